@@ -1,0 +1,3 @@
+Public Class Card
+
+End Class

@@ -1,0 +1,244 @@
+Imports RenraRia.Types
+
+Partial Public Class BASICResult
+    Implements RenraRia.Localization.ILocalizationResource
+
+#Region "Expression Result"
+
+    ''' <summary>
+    ''' a single 'Token' (a value -or- an operator) of the Expression
+    ''' </summary>
+    ''' <remarks></remarks>
+    Partial Private Class hl
+
+        Private Function efm() As Object
+            Try
+                Select Case Value
+                    Case qi.gdo("Jŋɇ") 'If
+                        If CBool(Child(0).Result) = True Then
+                            Return Child(2).Result
+                        Else
+                            Return Child(4).Result
+                        End If
+                    Case qi.gdo("@Ŋɓ") 'Chr
+                        Return Chr(CInt(Child(0).Result))
+                    Case qi.gdo("Bőɂ") 'Asc
+                        Return Asc(CStr(Child(0).Result))
+                    Case qi.gdo("GŖɇ͊ы՛")
+                        Return ASCIIZ(CStr(Child(0).Result))
+                    Case qi.gdo("") 'Replace
+                        Return Replace(CStr(Child(0).Result), CStr(Child(2).Result), CStr(Child(4).Result))
+                    Case qi.gdo("") 'FormatNumber
+                        Return FormatNumber(Child(0).Result, CInt(Child(2).Result))
+                    Case qi.gdo("Wŋɖ͌х") 'Round
+                        Return Math.Round(CDbl(Child(0).Result), CInt(Child(2).Result))
+                    Case qi.gdo("")
+                        Return efw()
+                    Case qi.gdo("")
+                        Return efx(CStr(Child(0).Result))
+                    Case qi.gdo("")
+                        Return efv()
+                    Case qi.gdo("")
+                        Dim m As Double = CDbl(Child(0).Result)
+                        Select Case m
+                            Case 0
+                                Return Math.Round(m, 1).ToString & qi.gdo("#")
+                            Case Is > 1
+                                Return Math.Round(m, 1).ToString & qi.gdo("#")
+                            Case Else
+                                Dim b As Bruch_INT
+                                If Child(0).Value = qi.gdo(".") Then
+                                    Try
+                                        b = New Bruch_INT(CInt(Child(0).Child(0).Value), CInt(Child(0).Child(1).Value))
+                                    Catch
+                                        b = New Bruch_INT(CDbl(Child(0).Result))
+                                    End Try
+                                Else
+                                    b = New Bruch_INT(CDbl(Child(0).Result))
+                                End If
+
+                                If m < 0.1 Then
+                                    Return qi.gdo("3Į") & Math.Round(1 / m, 0).ToString
+                                ElseIf b.Numerator > 1 Then
+                                    Return Math.Round(m, 2).ToString & qi.gdo("#")
+                                Else
+                                    Return qi.gdo("3Į") & Math.Round(1 / m, 0).ToString
+                                End If
+                        End Select
+                    Case qi.gdo("UŃɍ") 'Val
+                        Return Val(Child(0).Result)
+                    Case qi.gdo("GŊɌ͕"), qi.gdo("GŏɌ͆") 'CInt
+                        Return CInt(Child(0).Result)
+                    Case qi.gdo("GŇɀ͍") 'CDbl
+                        Return CDbl(Child(0).Result)
+                    Case qi.gdo("GŐɅ͏") 'CSng
+                        Return CSng(Child(0).Result)
+                    Case qi.gdo("GŐɖ͓") 'CStr
+                        Return CStr(Child(0).Result)
+                    Case qi.gdo("DŖɑ̓ј")
+                        Return ega()
+                    Case qi.gdo("VŔɏ͋ѕ") 'Split
+                        Return Split(CStr(Child(0).Result), CStr(Child(2).Result))
+                    Case qi.gdo("NŌɋ͏") 'Concat
+                        Dim Concat_text As String = qi.gdo("!")
+                        Select Case Child.Count
+                            Case 1
+                            Case 3
+                                Concat_text = CStr(Child(2).Result)
+                            Case Else
+                                AppFunctions.ProtokollAppendText(qi.gdo("") & _Parent.mv_BASIC & qi.gdo("") & Child.Count.ToString)
+                        End Select
+
+                        Try
+                            Dim H As Array = CType(Child(0).Result, Array)
+                            Select Case True
+                                Case TypeOf H Is String()
+                                    Return String.Join(Concat_text, CType(H, String()))
+                                Case TypeOf H Is Byte(), TypeOf H Is SByte(), TypeOf H Is Integer(), TypeOf H Is UInteger(), _
+                                            TypeOf H Is Short(), TypeOf H Is UShort(), TypeOf H Is Char()
+                                    Dim r(H.GetUpperBound(0)) As String
+                                    For m = 0 To H.GetUpperBound(0)
+                                        r(m) = CStr(H.GetValue(m))
+                                    Next
+                                    Return String.Join(Concat_text, r)
+                                Case TypeOf H Is Bruch()
+                                    Dim r(H.GetUpperBound(0)) As String
+                                    For m = 0 To H.GetUpperBound(0)
+                                        r(m) = CType(H, Bruch())(m).ToString
+                                    Next
+                                    Return String.Join(Concat_text, r)
+                                Case Else
+                                    Return Nothing
+                            End Select
+                        Catch
+                            Return Nothing
+                        End Try
+                    Case qi.gdo("")
+                        Return efo(TryCast(Child(0).Result, String()), CStr(Child(2).Result))
+                    Case qi.gdo("")
+                        Return efp(TryCast(Child(0).Result, String()), CStr(Child(2).Result))
+                    Case qi.gdo("CŌɂ͝Є") 'Contains
+                        Return CStr(Child(0).Result).ToLower.Contains(CStr(Child(2).Result).ToLower)
+                    Case qi.gdo("Cňɂ͑щ")
+                        Return efy()
+                    Case qi.gdo("Cņɋ͑щ")
+                        Return efz()
+                    Case qi.gdo("" & "€ő") 'TimeSerial
+                        Return TimeSerial(CInt(Child(0).Result), CInt(Child(2).Result), CInt(Child(4).Result))
+                    Case qi.gdo("CŏɌ͆") 'DateSerial
+                        Return DateSerial(CInt(Child(0).Result), CInt(Child(2).Result), CInt(Child(4).Result))
+                    Case qi.gdo("DŏɌ͆")
+                        Return egb()
+                    Case qi.gdo("")
+                        Return egc()
+                    Case qi.gdo("HņɄ͕") 'Links
+                        Return Left(CStr(Child(0).Result), CInt(Child(2).Result))
+                    Case qi.gdo("WōɄ͊ѕ") 'Rechts
+                        Return Right(CStr(Child(0).Result), CInt(Child(2).Result))
+                    Case qi.gdo("NŋɅ") 'Teil
+                        Select Case Child.Count
+                            Case 3
+                                Return Mid(CStr(Child(0).Result), CInt(Child(2).Result))
+                            Case Else
+                                Return Mid(CStr(Child(0).Result), CInt(Child(2).Result), CInt(Child(4).Result))
+                        End Select
+                    Case qi.gdo("Pőɋ͌") 'Trim
+                        Return Trim(CStr(Child(0).Result))
+                    Case qi.gdo("KŇə") 'Hex
+                        Return Hex(Child(0).Result)
+                    Case qi.gdo("" & "€Ő") 'IsNumeric
+                        Return IsNumeric(Child(0).Result)
+                    Case qi.gdo("ClearRecentDocuments")
+                        Return egl(Child(0).Result)
+                    Case qi.gdo("")
+                        Return egm()
+                    Case qi.gdo("")
+                        Return egn()
+                    Case qi.gdo("")
+                        Return egi(Child(0).Result, Child(2).Result)
+                    Case qi.gdo("")
+                        Return egh(Child(0).Result, Child(2).Result)
+                    Case qi.gdo("6rö")
+                        Dim Key As INI.Key
+                        Try
+                            Key = _Parent.mv_ExifTranslateTags.DefFile.Item(CStr(Child(0).Result), True).Item(CStr(Child(2).Result))
+                            If Key IsNot Nothing Then Return Key.Value
+                            If Child.Count = 5 Then
+                                Key = _Parent.mv_ExifTranslateTags.DefFile.Item(CStr(Child(0).Result), True).Item(CStr(Child(4).Result))
+                                If Key IsNot Nothing Then Return Key.Value
+                                Return CStr(Child(2).Result) & qi.gdo("") & CStr(Child(4).Result) & qi.gdo("(")
+                            Else
+                                Return CStr(Child(2).Result)
+                            End If
+                        Catch ex As NullReferenceException
+                            Return Nothing
+                        End Try
+                    Case qi.gdo("")
+                        Return efn()
+                    Case qi.gdo("") 'SPEED
+                        Return efr(2 ^ -CDbl(Child(0).Result))
+                    Case qi.gdo("") 'APERTURE
+                        Return FormatNumber(2 ^ (CDbl(Child(0).Result) / 2), 1)
+                    Case qi.gdo("")
+                        Return ege(Child(0).Result, Child(2).Result, Child(4).Result)
+                    Case qi.gdo("")
+                        Return egf(Child(0).Result, Child(2).Result, Child(4).Result, Child(6).Result)
+                    Case qi.gdo("")
+                        Return egg(Child(0).Result, Child(2).Result, Child(4).Result, Child(6).Result, Child(8).Result, Child(10).Result, Child(12).Result)
+                    Case qi.gdo("FŐɚ͒ф")
+                        Return egd()
+                    Case qi.gdo("")
+                        Return egj(Child(0).Result, Child(2).Result)
+                    Case qi.gdo("")
+                        Return egk(Child(0).Result, Child(2).Result)
+                    Case qi.gdo("")
+                        Return egp()
+                    Case qi.gdo("")
+                        Return efs(CUInt(Child(0).Result))
+                    Case qi.gdo("")
+                        Return efu(CStr(Child(0).Result), CInt(Child(2).Result))
+                    Case qi.gdo("")
+                        Dim i As Object = Child(0).Result
+                        Dim t As Object = Child(2).Result
+                        If Not IsArray(i) Then Return qi.gdo("") & _Resources(3) & qi.gdo("\")
+                        If Not IsNumeric(t) Then Return qi.gdo("") & _Resources(2) & qi.gdo("\")
+                        Dim m As Integer = CInt(t)
+                        If m > -1 AndAlso m < DirectCast(i, Array).Length Then Return DirectCast(i, Array).GetValue(m)
+                        Return qi.gdo("") & _Resources(1) & qi.gdo("\")
+                    Case qi.gdo("")
+                        Return eft(CUShort(Child(0).Result), CInt(Child(2).Result), CInt(Child(4).Result))
+                    Case qi.gdo("NŜɐ͎") 'SonyDecipher
+                        Return RenraRia.Picture.MakerNotes.SonyDecipher(CType(Child(0).Result, Byte()), CInt(Child(2).Result), CInt(Child(4).Result))
+                    Case qi.gdo("") 'SonyDecipher
+                        Return RenraRia.Picture.MakerNotes.SonyDecipher(CInt(Child(0).Result))
+                    Case qi.gdo("")
+                        Return efq()
+                    Case qi.gdo("CŏɌ͆")
+                        Return qi.gdo("")
+                    Case qi.gdo("Bŀɒ") 'Absolutwert
+                        Return Math.Abs(CDbl(Child(0).Result))
+                    Case qi.gdo("WŊɅ͏") 'Vorzeichen
+                        Return Math.Sign(CDbl(Child(0).Result))
+                    Case Else
+                        Return qi.gdo("") & Value & qi.gdo("8Ļ") & _Resources(4) & qi.gdo("\")
+                End Select
+            Catch ex As ApplicationException
+                Return Nothing
+            Catch ex As Exception
+                Dim mm As String = qi.gdo("")
+                For mo = 0 To Child.Count - 1
+                    mm = mm & qi.gdo(".ġ") & Child(mo).Type.ToString
+                    If Child(mo).Type = TokenType.Result Or Child(mo).Type = TokenType.Number Then
+                        mm = mm & qi.gdo(")") & Child(mo).Value & qi.gdo("(")
+                    End If
+                Next
+                Return qi.gdo("") & Value & qi.gdo("") & Mid(mm, 3) & qi.gdo("8Ļ") & ex.Message & qi.gdo("\")
+            End Try
+
+        End Function
+
+    End Class
+
+#End Region
+
+End Class

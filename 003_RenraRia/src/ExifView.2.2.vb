@@ -1,0 +1,5 @@
+Imports RenraRia.Framework.LanguageSupport
+
+Partial Public Class ExifView
+
+End Class

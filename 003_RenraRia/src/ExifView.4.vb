@@ -1,0 +1,215 @@
+Imports System.IO
+Imports System.Drawing.Imaging
+Imports System.Drawing
+Imports RenraRia.Dialog.Routinen.Conversion
+Imports RenraRia.Dialog
+Imports System.Windows.Forms
+Imports System.Runtime.InteropServices
+Imports RenraRia.Dialog.Routinen.Security
+Imports RenraRia.Dialog.Routinen
+Imports RenraRia.Dialog.Routinen.Windows.Shell
+Imports System.DirectoryServices
+Imports RenraRia.Dialog.Routinen.Graphics
+Imports System.Windows.Resources
+Imports RenraRia.Localization
+Imports RenraRia.Dialog.Routinen.Controls.Grid
+Imports RenraRia.Dialog.Routinen.Controls
+Imports RenraRia.Picture.Compress.Win_Specific
+Imports RenraRia.Picture.Compress.CommandLine
+Imports RenraRia.Dialog.Routinen.Windows.IO.Devices
+Imports RenraRia.Box
+Imports Microsoft.WindowsAPICodePack.Shell
+Imports Accord.Vision.Detection
+Imports System.Runtime.CompilerServices
+Imports RenraRia.Picture
+' ReSharper disable StringLiteralTypo
+' ReSharper disable CommentTypo
+' ReSharper disable LocalizableElement
+
+Partial Public Class ExifView
+    Implements ILocalizationResource
+
+    Public Sub View(ByVal h As RenraRia.Picture.Picture, Optional ByVal Open As Boolean = False, Optional ByVal m As Boolean = True)
+        mv_bExifInitial = False
+        _XMPFullImport = False
+        _XMP = Nothing
+        _Picture = h
+        _CurrentTiffObject = Nothing
+        While Not (h Is Nothing)
+            Select Case h.ImageType
+                Case RenraRia.Picture.Type.JPG
+                    Dim p As JPEG = DirectCast(h.SourceClass, JPEG)
+                    If _Page >= p.Pages Then
+                        _Page = p.Pages - 1
+                    End If
+                    _CurrentTiffObject = p.Page(_Page).ExifObject
+                    _CurrentTiffObject.UseEXIF3UTFTagTypes = ExifWriteSupport = ExifCharSet.UTF8
+                    If XMP.ConvertData.ImportExif AndAlso p.Page(_Page).HasXMP Then
+                        _XMP = New XMP.Document(p.Page(_Page).XMPData)
+                        Dim Converter As New XMP.ConvertToExif(_XMP)
+                        If _CurrentTiffObject Is Nothing Then
+                            _CurrentTiffObject = Converter.Export
+                            _XMPFullImport = True
+                        Else : _CurrentTiffObject.ImportLazyTags(Converter.Export)
+                        End If
+                        Converter = Nothing
+                    End If
+                    p = Nothing
+                Case Else
+                    _Page = 0
+                    _CurrentTiffObject = h.ExifObject
+                    _CurrentTiffObject.UseEXIF3UTFTagTypes = ExifWriteSupport = ExifCharSet.UTF8
+                    If XMP.ConvertData.ImportExif Then
+                        If _CurrentTiffObject Is Nothing OrElse _CurrentTiffObject?.IDName <> vbNullString Then
+                            If h.HasXMP Then
+                                _XMP = h.XMPDocument
+                                Dim Converter As New XMP.ConvertToExif(_XMP)
+                                If _CurrentTiffObject Is Nothing Then
+                                    _CurrentTiffObject = Converter.Export
+                                    _XMPFullImport = True
+                                Else : _CurrentTiffObject.ImportLazyTags(Converter.Export)
+                                End If
+                                Converter = Nothing
+                            End If
+                        End If
+                    End If
+            End Select
+            Exit While
+        End While
+        mv_TreeOpen = Open
+        mv_bDrawedMain = False
+        mv_bDrawedTree = False
+        mv_bDrawedDetail = False
+        ExifEdit = m
+        If _CurrentTiffObject Is Nothing Then
+            If m Then mv_ToolStrip.Items("1").Enabled = True Else mv_ToolStrip.Items("1").Enabled = False
+        Else
+            If _CurrentTiffObject.ExifExists Then mv_ToolStrip.Items("1").Enabled = False Else mv_ToolStrip.Items("1").Enabled = True
+        End If
+        If mv_cmdExifMainView.Checked Then Me.edg(_CurrentTiffObject)
+        If mv_cmdExifTreeView.Checked Then CreateTreeView()
+        If mv_cmdExifDetailView.Checked Then Me.edh(_CurrentTiffObject)
+    End Sub
+    Private Sub CreateTreeView()
+        While Not (_Picture Is Nothing)
+            If Not mv_bDrawedTree Then mv_bDrawedTree = True Else Exit While
+            Try
+                mv_TreeView.BeginUpdate()
+                mv_TreeView.Nodes.Clear()
+                Do While Not (_Picture Is Nothing)
+                    Dim t1 As TreeNode = mv_TreeView.Nodes.Add("", Path.GetFileName(_Picture.FileName))
+                    Select Case _Picture.ImageType
+                        Case RenraRia.Picture.Type.JPG
+                            Dim Picture As JPEG = DirectCast(_Picture.SourceClass, JPEG)
+                            Dim MPEntries As List(Of MPEntry) = Picture.MPOEntries
+                            For i As Integer = 0 To Picture.Pages - 1
+                                Dim Node As TreeNode = t1.Nodes.Add("MPO" & (i + 1).ToString, String.Format(_Resources(5), i + 1))
+                                Node.BackColor = Color.Goldenrod
+                                Node.ForeColor = Color.White
+                                Dim MPENode As TreeNode = Node.Nodes.Add(_Resources(6))
+                                Node.Expand()
+                                MPENode.BackColor = Color.DarkGoldenrod
+                                MPENode.ForeColor = Color.White
+                                If i < MPEntries.Count Then
+                                    MPENode = MPENode.Nodes.Add("", _Resources(7))
+                                    CreateMPOTreeView(MPENode, MPEntries(i))
+                                End If
+                                Dim IFDNode As TreeNode
+                                Dim p As JPEG = Picture.Page(i)
+                                CreateTreeView(MPENode, p.MPOStructure, i)
+                                MPENode.Collapse()
+                                IFDNode = Node.Nodes.Add("", "IFD")
+                                IFDNode.BackColor = Color.Yellow
+                                IFDNode.ForeColor = Color.Black
+                                CreateTreeView(IFDNode, p.ExifObject, i)
+                                IFDNode.Expand()
+                                p = Nothing
+                            Next
+                            Picture = Nothing
+                        Case Else
+                            CreateTreeView(t1, _CurrentTiffObject, -1)
+                    End Select
+                    If mv_TreeOpen Then t1.Expand()
+                    Try
+                        If Not String.IsNullOrEmpty(mv_ExifTreeKey) Then
+                            Dim tNode As TreeNode = FindFullTreeNodePath(mv_TreeView, mv_ExifTreeKey)
+                            mv_TreeView.SelectedNode = tNode
+                            tNode.Expand()
+                            tNode.EnsureVisible()
+                        End If
+                    Catch ex As Exception
+                    End Try
+                    Exit Do
+                Loop
+            Finally
+                mv_TreeView.EndUpdate()
+            End Try
+            Exit While
+        End While
+    End Sub
+    Public Function MPOEntryTypeCodeTranslation(ByVal MPTypeCode As RenraRia.Picture.MPTypeCode) As String
+        Select Case MPTypeCode
+            Case RenraRia.Picture.MPTypeCode.MultiViewImage
+                Return _Resources(8)
+            Case RenraRia.Picture.MPTypeCode.LargeThumbnailImageClass1
+                Return _Resources(9)
+            Case RenraRia.Picture.MPTypeCode.LargeThumbnailImageClass2
+                Return _Resources(10)
+            Case RenraRia.Picture.MPTypeCode.PanoramaImage
+                Return _Resources(11)
+            Case RenraRia.Picture.MPTypeCode.Disclosure
+                Return _Resources(12)
+            Case RenraRia.Picture.MPTypeCode.MultiFrameImage
+                Return _Resources(13)
+            Case RenraRia.Picture.MPTypeCode.Undefined
+                Return _Resources(14)
+            Case Else
+                Return MPTypeCode.ToString
+        End Select
+    End Function
+    Private Sub CreateMPOTreeView(ByVal ParentNode As TreeNode, ByVal MPEntry As MPEntry)
+        ' Add MPO picture detail
+        Dim EntryNode As TreeNode = ParentNode.Nodes.Add(_Resources(15))
+        EntryNode.BackColor = Color.Maroon
+        EntryNode.ForeColor = Color.White
+        EntryNode.Nodes.Add(String.Format(_Resources(16), MPEntry.FlagRepresentativeImage))
+        EntryNode.Nodes.Add(String.Format(_Resources(17), MPEntry.ImageDataFormat))
+        EntryNode.Nodes.Add(String.Format(_Resources(18), MPOEntryTypeCodeTranslation(MPEntry.MPTypeCode)))
+        EntryNode.Nodes.Add(String.Format(_Resources(19), MPEntry.ImageOffset))
+        EntryNode.Nodes.Add(String.Format(_Resources(20), MPEntry.ImageSize))
+        EntryNode.Nodes.Add(String.Format(_Resources(21), MPEntry.DependentParentImageFlag))
+        EntryNode.Nodes.Add(String.Format(_Resources(22), MPEntry.DependentChildImageFlag))
+        EntryNode.Nodes.Add(String.Format(_Resources(23), MPEntry.DependentImage1EntryNo))
+        EntryNode.Nodes.Add(String.Format(_Resources(24), MPEntry.DependentImage2EntryNo))
+    End Sub
+    Public Sub InitMainGrid()
+        With mv_MainGrid
+            With .Sections.Add("Section1", _Resources(32)).HeaderRow
+                .ForeColor = Color.Black
+                .BackColor = Color.White
+                .Text3D = Text3DDirection.LowerRight
+            End With
+            With .Sections.Add("Section2", _Resources(33)).HeaderRow
+                .ForeColor = Color.White
+                .BackColor = Color.Green
+                .Text3D = Text3DDirection.UpperLeft
+            End With
+            With .Sections.Add("Section3", "Section3").HeaderRow
+                .ForeColor = Color.White
+                .BackColor = Color.Maroon
+                .Text3D = Text3DDirection.UpperLeft
+            End With
+            With .Sections.Add("Section4", _Resources(34)).HeaderRow
+                .ForeColor = Color.White
+                .BackColor = Color.FromArgb(70, 70, 70)
+                .Text3D = Text3DDirection.UpperLeft
+            End With
+            With .Sections.Add("Section5", _Resources(35)).HeaderRow
+                .ForeColor = Color.Black
+                .BackColor = Color.Cyan
+                .Text3D = Text3DDirection.LowerRight
+            End With
+            .HideAllSection()
+        End With
+    End Sub
+End Class

@@ -1,0 +1,55 @@
+Namespace INI
+Public Class INISecurityException
+    Inherits Exception
+
+#Region "SPEC"
+    Sub New()
+        MyBase.New(FileBase.ResourceString(FileBase.ResourceIndex.ErrorSecurityBreakAccess))
+    End Sub
+
+    Sub New(h As String)
+        MyBase.New(h)
+    End Sub
+
+    Sub New(h As ErrObject)
+        ' Passing Nothing throws NullReferenceException here, before the base constructor runs.
+        MyBase.New(h.Description)
+        _ErrObject = h
+    End Sub
+
+    Sub New(h As String, m As ErrObject)
+        MyBase.New(h)
+        _ErrObject = m
+    End Sub
+
+    Sub New(h As String, m As Exception)
+        MyBase.New(h, m)
+    End Sub
+
+    Private _ErrObject As ErrObject
+
+    ''' <summary>
+    ''' Контейнер данных об ошибки VB.
+    ''' </summary>
+    ReadOnly Property ErrObject As ErrObject
+        Get
+            Return _ErrObject
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Возвращает True, если объект "ErrObject" требуется передать.
+    ''' </summary>
+    ReadOnly Property ContainsErrObject As Boolean
+        Get
+            ' True only for instances built by the two ErrObject constructors; the other overloads
+            ' leave the field Nothing.
+            Return Not _ErrObject Is Nothing
+        End Get
+    End Property
+
+
+#End Region
+
+End Class
+End Namespace

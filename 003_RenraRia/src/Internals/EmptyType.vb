@@ -1,0 +1,4 @@
+Namespace Internals
+Friend NotInheritable Class EmptyType
+End Class
+End Namespace

@@ -1,0 +1,52 @@
+Partial Public Class POI
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents tlpMaster As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents labPOIList As System.Windows.Forms.Label
+    Friend WithEvents grdPOIList As WPSectionGrid
+    Friend WithEvents btnPoiDelete As System.Windows.Forms.Button
+    Friend WithEvents btnPOIDn As System.Windows.Forms.Button
+    Friend WithEvents btnPOIUp As System.Windows.Forms.Button
+    Friend WithEvents labPOI As System.Windows.Forms.Label
+    Friend WithEvents txtPOI As System.Windows.Forms.TextBox
+    Friend WithEvents labLatitude As System.Windows.Forms.Label
+    Friend WithEvents labLongitude As System.Windows.Forms.Label
+    Friend WithEvents btnPOIAdd As System.Windows.Forms.Button
+    Friend WithEvents geoLatitude As GeoField
+    Friend WithEvents geoLongitude As GeoField
+    Friend WithEvents labHeight As System.Windows.Forms.Label
+    Friend WithEvents numHeight As System.Windows.Forms.NumericUpDown
+    Friend WithEvents labRadius As System.Windows.Forms.Label
+    Friend WithEvents numRadius As System.Windows.Forms.NumericUpDown
+    Friend WithEvents tlpButtons As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents btnApply As ColorButton
+    Friend WithEvents btnOK As ColorButton
+    Friend WithEvents btnCancel As ColorButton
+    Friend WithEvents btnImport As ColorButton
+    Friend WithEvents btnSectionAdd As System.Windows.Forms.Button
+    Friend WithEvents StatusStrip As System.Windows.Forms.StatusStrip
+    Friend WithEvents staProgress As System.Windows.Forms.ToolStripProgressBar
+    Private WithEvents tsbProgressAbort As System.Windows.Forms.ToolStripDropDownButton
+    Private WithEvents Status As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents tlpActionButtons As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents btnIPTCCity As ColorButton
+    Friend WithEvents btnIPTCKeyWords As ColorButton
+    Friend WithEvents ToolTip As System.Windows.Forms.ToolTip
+    Friend WithEvents chkAddWithDistance As System.Windows.Forms.CheckBox
+    Friend WithEvents btnFindGPS As ColorButton
+    Friend WithEvents grdContextMenu As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents tsmPriority As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents KeineToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents Sep1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents colPOI As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents GeoLatitudeColumn As RenraRia.Grid.GeoLatitudeColumn
+    Friend WithEvents GeoLongitudeColumn As RenraRia.Grid.GeoLongitudeColumn
+    Friend WithEvents colAltitude As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents colRadius As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents colPriority As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents labPriority As System.Windows.Forms.Label
+    Friend WithEvents cmbPriority As System.Windows.Forms.ComboBox
+    Friend WithEvents btnSetGPS As ColorButton
+    Friend WithEvents btnExport As ColorButton
+    Friend WithEvents btnReadGPS As ColorButton
+End Class

@@ -1,0 +1,52 @@
+Partial Class PictureInfo
+    Inherits System.Windows.Forms.UserControl
+
+    Private WithEvents scInfo As WPSplitContainer
+    Private WithEvents grdLeft As DataGridView
+    Private WithEvents grdRight As DataGridView
+    Private WithEvents pbThumbnail As PictureBox
+    Friend WithEvents DataGridViewTextBoxColumn3 As DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn4 As DataGridViewTextBoxColumn
+    Private WithEvents ToolTip As ToolTip
+    Private WithEvents tlpInfo As TableLayoutPanel
+    Private WithEvents labDPI As Label
+    Private WithEvents tlpLeftInfo As TableLayoutPanel
+    Friend WithEvents DataGridViewTextBoxColumn1 As DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn2 As DataGridViewTextBoxColumn
+    Private WithEvents HelpProvider As HelpProvider
+    Private WithEvents staFlash As System.Windows.Forms.TextBox
+    Private WithEvents staProgram As ExifComboBox
+    Private WithEvents staFNumber As ExifTextBox
+    Private WithEvents staExposure As ExifTextBox
+    Private WithEvents staMake As ExifTextBox
+    Private WithEvents staDateTime As System.Windows.Forms.TextBox
+    Private WithEvents staModel As ExifTextBox
+    Private WithEvents staDateTimeOriginal As System.Windows.Forms.TextBox
+    Private WithEvents staPrintSize As System.Windows.Forms.TextBox
+    Private WithEvents staSize As System.Windows.Forms.TextBox
+    Private WithEvents staFileTime As System.Windows.Forms.TextBox
+    Private WithEvents staFileSize As System.Windows.Forms.TextBox
+    Private WithEvents staEV As ExifTextBox
+    Private WithEvents staDPI As System.Windows.Forms.TextBox
+    Private WithEvents staFilePath As System.Windows.Forms.TextBox
+    Friend WithEvents ToolStripLeft As ToolStrip
+    Friend WithEvents ToolStripRight As ToolStrip
+    Private WithEvents staFocalLength As ExifTextBox
+    Friend WithEvents staExif As System.Windows.Forms.Label
+    Friend WithEvents staIPTC As System.Windows.Forms.Label
+    Friend WithEvents SplitLeft As System.Windows.Forms.SplitContainer
+    Friend WithEvents tsbIPTC As System.Windows.Forms.ToolStripButton
+    Friend WithEvents SplitRight As System.Windows.Forms.SplitContainer
+    Friend WithEvents grdExif As System.Windows.Forms.DataGridView
+    Friend WithEvents colDescription As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents colData As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents grdIPTC As System.Windows.Forms.DataGridView
+    Friend WithEvents DataGridViewTextBoxColumn5 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn6 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn7 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn8 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Private WithEvents btnLeftEdit As System.Windows.Forms.ToolStripButton
+    Private WithEvents btnRightEdit As System.Windows.Forms.ToolStripButton
+    Private WithEvents tsbExif As ToolStripButton
+    Private WithEvents staISO As ExifTextBox
+End Class

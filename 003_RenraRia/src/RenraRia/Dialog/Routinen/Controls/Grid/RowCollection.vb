@@ -1,0 +1,241 @@
+Namespace RenraRia.Dialog.Routinen.Controls.Grid
+''' <summary>
+''' Rows of one section, kept in the grid directly below its header row. In virtual mode a collapsed
+''' section keeps its rows only in this list, off the grid. Otherwise every row sits in the grid and
+''' collapsing only hides it.
+''' </summary>
+Public Class RowCollection
+	Implements ICollection(Of DataGridViewRow)
+
+	Protected _Section As Section
+	Protected _Rows As List(Of DataGridViewRow)
+
+
+	ReadOnly Property List As List(Of DataGridViewRow)
+		Get
+			Return _Rows
+		End Get
+	End Property
+
+
+	Public Sub New(h As Section)
+		_Rows = New List(Of DataGridViewRow)()
+		_Section = h
+	End Sub
+
+
+#Region "Listenelemente"
+	Default Public ReadOnly Property Item(h As Integer) As DataGridViewRow
+		Get
+			Return _Rows(h)
+		End Get
+	End Property
+#End Region ' Listenelemente
+
+
+#Region "Listenmethoden"
+	''' <summary>
+	''' The adding event runs first. A cancelled row reaches neither the list nor the grid.
+	''' </summary>
+	Public Sub Add(h As DataGridViewRow) Implements ICollection(Of DataGridViewRow).Add
+		Dim e As DataGridSectionEventArgs = New DataGridSectionEventArgs(_Section, h, Action.AddItem)
+		_Section.OnAddingItem(e)
+
+		If e.Cancel Then Return
+
+		_Rows.Add(h)
+		Dim hidx As SectionRow = _Section.HeaderRow
+
+		If hidx IsNot Nothing Then
+			' Count is read after the list grew, so this lands right after the last member.
+			' Example: header at 4 with two rows, count becomes 3, insert at 7.
+			Dim idx As Integer = hidx.Index + _Rows.Count
+
+			' A collapsed virtual section leaves the row out of the grid, so the row stays
+			' Visible.
+			If _Section.UseVirtualMode Then
+				If _Section.IsExpanded Then _Section.Grid.Rows.Insert(idx, h)
+				h.Visible = True
+			Else
+				_Section.Grid.Rows.Insert(idx, h)
+				h.Visible = _Section.IsExpanded
+			End If
+		End If
+
+		_Section.OnAddedItem(e)
+	End Sub
+
+
+	''' <summary>
+	''' Without a header row nothing is added and Nothing is returned.
+	''' </summary>
+	Public Function Add(ParamArray h() As Object) As DataGridViewRow
+		Dim hidx As SectionRow = _Section.HeaderRow
+
+		If hidx IsNot Nothing Then
+			Dim e As DataGridSectionEventArgs = New DataGridSectionEventArgs(_Section, Action.AddItem, h)
+			_Section.OnAddingItem(e)
+
+			If e.Cancel Then Return Nothing
+
+			' The count is read before adding, hence the +1.
+			Dim idx As Integer = _Section.HeaderRow.Index + _Rows.Count + 1
+
+			If (_Section.UseVirtualMode AndAlso Not _Section.IsExpanded) Then
+				Dim r As DataGridViewRow = New DataGridViewRow() : Dim cell As DataGridViewCell
+
+				' Cell i is cloned from column i's template, so more values than columns throws.
+				For i As Integer = 0 To h.GetUpperBound(0)
+					cell = _Section.Grid.Columns(i).CellTemplate.Clone()
+					cell.Value = h.GetValue(i)
+
+					r.Cells.Add(cell)
+				Next
+
+				r.Visible = True
+				_Rows.Add(r)
+
+				Return r
+			Else
+				With _Section.Grid.Rows
+					.Insert(idx, h)
+					_Rows.Add(.Item(idx))
+					.Item(idx).Visible = _Section.IsExpanded
+				End With
+
+				_Section.OnAddedItem(e)
+
+				Return _Section.Grid.Rows(idx)
+			End If
+		End If
+
+		Return Nothing
+	End Function
+
+
+	Public Sub Insert(h As Integer, m As DataGridViewRow)
+		Dim e As DataGridSectionEventArgs = New DataGridSectionEventArgs(_Section, m, Action.AddItem)
+		_Section.OnAddingItem(e)
+
+		If e.Cancel Then Return
+
+		_Rows.Insert(h, m)
+		Dim hidx As SectionRow = _Section.HeaderRow
+
+		If hidx IsNot Nothing Then
+			' h counts from the first row below the header: h = 0 inserts directly under it.
+			Dim idx As Integer = _Section.HeaderRow.Index + h + 1
+
+			If _Section.UseVirtualMode Then
+				If _Section.IsExpanded Then _Section.Grid.Rows.Insert(idx, m)
+				m.Visible = True
+			Else
+				_Section.Grid.Rows.Insert(idx, m)
+				m.Visible = _Section.IsExpanded
+			End If
+		End If
+
+		_Section.OnAddedItem(e)
+	End Sub
+
+
+	Public Sub Insert(h As Integer, ParamArray m() As Object)
+		Dim hidx As SectionRow = _Section.HeaderRow
+
+		If hidx IsNot Nothing Then
+			Dim e As DataGridSectionEventArgs = New DataGridSectionEventArgs(_Section, Action.AddItem, m)
+			_Section.OnAddingItem(e)
+
+			If e.Cancel Then Exit Sub
+
+			Dim idx As Integer = _Section.HeaderRow.Index + h + 1
+
+			If (_Section.UseVirtualMode AndAlso Not _Section.IsExpanded) Then
+				Dim r As DataGridViewRow = New DataGridViewRow() : Dim cell As DataGridViewCell
+
+				For i As Integer = 0 To m.GetUpperBound(0)
+					cell = _Section.Grid.Columns(i).CellTemplate.Clone()
+					cell.Value = m.GetValue(i)
+
+					r.Cells.Add(cell)
+				Next
+
+				r.Visible = True
+				_Rows.Insert(h, r)
+			Else
+				Dim flw As DataGridViewRowCollection = _Section.Grid.Rows
+				flw.Insert(idx, m)
+				_Rows.Insert(h, flw(idx))
+				flw(idx).Visible = _Section.IsExpanded
+				flw = Nothing
+			End If
+
+			_Section.OnAddedItem(e)
+		End If
+	End Sub
+
+
+	Public Function IndexOf(h As DataGridViewRow) As Integer
+		Return _Rows.IndexOf(h)
+	End Function
+
+
+	Public Sub Clear() Implements ICollection(Of DataGridViewRow).Clear
+		' Rows of a collapsed virtual section are not in the grid, so only the list is emptied.
+		If (Not _Section.UseVirtualMode OrElse _Section.IsExpanded) Then
+			With _Section.Grid.Rows
+				For i As Integer = _Rows.Count - 1 To 0 Step -1
+					' Index -1 marks a row that is not in the grid.
+					If _Rows.Item(i).Index > -1 Then .Remove(_Rows(i))
+				Next
+			End With
+		End If
+
+		_Rows.Clear()
+	End Sub
+
+
+	Public Function Contains(h As DataGridViewRow) As Boolean Implements ICollection(Of DataGridViewRow).Contains
+		Return _Rows.Contains(h)
+	End Function
+
+
+	Public Sub CopyTo(h() As DataGridViewRow, m As Integer) Implements ICollection(Of DataGridViewRow).CopyTo
+		_Rows.CopyTo(h, m)
+	End Sub
+
+
+	ReadOnly Property Count As Integer Implements ICollection(Of DataGridViewRow).Count
+		Get
+			Return _Rows.Count
+		End Get
+	End Property
+
+
+	ReadOnly Property IsReadOnly As Boolean Implements ICollection(Of DataGridViewRow).IsReadOnly
+		Get
+			Return False
+		End Get
+	End Property
+
+
+	Public Function Remove(h As DataGridViewRow) As Boolean Implements ICollection(Of DataGridViewRow).Remove
+		' The grid is touched only where section rows live in it; the result reports the list
+		' removal.
+		If (Not _Section.UseVirtualMode OrElse _Section.IsExpanded) Then _Section.Grid.Rows.Remove(h)
+
+		Return _Rows.Remove(h)
+	End Function
+
+
+	Public Function GetEnumerator() As IEnumerator(Of DataGridViewRow) Implements IEnumerable(Of DataGridViewRow).GetEnumerator
+		Return _Rows.GetEnumerator()
+	End Function
+
+
+	Public Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+		Return _Rows.GetEnumerator()
+	End Function
+#End Region ' Listenmethoden
+End Class
+End Namespace

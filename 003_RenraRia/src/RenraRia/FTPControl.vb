@@ -1,0 +1,358 @@
+Imports System.ComponentModel
+Imports System.Data
+Imports System.IO
+Imports System.Runtime.Serialization
+Imports System.Threading
+Imports My.Resources
+Imports RenraRia
+Imports RenraRia.ExifTool
+Imports RenraRia.FTP
+Imports RenraRia.FTPRoutinen
+Imports RenraRia.Picture
+Imports RenraRia.Types
+Imports RenraRia.Visual
+Imports RenraRia.Windows.CtxMenu
+Imports RenraRia.Windows.FS
+Imports Controls = RenraRia.Localization.Localization.Controls
+
+Namespace RenraRia
+Partial Public Class FTPControl
+    Inherits UserControl
+
+    Private Class jj
+        Private _Uri As Uri
+
+        Public Sub New(findUri As Uri)
+            _Uri = findUri
+        End Sub
+
+        Public Function PicInfoFindByUri(info As jf) As Boolean
+            Return info.Uri.Equals(_Uri)
+        End Function
+    End Class
+
+    Partial Private Class jf
+        Implements IDisposable
+
+        Public Image As Image
+        Public Infos As List(Of Tuple(Of String, String))
+
+        Private _Stream As FTPBufferedReadFileStream
+        Private _Thread As Thread
+        Private _FileName As String
+        Private _Uri As Uri
+        Private _Credentials As Net.NetworkCredential
+        Private _UseSSL As Boolean
+        Private _IsDisposed As Boolean
+
+        Private Sub fds()
+            Try
+                _Stream = New FTPBufferedReadFileStream(_Uri, _Credentials, _UseSSL)
+            Catch
+                RaiseEvent InfoError(Me, _FileName)
+                Exit Sub
+            End Try
+
+            Dim pic As Picture.Picture = Nothing
+            Try
+                Dim extension As String
+                With _Uri
+                    _FileName = IO.Path.GetFileName(.AbsoluteUri)
+                    extension = IO.Path.GetExtension(.AbsoluteUri).ToLower
+                End With
+                Dim fileName As String = _FileName
+                If fileName.Contains(Decoder.d("$")) Then
+                    Dim parts As String() = fileName.Split("%"c)
+                    For i As Integer = 1 To parts.GetUpperBound(0)
+                        parts(i) = String.Concat(Chr(CInt(String.Concat(Decoder.d("$ŉ"), parts(i).Substring(0, 2)))), parts(i).Substring(2))
+                    Next
+                    fileName = String.Join(Decoder.d(""), parts)
+                End If
+                If fileName.Contains(Decoder.d("Â")) Then _
+                    fileName = System.Text.Encoding.UTF8.GetString(System.Text.Encoding.Default.GetBytes(fileName))
+                Infos.Add(New Tuple(Of String, String)(Decoder.d("Kťɮͧл"), fileName))
+
+                Select Case extension
+                    Case Decoder.d("*ũɲͦ")
+                        Dim jpeg As New FastJPEG(_Stream, _FileName)
+                        pic = New Picture.Picture(jpeg, Picture.Type.FASTJPEG)
+                    Case Decoder.d("*ũɲͲ")
+                        Dim jpeg As New FastJPEG(_Stream, _FileName)
+                        pic = New Picture.Picture(jpeg, Picture.Type.FASTJPS)
+                    Case Decoder.d("*Ůɲͮ")
+                        Dim jpeg As New FastJPEG(_Stream, _FileName)
+                        pic = New Picture.Picture(jpeg, Picture.Type.FASTMPO)
+                    Case Decoder.d("*Űɱͨ")
+                        Dim jpeg As New FastJPEG(_Stream, _FileName)
+                        pic = New Picture.Picture(jpeg, Picture.Type.FASTSSI)
+                    Case Decoder.d("+Űɪͤѧ")
+                        Dim tiff As New FastTIFF(_Stream, _FileName, Decoder.d("PŪɤͧ"))
+                        pic = New Picture.Picture(tiff, Picture.Type.FASTTIFF)
+
+                    ' Non-metadata, but supported file extentions:
+                    Case Decoder.d("*Ťɫͧ"), Decoder.d("*ųɬͦ")
+                        Image = Drawing.Image.FromStream(_Stream)
+                        Infos.Add(New Tuple(Of String, String)(Decoder.d(""), String.Concat(Image.Width, Decoder.d("y"), Image.Height)))
+                        Try
+                            _Stream.Close()
+                            _Stream.Dispose()
+                        Catch
+                            ' do ignore
+                        Finally
+                            _Stream = Nothing
+                        End Try
+                        Exit Sub
+                    Case Else
+                        Exit Sub
+                End Select
+                If pic IsNot Nothing AndAlso pic.ImageType > 0 Then
+                    Image = pic.Thumbnail
+                    If Image Is Nothing AndAlso _Stream.Length < 150000 Then
+                        _Stream.Position = 0
+                        Image = New Bitmap(_Stream)
+                    End If
+                End If
+                Infos.Add(New Tuple(Of String, String)(Decoder.d(""), String.Concat(pic.Width, Decoder.d("y"), pic.Height)))
+                If pic.HasExif(False) Then
+                    With pic.FastExifObject.Page(0)
+                        If .TagExists(ExifTag.ExifOffset) Then
+                            With .Value(ExifTag.ExifOffset, True, -1)(0)
+                                Dim tagValue As Object = .Value(ExifTag.ExifISOSpeedRatings)
+                                If tagValue IsNot Nothing Then _
+                                    Infos.Add(New Tuple(Of String, String)(Decoder.d("MŐɍ̻"), FormatTagValue(tagValue)))
+                                tagValue = .Value(ExifTag.ExifFNumber)
+                                If tagValue IsNot Nothing Then _
+                                    Infos.Add(New Tuple(Of String, String)(Decoder.d(""), String.Concat(Decoder.d("dĮ"), FormatTagValue(Math.Round(DirectCast(tagValue, Bruch).ToDouble, 1)))))
+                                tagValue = .Value(ExifTag.ExifFocalLength)
+                                If tagValue IsNot Nothing Then _
+                                    Infos.Add(New Tuple(Of String, String)(Decoder.d(""), String.Concat(FormatTagValue(Math.Round(DirectCast(tagValue, Bruch).ToDouble, 2)), Decoder.d("#ůɬ"))))
+                                tagValue = .Value(ExifTag.ExifFocalLengthIn35mmFilm)
+                                If tagValue IsNot Nothing Then _
+                                    Infos.Add(New Tuple(Of String, String)(Decoder.d(""), String.Concat(FormatTagValue(tagValue), Decoder.d("#ůɬ"))))
+                                tagValue = .Value(ExifTag.ExifExposureTime)
+                                If tagValue IsNot Nothing Then _
+                                    Infos.Add(New Tuple(Of String, String)(Decoder.d(""), String.Concat(FormatTagValue(tagValue), Decoder.d("""Ų"))))
+                            End With
+                        End If
+                    End With
+                End If
+            Catch ex As Exception
+                Infos.Add(New Tuple(Of String, String)(Decoder.d(""), ex.Message))
+            Finally
+                Thread.BeginCriticalRegion()
+                Try
+                    If pic IsNot Nothing Then
+                        pic.Dispose()
+                    ElseIf _Stream IsNot Nothing Then
+                        _Stream.Dispose()
+                    End If
+                Catch
+                    ' do ignore
+                Finally
+                    pic = Nothing
+                    _Stream = Nothing
+                End Try
+                RaiseEvent InfoReady(Me, _FileName)
+                Thread.EndCriticalRegion()
+            End Try
+        End Sub
+
+        Private Function FormatTagValue(value As Object) As String
+            If value Is Nothing Then
+                Return Decoder.d("")
+            ElseIf TypeOf value Is Array Then
+                Dim items As Array = value
+                Dim texts(items.GetUpperBound(0)) As String
+                For i As Integer = 0 To items.GetUpperBound(0)
+                    Dim item As Object = items.GetValue(i)
+                    If item Is Nothing Then
+                        texts(i) = Decoder.d("")
+                    ElseIf TypeOf item Is Bruch Then
+                        texts(i) = DirectCast(item, Bruch).ToString(True)
+                    Else
+                        texts(i) = item
+                    End If
+                Next
+                Return String.Join(Decoder.d("-"), texts)
+            ElseIf TypeOf value Is Bruch Then
+                Return DirectCast(value, Bruch).ToString(True)
+            Else
+                Return value
+            End If
+        End Function
+
+        Protected Overridable Sub Dispose(disposing As Boolean)
+            If _IsDisposed Then Exit Sub
+
+            ' If disposing = True, dispose all managed resources.
+            If disposing Then
+                Try
+                    If _Thread.IsAlive Then
+                        _Thread.Abort()
+                    End If
+                Catch
+                    ' do ignore
+                Finally
+                    _Thread = Nothing
+                End Try
+                Try
+                    If Image IsNot Nothing Then _
+                        Image.Dispose()
+                Catch
+                    ' do ignore
+                Finally
+                    Image = Nothing
+                End Try
+                Infos.Clear()
+                Infos = Nothing
+                _IsDisposed = True
+            End If
+        End Sub
+
+        Public ReadOnly Property IsDisposed As Boolean
+            Get
+                Return _IsDisposed
+            End Get
+        End Property
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            ' Call the protected Dispose(disposing As Boolean) routine.
+            Dispose(True)
+
+            GC.SuppressFinalize(Me)
+        End Sub
+
+        Public Delegate Sub InfoErrorEventHandler(p0 As jf, p1 As String)
+        Public Delegate Sub InfoReadyEventHandler(p0 As jf, p1 As String)
+
+    End Class
+
+
+    Public Class FTPControlException
+        Inherits Exception
+
+        Public Enum FTPErrorCode
+            SerializationInfo = -3
+            InnerException = -2
+            UnKnown = -1
+            [Nothing] = 0
+            SourceControlException = 1
+            eMailAddressNotValid
+            INIPropertyClassNotValid
+        End Enum
+
+        Private _Code As FTPErrorCode
+
+        Public Sub New()
+            MyBase.New()
+            _Code = FTPErrorCode.UnKnown
+        End Sub
+
+        Public Sub New(ByVal message As String)
+            MyBase.New(message)
+            _Code = FTPErrorCode.UnKnown
+        End Sub
+
+        Public Sub New(ByVal message As String, exCode As FTPErrorCode)
+            MyBase.New(message)
+            _Code = exCode
+        End Sub
+
+        Public Sub New(ByVal message As String, ByVal inner As Exception)
+            MyBase.New(message, inner)
+            _Code = FTPErrorCode.InnerException
+        End Sub
+
+        Public Sub New(ByVal message As String, ByVal inner As Exception, exCode As FTPErrorCode)
+            MyBase.New(message, inner)
+            _Code = exCode
+        End Sub
+
+        Public Sub New(info As SerializationInfo, context As StreamingContext)
+            MyBase.New(info, context)
+            _Code = FTPErrorCode.SerializationInfo
+        End Sub
+
+        Public ReadOnly Property ErrCode As FTPErrorCode
+            Get
+                Return _Code
+            End Get
+        End Property
+
+    End Class
+
+    Public Enum ResourceIndex
+        StateNotConnected
+        StateUpdateDirList
+        StateDrawState
+        StateReadDirectory
+        StateErrorReadDirectory
+        StateDirectory
+        StateFile
+        StateReady
+        MsgBoxReadFTPDirsTitle
+        MsgBoxReadFTPDirTitle
+        MessageEMailInvalid
+        MessageConnectionFailed
+        MessageServerExpectedSSL
+        MessageServerExpectedNoSSL
+        MsgBoxFTPCheckDirectoryTitle
+        MsgBoxAskFilesDeleteFromServer
+        MsgBoxStateFilesDeleted
+        MsgBoxDeleteDirTitle
+        MsgBoxAskDirectoryDeleteFromServer
+        MsgBoxDirectoryDeleted
+        MsgBoxErrorDeleteDirectoryFailed
+        MsgBoxMustBeUniqueProfileName
+        MsgBoxProfileNameInvalidChars
+        MsgBoxServerUserAndPasswordCouldNotEmpty
+        MsgBoxProfilNameAlreadyExists
+        MsgBoxAskDeleteProfile
+        BtnConnectText
+        BtnConnectToolTipText
+        BtnDisConnectText
+        BtnDisConnectToolTipText
+        MsgBoxAskToSaveDownloadJobs
+        MsgBoxFTPCloseTitle
+        StateMoveTo
+        MsgBoxErrorMoveFileNotFound
+        MsgBoxErrorMoveDirectoryNotFound
+        MsgBoxAskMoveCountinue
+        MsgBoxSource
+        MsgBoxDestination
+        MsgBoxJobIsCanceled
+        FolderBrowserDescriptionSave
+        MsgBoxRenameTitle
+        txtNewFolder
+        txtNewFTPFolder
+        MsgBoxAskSaveJobState
+        MsgBoxAskSaveJobStateHelp
+        txtUploadDestination
+        txtUpload
+        txtFTPOffline
+        ToolTipBrokenJobs
+        ToolTipBrokenJob
+        MsgBoxCopyOfPathFailedTitle
+        MsgBoxCopyOfPathFailed
+        [Continue]
+    End Enum
+
+    Public Delegate Sub DelegateSubBoolean(p0 As Boolean)
+
+    Public Delegate Sub RefreshFileSystemEventHandler()
+
+    Private Delegate Sub iv(Text As String)
+    Private Delegate Sub iw()
+    Private Delegate Sub ix(p0 As List(Of FTPListItem), p1 As TreeNode, p2 As String)
+    Private Delegate Function iy(Files() As String) As Boolean
+    Private Delegate Function iz() As TreeNode
+    Private Delegate Function ja(p0 As Integer) As TreeNode
+    Private Delegate Sub jb(p0 As ListViewItem, p1 As ProgressBar, p2 As Label)
+    Private Delegate Sub jc(p0 As FtpState)
+    Private Delegate Sub jd()
+    Private Delegate Sub je(p0 As Boolean)
+    Private Delegate Function jg() As ListViewItem
+    Private Delegate Function jh() As TreeNode
+    Private Delegate Sub ji(p0 As Integer)
+End Class
+End Namespace

@@ -1,0 +1,75 @@
+Namespace Search
+Public Class IPTCGMT
+    Inherits IPTCDateTimeDefinitionMaster
+    ''' <summary>
+    ''' Whole-hour offset in -23..23, e.g. 5 gives "*0500" and -5 gives "-0500".
+    ''' </summary>
+    Public Sub New(ByVal m As Integer)
+        Select Case m
+            Case Is < -23, Is > 23
+                mv_Value = ".Ĵȳ̲б"
+            Case Else
+                With Me
+                    .mv_Value = m.ToString("00") & "00"
+                End With
+        End Select
+        If mv_Value.Length = 4 Then
+            mv_Value = "*" & mv_Value
+        End If
+    End Sub
+    ''' <summary>
+    ''' One or two characters are hours: "-5" gives "-0500" through Right(..., 5). Four digits get
+    ''' "*", five are kept, and anything else becomes empty.
+    ''' </summary>
+    Public Sub New(ByVal m As String)
+        If IsNumeric(m) Then
+            Select Case m.Length
+                Case 1 To 2
+                    mv_Value = Right("*" & CInt(m).ToString("00") & "00", 5)
+                Case 4
+                    mv_Value = "*" & m
+                Case 5
+                    mv_Value = m
+                Case Else
+                    mv_Value = ""
+            End Select
+        Else
+            mv_Value = ""
+        End If
+
+
+    End Sub
+
+
+    Public Overrides Function Test(ByVal h As Object) As Boolean
+        Try
+            If TypeOf (h) Is String Then
+                ' Compares the five characters after HHMMSS as plain text. A string shorter than
+                ' seven characters yields "", which matches an empty mv_Value.
+                Return mv_Value = Mid(CStr(h), 7, 5)
+            ElseIf TypeOf (h) Is Date Then
+                Return True
+            End If
+        Catch
+
+        End Try
+        Return False
+    End Function
+
+    Public Overrides Function ToString() As String
+        Try
+            ' "*0230" shows as "*02:30". A value under five characters throws and is shown
+            ' unchanged.
+            Return _Resources(9) & "8ġ" & mv_Value.Substring(0, 3) & ":" & mv_Value.Substring(3, 2)
+        Catch ex As Exception
+            Return _Resources(9) & "8ġ" & mv_Value
+        End Try
+
+    End Function
+    Public Overrides ReadOnly Property Value As String
+        Get
+            Return _Resources(9) & "<" & mv_Value
+        End Get
+    End Property
+End Class
+End Namespace

@@ -1,0 +1,39 @@
+Namespace Search
+Public Class IPTCMinute
+    Inherits IPTCDateTimeDefinitionMaster
+    Private mv_Minute As Integer
+    ''' <summary>
+    ''' The minute is stored as a number for Test and as two-digit text for Value.
+    ''' </summary>
+    Public Sub New(ByVal i As Integer)
+        mv_Minute = i
+        mv_Value = i.ToString("00")
+    End Sub
+    Public Overrides Function Test(ByVal h As Object) As Boolean
+        Try
+            If TypeOf (h) Is String Then
+                ' Reads characters 3–4 of an HHMMSS time. Short or non-numeric text throws and
+                ' ends as False.
+                Return mv_Minute = CInt(Mid(CStr(h), 3, 2))
+            ElseIf TypeOf (h) Is Date Then
+                Return mv_Minute = CDate(h).Minute
+            End If
+        Catch
+
+        End Try
+        Return False
+    End Function
+    Public Overrides Function ToString() As String
+        Return _Resources(7) & "8ġ" & mv_Minute.ToString("00")
+    End Function
+    ''' <summary>
+    ''' Value puts a resource label and "&lt;" before the digits, unlike the inherited Value.
+    ''' </summary>
+    Public Overrides ReadOnly Property Value As String
+        Get
+            Return _Resources(7) & "<" & mv_Value
+        End Get
+    End Property
+
+End Class
+End Namespace

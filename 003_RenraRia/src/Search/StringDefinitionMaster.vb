@@ -1,0 +1,63 @@
+Namespace Search
+''' <summary>
+''' Base for text criteria. Test compares hash codes, so subclasses must set _HashCode from
+''' mv_Value.
+''' </summary>
+Public MustInherit Class StringDefinitionMaster
+    Inherits SearchMaster
+    Implements SearchDefinition
+    Protected mv_Value As String = ""
+    Protected _HashCode As Integer
+    Protected mv_Compare As CompareMethod = CompareMethod.Text
+    Public Overridable Function Test(ByVal h As Object) As Boolean Implements SearchDefinition.Test
+        Select Case mv_Compare
+            Case CompareMethod.Binary
+                If TypeOf (h) Is String Then
+                    Return _HashCode = CStr(h).GetHashCode
+                ElseIf TypeOf (h) Is String() Then
+                    Dim hh() As String = h
+                    For i = 0 To hh.Length - 1
+                        Dim hhh = hh(i)
+                        If _HashCode = hhh.GetHashCode Then
+                            Return True
+                        End If
+                    Next
+                    Return False
+                Else
+                    Return False
+                End If
+            ' The candidate is lower-cased before hashing, so a case-insensitive match needs
+            ' _HashCode taken from lower-cased text.
+            Case CompareMethod.Text
+                If TypeOf (h) Is String Then
+                    Return _HashCode = CStr(h).ToLower.GetHashCode
+                ElseIf TypeOf (h) Is String() Then
+                    Dim hh() As String = h
+                    For i = 0 To hh.Length - 1
+                        Dim hhh = hh(i).ToLower
+                        If _HashCode = hhh.GetHashCode Then
+                            Return True
+                        End If
+                    Next
+                    Return False
+                Else
+                    Return False
+                End If
+        End Select
+        ' Reached only for a compare mode other than Binary or Text.
+        Return False
+    End Function
+
+    Public Overrides Function ToString() As String
+        With Me
+            Return .GetType.Name & "8ġ" & mv_Value
+        End With
+    End Function
+
+    Public Overridable ReadOnly Property Value As String Implements SearchDefinition.Value
+        Get
+            Return mv_Value
+        End Get
+    End Property
+End Class
+End Namespace

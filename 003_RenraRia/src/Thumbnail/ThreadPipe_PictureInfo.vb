@@ -1,0 +1,260 @@
+Namespace Thumbnail
+Public Class ThreadPipe_PictureInfo
+    Inherits RenraRia.Threading.ThreadWrapperBase
+    Implements IDisposable
+
+    Public Delegate Sub AbortEventHandler(FileInfo As RenraRia.File.FileInfo, p1 As Date)
+    Public Event InfoReady(FileInfo As RenraRia.File.FileInfo, p1 As Integer, p2 As Date, p3 As PictureInfo)
+    Public Event Abort As AbortEventHandler
+    Public Delegate Sub ErrorEventHandler(p0 As String, p1 As Integer, p2 As Date, p3 As ErrCode, p4 As PictureInfo)
+    Public Event [Error] As ErrorEventHandler
+    Public Delegate Sub IsReadyEventHandler()
+    Public Event IsReady As IsReadyEventHandler
+
+    Public Property FileInfo As RenraRia.File.FileInfo
+
+    Public Property Index As Integer
+
+    Public Property oGUID As Date
+
+#Disable Warning BC42105 ' Funktion leitet nicht alle Codepfade ab
+    Public Delegate Function CacheGetFile(ByRef p0 As Integer, ByRef p1 As Date) As RenraRia.File.FileInfo
+    Public Delegate Sub CacheRemove(p0 As String, p1 As Date)
+#Enable Warning BC42105 ' Funktion leitet nicht alle Codepfade ab
+
+    Public Enum ErrCode As Integer
+        NoError = 0
+        [Error] = 1
+        FileNotNamed = 2
+        FileInUse = 3
+        FileNotSupported = 4
+    End Enum
+    Public Delegate Function GetPictureInfo(p0 As String) As PictureInfo
+    Public Delegate Sub PictureInfoAdd(p0 As String, p1 As PictureInfo)
+
+    Public Property IsStopped As Boolean = True
+
+    Private _CacheGetFile As CacheGetFile
+    Private _CacheRemove As CacheRemove
+    Private _GetPictureInfo As GetPictureInfo
+    Private _PictureInfoAdd As PictureInfoAdd
+
+    Private _EmptyTimeAlive As Integer = 2
+    Private _Priority As Threading.ThreadPriority = Threading.ThreadPriority.Highest
+    Private _dLeerlaufEnde As Date
+    Private _TimeOutTime As Date
+
+    Private _TimeOut As Integer
+
+    Public ReadOnly Property TimeOutTime As Date
+        Get
+            Return Me._TimeOutTime
+        End Get
+    End Property
+
+    Property TimeOut As Integer
+        Get
+            Return Me._TimeOut
+        End Get
+        Set(value As Integer)
+            Me._TimeOut = value
+        End Set
+    End Property
+
+    Public Sub New(ByVal p0 As PictureInfoAdd, ByVal p1 As GetPictureInfo, ByVal p2 As CacheGetFile, ByVal p3 As CacheRemove)
+        _PictureInfoAdd = p0
+        _GetPictureInfo = p1
+        _CacheGetFile = p2
+        _CacheRemove = p3
+        ' Kill does nothing until the first StartTask has run.
+        _IsCompleted = True
+
+    End Sub
+
+    Public Overrides Sub Start()
+        ' A new thread is created only when none exists, the old one has ended or a stop was
+        ' requested. Otherwise the running worker just gets another idle window.
+        If Thread Is Nothing OrElse Not (Thread.IsAlive) OrElse IsStopped Then
+            Thread = New Threading.Thread(AddressOf StartTask)
+            Thread.CurrentCulture = My.Application.Culture
+            Thread.Start()
+        Else
+            _dLeerlaufEnde = Now.AddSeconds(_EmptyTimeAlive)
+        End If
+
+    End Sub
+
+    Public Overloads Sub Start(ByVal p1 As Threading.ThreadPriority)
+        _Priority = p1
+        If Thread Is Nothing OrElse Not (Thread.IsAlive) OrElse IsStopped Then
+            Thread = New Threading.Thread(AddressOf StartTask)
+            Thread.CurrentCulture = My.Application.Culture
+            Thread.Priority = _Priority
+            Thread.Start()
+        Else
+            _dLeerlaufEnde = Now.AddSeconds(_EmptyTimeAlive)
+            ' The thread may end between the check and this call, so a failure to set the priority
+            ' is ignored.
+            Try
+                Thread.Priority = p1
+            Catch ex As Exception
+            End Try
+        End If
+    End Sub
+
+    Public Overrides Sub [Stop]()
+        IsStopped = True
+    End Sub
+
+    Public Property Priority As Threading.ThreadPriority
+        Get
+            Return Me._Priority
+        End Get
+        Set(value As Threading.ThreadPriority)
+            Me._Priority = value
+            Try
+                If Thread.IsAlive Then Thread.Priority = _Priority
+            Catch ex As Exception
+            End Try
+        End Set
+    End Property
+
+    Public Property EmptyTimeAlive As Integer
+        Get
+            Return Me._EmptyTimeAlive
+        End Get
+        Set(value As Integer)
+            ' Negative values become 5 seconds. Zero is kept, so the worker ends after the first
+            ' empty poll.
+            If value < 0 Then
+                _EmptyTimeAlive = 5
+            Else
+                _EmptyTimeAlive = value
+            End If
+        End Set
+    End Property
+
+    Protected Overrides Sub StartTask()
+        _IsCompleted = False
+        IsStopped = False
+        Try
+            ' Set once per thread start. TimeOut = 30 gives a TimeOutTime 30 seconds after the
+            ' start.
+            _TimeOutTime = Now.AddSeconds(TimeOut)
+
+            Do Until IsStopped
+                ' The idle window restarts after every processed file. With EmptyTimeAlive = 2 the
+                ' worker polls every 50 ms, about 40 times, before it ends.
+                _dLeerlaufEnde = Now.AddSeconds(_EmptyTimeAlive)
+                Do
+                    Try
+                        ' Checked on every poll so a disposed worker stops before using the
+                        ' cleared delegates.
+                        If Disposed Then Exit Sub
+                        ' The delegate fills Index and oGUID through ByRef, so they describe the
+                        ' returned file.
+                        Me._FileInfo = _CacheGetFile(Me._Index, Me._oGUID)
+
+                        ' File exists
+                        If Me._FileInfo IsNot Nothing Then Exit Do
+
+                        If Now <= _dLeerlaufEnde Then
+                            Threading.Thread.Sleep(50)
+                        Else
+                            Exit Sub
+                        End If
+
+                    Catch ex As NullReferenceException
+                        Exit Sub
+                    End Try
+
+                Loop
+
+                Me.DoTask()
+
+            Loop
+
+        Finally
+            ' Both flags are reset however the loop ends, so the next Start creates a fresh
+            ' thread.
+            IsStopped = True
+            _IsCompleted = True
+
+            If Not IsStopped Then
+                RaiseEvent IsReady()
+
+            End If
+        End Try
+
+    End Sub
+
+    Public Overrides Sub Kill()
+        If Not _IsCompleted Then
+            If IsStopped Then Exit Sub
+
+            ' Uses the file currently being processed, so that file's picture is not drawn after
+            ' the thread is ended.
+            With _GetPictureInfo(_FileInfo.FullName())
+                .DrawInfo = Redraw.NoDraw
+
+            End With
+            MyBase.Kill()
+
+            _IsCompleted = True
+            IsStopped = True
+        End If
+    End Sub
+
+    Private Function ThumbnailAbortCallback() As Boolean
+        Return True
+
+    End Function
+
+    Private _fcallback As New Image.GetThumbnailImageAbort(AddressOf ThumbnailAbortCallback)
+
+    Private _fcallbackData As New IntPtr()
+
+    Public Property [Disposed] As Boolean = False
+
+    ' The core Dispose method that does the actual work.
+    Protected Overridable Overloads Sub Dispose(ByVal disposing As Boolean)
+
+        If Not Me._Disposed Then
+            If disposing Then
+                ' Dispose managed resources here.
+                _GetPictureInfo = Nothing
+                _CacheRemove = Nothing
+                _CacheGetFile = Nothing
+
+                Try
+                    ' Stop only sets the flag. The thread finishes its current file or poll and
+                    ' then exits.
+                    If Not IsStopped Then [Stop]()
+                    Me.Thread = Nothing
+                Catch ex As Threading.ThreadAbortException
+
+                End Try
+            End If
+
+            ' Release unmanaged resources here.
+            ' ( remember that this code is not run inside a Critical Finalizer! )
+        End If
+
+        Me._Disposed = True
+
+    End Sub
+
+    ' Add this new Overloads so users of your class can call Dispose
+    ' without passing a parameter.
+    Public Overloads Sub Dispose() Implements IDisposable.Dispose
+        ' Calls the core Dispose method, passing a 'True' parameter
+        Dispose(True)
+
+        ' Tell the garbage collector not to call the finalizer for this
+        ' object, because there is nothing left for the finalizer to do
+        ' for this object.
+        GC.SuppressFinalize(Me)
+    End Sub
+
+End Class
+End Namespace

@@ -1,0 +1,55 @@
+Partial Class dlgOptions
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents cmdRestoreDefaultCodeSetValues As System.Windows.Forms.Button
+    Friend WithEvents btnFavoriteAddFromHistory As System.Windows.Forms.Button
+    Friend WithEvents HelpProvider As System.Windows.Forms.HelpProvider
+    Friend WithEvents ToolTip As System.Windows.Forms.ToolTip
+    Friend WithEvents TabPagePrograms As WPTabPage
+    Friend WithEvents grpPrograms As System.Windows.Forms.GroupBox
+    Friend WithEvents tlpPrograms As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents dgvPrograms As System.Windows.Forms.DataGridView
+    Friend WithEvents DataGridViewTextBoxColumn9 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn10 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn11 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn12 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn13 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents btnDelProgram As System.Windows.Forms.Button
+    Friend WithEvents ofdPrograms As System.Windows.Forms.OpenFileDialog
+    Friend WithEvents tlpXMPMaster As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents grpXMPProperties As System.Windows.Forms.GroupBox
+    Friend WithEvents TableLayoutPanel1 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents chkXMPExifImport As System.Windows.Forms.CheckBox
+    Friend WithEvents chkXMPIPTCImport As System.Windows.Forms.CheckBox
+    Friend WithEvents grpXMPTiff As System.Windows.Forms.GroupBox
+    Friend WithEvents TableLayoutPanel2 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents btnXMPUsedExifTagsDel As System.Windows.Forms.Button
+    Friend WithEvents lstXMPUsedExifTags As System.Windows.Forms.ListBox
+    Friend WithEvents btnXMPUsedExifTagsAdd As System.Windows.Forms.Button
+    Friend WithEvents grpXMPGPS As System.Windows.Forms.GroupBox
+    Friend WithEvents TableLayoutPanel3 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents btnXMPUsedGPSTagsDel As System.Windows.Forms.Button
+    Friend WithEvents lstXMPUsedGPSTags As System.Windows.Forms.ListBox
+    Friend WithEvents btnXMPUsedGPSTagsAdd As System.Windows.Forms.Button
+    Friend WithEvents grpXMPIPTC As System.Windows.Forms.GroupBox
+    Friend WithEvents TableLayoutPanel4 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents btnXMPUsedIPTCTagsDel As System.Windows.Forms.Button
+    Friend WithEvents lstXMPUsedIPTCTags As System.Windows.Forms.ListBox
+    Friend WithEvents btnXMPUsedIPTCTagsAdd As System.Windows.Forms.Button
+    Friend WithEvents DataGridViewTextBoxColumn14 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn15 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents chkXMPAddressImport As System.Windows.Forms.CheckBox
+    Friend WithEvents TabPageXMPAddress As WPTabPage
+    Friend WithEvents tlpAddressMaster As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents tsAddress As System.Windows.Forms.ToolStrip
+    Friend WithEvents tsbVCardAdd As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tsbVCardRemove As System.Windows.Forms.ToolStripButton
+    Friend WithEvents VCardControl As VCardControl
+    Friend WithEvents tscVCard As ToolStripWPComboBox
+    Friend WithEvents tssVCard1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents tsbVCardImport As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tsbVCardExport As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tsbVCardSort As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tssVCard2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents tslDefault As System.Windows.Forms.ToolStripLabel
+End Class

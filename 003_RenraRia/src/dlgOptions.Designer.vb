@@ -1,0 +1,52 @@
+Partial Class dlgOptions
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents TableLayoutSchaltflächen As Windows.Forms.TableLayoutPanel
+    Friend WithEvents OK_Button As ColorButton
+    Friend WithEvents Cancel_Button As ColorButton
+    Friend WithEvents TableLayoutMaster As Windows.Forms.TableLayoutPanel
+    Friend WithEvents TabMaster As AlleTro
+    Friend WithEvents TabPageMisc As WPTabPage
+    Friend WithEvents TabPagePath As WPTabPage
+    Friend WithEvents TabPageIPTC As WPTabPage
+    Friend WithEvents TabPageXMP As WPTabPage
+    Friend WithEvents DataMisc As WPSectionGrid
+    Friend WithEvents Description As Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents Data As Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents Button As Windows.Forms.DataGridViewButtonColumn
+    Friend WithEvents TableLayoutPathMaster As Windows.Forms.TableLayoutPanel
+    Friend WithEvents grpFavorites As Windows.Forms.GroupBox
+    Friend WithEvents grpHistory As Windows.Forms.GroupBox
+    Friend WithEvents TableLayoutFavorite As Windows.Forms.TableLayoutPanel
+    Friend WithEvents labFavoritePath As Windows.Forms.Label
+    Friend WithEvents txtFavorite As Windows.Forms.TextBox
+    Friend WithEvents lstFavorite As Windows.Forms.ListBox
+    Friend WithEvents btnFavoriteAdd As Windows.Forms.Button
+    Friend WithEvents btnFavoriteDel As Windows.Forms.Button
+    Friend WithEvents btnFavoriteUp As Windows.Forms.Button
+    Friend WithEvents btnFavoriteDown As Windows.Forms.Button
+    Friend WithEvents TableLayoutHistory As Windows.Forms.TableLayoutPanel
+    Friend WithEvents lstHistory As Windows.Forms.ListBox
+    Friend WithEvents btnHistoryDel As Windows.Forms.Button
+    Friend WithEvents btnHistoryUp As Windows.Forms.Button
+    Friend WithEvents btnHistoryDn As Windows.Forms.Button
+    Friend WithEvents btnPathDialog As Windows.Forms.Button
+    Friend WithEvents TableLayoutIPTCMaster As Windows.Forms.TableLayoutPanel
+    Friend WithEvents grpIPTCVariablen As Windows.Forms.GroupBox
+    Friend WithEvents tlpIPTCVariable As Windows.Forms.TableLayoutPanel
+    Friend WithEvents labVariableDialog As Windows.Forms.Label
+    Friend WithEvents cmdIPTCReplaceDialog As Windows.Forms.Button
+    Friend WithEvents dgvIPTCReplace As Windows.Forms.DataGridView
+    Friend WithEvents grpCodeSet As Windows.Forms.GroupBox
+    Friend WithEvents dgvCodeSet As Windows.Forms.DataGridView
+    Friend WithEvents DataGridViewTextBoxColumn1 As Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn2 As Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn3 As Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn4 As Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn5 As Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn6 As Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn7 As Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn8 As Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents tlpCodeSet As Windows.Forms.TableLayoutPanel
+    Friend WithEvents cmdDelCodeSet As Windows.Forms.Button
+End Class

@@ -1,0 +1,53 @@
+Partial Class frmPrint
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents btnGroup As ColorButton
+    Friend WithEvents tssPrint5 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents tsbEqualOrigin As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tblBoundRelevation As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents radBounds As System.Windows.Forms.RadioButton
+    Friend WithEvents radOrigin As System.Windows.Forms.RadioButton
+    Friend WithEvents radClientBounds As System.Windows.Forms.RadioButton
+    Friend WithEvents btnXCopy As ColorButton
+    Friend WithEvents btnXPaste As ColorButton
+    Friend WithEvents btnYCopy As ColorButton
+    Friend WithEvents btnYPaste As ColorButton
+    Friend WithEvents btnWidthCopy As ColorButton
+    Friend WithEvents btnWidthPaste As ColorButton
+    Friend WithEvents btnHeightCopy As ColorButton
+    Friend WithEvents btnHeightPaste As ColorButton
+    Friend WithEvents grpPicture As WPGroupControl
+    Friend WithEvents grpRectangle As WPGroupControl
+    Friend WithEvents grpText As WPGroupControl
+    Friend WithEvents tableText As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents labText As System.Windows.Forms.Label
+    Friend WithEvents labTextForeColor As System.Windows.Forms.Label
+    Friend WithEvents txtTextText As System.Windows.Forms.TextBox
+    Friend WithEvents numTextFontSize As System.Windows.Forms.NumericUpDown
+    Friend WithEvents cmbTextTextColor As WPColorComboBox
+    Friend WithEvents trkTextTransparency As System.Windows.Forms.TrackBar
+    Friend WithEvents labFont As System.Windows.Forms.Label
+    Friend WithEvents cmbTextFont As WPComboBox
+    Friend WithEvents labTextPosition As System.Windows.Forms.Label
+    Friend WithEvents labFontSize As System.Windows.Forms.Label
+    Friend WithEvents tblTextPosition As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents radTextOL As System.Windows.Forms.RadioButton
+    Friend WithEvents radTextOM As System.Windows.Forms.RadioButton
+    Friend WithEvents radTextOR As System.Windows.Forms.RadioButton
+    Friend WithEvents radTextL As System.Windows.Forms.RadioButton
+    Friend WithEvents radTextM As System.Windows.Forms.RadioButton
+    Friend WithEvents radTextR As System.Windows.Forms.RadioButton
+    Friend WithEvents radTextUL As System.Windows.Forms.RadioButton
+    Friend WithEvents radTextUM As System.Windows.Forms.RadioButton
+    Friend WithEvents radTextUR As System.Windows.Forms.RadioButton
+    Friend WithEvents labTextTransparency As System.Windows.Forms.Label
+    Friend WithEvents labTextRotate As System.Windows.Forms.Label
+    Friend WithEvents trkTextAngle As System.Windows.Forms.TrackBar
+    Friend WithEvents labTextServer As System.Windows.Forms.Label
+    Friend WithEvents tlpTextServer As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents txtTextServerName As System.Windows.Forms.Label
+    Friend WithEvents btnTextServerObject As ColorButton
+    Friend WithEvents tsTools As System.Windows.Forms.ToolStrip
+    Friend WithEvents tlpTextField As TableLayoutPanel
+    Friend WithEvents btnTextSetVariable As ColorButton
+End Class

@@ -1,0 +1,715 @@
+Imports RenraRia.Tools
+Imports IxteRio.FileTagger
+Imports RenraRia.Picture
+Imports RenraRia.Types
+Imports RenraRia
+
+Partial Public Class frmProcess
+    Inherits Form
+
+#Region "TAG VARIABLES"
+
+    ''' <summary>
+    ''' Replace tag variables in a file name or folder with the value of the tags in the file.
+    ''' </summary>
+    ''' <param name="h">Text to replace variables in.</param>
+    ''' <param name="m">Exif tags to translate from tag variables.</param>
+    ''' <param name="q">IPTC tags to get values from.</param>
+    ''' <param name="t">Path of file where text to be replaced in is from.</param>
+    Public Function ReplaceTagVars(h As String, Optional m As Tiff = Nothing, Optional q As IPTC = Nothing, Optional t As String = "") As String
+        Dim x As Boolean = False 'If Exif Tags are being passed through.
+        Dim y As Boolean = False 'If IPTC Tags are being passed through.
+
+        If Not m Is Nothing Then
+            x = True
+        End If
+        If Not q Is Nothing Then
+            y = True
+        End If
+
+        If h Is Nothing Then Return ""
+
+        'Split the original text up by "%". All the odd sections of the array after the split are tag variables.
+        Dim u As String() = h.Split(New Char() {"%"c})
+        'If the file name/path has no tag variables, return the original value
+        If u.Length < 2 Then Return h
+
+        'Search the descriptions for tag variables
+        Dim exifsubTiff As IFD = Nothing
+        If x Then
+            If m.Page(0).TagExists(ExifTag.ExifIFDPointer) Then
+                exifsubTiff = m.Page(0).Tag(ExifTag.ExifIFDPointer).Value
+            End If
+        End If
+        Dim y1 As IFDTag
+        For n As Integer = 1 To u.GetUpperBound(0) Step 2 'Only the odd values will be a Tag Variable. Tag variables will be surrounded by "%"
+            Dim tagVar As String = u(n).ToLower()
+            Select Case tagVar
+                Case VariableNames.exifMake
+                    If x Then
+                        y1 = m.Page(0).Tag(ExifTag.Software)
+                        If Not y1 Is Nothing Then
+                            Try
+                                u(n) = TextExtension.ASCIIZ(y1.Value)
+                            Catch
+                                u(n) = VariableNames.NoTagValue
+                            End Try
+                        Else
+                            u(n) = VariableNames.NoTagValue
+                        End If
+                    Else
+                        Continue For
+                    End If
+                Case VariableNames.exifModel
+                    If x Then
+                        y1 = m.Page(0).Tag(ExifTag.Artist)
+                        If Not y1 Is Nothing Then
+                            u(n) = TextExtension.ASCIIZ(y1.Value)
+                        Else
+                            u(n) = VariableNames.NoTagValue
+                        End If
+                    Else
+                        Continue For
+                    End If
+                Case VariableNames.exifDate
+                    If x AndAlso Not exifsubTiff Is Nothing Then
+                        y1 = exifsubTiff.Tag(ExifTag.DateTimeOriginal)
+                        If Not y1 Is Nothing Then
+                            u(n) = FormatDateTime(exifDateFromString(y1.Value), DateFormat.GeneralDate)
+                        Else
+                            u(n) = VariableNames.NoTagValue
+                        End If
+                    Else
+                        Continue For
+                    End If
+                Case VariableNames.exifShortDate
+                    If x AndAlso Not exifsubTiff Is Nothing Then
+                        y1 = exifsubTiff.Tag(ExifTag.DateTimeOriginal)
+                        If Not y1 Is Nothing Then
+                            u(n) = FormatDateTime(exifDateFromString(y1.Value), DateFormat.ShortDate)
+                        Else
+                            u(n) = VariableNames.NoTagValue
+                        End If
+                    Else
+                        Continue For
+                    End If
+                Case VariableNames.exifShortTime
+                    If x AndAlso Not exifsubTiff Is Nothing Then
+                        y1 = exifsubTiff.Tag(ExifTag.DateTimeOriginal)
+                        If Not y1 Is Nothing Then
+                            u(n) = FormatDateTime(exifDateFromString(y1.Value), DateFormat.ShortTime)
+                        Else
+                            u(n) = VariableNames.NoTagValue
+                        End If
+                    Else
+                        Continue For
+                    End If
+                Case VariableNames.exifColorSpace
+                    If x Then
+                        y1 = m.Page(0).Tag(ExifTag.Copyright)
+                        If Not y1 Is Nothing Then
+                            u(n) = Split(y1.Value, vbNullChar)(0)
+                        Else
+                            u(n) = VariableNames.NoTagValue
+                        End If
+                    Else
+                        Continue For
+                    End If
+                Case VariableNames.exifOriginalName
+                    If x Then
+                        y1 = m.Page(0).Tag(ExifTag.Copyright)
+                        If Not y1 Is Nothing Then
+                            If InStr(y1.Value, vbNullChar) > 0 Then
+                                u(n) = Split(y1.Value, vbNullChar)(1)
+                            Else
+                                u(n) = "$" & u(n) & "$"
+                            End If
+                        Else
+                            u(n) = VariableNames.NoTagValue
+                        End If
+                    Else
+                        Continue For
+                    End If
+                Case VariableNames.exifSoftware
+                    If x Then
+                        y1 = m.Page(0).Tag(ExifTag.ImageDescription)
+                        If Not y1 Is Nothing Then
+                            u(n) = TextExtension.ASCIIZ(y1.Value)
+                        Else
+                            u(n) = VariableNames.NoTagValue
+                        End If
+                    Else
+                        Continue For
+                    End If
+                Case VariableNames.exifArtist
+                    If x AndAlso Not exifsubTiff Is Nothing Then
+                        y1 = exifsubTiff.Tag(ExifTag.CameraOwnerName)
+                        If Not y1 Is Nothing Then
+                            u(n) = TextExtension.ASCIIZ(y1.Value).Trim()
+                        Else
+                            u(n) = VariableNames.NoTagValue
+                        End If
+                    Else
+                        Continue For
+                    End If
+                '---------- EXIF TAGS ------------
+                Case VariableNames.exifCameraOwner
+                    If x AndAlso Not exifsubTiff Is Nothing Then
+                        y1 = exifsubTiff.Tag(ExifTag.BodySerialNumber)
+                        If Not y1 Is Nothing Then
+                            u(n) = TextExtension.ASCIIZ(y1.Value).Trim()
+                        Else
+                            u(n) = VariableNames.NoTagValue
+                        End If
+                    Else
+                        Continue For
+                    End If
+                Case VariableNames.exifBodySerialNum
+                    u(n) = CStr(TranslateExif2String(m, "", -1))
+                    If u(n) Is Nothing Then
+                        u(n) = VariableNames.NoTagValue
+                    End If
+                Case VariableNames.exifLensSpec
+                    If x AndAlso Not exifsubTiff Is Nothing Then
+                        y1 = exifsubTiff.Tag(ExifTag.LensMake)
+                        If Not y1 Is Nothing Then
+                            u(n) = TextExtension.ASCIIZ(y1.Value).Trim()
+                        Else
+                            u(n) = VariableNames.NoTagValue
+                        End If
+                    Else
+                        Continue For
+                    End If
+                Case VariableNames.exifLensMake
+                    If x AndAlso Not exifsubTiff Is Nothing Then
+                        y1 = exifsubTiff.Tag(ExifTag.LensModel)
+                        If Not y1 Is Nothing Then
+                            u(n) = TextExtension.ASCIIZ(y1.Value).Trim()
+                        Else
+                            u(n) = VariableNames.NoTagValue
+                        End If
+                    Else
+                        Continue For
+                    End If
+                Case VariableNames.exifLensModel
+                    If x AndAlso Not exifsubTiff Is Nothing Then
+                        y1 = exifsubTiff.Tag(ExifTag.LensSerialNumber)
+                        If Not y1 Is Nothing Then
+                            u(n) = TextExtension.ASCIIZ(y1.Value).Trim()
+                        Else
+                            u(n) = VariableNames.NoTagValue
+                        End If
+                    Else
+                        Continue For
+                    End If
+                'GetLensData - Get Lens Correction Data
+                Case VariableNames.exifLensData
+                    If x AndAlso Not exifsubTiff Is Nothing Then
+                        y1 = exifsubTiff.Tag(ExifTag.FocalLengthIn35mmFormat)
+                        If y1 Is Nothing Then
+                            y1 = exifsubTiff.Tag(ExifTag.FocalLength)
+                            If y1 Is Nothing Then
+                                u(n) = VariableNames.NoTagValue
+                            Else
+                                Dim focalLength As Double = CType(y1.Value, Bruch).ToDouble()
+                                Dim lensmodel As String = ""
+                                'Get the normal sensor size data
+                                Dim miscIfd0 As IFD = m.Page(0)
+                                y1 = miscIfd0.Tag(ExifTag.Make)
+                                If Not y1 Is Nothing Then
+                                    lensmodel = CStr(y1.Value).Replace(ControlChars.FormFeed, "!").Replace(ControlChars.VerticalTab, "!").Split(ControlChars.NullChar)(0)
+                                End If
+                                y1 = miscIfd0.Tag(ExifTag.Model)
+                                If Not y1 Is Nothing Then
+                                    lensmodel &= "/" & CStr(y1.Value).Replace(ControlChars.FormFeed, "!").Replace(ControlChars.VerticalTab, "!").Split(ControlChars.NullChar)(0)
+                                End If
+                                miscIfd0 = Nothing
+
+                                If String.IsNullOrEmpty(lensmodel) Then
+                                    u(n) = VariableNames.NoTagValue
+                                Else
+                                    'Look up camera body data
+                                    Dim lensdata As INI.Section = processOptions.App.LensData
+                                    Dim factor As String = lensdata.KeyExt(lensmodel.Trim, "")
+                                    If String.IsNullOrEmpty(factor) Then
+                                        u(n) = VariableNames.defaultBlank
+                                    Else
+                                        u(n) = Math.Round(Val(factor) * focalLength, 0).ToString
+                                    End If
+                                    lensdata = Nothing
+                                End If
+                            End If
+                        Else
+                            u(n) = TextExtension.ASCIIZ(y1.Value).Trim()
+                        End If
+                    Else
+                        Continue For
+                    End If
+                Case VariableNames.exifYear
+                    If x AndAlso Not exifsubTiff Is Nothing Then
+                        y1 = exifsubTiff.Tag(ExifTag.DateTimeOriginal)
+                        If Not y1 Is Nothing Then
+                            u(n) = Strings.Left(y1.Value, 4)
+                        Else
+                            u(n) = VariableNames.NoTagValue
+                        End If
+                    Else
+                        Continue For
+                    End If
+                Case VariableNames.exifMonth
+                    If x AndAlso Not exifsubTiff Is Nothing Then
+                        y1 = exifsubTiff.Tag(ExifTag.DateTimeOriginal)
+                        If Not y1 Is Nothing Then
+                            u(n) = Mid(y1.Value, 3, 2)
+                        Else
+                            u(n) = VariableNames.NoTagValue
+                        End If
+                    Else
+                        Continue For
+                    End If
+                Case VariableNames.exifDay
+                    If x AndAlso Not exifsubTiff Is Nothing Then
+                        y1 = exifsubTiff.Tag(ExifTag.DateTimeOriginal)
+                        If Not y1 Is Nothing Then
+                            u(n) = Mid(y1.Value, 6, 2)
+                        Else
+                            u(n) = VariableNames.NoTagValue
+                        End If
+                    Else
+                        Continue For
+                    End If
+                Case VariableNames.exifHour
+                    If x AndAlso Not exifsubTiff Is Nothing Then
+                        y1 = exifsubTiff.Tag(ExifTag.DateTimeOriginal)
+                        If Not y1 Is Nothing Then
+                            u(n) = Mid(y1.Value, 9, 2)
+                        Else
+                            u(n) = VariableNames.NoTagValue
+                        End If
+                    Else
+                        Continue For
+                    End If
+                Case VariableNames.exifMinute
+                    If x AndAlso Not exifsubTiff Is Nothing Then
+                        y1 = exifsubTiff.Tag(ExifTag.DateTimeOriginal)
+                        If Not y1 Is Nothing Then
+                            Try
+                                u(n) = Format(exifDateFromString(y1.Value), FormatConstants.Minute)
+                            Catch
+                                u(n) = VariableNames.NoTagValue
+                            End Try
+                        Else
+                            u(n) = VariableNames.NoTagValue
+                        End If
+                    Else
+                        Continue For
+                    End If
+                Case VariableNames.exifSecond
+                    If x AndAlso Not exifsubTiff Is Nothing Then
+                        y1 = exifsubTiff.Tag(ExifTag.DateTimeOriginal)
+                        If Not y1 Is Nothing Then
+                            Try
+                                u(n) = Format(exifDateFromString(y1.Value), FormatConstants.Second)
+                            Catch
+                                u(n) = VariableNames.NoTagValue
+                            End Try
+                        Else
+                            u(n) = VariableNames.NoTagValue
+                        End If
+                    Else
+                        Continue For
+                    End If
+                Case VariableNames.exifWeek
+                    If x AndAlso Not exifsubTiff Is Nothing Then
+                        y1 = exifsubTiff.Tag(ExifTag.DateTimeOriginal)
+                        If Not y1 Is Nothing Then
+                            Try
+                                u(n) = DatePart(DateInterval.WeekOfYear, exifDateFromString(y1.Value)).ToString
+                            Catch
+                                u(n) = VariableNames.NoTagValue
+                            End Try
+                        Else
+                            u(n) = VariableNames.NoTagValue
+                        End If
+                    Else
+                        Continue For
+                    End If
+                Case VariableNames.exifYear2
+                    If x AndAlso Not exifsubTiff Is Nothing Then
+                        y1 = exifsubTiff.Tag(ExifTag.DateTimeOriginal)
+                        If Not y1 Is Nothing Then
+                            Try
+                                u(n) = DatePart(DateInterval.Year, exifDateFromString(y1.Value)).ToString
+                            Catch
+                                u(n) = VariableNames.NoTagValue
+                            End Try
+                        Else
+                            u(n) = VariableNames.NoTagValue
+                        End If
+                    Else
+                        Continue For
+                    End If
+                Case VariableNames.exifQuarter
+                    If x AndAlso Not exifsubTiff Is Nothing Then
+                        y1 = exifsubTiff.Tag(ExifTag.DateTimeOriginal)
+                        If Not y1 Is Nothing Then
+                            Try
+                                u(n) = DatePart(DateInterval.Quarter, exifDateFromString(y1.Value)).ToString
+                            Catch
+                                u(n) = VariableNames.NoTagValue
+                            End Try
+                        Else
+                            u(n) = VariableNames.NoTagValue
+                        End If
+                    Else
+                        Continue For
+                    End If
+                '---------- END EXIF TAGS ------------
+                '---------- File Variables ------------
+                Case VariableNames.fileParentName
+                    If t.Length > 0 Then
+                        u(n) = IO.Path.GetFileName(t)
+                    Else
+                        u(n) = VariableNames.NoTagValue
+                    End If
+                Case VariableNames.fileParentNameNoExtension
+                    If t.Length > 0 Then
+                        u(n) = IO.Path.GetFileNameWithoutExtension(t)
+                    Else
+                        u(n) = VariableNames.NoTagValue
+                    End If
+                Case VariableNames.fileParentExtension
+                    If t.Length > 0 Then
+                        u(n) = IO.Path.GetExtension(t)
+                    Else
+                        u(n) = VariableNames.NoTagValue
+                    End If
+                Case VariableNames.fileParentPath
+                    If t.Length > 0 Then
+                        u(n) = t
+                    Else
+                        u(n) = VariableNames.NoTagValue
+                    End If
+                Case VariableNames.fileProductName
+                    u(n) = Application.ProductName
+                Case VariableNames.fileProductVersion
+                    u(n) = Application.ProductVersion
+                Case VariableNames.fileBackslash
+                    u(n) = "\"c
+                Case VariableNames.fileBlankValue, VariableNames.fileBlankValue2
+                    u(n) = VariableNames.defaultBlank
+                Case VariableNames.fileVerticalBar
+                    u(n) = "|"c
+                Case Else
+                    If Not _ExifTranslate Is Nothing AndAlso u(n).Contains(VariableNames.varSplitChar) AndAlso x Then
+                        ''PURPOSE: Parse an Exif Tag as defined in the Tag Variable File
+                        Dim ar1 As String() = u(n).Split("."c)
+                        Select Case ar1(0).ToLower()
+                            Case VariableNames.makerNote
+                                If ar1.Length < 5 Then Exit Select
+                                If Not IsNumeric(ar1(3)) Then Exit Select
+                                Dim makerIfd0 As IFD = m.Page(0)
+                                y1 = makerIfd0.Tag(ExifTag.Make)
+                                If Not y1 Is Nothing Then
+                                    If y1.Value.ToString().Replace(VariableNames.varSplitChar, "") = ar1(1) Then
+                                        If exifsubTiff Is Nothing Then
+                                            u(n) = VariableNames.NoTagValue
+                                        Else
+                                            y1 = makerIfd0.Tag(ExifTag.Model)
+                                            If y1 Is Nothing Then
+                                                u(n) = VariableNames.NoTagValue
+                                            ElseIf ar1(2) = "+" OrElse y1.Value.ToString().Replace(VariableNames.varSplitChar, "") = ar1(2) Then
+                                                u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.MakerNotes, ar1(4), CInt(ar1(3)), True)
+                                                If u(n) Is Nothing Then
+                                                    If ar1.Length > 6 Then
+                                                        If String.IsNullOrEmpty(u(n)) Then
+                                                            If ar1(6) = "+" Then
+                                                                u(n) = VariableNames.NoTagValue
+                                                            Else
+                                                                u(n) = ar1(6)
+                                                            End If
+                                                        End If
+                                                    Else
+                                                        u(n) = VariableNames.defaultBlank
+                                                    End If
+                                                    Continue For
+                                                End If
+                                                If ar1.Length > 5 Then
+                                                    Select Case ar1(5).ToLower()
+                                                        Case VariableNames.trunc
+                                                            u(n) = u(n).Trim()
+                                                        Case VariableNames.truncComma
+                                                            u(n) = u(n).Split(ControlChars.NullChar)(0)
+                                                        Case VariableNames.truncSpace
+                                                            u(n) = u(n).TrimEnd(" "c)
+                                                        Case VariableNames.truncLeadingSpace
+                                                            u(n) = u(n).TrimStart(" "c)
+                                                    End Select
+                                                End If
+                                            Else
+                                                If ar1.Length > 6 Then
+                                                    If ar1(6) = "+" Then
+                                                        u(n) = VariableNames.NoTagValue
+                                                    Else
+                                                        u(n) = ar1(6)
+                                                    End If
+                                                Else
+                                                    u(n) = VariableNames.defaultBlank
+                                                End If
+                                                Continue For
+                                            End If
+                                        End If
+                                    Else
+                                        If ar1.Length > 6 Then
+                                            If ar1(6) = "+" Then
+                                                u(n) = VariableNames.NoTagValue
+                                            Else
+                                                u(n) = ar1(6)
+                                            End If
+                                        Else
+                                            u(n) = VariableNames.NoTagValue
+                                        End If
+                                        Continue For
+                                    End If
+                                End If
+                                makerIfd0 = Nothing
+                                Continue For
+                            Case VariableNames.exif
+                                Select Case ar1.Length
+                                    Case 2
+                                        u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.IFD, ar1(1), 0, True)
+                                        If u(n) Is Nothing Then u(n) = VariableNames.defaultBlank
+                                        Continue For
+                                    Case 3
+                                        If Not IsNumeric(ar1(1)) Then Exit Select
+                                        u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.IFD, ar1(2), CInt(ar1(1)), True)
+                                        If u(n) Is Nothing Then u(n) = VariableNames.defaultBlank
+                                        Continue For
+                                    Case 4
+                                        If Not IsNumeric(ar1(1)) Then Exit Select
+                                        u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.IFD, ar1(2), CInt(ar1(1)), True)
+                                        If u(n) Is Nothing Then
+                                            u(n) = VariableNames.defaultBlank
+                                            Continue For
+                                        End If
+                                        Select Case ar1(3).ToLower()
+                                            Case VariableNames.trunc
+                                                u(n) = u(n).Trim()
+                                            Case VariableNames.truncComma
+                                                u(n) = u(n).Split(ControlChars.NullChar)(0)
+                                            Case VariableNames.truncSpace
+                                                u(n) = u(n).TrimEnd(" "c)
+                                            Case VariableNames.truncLeadingSpace
+                                                u(n) = u(n).TrimStart(" "c)
+                                        End Select
+                                        Continue For
+                                    Case 5
+                                        If Not IsNumeric(ar1(1)) Then Exit Select
+                                        u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.IFD, ar1(2), CInt(ar1(1)), True)
+                                        If u(n) Is Nothing Then
+                                            If ar1(4) = "+" Then
+                                                u(n) = VariableNames.NoTagValue
+                                            Else
+                                                u(n) = ar1(4)
+                                            End If
+                                            Continue For
+                                        End If
+                                        Select Case ar1(3).ToLower()
+                                            Case VariableNames.trunc
+                                                u(n) = u(n).Trim()
+                                            Case VariableNames.truncComma
+                                                u(n) = u(n).Split(ControlChars.NullChar)(0)
+                                            Case VariableNames.truncSpace
+                                                u(n) = u(n).TrimEnd(" "c)
+                                            Case VariableNames.truncLeadingSpace
+                                                u(n) = u(n).TrimStart(" "c)
+                                        End Select
+                                        Continue For
+                                End Select
+                            Case VariableNames.exifSub
+                                Select Case ar1.Length
+                                    Case 2
+                                        u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.Exif, ar1(1), 0, True)
+                                        If u(n) Is Nothing Then u(n) = VariableNames.defaultBlank
+                                        Continue For
+                                    Case 3
+                                        If Not IsNumeric(ar1(1)) Then Exit Select
+                                        u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.Exif, ar1(2), CInt(ar1(1)), True)
+                                        If u(n) Is Nothing Then u(n) = VariableNames.defaultBlank
+                                        Continue For
+                                    Case 4
+                                        If Not IsNumeric(ar1(1)) Then Exit Select
+                                        u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.Exif, ar1(2), CInt(ar1(1)), True)
+                                        If u(n) Is Nothing Then
+                                            u(n) = VariableNames.defaultBlank
+                                            Continue For
+                                        End If
+                                        Select Case ar1(3).ToLower()
+                                            Case VariableNames.trunc
+                                                u(n) = u(n).Trim()
+                                            Case VariableNames.truncComma
+                                                u(n) = u(n).Split(ControlChars.NullChar)(0)
+                                            Case VariableNames.truncSpace
+                                                u(n) = u(n).TrimEnd(" "c)
+                                            Case VariableNames.truncLeadingSpace
+                                                u(n) = u(n).TrimStart(" "c)
+                                        End Select
+                                        Continue For
+                                    Case 5
+                                        If Not IsNumeric(ar1(1)) Then Exit Select
+                                        u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.Exif, ar1(2), CInt(ar1(1)), True)
+                                        If u(n) Is Nothing Then
+                                            If ar1(4) = "+" Then
+                                                u(n) = VariableNames.NoTagValue
+                                            Else
+                                                u(n) = ar1(4)
+                                            End If
+                                            Continue For
+                                        End If
+                                        Select Case ar1(3).ToLower()
+                                            Case VariableNames.trunc
+                                                u(n) = u(n).Trim()
+                                            Case VariableNames.truncComma
+                                                u(n) = u(n).Split(ControlChars.NullChar)(0)
+                                            Case VariableNames.truncSpace
+                                                u(n) = u(n).TrimEnd(" "c)
+                                            Case VariableNames.truncLeadingSpace
+                                                u(n) = u(n).TrimStart(" "c)
+                                        End Select
+                                        Continue For
+                                End Select
+                            Case VariableNames.interop
+                                Select Case ar1.Length
+                                    Case 2
+                                        u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.IOP, ar1(1), 0, True)
+                                        If u(n) Is Nothing Then u(n) = VariableNames.defaultBlank
+                                        Continue For
+                                    Case 3
+                                        If Not IsNumeric(ar1(1)) Then Exit Select
+                                        u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.IOP, ar1(2), CInt(ar1(1)), True)
+                                        If u(n) Is Nothing Then u(n) = VariableNames.defaultBlank
+                                        Continue For
+                                    Case 4, 5
+                                        If Not IsNumeric(ar1(1)) Then Exit Select
+                                        u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.IOP, ar1(2), CInt(ar1(1)), True)
+                                        If u(n) Is Nothing Then
+                                            If ar1.Length = 5 Then
+                                                If ar1(4) = "+" Then
+                                                    u(n) = VariableNames.NoTagValue
+                                                Else
+                                                    u(n) = ar1(4)
+                                                End If
+                                            Else
+                                                u(n) = VariableNames.defaultBlank
+                                            End If
+                                            Continue For
+                                        End If
+                                        Select Case ar1(3).ToLower()
+                                            Case VariableNames.trunc
+                                                u(n) = u(n).Trim()
+                                            Case VariableNames.truncComma
+                                                u(n) = u(n).Split(ControlChars.NullChar)(0)
+                                            Case VariableNames.truncSpace
+                                                u(n) = u(n).TrimEnd(" "c)
+                                            Case VariableNames.truncLeadingSpace
+                                                u(n) = u(n).TrimStart(" "c)
+                                        End Select
+                                        Continue For
+                                End Select
+                            Case VariableNames.gps
+                                Select Case ar1.Length
+                                    Case 2
+                                        u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.GPS, ar1(1), 0, True)
+                                        If u(n) Is Nothing Then u(n) = VariableNames.defaultBlank
+                                        Continue For
+                                    Case 3
+                                        If Not IsNumeric(ar1(1)) Then Exit Select
+                                        u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.GPS, ar1(2), CInt(ar1(1)), True)
+                                        If u(n) Is Nothing Then u(n) = VariableNames.defaultBlank
+                                        Continue For
+                                    Case 4, 5
+                                        If Not IsNumeric(ar1(1)) Then Exit Select
+                                        u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.GPS, ar1(2), CInt(ar1(1)), True)
+                                        If u(n) Is Nothing Then
+                                            If ar1.Length = 5 Then
+                                                If ar1(4) = "+" Then
+                                                    u(n) = VariableNames.NoTagValue
+                                                Else
+                                                    u(n) = ar1(4)
+                                                End If
+                                            Else
+                                                u(n) = VariableNames.defaultBlank
+                                            End If
+                                            Continue For
+                                        End If
+                                        Select Case ar1(3).ToLower()
+                                            Case VariableNames.trunc
+                                                u(n) = u(n).Trim()
+                                            Case VariableNames.truncComma
+                                                u(n) = u(n).Split(ControlChars.NullChar)(0)
+                                            Case VariableNames.truncSpace
+                                                u(n) = u(n).TrimEnd(" "c)
+                                            Case VariableNames.truncLeadingSpace
+                                                u(n) = u(n).TrimStart(" "c)
+                                        End Select
+                                        Continue For
+                                End Select
+                            Case VariableNames.iptc
+                                If q Is Nothing Then Exit Select
+                                Dim iptcTags As IPTCTag() = q.Tag(ar1(1))
+                                If iptcTags.GetUpperBound(0) = -1 Then Exit Select
+                                Dim iptcValues(iptcTags.GetUpperBound(0)) As String
+                                Dim iptcType As IPTCValueType = iptcTags(0).ValueType()
+                                If iptcType = IPTCValueType.[Nothing] Then Exit Select
+                                Select Case iptcType
+                                    Case IPTCValueType.String
+                                        For idx As Integer = 0 To iptcTags.GetUpperBound(0)
+                                            iptcValues(idx) = CStr(iptcTags(idx).Value)
+                                        Next
+                                    Case IPTCValueType.Binary
+                                        For idx As Integer = 0 To iptcTags.GetUpperBound(0)
+                                            iptcValues(idx) = CType(iptcTags(idx).Value, Binary).getASCIIZ(0, 0)
+                                        Next
+                                    Case IPTCValueType.Date
+                                        For idx As Integer = 0 To iptcTags.GetUpperBound(0)
+                                            iptcValues(idx) = CStr(iptcTags(idx).Value)
+                                        Next
+                                    Case IPTCValueType.Integer
+                                        For idx As Integer = 0 To iptcTags.GetUpperBound(0)
+                                            iptcValues(idx) = CStr(iptcTags(idx).Value)
+                                        Next
+                                    Case IPTCValueType.Byte
+                                        For idx As Integer = 0 To iptcTags.GetUpperBound(0)
+                                            iptcValues(idx) = CStr(iptcTags(idx).Value)
+                                        Next
+                                    Case IPTCValueType.UShort
+                                        For idx As Integer = 0 To iptcTags.GetUpperBound(0)
+                                            iptcValues(idx) = CStr(iptcTags(idx).Value)
+                                        Next
+                                    Case IPTCValueType.UTCDateTime
+                                        For idx As Integer = 0 To iptcTags.GetUpperBound(0)
+                                            iptcValues(idx) = CType(iptcTags(idx).Value, UTCDateTime).ToString()
+                                        Next
+                                End Select
+                                u(n) = String.Join("", iptcValues)
+                                Continue For
+                        End Select
+                    End If
+                    'Unknown tag variable: keep it as it was written
+                    If n = u.GetUpperBound(0) Then
+                        u(n) = "$" & u(n)
+                    Else
+                        u(n) = "$" & u(n) & "$"
+                    End If
+            End Select
+        Next
+
+        'Dispose unused objects
+        y1 = Nothing
+        exifsubTiff = Nothing
+        Return String.Join("", u)
+    End Function
+
+#End Region
+
+End Class
