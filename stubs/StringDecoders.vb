@@ -1,0 +1,42 @@
+' Stand-in: the project's own string-hiding helpers, which no file of the first commit holds.
+' Each gives back the string it is given and decodes nothing; the hidden strings stay as they are.
+
+Public NotInheritable Class StringDecoder
+    Public Shared Function DecodeString(ByVal value As String) As String
+        Return value
+    End Function
+
+    Public Shared Function Decode(ByVal value As String) As String
+        Return value
+    End Function
+End Class
+
+Public NotInheritable Class StringCodec
+    Public Shared Function Decode(ByVal value As String) As String
+        Return value
+    End Function
+End Class
+
+Public NotInheritable Class StringCrypt
+    Public Shared Function Decode(ByVal value As String) As String
+        Return value
+    End Function
+End Class
+
+Public NotInheritable Class StringCipher
+    Public Shared Function Decode(ByVal value As String) As String
+        Return value
+    End Function
+End Class
+
+Public NotInheritable Class Decoder
+    Public Shared Function d(ByVal value As String) As String
+        Return value
+    End Function
+End Class
+
+Public Module qi
+    Public Function gdo(ByVal value As String) As String
+        Return value
+    End Function
+End Module
