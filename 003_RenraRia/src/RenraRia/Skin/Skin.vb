@@ -31,6 +31,7 @@ Public Module Skin
         Auto = -1
         Vista = 0
         Windows8 = 1
+        Windows10 = Windows8
     End Enum
 End Module
 End Namespace

@@ -26,7 +26,7 @@ Namespace RenraRia.Dialog.Routinen
 				End If
 			End With
 		End Function
-		Public Shared Function GetDragBoxFromMouseDown(ByVal list As ListBox, ByVal e As MouseEventArgs) As Rectangle
+		Public Shared Function GetDragBoxFromMouseDown(ByVal list As System.Windows.Forms.ListBox, ByVal e As MouseEventArgs) As Rectangle
 			With list
 				If .SelectedIndices.Count <> 0 Then
 					Dim itemBounds As Rectangle

@@ -150,7 +150,7 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
 
         Protected Overridable Function PaintDragCursor(ByRef hwnd As IntPtr) As Boolean
             If Me._DragCursorRectangle.IsEmpty Then Exit Function
-            Using g As Graphics = Graphics.FromHwnd(hwnd)
+            Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromHwnd(hwnd)
                 g.FillRectangle(Brushes.Black, Me._DragCursorRectangle)
             End Using
             Return False
@@ -234,7 +234,7 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
             Me._In = False 'this makes this point, se above point one step earlier.
             Select Case Me._DragSaveSelPos
                 Case Is > -1
-                    If TypeOf Me._Control Is ComboBox Then
+                    If TypeOf Me._Control Is System.Windows.Forms.ComboBox Then
                         Me.Select(Me._DragSaveSelPos, Me._DragSaveSelLength)
                     End If
                     Me._DragSaveSelPos = -1

@@ -5,7 +5,7 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
     <DebuggerStepThrough()>
     Public Class WPDragDropComboBox : Inherits WPDragDropBasics
 
-        Public Sub New(h As ComboBox)
+        Public Sub New(h As System.Windows.Forms.ComboBox)
             MyBase.New(h)
         End Sub
 
@@ -16,14 +16,14 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
             If Not isFileDrop Then
                 If h.Data.GetDataPresent(DataFormats.UnicodeText) Then
                     _Control.Text = h.Data.GetData(DataFormats.UnicodeText)
-                    CType(_Control, ComboBox).SelectAll()
+                    CType(_Control, System.Windows.Forms.ComboBox).SelectAll()
                 End If
             Else
                 Dim dropFiles() As String = DragDrop.DragFiles(h)
                 Select Case h.Effect
                     Case DragDropEffects.Copy
                         _Control.Text = String.Join("", dropFiles)
-                        CType(_Control, ComboBox).SelectAll()
+                        CType(_Control, System.Windows.Forms.ComboBox).SelectAll()
                     Case DragDropEffects.Move
                         h.Effect = DragDropEffects.None
                     Case DragDropEffects.Link
@@ -31,7 +31,7 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
                             dropFiles(x) = System.IO.Path.GetFileName(dropFiles(x))
                         Next
                         _Control.Text = String.Join("", dropFiles)
-                        CType(_Control, ComboBox).SelectAll()
+                        CType(_Control, System.Windows.Forms.ComboBox).SelectAll()
                 End Select
             End If
 
@@ -86,13 +86,13 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
         Protected Overrides Sub OnMouseMove(h As MouseEventArgs)
             If _dragBoxFromMouseDown <> Nothing AndAlso
                Not _dragBoxFromMouseDown.Contains(h.X, h.Y) Then '  Remember to disable AllowDrop at the combobox!
-                With CType(_Control, ComboBox)
+                With CType(_Control, System.Windows.Forms.ComboBox)
                     Dim dragData As New List(Of Rectangle)
                     Dim tmpRect As Rectangle
                     tmpRect.Size = TextRenderer.MeasureText(_Control.Text, _Control.Font, _Control.ClientSize)
                     If tmpRect.IsEmpty Then Exit Sub
                     Using tmpImg As New Bitmap(tmpRect.Width + 16, tmpRect.Height, PixelFormat.Format24bppRgb)
-                        Using tmpGra As Graphics = Graphics.FromImage(tmpImg)
+                        Using tmpGra As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(tmpImg)
                             '   Add DragGraphicOn
                             tmpRect.X = 16
                             tmpGra.FillRectangle(SystemBrushes.Highlight, tmpRect)
@@ -147,28 +147,28 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
         End Function
 
         Public Overrides Function SelectedText() As String '           A part of the .Net Framework Control
-            Return CType(_Control, ComboBox).SelectedText
+            Return CType(_Control, System.Windows.Forms.ComboBox).SelectedText
         End Function
 
         Public Overrides Property SelectionStart As Integer '           A part of the .Net Framework Control
             Get
-                Return CType(_Control, ComboBox).SelectionStart
+                Return CType(_Control, System.Windows.Forms.ComboBox).SelectionStart
             End Get
             Set(value As Integer)
-                CType(_Control, ComboBox).SelectionStart = value
+                CType(_Control, System.Windows.Forms.ComboBox).SelectionStart = value
             End Set
         End Property
         Public Overrides Property SelectionLength As Integer '           A part of the .Net Framework Control
             Get
-                Return CType(_Control, ComboBox).SelectionLength
+                Return CType(_Control, System.Windows.Forms.ComboBox).SelectionLength
             End Get
             Set(value As Integer)
-                CType(_Control, ComboBox).SelectionLength = value
+                CType(_Control, System.Windows.Forms.ComboBox).SelectionLength = value
             End Set
         End Property
 
         Public Overloads Overrides Sub [Select](h As Integer, m As Integer) '       A part of the .Net Framework Control
-            CType(_Control, ComboBox).Select(h, m)
+            CType(_Control, System.Windows.Forms.ComboBox).Select(h, m)
         End Sub
 
         Public Overrides ReadOnly Property TextLength As Integer
@@ -180,7 +180,7 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
         End Property
 
         Protected Overrides Sub GetSelectionStartAndLength(ByRef strtPos As Integer, ByRef selLen As Integer) '  A part of the .Net Framework Control
-            With CType(_Control, ComboBox)
+            With CType(_Control, System.Windows.Forms.ComboBox)
                 strtPos = .SelectionStart
                 selLen = .SelectionLength
             End With

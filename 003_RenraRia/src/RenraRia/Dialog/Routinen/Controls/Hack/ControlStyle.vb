@@ -42,7 +42,7 @@ Namespace RenraRia.Dialog.Routinen.Controls.Hack
             Return DirectCast(_MethodInfoGet.Invoke(obj, New Object() {flag}), Boolean)
         End Function
 
-        Public Shared Sub SetComboHeight(combo As ComboBox, Height As Integer)
+        Public Shared Sub SetComboHeight(combo As System.Windows.Forms.ComboBox, Height As Integer)
             SendMessage(combo.Handle, Messages.SetItemHeight, New IntPtr(-1), New IntPtr(Height))
         End Sub
     End Class

@@ -102,7 +102,7 @@ Namespace RenraRia.Dialog.Routinen.Controls.Hack
                                 Signatur(Position) = Signatur(Position) & ParameterInfo.ParameterType.FullName
 
                                 If (ParameterInfo.Attributes And System.Reflection.ParameterAttributes.HasDefault) <> 0 Then
-                                    Signatur(Position) = Signatur(Position) & "#Ŀȡ" & Convert.ToString(ParameterInfo.DefaultValue)
+                                    Signatur(Position) = Signatur(Position) & "#Ŀȡ" & System.Convert.ToString(ParameterInfo.DefaultValue)
                                 End If
                             End If
                         Next
