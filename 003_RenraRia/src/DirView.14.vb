@@ -256,7 +256,7 @@ Partial Public Class DirView
         ''' <summary>
         ''' Determines whether item has to be printed bold
         ''' </summary>
-        Public Property Bold() As Boolean
+        Public Property Bold() As Boolean Implements ExtendedListItem.Bold
             Get
                 Return _Bold
             End Get

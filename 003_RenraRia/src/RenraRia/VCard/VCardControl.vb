@@ -620,7 +620,7 @@ Partial Public Class VCardControl
     Private Class ExtendedListItem_Value
         Implements ListBasics.ExtendedListItem
         Public Property Value As String = "" Implements ListBasics.ExtendedListItem.Value
-        Public Property Bold As Boolean = False
+        Public Property Bold As Boolean = False Implements ListBasics.ExtendedListItem.Bold
         Public Property Image As Image = Nothing Implements ListBasics.ExtendedListItem.Image
 
         Public Sub New()
@@ -645,7 +645,7 @@ Partial Public Class VCardControl
     Private Class ExtendedListItem_Telefon
         Implements ListBasics.ExtendedListItem
         Public Property Value As String = "" Implements ListBasics.ExtendedListItem.Value
-        Public Property Bold As Boolean = False
+        Public Property Bold As Boolean = False Implements ListBasics.ExtendedListItem.Bold
         Public Property Image As Image = Nothing Implements ListBasics.ExtendedListItem.Image
 
         Public Type As Definition.TelefonType = Definition.TelefonType.Standard

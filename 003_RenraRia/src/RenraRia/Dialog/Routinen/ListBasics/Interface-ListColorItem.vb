@@ -10,6 +10,7 @@ Namespace RenraRia.Dialog.Routinen.ListBasics
 
   Public Interface ExtendedListItem
     Property Value As String
+    Property Bold As Boolean
     Property Image As Image
   End Interface
 End Namespace

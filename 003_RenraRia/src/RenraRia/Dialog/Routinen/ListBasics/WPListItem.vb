@@ -10,7 +10,7 @@ Namespace RenraRia.Dialog.Routinen.ListBasics
 			Image = Nothing
 		End Sub
 
-		Public Overridable Property Bold As Boolean
+		Public Overridable Property Bold As Boolean Implements ExtendedListItem.Bold
 		Public Overridable Property Value As String Implements ExtendedListItem.Value
 			Get
 				Return _Value
