@@ -29,7 +29,7 @@ Partial Public Class VelmeLix
 
     Private _ChangeItemTime As Date = Now
     Private _ChangeItemIndex As Integer = -1
-    Private WithEvents EditTextBox As TextBox
+    Private WithEvents EditTextBox As System.Windows.Forms.TextBox
 
     Private _EditTextBoxEscape As Boolean = False
 
@@ -38,7 +38,7 @@ Partial Public Class VelmeLix
                                                      TextFormatFlags.VerticalCenter Or
                                                      TextFormatFlags.PreserveGraphicsClipping
 
-    Private _BoldFont As Drawing.Font
+    Private _BoldFont As System.Drawing.Font
 
     Protected _AllowDrop As Boolean = MyBase.AllowDrop
 
@@ -175,30 +175,30 @@ Partial Public Class VelmeLix
         End Set
     End Property
 
-    Protected _SelectedForeColor As Drawing.Color = SystemColors.HighlightText
+    Protected _SelectedForeColor As System.Drawing.Color = SystemColors.HighlightText
     <Category("Appearance"),
      Description("Vordergrundfarbe von markierten Einträgen"),
-     DefaultValue(GetType(Drawing.Color), "HighlightText")>
-    Public Property SelectedForeColor As Drawing.Color
+     DefaultValue(GetType(System.Drawing.Color), "HighlightText")>
+    Public Property SelectedForeColor As System.Drawing.Color
         Get
             Return _SelectedForeColor
         End Get
-        Set(value As Drawing.Color)
+        Set(value As System.Drawing.Color)
             _SelectedForeColor = value
         End Set
     End Property
 
     Public FocusedItem As Integer = -1
 
-    Protected _SelectedBackColor As Drawing.Color = SystemColors.Highlight
+    Protected _SelectedBackColor As System.Drawing.Color = SystemColors.Highlight
     <Category("Appearance"),
      Description("Hintergrundfarbe von markierten Einträgen"),
-     DefaultValue(GetType(Drawing.Color), "Highlight")>
-    Public Property SelectedBackColor As Drawing.Color
+     DefaultValue(GetType(System.Drawing.Color), "Highlight")>
+    Public Property SelectedBackColor As System.Drawing.Color
         Get
             Return _SelectedBackColor
         End Get
-        Set(value As Drawing.Color)
+        Set(value As System.Drawing.Color)
             _SelectedBackColor = value
             Try
                 _SelectedBackColorBrush.Dispose()
@@ -208,7 +208,7 @@ Partial Public Class VelmeLix
         End Set
     End Property
 
-    Protected _SelectedBackColorBrush As Drawing.Brush = New SolidBrush(SystemColors.Highlight)
+    Protected _SelectedBackColorBrush As System.Drawing.Brush = New SolidBrush(SystemColors.Highlight)
 
     <Category("Appearance"),
      DefaultValue(GetType(Boolean), "False"),
@@ -606,7 +606,7 @@ Partial Public Class VelmeLix
 
     Public Function MeasureItemWidth(index As Integer) As Integer
         Try
-            Using g As Drawing.Graphics = Me.CreateGraphics
+            Using g As System.Drawing.Graphics = Me.CreateGraphics
                 Dim itm As Object = Items.Item(index)
                 Select Case True
                     Case TypeOf itm Is ExtendedListItem
@@ -626,7 +626,7 @@ Partial Public Class VelmeLix
     End Function
 
     Public Function MeasureMaxItemWidth() As Integer
-        Using g As Drawing.Graphics = Me.CreateGraphics
+        Using g As System.Drawing.Graphics = Me.CreateGraphics
             Dim maxWidth As Integer = 0
             For Each itm In Items
                 Dim width As Integer
@@ -654,7 +654,7 @@ Partial Public Class VelmeLix
 
     Public Sub New()
         CanFocus = True
-        EditTextBox = New TextBox With {
+        EditTextBox = New System.Windows.Forms.TextBox With {
             .Font = SystemFonts.DialogFont,
             .Left = 0,
             .Multiline = True,
@@ -667,7 +667,7 @@ Partial Public Class VelmeLix
         Me.Controls.Add(EditTextBox)
         DrawMode = System.Windows.Forms.DrawMode.OwnerDrawFixed
         MyBase.Font = SystemFonts.DefaultFont
-        _BoldFont = New Drawing.Font(Font, FontStyle.Bold)
+        _BoldFont = New System.Drawing.Font(Font, FontStyle.Bold)
         Me.SetStyle(ControlStyles.AllPaintingInWmPaint, True)
         Me.SetStyle(ControlStyles.OptimizedDoubleBuffer, True)
         Me.FormattingEnabled = False
@@ -697,7 +697,7 @@ Partial Public Class VelmeLix
             Catch
             End Try
         End If
-        _BoldFont = New Drawing.Font(MyBase.Font, FontStyle.Bold)
+        _BoldFont = New System.Drawing.Font(MyBase.Font, FontStyle.Bold)
         MyBase.OnFontChanged(e)
     End Sub
 
@@ -729,7 +729,7 @@ Partial Public Class VelmeLix
         Select Case m.Msg
             Case &HF ' WM_PAINT
                 If Items.Count = 0 AndAlso UseNoteText Then
-                    Using g As Drawing.Graphics = Drawing.Graphics.FromHwnd(MyBase.Handle)
+                    Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromHwnd(MyBase.Handle)
                         OnPaint(New PaintEventArgs(g, ClientRectangle))
                     End Using
                 End If
@@ -745,7 +745,7 @@ Partial Public Class VelmeLix
 
     Protected Overridable Function HandleMouseButtonUp(ByRef m As Message) As Boolean
         If _ClickRectangle <> Rectangle.Empty Then
-            Dim p As Drawing.Point = CType(New LParamMap(m.LParam), Drawing.Point)
+            Dim p As System.Drawing.Point = CType(New LParamMap(m.LParam), System.Drawing.Point)
             If _ClickRectangle.Contains(p) Then
                 ' C/D&D
                 SelectedIndices.Clear()
@@ -756,7 +756,7 @@ Partial Public Class VelmeLix
         Return False
     End Function
 
-    Public Function IsPointInSelection(p As Drawing.Point) As Boolean
+    Public Function IsPointInSelection(p As System.Drawing.Point) As Boolean
         For i As Integer = 0 To SelectedIndices.Count - 1
             Dim selrect As Rectangle = GetItemRectangle(SelectedIndices.Item(i))
             If selrect.IsEmpty Then Continue For
@@ -909,14 +909,14 @@ Partial Public Class VelmeLix
                         Using bmpList As New Bitmap(.Bounds.Width, .Bounds.Height, System.Drawing.Imaging.PixelFormat.Format24bppRgb)
                             .Update()
                             .DrawToBitmap(bmpList, New Rectangle(Point.Empty, bmpList.Size))
-                            Dim IMGedt As Drawing.Graphics = Drawing.Graphics.FromImage(bmp)
+                            Dim IMGedt As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bmp)
                             Try
                                 ' Bilder vorbereiten - dass alle markierten Zeilen zusammenhängend sind.
                                 Dim bmpY As Integer = 0
                                 IMGedt.Clear(SelectedBackColor)
                                 For i As Integer = 0 To rectDrag.Count - 1
                                     Dim recti As Rectangle = rectDrag(i)
-                                    IMGedt.DrawImage(bmpList, New System.Drawing.Rectangle(16, bmpY, recti.Width, recti.Height), rectDrag(i), Drawing.GraphicsUnit.Pixel)
+                                    IMGedt.DrawImage(bmpList, New System.Drawing.Rectangle(16, bmpY, recti.Width, recti.Height), rectDrag(i), System.Drawing.GraphicsUnit.Pixel)
                                     bmpY += recti.Height
                                 Next
                             Finally
@@ -1129,19 +1129,19 @@ Partial Public Class VelmeLix
     Protected Overrides Sub OnPaint(e As PaintEventArgs)
         MyBase.OnPaint(e)
         If MyBase.Enabled Then
-            Using backBrush As New Drawing.SolidBrush(MyBase.BackColor)
+            Using backBrush As New System.Drawing.SolidBrush(MyBase.BackColor)
                 e.Graphics.FillRectangle(backBrush, e.ClipRectangle)
             End Using
         Else
             e.Graphics.FillRectangle(System.Drawing.SystemBrushes.Control, e.ClipRectangle)
         End If
-        Using p As Drawing.StringFormat = New Drawing.StringFormat()
-            Using NoteFont As Drawing.Font = New Drawing.Font(MyBase.Font, Drawing.FontStyle.Italic)
+        Using p As System.Drawing.StringFormat = New System.Drawing.StringFormat()
+            Using NoteFont As System.Drawing.Font = New System.Drawing.Font(MyBase.Font, System.Drawing.FontStyle.Italic)
                 With p
-                    .Alignment = Drawing.StringAlignment.Center
-                    .FormatFlags = Drawing.StringFormatFlags.MeasureTrailingSpaces
-                    .LineAlignment = Drawing.StringAlignment.Center
-                    .Trimming = Drawing.StringTrimming.EllipsisCharacter
+                    .Alignment = System.Drawing.StringAlignment.Center
+                    .FormatFlags = System.Drawing.StringFormatFlags.MeasureTrailingSpaces
+                    .LineAlignment = System.Drawing.StringAlignment.Center
+                    .Trimming = System.Drawing.StringTrimming.EllipsisCharacter
                 End With
                 e.Graphics.DrawString(_NoteText, NoteFont, System.Drawing.SystemBrushes.GrayText, e.ClipRectangle, p)
             End Using
@@ -1163,7 +1163,7 @@ Partial Public Class VelmeLix
             ' Fehler verhindern, wenn zu viele Items
             If e.Index >= Items.Count Then Exit Sub
 
-            Dim fnt As Drawing.Font = MyBase.Font
+            Dim fnt As System.Drawing.Font = MyBase.Font
             Dim boldtest = TryCast(MyBase.Items.Item(e.Index), ExtendedListItem)
             If boldtest IsNot Nothing Then
                 If DirectCast(MyBase.Items.Item(e.Index), ExtendedListItem).Bold Then
@@ -1200,24 +1200,24 @@ Partial Public Class VelmeLix
                 Case _OwnerDrawFocus AndAlso (e.State And DrawItemState.Focus) <> 0 AndAlso (e.State And DrawItemState.Selected) <> 0
                     Dim nrect As Rectangle = e.Bounds
                     FocusedItem = e.Index
-                    DrawSelectItemRect(nrect, Drawing.Color.Gold, e.Graphics)
+                    DrawSelectItemRect(nrect, System.Drawing.Color.Gold, e.Graphics)
                     TextRenderer.DrawText(e.Graphics,
                                           text,
                                           fnt,
                                           lbrect,
-                                          Drawing.Color.Black,
+                                          System.Drawing.Color.Black,
                                           _ListItemFormat)
                     ControlPaint.DrawFocusRectangle(e.Graphics, nrect)
                     nrect.Offset(0, nrect.Height + 1)
 
                 Case _OwnerDrawFocus AndAlso (e.State And DrawItemState.Focus) > 0
                     Dim nrect As Rectangle = e.Bounds
-                    DrawSelectItemRect(nrect, Drawing.Color.Silver, e.Graphics)
+                    DrawSelectItemRect(nrect, System.Drawing.Color.Silver, e.Graphics)
                     TextRenderer.DrawText(e.Graphics,
                                           text,
                                           fnt,
                                           lbrect,
-                                          Drawing.Color.Black,
+                                          System.Drawing.Color.Black,
                                           _ListItemFormat)
                     ControlPaint.DrawFocusRectangle(e.Graphics, nrect)
 
@@ -1415,8 +1415,8 @@ Partial Public Class VelmeLix
         _EditIndex = MyBase.SelectedIndex
 
         ' Größe berechnen
-        Using g As Drawing.Graphics = EditTextBox.CreateGraphics
-            rect = New Drawing.Size(Me.ClientSize.Width,
+        Using g As System.Drawing.Graphics = EditTextBox.CreateGraphics
+            rect = New System.Drawing.Size(Me.ClientSize.Width,
                                     CInt(g.MeasureString(EditTextBox.Text, SystemFonts.DialogFont).Height) +
                                     EditTextBox.Padding.Top + EditTextBox.Padding.Bottom +
                                     EditTextBox.Margin.Top + EditTextBox.Margin.Bottom + 3)
