@@ -1,0 +1,71 @@
+Imports System.Diagnostics
+
+''' <summary>
+''' The launcher's jobs, each run from its own Sub Main in a host process (LauncherHost.exe) that answers its
+''' dialogs, with a settings folder of its own (XDG_CONFIG_HOME, where Mono puts ApplicationData).
+''' </summary>
+Public Class LauncherTests
+    Implements IDisposable
+
+    Private ReadOnly _Config As String = Path.Combine(Path.GetTempPath(), "launcher-tests-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly _Card As String = Path.Combine(Path.GetTempPath(), "launcher-card-" & Guid.NewGuid().ToString("N"))
+
+    Public Sub New()
+        Directory.CreateDirectory(_Config)
+        Directory.CreateDirectory(_Card)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(_Config, True)
+        Directory.Delete(_Card, True)
+    End Sub
+
+    ''' <summary>Starts the launcher with <paramref name="args"/>, answering its dialogs with <paramref name="answers"/>.</summary>
+    Private Function RunLauncher(ByVal answers As String, ByVal ParamArray args As String()) As String()
+        Dim host As String = Path.Combine(Path.GetDirectoryName(New Uri(GetType(LauncherTests).Assembly.CodeBase).LocalPath), "LauncherHost.exe")
+        Dim info As New ProcessStartInfo("mono", """" & host & """ " & String.Join(" ", args.Select(Function(a) """" & a & """"))) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True}
+        info.EnvironmentVariables("XDG_CONFIG_HOME") = _Config
+        info.EnvironmentVariables("LANG") = "en_US.UTF-8"
+        info.EnvironmentVariables("MONO_IOMAP") = "all"
+        info.EnvironmentVariables("LAUNCHER_ANSWERS") = answers
+        Using p As Process = Process.Start(info)
+            Dim output As String = p.StandardOutput.ReadToEnd()
+            Assert.True(p.WaitForExit(60000), "the launcher did not end")
+            Assert.Equal(0, p.ExitCode)
+            Return output.Split({Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries)
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub NoArgument_ShowsTheNoDrivePathMessageAndEnds()
+        Assert.Equal({"FORM dlgMessage"}, RunLauncher(""))
+    End Sub
+
+    <Fact>
+    Public Sub DrivePath_CreatesTheSettingsIniAndOffersTheProgramChoice()
+        Assert.Equal({"FORM frmProgrammChoice"}, RunLauncher("Cancel", _Card))
+        Assert.Single(Directory.GetFiles(_Config))
+    End Sub
+
+    <Fact>
+    Public Sub ProgramChoice_StartMainProgram_TellsWhenItIsNotFound()
+        Assert.Equal({"FORM frmProgrammChoice", "FORM dlgMessage"}, RunLauncher("cmdIxteRioStart,cmdOk", _Card))
+    End Sub
+
+    <Fact>
+    Public Sub ProgramChoice_FileManager_IsStartedByShell()
+        Assert.Equal({"FORM frmProgrammChoice", "EXCEPTION FileNotFoundException"}, RunLauncher("cmdWindowsExplorer", _Card))
+    End Sub
+
+    <Fact>
+    Public Sub RegisterSwitch_WritesTheDefaultPathFolder()
+        Assert.Equal({"FORM dlgMessage"}, RunLauncher("cmdOk", "-ų"))
+        Assert.True(Directory.Exists(Path.Combine(_Config, "DefaultPath.reg")))
+    End Sub
+
+    <Fact>
+    Public Sub LocalResources_HoldATextForEachMessageKey()
+        Assert.Equal(App.Launcher.ResourceNames().Length, App.Launcher.GetLocalResources("en-US", Nothing).Length)
+    End Sub
+End Class
