@@ -199,7 +199,7 @@ Public Class ErrorContainer
     Public Shared Function Indent(ByVal h As Integer, ByVal m As String) As String
         If (h > 0) AndAlso (Not String.IsNullOrEmpty(m)) Then
             Dim q As New StringBuilder(h * m.Length) 'Apriori known length
-            For a = 0 To h - 1
+            For a As Integer = 0 To h - 1
                 q.Append(m)
             Next
             Return q.ToString()
@@ -215,7 +215,7 @@ Public Class ErrorContainer
         Dim t As New StringBuilder
         t.AppendLine(Indent(h, m) & "ErrorContainer[" & q & mv_aError.Length)
         h += 1
-        For Each a In mv_aError
+        For Each a As ErrorSingle In mv_aError
             t.AppendLine(a.Structure(h, m, q))
         Next
         h -= 1

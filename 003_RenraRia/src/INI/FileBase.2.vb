@@ -20,7 +20,7 @@ Partial Public Class FileBase
 
 	Public Shared Function GetLocalResources(Culture As String, ByRef CurrentCultureName As String) As String()
 
-		Select Case Culture.Substring(0, 2)
+		Select Case Left(Culture, 2)
 			Case ""
 				CurrentCultureName = ""
 				Return New String() {

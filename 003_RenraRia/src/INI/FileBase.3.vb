@@ -43,7 +43,7 @@ Partial Public Class FileBase
 		End Get
 	End Property
 
-	Protected Sub _IOWatcher_Changed(sender As Object, e As IO.FileSystemEventArgs)
+	Protected Sub ReloadCheck(sender As Object, e As IO.FileSystemEventArgs)
 		SyncLock _LoadByEventSync
 			Dim fTime As New FileInfo(e.FullPath)
 			If _FileTime >= fTime.LastWriteTime Then Exit Sub
@@ -73,7 +73,7 @@ Partial Public Class FileBase
 			Dim aCurrSect As Section
 			For aSectIdx = 0 To OldSection.Count - 1
 				aCurrSect = Me.Item(OldSection(aSectIdx).Name, True)
-				OldSection(aSectIdx).Raise(New INIEventArgs(INIEventArgs.EventCreator.INIBase, INIEventArgs.EventAction.AutoLoad, OldSection(aSectIdx), aCurrSect))
+				OldSection(aSectIdx).OnAutoload(New INIEventArgs(INIEventArgs.EventCreator.INIBase, INIEventArgs.EventAction.AutoLoad, OldSection(aSectIdx), aCurrSect))
 			Next
 			OldSection.Clear()
 			RaiseEvent AutoLoaded(Me, New INIEventArgs(INIEventArgs.EventCreator.INIBase, INIEventArgs.EventAction.AutoLoad, Nothing))
@@ -101,7 +101,7 @@ Partial Public Class FileBase
 		Dim CurrSect As Section
 		For aSectIdx = 0 To OldSection.Count - 1
 			CurrSect = Me.Item(OldSection(aSectIdx).Name, True)
-			OldSection(aSectIdx).Raise(New INIEventArgs(INIEventArgs.EventCreator.INIBase, INIEventArgs.EventAction.AutoLoad, OldSection(aSectIdx), CurrSect))
+			OldSection(aSectIdx).OnAutoload(New INIEventArgs(INIEventArgs.EventCreator.INIBase, INIEventArgs.EventAction.AutoLoad, OldSection(aSectIdx), CurrSect))
 		Next
 		OldSection.Clear()
 		RaiseEvent AutoLoaded(Me, New INIEventArgs(INIEventArgs.EventCreator.INIBase, INIEventArgs.EventAction.AutoLoad, Nothing))
@@ -212,17 +212,17 @@ Partial Public Class FileBase
 		Dim errCount As Integer = [Error].Count()
 		Create = False
 		If String.IsNullOrEmpty(mv_sFile) Then
-			If Not File.Exists(NewFile) Then
+			If Not IO.File.Exists(NewFile) Then
 				Try
 					Dim strContent As String = ":" & Path.GetFileName(NewFile) & Chr(&HA) & Chr(169) & ChrW(&H529) & ChrW(&H31A) & ChrW(&H471) & "1995-" & Year(Now) & Chr(&HD) & Chr(&HA)
-					File.WriteAllText(NewFile, strContent, Encoding.Default)
+					IO.File.WriteAllText(NewFile, strContent, Encoding.Default)
 				Catch ex As Exception
 					[Error].Raise(-2147221496, ex.Message, "", NewFile)
 					Return False
 				End Try
 			End If
 			Me.FileName = NewFile
-			If [Error].Count() = errCount Then Raise(New INIEventArgs(INIEventArgs.EventCreator.INIBase, INIEventArgs.EventAction.Create, Nothing)) : Return True
+			If [Error].Count() = errCount Then OnModified(New INIEventArgs(INIEventArgs.EventCreator.INIBase, INIEventArgs.EventAction.Create, Nothing)) : Return True
 			Return False
 		End If
 	End Function
@@ -233,11 +233,11 @@ Partial Public Class FileBase
 	''' <param name="NewFile">Filename to create</param>
 	''' <returns>Returns true if creation was successful, otherwise false</returns>
 	Public Shared Function CreateINI(ByVal NewFile As String) As Boolean
-		If String.IsNullOrEmpty(NewFile) OrElse File.Exists(NewFile) Then Return False
+		If String.IsNullOrEmpty(NewFile) OrElse IO.File.Exists(NewFile) Then Return False
 
 		Try
 			Dim strContent As String = ":" & Path.GetFileName(NewFile) & Chr(&HA) & Chr(169) & ChrW(&H529) & ChrW(&H31A) & ChrW(&H471) & "1995-" & Year(Now) & Chr(&HD) & Chr(&HA)
-			File.WriteAllText(NewFile, strContent, Encoding.Default)
+			IO.File.WriteAllText(NewFile, strContent, Encoding.Default)
 			Return True
 		Catch ex As Exception
 			Return False
@@ -324,7 +324,7 @@ Partial Public Class FileBase
 			Static StrCommentId As String = ""
 			If String.IsNullOrEmpty(mv_sFile) Then
 				_LoadSuccess = False
-				If File.Exists(Value) Then
+				If IO.File.Exists(Value) Then
 					Me.mv_sFile = Value
 					Dim fiFile As New FileInfo(Value)
 					Me._FileTime = fiFile.LastWriteTime
@@ -392,11 +392,11 @@ Partial Public Class FileBase
 	End Property
 
 	Public Overridable Sub LoadFromMemory(ByVal Source As String)
-		Dim Content As String = NewLine & Source
+		Dim Content As String = vbNewLine & Source
 		Dim aLines As String()
 		Dim aElems As String()
 		Dim SectIdx As Integer
-		aLines = Content.Split(New String() {NewLine}, StringSplitOptions.None)
+		aLines = Content.Split(New String() {vbNewLine & "["}, StringSplitOptions.None)
 		For SectIdx = 0 To _aSections.Count - 1
 			Dim oldParent As FileBase = _aSections.Item(SectIdx).Parent
 			If oldParent Is Me Then _aSections.Item(SectIdx).Parent = Nothing
@@ -409,13 +409,13 @@ Partial Public Class FileBase
 			_aSections.Add(CurrSect)
 			With CurrSect
 				.INIType = mv_lType
-				aElems = aLines(SectIdx).Split(New String() {NewLine}, StringSplitOptions.None)
+				aElems = aLines(SectIdx).Split(New String() {vbNewLine}, StringSplitOptions.None)
 				If aElems Is Nothing OrElse aElems.Length <= 0 Then Continue For
 				Dim BraceIdx As Integer = aElems(0).IndexOf("]"c)
 				If BraceIdx > -1 Then ._Name = aElems(0).Substring(0, BraceIdx)
 				Dim LoopIdx As Integer
 				For LoopIdx = 1 To aElems.GetUpperBound(0)
-					.AddKey(SplitLine(aElems(LoopIdx)))
+					.AddKeyInternal(SplitLine(aElems(LoopIdx)))
 				Next
 			End With
 		Next

@@ -103,12 +103,12 @@ Namespace INI
 			Get
 				If String.IsNullOrEmpty(sName) Then Return Nothing
 
-				Dim xFilter As New Section.NameFilter(sName)
+				Dim xFilter As New Section.SectionSearch(sName)
 				Dim xSection As Section = _aSections.Find(AddressOf xFilter.ByName)
 
 				If xSection Is Nothing And bRaiseError Then
 					Me.Error.Raise(vbObjectError + 12, _Resources(10), "", sName)
-					OnINIEvent(New INIEventArgs(INIEventArgs.EventCreator.INIBase, INIEventArgs.EventAction.SearchSection, sName))
+					OnSectionNotFound(New INIEventArgs(INIEventArgs.EventCreator.INIBase, INIEventArgs.EventAction.SearchSection, sName))
 
 				End If
 
@@ -129,7 +129,7 @@ Namespace INI
 			Get
 				If iSectionIndex < 0 Or iSectionIndex >= _aSections.Count Then
 					Me.Error.Raise(vbObjectError + 12, _Resources(10), "", iSectionIndex.ToString)
-					OnINIEvent(New INIEventArgs(INIEventArgs.EventCreator.INIBase, INIEventArgs.EventAction.SearchSection, iSectionIndex.ToString))
+					OnSectionNotFound(New INIEventArgs(INIEventArgs.EventCreator.INIBase, INIEventArgs.EventAction.SearchSection, iSectionIndex.ToString))
 
 					Return Nothing
 
@@ -502,7 +502,7 @@ Namespace INI
 								Exit Select
 
 							Case "app_path"
-								sNewPath = ReadSetting("", "", "")
+								sNewPath = RegFF("", "", "")
 
 								If sNewPath.Length = 0 Then
 									Me.Error.Raise(vbObjectError + 14, _Resources(13) & "!" & _Resources(14),
@@ -518,7 +518,7 @@ Namespace INI
 												Environment.ExpandEnvironmentVariables("") & "\Software\Geek Software\FixWindows", 1, -1, CompareMethod.Text)
 
 							Case "ini_file"
-								sNewPath = ReadSetting("", "", "")
+								sNewPath = RegFF("", "", "")
 
 								If sNewPath.Length = 0 Then
 									Me.Error.Raise(vbObjectError + 14, _Resources(13) & "!" & _Resources(14),

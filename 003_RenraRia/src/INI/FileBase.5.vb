@@ -61,12 +61,12 @@ Namespace INI
                 If String.IsNullOrEmpty(wpSection.Name) Then
                     ' default
                 Else
-                    sb.Append("")
-                    sb.Append("Z" & wpSection.Name & "\")
+                    sb.Append(vbNewLine)
+                    sb.Append("[" & wpSection.Name & "]")
                 End If
 
                 For i As Integer = 0 To wpSection.Count - 1
-                    sb.Append("" & JoinLine(wpSection.Key(i)))
+                    sb.Append(vbNewLine & JoinLine(wpSection.Key(i)))
                 Next
 
                 ' IsChanged-Flag wieder freigeben (sonst muss beim Neueinlesen nichts speichern markiert werden)
@@ -104,6 +104,47 @@ Namespace INI
 
             Return New IO.MemoryStream(bEncoded, False)
         End Function
+        ''' <summary>
+        ''' Save file to disk.
+        ''' </summary>
+        ''' <param name="Force">True: the file is written even if nothing has changed.</param>
+        ''' <returns>True: file saved or nothing to save; False: read only, no file name or write error (see <see cref="Error"/>).</returns>
+        Public Overridable Function Save(Optional ByVal Force As Boolean = False) As Boolean
+            If mv_bReadOnly Then
+                [Error].Raise(-2147221495, _Resources(3), "", mv_sFile)
+                Return False
+            End If
+            If String.IsNullOrEmpty(mv_sFile) Then Return False
+            If Not Force AndAlso Not IsChanged Then Return True
+
+            SyncLock _ThreadSaveSave
+                Dim bData() As Byte
+                Try
+                    bData = Encode(SaveToMemory(), mv_CodeType)
+                Catch ex As Exception
+                    mv_bDirty = True
+                    [Error].Raise(INIERR.SAVE_ERROR, _Resources(16) & ex.Message, "", mv_sFile)
+                    Return False
+                End Try
+
+                ' the own write shall not trigger the auto load
+                WatcherSuspend = True
+                Try
+                    IO.File.WriteAllBytes(mv_sFile, bData)
+                    _FileTime = New IO.FileInfo(mv_sFile).LastWriteTime
+                Catch ex As Exception
+                    mv_bDirty = True
+                    [Error].Raise(INIERR.SAVE_ERROR, _Resources(4) & vbNewLine & ex.Message, "", mv_sFile)
+                    Return False
+                Finally
+                    WatcherSuspend = False
+                End Try
+
+                Me.IsChanged = False
+            End SyncLock
+            Return True
+        End Function
+
         ''' <summary>
         ''' Save file with a new filename.
         ''' </summary>
@@ -147,7 +188,7 @@ Namespace INI
             Get
                 If _ActiveSection Is Nothing Then
                     Me.Error.Raise(INIERR.ACTIVE_SECTION_OBSOLETE, _Resources(2), "", "")
-                    Me.RaiseSearchSectionEvent(New INIEventArgs(INIEventArgs.EventCreator.INIBase, INIEventArgs.EventAction.SearchSection, Nothing))
+                    Me.OnSectionNotFound(New INIEventArgs(INIEventArgs.EventCreator.INIBase, INIEventArgs.EventAction.SearchSection, Nothing))
 
                     Return ""
                 Else
@@ -155,12 +196,12 @@ Namespace INI
                 End If
             End Get
             Set(ByVal sSection As String)
-                Dim SectionSearch As New Section.NameSearch(sSection)
+                Dim SectionSearch As New Section.SectionSearch(sSection)
                 _ActiveSection = _aSections.Find(AddressOf SectionSearch.ByName)
                 SectionSearch = Nothing
 
                 If _ActiveSection Is Nothing Then
-                    Me.RaiseSearchSectionEvent(New INIEventArgs(INIEventArgs.EventCreator.INIBase, INIEventArgs.EventAction.SearchSection, sSection))
+                    Me.OnSectionNotFound(New INIEventArgs(INIEventArgs.EventCreator.INIBase, INIEventArgs.EventAction.SearchSection, sSection))
 
                     Me.Error.Raise(INIERR.SECTION_NOKEY, _Resources(10), "", sSection)
                 End If
@@ -260,7 +301,7 @@ Namespace INI
                     _ActiveSection = wpSection
                 End If
 
-                RaiseSectionEvent(New INIEventArgs(wpSection, INIEventArgs.EventAction.Create))
+                OnModified(New INIEventArgs(wpSection, INIEventArgs.EventAction.Create))
                 Return True
             Else
                 ' no action required
@@ -312,7 +353,7 @@ Namespace INI
                 _ActiveSection = wpSection
             End If
 
-            Me.RaiseSectionEvent(New INIEventArgs(wpSection, INIEventArgs.EventAction.Create))
+            Me.OnModified(New INIEventArgs(wpSection, INIEventArgs.EventAction.Create))
 
             Return True
 
@@ -367,7 +408,7 @@ Namespace INI
                 wpSection.INIType = mv_lType
                 wpSection.Name = sSection
                 _aSections.Insert(lIndex, wpSection)
-                RaiseSectionEvent(New INIEventArgs(wpSection, INIEventArgs.EventAction.Add))
+                OnModified(New INIEventArgs(wpSection, INIEventArgs.EventAction.Add))
 
                 Return True
             Else
@@ -392,7 +433,7 @@ Namespace INI
                     _aSections.Insert(lIndex, wpSec)
                 End If
 
-                RaiseSectionEvent(New INIEventArgs(wpSec, INIEventArgs.EventAction.Move))
+                OnModified(New INIEventArgs(wpSec, INIEventArgs.EventAction.Move))
                 Return True
             End If
         End Function
@@ -437,7 +478,7 @@ Namespace INI
                 _aSections.Insert(lIndex, wpSec)
             End If
 
-            RaiseSectionEvent(New INIEventArgs(wpSec, INIEventArgs.EventAction.Move))
+            OnModified(New INIEventArgs(wpSec, INIEventArgs.EventAction.Move))
             Return True
         End Function
 
@@ -479,7 +520,7 @@ Namespace INI
                 _aSections.Insert(lIndex, wpSec)
             End If
 
-            RaiseSectionEvent(New INIEventArgs(wpSec, INIEventArgs.EventAction.Move))
+            OnModified(New INIEventArgs(wpSec, INIEventArgs.EventAction.Move))
             Return True
         End Function
 #End Region
@@ -491,7 +532,7 @@ Namespace INI
 
             cmpSec = New SectionComparer()
             _aSections.Sort(cmpSec)
-            Me.RaiseSectionEvent(New INIEventArgs(INIEventArgs.EventCreator.INIBase, INIEventArgs.EventAction.Sort, Nothing))
+            Me.OnModified(New INIEventArgs(INIEventArgs.EventCreator.INIBase, INIEventArgs.EventAction.Sort, Nothing))
         End Sub
         Public Overridable Sub SectionSort(ByVal lStartIndex As Integer, Optional ByVal count As Integer = -1)
             Dim Comparer As SectionComparer
@@ -526,7 +567,7 @@ Namespace INI
 
             Comparer = New SectionComparer()
             _aSections.Sort(lStartIndex, lCount, Comparer)
-            RaiseSectionEvent(New INIEventArgs(INIEventArgs.EventCreator.INIBase, INIEventArgs.EventAction.Sort, Nothing))
+            OnModified(New INIEventArgs(INIEventArgs.EventCreator.INIBase, INIEventArgs.EventAction.Sort, Nothing))
         End Sub
 
 #End Region
@@ -545,7 +586,7 @@ Namespace INI
         Public Function SectionDelete(ByVal sSection As String) As Boolean
             Dim wpSec As Section
 
-            Dim SectionSearch As New Section.NameSearch(sSection)
+            Dim SectionSearch As New Section.SectionSearch(sSection)
             wpSec = _aSections.Find(AddressOf SectionSearch.ByName)
             SectionSearch = Nothing
 
@@ -555,7 +596,7 @@ Namespace INI
                 End If
 
                 _aSections.Remove(wpSec)
-                RaiseSectionEvent(New INIEventArgs(wpSec, INIEventArgs.EventAction.Remove))
+                OnModified(New INIEventArgs(wpSec, INIEventArgs.EventAction.Remove))
 
                 Return True
             End If
@@ -579,7 +620,7 @@ Namespace INI
                 End If
 
                 _aSections.Remove(WPSec)
-                Me.RaiseSectionEvent(New INIEventArgs(WPSec, INIEventArgs.EventAction.Remove))
+                Me.OnModified(New INIEventArgs(WPSec, INIEventArgs.EventAction.Remove))
                 Return True
             End If
 
@@ -607,7 +648,7 @@ Namespace INI
             End If
             _aSections.RemoveAt(lIndex)
 
-            RaiseSectionEvent(New INIEventArgs(WPSec, INIEventArgs.EventAction.Remove))
+            OnModified(New INIEventArgs(WPSec, INIEventArgs.EventAction.Remove))
 
             Return True
         End Function
@@ -634,7 +675,7 @@ Namespace INI
             If sSection.Length = 0 Then Return True
 
             ' User Section
-            Dim SectionSearch As New Section.NameSearch(sSection)
+            Dim SectionSearch As New Section.SectionSearch(sSection)
 
             Try
                 Return _aSections.FindIndex(AddressOf SectionSearch.ByName) > -1
@@ -733,7 +774,7 @@ Namespace INI
                 wpSection.Name = sNewName
                 _aSections.Add(wpSection)
                 wpSection.Parent = Me
-                Me.RaiseSectionEvent(New INIEventArgs(wpSection, INIEventArgs.EventAction.Add))
+                Me.OnModified(New INIEventArgs(wpSection, INIEventArgs.EventAction.Add))
                 Return True
             End If
 

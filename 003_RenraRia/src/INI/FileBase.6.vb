@@ -6,6 +6,15 @@ Namespace INI
         Implements ILocalizationResource
 
 #Region "Constants"
+        Private Const LITERAL_1 As String = ""
+        Private Const LITERAL_2 As String = " Example Author"
+        Private Const LITERAL_3 As String = "©2003-"
+        Private Const LITERAL_4 As String = "[]=;"
+        Private Const LITERAL_5 As String = "{"
+        Private Const LITERAL_6 As String = "}"
+        Private Const LITERAL_7 As String = "%"
+        Private Const LITERAL_39 As String = "INI.FileBase"
+
         Public Enum ResourceIndex
             Copyright
             Version
@@ -60,19 +69,19 @@ Namespace INI
                 Dim l As Integer
                 h = Microsoft.VisualBasic.Trim(h)
                 Do While Not String.IsNullOrEmpty(h)
-                    If h.StartsWith(":") Then
-                        k.Name = ":"
+                    If h.StartsWith(";") Then
+                        k.Name = ";"
                         k.Comment = h.Substring(1)
                         Exit Do
-                    ElseIf h.StartsWith("INIFileVersion", StringComparison.OrdinalIgnoreCase) Then
+                    ElseIf h.StartsWith("rem ", StringComparison.OrdinalIgnoreCase) Then
                         k.Name = h.Substring(0, 4)
                         k.Comment = h.Substring(4)
                         Exit Do
-                    ElseIf Not h.Contains("<") Then
+                    ElseIf Not h.Contains("=") Then
                         Select Case mv_lType
                             Case Typ.Standard
                                 k._Value = ClearComment(h)
-                                If h.StartsWith("#") Then
+                                If h.StartsWith("""") Then
                                     l = h.IndexOf(";"c, k._Value.Length + 2)
                                 Else
                                     l = h.IndexOf(";"c, k._Value.Length)
@@ -85,9 +94,9 @@ Namespace INI
                         End Select
                         Exit Do
                     End If
-                    l = h.IndexOf("<")
+                    l = h.IndexOf("=")
                     Dim o As String = h.Substring(0, l).Trim({" "c, ControlChars.Tab})
-                    If o.Contains("#") OrElse o.Contains("-") Then
+                    If o.Contains("""") OrElse o.Contains(",") Then
                         h = h.Trim({" "c, ControlChars.Tab})
                     Else
                         k.Name = o
@@ -96,7 +105,7 @@ Namespace INI
                     Select Case mv_lType
                         Case Typ.Standard
                             k._Value = ClearComment(h)
-                            If h.StartsWith("#") Then
+                            If h.StartsWith("""") Then
                                 l = h.IndexOf(";"c, k._Value.Length + 2)
                             Else
                                 l = h.IndexOf(";"c, k._Value.Length)
@@ -128,10 +137,10 @@ Namespace INI
                             If o.Length < mv_lCommentTabulator - 1 Then
                                 o.Append(Strings.Space(mv_lCommentTabulator - o.Length - 1))
                             End If
-                            o.Append("; + y + " + k.Comment) ' add comments
+                            o.Append(" ;" & k.Comment) ' add comments
                         End If
                 End Select
-            ElseIf k.Name.Equals(":") OrElse k.Name.Equals("INIFileVersion", StringComparison.OrdinalIgnoreCase) Then
+            ElseIf k.Name.Equals(";") OrElse k.Name.Equals("rem ", StringComparison.OrdinalIgnoreCase) Then
                 o.Append(k.Name & k.Comment)
             Else
                 Dim p As String
@@ -140,33 +149,33 @@ Namespace INI
                         o.Append(k._Value)
                         If o.Length > 0 Then
                             p = o.ToString()
-                            If p.Contains(":") OrElse p.Contains("#") OrElse p.StartsWith("!") OrElse p.EndsWith("!") Then l = True
+                            If p.Contains(";") OrElse p.Contains("""") OrElse p.StartsWith(" ") OrElse p.EndsWith(" ") Then l = True
                             p = Nothing
                         End If
                         If l Then
-                            o.Replace("#", " + r + ")
-                            o.Insert(0, "#")
-                            o.Append("#")
+                            o.Replace("""", """""")
+                            o.Insert(0, """")
+                            o.Append("""")
                         End If
                         ' Make comments and section
-                        o.Insert(0, k.Name & "<")
+                        o.Insert(0, k.Name & "=")
                         If Not String.IsNullOrEmpty(k.Comment) Then
                             ' Test if comment tabulator is exceed line legth
                             If o.Length < mv_lCommentTabulator - 1 Then
                                 o.Append(Strings.Space(mv_lCommentTabulator - o.Length - 1))
                             End If
-                            o.Append("; + y + " + k.Comment) ' Add comments
+                            o.Append(" ;" & k.Comment) ' Add comments
                         End If
                     Case Else
-                        o.Append(k.Name & "<" & k._Value) ' add name
+                        o.Append(k.Name & "=" & k._Value) ' add name
                 End Select
             End If
             Return o.ToString()
         End Function
 
         Protected Overridable Function ClearComment(h As String) As String
-            If h.StartsWith("#") Then Return BasicStr(h)
-            If h.Contains(":") Then
+            If h.StartsWith("""") Then Return BasicStr(h)
+            If h.Contains(";") Then
                 Return h.Substring(0, h.IndexOf(";"c)).TrimEnd({" "c, ControlChars.Tab})
             Else
                 Return h.TrimEnd({" "c, ControlChars.Tab})
@@ -175,13 +184,13 @@ Namespace INI
 
         Protected Overridable Function BasicStr(h As String) As String
             Dim l, m As Integer
-            l = Microsoft.VisualBasic.InStr(2, h, " + y + ")
+            l = Microsoft.VisualBasic.InStr(2, h, """""")
             If l > 0 Then
-                h += " + z + "
+                h += "  "
                 l = 2
                 Do
-                    m = InStr(l, h, "#")
-                    If m <> 0 AndAlso Mid(h, m + 1, 1) = "#" Then
+                    m = InStr(l, h, """")
+                    If m <> 0 AndAlso Mid(h, m + 1, 1) = """" Then
                         l = m + 2
                     Else
                         Exit Do
@@ -189,17 +198,17 @@ Namespace INI
                 Loop
                 If m = 0 Then m = h.Length - 2
                 h = Microsoft.VisualBasic.Mid(h, 2, m - 2)
-                If h = " + z + " OrElse h = " + y + " Then
-                    h = " + y + "
-                ElseIf h <> " + y + " Then
-                    l = InStr(h, " + y + ")
+                If h = """""""""" OrElse h = """""""" Then
+                    h = """"""
+                ElseIf h <> """""" Then
+                    l = InStr(h, """""")
                     Do While l > 0
                         h = Microsoft.VisualBasic.Left(h, l) & Microsoft.VisualBasic.Mid(h, l + 2)
-                        l = Microsoft.VisualBasic.InStr(h, " + y + ")
+                        l = Microsoft.VisualBasic.InStr(h, """""")
                     Loop
                 End If
             Else
-                m = InStr(2, h, "#")
+                m = InStr(2, h, """")
                 h = Microsoft.VisualBasic.Mid(h, 2, m - 2)
             End If
             Return h

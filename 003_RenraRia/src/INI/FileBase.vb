@@ -46,7 +46,7 @@ Partial Public Class FileBase
     ''' <summary>
     ''' Resource strings.
     ''' </summary>
-    Protected Shared _Resources() As String = GetDefaultResources()
+    Protected Shared _Resources() As String = LoadResources()
 
     ''' <summary>
     ''' Name of the file in INI format including path.

@@ -36,4 +36,21 @@ Public Enum ErrCode
   PlaceHolderNotFound
   SectionNameErr
 End Enum
+
+''' <summary>
+''' Trennzeichen (Zeichencode) für Listen in Fehlermeldungen.
+''' </summary>
+Public Enum ListSeparators As Integer
+  KeyValues = 44
+End Enum
+
+''' <summary>
+''' Fehlernummern, die FileBase an den ErrorContainer meldet (vbObjectError + ErrCode).
+''' </summary>
+Public Enum INIERR As Integer
+  SAVE_ERROR = -2147221496
+  ACTIVE_SECTION_OBSOLETE = -2147221497
+  SECTION_NOKEY = -2147221492
+  INVALID_SECTION_NAME = -2147221489
+End Enum
 End Namespace

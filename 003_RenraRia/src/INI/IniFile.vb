@@ -362,6 +362,7 @@ Namespace INI
 			SaveIntervalModified = 11
 			AutoLoadModified = 12
 			AutoSaveModified = 13
+			Rename = 14
 		End Enum
 
 		Private _Creator As EventCreator

@@ -33,7 +33,7 @@ Public Class Section
 	Dim _Parent As FileBase = Nothing
 	Private bParent As Boolean = False
 
-	Private Shared _USProvider As CultureInfo = CultureInfo.CreateSpecificCulture("`ŪȮ͗ђ")
+	Private Shared _USProvider As CultureInfo = CultureInfo.CreateSpecificCulture("en-US")
 
 #Region "Localization"
 
@@ -204,7 +204,7 @@ Public Class Section
 	Protected Friend Sub OnChange(ByVal e As INIEventArgs) 'vbhide
 		mv_bDirty = True
 		If bParent Then
-			_Parent.ChangeItem(e)
+			_Parent.OnModified(e)
 		End If
 	End Sub
 
@@ -925,6 +925,37 @@ Public Class Section
 	End Function
 
 	''' <summary>
+	''' Finds all keys whose name fits the search term.
+	''' </summary>
+	''' <param name="sStr">Search term: with bMatch a name with the wildcard * at its start and/or end, otherwise a regular expression.</param>
+	''' <param name="bMatch">True: simple match (name, name*, *name, *name*, *); False: regular expression.</param>
+	''' <returns>The found keys (empty array if none).</returns>
+	Public Function KeyFind(ByVal sStr As String, ByVal bMatch As Boolean) As Key()
+		If sStr Is Nothing Then sStr = ""
+		Dim Test As Predicate(Of Key)
+
+		If bMatch Then
+			Dim bStart As Boolean = sStr.StartsWith("*"), bEnd As Boolean = sStr.EndsWith("*")
+			mv_Search.Name = sStr.Trim("*"c)
+			If bStart AndAlso bEnd Then
+				Test = AddressOf mv_Search.KeyFindNameSimple
+			ElseIf bEnd Then
+				Test = AddressOf mv_Search.KeyStartWith
+			ElseIf bStart Then
+				Test = AddressOf mv_Search.KeyEndsWith
+			Else
+				Test = AddressOf mv_Search.TestKeyName
+			End If
+		Else
+			mv_Search.Name = sStr
+			mv_Search.RegExp = New Regex(sStr, RegexOptions.IgnoreCase)
+			Test = AddressOf mv_Search.KeyFindNameByExp
+		End If
+
+		Return _aKeys.FindAll(Test).ToArray()
+	End Function
+
+	''' <summary>
 	''' Adds a key without notification (used while cloning)
 	''' </summary>
 	Friend Sub AddKeyInternal(ByVal kv As Key)
@@ -1183,7 +1214,7 @@ Public Class Section
 			mv_sSection = Value
 			IsChanged = True
 			If bParent Then
-				_Parent.ChangeItem(New INIEventArgs(Me, INIEventArgs.EventAction.Rename))
+				_Parent.OnModified(New INIEventArgs(Me, INIEventArgs.EventAction.Rename))
 			End If
 		End Set
 	End Property
