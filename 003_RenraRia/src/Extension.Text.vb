@@ -2,6 +2,11 @@ Imports System.Text
 
 Public Module TextExtension
 
+    ' Zeichen der Escape-Sequenzen \" \' \\
+    Public Const vbDoubleQuote As Char = ChrW(34)
+    Public Const vbQuote As Char = ChrW(39)
+    Public Const vbBackslah As Char = ChrW(92)
+
     ''' <summary>
     ''' prüft ob der in einem Text vorhanden Zeichensatz im ANSI-Bereich (0...127) liegt
     ''' </summary>

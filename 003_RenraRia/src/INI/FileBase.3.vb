@@ -117,7 +117,7 @@ Partial Public Class FileBase
 	''' <returns>
 	''' Returns the comment next to the identifier.
 	''' </returns>
-	Public Default ReadOnly Property Comment(ByVal Identifier As String) As String
+	Public ReadOnly Property Comment(ByVal Identifier As String) As String
 		Get
 			If _ActiveSection IsNot Nothing Then Return Me._ActiveSection(Identifier)
 			[Error].Raise(-2147221497, _Resources(2), "", Identifier)

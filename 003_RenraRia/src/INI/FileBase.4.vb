@@ -99,7 +99,7 @@ Namespace INI
 		''' or the name is <b>empty</b><br /><br />
 		''' or the requested <seealso cref="Section"/>
 		''' </returns>
-		Public ReadOnly Property Item(sName As String, Optional bRaiseError As Boolean = True) As Section
+		Default Public ReadOnly Property Item(sName As String, Optional bRaiseError As Boolean = True) As Section
 			Get
 				If String.IsNullOrEmpty(sName) Then Return Nothing
 
@@ -125,7 +125,7 @@ Namespace INI
 		''' <returns>
 		''' <b>Nothing</b> if the <seealso cref="Section"/> doesn't exists or the requested <seealso cref="Section"/>
 		''' </returns>
-		Public ReadOnly Property Item(iSectionIndex As Integer) As Section
+		Default Public ReadOnly Property Item(iSectionIndex As Integer) As Section
 			Get
 				If iSectionIndex < 0 Or iSectionIndex >= _aSections.Count Then
 					Me.Error.Raise(vbObjectError + 12, _Resources(10), "", iSectionIndex.ToString)

@@ -1316,6 +1316,26 @@ Public Class Section
 	End Function
 
 	''' <summary>
+	''' Gets or sets all values of a key as array.
+	''' FixFoto files hold one key per value, the other types one key with the values joined by <see cref="ListSeparators.KeyValues"/>.
+	''' </summary>
+	Public Property KeyArray(ByVal sKey As String) As String()
+		Get
+			Dim aValues() As String = Values(sKey)
+			If mv_lType = Typ.FixFoto OrElse aValues.Length <> 1 Then Return aValues
+			If aValues(0).Length = 0 Then Return New String() {}
+			Return aValues(0).Split(ChrW(ListSeparators.KeyValues))
+		End Get
+		Set(ByVal Value As String())
+			If mv_lType = Typ.FixFoto OrElse Value Is Nothing Then
+				Key(sKey) = Value
+			Else
+				Key(sKey) = String.Join(ChrW(ListSeparators.KeyValues), Value)
+			End If
+		End Set
+	End Property
+
+	''' <summary>
 	''' Gets the values of all keys with the given name
 	''' </summary>
 	Public Function Values(ByVal sKey As String) As String()

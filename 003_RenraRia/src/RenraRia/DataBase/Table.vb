@@ -173,7 +173,7 @@ Namespace RenraRia.DataBase
         ''' <summary>
         ''' Set String Key for Encode table
         ''' </summary>
-        Public MustOverride WriteOnly Property Key As Security.SecureString
+        Public MustOverride WriteOnly Property Key As System.Security.SecureString
 
         ''' <summary>
         ''' Close the handle of the table source.
@@ -211,7 +211,7 @@ Namespace RenraRia.DataBase
         ''' <remarks>
         ''' Assumes that the table is currently open
         ''' </remarks>
-        Public Overridable Function Encrypt(pwd As Security.SecureString, maxLevel As Integer) As Boolean
+        Public Overridable Function Encrypt(pwd As System.Security.SecureString, maxLevel As Integer) As Boolean
             Throw New NotSupportedException(My.Resources.MsgNotSupported)
         End Function
 
@@ -222,7 +222,7 @@ Namespace RenraRia.DataBase
         ''' <remarks>
         ''' Assumes that the table is currently open
         ''' </remarks>
-        Public Overridable Function Decrypt(pwd As Security.SecureString) As Boolean
+        Public Overridable Function Decrypt(pwd As System.Security.SecureString) As Boolean
             Throw New NotSupportedException(My.Resources.MsgNotSupported)
         End Function
 
@@ -233,7 +233,7 @@ Namespace RenraRia.DataBase
         ''' <remarks>
         ''' Assumes that the table is currently open
         ''' </remarks>
-        Public Overridable Function ChangeEncryption(pwd As Security.SecureString) As Boolean
+        Public Overridable Function ChangeEncryption(pwd As System.Security.SecureString) As Boolean
             Throw New NotSupportedException(My.Resources.MsgNotSupported)
         End Function
 

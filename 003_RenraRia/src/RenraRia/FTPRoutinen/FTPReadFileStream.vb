@@ -295,6 +295,35 @@ Partial Public Class FTPReadFileStream
     End Property
 
 
+    ''' <summary>
+    ''' Liest die Größe der Datei aus dem Verzeichnis-Listing (LIST) ihres Ordners.
+    ''' </summary>
+    ''' <returns>Die Größe in Bytes oder -1, wenn sie so nicht zu ermitteln ist.</returns>
+    Private Function ReadContentLength() As Long
+        Dim _Request As Net.FtpWebRequest = GetNewRequest(True)
+        Dim FileName As String = IO.Path.GetFileName(_Uri.LocalPath)
+        _Request.Method = WebRequestMethods.Ftp.ListDirectoryDetails
+        Try
+            Using _Resp As FtpWebResponse = CType(_Request.GetResponse(), FtpWebResponse),
+                  Reader As New IO.StreamReader(_Resp.GetResponseStream())
+                Do
+                    Dim Line As String = Reader.ReadLine()
+                    If Line Is Nothing Then Exit Do
+                    Dim Parts() As String = Line.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+                    If Parts.Length < 4 OrElse Not Line.EndsWith(" " & FileName) Then Continue Do
+                    ' Unix: Rechte Links Besitzer Gruppe Größe ...; DOS: Datum Zeit Größe Name
+                    Dim Size As Long
+                    If Long.TryParse(Parts(If(Parts.Length >= 9, 4, 2)), Size) Then Return Size
+                Loop
+            End Using
+        Catch ex As Exception
+            _LastException = ex
+        Finally
+            _Request.Abort()
+        End Try
+        Return -1
+    End Function
+
     Public Shared Function FindNumber(ByVal Text As String, ByVal Optional [Default] As Integer = 0) As Integer
 
         Dim r As Regex = New Regex("-?\d+")

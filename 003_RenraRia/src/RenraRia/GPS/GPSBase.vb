@@ -36,7 +36,7 @@ Namespace RenraRia.GPS
       Dim dd() As String = Directory.GetFiles(_BaseDir, "*.dat")
       Dim Y, Base As Integer
       For Base = 0 To dd.GetUpperBound(0)
-        If Integer.TryParse(Path.GetFileNameWithoutExtension(dd(Base)), Y) AndAlso File.Exists(Path.ChangeExtension(dd(Base), "")) Then
+        If Integer.TryParse(IO.Path.GetFileNameWithoutExtension(dd(Base)), Y) AndAlso File.Exists(IO.Path.ChangeExtension(dd(Base), "")) Then
           _Years.Add(Y)
         End If
       Next
@@ -90,7 +90,7 @@ Namespace RenraRia.GPS
       _CurrentYear = Year
       _CurrentIndex = Nothing
       Try
-        Using fs As New FileStream(Path.Combine(_BaseDir, Year.ToString & ".dat"), FileMode.Open, FileAccess.Read)
+        Using fs As New FileStream(IO.Path.Combine(_BaseDir, Year.ToString & ".dat"), FileMode.Open, FileAccess.Read)
           Dim bf As New BinaryFormatter()
           _YearIndex = CType(bf.Deserialize(fs), BaseIndex())
           fs.Close()
@@ -132,7 +132,7 @@ Namespace RenraRia.GPS
         Return Nothing
       End If
 
-      Using fs As New FileStream(Path.Combine(_BaseDir, _CurrentYear.ToString & ".tmp"), FileMode.Open, FileAccess.Read)
+      Using fs As New FileStream(IO.Path.Combine(_BaseDir, _CurrentYear.ToString & ".tmp"), FileMode.Open, FileAccess.Read)
         Using br As New BinaryReader(fs)
           Dim UpB As Integer = CType(_CurrentIndex.Length \ Marshal.SizeOf(GetType(Record)), Integer) - 1
           Dim array(UpB) As Record
@@ -174,8 +174,8 @@ Namespace RenraRia.GPS
       ' To be performed year by year.
       For Idx As Integer = 0 To lst.Count - 1
         Dim FS As FileStream = Nothing
-        Dim DestinationFN As String = Path.Combine(_BaseDir, lst(Idx).Item1.ToString() & ".tmp")
-        Dim DestinationIdxFN As String = Path.ChangeExtension(DestinationFN, "dat")
+        Dim DestinationFN As String = IO.Path.Combine(_BaseDir, lst(Idx).Item1.ToString() & ".tmp")
+        Dim DestinationIdxFN As String = IO.Path.ChangeExtension(DestinationFN, "dat")
 
         Dim NewIdxList As New List(Of BaseIndex)
         Try
@@ -233,7 +233,7 @@ Namespace RenraRia.GPS
             NewIdxList.Sort(AddressOf ComparerDate)
 
             Try
-              Using FSDest As New FileStream(Path.ChangeExtension(DestinationFN, ""), FileMode.Create, FileAccess.Write)
+              Using FSDest As New FileStream(IO.Path.ChangeExtension(DestinationFN, ""), FileMode.Create, FileAccess.Write)
                 Try
                   Using BW As New BinaryWriter(FSDest)
                     Dim BI As BaseIndex
@@ -284,7 +284,7 @@ Namespace RenraRia.GPS
               Return False
             End Try
             Try
-              Using FSDest As New FileStream(Path.ChangeExtension(DestinationFN, "new"), FileMode.Create, FileAccess.Write)
+              Using FSDest As New FileStream(IO.Path.ChangeExtension(DestinationFN, "new"), FileMode.Create, FileAccess.Write)
                 Dim bf As New BinaryFormatter()
                 bf.Serialize(FSDest, NewIdxList.ToArray)
                 FSDest.Flush(True)
@@ -310,19 +310,19 @@ Namespace RenraRia.GPS
         Dim ErrorIdx As Integer = 0
         Try
           ErrorIdx = 1
-          DeleteFile(Path.ChangeExtension(DestinationFN, "old"))
+          DeleteFile(IO.Path.ChangeExtension(DestinationFN, "old"))
           ErrorIdx = 2
-          DeleteFile(Path.ChangeExtension(DestinationFN, ""))
+          DeleteFile(IO.Path.ChangeExtension(DestinationFN, ""))
           Thread.Sleep(500)
           ErrorIdx = 3
-          RenameFile(DestinationFN, Path.ChangeExtension(DestinationFN, ""))
+          RenameFile(DestinationFN, IO.Path.ChangeExtension(DestinationFN, ""))
           ErrorIdx = 4
-          RenameFile(DestinationIdxFN, Path.ChangeExtension(DestinationFN, "old"))
+          RenameFile(DestinationIdxFN, IO.Path.ChangeExtension(DestinationFN, "old"))
           Thread.Sleep(500)
           ErrorIdx = 5
-          RenameFile(Path.ChangeExtension(DestinationFN, ""), DestinationFN)
+          RenameFile(IO.Path.ChangeExtension(DestinationFN, ""), DestinationFN)
           ErrorIdx = 6
-          RenameFile(Path.ChangeExtension(DestinationFN, "new"), DestinationIdxFN)
+          RenameFile(IO.Path.ChangeExtension(DestinationFN, "new"), DestinationIdxFN)
         Catch ex As Exception
           MessageTxt = DestinationFN & ": " & ErrorIdx.ToString & " " & ex.Message
           Return False
@@ -339,8 +339,8 @@ Namespace RenraRia.GPS
     Public Function RemoveBaseIndex(Year As Integer, ParamArray items() As BaseIndex) As Integer
       If Not HasYear(Year) Then Return Nothing
       If items Is Nothing OrElse items.Length = 0 Then Return Nothing
-      Dim YearFN As String = Path.Combine(_BaseDir, Year.ToString & ".tmp")
-      Dim DestinationIdxFN As String = Path.ChangeExtension(YearFN, "dat")
+      Dim YearFN As String = IO.Path.Combine(_BaseDir, Year.ToString & ".tmp")
+      Dim DestinationIdxFN As String = IO.Path.ChangeExtension(YearFN, "dat")
       Dim IndexList As New List(Of BaseIndex)
       Dim RemovedIndexes As Integer = 0
       Try
@@ -376,7 +376,7 @@ Namespace RenraRia.GPS
           Try
             Using fsSource As New FileStream(YearFN, FileMode.Open, FileAccess.Read)
               Using brSource As New BinaryReader(fsSource)
-                Using fsDest As New FileStream(Path.ChangeExtension(YearFN, ""), FileMode.Create, FileAccess.Write)
+                Using fsDest As New FileStream(IO.Path.ChangeExtension(YearFN, ""), FileMode.Create, FileAccess.Write)
                   Using bwDest As New BinaryWriter(fsDest)
                     Dim CurrRec As BaseIndex
                     Dim RemLen As Long
@@ -412,7 +412,7 @@ Namespace RenraRia.GPS
             Return Nothing
           End Try
           Try
-            Using fs As New FileStream(Path.ChangeExtension(YearFN, "new"), FileMode.Create, FileAccess.Write)
+            Using fs As New FileStream(IO.Path.ChangeExtension(YearFN, "new"), FileMode.Create, FileAccess.Write)
               Dim bf As New BinaryFormatter()
               bf.Serialize(fs, IndexList.ToArray)
               fs.Flush(True)
@@ -425,19 +425,19 @@ Namespace RenraRia.GPS
           Dim ErrorIdx As Integer = 0
           Try
             ErrorIdx = 1
-            DeleteFile(Path.ChangeExtension(YearFN, "old"))
+            DeleteFile(IO.Path.ChangeExtension(YearFN, "old"))
             ErrorIdx = 2
-            DeleteFile(Path.ChangeExtension(YearFN, ""))
+            DeleteFile(IO.Path.ChangeExtension(YearFN, ""))
             Thread.Sleep(500)
             ErrorIdx = 3
-            RenameFile(YearFN, Path.ChangeExtension(YearFN, ""))
+            RenameFile(YearFN, IO.Path.ChangeExtension(YearFN, ""))
             ErrorIdx = 4
-            RenameFile(DestinationIdxFN, Path.ChangeExtension(YearFN, "old"))
+            RenameFile(DestinationIdxFN, IO.Path.ChangeExtension(YearFN, "old"))
             Thread.Sleep(500)
             ErrorIdx = 5
-            RenameFile(Path.ChangeExtension(YearFN, ""), YearFN)
+            RenameFile(IO.Path.ChangeExtension(YearFN, ""), YearFN)
             ErrorIdx = 6
-            RenameFile(Path.ChangeExtension(YearFN, "new"), DestinationIdxFN)
+            RenameFile(IO.Path.ChangeExtension(YearFN, "new"), DestinationIdxFN)
           Catch ex As Exception
             Return Nothing
           End Try
@@ -460,8 +460,8 @@ Namespace RenraRia.GPS
     Public Function RemoveRecords(Year As Integer, ParamArray items() As BaseIndex) As Integer
       If Not HasYear(Year) Then Return Nothing
       If items Is Nothing OrElse items.Length = 0 Then Return Nothing
-      Dim YearFN As String = Path.Combine(_BaseDir, Year.ToString & ".tmp")
-      Dim DestinationIdxFN As String = Path.ChangeExtension(YearFN, "dat")
+      Dim YearFN As String = IO.Path.Combine(_BaseDir, Year.ToString & ".tmp")
+      Dim DestinationIdxFN As String = IO.Path.ChangeExtension(YearFN, "dat")
       Dim IndexList As New List(Of BaseIndex)
       Dim RemovedIndexes As Integer = 0
       Try
@@ -500,7 +500,7 @@ Namespace RenraRia.GPS
           Try
             Using fsSource As New FileStream(YearFN, FileMode.Open, FileAccess.Read)
               Using brSource As New BinaryReader(fsSource)
-                Using fsDest As New FileStream(Path.ChangeExtension(YearFN, ""), FileMode.Create, FileAccess.Write)
+                Using fsDest As New FileStream(IO.Path.ChangeExtension(YearFN, ""), FileMode.Create, FileAccess.Write)
                   Using bwDest As New BinaryWriter(fsDest)
                     Dim CurrRec As BaseIndex
                     Dim RemLen As Long
@@ -559,7 +559,7 @@ Namespace RenraRia.GPS
             Return Nothing
           End Try
           Try
-            Using fs As New FileStream(Path.ChangeExtension(YearFN, "new"), FileMode.Create, FileAccess.Write)
+            Using fs As New FileStream(IO.Path.ChangeExtension(YearFN, "new"), FileMode.Create, FileAccess.Write)
               Dim bf As New BinaryFormatter()
               bf.Serialize(fs, IndexList.ToArray)
               fs.Flush(True)
@@ -572,19 +572,19 @@ Namespace RenraRia.GPS
           Dim ErrorIdx As Integer = 0
           Try
             ErrorIdx = 1
-            DeleteFile(Path.ChangeExtension(YearFN, "old"))
+            DeleteFile(IO.Path.ChangeExtension(YearFN, "old"))
             ErrorIdx = 2
-            DeleteFile(Path.ChangeExtension(YearFN, ""))
+            DeleteFile(IO.Path.ChangeExtension(YearFN, ""))
             Thread.Sleep(500)
             ErrorIdx = 3
-            RenameFile(YearFN, Path.ChangeExtension(YearFN, ""))
+            RenameFile(YearFN, IO.Path.ChangeExtension(YearFN, ""))
             ErrorIdx = 4
-            RenameFile(DestinationIdxFN, Path.ChangeExtension(YearFN, "old"))
+            RenameFile(DestinationIdxFN, IO.Path.ChangeExtension(YearFN, "old"))
             Thread.Sleep(500)
             ErrorIdx = 5
-            RenameFile(Path.ChangeExtension(YearFN, ""), YearFN)
+            RenameFile(IO.Path.ChangeExtension(YearFN, ""), YearFN)
             ErrorIdx = 6
-            RenameFile(Path.ChangeExtension(YearFN, "new"), DestinationIdxFN)
+            RenameFile(IO.Path.ChangeExtension(YearFN, "new"), DestinationIdxFN)
           Catch ex As Exception
             Return Nothing
           End Try
@@ -638,6 +638,16 @@ Namespace RenraRia.GPS
         End Try
       End While
     End Sub
+
+    ''' <summary>Regroups the (time sorted) records by year.</summary>
+    Private Shared Function MakeYearLists(Table() As Record) As List(Of Tuple(Of Integer, Record()))
+      Return Table.GroupBy(Function(x) x.Time.Year).Select(Function(g) Tuple.Create(g.Key, g.ToArray())).ToList()
+    End Function
+
+    ''' <summary>Regroups the (time sorted) records of one year by the day of the year.</summary>
+    Private Shared Function MakeDayLists(Table() As Record) As List(Of Tuple(Of Integer, Record()))
+      Return Table.GroupBy(Function(x) x.Time.DayOfYear).Select(Function(g) Tuple.Create(g.Key, g.ToArray())).ToList()
+    End Function
 
     Private Function ComparerDate(x As BaseIndex, y As BaseIndex) As Integer
       If x.DayOfYear < y.DayOfYear Then

@@ -147,9 +147,27 @@ Namespace RenraRia.GPS
             ''' </summary>
             Public Profiles() As String
 
+            ''' <summary>
+            ''' Gets a value that indicates whether the specified profile belongs to this favorite.
+            ''' </summary>
+            Public Function Contains(Profile As String) As Boolean
+                If Profiles Is Nothing Then Return False
+                Return Array.FindIndex(Profiles, Function(x) String.Equals(x, Profile, StringComparison.OrdinalIgnoreCase)) > -1
+            End Function
+
         End Class
 
 #End Region
+
+        ''' <summary>
+        ''' Key of a favorite section: number of the camera group (bit position of the ID, 1 based).
+        ''' </summary>
+        Public Const VerFileAge As String = "CameraGroupNumber"
+
+        ''' <summary>
+        ''' Key of a favorite section: the profiles (cameras) of the group.
+        ''' </summary>
+        Public Const ProfileIni As String = "CameraGroupName"
 
         ''' <summary>
         ''' Raw data of the loaded camera favorites file.

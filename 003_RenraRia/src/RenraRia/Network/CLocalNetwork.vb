@@ -86,34 +86,34 @@ Namespace RenraRia.Network
             Public Overrides ReadOnly Property Message As String
                 Get
                     Select Case _ErrorCode
-                        Case NetWorkResource.ErrorCodes.ERROR_BAD_NET_PATH
+                        Case NetWorkResource.ErrorCodes.ErrorBadNetPath
                             'The specified network path is invalid
                             Return NetWorkResource.Resource(NetWorkResource.ResourceIndex.ErrorBadNetPath)
-                        Case NetWorkResource.ErrorCodes.ERROR_INVALID_ADDRESS
+                        Case NetWorkResource.ErrorCodes.ErrorInvalidAddress
                             'The specified address is invalid
                             Return NetWorkResource.Resource(NetWorkResource.ResourceIndex.ErrorInvalidAddress)
-                        Case NetWorkResource.ErrorCodes.ERROR_NETWORK_BUSY
+                        Case NetWorkResource.ErrorCodes.ErrorNetworkBusy
                             'Insufficient resources to complete the operation
                             Return NetWorkResource.Resource(NetWorkResource.ResourceIndex.ErrorNetworkBusy)
-                        Case NetWorkResource.ErrorCodes.ERROR_NO_NETWORK
+                        Case NetWorkResource.ErrorCodes.ErrorNoNetwork
                             'No network is present
                             Return NetWorkResource.Resource(NetWorkResource.ResourceIndex.ErrorNoNetwork)
-                        Case NetWorkResource.ErrorCodes.ERROR_ACCESS_DENIED
+                        Case NetWorkResource.ErrorCodes.ErrorAccessDenied
                             'Access is denied
                             Return NetWorkResource.Resource(NetWorkResource.ResourceIndex.ErrorAccessDenied)
-                        Case NetWorkResource.ErrorCodes.ERROR_BAD_NET_NAME
+                        Case NetWorkResource.ErrorCodes.ErrorBadNetName
                             'The share name is not valid or is not acceptaple to the remote server
                             Return NetWorkResource.Resource(NetWorkResource.ResourceIndex.ErrorBadNetName)
-                        Case NetWorkResource.ErrorCodes.ERROR_LOGON_FAILURE
+                        Case NetWorkResource.ErrorCodes.ErrorLogonFailure
                             'The server is not a NT Domain Controller or the user logon failed
                             Return NetWorkResource.Resource(NetWorkResource.ResourceIndex.ErrorLogonFailure)
-                        Case NetWorkResource.ErrorCodes.ERROR_INVALID_PARAMETER
+                        Case NetWorkResource.ErrorCodes.ErrorInvalidParameter
                             'A parameter is incorrect
                             Return NetWorkResource.Resource(NetWorkResource.ResourceIndex.ErrorInvalidParameters)
-                        Case NetWorkResource.ErrorCodes.NERR_NoBrowserServersFound
+                        Case NetWorkResource.ErrorCodes.ErrorNoBrowserServersFound
                             'The list of servers for this workgroup is not currently available
                             Return NetWorkResource.Resource(NetWorkResource.ResourceIndex.ErrorNoBrowserServersFound)
-                        Case NetWorkResource.ErrorCodes.ERROR_EXTENDED_ERROR
+                        Case NetWorkResource.ErrorCodes.ErrorExtendedError
                             Return NetWorkResource.Resource(NetWorkResource.ResourceIndex.ErrorExtendedError)
                         Case Else
                             Return _ErrorCode.ToString
@@ -208,12 +208,12 @@ Namespace RenraRia.Network
                         If Not String.IsNullOrEmpty(Server.Domain) Then RaiseEvent ResourceFound(Me, New NetWorkResource.NetItem(Server.Domain, Server.Server, Server.Share, Nothing, Server.Domain, Server.Comment, NetWorkResource.NetItemType.Domain))
                         If Not String.IsNullOrEmpty(Server.Server) Then RaiseEvent ResourceFound(Me, New NetWorkResource.NetItem(Server.Domain, Server.Server, Server.Share, Nothing, Server.Domain, Server.Comment, NetWorkResource.NetItemType.Server))
                     Catch ex As Net.Sockets.SocketException
-                        DirView.ProtokollAppendText("ReadServer-Fehler:" & vbCrLf & _
+                        AppFunctions.ProtokollAppendText("ReadServer-Fehler:" & vbCrLf & _
                                                     "Server:" & Server.Server & vbCrLf & _
                                                     "Fehler:" & ex.ErrorCode & vbCrLf & _
                                                     "Beschreibung:" & ex.Message)
                     Catch ex As Exception
-                        DirView.ProtokollAppendText("ReadServer-Fehler:" & vbCrLf & _
+                        AppFunctions.ProtokollAppendText("ReadServer-Fehler:" & vbCrLf & _
                                                     "Server:" & Server.Server & vbCrLf & _
                                                     "unbekannter Fehler:" & ex.GetType.ToString & vbCrLf & _
                                                     "Beschreibung:" & ex.Message)

@@ -259,12 +259,22 @@ Public Module ShareModule
 				Try
 					NetApiBufferFree(tmpBuffer)
 				Catch Exp As Exception
-					MessageBox.Show(Exp.Message)
+					System.Windows.Forms.MessageBox.Show(Exp.Message)
 				End Try
 			End If
 		Loop Until nRead >= nTotal OrElse nRead = 0
 		Return Servers
 	End Function
+
+	''' <summary>
+	''' Meldungen beim Lesen der Freigaben ({0} = Rechner).
+	''' </summary>
+	Friend NotInheritable Class ShareRes
+		Public Const AccessDenied As String = "Access to the shares of {0} denied."
+		Public Const NoShares As String = "The server service of {0} is not started."
+		Public Const BadNetPath As String = "The network path {0} was not found."
+		Public Const GenericError As String = "The shares of {0} could not be read."
+	End Class
 
 	Enum ErrorCodes
 		MaxPreferredLength = -1

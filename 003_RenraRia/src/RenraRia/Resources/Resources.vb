@@ -16,32 +16,32 @@ Public Module Resources
     Public Class ResImage
 
         Public Shared Function Delete() As Bitmap
-            Using mem As New MemoryStream(Convert.FromBase64String(_Delete))
+            Using mem As New MemoryStream(System.Convert.FromBase64String(_Delete))
                 Delete = CType(Image.FromStream(mem), Bitmap)
             End Using
         End Function
         Public Shared Function Info16() As Bitmap
-            Using mem As New MemoryStream(Convert.FromBase64String(_Info16))
+            Using mem As New MemoryStream(System.Convert.FromBase64String(_Info16))
                 Info16 = CType(Image.FromStream(mem), Bitmap)
             End Using
         End Function
         Public Shared Function Undo() As Bitmap
-            Using mem As New MemoryStream(Convert.FromBase64String(_Undo))
+            Using mem As New MemoryStream(System.Convert.FromBase64String(_Undo))
                 Undo = CType(Image.FromStream(mem), Bitmap)
             End Using
         End Function
         Public Shared Function Cut() As Bitmap
-            Using mem As New MemoryStream(Convert.FromBase64String(_Cut))
+            Using mem As New MemoryStream(System.Convert.FromBase64String(_Cut))
                 Cut = CType(Image.FromStream(mem), Bitmap)
             End Using
         End Function
         Public Shared Function Copy() As Bitmap
-            Using mem As New MemoryStream(Convert.FromBase64String(_Copy))
+            Using mem As New MemoryStream(System.Convert.FromBase64String(_Copy))
                 Copy = CType(Image.FromStream(mem), Bitmap)
             End Using
         End Function
         Public Shared Function Paste() As Bitmap
-            Using mem As New MemoryStream(Convert.FromBase64String(_Paste))
+            Using mem As New MemoryStream(System.Convert.FromBase64String(_Paste))
                 Paste = CType(Image.FromStream(mem), Bitmap)
             End Using
         End Function

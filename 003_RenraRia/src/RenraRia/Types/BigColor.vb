@@ -555,6 +555,11 @@ Namespace RenraRia.Types
         Return (Me = color)
     End Function
 
+    Public Overloads Function Equals(ByVal x As BigColor, ByVal y As BigColor) As Boolean Implements IEqualityComparer(Of BigColor).Equals
+        If x Is Nothing OrElse y Is Nothing Then Return x Is y
+        Return x.Equals(y)
+    End Function
+
     Public Overloads Function GetHashCode(ByVal obj As BigColor) As Integer Implements IEqualityComparer(Of BigColor).GetHashCode
         Return obj.GetHashCode
     End Function

@@ -482,7 +482,7 @@ Namespace RenraRia.Types
             If t Is GetType(String) Then
                 Select Case m.Name
                     Case "ašȮ͆ф"
-                        Return DirectCast(q, GeoCoordinate).ToString(GeoCoordinate.ViewFormat.Simple)
+                        Return DirectCast(q, GeoCoordinate).ToString(GeoCoordinate.ViewFormat.German)
                     Case Else
                         Return DirectCast(q, GeoCoordinate).ToString(GeoCoordinate.ViewFormat.Standard)
                 End Select

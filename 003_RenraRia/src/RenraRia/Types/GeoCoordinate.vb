@@ -169,6 +169,19 @@ Namespace RenraRia.Types
 #Region "overloads Shared Function FromValue"
 
         ''' <summary>
+        ''' Wie <see cref="FromValue(String)"/>, liefert aber False statt einer Ausnahme, wenn die Zeichenfolge keine Koordinate ist.
+        ''' </summary>
+        Public Shared Function TryParse(Value As String, ByRef Result As GeoCoordinate) As Boolean
+            Try
+                Result = FromValue(Value)
+                Return Result IsNot Nothing
+            Catch ex As ApplicationException
+                Result = Nothing
+                Return False
+            End Try
+        End Function
+
+        ''' <summary>
         ''' Erzeugt mit XMP-Standard-Daten neues GeoCoordinate-Objekt.
         ''' Enthält eine Zeichenfolge die korrekten XMP-Standard-Daten muss Aufruf vorzugsweise über <see cref="IsXMPValue(String)"/> vorgeschaltet sein!
         ''' </summary>

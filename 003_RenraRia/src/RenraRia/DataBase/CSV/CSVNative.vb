@@ -17,7 +17,7 @@ Namespace RenraRia.DataBase.CSV
             If (String.IsNullOrWhiteSpace(DBFolder)) Then _Name = "" : Exit Sub
             If (Not Directory.Exists(DBFolder)) Then _Name = "" : Exit Sub
             _DBFolder = DBFolder.TrimEnd("\")
-            _Name = Path.GetFileName(DBFolder.TrimEnd("\"))
+            _Name = IO.Path.GetFileName(DBFolder.TrimEnd("\"))
             If (String.IsNullOrWhiteSpace(_Name)) Then _Name = "CSV"
         End Sub
 
@@ -55,11 +55,39 @@ Namespace RenraRia.DataBase.CSV
             If (_Tables Is Nothing) Then
                 _Tables = Directory.GetFiles(_DBFolder, "*.csv")
                 For i As Integer = 0 To _Tables.GetUpperBound(0)
-                    _Tables(i) = Path.GetFileNameWithoutExtension(_Tables(i))
+                    _Tables(i) = IO.Path.GetFileNameWithoutExtension(_Tables(i))
                 Next
             End If
             Return _Tables.Clone()
         End Function
+
+        ''' <summary>
+        ''' Opens the table (CSV file) with the given name in the folder of the database.
+        ''' </summary>
+        Default Public Overrides ReadOnly Property Table(TableName As String, Optional CaseSensitive As Boolean = False) As Table
+            Get
+                Dim comparison As StringComparison = If(CaseSensitive, StringComparison.Ordinal, StringComparison.OrdinalIgnoreCase)
+                Dim Index As Integer = _OpenTables.FindIndex(Function(x) x IsNot Nothing AndAlso Not x.IsDisposed AndAlso x.Name.Equals(TableName, comparison))
+                If Index > -1 Then Return _OpenTables(Index)
+
+                Dim FilePath As String = IO.Path.Combine(_DBFolder, TableName & ".csv")
+                If Not File.Exists(FilePath) Then
+                    Throw New DataBaseException(TableName, DataBaseException.ExceptionType.Table_NotFound, Me, FilePath, "CSVNative.Table")
+                End If
+                Dim T As New CSVTable(FilePath)
+                _OpenTables.Add(T)
+                Return T
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Opens the table with the given index in the list of <see cref="Tables"/>.
+        ''' </summary>
+        Default Public Overrides ReadOnly Property Table(Index As Integer, Optional CaseSensitive As Boolean = False) As Table
+            Get
+                Return Me.Table(Tables()(Index), CaseSensitive)
+            End Get
+        End Property
 
         Public Overrides ReadOnly Property Type As String
             Get

@@ -1152,7 +1152,7 @@ Namespace RenraRia.DataBase.CSV
 
 					Dim e As New TableSaveEventArgs(Me, TableSaveEventArgs.TypeAction.GetFile)
 
-					OnGetSaveFileName(Me, e)
+					OnGetFileNameForSaveTable(Me, e)
 
 					If (e.Cancel = True) Then Return False
 
@@ -1166,7 +1166,7 @@ Namespace RenraRia.DataBase.CSV
 
 						Dim e As New TableSaveEventArgs(Me, TableSaveEventArgs.TypeAction.GetFolder)
 
-						OnGetSaveFileName(Me, e)
+						OnGetDirectoryForSaveTable(Me, e)
 
 						If (e.Cancel = True) Then Return False
 
@@ -1533,7 +1533,7 @@ Namespace RenraRia.DataBase.CSV
 
 					Dim Message As String = "" & Name
 
-					Throw New DataBaseException(Message, DataBaseException.ExceptionType.Table_FieldNameEmpty, Me, "", "")
+					Throw New DataBaseException(Message, DataBaseException.ExceptionType.FieldName_IsEmpty, Me, "", "")
 
 				End If
 
@@ -1541,7 +1541,7 @@ Namespace RenraRia.DataBase.CSV
 
 					Dim Message As String = "" & Name
 
-					Throw New DataBaseException(Message, DataBaseException.ExceptionType.Table_FieldNameMidleChars, Me, "" & Name, "")
+					Throw New DataBaseException(Message, DataBaseException.ExceptionType.FieldName_NotValid, Me, "" & Name, "")
 
 				End If
 

@@ -135,6 +135,15 @@ Namespace RenraRia.DataBase.dBASE
         End Property
 
         ''' <summary>
+        ''' Open the table with the given index in the list of <see cref="Tables"/>.
+        ''' </summary>
+        Default Public Overrides ReadOnly Property Table(ByVal Index As Integer, Optional ByVal [ReadOnly] As Boolean = False) As Table
+            Get
+                Return Me.Table(Tables()(Index), [ReadOnly])
+            End Get
+        End Property
+
+        ''' <summary>
         ''' Close a currently open <see cref="dBASETable"/>.
         ''' </summary>
         ''' <param name="Table">Table to close.</param>

@@ -56,7 +56,7 @@ Namespace RenraRia.GPS.Import
             Try
                 Me._FileStream = New FileStream(FileName, FileMode.Open, FileAccess.Read)
             Catch ex As IOException
-                Me.LastError = DS.MsgCantReadFile & ex.Message
+                Me.LastError = GPX.ResourceString(GPX.ResourceIndex.FileNotFound) & ex.Message
                 Me.CloseFileStream()
                 Throw ex
             Catch ex As Exception
@@ -225,6 +225,65 @@ Namespace RenraRia.GPS.Import
                 Return ImportType.NMEA
             End Get
         End Property
+
+        ''' <summary>
+        ''' Reads the track points of the specified file.
+        ''' Position, date and time come from the $GPRMC sentences, the altitude from a $GPGGA sentence of the same time.
+        ''' </summary>
+        Protected Overrides Sub ReadTracks()
+            Dim Inv As Globalization.CultureInfo = Globalization.CultureInfo.InvariantCulture
+            Dim Altitudes As New Dictionary(Of String, Single)
+            Dim RecordIndex As New Dictionary(Of String, Integer)
+            Dim Line As String
+
+            Using sr As New StreamReader(Me._FileStream)
+                Do
+                    Line = sr.ReadLine()
+                    If Line Is Nothing Then Exit Do
+                    Dim star As Integer = Line.IndexOf("*"c)
+                    If star > -1 Then Line = Line.Substring(0, star)
+                    Dim f() As String = Line.Trim().Split(","c)
+                    Try
+                        Select Case f(0)
+                            Case "$GPGGA"
+                                ' time, lat, N/S, lon, E/W, quality, satellites, HDOP, altitude, unit
+                                If f.Length > 9 AndAlso f(9).Length > 0 Then Altitudes(f(1)) = Single.Parse(f(9), Inv)
+                            Case "$GPRMC"
+                                ' time, status, lat, N/S, lon, E/W, speed, course, date
+                                If f.Length < 10 OrElse f(2) <> "A" Then Continue Do
+                                Dim Record As Record = Nothing
+                                Record.Latitude = NMEADegrees(f(3), Inv) * If(f(4) = "S", -1, 1)
+                                Record.Longitude = NMEADegrees(f(5), Inv) * If(f(6) = "W", -1, 1)
+                                Record.Time = DateTime.ParseExact(f(9) & f(1).Split("."c)(0), "ddMMyyHHmmss", Inv)
+                                Me._TrackList.Add(Record)
+                                RecordIndex(f(1)) = Me._TrackList.Count - 1
+                        End Select
+                    Catch
+                        Continue Do
+                    End Try
+                Loop
+            End Using
+            Me._FileStream = Nothing
+
+            For Each Time As String In Altitudes.Keys
+                Dim Index As Integer
+                If Not RecordIndex.TryGetValue(Time, Index) Then Continue For
+                Dim Record As Record = Me._TrackList(Index)
+                Record.Altitude = Altitudes(Time)
+                Me._TrackList(Index) = Record
+            Next
+
+            Me._TrackList.Sort(Function(x, y) DateTime.Compare(x.Time, y.Time))
+        End Sub
+
+        ''' <summary>
+        ''' Converts a NMEA position (d)ddmm.mmmm into decimal degrees.
+        ''' </summary>
+        Private Shared Function NMEADegrees(Value As String, Inv As IFormatProvider) As Double
+            Dim Raw As Double = Double.Parse(Value, Inv)
+            Dim Degrees As Double = Math.Floor(Raw / 100)
+            Return Degrees + (Raw - Degrees * 100) / 60
+        End Function
 
     End Class
 
