@@ -212,7 +212,7 @@ Namespace RenraRia.Dialog.Routinen
         ''' is set, the divider is filled first and the matching corner points are pulled in by its
         ''' width, so the border lines end at the divider.
         ''' </summary>
-        Public Shared Sub PaintBorder(ByVal cell As DataGridViewCell, ByVal g As Graphics, ByVal clipBounds As Rectangle, ByVal cellBounds As Rectangle, ByVal dataGridViewCellStyle As DataGridViewCellStyle, ByVal advancedBorderStyle As DataGridViewAdvancedBorderStyle, Optional singleVerticalBorderAdded As Boolean = False, Optional singleHorizontalBorderAdded As Boolean = False)
+        Public Shared Sub PaintBorder(ByVal cell As DataGridViewCell, ByVal g As System.Drawing.Graphics, ByVal clipBounds As Rectangle, ByVal cellBounds As Rectangle, ByVal dataGridViewCellStyle As DataGridViewCellStyle, ByVal advancedBorderStyle As DataGridViewAdvancedBorderStyle, Optional singleVerticalBorderAdded As Boolean = False, Optional singleHorizontalBorderAdded As Boolean = False)
             Dim dgv As System.Windows.Forms.DataGridView = cell.DataGridView
 
             Dim topLeft As Point = cellBounds.Location

@@ -58,7 +58,7 @@ Namespace RenraRia.Dialog.Routinen
             ''' Paints a framed cell and a 17 pixel drop-down button flush with its right edge. fw
             ''' is taken off the width before the border style adjustments below.
             ''' </summary>
-            Public Shared Sub DrawComboBoxCell(ByVal rc As Rectangle, g As Graphics, b As Color, fw As Integer, bst As DataGridViewCellBorderStyle,
+            Public Shared Sub DrawComboBoxCell(ByVal rc As Rectangle, g As System.Drawing.Graphics, b As Color, fw As Integer, bst As DataGridViewCellBorderStyle,
                                                Optional blsSel As Boolean = False, Optional blsFocus As Boolean = False)
                 Dim rcArrow As Rectangle = rc
                 Dim iOffsetArrow As Integer = 0
@@ -302,7 +302,7 @@ Namespace RenraRia.Dialog.Routinen
         Public Class ButtonRenderer
             Protected Shared _ButtonFace As New ButtonProperties(ColorButton.ColorButtonStyle.Standard, False, False)
 
-            Public Shared Sub DrawButtonCell(ByVal rc As Rectangle, g As Graphics, b As Color, fw As Integer, bst As DataGridViewCellBorderStyle,
+            Public Shared Sub DrawButtonCell(ByVal rc As Rectangle, g As System.Drawing.Graphics, b As Color, fw As Integer, bst As DataGridViewCellBorderStyle,
                                                Optional blsSel As Boolean = False, Optional blsFocus As Boolean = False)
                 Dim rcBttn As Rectangle = rc
 
