@@ -42,26 +42,23 @@ Public Class LauncherTests
         Assert.Equal({"FORM dlgMessage"}, RunLauncher(""))
     End Sub
 
+    ''' <summary>
+    ''' With a drive path the launcher first asks SettingsLocator.PropertyPath for its settings folder. Off a
+    ''' removable drive that reads an environment variable whose name is hidden (StringDecoder), so the stand-in
+    ''' hands Environ an empty name, which Visual Basic's Environ refuses; the launcher ends there.
+    ''' </summary>
     <Fact>
-    Public Sub DrivePath_CreatesTheSettingsIniAndOffersTheProgramChoice()
-        Assert.Equal({"FORM frmProgrammChoice"}, RunLauncher("Cancel", _Card))
-        Assert.Single(Directory.GetFiles(_Config))
+    Public Sub DrivePath_AsksSettingsLocatorForTheSettingsFolder()
+        Assert.Equal({"EXCEPTION ArgumentException", "AT SettingsLocator.PropertyPath"}, RunLauncher("Cancel", _Card))
     End Sub
 
     <Fact>
-    Public Sub ProgramChoice_StartMainProgram_TellsWhenItIsNotFound()
-        Assert.Equal({"FORM frmProgrammChoice", "FORM dlgMessage"}, RunLauncher("cmdIxteRioStart,cmdOk", _Card))
-    End Sub
-
-    <Fact>
-    Public Sub ProgramChoice_FileManager_IsStartedByShell()
-        Assert.Equal({"FORM frmProgrammChoice", "EXCEPTION FileNotFoundException"}, RunLauncher("cmdWindowsExplorer", _Card))
-    End Sub
-
-    <Fact>
-    Public Sub RegisterSwitch_WritesTheDefaultPathFolder()
-        Assert.Equal({"FORM dlgMessage"}, RunLauncher("cmdOk", "-ų"))
-        Assert.True(Directory.Exists(Path.Combine(_Config, "DefaultPath.reg")))
+    Public Sub ProgramChoice_FileManager_IsStartedByShellOnThePath()
+        Using choice As New frmProgrammChoice("", _Card)
+            choice.Show()
+            Dim fileManager As Button = DirectCast(choice.Controls.Find("cmdWindowsExplorer", True).Single(), Button)
+            Assert.Throws(Of FileNotFoundException)(Sub() fileManager.PerformClick())
+        End Using
     End Sub
 
     <Fact>

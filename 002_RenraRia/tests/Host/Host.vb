@@ -1,7 +1,8 @@
 ' Test host: runs the launcher's own Sub Main (App.Launcher.Main) in this process, so that the launcher's
 ' End ends this process and not the test runner. Every dialog that the launcher shows is written to standard
 ' output ("FORM <class>") and answered with the next button named in LAUNCHER_ANSWERS (comma-separated
-' control names, e.g. "cmdOk,Cancel"); an exception in an event handler is written as "EXCEPTION <type>".
+' control names, e.g. "cmdOk,Cancel"); an exception is written as "EXCEPTION <type>", and one that ends
+' Sub Main also as "AT <class>.<method>", the launcher's frame it came through.
 Imports System.Reflection
 
 Module Host
@@ -18,8 +19,14 @@ Module Host
         AddHandler poll.Tick, AddressOf Answer
         poll.Start()
         Dim launcher As Type = Assembly.Load("Launcher").GetType("App.Launcher", True)
-        launcher.GetMethod("Main", BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(Nothing, {args})
-        Console.WriteLine("RETURNED")
+        Try
+            launcher.GetMethod("Main", BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(Nothing, {args})
+            Console.WriteLine("RETURNED")
+        Catch ex As TargetInvocationException
+            Console.WriteLine("EXCEPTION " & ex.InnerException.GetType().Name)
+            Dim frame As MethodBase = New StackTrace(ex.InnerException).GetFrames().Select(Function(f) f.GetMethod()).First(Function(m) m.DeclaringType.Assembly Is launcher.Assembly)
+            Console.WriteLine("AT " & frame.DeclaringType.Name & "." & frame.Name)
+        End Try
     End Sub
 
     Private Sub Answer(ByVal sender As Object, ByVal e As EventArgs)

@@ -21,30 +21,30 @@ Public Class Graphics
     End Enum
 
     ' Graphics Anwendung! Standartn Zeichenfarben für Maussteuerung
-    Public Shared FramePen As System.Drawing.Pen
-    Public Shared FramePenDisabled As System.Drawing.Pen
-    Public Shared FramePenHover As System.Drawing.Pen
-    Public Shared FramePenHoverDark As System.Drawing.Pen
-    Public Shared FramePenToolstripHover As System.Drawing.Pen
+    Public Shared FramePen As System.Drawing.Pen = New System.Drawing.Pen(Color.FromArgb(112, 112, 112))
+    Public Shared FramePenDisabled As System.Drawing.Pen = New System.Drawing.Pen(Color.FromArgb(173, 178, 181))
+    Public Shared FramePenHover As System.Drawing.Pen = New System.Drawing.Pen(Color.FromArgb(183, 217, 237))
+    Public Shared FramePenHoverDark As System.Drawing.Pen = New System.Drawing.Pen(Color.FromArgb(60, 127, 177))
+    Public Shared FramePenToolstripHover As System.Drawing.Pen = New System.Drawing.Pen(Color.FromArgb(51, 153, 255))
     ' Graphics Anwendung! Standartn Zeichenfarben für mittelt Transparenz
-    Public Shared BrushWhiteTransparent, BrushBlackTransparent As System.Drawing.SolidBrush
-    Public Shared PenWhiteTransparent, PenBlackTransparent As System.Drawing.Pen
+    Public Shared BrushWhiteTransparent As New System.Drawing.SolidBrush(Color.FromArgb(128, Color.White)), BrushBlackTransparent As New System.Drawing.SolidBrush(Color.FromArgb(128, Color.Black))
+    Public Shared PenWhiteTransparent As New System.Drawing.Pen(Color.FromArgb(128, Color.White)), PenBlackTransparent As New System.Drawing.Pen(Color.FromArgb(128, Color.Black))
 
     ''' <summary>
     ''' This anchors the bitmap-sized rectangles and is the start point of the glass gradients.
     ''' </summary>
-    Public Shared ReadOnly ZeroPoint As Point
+    Public Shared ReadOnly ZeroPoint As Point = New Point(0, 0)
     ''' <summary>
     ''' This is only read as the start point of the Win8 and Vista gradients.
     ''' </summary>
-    Private Shared ReadOnly MinusPoint As Point
+    Private Shared ReadOnly MinusPoint As Point = New Point(-1, -1)
 
     ''' <summary>
     ''' This colour pair forms the white overlay on the upper part of glass bars and of UserDefined
     ''' Vista bars.
     ''' </summary>
-    Private Shared ReadOnly UpperWhiteColor As Color
-    Private Shared ReadOnly UnderWhiteColor As Color
+    Private Shared ReadOnly UpperWhiteColor As Color = Color.FromArgb(100, 255, 255, 255)
+    Private Shared ReadOnly UnderWhiteColor As Color = Color.FromArgb(30, 255, 255, 255)
 
     ''' <summary>
     ''' Standard through BlackPressed use fixed colours. Only UserDefined reads the extra colour
