@@ -44,11 +44,11 @@ Namespace RenraRia.Dialog.Routinen.MouseAction
             ' Matches are collected first, so _Controls is not being walked by For Each while
             ' Detach runs on its members.
             Dim controlListToRemove As New List(Of Control)
-            For Each c In _Controls
+            For Each c As Control In _Controls
                 Dim f As Form = c.FindForm
                 If f Is frm Then controlListToRemove.Add(c)
             Next c
-            For Each c In controlListToRemove
+            For Each c As Control In controlListToRemove
                 Detach(c)
             Next c
             controlListToRemove.Clear()
