@@ -77,11 +77,11 @@ Public Class dlgMessage
                 Symbol.Image = System.Drawing.SystemIcons.Shield.ToBitmap
                 Me.Icon = System.Drawing.SystemIcons.Shield
                 If _tba IsNot Nothing Then _tba.SetProgressState(TaskbarProgressBarState.Paused, Me.Handle)
-            Case eIcon.Windows
+            Case eIcon.WinLogo
                 Symbol.Image = System.Drawing.SystemIcons.WinLogo.ToBitmap
                 Me.Icon = System.Drawing.SystemIcons.WinLogo
                 If _tba IsNot Nothing Then _tba.SetProgressState(TaskbarProgressBarState.Normal, Me.Handle)
-            Case eIcon.PC
+            Case eIcon.MyApplication
                 Symbol.Image = System.Drawing.SystemIcons.Application.ToBitmap
                 Me.Icon = System.Drawing.SystemIcons.Application
                 If _tba IsNot Nothing Then _tba.SetProgressState(TaskbarProgressBarState.Normal, Me.Handle)

@@ -73,6 +73,59 @@ Public Class CoreTests
         Assert.Contains("a=2", IO.File.ReadAllText(file, Latin1))
     End Sub
 
+    ''' <summary>A dBASE III file: NAME C(10), AGE N(5); the second record is deleted.</summary>
+    Private Shared Function DbfBytes() As Byte()
+        Dim b As New List(Of Byte) From {3, 124, 1, 1}
+        b.AddRange(BitConverter.GetBytes(2I))
+        b.AddRange(BitConverter.GetBytes(CShort(32 + 2 * 32 + 1)))
+        b.AddRange(BitConverter.GetBytes(CShort(1 + 10 + 5)))
+        b.AddRange(New Byte(19) {})
+        For Each f In {Tuple.Create("NAME", "C"c, 10), Tuple.Create("AGE", "N"c, 5)}
+            Dim d(31) As Byte
+            Encoding.ASCII.GetBytes(f.Item1).CopyTo(d, 0)
+            d(11) = AscW(f.Item2) : d(16) = CByte(f.Item3)
+            b.AddRange(d)
+        Next
+        b.Add(&HD)
+        b.AddRange(Encoding.ASCII.GetBytes(" Anna         42*Bert          7"))
+        b.Add(&H1A)
+        Return b.ToArray()
+    End Function
+
+    <Fact>
+    Public Sub DBaseTableIsReadFoundByKeyAndWritten()
+        Dim file As String = TempFile("people.dbf", Nothing)
+        IO.File.WriteAllBytes(file, DbfBytes())
+
+        Using t As New RenraRia.DataBase.dBASE.dBASETable(file, False, False, True)
+            Assert.Equal(2L, t.RecordCount)
+            Assert.Equal(New String() {"NAME", "AGE"}, t.FieldSet.FieldNames())
+            Assert.Equal("Anna", t(0)("NAME"))
+            Assert.Equal(42L, t(0).ValueExt("AGE", 0L))
+            Assert.True(t(1).IsDeleted)
+            t.InitiateKeyAccess4String(t.FieldSet("NAME").Index, True, True)
+            Assert.Equal(0L, t.FindByKey("anna").Position)
+            t(0)("AGE") = 43
+        End Using
+
+        Using t As New RenraRia.DataBase.dBASE.dBASETable(file, True, True, False)
+            Assert.Equal(43L, t(0)("AGE"))
+            Assert.Equal("Bert", t(1)("NAME"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CsvTableIsRead()
+        Dim file As String = TempFile("people.csv", "Name;Age" & vbCrLf & "Anna;42" & vbCrLf & """Bert; jr."";7" & vbCrLf)
+        Using t As New RenraRia.DataBase.CSV.CSVTable(file, 1252)
+            Assert.Equal(New String() {"Name", "Age"}, t.FieldSet.FieldNames())
+            Assert.Equal(2L, t.RecordCount)
+            Assert.Equal("Anna", t(0).ValueExt("Name", ""))
+            Assert.Equal(7, t(1).ValueExt("Age", 0))
+            Assert.Equal("Bert; jr.", t(1).ValueExt("Name", ""))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub AutoLoadReloadsAFileChangedOutside()
         Dim file As String = TempFile("watch.cfg", "[S]" & vbCrLf & "a=1")

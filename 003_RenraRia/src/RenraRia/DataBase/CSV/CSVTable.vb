@@ -853,14 +853,14 @@ Namespace RenraRia.DataBase.CSV
 
 					Case Parts(JJ) = Nothing
 
-					Case Value.StartsWith("#")
+					Case Value.StartsWith("""")
 
 						If (Field.ValueType() Is Nothing) Then Field.SetType(GetType(String))
 
 						TextValue = Value.Substring(1)
 
-						If (TextValue.EndsWith("#") = True) Then TextValue = TextValue.Substring(0, TextValue.Length - 1)
-						If (TextValue.Contains(" ģ") = True) Then TextValue = TextValue.Replace(" ģ", "#")
+						If (TextValue.EndsWith("""") = True) Then TextValue = TextValue.Substring(0, TextValue.Length - 1)
+						If (TextValue.Contains("""""") = True) Then TextValue = TextValue.Replace("""""", """")
 
 						Values(JJ) = TextValue
 
@@ -1766,7 +1766,7 @@ Namespace RenraRia.DataBase.CSV
 					Select Case _Type
 
 						Case GetType(String)
-							Return "#" & DirectCast(Value, String).Replace("#", " ģ") & "#"
+							Return """" & DirectCast(Value, String).Replace("""", """""") & """"
 
 						Case GetType(Int32)
 							Return Value
@@ -1833,7 +1833,7 @@ Namespace RenraRia.DataBase.CSV
 							Return DirectCast(Value, Boolean).ToString()
 
 						Case Else
-							Return "#" & CStr(Value).Replace("#", " ģ") & "#"
+							Return """" & CStr(Value).Replace("""", """""") & """"
 
 					End Select
 				Catch

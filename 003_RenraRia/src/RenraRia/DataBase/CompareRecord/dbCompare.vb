@@ -6,7 +6,7 @@ Namespace RenraRia.DataBase.CompareRecord
 
         Public Sub New(ByVal FIndex As Integer, ByVal [Operator] As eOperator)
             Me.FieldIndex = FIndex
-            If FIndex < 0 Then Throw New RenraRia.DataBase.dBASE.dBASENativeException("", DataBaseException.ExceptionType.Field_IndexOutOfRange, Me, "", "")
+            If FIndex < 0 Then Throw New RenraRia.DataBase.dBASE.dBASENativeException("", DataBaseException.ExceptionType.FieldIndex_OutOfBounds, Me, "", "")
             _Operator = [Operator]
         End Sub
         ''' <summary>
@@ -44,7 +44,7 @@ Namespace RenraRia.DataBase.CompareRecord
 
         Public Sub New(ByVal FIndex As Integer, ByVal Compare As Date, ByVal [Operator] As eOperator)
             Me.FieldIndex = FIndex
-            If FIndex < 0 Then Throw New RenraRia.DataBase.dBASE.dBASENativeException("", DataBaseException.ExceptionType.Field_IndexOutOfRange, Me, "", "")
+            If FIndex < 0 Then Throw New RenraRia.DataBase.dBASE.dBASENativeException("", DataBaseException.ExceptionType.FieldIndex_OutOfBounds, Me, "", "")
             _Compare = Compare
             _Operator = [Operator]
         End Sub
@@ -82,7 +82,7 @@ Namespace RenraRia.DataBase.CompareRecord
 
         Public Sub New(ByVal FIndex As Integer, ByVal Compare As Object)
             Me.FieldIndex = FIndex
-            If FIndex < 0 Then Throw New RenraRia.DataBase.dBASE.dBASENativeException("", DataBaseException.ExceptionType.Field_IndexOutOfRange, Me, "", "")
+            If FIndex < 0 Then Throw New RenraRia.DataBase.dBASE.dBASENativeException("", DataBaseException.ExceptionType.FieldIndex_OutOfBounds, Me, "", "")
             _Compare = Compare
         End Sub
 
