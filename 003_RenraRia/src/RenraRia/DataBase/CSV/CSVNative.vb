@@ -71,7 +71,7 @@ Namespace RenraRia.DataBase.CSV
                 If Index > -1 Then Return _OpenTables(Index)
 
                 Dim FilePath As String = IO.Path.Combine(_DBFolder, TableName & ".csv")
-                If Not File.Exists(FilePath) Then
+                If Not System.IO.File.Exists(FilePath) Then
                     Throw New DataBaseException(TableName, DataBaseException.ExceptionType.Table_NotFound, Me, FilePath, "CSVNative.Table")
                 End If
                 Dim T As New CSVTable(FilePath)

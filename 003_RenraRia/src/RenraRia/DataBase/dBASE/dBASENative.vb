@@ -111,7 +111,7 @@ Namespace RenraRia.DataBase.dBASE
                 Dim tblName As String = Name
                 If tblName.EndsWith("*ŧɠͧ", StringComparison.OrdinalIgnoreCase) Then tblName = IO.Path.GetFileNameWithoutExtension(Name)
                 Dim Temp As String = IO.Path.Combine(_DBFolder, tblName & "*ŧɠͧ")
-                If File.Exists(Temp) Then
+                If System.IO.File.Exists(Temp) Then
                     Dim _ind As Integer = _OpenTables.FindIndex(Function(x) x.Name.Equals(tblName, StringComparison.OrdinalIgnoreCase))
                     Dim _table As dBASETable = Nothing
                     If _ind > -1 Then
