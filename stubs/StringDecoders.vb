@@ -39,4 +39,9 @@ Public Module qi
     Public Function gdo(ByVal value As String) As String
         Return value
     End Function
+
+    ' Hidden resource text by its number: gives the number back as text.
+    Public Function ResStr(ByVal id As Integer) As String
+        Return CStr(id)
+    End Function
 End Module

@@ -174,6 +174,19 @@ Public Class AutoComplete
         Return _CurrentCultureName
     End Function
 
+    Private Sub SetCurrentCultureName(value As String) Implements ILocalizationResource.SetCurrentCultureName
+        Dim section As INI.Section
+        If _LocalizationBase IsNot Nothing Then
+            section = _LocalizationBase.LoadResourceDataSection(value, _ResourceClassName)
+            If section IsNot Nothing Then
+                _Resources = LanguageResourceBase.LoadLocalizationFromSection(section, [Enum].GetNames(GetType(ResourceIndex)), GetLocalResources(value, Nothing))
+                _CurrentCultureName = value
+                Return
+            End If
+        End If
+        _Resources = GetLocalResources(value, _CurrentCultureName)
+    End Sub
+
     Private Function GetCultureData(cultureName As String, ByRef names() As String, ByRef Values As String()) As Boolean Implements ILocalizationResource.GetCultureData
         names = [Enum].GetNames(GetType(ResourceIndex))
         If _Resources Is Nothing Then

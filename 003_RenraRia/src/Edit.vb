@@ -548,6 +548,42 @@ Partial Public Class Edit
         End If
     End Sub
 
+    ' Hält den Cursor an und löst die Tastatur-Handler vom bisherigen PaintControl.
+    Private _HandlerControl As Control = Nothing
+    Private Sub StopCursor()
+        If oTimer IsNot Nothing Then
+            oTimer.Stop()
+            oTimer.Dispose()
+            oTimer = Nothing
+        End If
+        _Blink = False
+        If _HandlerControl IsNot Nothing Then
+            RemoveHandler _HandlerControl.KeyDown, AddressOf _PaintControl_KeyDown
+            RemoveHandler _HandlerControl.KeyPress, AddressOf _PaintControl_KeyPress
+            RemoveHandler _HandlerControl.PreviewKeyDown, AddressOf _PaintControl_PreviewKeyDown
+            _HandlerControl = Nothing
+        End If
+        _HandlerState = bf.Empty
+    End Sub
+
+    ' Hängt die Tastatur-Handler an das PaintControl und übernimmt dessen Fokuszustand in die Darstellung
+    ' (All: Paint- und ActionControl sind dasselbe, Difference: sie sind verschieden).
+    Private Sub ApplyFocusedStateToDraw(state As bf)
+        If _PaintControl Is Nothing Then Exit Sub
+        If _HandlerControl IsNot _PaintControl Then
+            AddHandler _PaintControl.KeyDown, AddressOf _PaintControl_KeyDown
+            AddHandler _PaintControl.KeyPress, AddressOf _PaintControl_KeyPress
+            AddHandler _PaintControl.PreviewKeyDown, AddressOf _PaintControl_PreviewKeyDown
+            _HandlerControl = _PaintControl
+        End If
+        _HandlerState = state
+        If _ActionControl IsNot Nothing AndAlso _ActionControl.Focused Then
+            _ActionControl_GotFocus(_ActionControl, EventArgs.Empty)
+        Else
+            _PaintControl.Invalidate(_ClientRectangle)
+        End If
+    End Sub
+
     Private Sub oTimer_Tick(sender As Object, e As EventArgs) Handles oTimer.Tick
         _Blink = _Blink Xor True
         _PaintControl.Invalidate(_ClientRectangle)

@@ -245,10 +245,17 @@ Partial Public Class Rating
     ''' Liest die aktuelle Bewertung in Anzahl Sternen.
     ''' </summary>
     <Description("Bewertung als Anzahl Sterne"), Category("Data"), DefaultValue("0")> _
-    Public ReadOnly Property Rating As Integer
+    Public Property Rating As Integer
         Get
             Return _Stars
         End Get
+        Set(value As Integer)
+            If value < 0 OrElse value > _StarsCount Then Return
+            _Dirty = False
+            _Stars = value
+            Me.Invalidate(ClientRectangle)
+            Me.Update()
+        End Set
     End Property
     Private Sub SetVisible(ByVal value As Boolean)
         Visible = value
@@ -542,6 +549,64 @@ Partial Public Class Rating
                 GetBorderPath = New System.Drawing.Drawing2D.GraphicsPath
         End Select
     End Function
+
+    ''' <summary>
+    ''' Zeichnet eine Bewertung ohne eigenes Control, z. B. in eine Tabellenzelle. Ein Double-Wert gilt als Prozentangabe
+    ''' (wie RatingPercent), jeder andere Zahlwert als Anzahl Sterne.
+    ''' </summary>
+    Public Shared Sub OpenPaint(ByVal g As System.Drawing.Graphics, ByVal value As Object, ByVal enabled As Boolean, ByVal count As Integer, ByVal edges As Integer,
+                                ByVal starColor As Color, ByVal foreColor As Color, ByVal backColor As Color, ByVal buttonBackground As Boolean,
+                                ByVal client As Rectangle, ByVal innerPointsDivisor As Double, ByVal borderStyle As System.Windows.Forms.BorderStyle,
+                                ByVal padding As Padding, ByVal alignment As HorizontalAlignment, ByVal paintBackground As Boolean)
+        If count < 1 Then Return
+        Dim stars As Integer = 0
+        If TypeOf value Is Double Then
+            ' Prozentstufen wie bei StarsCount: 0, 1, dann gleichmäßig bis 99
+            For i As Integer = count To 0 Step -1
+                Dim p As Integer = If(i = 0, 0, If(i = 1, 1, If(i = count, 99, 100 * (i - 1) \ (count - 1))))
+                If CDbl(value) >= p Then stars = i : Exit For
+            Next
+        ElseIf value IsNot Nothing AndAlso IsNumeric(value) Then
+            stars = Math.Max(0, Math.Min(count, CInt(value)))
+        End If
+        If paintBackground AndAlso backColor <> Color.Transparent Then
+            If buttonBackground Then
+                RenraRia.Dialog.Routinen.Graphics.DrawBarOS(client, backColor, g)
+            Else
+                Using Brush = New SolidBrush(backColor)
+                    g.FillRectangle(Brush, client)
+                End Using
+            End If
+        End If
+        Dim r As Rectangle
+        Dim size As Integer
+        CalculateStars(client, count, r, size, padding, alignment)
+        If size < 1 Then Return
+        Using Stern = Star(size, edges, innerPointsDivisor),
+              Brush = RenraRia.Dialog.Routinen.Graphics.GetGlassBarBrush(New Size(size, size), If(enabled, starColor, Color.LightGray), RotateFlipType.RotateNoneFlipNone),
+              BPen = New Pen(foreColor)
+            Dim mode As System.Drawing.Drawing2D.SmoothingMode = g.SmoothingMode
+            g.SmoothingMode = System.Drawing.Drawing2D.SmoothingMode.HighQuality
+            Dim Container As GraphicsContainer = g.BeginContainer
+            g.TranslateTransform(r.X, r.Y)
+            For i As Integer = 1 To count
+                If i <= stars Then
+                    g.FillPath(Brush, Stern)
+                    g.DrawPath(BPen, Stern)
+                Else
+                    g.DrawPath(System.Drawing.SystemPens.GrayText, Stern)
+                End If
+                g.TranslateTransform(size + 1, 0)
+            Next
+            g.EndContainer(Container)
+            g.SmoothingMode = mode
+        End Using
+        If borderStyle <> System.Windows.Forms.BorderStyle.None Then
+            Using Path = GetBorderPath(borderStyle, client)
+                g.DrawPath(SystemPens.ControlDarkDark, Path)
+            End Using
+        End If
+    End Sub
 
     Protected Overridable Sub InternDirty()
         RaiseEvent ValueChanged(Me)

@@ -11,6 +11,11 @@ Partial Public Class ToolStripWPComboBox
     ''' </summary>
     Dim WithEvents _ComboBox As WPComboBox
 
+    Public Sub New()
+        MyBase.New(New WPComboBox)
+        _ComboBox = DirectCast(Control, WPComboBox)
+    End Sub
+
     protected Overrides sub Dispose( disposing As boolean )
         ' Setting a WithEvents field to Nothing detaches its Handles handlers (TextChanged,
         ' VisibleChanged) before the base disposes the hosted control.

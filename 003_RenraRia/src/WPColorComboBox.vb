@@ -234,6 +234,11 @@ Partial Public Class WPColorComboBox
 
    Public Event ColorChanged(p0 As System.Drawing.Color)
 
+   ' Meldet die neu gewählte Farbe (im Konstruktor an SelectedIndexChanged gehängt)
+   Private Sub ComboSelectedIndexChanged(sender As Object, e As EventArgs)
+      RaiseEvent ColorChanged(CurrentColor)
+   End Sub
+
 #Region "Tastatur-Events"
 
    Protected Overrides Sub OnKeyPress(e As KeyPressEventArgs)

@@ -331,6 +331,15 @@ Partial Public Class WPDateUpDown
         End Select
     End Sub
 
+    ' Übernimmt ein Datum aus der Zwischenablage; TextBox_TextChanged meldet die Änderung.
+    Public Sub Paste()
+        Dim d As Date
+        If Clipboard.ContainsText() AndAlso Date.TryParse(Clipboard.GetText(), d) Then
+            _TextBox.Text = d.ToString(DateFormat)
+            _KeyPress = True
+        End If
+    End Sub
+
     Public Sub Copy()
         Dim value As Boolean
         value = True

@@ -859,6 +859,10 @@ Public Class WPGroupControl
     Private _InitCollapsed As Boolean
     Private _InitHotTracking As Boolean
     Private _InitToggleFullRowClick As Boolean
+    ' Schlüsselnamen, wie SaveProperties sie schreibt
+    Private Const Ini_Width As String = "Width", Ini_Height As String = "Height", Ini_BorderWidth As String = "BorderWidth"
+    Private Const Ini_HeaderHeight As String = "HeaderHeight", Ini_BorderColor As String = "BorderColor", Ini_HeaderTextColor As String = "HeaderTextColor"
+    Private Const Ini_Collapsed As String = "Collapsed", Ini_ToggleFullRowClick As String = "ToggleFullRowClick", Ini_HotTracking As String = "HotTracking"
     Public Overloads Sub InitDefaults() Implements RenraRia.Initialization.Initable.InitDefaults
         _InitSize = Size
         _InitBorderWidth = _BorderWidth
@@ -903,7 +907,7 @@ Public Class WPGroupControl
         End Try
     End Sub
 
-    Private ReadOnly Property InitableName As String Implements RenraRia.Initialization.Initable.Name
+    Private ReadOnly Property InitableName As String
         Get
             Return Name
         End Get
@@ -962,3 +966,8 @@ Public Class WPGroupControl
 #End Region
 
 End Class
+
+' Werte, die für die ganze Sitzung gelten: das Drag&Drop-Format einer Gruppe, das TableLayoutPanel4Groups annimmt
+Public Module Sessionvariables
+    Public Const DataFormatWPGroupControl As String = "WindowsForms10PersistentObject"
+End Module

@@ -413,6 +413,16 @@ Partial Public Class WPTimeUpDown
         End If
     End Sub
 
+    ' Übernimmt eine Uhrzeit aus der Zwischenablage in das Zeitformat des Controls.
+    Public Sub Paste()
+        Dim d As Date
+        If Clipboard.ContainsText() AndAlso Date.TryParse(Clipboard.GetText(), d) Then
+            _Date = _Date.Date.Add(d.TimeOfDay)
+            _TextBox.Text = _Date.ToString(TimeFormat)
+            ValueChanging()
+        End If
+    End Sub
+
     Public Sub Copy()
 
         If _TextBox.SelectionLength = 0 Then

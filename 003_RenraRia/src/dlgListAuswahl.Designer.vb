@@ -23,9 +23,9 @@ Partial Class dlgListAuswahl
   <System.Diagnostics.DebuggerStepThrough()> _
   Private Sub InitializeComponent()
     Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(dlgListAuswahl))
-    Me.OK_Button = New RenraRia.Dialog.ColorButton()
-    Me.Cancel_Button = New RenraRia.Dialog.ColorButton()
-    Me.lstListe = New RenraRia.Dialog.VelmeLix()
+    Me.OK_Button = New ColorButton()
+    Me.Cancel_Button = New ColorButton()
+    Me.lstListe = New VelmeLix()
     Me.tlpDialog = New System.Windows.Forms.TableLayoutPanel()
     Me.txtNew = New System.Windows.Forms.TextBox()
     Me.tlpDialog.SuspendLayout()
@@ -39,7 +39,7 @@ Partial Class dlgListAuswahl
     Me.OK_Button.HotColor = System.Drawing.Color.FromArgb(CType(CType(190, Byte), Integer), CType(CType(230, Byte), Integer), CType(CType(253, Byte), Integer))
     Me.OK_Button.Name = "OK_Button"
     Me.OK_Button.PressedColor = System.Drawing.Color.FromArgb(CType(CType(152, Byte), Integer), CType(CType(209, Byte), Integer), CType(CType(239, Byte), Integer))
-    Me.OK_Button.Text3D = RenraRia.Dialog.ColorButton.Text3DDirection.UpperLeft
+    Me.OK_Button.Text3D = ColorButton.Text3DDirection.UpperLeft
     Me.OK_Button.UserOffset = New System.Drawing.Size(0, 0)
     Me.OK_Button.UserResize = New System.Drawing.Size(0, 0)
     Me.OK_Button.UseVisualStyleBackColor = False
@@ -53,7 +53,7 @@ Partial Class dlgListAuswahl
     Me.Cancel_Button.HotColor = System.Drawing.Color.FromArgb(CType(CType(190, Byte), Integer), CType(CType(230, Byte), Integer), CType(CType(253, Byte), Integer))
     Me.Cancel_Button.Name = "Cancel_Button"
     Me.Cancel_Button.PressedColor = System.Drawing.Color.FromArgb(CType(CType(152, Byte), Integer), CType(CType(209, Byte), Integer), CType(CType(239, Byte), Integer))
-    Me.Cancel_Button.Text3D = RenraRia.Dialog.ColorButton.Text3DDirection.UpperLeft
+    Me.Cancel_Button.Text3D = ColorButton.Text3DDirection.UpperLeft
     Me.Cancel_Button.UserOffset = New System.Drawing.Size(0, 0)
     Me.Cancel_Button.UserResize = New System.Drawing.Size(0, 0)
     Me.Cancel_Button.UseVisualStyleBackColor = False
@@ -106,9 +106,9 @@ Partial Class dlgListAuswahl
     Me.ResumeLayout(False)
 
   End Sub
-  Friend WithEvents OK_Button As RenraRia.Dialog.ColorButton
-  Friend WithEvents Cancel_Button As RenraRia.Dialog.ColorButton
-  Friend WithEvents lstListe As RenraRia.Dialog.VelmeLix
+  Friend WithEvents OK_Button As ColorButton
+  Friend WithEvents Cancel_Button As ColorButton
+  Friend WithEvents lstListe As VelmeLix
   Friend WithEvents tlpDialog As TableLayoutPanel
   Friend WithEvents txtNew As TextBox
 End Class

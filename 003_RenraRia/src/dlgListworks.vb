@@ -100,7 +100,7 @@ Public Class dlgListworks
     End Sub
     Private Sub lstListBox_SelectedIndexChanged(sender As Object, e As EventArgs) Handles lstListBox.SelectedIndexChanged
         Select Case lstListBox.SelectedIndex
-            Case Is = ListBox.NoSelection : txtTextItem.Text = String.Empty
+            Case Is = -1 : txtTextItem.Text = String.Empty
             Case Else
                 txtTextItem.Text = lstListBox.GetItemText(lstListBox.Items(lstListBox.SelectedIndex))
         End Select

@@ -38,16 +38,16 @@ Partial Class FileActionDialog
         Me.txtRestElemente = New System.Windows.Forms.Label()
         Me.txtRestDauer = New System.Windows.Forms.Label()
         Me.staPercent = New System.Windows.Forms.Label()
-        Me.btnPAUSE_CONTINUE = New System.Windows.Forms.ColorButton()
-        Me.pbStatus = New System.Windows.Forms.WPProgress()
-        Me.btnCANCEL = New System.Windows.Forms.ColorButton()
+        Me.btnPAUSE_CONTINUE = New ColorButton()
+        Me.pbStatus = New WPProgress()
+        Me.btnCANCEL = New ColorButton()
         Me.tlpReplaceOrIgnore = New System.Windows.Forms.TableLayoutPanel()
         Me.staStatement = New System.Windows.Forms.Label()
-        Me.btnReplace = New System.Windows.Forms.ColorButton()
-        Me.btnIgnore = New System.Windows.Forms.ColorButton()
-        Me.btnChoice = New System.Windows.Forms.ColorButton()
+        Me.btnReplace = New ColorButton()
+        Me.btnIgnore = New ColorButton()
+        Me.btnChoice = New ColorButton()
         Me.tlpWindowSize = New System.Windows.Forms.TableLayoutPanel()
-        Me.btnWindowSize = New System.Windows.Forms.ColorButton()
+        Me.btnWindowSize = New ColorButton()
         Me.labDetails = New System.Windows.Forms.Label()
         Me.tlpMaster.SuspendLayout()
         Me.tlpDetails.SuspendLayout()
@@ -258,7 +258,7 @@ Partial Class FileActionDialog
         'btnPAUSE_CONTINUE
         '
         Me.btnPAUSE_CONTINUE.Anchor = System.Windows.Forms.AnchorStyles.Right
-        Me.btnPAUSE_CONTINUE.ButtonStyle = System.Windows.Forms.ColorButton.ColorButtonStyle.UserControl
+        Me.btnPAUSE_CONTINUE.ButtonStyle = ColorButton.ColorButtonStyle.UserControl
         Me.btnPAUSE_CONTINUE.Font = New System.Drawing.Font("", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(2, Byte))
         Me.btnPAUSE_CONTINUE.HotColor = System.Drawing.Color.FromArgb(CType(CType(190, Byte), Integer), CType(CType(230, Byte), Integer), CType(CType(253, Byte), Integer))
         Me.btnPAUSE_CONTINUE.Image = Nothing
@@ -275,7 +275,7 @@ Partial Class FileActionDialog
         '
         'pbStatus
         '
-        Me.pbStatus.Action = System.Windows.Forms.WPProgress.ProgressAction.Run
+        Me.pbStatus.Action = WPProgress.ProgressAction.Run
         Me.pbStatus.Anchor = CType((System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.pbStatus.BackColor = System.Drawing.SystemColors.Control
         Me.pbStatus.ColorError = System.Drawing.Color.Red
@@ -291,12 +291,12 @@ Partial Class FileActionDialog
         Me.pbStatus.Name = ""
         Me.pbStatus.Size = New System.Drawing.Size(392, 75)
         Me.pbStatus.TabIndex = 3
-        Me.pbStatus.ViewType = System.Windows.Forms.WPProgress.ProgressType.FileTransport
+        Me.pbStatus.ViewType = WPProgress.ProgressType.FileTransport
         '
         'btnCANCEL
         '
         Me.btnCANCEL.Anchor = System.Windows.Forms.AnchorStyles.Right
-        Me.btnCANCEL.ButtonStyle = System.Windows.Forms.ColorButton.ColorButtonStyle.UserControl
+        Me.btnCANCEL.ButtonStyle = ColorButton.ColorButtonStyle.UserControl
         Me.btnCANCEL.Font = New System.Drawing.Font("", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(2, Byte))
         Me.btnCANCEL.HotColor = System.Drawing.Color.FromArgb(CType(CType(190, Byte), Integer), CType(CType(230, Byte), Integer), CType(CType(253, Byte), Integer))
         Me.btnCANCEL.Image = Nothing
@@ -350,7 +350,7 @@ Partial Class FileActionDialog
         Me.btnReplace.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
             Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.btnReplace.ButtonStyle = System.Windows.Forms.ColorButton.ColorButtonStyle.Flat
+        Me.btnReplace.ButtonStyle = ColorButton.ColorButtonStyle.Flat
         Me.btnReplace.FlatAppearance.MouseDownBackColor = System.Drawing.Color.FromArgb(CType(CType(204, Byte), Integer), CType(CType(232, Byte), Integer), CType(CType(255, Byte), Integer))
         Me.btnReplace.FlatAppearance.MouseOverBackColor = System.Drawing.Color.FromArgb(CType(CType(229, Byte), Integer), CType(CType(243, Byte), Integer), CType(CType(255, Byte), Integer))
         Me.btnReplace.Font = New System.Drawing.Font("", 12.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -376,7 +376,7 @@ Partial Class FileActionDialog
         Me.btnIgnore.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
             Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.btnIgnore.ButtonStyle = System.Windows.Forms.ColorButton.ColorButtonStyle.Flat
+        Me.btnIgnore.ButtonStyle = ColorButton.ColorButtonStyle.Flat
         Me.btnIgnore.FlatAppearance.MouseDownBackColor = System.Drawing.Color.FromArgb(CType(CType(204, Byte), Integer), CType(CType(232, Byte), Integer), CType(CType(255, Byte), Integer))
         Me.btnIgnore.FlatAppearance.MouseOverBackColor = System.Drawing.Color.FromArgb(CType(CType(229, Byte), Integer), CType(CType(243, Byte), Integer), CType(CType(255, Byte), Integer))
         Me.btnIgnore.Font = New System.Drawing.Font("", 12.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -402,7 +402,7 @@ Partial Class FileActionDialog
         Me.btnChoice.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
             Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.btnChoice.ButtonStyle = System.Windows.Forms.ColorButton.ColorButtonStyle.Flat
+        Me.btnChoice.ButtonStyle = ColorButton.ColorButtonStyle.Flat
         Me.btnChoice.FlatAppearance.MouseDownBackColor = System.Drawing.Color.FromArgb(CType(CType(204, Byte), Integer), CType(CType(232, Byte), Integer), CType(CType(255, Byte), Integer))
         Me.btnChoice.FlatAppearance.MouseOverBackColor = System.Drawing.Color.FromArgb(CType(CType(229, Byte), Integer), CType(CType(243, Byte), Integer), CType(CType(255, Byte), Integer))
         Me.btnChoice.Font = New System.Drawing.Font("", 12.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -444,7 +444,7 @@ Partial Class FileActionDialog
         'btnWindowSize
         '
         Me.btnWindowSize.Anchor = System.Windows.Forms.AnchorStyles.Left
-        Me.btnWindowSize.ButtonStyle = System.Windows.Forms.ColorButton.ColorButtonStyle.Modern
+        Me.btnWindowSize.ButtonStyle = ColorButton.ColorButtonStyle.Modern
         Me.btnWindowSize.Font = New System.Drawing.Font("", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.btnWindowSize.HotColor = System.Drawing.Color.FromArgb(CType(CType(190, Byte), Integer), CType(CType(230, Byte), Integer), CType(CType(253, Byte), Integer))
         Me.btnWindowSize.Image = Nothing
@@ -513,7 +513,7 @@ Partial Class FileActionDialog
     Friend WithEvents flpStatus As System.Windows.Forms.FlowLayoutPanel
     Friend WithEvents staCount As System.Windows.Forms.Label
     Friend WithEvents tlpWindowSize As System.Windows.Forms.TableLayoutPanel
-    Friend WithEvents btnWindowSize As System.Windows.Forms.ColorButton
+    Friend WithEvents btnWindowSize As ColorButton
     Friend WithEvents labDetails As System.Windows.Forms.Label
     Friend WithEvents staPercent As System.Windows.Forms.Label
     Friend WithEvents btnPAUSE_CONTINUE As ColorButton
@@ -521,7 +521,7 @@ Partial Class FileActionDialog
     Friend WithEvents txtName As System.Windows.Forms.Label
     Friend WithEvents txtRestDauer As System.Windows.Forms.Label
     Friend WithEvents txtRestElemente As System.Windows.Forms.Label
-    Public WithEvents pbStatus As System.Windows.Forms.WPProgress
+    Public WithEvents pbStatus As WPProgress
     Friend WithEvents tlpProgress As System.Windows.Forms.TableLayoutPanel
     Friend WithEvents tlpReplaceOrIgnore As System.Windows.Forms.TableLayoutPanel
     Friend WithEvents staStatement As System.Windows.Forms.Label

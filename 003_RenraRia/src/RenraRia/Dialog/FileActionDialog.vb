@@ -128,6 +128,13 @@ Public Class FileActionDialog
         AddHandler btnPAUSE_CONTINUE.Click, AddressOf btnPAUSE_CONTINUE_Click
     End Sub
 
+    ' Pause/Weiter: löst die im Tag vermerkte Aktion aus und merkt die Gegenaktion für den nächsten Klick vor.
+    Private Sub btnPAUSE_CONTINUE_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Dim NextAction As WPProgress.ProgressAction = CType(btnPAUSE_CONTINUE.Tag, WPProgress.ProgressAction)
+        ChangeAction(NextAction)
+        btnPAUSE_CONTINUE.Tag = If(NextAction = WPProgress.ProgressAction.Wait, WPProgress.ProgressAction.Run, WPProgress.ProgressAction.Wait)
+    End Sub
+
     Public ReadOnly Property CurrentAction As WPProgress.ProgressAction
         Get
             Return _CurrentAction
@@ -494,7 +501,7 @@ Public Class FileActionDialog
             If (Laenge > 0) Then
                 Do
                     While (_CurrentAction = WPProgress.ProgressAction.Wait)
-                        Threading.Thread.Sleep(50)
+                        System.Threading.Thread.Sleep(50)
                     End While
                     Len = Quelle.Read(Buffer, 0, Math.Min(BufferSize, Laenge))
                     Ziel.Write(Buffer, 0, Len)
@@ -507,7 +514,7 @@ Public Class FileActionDialog
             ElseIf (Laenge = -1) Then
                 Do
                     While (_CurrentAction = WPProgress.ProgressAction.Wait)
-                        Threading.Thread.Sleep(50)
+                        System.Threading.Thread.Sleep(50)
                     End While
                     Len = Quelle.Read(Buffer, 0, BufferSize)
                     Ziel.Write(Buffer, 0, Len)

@@ -1,4 +1,4 @@
-Imports RenraRia.INI
+Imports INI
 
 Namespace RenraRia.Dialog
 Public Class INIForms

@@ -25,7 +25,7 @@ Namespace RenraRia.Dialog
 
         ''' <summary>Gibt die Anzahl der Icons in einer Datei zurück.</summary>
         Function CountFileIcons(filePath As String, Form As Form) As Integer
-            If File.Exists(filePath) Then
+            If System.IO.File.Exists(filePath) Then
                 Return Symbol.ExtractIcon(Form.Handle.ToInt32, filePath, -1)
             Else : Throw New Path.PathException("", Path.PathException.ErrCode.FileNotFound, "", filePath)
             End If

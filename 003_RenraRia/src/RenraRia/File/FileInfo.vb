@@ -31,7 +31,7 @@ Namespace RenraRia.File
             Else
                 _HashCode = String.Empty.GetHashCode
             End If
-            _DisplayName = If(DisplayName = Nothing, Path.GetFileName(FullName), DisplayName)
+            _DisplayName = If(DisplayName = Nothing, System.IO.Path.GetFileName(FullName), DisplayName)
             _AccessType = fileAccess
             Me.StreamHelper = StreamHelper
             Directory = dir
@@ -99,7 +99,7 @@ Namespace RenraRia.File
         Public Overridable ReadOnly Property Extension() As String
             Get
                 If FullName IsNot Nothing Then
-                    Return Path.GetExtension(FullName)
+                    Return System.IO.Path.GetExtension(FullName)
                 End If
                 Return Nothing
             End Get
@@ -199,7 +199,7 @@ Namespace RenraRia.File
         End Function
 
         Public Overridable Sub UpdateFileName(ByVal newName As String)
-            _DisplayName = Path.GetFileName(newName)
+            _DisplayName = System.IO.Path.GetFileName(newName)
             _FullName = DirectoryName & _FullName.Substring(DirectoryName.Length, 1) & _DisplayName
             _HashCode = _FullName.GetHashCode
         End Sub
@@ -208,7 +208,7 @@ Namespace RenraRia.File
             If _Directory Is Nothing Then
                 Throw New DirectoryNotFoundException(qi.gdo("") & _FullName & qi.gdo(""))
             End If
-            Dim oldName As String = Path.GetFileName(_FullName)
+            Dim oldName As String = System.IO.Path.GetFileName(_FullName)
             If _Directory.RenameFile(oldName, newName) Then
                 DisplayName = newName
             Else
@@ -402,7 +402,7 @@ Namespace RenraRia.File
 
         Public Overridable Function CombinePath(ParamArray Parts() As String) As String
             If _AccessType = AccessType.Local OrElse _Directory Is Nothing OrElse _Directory.ItemContainer Is Nothing Then
-                Return Path.Combine(Parts)
+                Return System.IO.Path.Combine(Parts)
             End If
             If Parts Is Nothing OrElse Parts.Length = 0 Then
                 Throw New ArgumentNullException(qi.gdo("UťɷͪѲ"))

@@ -266,7 +266,7 @@ Namespace RenraRia.File
             End Try
             If InfoFiles.Length = 0 Then Return False
             Dim fal As New FileActionList(InfoFiles, InfoDirectory)
-            Dim thr As New Threading.Thread(AddressOf _FindEqualDestinations) With {.Priority = Threading.ThreadPriority.Highest, .Name = "Find equal destinations"}
+            Dim thr As New System.Threading.Thread(AddressOf _FindEqualDestinations) With {.Priority = System.Threading.ThreadPriority.Highest, .Name = "Find equal destinations"}
             'get equal names and set fal.Action
             thr.Start(fal) : thr.Join()
             Using fadf As New FileActionDialog
@@ -280,7 +280,7 @@ Namespace RenraRia.File
                     fadf.ShowCheckForOverride(fal.ActionCount, InfoFiles.Length, Src, Dest)
                     AddHandler fadf.FileHandling, AddressOf fal.FileHandling
                 End If
-                thr = New Threading.Thread(AddressOf _Copy_Worker) With {.Priority = Threading.ThreadPriority.Highest, .Name = "Copy worker thread"}
+                thr = New System.Threading.Thread(AddressOf _Copy_Worker) With {.Priority = System.Threading.ThreadPriority.Highest, .Name = "Copy worker thread"}
                 thr.Start(fal) : fadf.ShowDialog(Form) : thr.Join() : Return fal.Success
             End Using
         End Function
@@ -290,17 +290,17 @@ Namespace RenraRia.File
             Dim fal As FileActionList = TryCast(o, FileActionList)
             If fal Is Nothing Then Return
             Dim fal_ As FileActionList = o, fadf As FileActionDialog = fal_.Dialog, TotalSize As Long = 0, Abort As Boolean = False
-            Do While fadf.Page = FileActionDialog.ePage.CheckForOverride
-                Threading.Thread.Sleep(500)
+            Do While fadf.Page = FileActionDialog.ePage.ReplaceOrIgnore
+                System.Threading.Thread.Sleep(500)
                 If fadf.IsDisposed Then Return
                 If Not fadf.IsHandleCreated Then Return
             Loop
             For x As Integer = 0 To fal.Source.GetUpperBound(0) : TotalSize += fal.Source(x).Length : Next
-            While Not fadf.Visible : Threading.Thread.Sleep(50) : End While
+            While Not fadf.Visible : System.Threading.Thread.Sleep(50) : End While
             fadf.ThreadSaveRefresh() : fadf.StartAction(fal.Source.Length, TotalSize)
             For x As Integer = 0 To fal_.Source.GetUpperBound(0)
-                Do Until Not fadf.CurrentAction = WPProgress.ProgressAction.Pause : Threading.Thread.Sleep(50) : Loop
-                If fadf.CurrentAction = WPProgress.ProgressAction.Abort OrElse Not fadf.IsHandleCreated Then Exit For
+                Do Until Not fadf.CurrentAction = WPProgress.ProgressAction.Wait : System.Threading.Thread.Sleep(50) : Loop
+                If fadf.CurrentAction = WPProgress.ProgressAction.Stop OrElse Not fadf.IsHandleCreated Then Exit For
                 Dim src As FileInfo = fal_.Source(x), dest As FileInfo = fal_.Destination(x) : fadf.StartNewElement(src, dest.Directory.DisplayName)
                 Select Case fal_.Action(x)
                     Case FileActionList.DoAction.Override
@@ -441,17 +441,17 @@ Namespace RenraRia.File
             Dim fal As FileActionList = TryCast(o, FileActionList)
             If fal Is Nothing Then Return
             Dim fal_ As FileActionList = o, fadf As FileActionDialog = fal_.Dialog, TotalSize As Long = 0, Abort As Boolean = False
-            Do While fadf.Page = FileActionDialog.ePage.CheckForOverride
-                Threading.Thread.Sleep(500)
+            Do While fadf.Page = FileActionDialog.ePage.ReplaceOrIgnore
+                System.Threading.Thread.Sleep(500)
                 If fadf.IsDisposed Then Return
                 If Not fadf.IsHandleCreated Then Return
             Loop
             For x As Integer = 0 To fal.Source.GetUpperBound(0) : TotalSize += fal.Source(x).Length : Next
-            While Not fadf.Visible : Threading.Thread.Sleep(50) : End While
+            While Not fadf.Visible : System.Threading.Thread.Sleep(50) : End While
             fadf.ThreadSaveRefresh() : fadf.StartAction(fal.Source.Length, TotalSize)
             For x As Integer = 0 To fal_.Source.GetUpperBound(0)
-                Do Until Not fadf.CurrentAction = WPProgress.ProgressAction.Pause : Threading.Thread.Sleep(50) : Loop
-                If fadf.CurrentAction = WPProgress.ProgressAction.Abort OrElse Not fadf.IsHandleCreated Then Exit For
+                Do Until Not fadf.CurrentAction = WPProgress.ProgressAction.Wait : System.Threading.Thread.Sleep(50) : Loop
+                If fadf.CurrentAction = WPProgress.ProgressAction.Stop OrElse Not fadf.IsHandleCreated Then Exit For
                 Dim src As FileInfo = fal_.Source(x), dest As FileInfo = fal_.Destination(x) : fadf.StartNewElement(src, dest.Directory.DisplayName)
                 Select Case fal_.Action(x)
                     Case FileActionList.DoAction.Override
@@ -657,7 +657,7 @@ Namespace RenraRia.File
             End Try
             If InfoFiles.Length = 0 Then Return False
             Dim fal As New FileActionList(InfoFiles, InfoDirectory)
-            Dim thr As New Threading.Thread(AddressOf _FindEqualDestinations) With {.Priority = Threading.ThreadPriority.Highest, .Name = "Find equal destinations"}
+            Dim thr As New System.Threading.Thread(AddressOf _FindEqualDestinations) With {.Priority = System.Threading.ThreadPriority.Highest, .Name = "Find equal destinations"}
             'get equal names and set fal.Action
             thr.Start(fal) : thr.Join()
             Using fadf As New FileActionDialog
@@ -671,7 +671,7 @@ Namespace RenraRia.File
                     fadf.ShowCheckForOverride(fal.ActionCount, InfoFiles.Length, Src, Dest)
                     AddHandler fadf.FileHandling, AddressOf fal.FileHandling
                 End If
-                thr = New Threading.Thread(AddressOf _Move_Worker) With {.Priority = Threading.ThreadPriority.Highest, .Name = "Move worker thread"}
+                thr = New System.Threading.Thread(AddressOf _Move_Worker) With {.Priority = System.Threading.ThreadPriority.Highest, .Name = "Move worker thread"}
                 thr.Start(fal) : fadf.ShowDialog(Form) : thr.Join() : Return fal.Success
             End Using
         End Function

@@ -107,7 +107,7 @@ Public Class FileIcon
 
       Select Case File.AccessType
 
-        Case AccessType.Allowed
+        Case AccessType.Local
 
           Dim Info As New ShellFileInfo(File.FullName, Flags)
           DisplayName = Info.DisplayName

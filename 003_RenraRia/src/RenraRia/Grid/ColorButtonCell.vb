@@ -24,11 +24,11 @@ Namespace RenraRia.Grid
     ''' <summary>
     ''' Ausrichtung des Bildes innerhalb seines Zellenbereichs.
     ''' </summary>
-    Public Property ImageAlignment As ContentAlignment = ContentAlignment.MiddleCenter
+    Public Property ImageAlignment As System.Drawing.ContentAlignment = System.Drawing.ContentAlignment.MiddleCenter
     ''' <summary>
     ''' Ausrichtung des Textes zum Zellenbereich.
     ''' </summary>
-    Public Property TextAlignment As ContentAlignment = ContentAlignment.MiddleCenter
+    Public Property TextAlignment As System.Drawing.ContentAlignment = System.Drawing.ContentAlignment.MiddleCenter
     ''' <summary>
     ''' Anordnung von Text und Bild zueinander.
     ''' </summary>
@@ -76,7 +76,7 @@ Namespace RenraRia.Grid
     ' Das angegebene Editing-Control bearbeiten und passent für die Zelle vorbereiten.
     Public Overrides Sub InitializeEditingControl(ByVal RowIndex As Integer, ByVal InitialFormattedValue As Object, ByVal CellStyle As DataGridViewCellStyle)
       MyBase.InitializeEditingControl(RowIndex, InitialFormattedValue, CellStyle)
-      Dim ctl As ColorButtonEdit = DirectCast(DataGridView.EditingControl, ColorButtonEdit)
+      Dim ctl As Global.c.e.ColorButtonEditingControl = DirectCast(DataGridView.EditingControl, Global.c.e.ColorButtonEditingControl)
       With ctl
         .Format = _Format
         .TextImageRelation = _TextImageRelation
@@ -153,7 +153,7 @@ Namespace RenraRia.Grid
     End Property
 
     ' Zeichnet die Zelle auf die entsprechende Ausgabefläche.
-    Protected Overrides Sub Paint(ByVal g As Graphics, ByVal clipBounds As Rectangle, ByVal cellBounds As Rectangle, ByVal rowIndex As Integer, ByVal cellState As DataGridViewElementStates, ByVal value As Object, ByVal formattedValue As Object, ByVal errorText As String, ByVal cellStyle As DataGridViewCellStyle, ByVal advancedBorderStyle As DataGridViewAdvancedBorderStyle, ByVal paintParts As DataGridViewPaintParts)
+    Protected Overrides Sub Paint(ByVal g As System.Drawing.Graphics, ByVal clipBounds As Rectangle, ByVal cellBounds As Rectangle, ByVal rowIndex As Integer, ByVal cellState As DataGridViewElementStates, ByVal value As Object, ByVal formattedValue As Object, ByVal errorText As String, ByVal cellStyle As DataGridViewCellStyle, ByVal advancedBorderStyle As DataGridViewAdvancedBorderStyle, ByVal paintParts As DataGridViewPaintParts)
       Dim singleHorizontalBorderAdded As Boolean, singleVerticalBorderAdded As Boolean
 
       ' Wird irgendwoher der Aufruf nicht über den Aufruf <dgv.InvalideBounds> o. ä. erreicht, ist ggf.
@@ -532,7 +532,7 @@ Namespace RenraRia.Grid
     End Function
 
     ' Die Funktion der Basisklasse wird übernommen und für die benötigte Methode angepasst.
-    Protected Overrides Function GetPreferredSize(ByVal graphics As Graphics, ByVal cellStyle As DataGridViewCellStyle, ByVal rowIndex As Integer, ByVal constraintSize As Size) As Size
+    Protected Overrides Function GetPreferredSize(ByVal graphics As System.Drawing.Graphics, ByVal cellStyle As DataGridViewCellStyle, ByVal rowIndex As Integer, ByVal constraintSize As Size) As Size
       With DataGridView
         If Not (DataGridView IsNot Nothing) Then Return New Size(-1, -1)
         Dim dgvCellStyle As DataGridViewCellStyle = cellStyle
@@ -560,7 +560,7 @@ Namespace RenraRia.Grid
 
         ' Determine the text formatting.
         Dim hp As New Controls.Hack.ExecutePrivateProperty(DataGridView)
-        Dim textFormat As TextFormatFlags = GetTextFormatting(CBool(hp(clsDataGridView_RightToLeftAsInheritedFromCellOrColumnStyle)), _
+        Dim textFormat As TextFormatFlags = GetTextFormatting(CBool(hp("RightToLeftInternal")), _
                                                               cellStyle.Alignment, cellStyle.WrapMode)
 
         ' work out the core preferredSize

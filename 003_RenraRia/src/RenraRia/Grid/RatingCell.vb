@@ -17,7 +17,7 @@ Namespace RenraRia.Grid
             _StarColor = BColor
         End Sub
 
-        Private WithEvents _Rating As Rating
+        Private WithEvents _Rating As Global.c.e.RatingEditingColumn
 
 
 
@@ -85,7 +85,7 @@ Namespace RenraRia.Grid
                dataGridViewCellStyle)
 
             ' Store a reference to the editing control
-            Me._Rating = CType(Me.DataGridView.EditingControl(), Rating)
+            Me._Rating = CType(Me.DataGridView.EditingControl(), Global.c.e.RatingEditingColumn)
             Me._Panel = Me.DataGridView.EditingPanel
             With _Rating
                 .BorderStyle = BorderStyle.None
@@ -171,7 +171,7 @@ Namespace RenraRia.Grid
         Public Overrides ReadOnly Property EditType() As Type
             Get
                 ' Return the type of the editing contol that this cell uses.
-                Return GetType(Rating)
+                Return GetType(Global.c.e.RatingEditingColumn)
 
             End Get
         End Property

@@ -64,7 +64,7 @@ Namespace RenraRia.HTML
                     Dim HasEndTag As Boolean = False
                     Dim IsXmlLikeSingleTag As Boolean = False
 
-                    BaseTag.InitTag(h, i, MyName, MyProperties, MyChilds, HasEndTag, IsXmlLikeSingleTag)
+                    BaseTag.ParseHtml(h, i, MyName, MyProperties, MyChilds, HasEndTag, IsXmlLikeSingleTag)
 
                     If String.IsNullOrEmpty(MyName) = True Then
                         If MyChilds.Count > 0 Then _Childs.AddRange(MyChilds)

@@ -40,7 +40,7 @@ Namespace RenraRia.HTML
 
 			Select Case _Name.ToLower
 				Case "`ų", "tŠɳ"
-					txt &= "" & FormatTagContent(CharInLine, Tab)
+					txt &= "" & GetStringOfString(CharInLine, Tab)
 			End Select
 
 			Return txt

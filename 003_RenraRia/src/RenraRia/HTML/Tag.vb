@@ -16,11 +16,11 @@ Namespace RenraRia.HTML
         Public Sub New(ByVal h As String)
             Dim m As String = h
             Dim i As Integer = 0
-            bhi(m, i, _Name, _Properties, _Childs, _HasEndTag, _IsSingleXMLLikeTag)
+            ParseHtml(m, i, _Name, _Properties, _Childs, _HasEndTag, _IsSingleXMLLikeTag)
         End Sub
 
         Public Sub New(ByVal h As String, ByRef m As Integer)
-            HTML.BaseTag.bhi(h, m, _Name, _Properties, _Childs, _HasEndTag, _IsSingleXMLLikeTag)
+            HTML.BaseTag.ParseHtml(h, m, _Name, _Properties, _Childs, _HasEndTag, _IsSingleXMLLikeTag)
         End Sub
 
         Public Overrides Property Content() As String
@@ -46,7 +46,7 @@ Namespace RenraRia.HTML
                 Return m.ToString
             End Get
             Set(ByVal v As String)
-                bhi(v, 0, _Name, _Properties, _Childs, _HasEndTag, _IsSingleXMLLikeTag)
+                ParseHtml(v, 0, _Name, _Properties, _Childs, _HasEndTag, _IsSingleXMLLikeTag)
             End Set
         End Property
 
@@ -59,21 +59,21 @@ Namespace RenraRia.HTML
 
                 Case "qťɡͮѤ", "gūɷ", "qŬɦͣѥ", "qŦɬͦѸ", "lŦɣͥ", "body"
                     s.AppendLine()
-                    s.Append(bhh(indentCount, indentText))
+                    s.Append(GetStringOfString(indentCount, indentText))
                     indentCount += 1
                 Case "script", "vŰɺͮѤ"
                     s.AppendLine()
-                    s.Append(bhh(indentCount, indentText))
+                    s.Append(GetStringOfString(indentCount, indentText))
                     indentCount += 1
                 Case "vų", "wŭ", "kŭ", "li"
                     s.AppendLine()
-                    s.Append(bhh(indentCount, indentText))
+                    s.Append(GetStringOfString(indentCount, indentText))
                 Case "qŭɷͮѤ", "hŪɬͪ", "iŦɶ͠"
                     s.AppendLine()
-                    s.Append(bhh(indentCount, indentText))
+                    s.Append(GetStringOfString(indentCount, indentText))
                 Case "q", "jİ" To "jķ", "br"
                     s.AppendLine()
-                    s.Append(bhh(indentCount, indentText))
+                    s.Append(GetStringOfString(indentCount, indentText))
             End Select
 
             s.Append("="c & _Name)
@@ -94,13 +94,13 @@ Namespace RenraRia.HTML
                 Case "script"
                     s.AppendLine()
                     indentCount += 1
-                    s.Append(bhh(indentCount, indentText))
+                    s.Append(GetStringOfString(indentCount, indentText))
             End Select
 
             If _Name = "vŰɺͮѤ" Then
                 For x As Integer = 0 To _Childs.Count - 1
                     Dim lines As String() = _Childs(x).Content.Split(New Char() {ControlChars.Cr, ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries)
-                    Dim y As String = bhh(indentCount, indentText)
+                    Dim y As String = GetStringOfString(indentCount, indentText)
                     For z As Integer = 0 To lines.GetUpperBound(0)
                         lines(z) = y & lines(z).Trim(" "c, ControlChars.Tab)
                     Next
@@ -127,12 +127,12 @@ Namespace RenraRia.HTML
                 Case "qťɡͮѤ", "gūɷ", "qŬɦͣѥ", "qŦɬͦѸ", "lŦɣͥ", "body"
                     indentCount -= 1
                     s.AppendLine()
-                    s.Append(bhh(indentCount, indentText))
+                    s.Append(GetStringOfString(indentCount, indentText))
 
                 Case "vŰɺͮѤ", "script"
                     indentCount -= 2
                     s.AppendLine()
-                    s.Append(bhh(indentCount, indentText))
+                    s.Append(GetStringOfString(indentCount, indentText))
             End Select
 
             If _HasEndTag Then

@@ -71,28 +71,28 @@ Namespace c.e
             Get
 
                 If Me._ValueType.Equals(GetType(Integer)) Then
-                    Return Value
+                    Return Me.Rating
                 End If
 
                 If Me._ValueType.Equals(GetType(Double)) Then
                     Return Me.RatingPercent
                 End If
 
-                Return Me.Value
+                Return Me.Rating
             End Get
             Set(value As Object)
 
                 If TypeOf value Is Integer Then
-                    Me.Value = CInt(value)
+                    Me.Rating = CInt(value)
                     Me._ValueType = GetType(Integer)
                 ElseIf TypeOf value Is Double Then
                     Me.RatingPercent = CDbl(value)
                     Me._ValueType = GetType(Double)
                 ElseIf IsNumeric(value) Then
-                    Me.Value = CInt(value)
+                    Me.Rating = CInt(value)
                     Me._ValueType = GetType(Integer)
                 Else
-                    Me.Value = 0
+                    Me.Rating = 0
                     Me._ValueType = GetType(Integer)
                 End If
             End Set
@@ -104,14 +104,14 @@ Namespace c.e
         Public Function GetEditingControlFormattedValue(context As System.Windows.Forms.DataGridViewDataErrorContexts) As Object Implements IDataGridViewEditingControl.GetEditingControlFormattedValue
 
             If Me._ValueType.Equals(GetType(Integer)) Then
-                Return Value
+                Return Me.Rating
             End If
 
             If Me._ValueType.Equals(GetType(Double)) Then
                 Return Me.RatingPercent
             End If
 
-            Return Me.Value
+            Return Me.Rating
         End Function
 
         Public Sub ApplyCellStyleToEditingControl(cellStyle As System.Windows.Forms.DataGridViewCellStyle) Implements IDataGridViewEditingControl.ApplyCellStyleToEditingControl

@@ -26,6 +26,23 @@ Partial Public Class ControlItem
         End Get
     End Property
 
+    ' Liest, was Save schreibt: "<Name>_X" = X;Y und "<Name>_Width" = Breite;Höhe
+    Public Overridable Sub Load(section As INI.Section)
+        If mv_oControl Is Nothing Then Exit Sub
+        Dim a() As String
+        Dim n1, n2 As Integer
+        With section
+            If .KeyExists(mv_oControl.Name & "_X") Then
+                a = (.KeyExt(mv_oControl.Name & "_X", "") & ";").Split(";"c)
+                If Integer.TryParse(a(0), n1) AndAlso Integer.TryParse(a(1), n2) Then mv_oControl.Location = New Point(n1, n2)
+            End If
+            If .KeyExists(mv_oControl.Name & "_Width") Then
+                a = (.KeyExt(mv_oControl.Name & "_Width", "") & ";").Split(";"c)
+                If Integer.TryParse(a(0), n1) AndAlso Integer.TryParse(a(1), n2) Then mv_oControl.Size = New Size(n1, n2)
+            End If
+        End With
+    End Sub
+
     Public Overridable Sub Save(section As INI.Section)
         With section
             .Key(mv_oControl.Name & "_X") = mv_oControl.Location.X & ";" & mv_oControl.Location.Y

@@ -23,7 +23,7 @@ Namespace RenraRia.Initialization.ControlItems
         Public Overrides Sub Load(ByVal h As INI.Section)
             If h.KeyExists("Location") Then
                 With CType(h.Key("Location"), INI.Key)
-                    Dim a As String() = (.Value & ";").Split(":")
+                    Dim a As String() = (.Value & ";").Split(";")
                     Dim iX As Integer
                     If IsNumeric(a(0)) Then
                         iX = CInt(a(0))
@@ -43,7 +43,7 @@ Namespace RenraRia.Initialization.ControlItems
             End If
             If mv_oForm.FormBorderStyle = FormBorderStyle.Sizable OrElse mv_oForm.FormBorderStyle = FormBorderStyle.SizableToolWindow Then
                 If h.KeyExists("Size") Then
-                    Dim a As String() = (CType(h.Key("Size"), INI.Key).Value & ";").Split(":")
+                    Dim a As String() = (CType(h.Key("Size"), INI.Key).Value & ";").Split(";")
                     Dim iW As Integer
                     If IsNumeric(a(0)) Then
                         iW = CInt(a(0))
