@@ -88,7 +88,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
     Private _ShowSpecialButton As Boolean = False
     Private _ShowSeekButton As Boolean = False
 
-    Private _ContextNode As WPTreeView.WPTreeNode = Nothing
+    Private _ContextNode As WPCheckTreeView.WPTreeNodeCheckEx = Nothing
 
     Private _AutoCompleteSection As TestEditBox = Nothing
 

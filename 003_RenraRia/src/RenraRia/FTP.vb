@@ -1242,6 +1242,108 @@ Namespace RenraRia
 
 #End Region
 
+#Region "Verzeichnisse"
+        ''' <summary>
+        ''' Liest den Inhalt eines Verzeichnisses auf dem Server (LIST). Mit FullPath enthält Name den Pfad des Verzeichnisses,
+        ''' sonst nur den Namen des Eintrags. Gibt Nothing zurück, wenn das Verzeichnis nicht gelesen werden kann; der Fehler
+        ''' steht dann in [Error].
+        ''' </summary>
+        Public Function DirectoryRead(ByVal Path As String, ByVal FullPath As Boolean) As List(Of FTPListItem)
+            Dim Items As New List(Of FTPListItem)
+            Dim Request As FtpWebRequest = Connect(Path)
+            Request.Method = WebRequestMethods.Ftp.ListDirectoryDetails
+            Try
+                Using Response As FtpWebResponse = CType(Request.GetResponse(), FtpWebResponse)
+                    Using Reader As New IO.StreamReader(Response.GetResponseStream())
+                        Do
+                            Dim Line As String = Reader.ReadLine()
+                            If Line Is Nothing Then Exit Do
+                            Dim Item As FTPListItem = FTPListItem.Parse(Line)
+                            If Item Is Nothing Then Continue Do
+                            If FullPath Then Item.Name = Path.TrimEnd("/"c) & "/" & Item.Name
+                            Items.Add(Item)
+                        Loop
+                    End Using
+                End Using
+                Return Items
+            Catch ex As WebException
+                AddError(ex, Path)
+                Return Nothing
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' Gibt den Pfad zurück, wenn das Verzeichnis auf dem Server besteht, sonst Nothing.
+        ''' </summary>
+        Public Function GetReallyPath(ByVal Path As String) As String
+            Dim Request As FtpWebRequest = Connect(Path)
+            Request.Method = WebRequestMethods.Ftp.ListDirectory
+            Try
+                Using Response As FtpWebResponse = CType(Request.GetResponse(), FtpWebResponse)
+                    Return Path
+                End Using
+            Catch ex As WebException
+                Return Nothing
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' Legt ein Verzeichnis auf dem Server an (MKD).
+        ''' </summary>
+        Public Function DirectoryCreate(ByVal Path As String) As Boolean
+            Dim Request As FtpWebRequest = Connect(Path)
+            Request.Method = WebRequestMethods.Ftp.MakeDirectory
+            Try
+                Using Response As FtpWebResponse = CType(Request.GetResponse(), FtpWebResponse)
+                    Return True
+                End Using
+            Catch ex As WebException
+                AddError(ex, Path)
+                Return False
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' Größe einer Datei auf dem Server (SIZE), -1 wenn sie nicht ermittelt werden kann.
+        ''' </summary>
+        Public Function FilesGetSize(ByVal Path As String) As Long
+            Dim Request As FtpWebRequest = Connect(Path)
+            Request.Method = WebRequestMethods.Ftp.GetFileSize
+            Try
+                Using Response As FtpWebResponse = CType(Request.GetResponse(), FtpWebResponse)
+                    Return Response.ContentLength
+                End Using
+            Catch ex As WebException
+                AddError(ex, Path)
+                Return -1
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' Änderungsdatum einer Datei auf dem Server (MDTM), Date.MinValue wenn es nicht ermittelt werden kann.
+        ''' </summary>
+        Public Function FilesDateTimeModified(ByVal Path As String) As Date
+            Dim Request As FtpWebRequest = Connect(Path)
+            Request.Method = WebRequestMethods.Ftp.GetDateTimestamp
+            Try
+                Using Response As FtpWebResponse = CType(Request.GetResponse(), FtpWebResponse)
+                    Return Response.LastModified
+                End Using
+            Catch ex As WebException
+                AddError(ex, Path)
+                Return Date.MinValue
+            End Try
+        End Function
+
+        ' Hält einen Fehler des Servers mit seinem Antwortcode in [Error] fest.
+        Private Sub AddError(ByVal ex As WebException, ByVal Path As String)
+            Dim Code As Integer = 0
+            Dim Response As FtpWebResponse = TryCast(ex.Response, FtpWebResponse)
+            If Response IsNot Nothing Then Code = CInt(Response.StatusCode)
+            [Error].Add(Code, ex.Message, Me.GetType.Name, Path)
+        End Sub
+#End Region
+
 #Region "Class"
 
         Public Class FTPListItemComparer
@@ -1269,6 +1371,29 @@ Namespace RenraRia
 
 
         Public Class FTPListItem
+
+            ''' <summary>
+            ''' Liest eine Zeile eines Unix-Verzeichnislistings ("drwxr-xr-x 2 user group 4096 Jan 01 12:00 Name").
+            ''' Gibt Nothing zurück für Zeilen, die kein Eintrag sind (z. B. "total 8").
+            ''' </summary>
+            Public Shared Function Parse(ByVal Line As String) As FTPListItem
+                Dim Parts As String() = Line.Split(New Char() {" "c}, 9, StringSplitOptions.RemoveEmptyEntries)
+                If Parts.Length < 9 OrElse Parts(0).Length < 10 Then Return Nothing
+                Dim Item As New FTPListItem
+                Item.Attribute = Parts(0)
+                Integer.TryParse(Parts(1), Item.Unknown)
+                Item.User = Parts(2)
+                Item.Group = Parts(3)
+                Long.TryParse(Parts(4), Item.Size)
+                Dim Stamp As String = Parts(5) & " " & Parts(6) & " " & Parts(7)
+                Dim Formats As String() = {"MMM d HH:mm", "MMM dd HH:mm", "MMM d yyyy", "MMM dd yyyy"}
+                If Not Date.TryParseExact(Stamp, Formats, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.AllowWhiteSpaces, Item.DateTimeLastModified) Then
+                    Item.DateTimeLastModified = Date.MinValue
+                End If
+                Item.Name = Parts(8)
+                Item.Type = Item.Attribute.Substring(0, 1)
+                Return Item
+            End Function
 
             Public Attribute As String
 
@@ -1388,6 +1513,12 @@ Namespace RenraRia
                     _MilliCalcSize = _BufferSize * 1000
                 End If
             End Sub
+            ' Meldet die Länge der Übertragung an die Fortschrittsanzeige (im Thread ihrer Form).
+            Public Sub Size(ByVal Length As Long, ByVal BufferSize As Integer)
+                _FileSize = Length
+                If _bProgress Then _Form.Invoke(New SizeDelegate(AddressOf InitProgressBar), Length, BufferSize)
+            End Sub
+
             Public Sub ProgressStep(ByVal TransferedBytes As Integer)
                 _TransferBytes = TransferedBytes
                 If _bProgress Then _Form.Invoke(_DelegateProgressValue)
@@ -1726,7 +1857,7 @@ Namespace RenraRia
             Public Function Serialize() As String
                 Dim ini As New INI.File(AppFunctions.INIKey)
                 Try
-                    ini.INIType = INI.Typ.FixFoto
+                    ini.INIType = Global.INI.Typ.FixFoto
                     ini.SectionAdd("HEADER", True)
                     ini.SectionAdd("FTP", True)
 

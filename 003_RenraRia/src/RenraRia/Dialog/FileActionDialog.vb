@@ -122,7 +122,7 @@ Public Class FileActionDialog
         labDetails.Text = _DetailsText(1)
         btnWindowSize_Click(btnWindowSize, New EventArgs())
 
-        If (Microsoft.WindowsAPICodePack.Taskbar.TaskbarManager.IsPlatformSupported AndAlso Routinen.OperatingSystem.WhichOS() >= Routinen.OS.Win7) Then
+        If (Microsoft.WindowsAPICodePack.Taskbar.TaskbarManager.IsPlatformSupported AndAlso Routinen.OperatingSystem.WhichOS() >= Routinen.OS.Windows7) Then
             _tba = Microsoft.WindowsAPICodePack.Taskbar.TaskbarManager.Instance
         End If
         AddHandler btnPAUSE_CONTINUE.Click, AddressOf btnPAUSE_CONTINUE_Click

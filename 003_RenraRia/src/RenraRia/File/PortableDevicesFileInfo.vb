@@ -58,7 +58,7 @@ Public Class PortableDevicesFileInfo
     Public Overrides ReadOnly Property Extension As String
         Get
             If String.IsNullOrEmpty(_FriendlyName) Then Return MyBase.Name
-            Return Path.GetExtension(_FriendlyName)
+            Return System.IO.Path.GetExtension(_FriendlyName)
         End Get
     End Property
 

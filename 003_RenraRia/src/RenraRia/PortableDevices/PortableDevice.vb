@@ -140,7 +140,7 @@ Namespace RenraRia.PortableDevices
                 Catch ex As IO.FileNotFoundException
                     If Attempts = 9 Then Return False
                 End Try
-                Threading.Thread.Sleep(200)
+                System.Threading.Thread.Sleep(200)
             Next
             _IsConnected = True
             Return True
