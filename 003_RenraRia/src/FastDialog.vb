@@ -26,7 +26,7 @@ Public Class FastDialog
 			If oMyFile IsNot Nothing Then
 				If RenraRia.Picture.Picture.TestFileType(oFile.FullName) Then
 					Select Case oFile.AccessType
-						Case AccessType.FullName
+						Case AccessType.Local
 							If Not System.IO.File.Exists(oFile.FullName) Then
 								Continue For
 							End If

@@ -55,6 +55,11 @@ Public Class FileCompareOverrideDialog
     ''' </summary>
     Protected _ListBoxLabel As Label = Nothing
 
+    ''' <summary>
+    ''' Name der Thumbnail-Manager-Instanz dieses Dialogs.
+    ''' </summary>
+    Private Const ApplicationID As String = NameOf(FileCompareOverrideDialog)
+
     Protected WithEvents _ThumbManager As Thumbnail.Manager = Thumbnail.Manager.CreateInstance(Me, False, ApplicationID, Nothing)
 
     ''' <summary>
@@ -401,7 +406,7 @@ Public Class FileCompareOverrideDialog
     Private Sub CalcList()
         If chkIgnoreFilesWithEqualSize.Checked = True Then
             For n = 0 To _List.Action.GetUpperBound(0)
-                If _List.Action(n) = FileSystemInfo.FileActionList.DoAction.Run Then
+                If _List.Action(n) = FileSystemInfo.FileActionList.DoAction.Exists Then
                     Dim oldFile As FileInfo = _List.Source(n)
                     Dim newFile As FileInfo = _List.Destination(n)
                     If oldFile.Length = newFile.Length AndAlso
@@ -501,7 +506,7 @@ Public Class FileCompareOverrideDialog
                 stamp = Now
 
                 For n = 0 To _List.Action.GetUpperBound(0)
-                    If _List.Action(n) = FileSystemInfo.FileActionList.DoAction.Run Then
+                    If _List.Action(n) = FileSystemInfo.FileActionList.DoAction.Exists Then
                         ' Reset the listitem for calculations.
                         countFiles += 1
 
@@ -800,6 +805,61 @@ Public Class FileCompareOverrideDialog
             Dest = 2
             Both = 3
         End Enum
+
+        ''' <summary>
+        ''' Eintrag für eine Datei, die am Ziel schon besteht. Zu Beginn ist keine der beiden Seiten gewählt.
+        ''' </summary>
+        ''' <param name="Source">Die Herkunftsdatei.</param>
+        ''' <param name="Dest">Die bestehende Zieldatei.</param>
+        ''' <param name="Index">Index der Datei in der FileActionList.</param>
+        ''' <param name="CheckAction">Meldet die Auswahl nach jedem Klick auf eine Auswahlbox.</param>
+        Public Sub New(Source As FileInfo, Dest As FileInfo, Index As Integer, CheckAction As Action(Of CopyAction, Integer))
+            _Source = Source
+            _Dest = Dest
+            _Index = Index
+            _CheckAction = CheckAction
+            _Action = CopyAction.None
+        End Sub
+
+        ''' <summary>
+        ''' Zeichnet den Eintrag: links die Herkunftsdatei, rechts die Zieldatei, je mit Auswahlbox, Vorschaubild, Name,
+        ''' Größe und Änderungsdatum. Die Bereiche der Auswahlboxen werden relativ zum Eintrag für HitTest gemerkt.
+        ''' </summary>
+        Public Sub OnPaint(lst As ListBox, e As DrawItemEventArgs)
+            Dim g As System.Drawing.Graphics = e.Graphics
+            Dim r As Rectangle = e.Bounds
+            Using back As New SolidBrush(lst.BackColor)
+                g.FillRectangle(back, r)
+            End Using
+            _Bounds = New Rectangle(Point.Empty, r.Size)
+            Dim half As Integer = r.Width \ 2
+            _SourceCheckRect = New Rectangle(New Point(4, YFileName), CheckBoxFace.Size)
+            _DestCheckRect = New Rectangle(New Point(half + 4, YFileName), CheckBoxFace.Size)
+            PaintSide(g, lst, r, _SourceCheckRect, half, _Source, _SourceImage, CopyAction.Source)
+            PaintSide(g, lst, r, _DestCheckRect, half, _Dest, _DestImage, CopyAction.Dest)
+            Using linePen As New Pen(SystemColors.ControlLight)
+                g.DrawLine(linePen, r.Left, r.Bottom - 1, r.Right, r.Bottom - 1)
+            End Using
+        End Sub
+
+        Private Sub PaintSide(g As System.Drawing.Graphics, lst As ListBox, r As Rectangle, check As Rectangle, width As Integer, file As FileInfo, img As Image, side As CopyAction)
+            Dim face As Bitmap = If((_Action And side) <> CopyAction.None, CheckBoxFaceChecked, CheckBoxFace)
+            Dim checkRect As New Rectangle(r.X + check.X, r.Y + check.Y, check.Width, check.Height)
+            g.DrawImage(face, checkRect)
+            If _CheckDown = side Then g.FillRectangle(MouseDownBrush, checkRect)
+            Dim imgArea As New Rectangle(check.Right + 4, 4, r.Height - 8, r.Height - 8)
+            If img IsNot Nothing AndAlso imgArea.Width > 0 AndAlso imgArea.Height > 0 Then
+                Dim state As Drawing2D.GraphicsState = g.Save()
+                g.TranslateTransform(r.X + imgArea.X, r.Y + imgArea.Y)
+                g.DrawImage(img, GetImageBounds(img.Size, New Rectangle(Point.Empty, imgArea.Size)))
+                g.Restore(state)
+            End If
+            If file Is Nothing Then Return
+            Dim textLeft As Integer = imgArea.Right + 4
+            Dim textWidth As Integer = Math.Max(0, check.X - 4 + width - textLeft)
+            TextRenderer.DrawText(g, file.DisplayName, lst.Font, New Rectangle(r.X + textLeft, r.Y + YFileName, textWidth, lst.Font.Height), lst.ForeColor, TextFormatFlags.EndEllipsis Or TextFormatFlags.NoPrefix)
+            TextRenderer.DrawText(g, file.Length.ToString("N0") & " Bytes" & Environment.NewLine & file.LastWriteTime.ToString(), lst.Font, New Rectangle(r.X + textLeft, r.Y + YInfo, textWidth, r.Height - YInfo), SystemColors.GrayText, TextFormatFlags.NoPrefix)
+        End Sub
 
         Public ReadOnly Property Source As FileInfo
             Get

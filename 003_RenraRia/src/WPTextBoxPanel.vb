@@ -354,7 +354,7 @@ Imports RenraRia.Skin.Skin
     Private Sub SetupSkin()
         If _Border Then
             Select Case SkinStyle
-                Case SkinStyleMember.Flat
+                Case SkinStyleMember.Windows8
                     Dim Rect As Rectangle = ClientRectangle
                     Rect.Location = Point.Empty
                     ' The region clips the control to the outer shape, so nothing paints outside

@@ -238,14 +238,14 @@ Namespace RenraRia.Grid
             Select Case _ControlStyle
               Case Dialog.Routinen.DataGridView.ControlStyle.Grid
                 Select Case Skin.Skin.SkinStyle
-                  Case Skin.Skin.SkinStyleMember.XPVista7 : r.Width -= 1
+                  Case Skin.Skin.SkinStyleMember.Vista : r.Width -= 1
                   Case Else
                     r.Inflate(-1, -1)
                     If ColumnSpan > 1 Then r.Width -= 1
                 End Select
               Case Dialog.Routinen.DataGridView.ControlStyle.Control
                 Select Case Skin.Skin.SkinStyle
-                  Case Skin.Skin.SkinStyleMember.XPVista7
+                  Case Skin.Skin.SkinStyleMember.Vista
                     r.X -= 1
                     r.Width += 1
                     If ColumnSpan = 1 Then r.Width += 1

@@ -29,7 +29,7 @@ Namespace RenraRia.Initialization.ControlItems
                 Next
                 .Parent = Nothing 'Nötig, um zu verhindern, dass GenerateBackgroundImageVistaBar den 'ParentBackColor' zieht
                 Select Case Skin.Skin.SkinStyle
-                    Case Skin.Skin.SkinStyleMember.Win8
+                    Case Skin.Skin.SkinStyleMember.Windows8
                         Routinen.Graphics.GenerateBackgroundImageWin8Bar(mv_oControl, 2)
                     Case Else
                         Routinen.Graphics.GenerateBackgroundImageVistaBar(mv_oControl, 2)
