@@ -122,7 +122,7 @@ Namespace RenraRia.Grid
     ' Der Typ des Editor-Control.
     Public Overrides ReadOnly Property EditType As Type
       Get
-        Return Nothing
+        Return GetType(Global.c.e.ColorButtonEditingControl)
       End Get
     End Property
 
