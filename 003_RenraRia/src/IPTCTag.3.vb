@@ -10,7 +10,7 @@ Partial Public Class IPTCTag
                 Case IPTCRecord.Envelope
                     Dim eTag As IPTCEnvelopeTag = CType(Tag, IPTCEnvelopeTag)
                     Select Case eTag
-                        Case IPTCEnvelopeTag.ModelVersion
+                        Case IPTCEnvelopeTag.Version
                             If mv_Value.Count >= 2 Then Return mv_Value.getUShort(0)
                         Case IPTCEnvelopeTag.FileFormat
                             If mv_Value.Count >= 2 Then Return mv_Value.getUShort(0)
@@ -19,7 +19,7 @@ Partial Public Class IPTCTag
                         Case IPTCEnvelopeTag.DateSent
                             Return GetDateValue()
                         Case IPTCEnvelopeTag.TimeSent
-                            Return GetTimeValue()
+                            Return GetDateTimeValue()
                         Case IPTCEnvelopeTag.ARMIdentifier
                             If mv_Value.Count >= 2 Then Return mv_Value.getUShort(0)
                         Case IPTCEnvelopeTag.ARMVersion
@@ -29,48 +29,48 @@ Partial Public Class IPTCTag
                     End Select
                 Case IPTCRecord.Application
                     Select Case Tag
-                        Case IPTCApplicationTag.RecordVersion
+                        Case IPTCApplicationTag.Version
                             If mv_Value.Count >= 2 Then Return mv_Value.getUShort(0)
                         Case IPTCApplicationTag.Urgency
                             If mv_Value.Count > 0 Then Return Val(Chr(mv_Value.getByte(0)))
                         Case IPTCApplicationTag.ReleaseDate
                             Return GetDateValue()
                         Case IPTCApplicationTag.ReleaseTime
-                            Return GetTimeValue()
+                            Return GetDateTimeValue()
                         Case IPTCApplicationTag.ExpirationDate
                             Return GetDateValue()
                         Case IPTCApplicationTag.ExpirationTime
-                            Return GetTimeValue()
+                            Return GetDateTimeValue()
                         Case IPTCApplicationTag.ReferenceDate
                             Return GetDateValue()
                         Case IPTCApplicationTag.DateCreated
                             Return GetDateValue()
                         Case IPTCApplicationTag.TimeCreated
-                            Return GetTimeValue()
-                        Case IPTCApplicationTag.DigitalDateCreated
+                            Return GetDateTimeValue()
+                        Case IPTCApplicationTag.DigitalCreationDate
                             Return GetDateValue()
-                        Case IPTCApplicationTag.DigitalTimeCreated
-                            Return GetTimeValue()
-                        Case IPTCApplicationTag.PreviewFileFormat
+                        Case IPTCApplicationTag.DigitalCreationTime
+                            Return GetDateTimeValue()
+                        Case IPTCApplicationTag.ObjectPreviewFileFormat
                             If mv_Value.Count >= 2 Then Return mv_Value.getUShort(0)
-                        Case IPTCApplicationTag.PreviewFileFormatVersion
+                        Case IPTCApplicationTag.ObjectPreviewFileVersion
                             If mv_Value.Count >= 2 Then Return mv_Value.getUShort(0)
                         Case Else
                             Return mv_Value
                     End Select
                 Case IPTCRecord.NewsPhoto
                     Select Case Tag
-                        Case IPTCNewsPhotoTag.RecordVersion
+                        Case IPTCNewsPhotoTag.Version
                             If mv_Value.Count >= 2 Then Return mv_Value.getUShort(0)
-                        Case IPTCNewsPhotoTag.PixelsPerLine
+                        Case IPTCNewsPhotoTag.ImageWidth
                             If mv_Value.Count >= 2 Then Return mv_Value.getUShort(0)
-                        Case IPTCNewsPhotoTag.NumberOfLines
+                        Case IPTCNewsPhotoTag.ImageHeight
                             If mv_Value.Count >= 2 Then Return mv_Value.getUShort(0)
-                        Case IPTCNewsPhotoTag.PixelSizeInScanningDirection
+                        Case IPTCNewsPhotoTag.PixelWidth
                             If mv_Value.Count >= 2 Then Return mv_Value.getUShort(0)
-                        Case IPTCNewsPhotoTag.PixelSizePerpendicular
+                        Case IPTCNewsPhotoTag.PixelHeight
                             If mv_Value.Count >= 2 Then Return mv_Value.getUShort(0)
-                        Case IPTCNewsPhotoTag.SupplementType
+                        Case IPTCNewsPhotoTag.SupplementalType
                             If mv_Value.Count >= 1 Then Return mv_Value.getByte(0)
                             Return 0
                         Case IPTCNewsPhotoTag.ColorRepresentation
@@ -126,14 +126,14 @@ Partial Public Class IPTCTag
             Select Case Section
                 Case IPTCRecord.Envelope
                     Select Case Tag
-                        Case IPTCEnvelopeTag.ModelVersion
-                            SetUShortValue(value, 4)
+                        Case IPTCEnvelopeTag.Version
+                            SetShortValue(value, 4)
                         Case IPTCEnvelopeTag.Destination
                             SetStringValue(value, 1024, Nothing, Nothing)
                         Case IPTCEnvelopeTag.FileFormat
-                            SetUShortValue(value, 0)
+                            SetShortValue(value, 0)
                         Case IPTCEnvelopeTag.FileVersion
-                            SetUShortValue(value, 0)
+                            SetShortValue(value, 0)
                         Case IPTCEnvelopeTag.ServiceIdentifier
                             SetStringValue(value, 10, Nothing, Nothing)
                         Case IPTCEnvelopeTag.EnvelopeNumber
@@ -151,20 +151,20 @@ Partial Public Class IPTCTag
                         Case IPTCEnvelopeTag.UniqueObjectName
                             SetStringValue(value, 32, Nothing, Nothing)
                         Case IPTCEnvelopeTag.ARMIdentifier
-                            SetUShortValue(value, 0)
+                            SetShortValue(value, 0)
                         Case IPTCEnvelopeTag.ARMVersion
-                            SetUShortValue(value, 0)
+                            SetShortValue(value, 0)
                     End Select
                 Case IPTCRecord.Application
                     Select Case Tag
-                        Case IPTCApplicationTag.RecordVersion
-                            SetUShortValue(value, 4)
+                        Case IPTCApplicationTag.Version
+                            SetShortValue(value, 4)
                         Case IPTCApplicationTag.ObjectTypeReference
                         Case IPTCApplicationTag.ObjectAttributeReference
                             SetStringValue(value, -1, Nothing, Nothing)
                         Case IPTCApplicationTag.ObjectName
                             SetStringValue(value, 64, Nothing, Nothing)
-                        Case IPTCApplicationTag.EditStatus
+                        Case IPTCApplicationTag.EditState
                             SetStringValue(value, 64, Nothing, Nothing)
                         Case IPTCApplicationTag.EditorialUpdate
                             SetStringValue(value, 2, LockVal, Nothing)
@@ -206,9 +206,9 @@ Partial Public Class IPTCTag
                             SetDateValue(value)
                         Case IPTCApplicationTag.TimeCreated
                             SetTimeValue(value)
-                        Case IPTCApplicationTag.DigitalDateCreated
+                        Case IPTCApplicationTag.DigitalCreationDate
                             SetDateValue(value)
-                        Case IPTCApplicationTag.DigitalTimeCreated
+                        Case IPTCApplicationTag.DigitalCreationTime
                             SetTimeValue(value)
                         Case IPTCApplicationTag.OriginatingProgram
                             SetStringValue(value, 32, Nothing, Nothing)
@@ -226,9 +226,9 @@ Partial Public Class IPTCTag
                             SetStringValue(value, 32, Nothing, Nothing)
                         Case IPTCApplicationTag.ProvinceState
                             SetStringValue(value, 32, Nothing, Nothing)
-                        Case IPTCApplicationTag.CountryCode
+                        Case IPTCApplicationTag.CountryPrimaryLocationCode
                             SetStringValue(value, 3, Nothing, Nothing)
-                        Case IPTCApplicationTag.CountryName
+                        Case IPTCApplicationTag.CountryPrimaryLocationName
                             SetStringValue(value, 64, Nothing, Nothing)
                         Case IPTCApplicationTag.OriginalTransmissionReference
                             SetStringValue(value, 32, Nothing, Nothing)
@@ -264,31 +264,31 @@ Partial Public Class IPTCTag
                             SetStringValue(value, 6, LockVal2, Nothing)
                         Case IPTCApplicationTag.AudioOutcue
                             SetStringValue(value, 64, Nothing, Nothing)
-                        Case IPTCApplicationTag.PreviewFileFormat
-                            SetUShortValue(value, 0)
-                        Case IPTCApplicationTag.PreviewFileFormatVersion
-                            SetUShortValue(value, 0)
-                        Case IPTCApplicationTag.PreviewData
+                        Case IPTCApplicationTag.ObjectPreviewFileFormat
+                            SetShortValue(value, 0)
+                        Case IPTCApplicationTag.ObjectPreviewFileVersion
+                            SetShortValue(value, 0)
+                        Case IPTCApplicationTag.ObjectPreviewData
                             SetStringValue(value, 256000, Nothing, Nothing)
                     End Select
                 Case IPTCRecord.NewsPhoto
                     Select Case Tag
-                        Case IPTCNewsPhotoTag.RecordVersion
-                            SetUShortValue(value, 0)
+                        Case IPTCNewsPhotoTag.Version
+                            SetShortValue(value, 0)
                         Case IPTCNewsPhotoTag.PictureNumber
                             SetStringValue(value, 16, Nothing, Nothing)
-                        Case IPTCNewsPhotoTag.PixelsPerLine
-                            SetUShortValue(value, 0)
-                        Case IPTCNewsPhotoTag.NumberOfLines
-                            SetUShortValue(value, 0)
-                        Case IPTCNewsPhotoTag.PixelSizeInScanningDirection
-                            SetUShortValue(value, 0)
-                        Case IPTCNewsPhotoTag.PixelSizePerpendicular
-                            SetUShortValue(value, 0)
-                        Case IPTCNewsPhotoTag.SupplementType
-                            SetUShortValue(value, 0)
+                        Case IPTCNewsPhotoTag.ImageWidth
+                            SetShortValue(value, 0)
+                        Case IPTCNewsPhotoTag.ImageHeight
+                            SetShortValue(value, 0)
+                        Case IPTCNewsPhotoTag.PixelWidth
+                            SetShortValue(value, 0)
+                        Case IPTCNewsPhotoTag.PixelHeight
+                            SetShortValue(value, 0)
+                        Case IPTCNewsPhotoTag.SupplementalType
+                            SetShortValue(value, 0)
                         Case IPTCNewsPhotoTag.ColorRepresentation
-                            SetUShortValue(value, 0)
+                            SetShortValue(value, 0)
                         Case IPTCNewsPhotoTag.InterchangeColorSpace
                             SetByteValue(value, 0)
                         Case IPTCNewsPhotoTag.ColorSequence
@@ -300,8 +300,8 @@ Partial Public Class IPTCTag
                         Case IPTCNewsPhotoTag.LookupTable
                             SetStringValue(value, -1, Nothing, Nothing)
                         Case IPTCNewsPhotoTag.NumIndexEntries
-                            SetUShortValue(value, 0)
-                        Case IPTCNewsPhotoTag.IndexEntries
+                            SetShortValue(value, 0)
+                        Case IPTCNewsPhotoTag.ColorPalette
                             SetStringValue(value, -1, Nothing, Nothing)
                         Case IPTCNewsPhotoTag.BitsPerSample
                             SetByteValue(value, 0)
@@ -320,9 +320,9 @@ Partial Public Class IPTCTag
                         Case IPTCNewsPhotoTag.BitsPerComponent
                             SetByteValue(value, 0)
                         Case IPTCNewsPhotoTag.MaximumDensityRange
-                            SetUShortValue(value, 0)
+                            SetShortValue(value, 0)
                         Case IPTCNewsPhotoTag.GammaCompensatedValue
-                            SetUShortValue(value, 0)
+                            SetShortValue(value, 0)
                     End Select
                 Case IPTCRecord.PreObject, IPTCRecord.[Object], IPTCRecord.PostObject
                     SetStringValue(value, -1, Nothing, Nothing)

@@ -17,7 +17,7 @@ Partial Public Class IPTCTag
                 ' member reach Case Else.
                 Dim tg As IPTCEnvelopeTag = Tag
                 Select Case tg
-                    Case IPTCEnvelopeTag.ModelVersion, IPTCEnvelopeTag.FileFormat, IPTCEnvelopeTag.FileVersion
+                    Case IPTCEnvelopeTag.Version, IPTCEnvelopeTag.FileFormat, IPTCEnvelopeTag.FileVersion
                         ' A UShort needs two bytes. With fewer, control leaves the Select and the
                         ' function returns the zero value of the enum.
                         If mv_Value.Count >= 2 Then
@@ -43,7 +43,7 @@ Partial Public Class IPTCTag
             Case IPTCRecord.Application
                 Dim tg As IPTCApplicationTag = Tag
                 Select Case tg
-                    Case IPTCApplicationTag.RecordVersion
+                    Case IPTCApplicationTag.Version
                         If mv_Value.Count >= 2 Then
                             Return IPTCValueType.UShort
                         End If
@@ -60,15 +60,15 @@ Partial Public Class IPTCTag
                         Return IPTCValueType.Date
                     Case IPTCApplicationTag.ExpirationTime
                         Return IPTCValueType.UTCDateTime
-                    Case IPTCApplicationTag.ReferenceDate, IPTCApplicationTag.CreationDate
+                    Case IPTCApplicationTag.ReferenceDate, IPTCApplicationTag.DateCreated
                         Return IPTCValueType.Date
-                    Case IPTCApplicationTag.CreationTime
+                    Case IPTCApplicationTag.TimeCreated
                         Return IPTCValueType.UTCDateTime
                     Case IPTCApplicationTag.DigitalCreationDate
                         Return IPTCValueType.Date
                     Case IPTCApplicationTag.DigitalCreationTime
                         Return IPTCValueType.UTCDateTime
-                    Case IPTCApplicationTag.PreviewFileFormat, IPTCApplicationTag.PreviewFileFormatVersion
+                    Case IPTCApplicationTag.ObjectPreviewFileFormat, IPTCApplicationTag.ObjectPreviewFileVersion
                         If mv_Value.Count >= 2 Then
                             Return IPTCValueType.UShort
                         End If
@@ -80,11 +80,11 @@ Partial Public Class IPTCTag
             Case IPTCRecord.NewsPhoto
                 Dim tg As IPTCNewsPhotoTag = Tag
                 Select Case tg
-                    Case IPTCNewsPhotoTag.NPSVersion, IPTCNewsPhotoTag.PixelsPerLine, IPTCNewsPhotoTag.NumberOfLines, IPTCNewsPhotoTag.PixelSizeInScanningDirection, IPTCNewsPhotoTag.PixelSizePerpendicular
+                    Case IPTCNewsPhotoTag.Version, IPTCNewsPhotoTag.ImageWidth, IPTCNewsPhotoTag.ImageHeight, IPTCNewsPhotoTag.PixelWidth, IPTCNewsPhotoTag.PixelHeight
                         If mv_Value.Count >= 2 Then
                             Return IPTCValueType.UShort
                         End If
-                    Case IPTCNewsPhotoTag.SupplementType
+                    Case IPTCNewsPhotoTag.SupplementalType
                         Return IPTCValueType.Byte
                     Case IPTCNewsPhotoTag.ColorRepresentation
                         If mv_Value.Count >= 2 Then
@@ -92,11 +92,11 @@ Partial Public Class IPTCTag
                         End If
                     Case IPTCNewsPhotoTag.InterchangeColorSpace, IPTCNewsPhotoTag.ColorSequence
                         Return IPTCValueType.Byte
-                    Case IPTCNewsPhotoTag.NumberOfIndexEntries
+                    Case IPTCNewsPhotoTag.NumIndexEntries
                         If mv_Value.Count >= 2 Then
                             Return IPTCValueType.UShort
                         End If
-                    Case IPTCNewsPhotoTag.BitsPerSample, IPTCNewsPhotoTag.SamplingStructure, IPTCNewsPhotoTag.ScanningDirection, IPTCNewsPhotoTag.ImageRotation
+                    Case IPTCNewsPhotoTag.BitsPerSample, IPTCNewsPhotoTag.SampleStructure, IPTCNewsPhotoTag.ScanningDirection, IPTCNewsPhotoTag.ImageRotation
                         Return IPTCValueType.Byte
                     Case IPTCNewsPhotoTag.QuantizationMethod, IPTCNewsPhotoTag.ExcursionTolerance, IPTCNewsPhotoTag.BitsPerComponent
                         Return IPTCValueType.Byte
@@ -127,7 +127,7 @@ Partial Public Class IPTCTag
                 ' These inner Selects have no Case Else, so an unmatched tag falls through to the
                 ' final Return Binary.
                 Select Case tg
-                    Case IPTCEnvelopeTag.ModelVersion
+                    Case IPTCEnvelopeTag.Version
                         Return IPTCValueType.UShort
                     Case IPTCEnvelopeTag.FileFormat, IPTCEnvelopeTag.FileVersion
                         Return 4
@@ -144,7 +144,7 @@ Partial Public Class IPTCTag
             Case IPTCRecord.Application
                 Dim tg As IPTCApplicationTag = Tag
                 Select Case tg
-                    Case IPTCApplicationTag.RecordVersion
+                    Case IPTCApplicationTag.Version
                         Return IPTCValueType.UShort
                     Case IPTCApplicationTag.Urgency
                         Return IPTCValueType.Integer
@@ -156,36 +156,36 @@ Partial Public Class IPTCTag
                         Return IPTCValueType.Date
                     Case IPTCApplicationTag.ExpirationTime
                         Return IPTCValueType.UTCDateTime
-                    Case IPTCApplicationTag.ReferenceDate, IPTCApplicationTag.CreationDate
+                    Case IPTCApplicationTag.ReferenceDate, IPTCApplicationTag.DateCreated
                         Return IPTCValueType.Date
-                    Case IPTCApplicationTag.CreationTime
+                    Case IPTCApplicationTag.TimeCreated
                         Return IPTCValueType.UTCDateTime
                     Case IPTCApplicationTag.DigitalCreationDate
                         Return 6
                     Case IPTCApplicationTag.DigitalCreationTime
                         Return 7
-                    Case IPTCApplicationTag.PreviewFileFormat
+                    Case IPTCApplicationTag.ObjectPreviewFileFormat
                         Return 4
-                    Case IPTCApplicationTag.PreviewFileFormatVersion
+                    Case IPTCApplicationTag.ObjectPreviewFileVersion
                         Return IPTCValueType.UShort
                 End Select
 
             Case IPTCRecord.NewsPhoto
                 Dim tg As IPTCNewsPhotoTag = Tag
                 Select Case tg
-                    Case IPTCNewsPhotoTag.NPSVersion, IPTCNewsPhotoTag.PixelsPerLine, IPTCNewsPhotoTag.NumberOfLines
+                    Case IPTCNewsPhotoTag.Version, IPTCNewsPhotoTag.ImageWidth, IPTCNewsPhotoTag.ImageHeight
                         Return IPTCValueType.UShort
-                    Case IPTCNewsPhotoTag.PixelSizeInScanningDirection, IPTCNewsPhotoTag.PixelSizePerpendicular
+                    Case IPTCNewsPhotoTag.PixelWidth, IPTCNewsPhotoTag.PixelHeight
                         Return IPTCValueType.UShort
-                    Case IPTCNewsPhotoTag.SupplementType
+                    Case IPTCNewsPhotoTag.SupplementalType
                         Return IPTCValueType.Byte
                     Case IPTCNewsPhotoTag.ColorRepresentation
                         Return IPTCValueType.UShort
                     Case IPTCNewsPhotoTag.InterchangeColorSpace, IPTCNewsPhotoTag.ColorSequence
                         Return IPTCValueType.Byte
-                    Case IPTCNewsPhotoTag.NumberOfIndexEntries
+                    Case IPTCNewsPhotoTag.NumIndexEntries
                         Return IPTCValueType.UShort
-                    Case IPTCNewsPhotoTag.BitsPerSample, IPTCNewsPhotoTag.SamplingStructure, IPTCNewsPhotoTag.ScanningDirection
+                    Case IPTCNewsPhotoTag.BitsPerSample, IPTCNewsPhotoTag.SampleStructure, IPTCNewsPhotoTag.ScanningDirection
                         Return IPTCValueType.Byte
                     Case IPTCNewsPhotoTag.ImageRotation, IPTCNewsPhotoTag.QuantizationMethod
                         Return IPTCValueType.Byte

@@ -34,6 +34,32 @@ Partial Public Class IPTCTag
     End Try
   End Function
 
+  Private Sub SetDateValue(ByVal vUsrVal As Object)
+    'Value format: YYYYMMDD
+    If TypeOf vUsrVal Is RenraRia.Types.UTCDateTime Then vUsrVal = DirectCast(vUsrVal, RenraRia.Types.UTCDateTime).DateTime
+    If TypeOf vUsrVal Is Date Then
+      SetStringValue(CDate(vUsrVal).ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture), 8, Nothing, Nothing)
+    Else
+      SetStringValue(vUsrVal, 8, Nothing, Nothing)
+    End If
+  End Sub
+
+  Private Sub SetTimeValue(ByVal vUsrVal As Object)
+    'Value format: HHMMSS±hhmm
+    Dim tTime As Date, tOffset As TimeSpan
+    If TypeOf vUsrVal Is RenraRia.Types.UTCDateTime Then
+      tTime = DirectCast(vUsrVal, RenraRia.Types.UTCDateTime).DateTime
+      tOffset = DirectCast(vUsrVal, RenraRia.Types.UTCDateTime).UTC
+    ElseIf TypeOf vUsrVal Is Date Then
+      tTime = CDate(vUsrVal)
+      tOffset = TimeZone.CurrentTimeZone.GetUtcOffset(tTime)
+    Else
+      SetStringValue(vUsrVal, 11, Nothing, Nothing)
+      Exit Sub
+    End If
+    SetStringValue(tTime.ToString("HHmmss", Globalization.CultureInfo.InvariantCulture) & If(tOffset < TimeSpan.Zero, "-", "+") & tOffset.Duration.ToString("hhmm"), 11, Nothing, Nothing)
+  End Sub
+
   Private Sub SetShortValue(ByVal vUsrVal As Object, Optional ByVal vDefault As UShort = 0US)
     mv_Value.Resize(2)
     If TypeOf vUsrVal Is Binary Then
@@ -126,7 +152,7 @@ Partial Public Class IPTCTag
     End Get
     Set(ByVal value As Binary)
       mv_Value = value
-      mv_Value.ByteOrder = BinaryByteOrder.BigEndian 'IPTC spec does not specifically say the byte order is big-endian, but it implies it (the example given in the spec is based on big-endian)
+      mv_Value.ByteOrder = ByteOrder.BigEndian 'IPTC spec does not specifically say the byte order is big-endian, but it implies it (the example given in the spec is based on big-endian)
     End Set
   End Property
 #End Region
@@ -271,7 +297,7 @@ End Class
 
 #Region "Constructors"
   Public Sub New()
-    mv_Value = New Binary(Nothing, BinaryByteOrder.BigEndian, "", BinaryCharSet.Default, -1)
+    mv_Value = New Binary(Nothing, ByteOrder.BigEndian, "", BinaryCharSet.Default, -1)
   End Sub
 
   Public Sub New(ByVal sTagName As String, ByVal vValue As Binary, Optional ByVal eReadWithCharSet As BinaryCharSet = BinaryCharSet.UnKnown)
@@ -279,7 +305,7 @@ End Class
     If tga.GetUpperBound(0) > 0 Then
       Me.Section = CType(tga(0), IPTCRecord)
       Me.Tag = tga(1)
-      vValue.ByteOrder = BinaryByteOrder.BigEndian
+      vValue.ByteOrder = ByteOrder.BigEndian
       Select Case eReadWithCharSet
         Case BinaryCharSet.UnKnown
         Case Else
@@ -294,7 +320,7 @@ End Class
     If aTagNr.Length > 1 Then
       Me.Section = CType(aTagNr(0), IPTCRecord)
       Me.Tag = aTagNr(1)
-      mv_Value = New Binary(Nothing, BinaryByteOrder.BigEndian, "", eCharSet, vCodePageNumber)
+      mv_Value = New Binary(Nothing, ByteOrder.BigEndian, "", eCharSet, vCodePageNumber)
       Me.Value = vValue
     End If
   End Sub

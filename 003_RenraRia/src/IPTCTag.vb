@@ -13,7 +13,7 @@ Partial Public Class IPTCTag
 	Private Shared WithEvents _LocalizationBase As LanguageResourceBase
 	Private Shared _CurrentCultureName As String
 	Private Shared ReadOnly _ResourceClassName As String = ""
-	Private Shared _Resources As String() = arn()
+	Private Shared _Resources As String() = LoadResourceList()
 
 	Public Sub New()
 		mv_Value = New Binary(Nothing, "", "")

@@ -134,12 +134,12 @@ Namespace RenraRia.InteropServices
         ''' </summary>
         Public Class DLLDefinitions
 
-            Public Delegate Function _AverangePixel(ByVal ImageData As BMPData, ByVal area As Drawing.Rectangle, ByVal AverageMode As Int32, ByVal Pixel As IntPtr) As LibResult
+            Public Delegate Function _AverangePixel(ByVal ImageData As BMPData, ByVal area As System.Drawing.Rectangle, ByVal AverageMode As Int32, ByVal Pixel As IntPtr) As LibResult
             <DllImport("ValteVel_32.dll", EntryPoint:="AveragePixel", CallingConvention:=CallingConvention.Cdecl)>
-            Public Shared Function AveragePixel32(ByVal ImageData As BMPData, ByVal area As Drawing.Rectangle, ByVal AverageMode As Int32, ByVal Pixel As IntPtr) As LibResult
+            Public Shared Function AveragePixel32(ByVal ImageData As BMPData, ByVal area As System.Drawing.Rectangle, ByVal AverageMode As Int32, ByVal Pixel As IntPtr) As LibResult
             End Function
             <DllImport("ValteVel_64.dll", EntryPoint:="AveragePixel", CallingConvention:=CallingConvention.Cdecl)>
-            Public Shared Function AveragePixel64(ByVal ImageData As BMPData, ByVal area As Drawing.Rectangle, ByVal AverageMode As Int32, ByVal Pixel As IntPtr) As LibResult
+            Public Shared Function AveragePixel64(ByVal ImageData As BMPData, ByVal area As System.Drawing.Rectangle, ByVal AverageMode As Int32, ByVal Pixel As IntPtr) As LibResult
             End Function
 
             Public Delegate Function _MeasureColors(ByVal ImageData As BMPData, ByVal Pixel As IntPtr, ByVal Mean As IntPtr, ByVal StdDev As IntPtr, ByVal Min As IntPtr, ByVal Max As IntPtr) As LibResult
@@ -153,31 +153,31 @@ Namespace RenraRia.InteropServices
 
 #Region "InCopy"
 
-            Public Delegate Function _InCopy(ByVal DestImg As BMPData, ByVal DestRect As Drawing.Rectangle, ByVal SourceImg As BMPData, ByVal SourceRect As Drawing.Rectangle, ByVal LayerType As LayerType, ByVal PixelLink As PixelLink) As LibResult
+            Public Delegate Function _InCopy(ByVal DestImg As BMPData, ByVal DestRect As System.Drawing.Rectangle, ByVal SourceImg As BMPData, ByVal SourceRect As System.Drawing.Rectangle, ByVal LayerType As LayerType, ByVal PixelLink As PixelLink) As LibResult
             <DllImport("ValteVel_32.dll", EntryPoint:="InCopy", CallingConvention:=CallingConvention.Cdecl)>
-            Public Shared Function InCopy32(ByVal DestImg As BMPData, ByVal DestRect As Drawing.Rectangle, ByVal SourceImg As BMPData, ByVal SourceRect As Drawing.Rectangle, ByVal LayerType As LayerType, ByVal PixelLink As PixelLink) As LibResult
+            Public Shared Function InCopy32(ByVal DestImg As BMPData, ByVal DestRect As System.Drawing.Rectangle, ByVal SourceImg As BMPData, ByVal SourceRect As System.Drawing.Rectangle, ByVal LayerType As LayerType, ByVal PixelLink As PixelLink) As LibResult
             End Function
             <DllImport("ValteVel_64.dll", EntryPoint:="InCopy", CallingConvention:=CallingConvention.Cdecl)>
-            Public Shared Function InCopy64(ByVal DestImg As BMPData, ByVal DestRect As Drawing.Rectangle, ByVal SourceImg As BMPData, ByVal SourceRect As Drawing.Rectangle, ByVal LayerType As LayerType, ByVal PixelLink As PixelLink) As LibResult
+            Public Shared Function InCopy64(ByVal DestImg As BMPData, ByVal DestRect As System.Drawing.Rectangle, ByVal SourceImg As BMPData, ByVal SourceRect As System.Drawing.Rectangle, ByVal LayerType As LayerType, ByVal PixelLink As PixelLink) As LibResult
             End Function
 
 #End Region
 
 #Region "Scale"
 
-            Public Delegate Function _CalcDestLineBicubic(ByVal ImageData As BMPData, ByVal DestRect As Drawing.Rectangle, ByVal ImageSource As BMPData, ByVal available_lines As Int32) As LibResult
+            Public Delegate Function _CalcDestLineBicubic(ByVal ImageData As BMPData, ByVal DestRect As System.Drawing.Rectangle, ByVal ImageSource As BMPData, ByVal available_lines As Int32) As LibResult
             <DllImport("ValteVel_32.dll", EntryPoint:="CalcDestLineBicubic", CallingConvention:=CallingConvention.Cdecl)>
-            Public Shared Function CalcDestLineBicubic_32(ByVal ImageData As BMPData, ByVal DestRect As Drawing.Rectangle, ByVal ImageSource As BMPData, ByVal available_lines As Int32) As LibResult
+            Public Shared Function CalcDestLineBicubic_32(ByVal ImageData As BMPData, ByVal DestRect As System.Drawing.Rectangle, ByVal ImageSource As BMPData, ByVal available_lines As Int32) As LibResult
             End Function
             <DllImport("ValteVel_64.dll", EntryPoint:="CalcDestLineBicubic", CallingConvention:=CallingConvention.Cdecl)>
-            Public Shared Function CalcDestLineBicubic_64(ByVal ImageData As BMPData, ByVal DestRect As Drawing.Rectangle, ByVal ImageSource As BMPData, ByVal available_lines As Int32) As LibResult
+            Public Shared Function CalcDestLineBicubic_64(ByVal ImageData As BMPData, ByVal DestRect As System.Drawing.Rectangle, ByVal ImageSource As BMPData, ByVal available_lines As Int32) As LibResult
             End Function
 
             <DllImport("ValteVel_32.dll", EntryPoint:="CalcDestLineBicubic2", CallingConvention:=CallingConvention.Cdecl)>
-            Public Shared Function CalcDestLineBicubic2_32(ByVal ImageData As BMPData, ByVal DestRect As Drawing.Rectangle, ByVal ImageSource As BMPData, ByVal available_lines As Int32) As LibResult
+            Public Shared Function CalcDestLineBicubic2_32(ByVal ImageData As BMPData, ByVal DestRect As System.Drawing.Rectangle, ByVal ImageSource As BMPData, ByVal available_lines As Int32) As LibResult
             End Function
             <DllImport("ValteVel_64.dll", EntryPoint:="CalcDestLineBicubic2", CallingConvention:=CallingConvention.Cdecl)>
-            Public Shared Function CalcDestLineBicubic2_64(ByVal ImageData As BMPData, ByVal DestRect As Drawing.Rectangle, ByVal ImageSource As BMPData, ByVal available_lines As Int32) As LibResult
+            Public Shared Function CalcDestLineBicubic2_64(ByVal ImageData As BMPData, ByVal DestRect As System.Drawing.Rectangle, ByVal ImageSource As BMPData, ByVal available_lines As Int32) As LibResult
             End Function
 
 #End Region
@@ -324,7 +324,7 @@ Namespace RenraRia.InteropServices
                 Blue = BlueValue
                 Transparent = AlphaChannelValue
             End Sub
-            Public Sub New(ByVal color As Drawing.Color)
+            Public Sub New(ByVal color As System.Drawing.Color)
                 Red = color.R
                 Green = color.G
                 Blue = color.B
@@ -542,7 +542,7 @@ Namespace RenraRia.InteropServices
         ''' BMPData handed to the native call, in the destination position, and ImageSource fills
         ''' the second, in the source position.
         ''' </summary>
-        Public Shared Function InCopy(ByVal img As Bitmap, ByVal DestRect As Drawing.Rectangle, ByVal ImageSource As Bitmap, ByVal SourceRect As Drawing.Rectangle, ByVal LayerType As LayerType, ByVal PixelLink As PixelLink) As Boolean
+        Public Shared Function InCopy(ByVal img As Bitmap, ByVal DestRect As System.Drawing.Rectangle, ByVal ImageSource As Bitmap, ByVal SourceRect As System.Drawing.Rectangle, ByVal LayerType As LayerType, ByVal PixelLink As PixelLink) As Boolean
             ' Each Bitmap's palette is only used when the pixel format is Format8bppIndexed.
             Dim DestImgD As BMPData = ValteVel.BMPDataFromPixelFormat(ImageSource.Width, ImageSource.Height, ImageSource.PixelFormat, ImageSource.Palette)
             Dim Srcd As BMPData = ValteVel.BMPDataFromPixelFormat(img.Width, img.Height, img.PixelFormat, img.Palette)
@@ -552,8 +552,8 @@ Namespace RenraRia.InteropServices
             Try
                 ' Both bitmaps stay locked until the native call returns. If the second lock
                 ' throws, the Finally still unlocks the first.
-                dataD = ImageSource.LockBits(New Drawing.Rectangle(0, 0, ImageSource.Width, ImageSource.Height), ImageLockMode.ReadOnly, ImageSource.PixelFormat)
-                data = img.LockBits(New Drawing.Rectangle(0, 0, img.Width, img.Height), ImageLockMode.ReadOnly, img.PixelFormat)
+                dataD = ImageSource.LockBits(New System.Drawing.Rectangle(0, 0, ImageSource.Width, ImageSource.Height), ImageLockMode.ReadOnly, ImageSource.PixelFormat)
+                data = img.LockBits(New System.Drawing.Rectangle(0, 0, img.Width, img.Height), ImageLockMode.ReadOnly, img.PixelFormat)
                 DestImgD.ImageBuffer = dataD.Scan0
                 DestImgD.Stride = dataD.Stride
                 Srcd.ImageBuffer = data.Scan0
@@ -574,7 +574,7 @@ Namespace RenraRia.InteropServices
         ''' ImageBuffer and Stride in both descriptions must already point at memory that stays
         ''' fixed for the whole call. Any LibResult other than Ok becomes False.
         ''' </summary>
-        Public Shared Function InCopy(ByVal DestImg As BMPData, ByVal DestRect As Drawing.Rectangle, ByVal SourceImg As BMPData, ByVal SourceRect As Drawing.Rectangle, ByVal LayerType As LayerType, ByVal PixelLink As PixelLink) As Boolean
+        Public Shared Function InCopy(ByVal DestImg As BMPData, ByVal DestRect As System.Drawing.Rectangle, ByVal SourceImg As BMPData, ByVal SourceRect As System.Drawing.Rectangle, ByVal LayerType As LayerType, ByVal PixelLink As PixelLink) As Boolean
             Return LibResult.Ok = _InCopy(DestImg, DestRect, SourceImg, SourceRect, LayerType, PixelLink)
         End Function
 
@@ -726,7 +726,7 @@ Namespace RenraRia.InteropServices
         ''' <summary>
         ''' No alpha-format check is made here, unlike the Bitmap overload.
         ''' </summary>
-        Public Shared Function MakeTransparent(ByVal img As RenraRia.Picture.ColorProfile.CMS.CMSBitmapData, ByVal Color As Drawing.Color, ByVal brightness As Int32, ByVal TranspType As TransparentType) As Boolean
+        Public Shared Function MakeTransparent(ByVal img As RenraRia.Picture.ColorProfile.CMS.CMSBitmapData, ByVal Color As System.Drawing.Color, ByVal brightness As Int32, ByVal TranspType As TransparentType) As Boolean
             If img Is Nothing Then
                 Return False
             End If
@@ -755,7 +755,7 @@ Namespace RenraRia.InteropServices
         ''' Returns False for Nothing and for bitmaps without an alpha channel. This happens before
         ''' anything is locked.
         ''' </summary>
-        Public Shared Function MakeTransparent(ByVal img As Bitmap, ByVal Color As Drawing.Color, ByVal brightness As Int32, ByVal TranspType As TransparentType) As Boolean
+        Public Shared Function MakeTransparent(ByVal img As Bitmap, ByVal Color As System.Drawing.Color, ByVal brightness As Int32, ByVal TranspType As TransparentType) As Boolean
             If img Is Nothing Then
                 Return False
             End If
@@ -770,7 +770,7 @@ Namespace RenraRia.InteropServices
             Dim data As BitmapData = Nothing
             Try
                 ' The lock is ReadWrite because the native lines change the pixels in place.
-                data = img.LockBits(New Drawing.Rectangle(0, 0, img.Width, img.Height), ImageLockMode.ReadWrite, img.PixelFormat)
+                data = img.LockBits(New System.Drawing.Rectangle(0, 0, img.Width, img.Height), ImageLockMode.ReadWrite, img.PixelFormat)
                 imageInfo.ImageBuffer = data.Scan0
                 imageInfo.Stride = data.Stride
                 Dim action As New Action(Of Integer)(Sub(lineIndex As Integer) MakeTransparentLine(lineIndex, imageInfo, New ColorRGB(Color), brightness, TranspType))
@@ -791,7 +791,7 @@ Namespace RenraRia.InteropServices
         ''' SampleCount and every channel position at 0, not -1, so BPP 0 is the only sign that the
         ''' format is unsupported.
         ''' </summary>
-        Public Shared Function BMPDataFromPixelFormat(ByVal Width As Int32, ByVal Height As Int32, ByVal PixelFormat As Drawing.Imaging.PixelFormat, Optional ByVal Palette As ColorPalette = Nothing) As BMPData
+        Public Shared Function BMPDataFromPixelFormat(ByVal Width As Int32, ByVal Height As Int32, ByVal PixelFormat As System.Drawing.Imaging.PixelFormat, Optional ByVal Palette As ColorPalette = Nothing) As BMPData
             Dim bmpD As New BMPData
             bmpD.Width = Width
             bmpD.Height = Height

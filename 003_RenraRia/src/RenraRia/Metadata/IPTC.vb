@@ -107,7 +107,7 @@ Public Class IPTC
         Loop
 
         'Read Escape Sequence from IPTC Marker
-        Dim T() As IPTCTag = Tag(IPTCRecord.LegacyControl, 90)
+        Dim T() As IPTCTag = Tag(IPTCRecord.Envelope, 90)
 
         If Sequences Is Nothing = False Then
             mv_Sequences = Sequences
@@ -162,9 +162,9 @@ Public Class IPTC
     Public ReadOnly Property Data() As Binary
         Get
             'Delete old Escape Sequence I/O Markers
-            TagDelete(IPTCRecord.LegacyControl, 90)           'ESC Sequence
-            TagDelete(IPTCRecord.LegacyControl, 0)            'RecVer
-            TagDelete(IPTCRecord.ApplicationData, 0)          'RecVer
+            TagDelete(IPTCRecord.Envelope, 90)           'ESC Sequence
+            TagDelete(IPTCRecord.Envelope, 0)            'RecVer
+            TagDelete(IPTCRecord.Application, 0)          'RecVer
 
             Dim L1 As Integer
             Dim B As Integer
@@ -178,8 +178,8 @@ Public Class IPTC
             Select Case mv_CodeSet
                 Case BinaryCharSet.UTF7, BinaryCharSet.UTF8
                     'Set Escape Sequence and RecVer 4
-                    TagAdd(IPTCRecord.LegacyControl, 90, "")
-                    TagAdd(IPTCRecord.LegacyControl, 0, 4)
+                    TagAdd(IPTCRecord.Envelope, 90, "")
+                    TagAdd(IPTCRecord.Envelope, 0, 4)
 
                 Case BinaryCharSet.CodePage
                     'Set Escape Sequence
@@ -196,11 +196,11 @@ Public Class IPTC
                         Next
                     End If
                     If Esc.Length > 0 Then
-                        TagAdd(IPTCRecord.LegacyControl, 90, Esc)
-                        TagAdd(IPTCRecord.LegacyControl, 0, 4)
+                        TagAdd(IPTCRecord.Envelope, 90, Esc)
+                        TagAdd(IPTCRecord.Envelope, 0, 4)
                     End If
             End Select
-            TagAdd(IPTCRecord.ApplicationData, 0, 4)
+            TagAdd(IPTCRecord.Application, 0, 4)
 
             'Write Tags
             For L1 = 0 To _IPTCTags.Count - 1
@@ -316,7 +316,7 @@ Public Class IPTC
                 Select Case .ValueType
                     Case IPTCValueType.Binary
                         Select Case .Section
-                            Case IPTCRecord.ApplicationData
+                            Case IPTCRecord.Application
                                 With CType(.BinaryValue, Binary)
                                     B = .getString(0, -1)
                                     .CodePageNumber = CharSet
@@ -352,7 +352,7 @@ Public Class IPTC
                 Select Case .ValueType
                     Case IPTCValueType.Binary
                         Select Case .Section
-                            Case IPTCRecord.ApplicationData
+                            Case IPTCRecord.Application
                                 With CType(.BinaryValue, Binary)
                                     B = .getString(0, -1)
                                     .CharSet = CodeSet
@@ -812,7 +812,7 @@ Public Class IPTC
             T = IPTC.Tags
 
             For L1 = 0 To T.GetUpperBound(0)
-                If T(L1).Section = IPTCRecord.ApplicationData Then
+                If T(L1).Section = IPTCRecord.Application Then
                     Select Case CType(T(L1).Tag, IPTCApplicationTag)
                         Case IPTCApplicationTag.ByLine,
                             IPTCApplicationTag.ByLineTitle,
@@ -910,8 +910,8 @@ Public Class IPTC
         If CodeSequence IsNot Nothing Then
             sb.AppendLine(RenraRia.Picture.JPEG.Indent(Indent, IndentString) & "Character Set: " & TrimChar & CodeSequence.Name)
             sb.AppendLine(RenraRia.Picture.JPEG.Indent(Indent, IndentString) & "Escape Sequence: " & TrimChar & ViewEscapeSequence(CodeSequence.Escape, True))
-        ElseIf TagExists(IPTCRecord.LegacyControl, 90) Then
-            sb.AppendLine(RenraRia.Picture.JPEG.Indent(Indent, IndentString) & "Character Set: " & TrimChar & ViewEscapeSequence(Tag(IPTCRecord.LegacyControl, 90)(0).Value.ToString, False))
+        ElseIf TagExists(IPTCRecord.Envelope, 90) Then
+            sb.AppendLine(RenraRia.Picture.JPEG.Indent(Indent, IndentString) & "Character Set: " & TrimChar & ViewEscapeSequence(Tag(IPTCRecord.Envelope, 90)(0).Value.ToString, False))
         End If
 
         sb.AppendLine(RenraRia.Picture.JPEG.Indent(Indent, IndentString) & "Total IPTC Tags: " & TrimChar & Me.Count)
@@ -919,7 +919,7 @@ Public Class IPTC
 
         For L1 = 0 To Me.Count - 1
             With _IPTCTags(L1)
-                If .Section = IPTCRecord.LegacyControl AndAlso .Tag = 90 Then
+                If .Section = IPTCRecord.Envelope AndAlso .Tag = 90 Then
                     sb.AppendLine(RenraRia.Picture.JPEG.Indent(Indent, IndentString) &
                         .Description & ") " & .Name & "Section " & CType(.Section, Byte).ToString("D1") & "; Tag " & .Tag.ToString & ";" & .Length & " bytes(" & TrimChar &
                         ViewEscapeSequence(CType(.Value, Binary).getString(0, -1), False))

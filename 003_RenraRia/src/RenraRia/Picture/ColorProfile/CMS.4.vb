@@ -8,6 +8,10 @@ Namespace RenraRia.Picture.ColorProfile
         Partial Public Class CMSBitmapData
             Implements IDisposable, ICloneable
 
+            ''' <summary>
+            ''' Pixel rows lie _Stride bytes apart in _PixelArray, and each pixel takes _BitsPerPixel /
+            ''' 8 bytes.
+            ''' </summary>
             Protected _PixelArray As Byte()
             Protected _Width As Int32
             Protected _Height As Int32
@@ -23,8 +27,6 @@ Namespace RenraRia.Picture.ColorProfile
             Private SyncObject As New Object
 #End Region
 
-            Protected _Lock As Int32 = 0
-            Protected _GCHandle As New List(Of Runtime.InteropServices.GCHandle)
 
             Sub New(h As Drawing.Bitmap)
                 If h Is Nothing OrElse h.PixelFormat = Imaging.PixelFormat.Undefined Then

@@ -12,6 +12,9 @@ Partial Public Class CMS
     Partial Public Class CMSBitmapData
         Implements ICloneable, IDisposable
 
+        ''' <summary>
+        ''' Set on some scaled results to the image and clamped area they came from.
+        ''' </summary>
         Protected _Parent As CMSBitmapData
         Protected _ParentArea As Rectangle
 

@@ -15,22 +15,6 @@ Namespace RenraRia.Picture.ColorProfile
 Partial Public Class CMS
     Partial Public Class CMSBitmapData
         Implements IDisposable, ICloneable
-        ''' <summary>
-        ''' Pixel rows lie _Stride bytes apart in _PixelArray, and each pixel takes _BitsPerPixel /
-        ''' 8 bytes.
-        ''' </summary>
-        Protected _PixelArray() As Byte
-        Protected _Width As Integer
-        Protected _Height As Integer
-        Protected _Pixelformat As CMSEnum.LCMSPixelFormat
-        Protected _Stride As Integer
-        Protected _BitsPerPixel As Integer
-        ''' <summary>
-        ''' Set on some scaled results to the image and clamped area they came from.
-        ''' </summary>
-        Protected _Parent As CMSBitmapData
-        Protected _ParentArea As Rectangle
-        Protected Shared IConvert As IConvert
 
 #Region "Cropping and Scaling"
         ''' <summary>

@@ -134,7 +134,7 @@ Namespace RenraRia.Picture.ColorProfile
 
                 Protected _HeaderData As Byte() = New Byte(500 - 1) {}
 
-                Protected _ProcessProgress As gq
+                Protected _ProcessProgress As ProcessData
 
                 Protected _CompleteLength As Long
 

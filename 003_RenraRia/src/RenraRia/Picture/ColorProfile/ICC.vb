@@ -926,7 +926,7 @@ Namespace RenraRia.Picture.ColorProfile
             Text.AppendLine(JPEG.Indent(Level, Indentation) & "│" & Mark & _Header.PrimaryPlattformSignature.Description & "##" & EliminateNull(_Header.PrimaryPlattformSignature.Platform))
             Text.AppendLine(JPEG.Indent(Level, Indentation) & "│" & Mark & _Header.Flags.Description & "##" & EliminateNull(_Header.Flags.Flags.ToString))
             Text.AppendLine(JPEG.Indent(Level, Indentation) & "│" & Mark & _Header.DeviceManufacturer.Description & "##" & EliminateNull(_Header.DeviceManufacturer.Manufacturer))
-            Text.AppendLine(JPEG.Indent(Level, Indentation) & "│" & Mark & _Header.DeviceModel.Description & "##" & EliminateNull(_Header.DeviceModel.Model))
+            Text.AppendLine(JPEG.Indent(Level, Indentation) & "│" & Mark & _Header.DeviceModel.Description & "##" & EliminateNull(_Header.DeviceModel.Device))
             Text.AppendLine(JPEG.Indent(Level, Indentation) & "│" & Mark & _Header.DeviceAttributes.Description & "##" & EliminateNull(_Header.DeviceAttributes.Attributes.ToString))
             Text.AppendLine(JPEG.Indent(Level, Indentation) & "│" & Mark & _Header.VenderAttributes.ToString)
             Text.AppendLine(JPEG.Indent(Level, Indentation) & "│" & Mark & _Header.RenderIntent.Description & "##" & EliminateNull(_Header.RenderIntent.RenderType.ToString))

@@ -21,7 +21,7 @@ Namespace RenraRia.Picture.XMP
             _IPTC = New IPTC
 
             _IPTC.CodeSet = BinaryCharSet.UTF8
-            _IPTC.TagAdd(IPTCEnvelopeTag.Coded_Character_Set, "7.2.5.6")
+            _IPTC.TagAdd(IPTCEnvelopeTag.CodedCharacterSet, "7.2.5.6")
             For Index As Integer = 1 To _INI.Count - 1
 
                 Dim Item As INI.Section = _INI.Item(Index)
@@ -53,7 +53,7 @@ Namespace RenraRia.Picture.XMP
 
                         With Keys(KeyIndex)
 
-                            _IPTC.TagImport(IPTCRecord.Application, CByte(IPTCApplicationTag.By_line_Title), .Value)
+                            _IPTC.TagImport(IPTCRecord.Application, CByte(IPTCApplicationTag.ByLineTitle), .Value)
 
                         End With
 
@@ -61,7 +61,7 @@ Namespace RenraRia.Picture.XMP
 
                         With Keys(KeyIndex)
 
-                            _IPTC.TagImport(IPTCRecord.Application, CByte(IPTCApplicationTag.Writer_Editor), .Value)
+                            _IPTC.TagImport(IPTCRecord.Application, CByte(IPTCApplicationTag.WriterEditor), .Value)
 
                         End With
 
@@ -85,7 +85,7 @@ Namespace RenraRia.Picture.XMP
 
                         With Keys(KeyIndex)
 
-                            _IPTC.TagImport(IPTCRecord.Application, CByte(IPTCApplicationTag.Country_Primary_Location_Name), .Value)
+                            _IPTC.TagImport(IPTCRecord.Application, CByte(IPTCApplicationTag.CountryPrimaryLocationName), .Value)
 
                         End With
 
@@ -101,8 +101,8 @@ Namespace RenraRia.Picture.XMP
 
                         Dim Value As UTCDateTime = UTCDateTime.FromString(Keys(KeyIndex).Value, TimeBasics.DateTimeType.XMPStandard)
 
-                        _IPTC.TagImport(IPTCRecord.Application, CByte(IPTCApplicationTag.Date_Created), Value)
-                        _IPTC.TagImport(IPTCRecord.Application, CByte(IPTCApplicationTag.Time_Created), Value)
+                        _IPTC.TagImport(IPTCRecord.Application, CByte(IPTCApplicationTag.DateCreated), Value)
+                        _IPTC.TagImport(IPTCRecord.Application, CByte(IPTCApplicationTag.TimeCreated), Value)
 
                     Case ""
 
@@ -116,7 +116,7 @@ Namespace RenraRia.Picture.XMP
 
                         With Keys(KeyIndex)
 
-                            _IPTC.TagImport(IPTCRecord.Application, CByte(IPTCApplicationTag.Special_Instructions), .Value)
+                            _IPTC.TagImport(IPTCRecord.Application, CByte(IPTCApplicationTag.SpecialInstructions), .Value)
 
                         End With
 
@@ -140,7 +140,7 @@ Namespace RenraRia.Picture.XMP
 
                         With Keys(KeyIndex)
 
-                            Dim temp() As String = Item.KeyArray(""), PropList As IPTCTag() = _IPTC.Tag(IPTCRecord.Application, CByte(IPTCApplicationTag.Supplemental_Category))
+                            Dim temp() As String = Item.KeyArray(""), PropList As IPTCTag() = _IPTC.Tag(IPTCRecord.Application, CByte(IPTCApplicationTag.SupplementalCategories))
                             Dim Index As Integer = temp.GetUpperBound(0)
 
                             ReDim Preserve temp(Index + PropList.Length)
@@ -151,11 +151,11 @@ Namespace RenraRia.Picture.XMP
 
                             Dim Categories As String() = SplitKeywords(temp, True)
 
-                            _IPTC.TagDelete(IPTCRecord.Application, CByte(IPTCApplicationTag.Supplemental_Category))
+                            _IPTC.TagDelete(IPTCRecord.Application, CByte(IPTCApplicationTag.SupplementalCategories))
 
                             For PropCount As Integer = 0 To Categories.GetUpperBound(0)
 
-                                _IPTC.TagImport(IPTCRecord.Application, CByte(IPTCApplicationTag.Supplemental_Category), Categories(PropCount))
+                                _IPTC.TagImport(IPTCRecord.Application, CByte(IPTCApplicationTag.SupplementalCategories), Categories(PropCount))
 
                             Next
 
@@ -165,7 +165,7 @@ Namespace RenraRia.Picture.XMP
 
                         With Keys(KeyIndex)
 
-                            _IPTC.TagImport(IPTCRecord.Application, CByte(IPTCApplicationTag.Original_Transmission_Reference), .Value)
+                            _IPTC.TagImport(IPTCRecord.Application, CByte(IPTCApplicationTag.OriginalTransmissionReference), .Value)
 
                         End With
 
@@ -181,7 +181,7 @@ Namespace RenraRia.Picture.XMP
 
                         With Keys(KeyIndex)
 
-                            _IPTC.TagImport(IPTCRecord.Application, CByte(IPTCApplicationTag.Object_Attribute_Reference), .Value)
+                            _IPTC.TagImport(IPTCRecord.Application, CByte(IPTCApplicationTag.ObjectAttributeReference), .Value)
 
                         End With
 
@@ -239,7 +239,7 @@ Namespace RenraRia.Picture.XMP
 
                         With Keys(KeyIndex)
 
-                            _IPTC.TagImport(IPTCRecord.Application, CByte(IPTCApplicationTag.Country_Primary_Location_Code), .Value)
+                            _IPTC.TagImport(IPTCRecord.Application, CByte(IPTCApplicationTag.CountryPrimaryLocationCode), .Value)
 
                         End With
 
@@ -247,7 +247,7 @@ Namespace RenraRia.Picture.XMP
 
                         With Keys(KeyIndex)
 
-                            _IPTC.TagImport(IPTCRecord.Application, CByte(IPTCApplicationTag.Sub_location), .Value)
+                            _IPTC.TagImport(IPTCRecord.Application, CByte(IPTCApplicationTag.SubLocation), .Value)
 
                         End With
 
@@ -380,7 +380,7 @@ Namespace RenraRia.Picture.XMP
 
                         With Keys(KeyIndex)
 
-                            _IPTC.TagImport(IPTCRecord.Application, CByte(IPTCApplicationTag.Caption_Abstract), .Value)
+                            _IPTC.TagImport(IPTCRecord.Application, CByte(IPTCApplicationTag.CaptionAbstract), .Value)
 
                         End With
 
@@ -396,7 +396,7 @@ Namespace RenraRia.Picture.XMP
 
                         With Keys(KeyIndex)
 
-                            _IPTC.TagImport(IPTCRecord.Application, CByte(IPTCApplicationTag.Object_Name), .Value)
+                            _IPTC.TagImport(IPTCRecord.Application, CByte(IPTCApplicationTag.ObjectName), .Value)
 
                         End With
 
@@ -404,7 +404,7 @@ Namespace RenraRia.Picture.XMP
 
                         With Keys(KeyIndex)
 
-                            _IPTC.TagImport(IPTCRecord.Application, CByte(IPTCApplicationTag.By_line), .Value)
+                            _IPTC.TagImport(IPTCRecord.Application, CByte(IPTCApplicationTag.ByLine), .Value)
 
                         End With
 

@@ -1964,7 +1964,7 @@ Namespace RenraRia.Picture.XMP
             End Select
         End Sub
 
-        Private Sub TreeViewEditEndEvent(ByVal sender As Control) Handles _TreeViewDateTimeEdit.AbortEdit
+        Private Sub TreeViewEditEndEvent(ByVal sender As System.Windows.Forms.Control) Handles _TreeViewDateTimeEdit.AbortEdit
             With CType(sender, WPDateTimePicker)
                 .Hide()
             End With

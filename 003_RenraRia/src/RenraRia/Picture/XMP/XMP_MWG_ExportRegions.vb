@@ -13,7 +13,7 @@ Namespace RenraRia.Picture.XMP
 
 #Region "Class Constructors"
 
-        Public Sub New(ByVal Picture As RenraRia.Picture.Document)
+        Public Sub New(ByVal Picture As RenraRia.Picture.XMP.Document)
 
             _XMLDocument = Picture.DataBase
 
