@@ -22,7 +22,7 @@ Namespace RenraRia.Picture.ColorProfile
                     ''' <summary>
                     ''' http://en.wikipedia.org/wiki/TIFF#cite_note-24
                     ''' </summary>
-                    <FieldOffset(0)> Public Tag As Tiff_Tag
+                    <FieldOffset(0)> Public Tag As ExifTag
 
                     <FieldOffset(2)> Public Type As TIFF_IFDType
 
@@ -110,7 +110,7 @@ Namespace RenraRia.Picture.ColorProfile
                     ''' the tag, type and count bytes are read.
                     ''' </summary>
                     Public Sub Read(source As Byte(), index As Integer, Convert As Convert)
-                        Tag = DirectCast(Convert.getUShort(source, index), Tiff_Tag)
+                        Tag = DirectCast(Convert.getUShort(source, index), ExifTag)
                         index += 2
                         Type = DirectCast(Convert.getUShort(source, index), TIFF_IFDType)
                         index += 2

@@ -81,9 +81,9 @@ Namespace RenraRia.Picture.ColorProfile
                                         Entry.Read(_HeaderData, _DataPos, _Convert)
                                         _DataPos += 12
                                         Select Case Entry.Tag
-                                            Case Tiff_Tag.NewSubfileType
+                                            Case ExifTag.NewSubfileType
                                                 _ProcessProgress = _ProcessProgress Or ProcessData.ImageType
-                                            Case Tiff_Tag.ImageWidth
+                                            Case ExifTag.ImageWidth
                                                 _ProcessProgress = _ProcessProgress Or ProcessData.Width
                                                 Select Case Entry.Type
                                                     ' Read and set the bitmaps width data.
@@ -92,7 +92,7 @@ Namespace RenraRia.Picture.ColorProfile
                                                     Case TIFF_IFDType.LONG
                                                         _BitmapdData._Width = CInt(Entry.LONGValue)
                                                 End Select
-                                            Case Tiff_Tag.ImageLength
+                                            Case ExifTag.ImageLength
                                                 _ProcessProgress = _ProcessProgress Or ProcessData.Height
                                                 Select Case Entry.Type
                                                     ' Read and set the bitmaps height data.
@@ -101,7 +101,7 @@ Namespace RenraRia.Picture.ColorProfile
                                                     Case TIFF_IFDType.LONG
                                                         _BitmapdData._Height = CInt(Entry.LONGValue)
                                                 End Select
-                                            Case Tiff_Tag.PhotometricInterpretation
+                                            Case ExifTag.PhotometricInterpretation
                                                 _ProcessProgress = _ProcessProgress Or ProcessData.PhotometricInterpretation
                                                 Select Case Entry.Type
                                                     ' Read and set the bitmaps colour map information.
@@ -110,7 +110,7 @@ Namespace RenraRia.Picture.ColorProfile
                                                     Case TIFF_IFDType.LONG
                                                         _PhotometricInterpretation = CInt(Entry.LONGValue)
                                                 End Select
-                                            Case Tiff_Tag.StripOffsets
+                                            Case ExifTag.StripOffsets
                                                 Select Case Entry.Length
                                                     ' Set a value (LONG uint [4 bytes]) because bitmap data is bound in the IFD count.
                                                     Case 1
@@ -125,7 +125,7 @@ Namespace RenraRia.Picture.ColorProfile
                                                         _StripOffsetPosition(0) = Entry.Offset
                                                         _StripOffsetPosition(1) = Entry.Offset + count2 + 4
                                                 End Select
-                                            Case Tiff_Tag.SamplesPerPixel
+                                            Case ExifTag.SamplesPerPixel
                                                 Select Case Entry.Length
                                                     ' Set a value (BYTE uint [1 byte]) because bitmap data is bound in the IFD count.
                                                     Case 1
@@ -137,10 +137,10 @@ Namespace RenraRia.Picture.ColorProfile
                                                         Dim count2 As Integer = CInt(Entry.Length)
                                                         _DataPosition(1) = Math.Max(_DataPosition(1), Entry.Offset + count2 * 2I)
                                                 End Select
-                                            Case Tiff_Tag.RowsPerStrip
+                                            Case ExifTag.RowsPerStrip
                                                 ' Set a value (LONG uint [4 bytes]) because bitmap data is bound in the IFD count.
                                                 _ProcessProgress = _ProcessProgress Or ProcessData.RowsPerStrip
-                                            Case Tiff_Tag.StripByteCounts
+                                            Case ExifTag.StripByteCounts
                                                 Select Case Entry.Length
                                                     ' Set a value (LONG uint [4 bytes]) because bitmap data is bound in the IFD count.
                                                     Case 1
@@ -155,73 +155,73 @@ Namespace RenraRia.Picture.ColorProfile
                                                         _StripValuePosition(1) = _StripValuePosition(0) + (count2) * 4I
                                                         _DataPosition(1) = Math.Max(_DataPosition(1), Entry.Offset + count2 * 4I)
                                                 End Select
-                                            Case Tiff_Tag.XResolution
+                                            Case ExifTag.XResolution
                                                 ' Address of Unsigned Fractional value - Doesn't really have a use.
                                                 _ProcessProgress = _ProcessProgress Or ProcessData.XResolution
                                                 _DataPosition(1) = Math.Max(_DataPosition(1), Entry.Offset + 8I)
-                                            Case Tiff_Tag.YResolution
+                                            Case ExifTag.YResolution
                                                 ' Address of Unsigned Fractional value - Doesn't really have a use.
                                                 _ProcessProgress = _ProcessProgress Or ProcessData.YResolution
                                                 _DataPosition(1) = Math.Max(_DataPosition(1), Entry.Offset + 8I)
-                                            Case Tiff_Tag.PlanarConfiguration
+                                            Case ExifTag.PlanarConfiguration
                                                 ' Should not come into play
                                                 _ProcessProgress = _ProcessProgress Or ProcessData.PlanarConfiguration
-                                            Case Tiff_Tag.ResolutionUnit
+                                            Case ExifTag.ResolutionUnit
                                                 ' Probably doesn't matter.
                                                 _ProcessProgress = _ProcessProgress Or ProcessData.ResolutionUnit
-                                            Case Tiff_Tag.DateTime
+                                            Case ExifTag.DateTime
                                                 ' Image information
                                                 _ProcessProgress = _ProcessProgress Or ProcessData.DateTime
                                                 _DataPosition(1) = Math.Max(_DataPosition(1), Entry.Offset + 8I)
-                                            Case Tiff_Tag.ExtraSamples
+                                            Case ExifTag.ExtraSamples
                                                 ' This seems to give errors in some TIFFS, where this has more uses.
                                                 Select Case Entry.SHORTValue(0)
                                                     Case 2 'Unassociated alpha (RGBA)
                                                         _Transparency = True
                                                 End Select
-                                            Case Tiff_Tag.SubfileType,
-                                                Tiff_Tag.BitsPerSample,
-                                                Tiff_Tag.Compression,
-                                                Tiff_Tag.Predictor,
-                                                Tiff_Tag.XPosition,
-                                                Tiff_Tag.YPosition,
-                                                Tiff_Tag.TileWidth,
-                                                Tiff_Tag.TileLength,
-                                                Tiff_Tag.PrimaryChromaticities,
-                                                Tiff_Tag.SubIFDS,
-                                                Tiff_Tag.InkSet,
-                                                Tiff_Tag.InkNames,
-                                                Tiff_Tag.NumberOfInks,
-                                                Tiff_Tag.DotRange,
-                                                Tiff_Tag.TargetPrinter,
-                                                Tiff_Tag.Thresholding,
-                                                Tiff_Tag.CellWidth,
-                                                Tiff_Tag.CellLength,
-                                                Tiff_Tag.FillOrder,
-                                                Tiff_Tag.DocumentName,
-                                                Tiff_Tag.ImageDescription,
-                                                Tiff_Tag.Make,
-                                                Tiff_Tag.Model,
-                                                Tiff_Tag.Orientation,
-                                                Tiff_Tag.MinSampleValue,
-                                                Tiff_Tag.MaxSampleValue,
-                                                Tiff_Tag.PageName,
-                                                Tiff_Tag.FreeOffsets,
-                                                Tiff_Tag.FreeByteCounts,
-                                                Tiff_Tag.GrayResponseUnit,
-                                                Tiff_Tag.GrayResponseCurve,
-                                                Tiff_Tag.T4Options,
-                                                Tiff_Tag.T6Options,
-                                                Tiff_Tag.PageNumber,
-                                                Tiff_Tag.TransferFunction,
-                                                Tiff_Tag.Artist,
-                                                Tiff_Tag.HostComputer,
-                                                Tiff_Tag.WhitePoint,
-                                                Tiff_Tag.ColorMap,
-                                                Tiff_Tag.HalfToneHints,
-                                                Tiff_Tag.TileOffsets,
-                                                Tiff_Tag.TileByteCounts,
-                                                Tiff_Tag.Software
+                                            Case ExifTag.SubfileType,
+                                                ExifTag.BitsPerSample,
+                                                ExifTag.Compression,
+                                                ExifTag.Predictor,
+                                                ExifTag.XPosition,
+                                                ExifTag.YPosition,
+                                                ExifTag.TileWidth,
+                                                ExifTag.TileLength,
+                                                ExifTag.PrimaryChromaticities,
+                                                ExifTag.SubIFDS,
+                                                ExifTag.InkSet,
+                                                ExifTag.InkNames,
+                                                ExifTag.NumberOfInks,
+                                                ExifTag.DotRange,
+                                                ExifTag.TargetPrinter,
+                                                ExifTag.Thresholding,
+                                                ExifTag.CellWidth,
+                                                ExifTag.CellLength,
+                                                ExifTag.FillOrder,
+                                                ExifTag.DocumentName,
+                                                ExifTag.ImageDescription,
+                                                ExifTag.Make,
+                                                ExifTag.Model,
+                                                ExifTag.Orientation,
+                                                ExifTag.MinSampleValue,
+                                                ExifTag.MaxSampleValue,
+                                                ExifTag.PageName,
+                                                ExifTag.FreeOffsets,
+                                                ExifTag.FreeByteCounts,
+                                                ExifTag.GrayResponseUnit,
+                                                ExifTag.GrayResponseCurve,
+                                                ExifTag.T4Options,
+                                                ExifTag.T6Options,
+                                                ExifTag.PageNumber,
+                                                ExifTag.TransferFunction,
+                                                ExifTag.Artist,
+                                                ExifTag.HostComputer,
+                                                ExifTag.WhitePoint,
+                                                ExifTag.ColorMap,
+                                                ExifTag.HalfToneHints,
+                                                ExifTag.TileOffsets,
+                                                ExifTag.TileByteCounts,
+                                                ExifTag.Software
                                                 ' To be dealt with with a LINQ query for the tags originator.
                                             Case Else
                                                 ' Tags that should be ignored and don't full under the "Reserved" category.
@@ -237,7 +237,7 @@ Namespace RenraRia.Picture.ColorProfile
                                     Dim Entries As TiffStreamHeader.IFDEntry = _Tags(TagIndex)
                                     Select Case Entries.Tag
                                         ' Set all of these as they are contained in the stream.
-                                        Case Tiff_Tag.BitsPerSample
+                                        Case ExifTag.BitsPerSample
                                             If (_ProcessProgress And ProcessData.BitsPerPixel) = 0 Then
                                                 _ProcessProgress = _ProcessProgress Or ProcessData.BitsPerPixel
                                                 Select Case Entries.Length
@@ -279,7 +279,7 @@ Namespace RenraRia.Picture.ColorProfile
                                                         End Select
                                                 End Select
                                             End If
-                                        Case Tiff_Tag.StripOffsets
+                                        Case ExifTag.StripOffsets
                                             If (_ProcessProgress And ProcessData.StripOffsets) = 0 Then
                                                 ' Data should already have been written to array below if int or load here.
                                                 ' This is here as a check should always enter if the data was not loaded first.
@@ -291,7 +291,7 @@ Namespace RenraRia.Picture.ColorProfile
                                                     Position += 4
                                                 Next
                                             End If
-                                        Case Tiff_Tag.StripByteCounts
+                                        Case ExifTag.StripByteCounts
                                             If (_ProcessProgress And ProcessData.StripByteCounts) = 0 Then
                                                 _ProcessProgress = _ProcessProgress Or ProcessData.StripByteCounts
                                                 Dim Position As Integer = Entries.Offset

@@ -268,25 +268,25 @@ Partial Public Class CMS
                 ReDim iefd(_IFDCnt - 1)
                 da = 10 + iefd.Length * 12 + 4
                 iefd(0) = New IFDEntry : With iefd(0)      'NewSubfileType
-                    .Tag = Tiff_Tag.NewSubfileType
+                    .Tag = ExifTag.NewSubfileType
                     .Type = TIFF_IFDType.LONG
                     .Length = 1
                     .LONGValue = 0
                 End With
                 iefd(1) = New IFDEntry : With iefd(1)      'ImageWidth
-                    .Tag = Tiff_Tag.ImageWidth
+                    .Tag = ExifTag.ImageWidth
                     .Type = TIFF_IFDType.LONG
                     .Length = 1
                     .LONGValue = _BitmapData.Width
                 End With
                 iefd(2) = New IFDEntry : With iefd(2)      'ImageHeight
-                    .Tag = Tiff_Tag.ImageLength
+                    .Tag = ExifTag.ImageLength
                     .Type = TIFF_IFDType.LONG
                     .Length = 1
                     .LONGValue = _BitmapData.Height
                 End With
                 iefd(3) = New IFDEntry : With iefd(3)      'BitsPerSample
-                    .Tag = Tiff_Tag.BitsPerSample
+                    .Tag = ExifTag.BitsPerSample
                     .Type = TIFF_IFDType.SHORT
                     .Length = PixelFormat.Length
                     .Offset = da
@@ -294,19 +294,19 @@ Partial Public Class CMS
                 Buffer.BlockCopy(PixelFormat, 0, _Data, da, PixelFormat.Length << 1)
                 da += PixelFormat.Length << 1
                 iefd(4) = New IFDEntry : With iefd(4)      'Compression
-                    .Tag = Tiff_Tag.Compression
+                    .Tag = ExifTag.Compression
                     .Type = TIFF_IFDType.SHORT
                     .Length = 1
                     .SHORTValue = {1, 0}
                 End With
                 iefd(5) = New IFDEntry : With iefd(5)      'PhotometricInterpretation
-                    .Tag = Tiff_Tag.PhotometricInterpretation
+                    .Tag = ExifTag.PhotometricInterpretation
                     .Type = TIFF_IFDType.SHORT
                     .Length = 1
                     .SHORTValue = {count, 0}
                 End With
                 iefd(6) = New IFDEntry : With iefd(6)      'StripOffsets
-                    .Tag = Tiff_Tag.StripOffsets
+                    .Tag = ExifTag.StripOffsets
                     .Type = TIFF_IFDType.LONG
                     .Length = _BitmapData._Height
                     .Offset = da
@@ -321,19 +321,19 @@ Partial Public Class CMS
                     ImgDataOfs += LineSize
                 Next i
                 iefd(7) = New IFDEntry : With iefd(7)      'SamplesPerPixel
-                    .Tag = Tiff_Tag.SamplesPerPixel
+                    .Tag = ExifTag.SamplesPerPixel
                     .Type = TIFF_IFDType.SHORT
                     .Length = 1
                     .SHORTValue = {CUShort(PixelFormat.Length), 0}
                 End With
                 iefd(8) = New IFDEntry : With iefd(8)      'RowsPerStrip
-                    .Tag = Tiff_Tag.RowsPerStrip
+                    .Tag = ExifTag.RowsPerStrip
                     .Type = TIFF_IFDType.LONG
                     .Length = 1
                     .LONGValue = 1
                 End With
                 iefd(9) = New IFDEntry : With iefd(9)      'StripByteCounters
-                    .Tag = Tiff_Tag.StripByteCounts
+                    .Tag = ExifTag.StripByteCounts
                     .Type = TIFF_IFDType.LONG
                     .Length = _BitmapData._Height
                     .Offset = da
@@ -344,7 +344,7 @@ Partial Public Class CMS
                     da += 4
                 Next i
                 iefd(10) = New IFDEntry : With iefd(10)    'XResolution
-                    .Tag = Tiff_Tag.XResolution
+                    .Tag = ExifTag.XResolution
                     .Type = TIFF_IFDType.RATIONAL
                     .Length = 1
                     .Offset = da
@@ -352,7 +352,7 @@ Partial Public Class CMS
                     da += 8
                 End With
                 iefd(11) = New IFDEntry : With iefd(11)   'YResolution
-                    .Tag = Tiff_Tag.YResolution
+                    .Tag = ExifTag.YResolution
                     .Type = TIFF_IFDType.RATIONAL
                     .Length = 1
                     .Offset = da
@@ -360,14 +360,14 @@ Partial Public Class CMS
                     da += 8
                 End With
                 iefd(12) = New IFDEntry : With iefd(12)   'ResolutionUnit
-                    .Tag = Tiff_Tag.ResolutionUnit
+                    .Tag = ExifTag.ResolutionUnit
                     .Type = TIFF_IFDType.SHORT
                     .Length = 1
                     .SHORTValue = {2, 0}
                 End With
                 If IsRGBA Then
                     iefd(13) = New IFDEntry : With iefd(13)   'ExtraSamples
-                        .Tag = Tiff_Tag.ExtraSamples
+                        .Tag = ExifTag.ExtraSamples
                         .Type = TIFF_IFDType.SHORT
                         .Length = 1
                         .SHORTValue = {2, 0}
