@@ -40,3 +40,9 @@ Public Module qi
         Return value
     End Function
 End Module
+
+Public Module nlsDecoder
+    Public Function nls(ByVal value As String) As String
+        Return value
+    End Function
+End Module

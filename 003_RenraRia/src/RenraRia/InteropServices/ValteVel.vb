@@ -125,6 +125,32 @@ Namespace RenraRia.InteropServices
             <MarshalAs(UnmanagedType.ByValArray, SizeConst:=256)>
             Public Palette As ColorRGB()
 
+            ''' <summary>
+            ''' Scales one destination row (Row) of Dest from the Crop area of this image by the
+            ''' native bicubic line routine.
+            ''' </summary>
+            Public Function BiCubic(ByVal Dest As BMPData, ByVal Crop As System.Drawing.Rectangle, ByVal Row As Int32) As LibResult
+                Return CalcDestLineBicubic(Dest, Crop, Me, Row)
+            End Function
+
+            ''' <summary>
+            ''' Fills destination row Line (DestWidth pixels) of Dest with the nearest source pixel of
+            ''' Source, which has this image's layout; the crop starts at X, Y and a destination pixel
+            ''' covers ScaleX by ScaleY source pixels. Dest has the row padding of the source.
+            ''' </summary>
+            Public Sub NearestNeighbor(ByVal Source As Byte(), ByVal X As Int32, ByVal Y As Int32, ByVal ScaleX As Double, ByVal ScaleY As Double, ByVal Dest As Byte(), ByVal DestWidth As Int32, ByVal Line As Int32, ByVal Index As Int32)
+                Dim BytesPerPixel As Int32 = BPP >> 3
+                Dim Padded As Boolean = (Stride <> Width * BytesPerPixel)
+                Dim DestStride As Int32 = If(Padded, ((DestWidth * BPP + 31) >> 5) << 2, DestWidth * BytesPerPixel)
+                Dim sy As Int32 = Math.Min(Height - 1, Y + CInt(Math.Floor((Line + 0.5) * ScaleY)))
+                Dim d As Int32 = Line * DestStride
+                For dx As Int32 = 0 To DestWidth - 1
+                    Dim sx As Int32 = Math.Min(Width - 1, X + CInt(Math.Floor((dx + 0.5) * ScaleX)))
+                    Array.Copy(Source, sy * Stride + sx * BytesPerPixel, Dest, d, BytesPerPixel)
+                    d += BytesPerPixel
+                Next
+            End Sub
+
         End Structure
 
         ''' <summary>
@@ -859,7 +885,7 @@ Namespace RenraRia.InteropServices
                     bmpD.MagentaPos = -1
                     bmpD.YellowPos = -1
                     bmpD.BlackPos = -1
-                Case PixelFormat.Format32bppCmyk
+                Case CType(8207, System.Drawing.Imaging.PixelFormat)
                     bmpD.BPP = 32
                     bmpD.SampleByteSize = 8
                     bmpD.SampleCount = 4

@@ -418,7 +418,7 @@ Namespace RenraRia.Picture.ColorProfile
                         ColorFormat = CMS.CMSEnum.LCMSPixelFormat.BGRA_8
                     Case Global.System.Drawing.Imaging.PixelFormat.Format32bppPArgb
                         ColorFormat = CMS.CMSEnum.LCMSPixelFormat.BGRA_8
-                    Case Global.System.Drawing.Imaging.PixelFormat.Format32bppCmyk
+                    Case CType(8207, Global.System.Drawing.Imaging.PixelFormat)
                         ColorFormat = CMS.CMSEnum.LCMSPixelFormat.CMYK_8_REV
                 End Select
                 Try

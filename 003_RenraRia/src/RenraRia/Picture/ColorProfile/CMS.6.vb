@@ -481,7 +481,7 @@ Partial Public Class CMS
                 If Not ConvertToPixelFormat(GetCompatibleFormat4MediaPixelFormat(_Pixelformat)) Then Return Nothing
             End If
             Dim pixstride As Integer
-            Dim pixels = ClientDataPixels(Area, pixstride)
+            Dim pixels = GetClientDataBytes(Area, pixstride)
             Dim st As New TransformedBitmap()
             ' TransformedBitmap takes its Source and Transform between BeginInit and EndInit and
             ' cannot be changed afterwards.

@@ -24,6 +24,13 @@ Namespace RenraRia.Picture.ColorProfile
             End Enum
 
             ''' <summary>
+            ''' Brings CMYK_8 data into the CMYK layout that <see cref="TiffStreamHeader"/> writes (CMYK_8_REV).
+            ''' </summary>
+            Private Sub AdvancedNativeBitmapData()
+                If _Pixelformat = CMSEnum.LCMSPixelFormat.CMYK_8 Then ConvertToPixelFormat(CMSEnum.LCMSPixelFormat.CMYK_8_REV)
+            End Sub
+
+            ''' <summary>
             ''' Reads the bitmap data as an uncompressed TIFF file: the header that
             ''' <see cref="TiffStreamHeader"/> builds, then one strip per row at its LineOffsets.
             ''' </summary>

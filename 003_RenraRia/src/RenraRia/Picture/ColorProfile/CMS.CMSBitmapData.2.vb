@@ -214,7 +214,7 @@ Namespace RenraRia.Picture.ColorProfile
                                 Me.Unlock(dcm)
                             End Try
 
-                            Dim newlength As Integer = NewStride * Me._Height + Me.StrideLength(BitsPerPixel, NewStrideType)
+                            Dim newlength As Integer = NewStride * Me._Height + Me.CalcPadding(BitsPerPixel, NewStrideType)
                             ' The array is only shrunk when it would lose more than 8 bytes per
                             ' row, to avoid reallocating for small differences. Example: Height
                             ' 100 gives a threshold of 800 bytes. Array.Resize keeps the front of
@@ -236,7 +236,7 @@ Namespace RenraRia.Picture.ColorProfile
                         ' to 800..1199, then row 1 (300..599) goes to 400..799, then row 0 goes to
                         ' 0..399.
                         Case NewStride > Me._Stride ' Create a new destination image
-                            Dim newlength As Integer = NewStride * Me._Height + Me.StrideLength(BitsPerPixel, NewStrideType)
+                            Dim newlength As Integer = NewStride * Me._Height + Me.CalcPadding(BitsPerPixel, NewStrideType)
                             Dim DestArray() As Byte 'MMX Crashes without pinnned arrays
                             ' The existing array is reused when it is already long enough for the
                             ' wider rows. Otherwise a new one is allocated.

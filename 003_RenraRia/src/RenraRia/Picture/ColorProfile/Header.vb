@@ -58,7 +58,7 @@ Public Class Header
     Public Sub New(ByVal h As Binary)
         If h IsNot Nothing Then
             If h.Count >= 128 Then
-                If h.ByteOrder <> Binary.BO_BigEndian Then h.ByteOrder = Binary.BO_BigEndian
+                If h.ByteOrder <> ByteOrder.BigEndian Then h.ByteOrder = ByteOrder.BigEndian
 
                 _Size = h.getInteger(0)
 

@@ -2,6 +2,38 @@ Namespace RenraRia.Picture.ColorProfile
 
     Public Class ICCTagType
 
+        ' Type signatures of the tag data (ICC.1), as ICC.InterPretICCTagData compares them with Name
+        Public Const chrm As String = "chrm"
+        Public Const clro As String = "clro"
+        Public Const clrt As String = "clrt"
+        Public Const curv As String = "curv"
+        Public Const data As String = "data"
+        Public Const desc As String = "desc"
+        Public Const dict As String = "dict"
+        Public Const dtim As String = "dtim"
+        Public Const mAB As String = "mAB "
+        Public Const mBA As String = "mBA "
+        Public Const meas As String = "meas"
+        Public Const mft1 As String = "mft1"
+        Public Const mft2 As String = "mft2"
+        Public Const mluc As String = "mluc"
+        Public Const mpet As String = "mpet"
+        Public Const ncl2 As String = "ncl2"
+        Public Const para As String = "para"
+        Public Const pseq As String = "pseq"
+        Public Const psid As String = "psid"
+        Public Const rcs2 As String = "rcs2"
+        Public Const sf32 As String = "sf32"
+        Public Const sig As String = "sig "
+        Public Const ASCIIZText As String = "text"
+        Public Const uf32 As String = "uf32"
+        Public Const ui08 As String = "ui08"
+        Public Const ui16 As String = "ui16"
+        Public Const ui32 As String = "ui32"
+        Public Const ui64 As String = "ui64"
+        Public Const view As String = "view"
+        Public Const XYZ As String = "XYZ "
+
         Private _Name As String
 
         Public Sub New(Name As String)

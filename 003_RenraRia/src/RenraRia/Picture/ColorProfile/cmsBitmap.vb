@@ -76,7 +76,7 @@ Partial Public Class CMS
             End If
 
             'Copy local to avoid complaining from VB.Net
-            Dim loc_PixelArray() As Byte = _Parent.GetAreaPixels(rc, lStride)
+            Dim loc_PixelArray() As Byte = _Parent.GetClientDataBytes(rc, lStride)
             Dim tsBitmap As BitmapSource = BitmapSource.Create(rc.Width, rc.Height, DPI.CalcDPIX(), DPI.CalcDPIY(), GetMediaPixelFormat(_Parent._Pixelformat), Nothing, loc_PixelArray, lStride)
             Dim scale As New ScaleTransform(rc.Width / scaled.Width, rc.Height / scaled.Height)
 
