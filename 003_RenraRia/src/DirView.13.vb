@@ -7,31 +7,13 @@ Partial Public Class DirView
 
 #Region "Variables"
 
-    Friend WithEvents Favorites As WPComboBox
-    Private WithEvents TreeView As System.Windows.Forms.TreeView
-    Public WithEvents ImageListFolder As System.Windows.Forms.ImageList
-    Private WithEvents _MenuContext As System.Windows.Forms.ContextMenuStrip
 
-    Private _Path      As String
-    Private _ShowEditButton As Boolean
-    Private _InternSelect As Boolean
-    Private _SaveFolderToFavorites As Boolean
 
-    Private _Stop As Boolean
-    Private _RecentStart As Integer
 
-    Private Const MaxFavorites As Integer = 20
 
-    Private _NormalFolderPos As Integer
 
-    Private _Network      As RenraRia.Network.LocalNetWork
-    Private _NetIsAvaible As Boolean '(für Context + Favoriten)
 
-    Private _NodeDesktop As TreeNode
-    Private _NodeComputer As TreeNode
-    Private _NodeNetWork As TreeNode
 
-    Private Shared _Resources() As String
 
 #End Region
 

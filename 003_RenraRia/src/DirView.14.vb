@@ -22,16 +22,6 @@ Partial Public Class DirView
     Implements Initable, ILocalizationResource
 
 #Region "Select path"
-    Public WithEvents Favorites As WPComboBox
-    Public WithEvents EditFavorites As ColorButton
-    Private WithEvents TreeView As System.Windows.Forms.TreeView
-    Private WithEvents _MenuContext As ContextMenuStrip
-    Private _Path As String
-    Private _TastaturEventCount As Integer
-    Private _NodeDesktop As TreeNode
-    Private _NodeNetWork As TreeNode
-    Private _NodesExtensions As List(Of ExtensionNode)
-    Private _NetworkAllwaysAutoRead As Boolean
 #End Region
 
 #Region "Favorites"

@@ -149,7 +149,7 @@ Partial Public Class DirView
   Private Delegate Sub cc(ByVal p0 As TreeNode, ByVal p1 As String, ByVal p2 As String, ByVal p3 As String)
   Private Delegate Sub cj()
 
-  Private Partial Class ch
+  Partial Private Class DriveInfoEnumerator
 
     Class DriveStatus
 
@@ -214,13 +214,6 @@ Partial Public Class DirView
 
 #Region "ch: Member"
 
-    Private _Drives() As ch.DriveStatus
-    Private _DriveInfos() As IO.DriveInfo
-    Private _ActualCount As Integer
-    Private _Stop As Boolean
-    Private _IsInited As Boolean
-    Private _StartIndex As Integer
-    Private _Ready As Boolean
 
 #End Region
 
@@ -230,7 +223,7 @@ Partial Public Class DirView
 
 #Region "apx"
 
-    Private Sub apx()
+    Private Sub __Looping()
 
       Dim aa As Integer
 
@@ -239,7 +232,7 @@ Partial Public Class DirView
         _DriveInfos = IO.DriveInfo.GetDrives
         ReDim _Drives(_DriveInfos.GetUpperBound(0))
         For aa = 0 To _Drives.GetUpperBound(0)
-          _Drives(aa) = New ch.DriveStatus(_DriveInfos(aa).Name)
+          _Drives(aa) = New DriveStatus(_DriveInfos(aa).Name)
         Next
 
       End If
@@ -311,7 +304,7 @@ Partial Public Class DirView
       End Get
     End Property
 
-    ReadOnly Property Drives As ch.DriveStatus()
+    ReadOnly Property Drives As DriveStatus()
       Get
         Return _Drives
       End Get

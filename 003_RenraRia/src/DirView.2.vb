@@ -17,7 +17,6 @@ Partial Public Class DirView
 #Region "Resource IDs"
 
     'The resource class name of this control:
-    Private Shared ReadOnly _ResourceClassName As String
 
 #End Region
 
@@ -81,6 +80,18 @@ Partial Public Class DirView
     Private Function GetLocalCultureNames() As String() Implements ILocalizationResource.GetLocalCultureNames
         Return New String() {"", ""}
     End Function
+
+    Private Sub SetCurrentCultureName(ByVal CultureName As String) Implements ILocalizationResource.SetCurrentCultureName
+        If _LocalizationBase IsNot Nothing Then
+            Dim ResourceSection As INI.Section = _LocalizationBase.LoadResourceDataSection(CultureName, _ResourceClassName)
+            If ResourceSection IsNot Nothing Then
+                _Resources = LanguageResourceBase.LoadLocalizationFromSection(ResourceSection, System.Enum.GetNames(GetType(ResourceIndex)), GetLocalResources(CultureName, Nothing))
+                _CurrentCultureName = CultureName
+                Return
+            End If
+        End If
+        _Resources = GetLocalResources(CultureName, _CurrentCultureName)
+    End Sub
 
 #End Region
 

@@ -825,268 +825,13 @@ Partial Public Class DirView
     ''' Hier nur auf den linken Mausklick reagieren
     ''' </summary>
     ''' <remarks></remarks>
-    Private _DragNode As bu = Nothing
+    Private _DragNode As TreeNode = Nothing
 
 #End Region ' TreeSorting
 
 
 #Region " Local Client Resources Language "
 
-    ''' <summary>
-    ''' Name of the Indexes from Values
-    ''' </summary>
-    ''' <remarks></remarks>
-    Private Enum ResourceIndex
-
-        BackupFolderImages
-
-        Network
-
-        Desktop
-
-        Libraries
-
-        StackingImpossible
-        Documents
-        Pictures
-        Images
-        Music
-        Videos
-
-        GetFreeSpace
-
-        CantLoadAllSubFolder
-        NoHidden
-        NetworkPath
-
-
-        PropertyFolder
-        _ThumbFolder
-        Thumbnail
-        NoThumb
-
-        FavoritesBackupDelete
-
-        AmountFiles
-        CurrentLockedDeleteInfo
-
-        FileOrFoldeExistsDoYouWantToOverwrite
-        ReplaceFileOrDir
-
-        CanReplaceAddBackupFolder
-
-        ItemNotFound
-
-        PropertyFile
-        CopyFilesTo
-        CopyFilesFrom
-        DoStackCommmand3
-
-        DoStackCommmand6
-
-        DoStackCommmand7
-
-        NotFoundTranslate
-
-        CopyFoto
-
-        MoveItemsTo
-
-        MoveItemsFrom
-
-        CreateFolder
-        CreateTextFile
-        CreateRelationFile
-
-        RelativeResultNotExist
-        RelativePath
-
-        RenameFile
-        DoStackCommmand5
-        Sicherheitsabfrage
-        FileNotDirectory
-
-        InfoCantReplacEReadOnlyBlocken
-        InfoErrorReplaceEmptyFolderCanIgnoriert
-        NoFreeSpace
-        NoListDevices
-        MissingAttachingFiles
-
-        ErrorCreateFolder
-
-        CreateChangeFolder
-
-        CreateNewFolder
-
-        ErrorRenameFolder
-        RenameFolder
-
-        ErrorFolderExists
-        FolderExists
-
-
-        DeleteFolderQuestion
-        CancelFolderDeleteQuestion
-
-        NoSmallerThumbnailLenght
-
-        Smaller96Pixel
-
-        Src
-
-        NoGreaterThanThumbSizeNewFolder
-
-        ThumbFizeSmaller64
-
-        PropertyCantSave
-
-        ErrorCreateLINK
-
-        _Bytes
-
-        _KB
-
-
-        _MB
-
-
-        _GB
-
-
-        _TB
-
-        ItemsSelected
-        Selected
-        Answear
-
-        ErrorCreateLINKDirectoryError
-
-        StartFiles
-
-        StartFolder
-
-        MassRenameError
-
-        MustSelecetedItemsSelectedAlpha
-
-        CreateBkFile
-
-        AddingFiles
-
-        CopyMoveError
-
-        CantLoadMuchContext
-
-        DeleteOnlyEmptyFolder
-
-        CantMove
-
-        OfFolderNotInUse
-
-        CantDeleteAllFiles
-
-        DirError
-
-
-
-        CantDrop
-
-        ItemNotFoundError
-
-        AreDirectorsAttaching
-
-        NoOverwrite
-
-        UsePowerRename
-
-        UseShowEmptyFolder
-
-        PleaseTryAgain
-
-        EmptyFolder
-
-        MovingItemNowDeleted
-
-        NotAllItemOverwrite
-
-        ErrorCantGetFileInfo
-
-        TotalOverBackupFilesSize
-
-        OverwriteTargetFolderInLine
-
-        CreateBackupFolder
-
-        NoBackupFolderConfiguration
-
-        CantAccesAllIcons
-
-        PleaseCheckContent
-
-        ErrorReplaceReadOnlyBlocken
-
-        NoShure
-
-        ReplaceInputFile
-
-        CantDeleteOnlyEmptyFolder
-
-        DirectoryIsUnaccessible
-
-        DiriretoryMissingOrNoAccess
-
-        QuestionDeleteFolder
-
-        Empty
-
-        Compare
-
-        Write
-
-        RenameItemsError
-
-        MarkItems
-
-        UnmarkItems
-
-        ErrorCreateFolderNotExists
-
-        Questions
-
-        QuestionDeleteFile
-
-        DoYouWantToDelete
-
-
-        EmptyFolderDeleteQuestion
-
-        ReplaceFile
-        ToDeleteFiles
-
-        BackupPath
-        BackupDescriptionRestoreHero
-        NetworkNoServer
-        NetworkNoServerDescription
-        NoNetwork
-        NoNetDescription
-
-        NextBackup
-        ClassicDesign
-
-        NoClassicDesign
-        MetroDesign
-        TreeNodeDrives
-        NoComputerNode
-        NoDesktopNode
-
-        NoFileOpenError
-        NoFileOpenAfterDeleteError
-
-        ReadMe
-
-        NetXPError
-
-    End Enum
 
     ''' <summary>
     ''' Wenn die kultur gesetzt ist, gebietsspezifisch nicht abfragen.
@@ -1150,7 +895,6 @@ Partial Public Class DirView
     ''' Local Resources Strings
     ''' </summary>
     ''' <remarks></remarks>
-    Private Shared _Resources As String()
 
 #End Region  ' Client Resources Language
 
@@ -1224,7 +968,7 @@ Partial Public Class DirView
     ''' Funktion zum einleisen per Hintergrundthread
     ''' </summary>
     ''' <remarks></remarks>
-    Private _ThreadChangeFolder As Threading.Thread
+    Private _ThreadChangeFolder As System.Threading.Thread
 
     ''' <summary>
     ''' Wenn KeyUp läuft, wollen wir eigendlich gerade abbrechen, deshal werden in 

@@ -10,11 +10,6 @@ Partial Public Class DirView
 	Implements ILocalizationResource
 #Region "privat"
 
-	Private WithEvents TreeView As TreeView
-	Private WithEvents _MenuContext As ContextMenuStrip
-	Private _NodeDesktop As TreeNode
-	Private _NodeComputer As TreeNode
-	Private _NodeNetWork As TreeNode
 #End Region
 
 #Region "Funktionen"

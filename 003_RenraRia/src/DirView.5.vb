@@ -17,10 +17,7 @@ Partial Public Class DirView
 
 #End Region
 
-    Private _NodeLibrary As TreeNode
-    Private _Node As TreeNode
 
-    Private WithEvents _MenuSubContext As ToolStripMenuItem
 
     Public Sub RefreshView()
         ' aktuelle Ansicht als Bitmap speichern

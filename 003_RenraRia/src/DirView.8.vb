@@ -8,9 +8,7 @@ Partial Public Class DirView
     Implements RenraRia.Localization.ILocalizationResource
 
 #Region "Properties"
-    Public WithEvents Favorites As WPComboBox
 
-    Public WithEvents EditFavorites As ColorButton
 
 #End Region
 

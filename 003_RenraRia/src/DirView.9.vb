@@ -9,7 +9,6 @@ Partial Public Class DirView
     Implements RenraRia.Initialization.Initable
     Implements RenraRia.Localization.ILocalizationResource
 
-    Public WithEvents ImageListFolder As ImageList
 
     Private Sub TreeClean()
         If _NodeDesktop Is Nothing Then amm()
@@ -405,7 +404,5 @@ Wiederholung:
         End If
     End Sub
 
-    Private _NodeUser As TreeNode
-    Private _NodePublic As TreeNode
 
 End Class

@@ -58,7 +58,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
 
     Private Shared ReadOnly _ResourceClassName As String = NameOf(VelmeLixWithCategorizedFavorites)
 
-    Private Shared _Resources As String() = _ResourceStrings()
+    Private Shared _Resources As String() = LoadResources()
 
 #End Region
 
@@ -72,7 +72,6 @@ Partial Public Class VelmeLixWithCategorizedFavorites
 
     Private _ReplaceAction As Boolean = False
 
-    Private _INIFavorite As IniFile = Nothing
 
 
     Private _Intern As Boolean = False
@@ -80,7 +79,6 @@ Partial Public Class VelmeLixWithCategorizedFavorites
     Private _ToolTipObject As System.Windows.Forms.ToolTip = Nothing
     Private _AttachMouseWheelRedirector As Boolean = False
 
-    Public Property ToolTip As String = Nothing
 
     Private _ToolTipSpecialButton As String = Nothing
     Private _ToolTipSearchButton As String = Nothing
@@ -88,9 +86,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
     Private _ShowSpecialButton As Boolean = False
     Private _ShowSeekButton As Boolean = False
 
-    Private _ContextNode As WPTreeView.WPTreeNode = Nothing
 
-    Private _AutoCompleteSection As TestEditBox = Nothing
 
     Private _dragBoxFromMouseDown As Rectangle = Rectangle.Empty
 
@@ -98,7 +94,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
 
     Private _DragTreeViewLineRectangle As Rectangle = Rectangle.Empty
 
-    Private _DragPos As DragPos = DragPos.Down
+    Private _DragPos As DropPosition = DropPosition.Down
 
     Private Shared WithEvents _LocalizationBase As LanguageResourceBase
 

@@ -16,7 +16,6 @@ Imports wpiptc.Thumbnail
 Namespace Batch
     Partial Public Class View : Implements IDisposable, ILocalizationResource
         Public Disposed As Boolean = False
-        Public Overridable Property [Error] As ErrorContainer = New ErrorContainer("")
         Private _Dirty As Boolean = False
         ''' <summary>
         ''' Marks unsaved changes by turning _DirtyControl red; the guard changes the colour only on

@@ -1,10 +1,9 @@
 Imports System.IO
 
-Namespace RenraRia
 Partial Public Class DirView
     Inherits UserControl
-    Implements Initialization.Initable
-    Implements Localization.ILocalizationResource
+    Implements RenraRia.Initialization.Initable
+    Implements RenraRia.Localization.ILocalizationResource
 
     Private Sub TreeView_DragDrop(sender As Object, e As DragEventArgs) Handles TreeView.DragDrop
         Dim TreeView1 As TreeView = DirectCast(sender, TreeView), Stop_Operation As Boolean = False, Continue_AtEnd As Boolean = True
@@ -35,7 +34,7 @@ Partial Public Class DirView
             If TypeOf Node_SelectedNode Is DirView.ExtensionNode Then
                 e.Effect = DragDropEffects.Copy
                 '
-                For Each DropItem As DragAndDrop.DragAndDropInterface In _DropHandler
+                For Each DropItem As RenraRia.DragAndDrop.DragAndDropInterface In _DropHandler
                     If e.Data.GetDataPresent(DropItem.DropType, True) Then
                         e.Effect = DragDropEffects.None
                         Stop_Operation = True
@@ -70,7 +69,7 @@ Partial Public Class DirView
             End If
 
             'drop-handler aufrufen
-            For Each item As DragAndDrop.DragAndDropInterface In _DropHandler
+            For Each item As RenraRia.DragAndDrop.DragAndDropInterface In _DropHandler
                 If e.Data.GetDataPresent(item.DropType, True) Then
                     e.Effect = item.DropUseData(TryCast(e.Data.GetData(item.DropType, True), String), Node_SelectedNode.Name)
                     TreeView_DoubleClick(Node_SelectedNode, True, False)
@@ -376,4 +375,3 @@ Partial Public Class DirView
         End Select
     End Sub
 End Class
-End Namespace

@@ -8,11 +8,10 @@ Imports Microsoft.WindowsAPICodePack
 
 Imports Microsoft.WindowsAPICodePack.Shell
 
-Namespace RenraRia
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Public Class DirView
     Inherits System.Windows.Forms.UserControl
-    Implements Initialization.Initable, Localization.ILocalizationResource
+    Implements RenraRia.Initialization.Initable, RenraRia.Localization.ILocalizationResource
 
     Private Declare Ansi Function SendMessage Lib "user32.dll" Alias "SendMessageA" (ByVal hWnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
 
@@ -46,8 +45,8 @@ Partial Public Class DirView
         Me.components = New System.ComponentModel.Container()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(DirView))
         Me.tlpMaster = New System.Windows.Forms.TableLayoutPanel()
-        Me.EditFavorites = New RenraRia.ColorButton()
-        Me.Favorites = New RenraRia.WPComboBox()
+        Me.EditFavorites = New ColorButton()
+        Me.Favorites = New RenraRia.Dialog.WPComboBox()
         Me.TreeView = New System.Windows.Forms.TreeView()
         Me.ImageListFolder = New System.Windows.Forms.ImageList(Me.components)
         Me.tlpMaster.SuspendLayout()
@@ -75,7 +74,7 @@ Partial Public Class DirView
         'EditFavorites
         '
         Me.EditFavorites.BackColor = System.Drawing.Color.White
-        Me.EditFavorites.ButtonStyle = RenraRia.ColorButton.ColorButtonStyle.UserControl
+        Me.EditFavorites.ButtonStyle = ColorButton.ColorButtonStyle.UserControl
         Me.EditFavorites.CheckOnClick = True
         Me.EditFavorites.HotColor = System.Drawing.Color.FromArgb(CType(CType(190, Byte), Integer), CType(CType(230, Byte), Integer), CType(CType(253, Byte), Integer))
         Me.EditFavorites.Image = CType(resources.GetObject("EditFavorites.Image"), System.Drawing.Image)
@@ -94,7 +93,7 @@ Partial Public Class DirView
         Me.Favorites.BackColor = System.Drawing.Color.White
         Me.Favorites.ButtonStyle = RenraRia.Dialog.Routinen.Graphics.ColorButtonStyle.UserControl
         Me.Favorites.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.Favorites.DrawBorder = RenraRia.WPComboBox.BorderDraw.DrawNoBorder
+        Me.Favorites.DrawBorder = RenraRia.Dialog.WPComboBox.BorderDraw.DrawNoBorder
         Me.Favorites.DrawMode = System.Windows.Forms.DrawMode.OwnerDrawVariable
         Me.Favorites.DrawSelectedSeparateLines = True
         Me.Favorites.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -190,55 +189,26 @@ Partial Public Class DirView
 
     End Sub
 
-    Public WithEvents Favorites As RenraRia.WPComboBox
-    Public WithEvents EditFavorites As RenraRia.ColorButton
+    Public WithEvents Favorites As RenraRia.Dialog.WPComboBox
+    Public WithEvents EditFavorites As ColorButton
     Private WithEvents TreeView As System.Windows.Forms.TreeView
     Public WithEvents ImageListFolder As System.Windows.Forms.ImageList
     Private WithEvents tlpMaster As TableLayoutPanel
 
     Public Event ChangeFolder As ChangeFolderEventHandler
     Public Event NoFolder As NoFolderEventHandler
-    Public LastFolder As String 'Für den Fall das ein Ordner doppelt ausgelöst wird.
-    Private _Path As String
-    Private _LoadLastPath As Boolean
-    Private _FolderSecurityError As List(Of String)
     Private Shared _TextFormatFlags As TextFormatFlags = TextFormatFlags.HorizontalCenter Or TextFormatFlags.NoPrefix Or TextFormatFlags.SingleLine Or TextFormatFlags.VerticalCenter Or TextFormatFlags.NoPadding
     Private Shared ReadOnly _ResourceClassName As String = ""
-    Private Shared _Resources As String() = InitResources()
+    Private Shared _Resources As String() = LoadLocalCultureResources()
     Protected Shared __ProtokollAppendText As New Action(Of String)(AddressOf ProtokollAppendText)
-    Private _Vista As Boolean 'Wenn Windows Vista installiert ist? Also auch 7,8 und 10.
-    Private _NetworkServer As List(Of Network.NetWorkResource.NetInfo)
-    Private _UseNetworkServerList As Boolean
-    Private _INI As INI.FileBase
-    Private _ShowEditButton As Boolean
-    Private _PortableDevices As Boolean
-    Private _Status As ToolStripStatusLabel
-    Private _StatusForeColor As Color
-    Private _Shown As Boolean
-    Private _InternSelect As Boolean
-    Private _SaveFolderToFavorites As Boolean
-    Private _MustTransfer As Boolean
-    Private _TastaturEventCount As Integer
-    Private _Stop As Boolean
-    Private _RecentStart As Integer
-    Const MaxFavorites As Integer = 20
-    Private _NoEventsOnce As Boolean
-    Private _RefreshOnNextMouseClick As Boolean
-
-    Private _bDragDropTreeView As Boolean      'Drag and Drop Funktion in der DirTreeView zulassen
-    Private _DragDropTreeViewSelectedBefore As TreeNode
-
-    Private _bOK_DragDrop As Boolean          'Kann eine Datei in die Verzeichnisliste gezogen werden -> wird in der Drop Funktion anstatt "ByVal e As System.Windows.Forms.DragEventArgs" ausgewertet.
-    Private _dragBoxFromMouseDown As Rectangle
 
 
-    Private _DropHandler As List(Of DragAndDrop.DragAndDropInterface)
 
-    Private _NormalFolderPos As Integer
 
-    Private _ShowFaultAccess As Boolean
 
-    Public Sub DropHandlerAdd(di As DragAndDrop.DragAndDropInterface)
+
+
+    Public Sub DropHandlerAdd(di As RenraRia.DragAndDrop.DragAndDropInterface)
         If di IsNot Nothing Then
             _DropHandler.Add(di)
         End If
@@ -246,14 +216,7 @@ Partial Public Class DirView
 
     Private WithEvents _MenuContext As ContextMenuStrip
     Private WithEvents _MenuSubContext As ToolStripMenuItem
-    Friend WithEvents _MenuFile As ToolStripMenuItem
-    Friend WithEvents _MenuContextServer As ContextMenuStrip
-    Friend WithEvents _MenuContextNetwork As ContextMenuStrip
-    Friend WithEvents _NetworkAutoReadMenuItem As ToolStripMenuItem
 
-    Private _Network As Network.LocalNetWork
-    Private _NetIsAvaible As Boolean
-    Private _NetTimeOut As Integer
 
     Private _NodeDesktop As TreeNode
     Private _NodeComputer As TreeNode
@@ -261,28 +224,12 @@ Partial Public Class DirView
     Private _NodePublic As TreeNode
     Private _NodeNetWork As TreeNode
     Private _NodeLibrary As TreeNode
-    Private _NodesExtensions As List(Of ExtensionNode)
     Private _Node As TreeNode
 
-    Friend WithEvents _DriveChangeHandler As File.DriveChangeWatcher
-    Private WithEvents _DirChangeHandler As System.IO.FileSystemWatcher
 
-    Friend Shared WithEvents _LocalizationBase As Localization.LanguageResourceBase
-    Private Shared _CurrentCultureName As String
 
-    Private _DoInit As Boolean 'Initialisieren
-    Private _NoEvents As Boolean
-    Private _NetworkAllwaysAutoRead As Boolean
-    Private _RecycleFiles As Boolean
 
-    Private _ThreadChangeFolder As Threading.Thread 'Der Thread der den Ordner Wechsel macht und die Liste auffüllt
 
-    Private _NoExpandNetworkNode As Boolean
-    Private _DirReadBusy As Boolean
-    Private _ExpandBusy As Boolean
 
-    Protected _SuppressNextKeyUp As Boolean
 
-    Private _DragNode As TreeNode
 End Class
-End Namespace

@@ -2,7 +2,6 @@ Imports System.ComponentModel
 Imports RenraRia.Localization
 Imports RenraRia.Dialog
 
-Namespace RenraRia
 Partial Public Class VelmeLixWithCategorizedFavorites
     Inherits System.Windows.Forms.UserControl
     Implements ILocalizationResource
@@ -377,81 +376,30 @@ Partial Public Class VelmeLixWithCategorizedFavorites
 
     End Sub
 
-    Friend WithEvents FavoritesDel As Button
-    Friend WithEvents FavoritesDown As Button
-    Friend WithEvents FavoritesUp As Button
-    Friend WithEvents ImageList As ImageList
-    Friend WithEvents cmFavorites As ContextMenuStrip
-    Friend WithEvents tsmFavoriteToggleNode As ToolStripMenuItem
-    Friend WithEvents tss1 As ToolStripSeparator
-    Friend WithEvents tsmFavoriteEdit As ToolStripMenuItem
-    Friend WithEvents tsmFavoriteDelete As ToolStripMenuItem
-    Friend WithEvents tss2 As ToolStripSeparator
-    Friend WithEvents tsmFavoriteSortASC As ToolStripMenuItem
-    Friend WithEvents tsmFavoriteSortDSC As ToolStripMenuItem
-    Friend WithEvents tss3 As ToolStripSeparator
-    Friend WithEvents tsmFavoriteUp As ToolStripMenuItem
-    Friend WithEvents tsmFavoriteDown As ToolStripMenuItem
-    Friend WithEvents tsmFavoriteIndent As ToolStripMenuItem
-    Friend WithEvents tsmFavoriteOutdent As ToolStripMenuItem
-    Friend WithEvents cmEntries As ContextMenuStrip
-    Friend WithEvents tsmEntriesSort As ToolStripMenuItem
-    Friend WithEvents tsmAutoTextEdit As ToolStripMenuItem
-    Friend WithEvents tsmEntriesAddToFavorite As ToolStripMenuItem
-    Friend WithEvents tssEntries2 As ToolStripSeparator
-    Friend WithEvents tssEntries3 As ToolStripSeparator
-    Friend WithEvents tssEntries1 As ToolStripSeparator
-    Friend WithEvents tsmEntryEdit As ToolStripMenuItem
-    Friend WithEvents tsmEntriesDelete As ToolStripMenuItem
-    Friend WithEvents tsmEntriesUp As ToolStripMenuItem
-    Friend WithEvents tsmEntriesDown As ToolStripMenuItem
-    Friend WithEvents ilDragSymbols As ImageList
 
 #Region "Declarations"
 
-    Protected _DragTextBox As RenraRia.Dialog.Routinen.DragDropBasics.WPDragDropTextBox
-    Protected _ReplaceAction As Boolean
     Protected _INIFavorite As INI.FileBase
-    Protected _Intern As Boolean
-    Protected _EditMenu As RenraRia.ContextMenu.EditContextMenu
 
     'Standard delegate and EventHandler.
-    Public Event DataChanged As DataChangedEventHandler
 
     'Standard delegate and EventHandler.
-    Public Event FavoritesChanged As FavoritesChangedEventHandler
 
     'Standard delegate and EventHandler.
-    Public Event SearchButtonClick As SearchButtonClickEventHandler
 
     'Standard delegate and EventHandler.
-    Public Event SpecialButtonClick As SpecialButtonClickEventHandler
 
 #End Region
 
 #Region "Localization"
 
-    Friend Shared WithEvents _LocalizationBase As LanguageResourceBase
     Private Shared _CurrentCultureName As String
 
 #End Region
 
-    Private _ToolTipObject As ToolTip
-    Protected _AttachMouseWheelRedirector As Boolean
 
     Private _ToolTip As String
-    Private _ToolTipSpecialButton As String
-    Private _ToolTipSearchButton As String
-    Private _ShowSpecialButton As Boolean
-    Private _ShowSeekButton As Boolean
     Private _ContextNode As TreeNode
     Private _AutoCompleteSection As String
-    Private _dragBoxFromMouseDown As Rectangle
-    Private _DragNode As TreeNode
-    Friend WithEvents _OpenTimer As System.Windows.Forms.Timer
-    Private _UnderlyingNode As TreeNode
-    Private _DragTreeViewLineRectangle As Rectangle
-    Private _DragPos As DragPosition
 
 End Class
-End Namespace

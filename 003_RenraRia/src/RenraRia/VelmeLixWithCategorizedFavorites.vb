@@ -1,24 +1,12 @@
 Imports System.ComponentModel
 Imports RenraRia.Dialog
 
-Namespace RenraRia
 
 Partial Public Class VelmeLixWithCategorizedFavorites
     Inherits System.Windows.Forms.UserControl
-    Implements Localization.ILocalizationResource
+    Implements RenraRia.Localization.ILocalizationResource
 
 #Region "Steuerelemente"
-    Public WithEvents Edit As System.Windows.Forms.TextBox
-    Public WithEvents Entries As RenraRia.VelmeLix
-    Private WithEvents ListAdd As System.Windows.Forms.Button
-    Private WithEvents ListDel As System.Windows.Forms.Button
-    Private WithEvents FavoritesAddFromList As System.Windows.Forms.Button
-    Public WithEvents SeekEntryButton As RenraRia.ColorButton
-    Public WithEvents SpecialButton As RenraRia.ColorButton
-    Public WithEvents Favorites As RenraRia.WPCheckTreeView
-    Private WithEvents FavoritesAdd As System.Windows.Forms.Button
-    Protected WithEvents _AutoComplete As AutoComplete
-    Protected WithEvents _AutoCompleteExif As AutoComplete
 #End Region
 
 #Region "Member und Events"
@@ -184,7 +172,6 @@ Partial Public Class VelmeLixWithCategorizedFavorites
 #End Region
 
 #Region "Ressourcen"
-    Private Shared _Resources() As String
 #End Region
 
 #Region "Tastatur- und Mausverhalten"
@@ -267,7 +254,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
         End With
     End Sub
 
-    Private Sub Entries_DataDeleted(ByVal sender As System.Windows.Forms.Control, e As RenraRia.VelmeLix.VelmeLixEventArgs) Handles Entries.DataDeleted
+    Private Sub Entries_DataDeleted(ByVal sender As System.Windows.Forms.Control, e As VelmeLix.VelmeLixEventArgs) Handles Entries.DataDeleted
         Dim _FoundNodes() As TreeNode = Favorites.Nodes.Find(e.Label, True)
 
         If _FoundNodes.Length > 0 Then
@@ -292,7 +279,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
         End If
     End Sub
 
-    Private Sub Entries_DataEdited(ByVal sender As System.Windows.Forms.Control, e As RenraRia.VelmeLix.VelmeLixEventArgs) Handles Entries.DataEdited
+    Private Sub Entries_DataEdited(ByVal sender As System.Windows.Forms.Control, e As VelmeLix.VelmeLixEventArgs) Handles Entries.DataEdited
         MarkAllFavorites(False)
     End Sub
 
@@ -438,5 +425,3 @@ Partial Public Class VelmeLixWithCategorizedFavorites
 #End Region
 
 End Class
-
-End Namespace

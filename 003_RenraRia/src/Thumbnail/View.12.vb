@@ -8,40 +8,6 @@ Namespace Thumbnail
   Partial Public Class View
     Implements IDisposable, Initable, ILocalizationResource
 
-#Region "Private Member"
-
-    Private mv_SearchPattern() As PatternInfo
-
-    Private mv_Mode As ViewMode
-
-    Private mv_lKeyDown As Integer
-
-    Private mv_lMouseDown As Integer
-
-    Private _ListViewItems As List(Of ListViewItem)
-
-    Private _DropHandler As List(Of DragAndDropInterface)
-
-    Private mv_VirtualListCount As Integer
-
-    Private mv_VirtualAdd As Boolean
-
-    Private mv_SetFocusAfterRefresh As FileInfo
-
-    Private mv_bOk_DragDrop As Boolean
-
-    Private mv_bDragLink As Boolean
-
-    Private mv_bDragFolder As Boolean
-
-    Private mv_dragBoxFromMouseDown As Rectangle
-
-    Private WithEvents mv_DirView As DirView
-
-    Private WithEvents mv_FileView As ListView
-
-#End Region
-
     Private Sub mv_FileView_KeyPress(ByVal Sender As Object, ByVal Args As System.Windows.Forms.KeyPressEventArgs) Handles mv_FileView.KeyPress
       Dim c As Char = Args.KeyChar
       Dim listView As ListView

@@ -11,7 +11,6 @@ Imports RenraRia.Localization
 Imports WPLanguageID = RenraRia.Localization.LanguageID
 
 
-Namespace RenraRia.Dialog
 
 
     Partial Public Class VelmeLixWithCategorizedFavorites
@@ -21,44 +20,31 @@ Namespace RenraRia.Dialog
 #Region " Resourcen"
 
         '*** Resourcen-Klasse
-        Private Shared ReadOnly _ResourceClassName As String
 
         '*** Aktuell geladene Sprach-Ressource
-        Private Shared _Resources As String()
 
         '*** Aktuell geladene Sprach-Kultur
-        Private Shared _CurrentCultureName As String
 
         '*** Zentrale Sprach-Ressourcen
-        Private Shared WithEvents _LocalizationBase As LanguageResourceBase
 
 #End Region
 
 #Region " Steuerelemente"
 
-        Public WithEvents Edit As TextBox
-        Public WithEvents Entries As VelmeLix
-        Public WithEvents Favorites As WPCheckTreeView
 
 #End Region
 
 #Region " Variablen"
 
         '*** Drag&Drop
-        Protected _DragTextBox As WPDragDropTextBox
 
         '*** Flag für Replace Action
-        Protected _ReplaceAction As Boolean
 
         '*** Verwaltung der Favoriten
-        Protected _INIFavorite As INI.FileBase
 
         '*** Kontextmenü mit Eingabebefehlen
-        Protected _EditMenu As ContextMenu.EditContextMenu
 
         '*** AutoComplete-Objekte
-        Protected WithEvents _AutoComplete As AutoComplete
-        Protected WithEvents _AutoCompleteExif As AutoComplete
 
 #End Region
 
@@ -431,5 +417,3 @@ Namespace RenraRia.Dialog
 #End Region
 
     End Class
-
-End Namespace

@@ -8,28 +8,13 @@ Imports RenraRia.Dialog.DialogErg
 Imports RenraRia.Dialog.Routinen
 Imports RenraRia.IO.FileSystem
 
-Namespace RenraRia.Dialog.Controls
 Partial Public Class DirView
     Inherits UserControl
     Implements Initable
-    Implements Localization.ILocalizationResource
+    Implements RenraRia.Localization.ILocalizationResource
 
-    Public WithEvents EditFavorites As ColorButton
-    Private WithEvents TreeView As System.Windows.Forms.TreeView
-    Private WithEvents tlpMaster As TableLayoutPanel
 
-    Public Event ChangeFolder As ChangeFolderEventHandler
-    Public Event NoFolder As NoFolderEventHandler
 
-    Private _Path As String
-    Private _Status As ToolStripStatusLabel
-    Private _StatusForeColor As Color
-    Private _Shown As Boolean
-    Private _RefreshOnNextMouseClick As Boolean
-    Private _NodeComputer As TreeNode
-    Private _NodeNetWork As TreeNode
-    Private _NoEvents As Boolean
-    Private _ThreadChangeFolder As System.Threading.Thread
 
 #Region "Design"
     <Category("Behavior")>
@@ -43,7 +28,6 @@ Partial Public Class DirView
             _RecycleFiles = value
         End Set
     End Property
-    Private _RecycleFiles As Boolean
 
     Protected Overrides Sub OnBackColorChanged(e As EventArgs)
         TreeView.BackColor = Me.BackColor
@@ -90,7 +74,6 @@ Partial Public Class DirView
             Loop
         End Set
     End Property
-    Private _ShowEditButton As Boolean
 
 #End Region
 
@@ -102,7 +85,6 @@ Partial Public Class DirView
         End Get
     End Property
 
-    Protected Shared __ProtokollAppendText As Action(Of String)
 
     Public Shared Sub Register_ProtokollAppendText(ByVal Method As Action(Of String))
         If Method Is Nothing Then
@@ -255,4 +237,3 @@ Partial Public Class DirView
     End Function
 
 End Class
-End Namespace
