@@ -15,14 +15,13 @@ Partial Public Class CopyCard
 
 #Region "Deklarationen"
 
-    Private Property _RenameINI As INI.FileBase
 
 #End Region
 
     Private Sub CopyCard_Load(sender As Object, e As EventArgs) _
         Handles MyBase.Load
         HelpProvider.HelpNamespace = AppFunctions.HelpProvider()
-        _DelegateStatus = AddressOf Status
+        _DelegateStatus = AddressOf UpdateStatus
 
         Me._WinInit = New InitClasses(Me, AppFunctions.PropertyFile(), Me.Name, Nothing)
         _INI = AppFunctions.PropertyFile()

@@ -287,6 +287,19 @@ Partial Public Class CopyCard
     UpdateButtons()
   End Sub
 
+  ''' <summary>
+  ''' Sortierung der Bilder beim Einlesen der Karte
+  ''' </summary>
+  Public Enum LinkSortingInfo
+    UnSorted
+    FileName
+    FileDateTime
+    ExifDateTimeOriginal
+  End Enum
+
+  Public Delegate Sub FirstFileEventHandler(ByVal FileName As String)
+  Private Delegate Sub StatusDelegate(ByVal Text As String)
+
   Public Class FileInfoCard
 
     Public FileNames As New List(Of FilePositions)

@@ -13,13 +13,13 @@ Partial Class CopyCard
         Me.components = New System.ComponentModel.Container()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(CopyCard))
         Me.tlpButtons = New System.Windows.Forms.TableLayoutPanel()
-        Me.OK_Button = New RenraRia.Dialog.ColorButton()
-        Me.Cancel_Button = New RenraRia.Dialog.ColorButton()
+        Me.OK_Button = New ColorButton()
+        Me.Cancel_Button = New ColorButton()
         Me.tlpMaster = New System.Windows.Forms.TableLayoutPanel()
         Me.TabControl = New RenraRia.Dialog.AlleTro()
         Me.TabPageStart = New RenraRia.Dialog.WPTabPage()
         Me.tlpLw = New System.Windows.Forms.TableLayoutPanel()
-        Me.cmdLoadFromFolder = New RenraRia.Dialog.ColorButton()
+        Me.cmdLoadFromFolder = New ColorButton()
         Me.cmdRefreshDrive = New System.Windows.Forms.Button()
         Me.labDrives = New System.Windows.Forms.Label()
         Me.lstDrives = New System.Windows.Forms.ListBox()
@@ -35,7 +35,7 @@ Partial Class CopyCard
         Me.txtBackupPath = New System.Windows.Forms.TextBox()
         Me.chkBackup = New System.Windows.Forms.CheckBox()
         Me.chkCacheAndWait = New System.Windows.Forms.CheckBox()
-        Me.cmdDirectoryBrowse = New RenraRia.Dialog.ColorButton()
+        Me.cmdDirectoryBrowse = New ColorButton()
         Me.cmbRenameList = New System.Windows.Forms.ComboBox()
         Me.btnFavoriteAdd = New System.Windows.Forms.Button()
         Me.btnFavoritesDel = New System.Windows.Forms.Button()
@@ -145,7 +145,7 @@ Partial Class CopyCard
         Me.OK_Button.Name = "OK_Button"
         Me.OK_Button.PressedColor = System.Drawing.Color.FromArgb(CType(CType(152, Byte), Integer), CType(CType(209, Byte), Integer), CType(CType(239, Byte), Integer))
         Me.HelpProvider.SetShowHelp(Me.OK_Button, CType(resources.GetObject("OK_Button.ShowHelp"), Boolean))
-        Me.OK_Button.Text3D = RenraRia.Dialog.ColorButton.Text3DDirection.UpperLeft
+        Me.OK_Button.Text3D = ColorButton.Text3DDirection.UpperLeft
         Me.ToolTip.SetToolTip(Me.OK_Button, resources.GetString("OK_Button.ToolTip"))
         Me.OK_Button.UserOffset = New System.Drawing.Size(0, 0)
         Me.OK_Button.UserResize = New System.Drawing.Size(0, 0)
@@ -161,7 +161,7 @@ Partial Class CopyCard
         Me.Cancel_Button.Name = "Cancel_Button"
         Me.Cancel_Button.PressedColor = System.Drawing.Color.FromArgb(CType(CType(152, Byte), Integer), CType(CType(209, Byte), Integer), CType(CType(239, Byte), Integer))
         Me.HelpProvider.SetShowHelp(Me.Cancel_Button, CType(resources.GetObject("Cancel_Button.ShowHelp"), Boolean))
-        Me.Cancel_Button.Text3D = RenraRia.Dialog.ColorButton.Text3DDirection.UpperLeft
+        Me.Cancel_Button.Text3D = ColorButton.Text3DDirection.UpperLeft
         Me.ToolTip.SetToolTip(Me.Cancel_Button, resources.GetString("Cancel_Button.ToolTip"))
         Me.Cancel_Button.UserOffset = New System.Drawing.Size(0, 0)
         Me.Cancel_Button.UserResize = New System.Drawing.Size(0, 0)

@@ -13,7 +13,7 @@ Partial Public Class CopyCard
     Friend WithEvents btnFavoritesDel As Button
     Friend WithEvents chkXMPImport As CheckBox
     Friend WithEvents chkDoEject As CheckBox
-    Friend WithEvents cmdLoadFromFolder As RenraRia.Controls.ColorButton
+    Friend WithEvents cmdLoadFromFolder As ColorButton
 
     Public Event FirstFile As FirstFileEventHandler
 

@@ -39,7 +39,7 @@ Partial Public Class FTPControl
 
     Private _PresslvFTPMoveButton As System.Windows.Forms.Keys = Keys.None
 
-    Private _PicInfo As List(Of PicInfo) = New List(Of PicInfo)
+    Private _PicInfo As List(Of PreviewInfoLoader) = New List(Of PreviewInfoLoader)
     Private _bFolderAdd As Boolean = False
     ''' <summary>
     ''' Starting column widths in pixels, before any stored settings are applied.

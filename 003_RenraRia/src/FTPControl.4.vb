@@ -12,7 +12,6 @@ Partial Public Class FTPControl
     Inherits UserControl
     Implements ILocalizationResource, DragAndDropInterface, Initable
 
-    Private Shared Property _LocalizationBase As LanguageResourceBase
 
     Private Function SetCultureData(CultureName As String, ResourceNames() As String, Values As String()) As Boolean Implements ILocalizationResource.SetCultureData
         Dim mResourceNames() As String = [Enum].GetNames(GetType(ResourceIndex))

@@ -57,12 +57,12 @@ Partial Public Class FTPControl
 
             Dim ImageStream As System.Net.FtpWebResponse = Nothing
 
-            Dim ItemPicInfo As ClassFTPPictureInfo
+            Dim ItemPicInfo As PreviewInfoLoader
 
             Select Case IO.Path.GetExtension(lvItem.Name).ToLower
                 Case ".png", ".bmp", ".tiff", ".gif", ".jpg", ".jpeg"
                     Try
-                        ItemPicInfo = New ClassFTPPictureInfo(Uri, _FTP.Credentials, _FTP.UseSSL)
+                        ItemPicInfo = New PreviewInfoLoader(Uri, _FTP.Credentials, _FTP.UseSSL)
                         AddHandler ItemPicInfo.InfoReady, AddressOf PicInfoReady
                         AddHandler ItemPicInfo.InfoError, AddressOf PicInfoError
                         _PicInfo.Add(ItemPicInfo)
@@ -81,7 +81,7 @@ Partial Public Class FTPControl
     End Sub
 
     Private Sub PreviewInfoLoad(Index As Int32)
-        Dim PicInfo As ClassFTPPictureInfo = _PicInfo(Index)
+        Dim PicInfo As PreviewInfoLoader = _PicInfo(Index)
 
         Me.PreView.Image = PicInfo.Image
         Try
@@ -105,7 +105,7 @@ Partial Public Class FTPControl
 
 
     Private Sub DisposePicInfo()
-        For Each Item As ClassFTPPictureInfo In _PicInfo
+        For Each Item As PreviewInfoLoader In _PicInfo
             RemoveHandler Item.InfoReady, AddressOf PicInfoReady
             RemoveHandler Item.InfoError, AddressOf PicInfoError
             Item.Dispose()
@@ -122,7 +122,7 @@ Partial Public Class FTPControl
         Return tvFTP.SelectedNode
     End Function
 
-    Private Sub PicInfoError(sender As ClassFTPPictureInfo, Message As String)
+    Private Sub PicInfoError(sender As PreviewInfoLoader, Message As String)
         RemoveHandler sender.InfoReady, AddressOf PicInfoReady
         RemoveHandler sender.InfoError, AddressOf PicInfoError
 
@@ -130,7 +130,7 @@ Partial Public Class FTPControl
     End Sub
 
 
-    Private Sub PicInfoReady(sender As ClassFTPPictureInfo, Message As String)
+    Private Sub PicInfoReady(sender As PreviewInfoLoader, Message As String)
         RemoveHandler sender.InfoReady, AddressOf PicInfoReady
         RemoveHandler sender.InfoError, AddressOf PicInfoError
 

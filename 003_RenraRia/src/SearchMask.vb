@@ -192,6 +192,21 @@ Public Class SearchMask
         _Resources = lStandardSprache
         Return True
     End Function
+
+    ''' <summary>
+    ''' Sprachressourcen der angegebenen Kultur aus der Sprachdatei laden, sonst die eingebauten Werte
+    ''' </summary>
+    Private Sub SetCurrentCultureName(Culture As String) Implements RenraRia.Localization.ILocalizationResource.SetCurrentCultureName
+        If Not _LocalizationBase Is Nothing Then
+            Dim section As INI.Section = _LocalizationBase.LoadResourceDataSection(Culture, _ResourceClassName)
+            If Not section Is Nothing Then
+                _Resources = RenraRia.Localization.LanguageResourceBase.LoadLocalizationFromSection(section, [Enum].GetNames(GetType(ResourceIndex)), GetLocalResources("", Nothing))
+                _CurrentCultureName = Culture
+                Return
+            End If
+        End If
+        _Resources = GetLocalResources(Culture, _CurrentCultureName)
+    End Sub
 #End Region
 
 #Region "Öffentliche Eigenschaften"

@@ -12,7 +12,7 @@ Partial Public Class dlgFileProperties
 #Region "Fields"
 
     ' Used for databinding
-    Private _Items As New List(Of FileEntry)
+    Private _Items As New List(Of _ItemInfo)
 
     Private WithEvents txtFileName As WPTextBox
 
@@ -20,7 +20,7 @@ Partial Public Class dlgFileProperties
     Private Shared ReadOnly _ResourceClassName As String = qi.gdo("")
 
     ' Shared static fields
-    Private Shared _Resources() As String = GetResourceNames()
+    Private Shared _Resources() As String = LoadLocalizedResources()
 
     Private SettedAttributes(System.Enum.GetNames(GetType(AttributeFlag)).Length - 1) As CheckState
 

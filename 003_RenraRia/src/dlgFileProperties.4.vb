@@ -20,10 +20,10 @@ Partial Public Class dlgFileProperties
         End If
 
         For Index As Integer = 0 To _Path.GetUpperBound(0)
-            Dim v As FileEntry
+            Dim v As _ItemInfo
 
             Try
-                v = New FileEntry(_Path(Index))
+                v = New _ItemInfo(_Path(Index))
             Catch : Continue For
             End Try
             If v.IsDirectory = True Then
@@ -127,7 +127,7 @@ Partial Public Class dlgFileProperties
         End If
 
         For Index As Integer = 0 To _Items.Count - 1
-            Dim Entry As FileEntry = _Items(Index)
+            Dim Entry As _ItemInfo = _Items(Index)
             If Entry.IsDirectory Then
                 Dirs += 1 : Path = Entry.Info.FullName
             Else
@@ -208,14 +208,14 @@ Partial Public Class dlgFileProperties
         CheckDirty()
     End Sub
 
-    Private Sub AddFolder(f As FileEntry)
+    Private Sub AddFolder(f As _ItemInfo)
         _Items.Add(f)
         Dim d As DirectoryInfo, fi As FileInfo
         For Each d In CType(f.Info, DirectoryInfo).GetDirectories
-            AddFolder(New FileEntry(d))
+            AddFolder(New _ItemInfo(d))
         Next d
         For Each fi In CType(f.Info, DirectoryInfo).GetFiles
-            _Items.Add(New FileEntry(fi))
+            _Items.Add(New _ItemInfo(fi))
         Next fi
     End Sub
 
@@ -267,13 +267,13 @@ Partial Public Class dlgFileProperties
         If chkIndexed.CheckState.Equals(chkIndexed.Tag) = False AndAlso chkIndexed.CheckState = CheckState.Unchecked Then newAttributes = newAttributes Or FileAttributes.NotContentIndexed
 
         For Index As Integer = 0 To _Items.Count - 1
-            Dim f As FileEntry = _Items(Index)
+            Dim f As _ItemInfo = _Items(Index)
             f.WriteAttributes(_AttributeChangeMask, newAttributes)
             f = Nothing
         Next Index
         chkArchive.Tag = chkArchive.CheckState : chkReadOnly.Tag = chkReadOnly.CheckState : chkHidden.Tag = chkHidden.CheckState : chkIndexed.Tag = chkIndexed.CheckState
         If txtFileName IsNot Nothing AndAlso txtFileName.Dirty = True Then
-            Dim f As FileEntry = _Items(0)
+            Dim f As _ItemInfo = _Items(0)
             Try
                 Dim fs As FileInfo = CType(f.Info, FileInfo)
                 Dim newPath As String = fs.CombinePath(fs.DirectoryName, txtFileName.Text)

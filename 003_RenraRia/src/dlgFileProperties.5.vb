@@ -9,13 +9,13 @@ Partial Public Class dlgFileProperties
     Implements ILocalizationResource
 
     Partial Private Class em
-        Private _DetailProperties As New ed
+        Private _DetailProperties As New _ManagedProperties
         Private WithEvents _Form As Form
-        Private _Items As List(Of ec)
+        Private _Items As List(Of _ItemInfo)
         Private _Grid As WPSectionGrid
         Private _Stop As Boolean = False
 
-        Public Sub New(ByVal Form As Form, ByVal Grid As WPSectionGrid, ByVal Files As List(Of ec))
+        Public Sub New(ByVal Form As Form, ByVal Grid As WPSectionGrid, ByVal Files As List(Of _ItemInfo))
             _Form = Form
             _Items = Files
             _Grid = Grid

@@ -195,7 +195,7 @@ Partial Public Class frmPictureList
     Private _ActualSection As String = ""
     Private _INI As INI.FileBase
     Private WithEvents _Section As INI.Section
-    Private WithEvents _FileSystemWatcher As New FileSystemWatcher()
+    Private WithEvents _FileSystemWatcher As New IO.FileSystemWatcher()
     Private _PictureListFileTime As Date
     Private _InfoDlgs As New List(Of FastDialog)
 #End Region

@@ -39,10 +39,27 @@ Namespace Batch
 
         Public Function Save() As String Implements BatchListItem.Save
             If TextExtension.IsCharSetASCII7(Value) Then
-                Return "" & CType(Me.MetaType, Integer) & "" & Variable & "" & Value.Replace(vbCr, Chr(255)).Replace(vbLf, Chr(254))
+                Return "W|" & CType(Me.MetaType, Integer) & "|" & Variable & "|" & Value.Replace(vbCr, Chr(255)).Replace(vbLf, Chr(254))
             Else
-                Return "" & CType(Me.MetaType, Integer) & "" & Variable & "" & Convert.ToBase64String(Encoding.UTF8.GetBytes(Value))
+                Return "W|" & CType(Me.MetaType, Integer) & "|" & Variable & "||" & Convert.ToBase64String(Encoding.UTF8.GetBytes(Value))
             End If
+        End Function
+
+        ''' <summary>
+        ''' Liest einen Eintrag, wie ihn Save schreibt ("W|Typ|Variable|Wert", ein leeres Feld vor dem Wert: Base64)
+        ''' </summary>
+        Public Function Load(ByVal Text As String) As BatchListItem Implements BatchListItem.Load
+            If String.IsNullOrEmpty(Text) Then Return Nothing
+            Dim Parts() As String = Text.Split("|"c)
+            If Parts.Length < 4 OrElse Parts(0) <> "W" Then Return Nothing
+            MetaType = CType(CInt(Parts(1)), MetaType)
+            Variable = Parts(2)
+            If Parts.Length > 4 AndAlso Parts(3).Length = 0 Then
+                Value = Encoding.UTF8.GetString(Convert.FromBase64String(Parts(4)))
+            Else
+                Value = Parts(3).Replace(Chr(255), vbCr).Replace(Chr(254), vbLf)
+            End If
+            Return Me
         End Function
 
         Public Overrides Function ToString() As String
@@ -164,18 +181,39 @@ Namespace Batch
             If TextExtension.IsCharSetASCII7(search) Then
 
                 If TextExtension.IsCharSetASCII7(Me.ReplaceValue) Then
-                    Return "" & CType(Me.MetaType, Integer) & "" & Me.Variable & "" & String.Join(Chr(31), Me.SearchValue).Replace(vbCr, Chr(255)).Replace(vbLf, Chr(254)) & "" & Me.ReplaceValue.Replace(vbCr, Chr(255)).Replace(vbLf, Chr(254))
+                    Return "S|" & CType(Me.MetaType, Integer) & "|" & Me.Variable & "|" & String.Join(Chr(31), Me.SearchValue).Replace(vbCr, Chr(255)).Replace(vbLf, Chr(254)) & "|" & Me.ReplaceValue.Replace(vbCr, Chr(255)).Replace(vbLf, Chr(254))
 
                 Else
-                    Return "" & CType(Me.MetaType, Integer) & "" & Me.Variable & "" & Convert.ToBase64String(Encoding.UTF8.GetBytes(search)) &
-                           "" & Convert.ToBase64String(Encoding.UTF8.GetBytes(Me.ReplaceValue))
+                    Return "S|" & CType(Me.MetaType, Integer) & "|" & Me.Variable & "||" & Convert.ToBase64String(Encoding.UTF8.GetBytes(search)) &
+                           "|" & Convert.ToBase64String(Encoding.UTF8.GetBytes(Me.ReplaceValue))
 
                 End If
             Else
-                Return "" & CType(Me.MetaType, Integer) & "" & Me.Variable & "" & Convert.ToBase64String(Encoding.UTF8.GetBytes(search)) &
-                       "" & Convert.ToBase64String(Encoding.UTF8.GetBytes(Me.ReplaceValue))
+                Return "S|" & CType(Me.MetaType, Integer) & "|" & Me.Variable & "||" & Convert.ToBase64String(Encoding.UTF8.GetBytes(search)) &
+                       "|" & Convert.ToBase64String(Encoding.UTF8.GetBytes(Me.ReplaceValue))
             End If
 
+        End Function
+
+        ''' <summary>
+        ''' Liest einen Eintrag, wie ihn Save schreibt ("S|Typ|Variable|Suchwerte|Ersatz", ein leeres Feld vor den Werten: Base64)
+        ''' </summary>
+        Public Function Load(ByVal Text As String) As BatchListItem Implements BatchListItem.Load
+            If String.IsNullOrEmpty(Text) Then Return Nothing
+            Dim Parts() As String = Text.Split("|"c)
+            If Parts.Length < 5 OrElse Parts(0) <> "S" Then Return Nothing
+            MetaType = CType(CInt(Parts(1)), MetaType)
+            Variable = Parts(2)
+            Dim Search As String
+            If Parts.Length > 5 AndAlso Parts(3).Length = 0 Then
+                Search = Encoding.UTF8.GetString(Convert.FromBase64String(Parts(4)))
+                ReplaceValue = Encoding.UTF8.GetString(Convert.FromBase64String(Parts(5)))
+            Else
+                Search = Parts(3).Replace(Chr(255), vbCr).Replace(Chr(254), vbLf)
+                ReplaceValue = Parts(4).Replace(Chr(255), vbCr).Replace(Chr(254), vbLf)
+            End If
+            SearchValue = Search.Split(Chr(31))
+            Return Me
         End Function
 
         Public Overrides Function ToString() As String

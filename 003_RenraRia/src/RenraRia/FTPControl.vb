@@ -15,35 +15,23 @@ Imports RenraRia.Windows.CtxMenu
 Imports RenraRia.Windows.FS
 Imports Controls = RenraRia.Localization.Localization.Controls
 
-Namespace RenraRia
 Partial Public Class FTPControl
     Inherits UserControl
 
-    Private Class jj
+    Private Class ClassFTPFindUri
         Private _Uri As Uri
 
         Public Sub New(findUri As Uri)
             _Uri = findUri
         End Sub
 
-        Public Function PicInfoFindByUri(info As jf) As Boolean
+        Public Function PicInfoFindByUri(info As PreviewInfoLoader) As Boolean
             Return info.Uri.Equals(_Uri)
         End Function
     End Class
 
-    Partial Private Class jf
+    Partial Private Class PreviewInfoLoader
         Implements IDisposable
-
-        Public Image As Image
-        Public Infos As List(Of Tuple(Of String, String))
-
-        Private _Stream As FTPBufferedReadFileStream
-        Private _Thread As Thread
-        Private _FileName As String
-        Private _Uri As Uri
-        Private _Credentials As Net.NetworkCredential
-        Private _UseSSL As Boolean
-        Private _IsDisposed As Boolean
 
         Private Sub fds()
             Try
@@ -222,8 +210,8 @@ Partial Public Class FTPControl
             GC.SuppressFinalize(Me)
         End Sub
 
-        Public Delegate Sub InfoErrorEventHandler(p0 As jf, p1 As String)
-        Public Delegate Sub InfoReadyEventHandler(p0 As jf, p1 As String)
+        Public Delegate Sub InfoErrorEventHandler(p0 As PreviewInfoLoader, p1 As String)
+        Public Delegate Sub InfoReadyEventHandler(p0 As PreviewInfoLoader, p1 As String)
 
     End Class
 
@@ -341,18 +329,17 @@ Partial Public Class FTPControl
 
     Public Delegate Sub RefreshFileSystemEventHandler()
 
-    Private Delegate Sub iv(Text As String)
+    Private Delegate Sub DelegateSubString(Text As String)
     Private Delegate Sub iw()
     Private Delegate Sub ix(p0 As List(Of FTPListItem), p1 As TreeNode, p2 As String)
     Private Delegate Function iy(Files() As String) As Boolean
-    Private Delegate Function iz() As TreeNode
-    Private Delegate Function ja(p0 As Integer) As TreeNode
-    Private Delegate Sub jb(p0 As ListViewItem, p1 As ProgressBar, p2 As Label)
+    Private Delegate Function DelegateFunctionTreeNode() As TreeNode
+    Private Delegate Function DelegateFunctionIntegerTreeNode(p0 As Integer) As TreeNode
+    Private Delegate Sub DelegateSubListViewItem(p0 As ListViewItem, p1 As ProgressBar, p2 As Label)
     Private Delegate Sub jc(p0 As FtpState)
     Private Delegate Sub jd()
     Private Delegate Sub je(p0 As Boolean)
-    Private Delegate Function jg() As ListViewItem
-    Private Delegate Function jh() As TreeNode
-    Private Delegate Sub ji(p0 As Integer)
+    Private Delegate Function GetListViewItemCallback() As ListViewItem
+    Private Delegate Function GetTreeViewItemCallback() As TreeNode
+    Private Delegate Sub LoadPreviewInfoToGuiCallback(p0 As Integer)
 End Class
-End Namespace

@@ -1,40 +1,37 @@
 Imports RenraRia.Windows
-Namespace RenraRia
 Partial Public Class dlgFileProperties
   Inherits System.Windows.Forms.Form
   Implements RenraRia.Localization.ILocalizationResource
 
-  Private _Items As List(Of _ItemInfo)
-  Private Shared _Resources() As String
 
 #Region " Identification of the item (name, type, (link to)path) "
   Private Sub NameBox_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
     Dim Box As WPTextBox = CType(sender, WPTextBox)
     If String.IsNullOrEmpty(Box.Text) Then
-      MessageBox.Message.Show(_Resources(70), Text,
-                              MessageBox.eIcon.Exclamation, MessageBox.eButton.Ok, MessageBox.eButton.None, "") : e.Cancel = True : Exit Sub
+      RenraRia.MessageBox.Message.Show(_Resources(70), Text,
+                              RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "") : e.Cancel = True : Exit Sub
     End If
     Box.Text = Box.Text.Trim
     If String.IsNullOrEmpty(Box.Text) Then
-      MessageBox.Message.Show(_Resources(70), Text,
-                              MessageBox.eIcon.Exclamation, MessageBox.eButton.Ok, MessageBox.eButton.None, "") : e.Cancel = True : Exit Sub
+      RenraRia.MessageBox.Message.Show(_Resources(70), Text,
+                              RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "") : e.Cancel = True : Exit Sub
     End If
     For Each c As Char In IO.Path.GetInvalidFileNameChars
       If Box.Text.Contains(c) Then
-        MessageBox.Message.Show(String.Format(_Resources(71), System.Environment.NewLine, Box.Text, c.ToString),
-                                Text, MessageBox.eIcon.Exclamation, MessageBox.eButton.Ok, MessageBox.eButton.None, "") : e.Cancel = True : Exit Sub
+        RenraRia.MessageBox.Message.Show(String.Format(_Resources(71), System.Environment.NewLine, Box.Text, c.ToString),
+                                Text, RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "") : e.Cancel = True : Exit Sub
       End If
     Next
-    Dim oFile As File.FileInfo = CType(_Items.Item(0).Info, File.FileInfo)
-    Dim Path As String = oFile.CombinePath(oFile.DirectoryName, Box.Text), np As File.FileInfo = oFile.Clone(Path)
+    Dim oFile As RenraRia.File.FileInfo = CType(_Items.Item(0).Info, RenraRia.File.FileInfo)
+    Dim Path As String = oFile.CombinePath(oFile.DirectoryName, Box.Text), np As RenraRia.File.FileInfo = oFile.Clone(Path)
     If Not oFile.FullName.Equals(Path, StringComparison.OrdinalIgnoreCase) Then
       If np.Exists Then
-        MessageBox.Message.Show(String.Format(_Resources(72), Path), Me.Text, MessageBox.eIcon.Exclamation, MessageBox.eButton.Ok, MessageBox.eButton.None, "") : e.Cancel = True : Exit Sub
+        RenraRia.MessageBox.Message.Show(String.Format(_Resources(72), Path), Me.Text, RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "") : e.Cancel = True : Exit Sub
       End If
       If Not oFile.Extension.Equals(np.Extension, StringComparison.OrdinalIgnoreCase) Then
-        Select Case MessageBox.Message.Show(_Resources(73) & System.Environment.NewLine & System.Environment.NewLine & _Resources(74), Me.Text,
-                                            MessageBox.eIcon.Question, MessageBox.eButton.YesNo, MessageBox.eButton.None, "")
-          Case MessageBox.eButton.No : e.Cancel = True : Exit Sub
+        Select Case RenraRia.MessageBox.Message.Show(_Resources(73) & System.Environment.NewLine & System.Environment.NewLine & _Resources(74), Me.Text,
+                                            RenraRia.MessageBox.eIcon.Question, RenraRia.MessageBox.eButton.YesNo, RenraRia.MessageBox.eButton.None, "")
+          Case RenraRia.MessageBox.eButton.No : e.Cancel = True : Exit Sub
         End Select
       End If
     End If
@@ -43,23 +40,23 @@ Partial Public Class dlgFileProperties
 #End Region
 
   Private Class _ItemInfo
-    Public Sub New(ByVal vInfo As File.FileSystemInfo)
+    Public Sub New(ByVal vInfo As RenraRia.File.FileSystemInfo)
       _Info = vInfo
-      If (TypeOf vInfo Is File.FileInfo) AndAlso (DirectCast(vInfo, File.FileInfo).Exists) Then
-        Dim oFile As File.FileInfo = DirectCast(vInfo, File.FileInfo)
+      If (TypeOf vInfo Is RenraRia.File.FileInfo) AndAlso (DirectCast(vInfo, RenraRia.File.FileInfo).Exists) Then
+        Dim oFile As RenraRia.File.FileInfo = DirectCast(vInfo, RenraRia.File.FileInfo)
         _Attributes = oFile.Attributes
         _Size = oFile.Length
         Select Case oFile.AccessType
-          Case File.AccessType.Hard, File.AccessType.NTFS, File.AccessType.ReparsePoint, File.AccessType.UNC
-            _FullSize = Dialog.Dialog.ClusterSizeInBytes(System.IO.Path.GetPathRoot(oFile.FullName))
+          Case RenraRia.File.AccessType.Hard, RenraRia.File.AccessType.NTFS, RenraRia.File.AccessType.ReparsePoint, RenraRia.File.AccessType.UNC
+            _FullSize = RenraRia.Dialog.Dialog.ClusterSizeInBytes(System.IO.Path.GetPathRoot(oFile.FullName))
             _FullSize = ((_Size + _FullSize - 1) \ _FullSize) * _FullSize
           Case Else
             _FullSize = _Size
         End Select
         _Extension = oFile.Extension.ToUpper
         oFile = Nothing
-      ElseIf (TypeOf vInfo Is File.DirectoryInfo) AndAlso (DirectCast(vInfo, File.DirectoryInfo).Exists) Then
-        _Attributes = DirectCast(vInfo, File.DirectoryInfo).Attributes
+      ElseIf (TypeOf vInfo Is RenraRia.File.DirectoryInfo) AndAlso (DirectCast(vInfo, RenraRia.File.DirectoryInfo).Exists) Then
+        _Attributes = DirectCast(vInfo, RenraRia.File.DirectoryInfo).Attributes
         _IsDirectory = True
       Else
         Throw New ApplicationException(_Resources(6))
@@ -73,7 +70,7 @@ Partial Public Class dlgFileProperties
       _Info.Attributes = _Attributes
     End Sub
 
-    Public Property Info() As File.FileSystemInfo
+    Public Property Info() As RenraRia.File.FileSystemInfo
 
     Public ReadOnly Property Extension() As String
       Get
@@ -460,4 +457,3 @@ Partial Public Class dlgFileProperties
   End Class
 
 End Class
-End Namespace

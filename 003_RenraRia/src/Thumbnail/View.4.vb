@@ -40,7 +40,7 @@ Namespace Thumbnail
       ProtokollAppendText(NameOf(View) & ": " & NameOf(Init) & " - " & "DirView done")
 
       ' Brushes initialisieren
-      InitBrushes(mv_Brushes)
+      InitDefaultColorMapping(mv_Brushes)
       ProtokollAppendText(NameOf(View) & ": " & NameOf(Init) & " - " & "Brushes created")
 
       ' IO Watcher initialisieren

@@ -115,7 +115,7 @@ jmpContinue:
 
     Public Sub DeInstallSortRoutine()
         If (mv_ListViewIndexCompare Is Nothing) Then
-            mv_ListViewIndexCompare = New hu
+            mv_ListViewIndexCompare = New ListViewItemComparer
         End If
 
         mv_ListViewIndexCompare.SortDirection = SortOrder.None
@@ -128,7 +128,7 @@ jmpContinue:
         If iSortIndex = -1 Then iSortIndex = tmpListView.Columns.IndexOfKey(tmpSortName)
 
         If (mv_ListViewIndexCompare Is Nothing) Then
-            mv_ListViewIndexCompare = New hu
+            mv_ListViewIndexCompare = New ListViewItemComparer
         ElseIf tmpSortName.Equals(mv_SortName) = True Then
             If (mv_ListViewIndexCompare.SortDirection = SortOrder.Descending) Or (bExchange = True) Then
                 mv_ListViewIndexCompare.SortDirection = SortOrder.Ascending

@@ -23,7 +23,7 @@ Partial Public Class View
 
   Private Shared ReadOnly _ResourceClassName As String = qi.gdo("")
 
-  Private Shared _Resources As String() = ehz()
+  Private Shared _Resources As String() = ReloadResources()
 
   Private Shared WithEvents _LocalizationBase As RenraRia.Localization.LanguageResourceBase
   Private Shared _CurrentCultureName As String
@@ -136,10 +136,10 @@ Partial Public Class View
   Private mv_bDragFolder As Boolean
   Private mv_dragBoxFromMouseDown As Rectangle
   Private _SortNameSave As String
-  Private mv_ListViewIndexCompare As hu
+  Private mv_ListViewIndexCompare As ListViewItemComparer
   Private _OwnPropertyDialog As Boolean
-  Private _SubInfoMessage As hy
-  Private _DelegateRefreshHelper As id
+  Private _SubInfoMessage As DelegateWithParamString
+  Private _DelegateRefreshHelper As DelegateWithParamInteger
   Private _IOWatcherStateSave As Boolean
   Private _IOWatcherSuspendCount As Integer
   Private disposedValue As Boolean
