@@ -20,7 +20,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites : Inherits UserControl : I
 
     Private _UnderlyingNode As TreeNode
 
-    Private Sub _SetDragPos(dragPos As DragFeedbackOutArea)
+    Private Sub _SetDragPos(dragPos As DropPosition)
 
         _DragPos = dragPos
 
@@ -31,7 +31,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites : Inherits UserControl : I
                 With myDragWindow
 
                     Select Case dragPos
-                        Case DragFeedbackOutArea.Nothing
+                        Case DropPosition.Nothing
                             .InfoPanel.BackgroundImage = Nothing
                             .InfoPanelVisible = False
                         Case Else
@@ -55,7 +55,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites : Inherits UserControl : I
         Select Case System.Windows.Forms.Control.MouseButtons
             Case System.Windows.Forms.MouseButtons.None
             Case Else
-                _SetDragPos(DragFeedbackOutArea.Nothing)
+                _SetDragPos(DropPosition.Nothing)
         End Select
     End Sub
 
@@ -133,7 +133,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites : Inherits UserControl : I
                     Using myWPDragWindow As New WPDragWindowEventArgs(mySimpleTreeView2, True, myDragImage, myDragWindowRegions)
 
                         Try
-                            _SetDragPos(DragFeedbackOutArea.Down)
+                            _SetDragPos(DropPosition.Down)
                             Dim myDataObject As New DataObject()
                             ' Node payloads are stored under the type's FullName, which is what
                             ' TestDragFeature searches myFormats for. Only TreeViewNode and
@@ -183,14 +183,14 @@ Partial Public Class VelmeLixWithCategorizedFavorites : Inherits UserControl : I
         End With
         ' DragEnter also switches to owner drawing for drags that started outside this tree.
         ' DragLeave switches back.
-        _SetDragPos(DragFeedbackOutArea.Down)
+        _SetDragPos(DropPosition.Down)
 
         TestDragFeature(DirectCast(sender, TreeView), e)
     End Sub
 
     Private Sub _Favorites_DragLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles Favorites.DragLeave
 
-        _SetDragPos(DragFeedbackOutArea.Nothing)
+        _SetDragPos(DropPosition.Nothing)
 
         DirectCast(sender, TreeView).DrawMode = TreeViewDrawMode.Normal
     End Sub
@@ -254,26 +254,26 @@ Partial Public Class VelmeLixWithCategorizedFavorites : Inherits UserControl : I
                         ' _SetDragPos is only called on a change, so the info panel image is not
                         ' reassigned on every DragOver.
                         Select Case _DragPos
-                            Case DragFeedbackOutArea.Down
+                            Case DropPosition.Down
                             Case Else
-                                _SetDragPos(DragFeedbackOutArea.Down)
+                                _SetDragPos(DropPosition.Down)
                         End Select
                     Else
                         Select Case _DragPos
-                            Case DragFeedbackOutArea.Right
+                            Case DropPosition.Right
                             Case Else
-                                _SetDragPos(DragFeedbackOutArea.Right)
+                                _SetDragPos(DropPosition.Right)
                         End Select
                     End If
                 Else
                     Select Case _DragPos
-                        Case DragFeedbackOutArea.Down
+                        Case DropPosition.Down
                         Case Else
-                            _SetDragPos(DragFeedbackOutArea.Down)
+                            _SetDragPos(DropPosition.Down)
                     End Select
                 End If
             Else
-                _SetDragPos(DragFeedbackOutArea.Nothing)
+                _SetDragPos(DropPosition.Nothing)
             End If
 
             Try

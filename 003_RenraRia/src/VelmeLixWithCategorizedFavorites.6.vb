@@ -54,10 +54,10 @@ Partial Public Class VelmeLixWithCategorizedFavorites
             Select Case e.Effect
                 Case DragDropEffects.Copy
                     Select Case _DragPos
-                        Case enuDragPos.[Nothing]
+                        Case DropPosition.[Nothing]
                             e.Effect = DragDropEffects.None
 
-                        Case enuDragPos.Down
+                        Case DropPosition.Down
                             ' Cannot add sibling as first item under root-node
                             If TypeOf objDestinationNode Is clsCategory Then
                                 e.Effect = DragDropEffects.None
@@ -142,7 +142,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                                 MarkURL(objDestinationCategoryNode)
                             End If
 
-                        Case enuDragPos.Right
+                        Case DropPosition.Right
                             Dim intCategoryIndex As Integer = objDestinationCategoryNode.Index
                             ' Add favorite to root-node
                             If intCategoryIndex = 0 Then
@@ -224,10 +224,10 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                     End If
 
                     Select Case _DragPos
-                        Case enuDragPos.[Nothing]
+                        Case DropPosition.[Nothing]
                             e.Effect = DragDropEffects.None
 
-                        Case enuDragPos.Down
+                        Case DropPosition.Down
                             ' Cannot add sibling as first item under root-node
                             If TypeOf objDestinationNode Is clsCategory Then
                                 e.Effect = DragDropEffects.None
@@ -340,7 +340,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                                 MarkURL(objDestinationCategoryNode)
                             End If
 
-                        Case enuDragPos.Right
+                        Case DropPosition.Right
                             Dim intCategoryIndex As Integer = objDestinationCategoryNode.Index
                             ' Add favorite to root-node
                             If intCategoryIndex = 0 Then

@@ -10,7 +10,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
 #Region "Eigene Delegates"
     Public Delegate Sub DataChangedEventHandler(ByVal sender As Control)
 
-    Public Delegate Sub FavoritesChangedEventHandler(ByVal sender As Control, ByVal section As Section)
+    Public Delegate Sub FavoritesChangedEventHandler(ByVal sender As Control, ByVal section As INI.Section)
 
     Public Delegate Sub SearchButtonClickEventHandler(ByVal sender As Control, ByVal e As EventArgs)
 
@@ -53,7 +53,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
     ' Klassen für TreeView nodes, welche die Daten repräsentieren.
 #Region "Stichwörter"
     Protected Class TreeNodeKeyword : Inherits WPCheckTreeView.WPTreeNodeCheckEx
-        Public INIKey As Key = Nothing
+        Public INIKey As INI.Key = Nothing
 
         Public Sub New()
         End Sub
@@ -70,7 +70,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
 
 #Region "Kategorien"
     Protected Class TreeNodeCategory : Inherits WPCheckTreeView.WPTreeNodeCheckEx
-        Public INISection As Section = Nothing
+        Public INISection As INI.Section = Nothing
 
         Public Sub New()
             ' Wird für temporäre Nodes verwendet.

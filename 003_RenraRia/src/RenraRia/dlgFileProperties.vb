@@ -306,16 +306,16 @@ Partial Public Class dlgFileProperties
     Private _Digits As Integer
   End Class
   Private Class _BruchValue : Inherits _BaseValue
-    Public Property Value() As Types.Bruch
+    Public Property Value() As RenraRia.Types.Bruch
       Get
         Return _Value
       End Get
-      Set(ByVal Val As Types.Bruch)
+      Set(ByVal Val As RenraRia.Types.Bruch)
         _Value = Val
       End Set
     End Property
 
-    Public Sub Add(ByVal Val As Types.Bruch)
+    Public Sub Add(ByVal Val As RenraRia.Types.Bruch)
       Count += 1
       Select Case Count
         Case 1 : _Value = Val : Exit Sub
@@ -338,7 +338,7 @@ Partial Public Class dlgFileProperties
       _Prefix = Prefix
       _Postfix = Postfix
     End Sub
-    Private _Value As Types.Bruch
+    Private _Value As RenraRia.Types.Bruch
     Private _Postfix, _Prefix As String
   End Class
   Private Class _DateValue : Inherits _BaseValue

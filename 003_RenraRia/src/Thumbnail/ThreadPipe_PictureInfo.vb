@@ -205,6 +205,55 @@ Public Class ThreadPipe_PictureInfo
         End If
     End Sub
 
+    ''' <summary>
+    ''' Liest das Bild der aktuellen Datei, füllt die Miniatur und die Basisdaten der PictureInfo
+    ''' und meldet sie mit InfoReady (oder Error); danach wird die Datei aus dem Cache genommen.
+    ''' </summary>
+    Protected Overrides Sub DoTask()
+        Dim fi As RenraRia.File.FileInfo = _FileInfo
+        If fi Is Nothing Then Exit Sub
+        Dim info As PictureInfo = _GetPictureInfo(fi.FullName)
+        If info Is Nothing Then
+            info = New PictureInfo(fi)
+            _PictureInfoAdd(fi.FullName, info)
+        End If
+        Try
+            If Not RenraRia.Picture.Picture.TestFileType(fi.FullName) Then
+                RaiseEvent [Error](fi.FullName, _Index, _oGUID, ErrCode.FileNotSupported, info)
+                Exit Sub
+            End If
+            Using pic As New RenraRia.Picture.Picture(fi.FullName, True, False)
+                With info.DBThumb
+                    .Width = pic.Width
+                    .Height = pic.Height
+                    .PixelCount = CUInt(Math.Max(0L, CLng(pic.Width) * pic.Height))
+                    .HasExif = pic.HasExif()
+                    .HasIPTC = pic.HasIPTC()
+                    .HasXMP = pic.HasXMP()
+                    .HasICC = pic.HasICC()
+                    .HasXMPSideCar = pic.HasXMPSideCar()
+                    .Is3D = pic.Is3D
+                    Dim thumb As Image = pic.Thumbnail()
+                    If thumb Is Nothing AndAlso pic.Image IsNot Nothing AndAlso pic.Width > 0 AndAlso pic.Height > 0 Then
+                        Dim f As Double = Math.Min(1.0, 160.0 / Math.Max(pic.Width, pic.Height))
+                        thumb = pic.Image.GetThumbnailImage(Math.Max(1, CInt(pic.Width * f)), Math.Max(1, CInt(pic.Height * f)), _fcallback, _fcallbackData)
+                    End If
+                    .Image = thumb
+                End With
+            End Using
+            info.FileError = False
+            RaiseEvent InfoReady(fi, _Index, _oGUID, info)
+        Catch ex As IO.IOException
+            info.FileError = True
+            RaiseEvent [Error](fi.FullName, _Index, _oGUID, ErrCode.FileInUse, info)
+        Catch ex As Exception
+            info.FileError = True
+            RaiseEvent [Error](fi.FullName, _Index, _oGUID, ErrCode.Error, info)
+        Finally
+            If _CacheRemove IsNot Nothing Then _CacheRemove(fi.FullName, _oGUID)
+        End Try
+    End Sub
+
     Private Function ThumbnailAbortCallback() As Boolean
         Return True
 

@@ -92,7 +92,7 @@ Partial Public Class View
     End Function
 
     Private Sub InitDefaultColorMapping(ByRef brush() As Brush)
-        mv_ThumbEnum = [Enum].GetNames(GetType(LedColor)).Length
+        mv_ThumbEnum = [Enum].GetNames(GetType(ThumbEnum)).Length
         ReDim brush(mv_ThumbEnum + mv_SearchPattern.GetUpperBound(0))
 
         brush(0) = New Drawing2D.HatchBrush(Drawing2D.HatchStyle.DarkUpwardDiagonal, Color.White, Color.Yellow)

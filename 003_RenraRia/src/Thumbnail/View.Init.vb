@@ -121,17 +121,9 @@ Namespace Thumbnail
 #End Region
 
     ''' <summary>
-    ''' Zustand eines Dialogs, den die Ansicht öffnet (StartDialogAction/EndDialogAction)
+    ''' Pinsel aus InitDefaultColorMapping (die LEDs sind LedColor); die Pinsel der Suchmuster folgen danach
     ''' </summary>
-    Public Class DialogState
-      Public Action As Boolean
-      Public Flags As Integer
-    End Class
-
-    ''' <summary>
-    ''' Index der Pinsel aus InitDefaultColorMapping; die Pinsel der Suchmuster folgen danach
-    ''' </summary>
-    Private Enum LedColor
+    Private Enum ThumbEnum
       Text = 0
       NoThumb = 1
       Exif = 2
