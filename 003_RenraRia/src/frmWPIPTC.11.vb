@@ -127,11 +127,11 @@ Partial Public Class frmWPIPTC
     End Sub
 
     Private Sub mvsclLoad_Click(ByVal sender As Object, ByVal e As EventArgs) Handles tsbPicListLoad.Click, tsmFile_PictureListLoad.Click
-        c.d.ha.Load(mv_FileView, Nothing, Nothing, Nothing, False)
+        IxteRio.Forms.ImportImageListDialogs.Load(mv_FileView, Nothing, Nothing, Nothing, False)
     End Sub
 
     Private Sub mvsclSave_Click(ByVal sender As Object, ByVal e As EventArgs) Handles tsbPicListSave.Click, tsmFile_PictureListSave.Click
-        c.d.ha.Save(mv_FileView, Nothing, Nothing, Nothing, False, False, False)
+        IxteRio.Forms.ImportImageListDialogs.Save(mv_FileView, Nothing, Nothing, Nothing, False, False, False)
     End Sub
 
     ''' <summary>
