@@ -490,6 +490,17 @@ Partial Public Class FTPControl
         UpLoadFiles(CType(Files, RenraRia.File.FileInfo()))
     End Sub
 
+    ''' <summary>
+    ''' Die Dateien, die die Dateiansicht dem Menü mitgegeben hat (Tag), in den gewählten FTP-Ordner hochladen
+    ''' </summary>
+    Private Sub tsmFTPUpLoad_Click(sender As Object, e As EventArgs) Handles tsmFTPUpLoad.Click
+        Dim Files As RenraRia.File.FileInfo() = TryCast(tsmFTP.Tag, RenraRia.File.FileInfo())
+        If Files Is Nothing OrElse Files.Length = 0 Then Exit Sub
+        Dim UpLoad As New System.Threading.Thread(AddressOf UpLoadFileInfosThread) With {.IsBackground = True}
+        _ThreadPool.Add(UpLoad)
+        UpLoad.Start(Files)
+    End Sub
+
     Private Function GetSelectedNode() As TreeNode
         Return tvFTP.SelectedNode
     End Function

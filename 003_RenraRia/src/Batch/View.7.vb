@@ -192,7 +192,7 @@ Partial Public Class View
 
             lstView.EndUpdate()
             lstView.ResumeLayout()
-            FileIsChanged()
+            Dirty()
             lstView = Nothing
         End If
 
@@ -229,7 +229,7 @@ Partial Public Class View
             lb.EndUpdate()
             lb.ResumeLayout()
 
-            FileIsChanged()
+            Dirty()
             lb = Nothing
         Else
             RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(220), "",
@@ -273,7 +273,7 @@ Partial Public Class View
                         NewItem.Value = mv_txtValueSetBatchValue.Text
                         .Add(NewItem)
                     End With
-                    FileIsChanged()
+                    Dirty()
                 Finally
                     lb.EndUpdate()
                     lb.ResumeLayout()
@@ -377,7 +377,7 @@ Partial Public Class View
                     End With
                     .EndUpdate()
                     .ResumeLayout()
-                    FileIsChanged()
+                    Dirty()
                 End With
                 lbBatchWork = Nothing
             Else
@@ -483,7 +483,190 @@ Partial Public Class View
         End Select
     End Sub
 
+    Private Sub mv_txtBatchReplaceNewValue_KeyPress(sender As Object, e As KeyPressEventArgs) Handles mv_txtBatchReplaceNewValue.KeyPress
+        Select Case Asc(e.KeyChar)
+            Case 1
+                mv_txtBatchReplaceNewValue.SelectAll()
+                e.Handled = True
+            Case 37
+                If mv_AutoCompleteExifVars IsNot Nothing AndAlso mv_AutoCompleteExifVars.Active = False Then
+                    mv_AutoCompleteExifVars.Start(mv_txtBatchReplaceNewValue.FindForm, mv_txtBatchReplaceNewValue, True)
+                End If
+        End Select
+    End Sub
+
 #End Region
+
+#Region "Variables, copyright and edit of the work list"
+    Private Sub mv_btnBatchReplaceSearchCopyright_Click(sender As Object, e As EventArgs) Handles mv_btnBatchReplaceSearchCopyright.Click
+        RenraRia.Dialog.Routinen.Textbox.InsertValue(mv_txtBatchReplaceSearchValue, My.Resources.Strings_MessageBox(236))
+        mv_txtBatchReplaceSearchValue.Focus()
+    End Sub
+
+    Private Sub mv_btnBatchReplaceValueCopyright_Click(sender As Object, e As EventArgs) Handles mv_btnBatchReplaceValueCopyright.Click
+        RenraRia.Dialog.Routinen.Textbox.InsertValue(mv_txtBatchReplaceNewValue, My.Resources.Strings_MessageBox(236))
+        mv_txtBatchReplaceNewValue.Focus()
+    End Sub
+
+    ''' <summary>
+    ''' Die Liste der Exif-Variablen für das Wertfeld öffnen (wie die Eingabe von %)
+    ''' </summary>
+    Private Sub mv_cmdValueSetVariable_Click(sender As Object, e As EventArgs) Handles mv_cmdValueSetVariable.Click
+        If mv_AutoCompleteExifVars IsNot Nothing AndAlso mv_AutoCompleteExifVars.Active = False Then
+            mv_AutoCompleteExifVars.Start(mv_txtValueSetBatchValue.FindForm, mv_txtValueSetBatchValue, True)
+        End If
+    End Sub
+
+    Private Sub mv_cmdBatchReplaceVariable_Click(sender As Object, e As EventArgs) Handles mv_cmdBatchReplaceVariable.Click
+        If mv_AutoCompleteExifVars IsNot Nothing AndAlso mv_AutoCompleteExifVars.Active = False Then
+            mv_AutoCompleteExifVars.Start(mv_txtBatchReplaceNewValue.FindForm, mv_txtBatchReplaceNewValue, True)
+        End If
+    End Sub
+
+    Private Sub mv_lstValueSetBatchVariable_Click(sender As Object, e As EventArgs) Handles mv_lstValueSetBatchVariable.Click
+        If mv_lstValueSetBatchVariable.SelectedIndex > -1 Then mv_txtValueSetBatchValue.Focus()
+    End Sub
+
+    Private Sub mv_lstBatchReplaceVariable_Click(sender As Object, e As EventArgs) Handles mv_lstBatchReplaceVariable.Click
+        If mv_lstBatchReplaceVariable.SelectedIndex > -1 Then mv_txtBatchReplaceSearchValue.Focus()
+    End Sub
+
+    ''' <summary>
+    ''' Den einen gewählten Eintrag der Arbeitsliste ersetzen, wenn er von der angegebenen Art ist
+    ''' </summary>
+    Private Function ReplaceSelectedWork(ByVal NewItem As BatchListItem) As Boolean
+        With mv_lstBatchWork
+            If .SelectedIndices.Count <> 1 OrElse .SelectedItem Is Nothing OrElse .SelectedItem.GetType IsNot NewItem.GetType Then
+                RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(233), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
+                Return False
+            End If
+            Dim Index As Integer = .SelectedIndex
+            .BeginUpdate()
+            .Items(Index) = NewItem
+            .EndUpdate()
+        End With
+        Dirty()
+        Return True
+    End Function
+
+    Private Sub mv_cmdValueSetBatchEdit_Click(sender As Object, e As EventArgs) Handles mv_cmdValueSetBatchEdit.Click
+        If mv_lstValueSetBatchMetaType.SelectedIndex < 0 OrElse mv_lstValueSetBatchVariable.SelectedIndex < 0 Then
+            RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(233), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
+            Exit Sub
+        End If
+        Dim NewItem As New ValueSet
+        NewItem.MetaType = CType(mv_lstValueSetBatchMetaType.SelectedIndex, MetaType)
+        NewItem.Variable = mv_lstValueSetBatchVariable.SelectedItem.ToString
+        NewItem.Value = mv_txtValueSetBatchValue.Text
+        ReplaceSelectedWork(NewItem)
+    End Sub
+
+    Private Sub mv_cmdBatchReplaceEdit_Click(sender As Object, e As EventArgs) Handles mv_cmdBatchReplaceEdit.Click
+        If mv_lstBatchReplaceMetaType.SelectedIndex < 0 OrElse mv_lstBatchReplaceVariable.SelectedIndex < 0 Then
+            RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(233), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
+            Exit Sub
+        End If
+        Dim Search As String()
+        If mv_lstBatchReplaceSearchValue.Items.Count = 0 Then
+            Search = New String() {mv_txtBatchReplaceSearchValue.Text}
+        Else
+            Search = mv_lstBatchReplaceSearchValue.Items.Cast(Of Object).Select(Function(o) CStr(o)).ToArray
+        End If
+        Dim NewItem As New ValueReplace
+        NewItem.MetaType = CType(mv_lstBatchReplaceMetaType.SelectedIndex, MetaType)
+        NewItem.Variable = mv_lstBatchReplaceVariable.SelectedItem.ToString
+        NewItem.SearchValue = Search
+        NewItem.ReplaceValue = mv_txtBatchReplaceNewValue.Text
+        ReplaceSelectedWork(NewItem)
+    End Sub
+
+    Private Function XMPItemFromControls(ByVal Index As Integer) As TransferXMP
+        Dim NewItem As New TransferXMP
+        NewItem.XMP = DirectCast(mv_lstBatchXMPActionVariable.Items(Index), ListTranslateItem).Name
+        NewItem.Action = CType(Math.Max(0, mv_lstBatchXMPActionType.SelectedIndex), XMPAction)
+        Return NewItem
+    End Function
+
+    Private Sub mv_cmdBatchXMPActionAdd_Click(sender As Object, e As EventArgs) Handles mv_cmdBatchXMPActionAdd.Click
+        If mv_lstBatchXMPActionVariable.SelectedIndices.Count = 0 OrElse mv_lstBatchXMPActionType.SelectedIndex < 0 Then
+            RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(233), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
+            Exit Sub
+        End If
+        With mv_lstBatchWork
+            .BeginUpdate()
+            For Each Index As Integer In mv_lstBatchXMPActionVariable.SelectedIndices
+                .Items.Add(XMPItemFromControls(Index))
+            Next
+            .EndUpdate()
+        End With
+        Dirty()
+    End Sub
+
+    Private Sub mv_cmdBatchXMPActionEdit_Click(sender As Object, e As EventArgs) Handles mv_cmdBatchXMPActionEdit.Click
+        If mv_lstBatchXMPActionVariable.SelectedIndex < 0 OrElse mv_lstBatchXMPActionType.SelectedIndex < 0 Then
+            RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(233), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
+            Exit Sub
+        End If
+        ReplaceSelectedWork(XMPItemFromControls(mv_lstBatchXMPActionVariable.SelectedIndex))
+    End Sub
+
+    Private Function MiscItemFromControls() As Misc
+        Dim NewItem As New Misc
+        NewItem.Action = CType([Enum].Parse(GetType(MiscAction), DirectCast(mv_lstBatchMiscAction.SelectedItem, ListTranslateItem).Name), MiscAction)
+        NewItem.Value = mv_txtBatchMiscValue.Text
+        Return NewItem
+    End Function
+
+    Private Sub mv_btnBatchMiscAdd_Click(sender As Object, e As EventArgs) Handles mv_btnBatchMiscAdd.Click
+        If mv_lstBatchMiscAction.SelectedIndex < 0 Then
+            RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(233), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
+            Exit Sub
+        End If
+        mv_lstBatchWork.Items.Add(MiscItemFromControls())
+        Dirty()
+    End Sub
+
+    Private Sub mv_btnBatchMiscEdit_Click(sender As Object, e As EventArgs) Handles mv_btnBatchMiscEdit.Click
+        If mv_lstBatchMiscAction.SelectedIndex < 0 Then
+            RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(233), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
+            Exit Sub
+        End If
+        ReplaceSelectedWork(MiscItemFromControls())
+    End Sub
+
+    ''' <summary>
+    ''' Die Arbeitsliste auf die gewählten Bilder anwenden
+    ''' </summary>
+    Private Sub mv_cmdAction_Click(sender As Object, e As EventArgs) Handles mv_cmdAction.Click
+        Run()
+    End Sub
+#End Region
+
+#Region "Settings of the batch INI follow the property file"
+    Private Sub _PropertyFile_AutoLoadModified(sender As INI.FileBase, e As INI.INIEventArgs) Handles _PropertyFile.AutoLoadModified
+        If mv_INI IsNot Nothing Then mv_INI.AutoLoad = sender.AutoLoad
+    End Sub
+
+    Private Sub _PropertyFile_AutoSaveModified(sender As INI.FileBase, e As INI.INIEventArgs) Handles _PropertyFile.AutoSaveModified
+        If mv_INI IsNot Nothing Then mv_INI.AutoSave = sender.AutoSave
+    End Sub
+
+    Private Sub _PropertyFile_AutoSaveIntervalModified(sender As INI.FileBase, e As INI.INIEventArgs) Handles _PropertyFile.AutoSaveIntervalModified
+        If mv_INI IsNot Nothing Then mv_INI.SaveInterval = sender.SaveInterval
+    End Sub
+
+    ''' <summary>
+    ''' Die Batch-Datei wurde neu eingelesen: die Liste der Profile neu füllen
+    ''' </summary>
+    Private Sub mv_INI_AutoLoaded(sender As INI.FileBase, e As INI.INIEventArgs) Handles mv_INI.AutoLoaded
+        With mv_lstBatchSectionList
+            .Items.Clear()
+            .Items.AddRange(CType(sender.Sections(VariantType.Array Or VariantType.String), String()))
+            If .Items.Count > 0 Then .Items.RemoveAt(0)
+        End With
+    End Sub
+#End Region
+
 #Region "Resources"
 
 #End Region

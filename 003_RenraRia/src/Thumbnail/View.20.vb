@@ -255,6 +255,17 @@ Partial Public Class View
         _DlgSearch.Dispose()
         _DlgSearch = Nothing
     End Sub
+    ''' <summary>
+    ''' Suche während der Eingabe: die fokussierte Datei bleibt, solange ihr Name den Text enthält, sonst die nächste passende
+    ''' </summary>
+    Private Sub SearchDialogSearchText(ByVal SearchText As String) Handles _DlgSearch.SearchText
+        If String.IsNullOrEmpty(SearchText) Then Exit Sub
+        Dim p_Item As ListViewItem = mv_FileView.FocusedItem
+        If p_Item IsNot Nothing AndAlso p_Item.Index < _ListViewItems.Count AndAlso
+           _ListViewItems(p_Item.Index).Name.IndexOf(SearchText, StringComparison.OrdinalIgnoreCase) > -1 Then Exit Sub
+        SearchDialogSearch(SearchText, True)
+    End Sub
+
     Private Sub SearchDialogSearch(ByVal SearchText As String, ByVal Forward As Boolean) Handles _DlgSearch.Search
         If (String.IsNullOrEmpty(SearchText) = False) Then
             Dim p_Item As ListViewItem = mv_FileView.FocusedItem

@@ -91,7 +91,7 @@ jmpContinue:
         End Try
     End Sub
 
-    Private Sub SetBasicReady()
+    Private Sub SetBasicReady() Handles mv_ThumbManager.PictureBasicReady
         _bBasicReady = True
     End Sub
 
