@@ -119,7 +119,7 @@ Namespace RenraRia.Mail
         ''' Schreibt die Mail-Datei, wie das Mail-Werkzeug sie liest
         ''' </summary>
         Public Sub WriteMailFile(ByVal FileName As String, ByVal Subject As String, ByVal Body As String)
-            Dim oINI As New INI.File(AppFunctions.INIKey)
+            Dim oINI As New INI.FileBase()
             AddSection(oINI, "To", _To)
             AddSection(oINI, "CC", _CC)
             AddSection(oINI, "BCC", _BCC)
@@ -139,7 +139,7 @@ Namespace RenraRia.Mail
             oINI.SaveAs(FileName)
         End Sub
 
-        Private Shared Sub AddSection(ByVal oINI As INI.File, ByVal Name As String, ByVal Items As List(Of KeyValuePair(Of String, String)))
+        Private Shared Sub AddSection(ByVal oINI As INI.FileBase, ByVal Name As String, ByVal Items As List(Of KeyValuePair(Of String, String)))
             If Items.Count = 0 Then Return
             oINI.SectionAdd(Name, True)
             With oINI.Item(Name, True)
