@@ -257,7 +257,7 @@ Public Class clsDateiVerbinder
                 If Not Show Is Nothing AndAlso Show.Visible Then
                     Show.Dispose()
                     Show = Nothing
-                    DirectCast(mv_ToolZeile.Items(Encoding.UTF8.GetString(New Byte() {&H5C, &H75, &H6E, &H73, &H69, &H63, &H68, &H74, &H62, &H61, &H72, &H5C, &H42, &H65, &H6E, &H75, &H74, &H7A, &H65, &H72})), ToolStripButton).Checked = False
+                    DirectCast(mv_ToolZeile.Items(Encoding.UTF8.GetString(New Byte() {&H53, &H68, &H6F, &H77})), ToolStripButton).Checked = False
                 End If
                 Dirty = False
                 CloseFile(_oFile)
@@ -733,7 +733,7 @@ Public Class clsDateiVerbinder
             State.Flags = Show.WindowState
             Try
                 Show.Hide()
-                DirectCast(mv_ToolZeile.Items(Encoding.UTF8.GetString(New Byte() {&H42, &H65, &H6E, &H75, &H74, &H7A, &H65, &H72})), ToolStripButton).Checked = False
+                DirectCast(mv_ToolZeile.Items(Encoding.UTF8.GetString(New Byte() {&H53, &H68, &H6F, &H77})), ToolStripButton).Checked = False
             Catch
             End Try
         End If
@@ -935,7 +935,7 @@ Public Class clsDateiVerbinder
     End Sub
 
     Private Sub View_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Show.FormClosed
-        DirectCast(mv_ToolZeile.Items(Encoding.UTF8.GetString(New Byte() {&H56, &H69, &H65, &H77})), ToolStripButton).Checked = False
+        DirectCast(mv_ToolZeile.Items(Encoding.UTF8.GetString(New Byte() {&H53, &H68, &H6F, &H77})), ToolStripButton).Checked = False
         Show = Nothing
     End Sub
 

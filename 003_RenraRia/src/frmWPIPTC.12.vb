@@ -9,7 +9,7 @@ Partial Public Class frmWPIPTC
     Implements ILocalizationResource
 
 #Region "Import GPS Track"
-    Private Sub ImportGPSTrack_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub ImportGPSTrack_Click(sender As System.Object, e As System.EventArgs) Handles tsbGPSImport.Click, tsbGPXImport.Click
         Using dlg As New dlgGPSTracksImport
 
             dlg.ShowDialog(Me)
@@ -31,7 +31,7 @@ Partial Public Class frmWPIPTC
         End Using
     End Sub
 
-    Private Sub ShowCountryStringsMenuItem(sender As System.Object, e As System.EventArgs)
+    Private Sub ShowCountryStringsMenuItem(sender As System.Object, e As System.EventArgs) Handles HilfeToolStripMenuItem.DropDownOpening
 
         Dim CtrlKey As Boolean = ((System.Windows.Forms.Control.ModifierKeys And Keys.Control) <> Nothing)
 
@@ -138,7 +138,7 @@ Partial Public Class frmWPIPTC
 
 #Region "Drucken"
 
-    Private Sub Print_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub Print_Click(sender As System.Object, e As System.EventArgs) Handles tsmPrint.Click
         If _PrintDialog Is Nothing OrElse _PrintDialog.IsDisposed Then
             _PrintDialog = New frmPrint
         End If
@@ -153,7 +153,7 @@ Partial Public Class frmWPIPTC
         End If
     End Sub
 
-    Private Sub tsbPrintEx_ButtonClick(sender As System.Object, e As System.EventArgs)
+    Private Sub tsbPrintEx_ButtonClick(sender As System.Object, e As System.EventArgs) Handles tsbPrintEx.ButtonClick
         If tsbPrintEx.Tag Is Nothing OrElse tsbPrintEx.Tag Is tsbPrintSimple Then 'Print
             tsmPrint.PerformClick()
             Exit Sub
@@ -170,7 +170,7 @@ Partial Public Class frmWPIPTC
         End If
     End Sub
 
-    Private Sub PrintSimple_Click(sender As Object, e As EventArgs)
+    Private Sub PrintSimple_Click(sender As Object, e As EventArgs) Handles tsbPrintSimple.Click
         tsbPrintEx.Tag = sender
         With CType(sender, ToolStripMenuItem)
             tsbPrintEx.Image = .Image
@@ -180,7 +180,7 @@ Partial Public Class frmWPIPTC
         tsmPrint.PerformClick()
     End Sub
 
-    Private Sub PrintFavoriteTemplate_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub PrintFavoriteTemplate_Click(sender As System.Object, e As System.EventArgs) Handles tsmPrintFavoriteTemplate.Click
         Dim NewForm As Boolean = False
         tsbPrintEx.Tag = sender
         With CType(sender, ToolStripMenuItem)
@@ -213,7 +213,7 @@ Partial Public Class frmWPIPTC
         End If
     End Sub
 
-    Private Sub PrintTemplate_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub PrintTemplate_Click(sender As System.Object, e As System.EventArgs) Handles tsmPrintTemplate.Click
         tsbPrintEx.Tag = sender
         With CType(sender, ToolStripMenuItem)
             tsbPrintEx.Image = .Image
@@ -245,7 +245,7 @@ Partial Public Class frmWPIPTC
 
 #Region "Patch EXIF"
 
-    Private Sub PatchExif_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub PatchExif_Click(sender As System.Object, e As System.EventArgs) Handles tsbPatchExif.Click
         Dim frmPatch As New PatchExif(mv_FileView)
         frmPatch.Show(Me)
     End Sub
@@ -253,7 +253,7 @@ Partial Public Class frmWPIPTC
 #End Region
 
 #Region "Fotobearbeitung"
-    Private Sub WorkImage_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub WorkImage_Click(sender As System.Object, e As System.EventArgs) Handles tsbWorkPicture.Click
         If mv_Verbinder.Picture Is Nothing Then Exit Sub
 
         If _DlgWork Is Nothing OrElse _DlgWork.IsDisposed Then
@@ -264,7 +264,7 @@ Partial Public Class frmWPIPTC
         _DlgWork.Picture = mv_Verbinder.Picture
     End Sub
 
-    Private Sub WorkImageMenu_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub WorkImageMenu_Click(sender As System.Object, e As System.EventArgs) Handles tsmWorkImage.Click
         tsbWorkPicture.PerformClick()
     End Sub
 
@@ -290,7 +290,7 @@ Partial Public Class frmWPIPTC
 #End Region
 
 #Region "TabPageControl"
-    Private Sub TabPageControl_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub TabPageControl_Click(sender As System.Object, e As System.EventArgs) Handles mnuExpertMode.Click
         With CType(sender, ToolStripMenuItem)
             If .Checked = False Then
                 .BackColor = Color.Maroon
@@ -331,7 +331,7 @@ Partial Public Class frmWPIPTC
 
 #Region "Structure"
 
-    Private Sub Structure_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub Structure_Click(sender As System.Object, e As System.EventArgs) Handles tsmImageInfoDump.Click
         If mv_Verbinder.Picture Is Nothing Then Exit Sub
 
         With mv_Verbinder.Picture
@@ -348,7 +348,7 @@ Partial Public Class frmWPIPTC
 #End Region
 
 #Region "Colorinfo"
-    Private Sub ColorInfo_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub ColorInfo_Click(sender As System.Object, e As System.EventArgs) Handles tsmHistogram.Click
         If mv_Verbinder.Picture Is Nothing Then Exit Sub
 
         With mv_Verbinder.Picture

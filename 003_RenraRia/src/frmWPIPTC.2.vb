@@ -37,7 +37,7 @@ Partial Public Class frmWPIPTC
     ''' Funktion welche die entsprechende Stringresourcen aus dem SubProject zurückgibt
     ''' </summary>
     ''' <remarks>Muss deklariert werden!</remarks>
-    Private Shared _Resources() As String = GetResources()
+    Private Shared _Resources() As String = LoadResources()
 
     Public Shared Sub test()
         Static csi As String

@@ -407,7 +407,7 @@ Partial Public Class frmWPIPTC
             mv_WindowsINIT = New RenraRia.Initialization.InitClasses(Me, AppFunctions.PropertyFile(), "WPService", ToolStripManager)
 
             _DlgStart.SetState(_Resources(9)) ' [Eigenschaften-Klasse wird initialisiert...]
-            Eigenschaften.PropertyFile = AppFunctions.PropertyFile()
+            c.g.LensDataSettings.PropertyFile = AppFunctions.PropertyFile()
 
             _DlgStart.SetState(_Resources(10)) ' [ContextMenu wird eingebunden...]
             mv_ContextMenu = New RenraRia.ContextMenu.EditContextMenu(Nothing)
@@ -591,7 +591,7 @@ Partial Public Class frmWPIPTC
                 _DlgStart.SetState(_Resources(21)) ' [Letzte Ansicht wird geladen...]
 
                 Dim sOrdner As String = Nothing
-                Dim sCmdLine As String() = ExpandCommandLine(sOrdner)
+                Dim sCmdLine As String() = AnalyseArguments(sOrdner)
 
                 If Directory.Exists(sCmdLine(0)) Then
                     _FastDirectory = True
@@ -603,7 +603,7 @@ Partial Public Class frmWPIPTC
                     ViewFolder.SelectPath(sCmdLine(0), False)
                 Else
                     If File.Exists(sCmdLine(0)) Then
-                        sCmdLine = AddFileNames(sCmdLine, mv_FileView.FilePattern)
+                        sCmdLine = FilterPatternArguments(sCmdLine, mv_FileView.FilePattern)
                         If sCmdLine.Length > 0 Then
                             Show()
                             If Not (SplitFile.Panel1Collapsed = True) Then
@@ -628,7 +628,7 @@ Partial Public Class frmWPIPTC
                                 _DlgStart = Nothing
                             End Try
 
-                            sCmdLine = ExpandCommandLine(Nothing)
+                            sCmdLine = AnalyseArguments(Nothing)
                             Dim Uebergabe As Boolean = True
 
                             Select Case Path.GetFileName(sCmdLine(0)).ToLower

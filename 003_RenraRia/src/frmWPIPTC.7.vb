@@ -34,7 +34,7 @@ Partial Public Class frmWPIPTC
     AutomatischesSpeichernToolStripMenuItem.Checked = cmdSaveWithOutAsk.Checked
   End Sub
 
-  Private Sub AutomatischesSpeichernToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+  Private Sub AutomatischesSpeichernToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles AutomatischesSpeichernToolStripMenuItem.Click
     cmdSaveWithOutAsk.PerformClick()
   End Sub
 
@@ -210,7 +210,7 @@ Partial Public Class frmWPIPTC
 
 #Region "Convert"
 
-  Private Sub tsmConvert_Click(ByVal sender As Object, ByVal e As EventArgs)
+  Private Sub tsmConvert_Click(ByVal sender As Object, ByVal e As EventArgs) Handles tsmConvert.Click
     tsbConvert.Tag = tsmConvert
     tsbConvert.Image = tsmConvert.Image
     tsbConvert.HideDropDown()
@@ -257,7 +257,7 @@ Partial Public Class frmWPIPTC
     Dim Prog As dlgProgress, ProgStep As Integer, ProgMax As Integer
     Prog =
       New dlgProgress(
-        CreateConvertJob(New ParameterizedThreadStart(AddressOf ConvertFilesThread), SaveWork, SelectedFiles,
+        ConvertPicture(New ParameterizedThreadStart(AddressOf ConvertFilesProc), SaveWork, SelectedFiles,
                          SaveDestination, ProgStep, ProgMax),
         _Resources(67), ProgStep, ProgMax, ToolIPTC.Renderer)
     Prog.Show()

@@ -7,7 +7,7 @@ Partial Public Class frmWPIPTC
     Inherits System.Windows.Forms.Form
     Implements RenraRia.Localization.ILocalizationResource
 
-    Private Sub tsbConvertAllSelected_MenuItemClick(sender As Object, e As System.EventArgs)
+    Private Sub tsbConvertAllSelected_MenuItemClick(sender As Object, e As System.EventArgs) Handles tsmConvertTo.Click
         Dim files() As RenraRia.File.FileInfo
 
         ' Tag anpassen
@@ -122,7 +122,7 @@ Partial Public Class frmWPIPTC
         DlgProg.Show()
     End Sub
 
-    Private Sub tsbConvertAllSelectedHierarchical_MenuItemClick(sender As Object, e As System.EventArgs)
+    Private Sub tsbConvertAllSelectedHierarchical_MenuItemClick(sender As Object, e As System.EventArgs) Handles tsmConvertToHierarchical.Click
         Dim files() As RenraRia.File.FileInfo
 
         ' Tag anpassen
@@ -256,7 +256,7 @@ Partial Public Class frmWPIPTC
         DlgProg.Show()
     End Sub
 
-    Private Sub tsbConvert_ButtonClick(sender As Object, e As System.EventArgs)
+    Private Sub tsbConvert_ButtonClick(sender As Object, e As System.EventArgs) Handles tsbConvert.ButtonClick
         Dim TSItem As ToolStripMenuItem
 
         If tsbConvert.Tag Is Nothing Then
@@ -279,7 +279,7 @@ Partial Public Class frmWPIPTC
         ThreadString.CurrentCulture = My.Application.Culture
         ThreadString.Priority = ThreadPriority.Highest
         Count = Files.Length
-        ConvertPicture = New ThreadPar With {
+        ConvertPicture = New ConvertProgressParameter With {
             .Parameter = Files,
             .Thread = ThreadString,
             .Count = Count,
@@ -309,7 +309,7 @@ Partial Public Class frmWPIPTC
         Me.SpeichernUnterToolStripMenuItem.PerformClick()
     End Sub
 
-    Private Sub mSaveAs_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub mSaveAs_Click(sender As System.Object, e As System.EventArgs) Handles SpeichernUnterToolStripMenuItem.Click, tsbSaveAs.Click
         Static ExportDir As String = Nothing
 
         Dim curFile As RenraRia.File.FileInfo = mv_Verbinder.File

@@ -108,7 +108,7 @@ Partial Public Class frmWPIPTC
         End Using
     End Sub
 
-    Private Sub ResetWindows_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ResetWindows_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ResetDialogdarstellungToolStripMenuItem.Click
         mv_WindowsINIT.Reset()
         If mv_Verbinder.Show Is Nothing Then
             mv_Verbinder.Show = New ViewPicture(AppFunctions.PropertyFile())
@@ -122,7 +122,7 @@ Partial Public Class frmWPIPTC
         RenraRia.MessageBox.Message.Show(String.Format(_Resources(30), Environment.NewLine, My.Application.Info.AssemblyName), _Resources(29), RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
     End Sub
 
-    Private Sub RestoreWindows_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub RestoreWindows_Click(ByVal sender As Object, ByVal e As EventArgs) Handles DialogdarstellungWiederherstellenToolStripMenuItem.Click
         TabControl.SuspendLayout()
         TabControl.TabPages(0).SuspendLayout()
         mv_WindowsINIT.Restore()
@@ -131,10 +131,10 @@ Partial Public Class frmWPIPTC
         End If
         TabControl.TabPages(0).ResumeLayout()
         TabControl.ResumeLayout()
-        InitTabPage(TabControl.SelectedTab.Name)
+        TabPageSelected(TabControl.SelectedTab.Name)
     End Sub
 
-    Private Sub ImportProperties_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ImportProperties_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ExifDefinitionenToolStripMenuItem.Click
         Using dlg As New System.Windows.Forms.OpenFileDialog()
             Try
                 AddHandler dlg.HelpRequest, AddressOf OpenFileDialog_HelpRequest
@@ -206,11 +206,11 @@ Partial Public Class frmWPIPTC
         System.Windows.Forms.Help.ShowHelp(Me, HelpProvider.HelpNamespace, System.Windows.Forms.HelpNavigator.Topic, "")
     End Sub
 
-    Private Sub cmdExplore_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub cmdExplore_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cmdExplore.CheckedChanged
         SplitFile.Panel1Collapsed = Not cmdExplore.Checked
     End Sub
 
-    Private Sub frmWPIPTC_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub frmWPIPTC_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         Select Case e.KeyData
             Case System.Windows.Forms.Keys.Escape
                 If mv_Action Then
@@ -248,8 +248,8 @@ Partial Public Class frmWPIPTC
         cmdAbort.Select()
     End Sub
 
-    Private Sub frmWPIPTC_Shown(ByVal sender As Object, ByVal e As EventArgs)
-        InitTabPage(TabControl.SelectedTab.Name)
+    Private Sub frmWPIPTC_Shown(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Shown
+        TabPageSelected(TabControl.SelectedTab.Name)
         _ThreadDirectoryThread = New Thread(New ParameterizedThreadStart(AddressOf ThreadDirectory))
         _ThreadDirectoryThread.CurrentCulture = My.Application.Culture
         _ThreadDirectoryThread.Priority = ThreadPriority.Highest
@@ -279,7 +279,7 @@ Partial Public Class frmWPIPTC
         ViewFolder.Focus()
     End Sub
 
-    Private Sub CheckLicense(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub CheckLicense(ByVal sender As Object, ByVal e As EventArgs) Handles LizenzschlüsselEingebenToolStripMenuItem.Click
         If Not AppFunctions.LizenzDialog() Then
             If Not AppFunctions.CheckForWork(30) Then
                 Me.BeendenToolStripMenuItem.PerformClick()
@@ -287,7 +287,7 @@ Partial Public Class frmWPIPTC
         End If
     End Sub
 
-    Private Sub mnuOptions_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub mnuOptions_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuOptions.Click
         If (Control.ModifierKeys And (System.Windows.Forms.Keys.Shift Or System.Windows.Forms.Keys.Control)) = (System.Windows.Forms.Keys.Shift Or System.Windows.Forms.Keys.Control) Then
             AppFunctions.ProtocolSwitch(True)
             Return
@@ -362,7 +362,7 @@ Partial Public Class frmWPIPTC
         propertyINI = Nothing
     End Sub
 
-    Private Sub OpenOptions(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OpenOptions(ByVal sender As Object, ByVal e As EventArgs) Handles tsbOptionen.Click
         mnuOptions.PerformClick()
     End Sub
 

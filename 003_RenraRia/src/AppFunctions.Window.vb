@@ -1,0 +1,116 @@
+''' <summary>
+''' Die Programmfunktionen, die Teile des Hauptfensters halten: Lizenzdialog, FTP- und
+''' Kontakt-Ansicht, Dateigruppen, Autovervollständigen, IPTC-Favoriten und IPTC-Zeichensätze.
+''' </summary>
+Partial Public Module AppFunctions
+
+#Region "Lizenzdialog"
+
+    ''' <summary>
+    ''' Zeigt den Dialog zur Eingabe des Lizenzschlüssels und gibt True zurück, wenn der
+    ''' eingegebene Schlüssel angenommen wurde.
+    ''' </summary>
+    Public Function LizenzDialog() As Boolean
+        Using Dialog As New dlgLizenz(InstallDate)
+            If Dialog.ShowDialog() <> DialogResult.OK Then Return False
+            Return WPLicens.Licence.Register(Dialog.txtRegName.Text, Dialog.txtEMail.Text, Dialog.txtKey.Text)
+        End Using
+    End Function
+
+#End Region
+
+#Region "FTP- und Kontakt-Ansicht"
+
+    Private _FTPControl As FTPControl
+    Private _VCardControl As VCardControl
+
+    ''' <summary>Die FTP-Ansicht des Hauptfensters, Nothing solange sie nicht geladen ist.</summary>
+    Public ReadOnly Property FTPControl As FTPControl
+        Get
+            Return _FTPControl
+        End Get
+    End Property
+
+    ''' <summary>Legt die FTP-Ansicht an und setzt sie in die Registerkarte FTP des Hauptfensters.</summary>
+    Public Sub LoadFTPControl(ByVal Owner As frmWPIPTC)
+        If _FTPControl IsNot Nothing Then Return
+        _FTPControl = New FTPControl()
+        _FTPControl.Name = "FTPControl"
+        _FTPControl.Dock = DockStyle.Fill
+        Owner.TabPageFTP.Controls.Add(_FTPControl)
+    End Sub
+
+    Public Sub DisposeFTPControl()
+        If _FTPControl Is Nothing Then Return
+        _FTPControl.Dispose()
+        _FTPControl = Nothing
+    End Sub
+
+    ''' <summary>Die Kontakt-Ansicht des Hauptfensters, Nothing solange sie nicht geladen ist.</summary>
+    Public ReadOnly Property VCardControl As VCardControl
+        Get
+            Return _VCardControl
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Legt die Kontakt-Ansicht an und setzt sie in die Registerkarte Kontakt des Hauptfensters.
+    ''' </summary>
+    Public Sub LoadVCardControl(ByVal Owner As frmWPIPTC)
+        If _VCardControl IsNot Nothing Then Return
+        _VCardControl = New VCardControl()
+        _VCardControl.Name = "VCardControl"
+        _VCardControl.Dock = DockStyle.Fill
+        Owner.ContactToolStripContainer.ContentPanel.Controls.Add(_VCardControl)
+    End Sub
+
+    Public Sub DisposeVCardControl()
+        If _VCardControl Is Nothing Then Return
+        _VCardControl.Dispose()
+        _VCardControl = Nothing
+    End Sub
+
+#End Region
+
+#Region "Dateigruppen, Autovervollständigen, Favoriten"
+
+    Private _FileGroups As FileGroups
+
+    ''' <summary>Die Dateigruppen der Dateiansicht, beim ersten Aufruf angelegt.</summary>
+    Public Function FileGroups() As FileGroups
+        If _FileGroups Is Nothing Then _FileGroups = New FileGroups()
+        Return _FileGroups
+    End Function
+
+    ''' <summary>Die Wortliste zum Autovervollständigen der IPTC-Eingaben des Hauptfensters.</summary>
+    Public Property AutoComplete As AutoComplete
+
+    ''' <summary>Die Favoriten der IPTC-Eingaben des Hauptfensters.</summary>
+    Public Property IPTCFavorites As INI.Section
+
+#End Region
+
+#Region "IPTC-Zeichensätze"
+
+    Private _IPTCEscapeSequences As EscapeSequence()
+
+    ''' <summary>
+    ''' Die Zeichensätze der IPTC-Daten: die in den Einstellungen eingerichteten, sonst die
+    ''' Standardzeichensätze.
+    ''' </summary>
+    Public Function IPTCEscapeSequences() As EscapeSequence()
+        If _IPTCEscapeSequences Is Nothing Then
+            _IPTCEscapeSequences = PictureInfo.ReadSequences()
+            If _IPTCEscapeSequences.Length = 0 Then _IPTCEscapeSequences = RenraRia.Metadata.IPTC.DefaultEscapeSequences()
+        End If
+        Return _IPTCEscapeSequences
+    End Function
+
+    ''' <summary>Liest die IPTC-Zeichensätze beim nächsten Zugriff neu aus den Einstellungen.</summary>
+    Public Sub InitiateIPTCEscapeSequences()
+        _IPTCEscapeSequences = Nothing
+    End Sub
+
+#End Region
+
+End Module
