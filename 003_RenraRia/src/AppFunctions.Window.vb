@@ -21,11 +21,11 @@ Partial Public Module AppFunctions
 
 #Region "FTP- und Kontakt-Ansicht"
 
-    Private _FTPControl As FTPControl
-    Private _VCardControl As VCardControl
+    Private _FTPControl As Global.FTPControl
+    Private _VCardControl As Global.VCardControl
 
     ''' <summary>Die FTP-Ansicht des Hauptfensters, Nothing solange sie nicht geladen ist.</summary>
-    Public ReadOnly Property FTPControl As FTPControl
+    Public ReadOnly Property FTPControl As Global.FTPControl
         Get
             Return _FTPControl
         End Get
@@ -34,7 +34,7 @@ Partial Public Module AppFunctions
     ''' <summary>Legt die FTP-Ansicht an und setzt sie in die Registerkarte FTP des Hauptfensters.</summary>
     Public Sub LoadFTPControl(ByVal Owner As frmWPIPTC)
         If _FTPControl IsNot Nothing Then Return
-        _FTPControl = New FTPControl()
+        _FTPControl = New Global.FTPControl()
         _FTPControl.Name = "FTPControl"
         _FTPControl.Dock = DockStyle.Fill
         Owner.TabPageFTP.Controls.Add(_FTPControl)
@@ -47,7 +47,7 @@ Partial Public Module AppFunctions
     End Sub
 
     ''' <summary>Die Kontakt-Ansicht des Hauptfensters, Nothing solange sie nicht geladen ist.</summary>
-    Public ReadOnly Property VCardControl As VCardControl
+    Public ReadOnly Property VCardControl As Global.VCardControl
         Get
             Return _VCardControl
         End Get
@@ -58,7 +58,7 @@ Partial Public Module AppFunctions
     ''' </summary>
     Public Sub LoadVCardControl(ByVal Owner As frmWPIPTC)
         If _VCardControl IsNot Nothing Then Return
-        _VCardControl = New VCardControl()
+        _VCardControl = New Global.VCardControl()
         _VCardControl.Name = "VCardControl"
         _VCardControl.Dock = DockStyle.Fill
         Owner.ContactToolStripContainer.ContentPanel.Controls.Add(_VCardControl)
@@ -74,16 +74,16 @@ Partial Public Module AppFunctions
 
 #Region "Dateigruppen, Autovervollständigen, Favoriten"
 
-    Private _FileGroups As FileGroups
+    Private _FileGroups As Global.FileGroups
 
     ''' <summary>Die Dateigruppen der Dateiansicht, beim ersten Aufruf angelegt.</summary>
-    Public Function FileGroups() As FileGroups
-        If _FileGroups Is Nothing Then _FileGroups = New FileGroups()
+    Public Function FileGroups() As Global.FileGroups
+        If _FileGroups Is Nothing Then _FileGroups = New Global.FileGroups()
         Return _FileGroups
     End Function
 
     ''' <summary>Die Wortliste zum Autovervollständigen der IPTC-Eingaben des Hauptfensters.</summary>
-    Public Property AutoComplete As AutoComplete
+    Public Property AutoComplete As Global.AutoComplete
 
     ''' <summary>Die Favoriten der IPTC-Eingaben des Hauptfensters.</summary>
     Public Property IPTCFavorites As INI.Section

@@ -657,4 +657,17 @@ Partial Public Class clsProgramStart
         _Resources = ResourcesDefault
         Return True
     End Function
+
+    Private Sub SetCurrentCultureName(CultureName As String) Implements RenraRia.Localization.ILocalizationResource.SetCurrentCultureName
+        Dim S As INI.Section = If(_LocalizationBase Is Nothing, Nothing, _LocalizationBase.LoadResourceDataSection(CultureName, _ResourceClassName))
+        If S IsNot Nothing Then
+            _Resources = RenraRia.Localization.LanguageResourceBase.LoadLocalizationFromSection(S, [Enum].GetNames(GetType(ResourceIndex)), GetLocalResources(CultureName, Nothing))
+            If _Resources IsNot Nothing Then
+                _CurrentCultureName = CultureName
+                Return
+            End If
+        End If
+        ' Ohne Abschnitt in der Sprachdatei bleibt der Kulturname, wie er ist.
+        _Resources = GetLocalResources(CultureName, _CurrentCultureName)
+    End Sub
 End Class

@@ -3,8 +3,6 @@ Imports RenraRia.MessageBox
 Partial Public Class dlgOptions
     Inherits System.Windows.Forms.Form
 
-    Private Property _oIPTCReplace As INI.FileBase
-
     Private Sub txtFavorite_KeyDown(ByVal sender As Object, e As KeyEventArgs) Handles txtFavorite.KeyDown
         Select Case e.KeyData
             Case Keys.Enter, Keys.Enter Or

@@ -12,10 +12,6 @@ Partial Public Class dlgOptions
     '*
     '********************************************************************************************************************
 
-    Private Shared _Resources() As String
-
-    Friend WithEvents dgvCodeSet As System.Windows.Forms.DataGridView
-    Friend WithEvents ofdPrograms As System.Windows.Forms.OpenFileDialog
 
 
     '********************************************************************************************************************

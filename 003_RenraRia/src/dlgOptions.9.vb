@@ -299,6 +299,13 @@ Partial Class dlgOptions
                 Next
         End Select
     End Sub
+    Private Sub btnFavoriteAdd_Click(sender As Object, e As EventArgs) Handles btnFavoriteAdd.Click
+        ' Tag: die Favoritenliste und das Textfeld mit dem neuen Pfad
+        Dim Targets() As Control = DirectCast(DirectCast(sender, System.Windows.Forms.Button).Tag, Control())
+        Dim NewPath As String = DirectCast(Targets(1), TextBox).Text.Trim
+        If NewPath.Length = 0 Then Exit Sub
+        RenraRia.Dialog.Routinen.ListBox.AddSingleItem(DirectCast(Targets(0), ListBox), NewPath, -1, CompareMethod.Text)
+    End Sub
     Private Sub btnFavoriteDel_Click(sender As Object, e As EventArgs) Handles btnFavoriteDel.Click, btnHistoryDel.Click
         With DirectCast(sender, System.Windows.Forms.Button)
             RenraRia.Dialog.Routinen.ListBox.DelItem(DirectCast(DirectCast(.Tag, Control())(0), ListBox), -2)

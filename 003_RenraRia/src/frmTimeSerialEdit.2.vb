@@ -325,6 +325,15 @@ Partial Public Class frmTimeSerialEdit
         End Try
     End Sub
 
+    Private Sub _ThumbManager_PictureBasicReady(GUID As Date) Handles _ThumbManager.PictureBasicReady
+        ' Die Grundinformationen aller Bilder des Auftrags liegen vor: die Liste, zu der er gehört, neu zeichnen
+        For Each lstImage As VelmeLix In New VelmeLix() {lstImageReference, lstImageDestination}
+            Dim Job As Thumbnail.BasicInfoThreadingStructure = TryCast(lstImage.Tag, Thumbnail.BasicInfoThreadingStructure)
+            If Job Is Nothing OrElse Job.GUID <> GUID Then Continue For
+            If lstImage.IsHandleCreated Then lstImage.Invoke(New RefreshDelegate(AddressOf lstImage.Refresh))
+        Next
+    End Sub
+
     Private Sub UpdateListItem(lstImage As VelmeLix, tIndex As Integer, Picture As PictureInfo)
         If tIndex = -1 Then
             Dim Entry As FileOrderEntry

@@ -171,7 +171,7 @@ Partial Class frmWPIPTC
         Me.ExifTextDetailGridKopierenToolStripButton = New ToolStripButton()
         Me.InhaltToolStripMenuItem = New ToolStripMenuItem()
         Me.mnuSepInfo1 = New ToolStripSeparator()
-        Me.HelpProvider = New HelpProvider(Me.components)
+        Me.HelpProvider = New HelpProvider()
         Me.AutotextEinrichtenToolStripMenuItem = New ToolStripMenuItem()
         Me.tsbPicList = New ToolStripButton()
         Me.AutotextDefinitionenToolStripMenuItem = New ToolStripMenuItem()
@@ -458,11 +458,9 @@ Partial Class frmWPIPTC
         '
         'ImageListSmallFiles
         '
-        Me.ImageListSmallFiles.Name = "ImageListSmallFiles"
         '
         'ImageListLargeFiles
         '
-        Me.ImageListLargeFiles.Name = "ImageListLargeFiles"
         '
         'staExif
         '
@@ -1144,7 +1142,6 @@ Partial Class frmWPIPTC
         '
         'ToolTip
         '
-        Me.ToolTip.Name = "ToolTip"
         '
         'HilfeToolStripMenuItem
         '
@@ -1195,7 +1192,6 @@ Partial Class frmWPIPTC
         '
         'HelpProvider
         '
-        Me.HelpProvider.Name = "HelpProvider"
         '
         'AutotextEinrichtenToolStripMenuItem
         '
@@ -2449,32 +2445,32 @@ Partial Class frmWPIPTC
         'txtExifName
         '
         Me.txtExifName.Name = "txtExifName"
-        Me.txtExifName.Text = "Name"
+        Me.txtExifName.HeaderText = "Name"
         '
         'txtExifValue
         '
         Me.txtExifValue.Name = "txtExifValue"
-        Me.txtExifValue.Text = "Wert"
+        Me.txtExifValue.HeaderText = "Wert"
         '
         'colDescription
         '
         Me.colDescription.Name = "colDescription"
-        Me.colDescription.Text = "Beschreibung"
+        Me.colDescription.HeaderText = "Beschreibung"
         '
         'colData
         '
         Me.colData.Name = "colData"
-        Me.colData.Text = "Wert"
+        Me.colData.HeaderText = "Wert"
         '
         'gcolICCFeld
         '
         Me.gcolICCFeld.Name = "gcolICCFeld"
-        Me.gcolICCFeld.Text = "Feld"
+        Me.gcolICCFeld.HeaderText = "Feld"
         '
         'gcolValues
         '
         Me.gcolValues.Name = "gcolValues"
-        Me.gcolValues.Text = "Wert"
+        Me.gcolValues.HeaderText = "Wert"
         '
         'tsmOrderLicense
         '
