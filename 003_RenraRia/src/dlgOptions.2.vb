@@ -8,8 +8,8 @@ Partial Public Class dlgOptions
   Inherits System.Windows.Forms.Form
 
 #Region "Class Member"
-  Private Shared ReadOnly _ResourceClassName As String = ColumnResourceName
-  Private Shared _Resources As String() = ColumnNames
+  Private Shared ReadOnly _ResourceClassName As String = "WPIPTC.dlgOptions"
+  Private Shared _Resources As String() = GetLocalResources()
 
   Private WithEvents _oINI As INI.FileBase
   Private WithEvents _oWinInit As InitClasses

@@ -7,7 +7,7 @@ Partial Public Class dlgOptions
     Inherits System.Windows.Forms.Form
     Implements RenraRia.Localization.ILocalizationResource
 
-    Public Shared Function GetLocalResources(localpath As String, ByRef sResourceSet As String) As String()
+    Public Shared Function GetLocalResources(localpath As String, Optional ByRef sResourceSet As String = Nothing) As String()
         Dim sResources() As String
         Select Case localpath.Substring(0, 2) ' Get the language code from the file name
             Case ""

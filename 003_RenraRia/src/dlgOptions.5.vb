@@ -240,7 +240,7 @@ Partial Public Class dlgOptions
 
         ReadINIPath()
         _oIPTCReplace = New INI.FileBase(AppFunctions.PropertyPath() & INI_FILE_IPTCREPLACEMENT)
-        CreateIPTCReplaceEntries()
+        InitIPTCData()
 
         Try
             _oINI.SectionAddIfNotExist(INI_SECTION_PROGRAMS, True)

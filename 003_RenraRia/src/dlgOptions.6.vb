@@ -422,10 +422,10 @@ Partial Public Class dlgOptions
                     Case dgvc.Tag Is Nothing
                     Case TypeOf dgvc.Tag Is INI.Key
                         Dim key As INI.Key = DirectCast(dgvc.Tag, INI.Key)
-                        key.Value = ConvertCellValue(dgvc.Value)
+                        key.Value = GetValue(dgvc.Value)
                     Case TypeOf dgvc.Tag Is INI.Key()
                         For Each key As INI.Key In DirectCast(dgvc.Tag, INI.Key())
-                            key.Value = ConvertCellValue(dgvc.Value)
+                            key.Value = GetValue(dgvc.Value)
                         Next
                 End Select
                 dgvc = Nothing

@@ -122,7 +122,7 @@ Partial Public Class dlgOptions
             oSection = Nothing
         End Try
 
-        SaveReplaceList()
+        SaveIPTCData()
         SaveFileTypes()
 
         ' Section "Programs" speichern
