@@ -152,12 +152,12 @@ Partial Class dlgOptions
         '
         'OK_Button
         '
-        Me.OK_Button.Name = "OK_Button"
+        DirectCast(Me.OK_Button, System.Windows.Forms.Control).Name = "OK_Button"
         Me.OK_Button.Text = "OK"
         '
         'Cancel_Button
         '
-        Me.Cancel_Button.Name = "Cancel_Button"
+        DirectCast(Me.Cancel_Button, System.Windows.Forms.Control).Name = "Cancel_Button"
         Me.Cancel_Button.Text = "Abbrechen"
         '
         'TableLayoutMaster
@@ -167,32 +167,32 @@ Partial Class dlgOptions
         '
         'TabMaster
         '
-        Me.TabMaster.Name = "TabMaster"
+        DirectCast(Me.TabMaster, System.Windows.Forms.Control).Name = "TabMaster"
         Me.TabMaster.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'TabPageMisc
         '
-        Me.TabPageMisc.Name = "TabPageMisc"
+        DirectCast(Me.TabPageMisc, System.Windows.Forms.Control).Name = "TabPageMisc"
         Me.TabPageMisc.Text = "Allgemein"
         '
         'TabPagePath
         '
-        Me.TabPagePath.Name = "TabPagePath"
+        DirectCast(Me.TabPagePath, System.Windows.Forms.Control).Name = "TabPagePath"
         Me.TabPagePath.Text = "Pfade"
         '
         'TabPageIPTC
         '
-        Me.TabPageIPTC.Name = "TabPageIPTC"
+        DirectCast(Me.TabPageIPTC, System.Windows.Forms.Control).Name = "TabPageIPTC"
         Me.TabPageIPTC.Text = "IPTC"
         '
         'TabPageXMP
         '
-        Me.TabPageXMP.Name = "TabPageXMP"
+        DirectCast(Me.TabPageXMP, System.Windows.Forms.Control).Name = "TabPageXMP"
         Me.TabPageXMP.Text = "XMP"
         '
         'DataMisc
         '
-        Me.DataMisc.Name = "DataMisc"
+        DirectCast(Me.DataMisc, System.Windows.Forms.Control).Name = "DataMisc"
         Me.DataMisc.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'Description
@@ -358,7 +358,7 @@ Partial Class dlgOptions
         '
         'TabPagePrograms
         '
-        Me.TabPagePrograms.Name = "TabPagePrograms"
+        DirectCast(Me.TabPagePrograms, System.Windows.Forms.Control).Name = "TabPagePrograms"
         Me.TabPagePrograms.Text = "Programme"
         '
         'grpPrograms
@@ -488,7 +488,7 @@ Partial Class dlgOptions
         '
         'TabPageXMPAddress
         '
-        Me.TabPageXMPAddress.Name = "TabPageXMPAddress"
+        DirectCast(Me.TabPageXMPAddress, System.Windows.Forms.Control).Name = "TabPageXMPAddress"
         Me.TabPageXMPAddress.Text = "Adressen"
         '
         'tlpAddressMaster
@@ -512,7 +512,7 @@ Partial Class dlgOptions
         '
         'VCardControl
         '
-        Me.VCardControl.Name = "VCardControl"
+        DirectCast(Me.VCardControl, System.Windows.Forms.Control).Name = "VCardControl"
         '
         'tscVCard
         '
@@ -781,7 +781,7 @@ Partial Class dlgOptions
         '
         'txtDomain
         '
-        Me.txtDomain.Name = "txtDomain"
+        DirectCast(Me.txtDomain, System.Windows.Forms.Control).Name = "txtDomain"
         '
         'labServer
         '
@@ -795,7 +795,7 @@ Partial Class dlgOptions
         '
         'txtServer
         '
-        Me.txtServer.Name = "txtServer"
+        DirectCast(Me.txtServer, System.Windows.Forms.Control).Name = "txtServer"
         '
         'treeServer
         '

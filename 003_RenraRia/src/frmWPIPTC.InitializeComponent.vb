@@ -512,12 +512,12 @@ Partial Class frmWPIPTC
         '
         'SplitMaster
         '
-        Me.SplitMaster.Name = "SplitMaster"
+        DirectCast(Me.SplitMaster, System.Windows.Forms.Control).Name = "SplitMaster"
         Me.SplitMaster.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'SplitFile
         '
-        Me.SplitFile.Name = "SplitFile"
+        DirectCast(Me.SplitFile, System.Windows.Forms.Control).Name = "SplitFile"
         Me.SplitFile.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'CaptionFileView
@@ -564,17 +564,17 @@ Partial Class frmWPIPTC
         '
         'TabControl
         '
-        Me.TabControl.Name = "TabControl"
+        DirectCast(Me.TabControl, System.Windows.Forms.Control).Name = "TabControl"
         Me.TabControl.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'TabPageIPTC
         '
-        Me.TabPageIPTC.Name = "Suchen"
+        DirectCast(Me.TabPageIPTC, System.Windows.Forms.Control).Name = "Suchen"
         Me.TabPageIPTC.Text = "IPTC"
         '
         'TabPageExif
         '
-        Me.TabPageExif.Name = "Exif"
+        DirectCast(Me.TabPageExif, System.Windows.Forms.Control).Name = "Exif"
         Me.TabPageExif.Text = "Exif"
         '
         'TreeExif
@@ -694,7 +694,7 @@ Partial Class frmWPIPTC
         '
         'ExifTreeSplitContainer
         '
-        Me.ExifTreeSplitContainer.Name = "ExifTreeSplitContainer"
+        DirectCast(Me.ExifTreeSplitContainer, System.Windows.Forms.Control).Name = "ExifTreeSplitContainer"
         Me.ExifTreeSplitContainer.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'ExifGrid
@@ -704,12 +704,12 @@ Partial Class frmWPIPTC
         '
         'ExifSplitContainer
         '
-        Me.ExifSplitContainer.Name = "ExifSplitContainer"
+        DirectCast(Me.ExifSplitContainer, System.Windows.Forms.Control).Name = "ExifSplitContainer"
         Me.ExifSplitContainer.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'ExifMainGrid
         '
-        Me.ExifMainGrid.Name = "ExifMainGrid"
+        DirectCast(Me.ExifMainGrid, System.Windows.Forms.Control).Name = "ExifMainGrid"
         Me.ExifMainGrid.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'ToolStripExifView
@@ -764,7 +764,7 @@ Partial Class frmWPIPTC
         '
         'ExifDetailSplitContainer
         '
-        Me.ExifDetailSplitContainer.Name = "ExifDetailSplitContainer"
+        DirectCast(Me.ExifDetailSplitContainer, System.Windows.Forms.Control).Name = "ExifDetailSplitContainer"
         Me.ExifDetailSplitContainer.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'ToolStripMenuItem5
@@ -830,12 +830,12 @@ Partial Class frmWPIPTC
         '
         'TabPageBatch
         '
-        Me.TabPageBatch.Name = "tabBatch"
+        DirectCast(Me.TabPageBatch, System.Windows.Forms.Control).Name = "tabBatch"
         Me.TabPageBatch.Text = "Stapel"
         '
         'TabPageSearch
         '
-        Me.TabPageSearch.Name = "tabSearch"
+        DirectCast(Me.TabPageSearch, System.Windows.Forms.Control).Name = "tabSearch"
         Me.TabPageSearch.Text = "Suche"
         '
         'BatchToolStripContainer
@@ -855,11 +855,11 @@ Partial Class frmWPIPTC
         '
         'lstBatchIPTC
         '
-        Me.lstBatchIPTC.Name = "lstBatchIPTC"
+        DirectCast(Me.lstBatchIPTC, System.Windows.Forms.Control).Name = "lstBatchIPTC"
         '
         'lstBatchExif
         '
-        Me.lstBatchExif.Name = "lstBatchExif"
+        DirectCast(Me.lstBatchExif, System.Windows.Forms.Control).Name = "lstBatchExif"
         '
         'cmbBatchDirection
         '
@@ -877,7 +877,7 @@ Partial Class frmWPIPTC
         '
         'lstBatchWork
         '
-        Me.lstBatchWork.Name = "lstBatchWork"
+        DirectCast(Me.lstBatchWork, System.Windows.Forms.Control).Name = "lstBatchWork"
         '
         'cmdBatchUp
         '
@@ -904,12 +904,12 @@ Partial Class frmWPIPTC
         '
         'TabBatch
         '
-        Me.TabBatch.Name = "TabBatch"
+        DirectCast(Me.TabBatch, System.Windows.Forms.Control).Name = "TabBatch"
         Me.TabBatch.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'TabPageBatchTransfer
         '
-        Me.TabPageBatchTransfer.Name = "TabPageBatchTransfer"
+        DirectCast(Me.TabPageBatchTransfer, System.Windows.Forms.Control).Name = "TabPageBatchTransfer"
         Me.TabPageBatchTransfer.Text = "Übertragen"
         '
         'TableLayoutBatchTransfer
@@ -919,7 +919,7 @@ Partial Class frmWPIPTC
         '
         'TabPageBatchErsetzen
         '
-        Me.TabPageBatchErsetzen.Name = "TabPageBatchErsetzen"
+        DirectCast(Me.TabPageBatchErsetzen, System.Windows.Forms.Control).Name = "TabPageBatchErsetzen"
         Me.TabPageBatchErsetzen.Text = "Ersetzen"
         '
         'ToolStripListBatchSection
@@ -944,12 +944,12 @@ Partial Class frmWPIPTC
         '
         'TabPageBatchXMP
         '
-        Me.TabPageBatchXMP.Name = "TabPageBatchXMP"
+        DirectCast(Me.TabPageBatchXMP, System.Windows.Forms.Control).Name = "TabPageBatchXMP"
         Me.TabPageBatchXMP.Text = "XMP"
         '
         'TabPageBatchValueSet
         '
-        Me.TabPageBatchValueSet.Name = "TabPageBatchValueSet"
+        DirectCast(Me.TabPageBatchValueSet, System.Windows.Forms.Control).Name = "TabPageBatchValueSet"
         Me.TabPageBatchValueSet.Text = "Setzen"
         '
         'TableLayoutBatchValueSet
@@ -969,11 +969,11 @@ Partial Class frmWPIPTC
         '
         'lstBatchValueSetMetaType
         '
-        Me.lstBatchValueSetMetaType.Name = "lstBatchValueSetMetaType"
+        DirectCast(Me.lstBatchValueSetMetaType, System.Windows.Forms.Control).Name = "lstBatchValueSetMetaType"
         '
         'lstBatchValueSetVariable
         '
-        Me.lstBatchValueSetVariable.Name = "lstBatchValueSetVariable"
+        DirectCast(Me.lstBatchValueSetVariable, System.Windows.Forms.Control).Name = "lstBatchValueSetVariable"
         '
         'labBatchSetValue
         '
@@ -1035,11 +1035,11 @@ Partial Class frmWPIPTC
         '
         'lstBatchReplaceMetaType
         '
-        Me.lstBatchReplaceMetaType.Name = "lstBatchReplaceMetaType"
+        DirectCast(Me.lstBatchReplaceMetaType, System.Windows.Forms.Control).Name = "lstBatchReplaceMetaType"
         '
         'lstBatchReplaceVariable
         '
-        Me.lstBatchReplaceVariable.Name = "lstBatchReplaceVariable"
+        DirectCast(Me.lstBatchReplaceVariable, System.Windows.Forms.Control).Name = "lstBatchReplaceVariable"
         '
         'cmdBatchReplaceAdd
         '
@@ -1071,7 +1071,7 @@ Partial Class frmWPIPTC
         '
         'lstBatchReplaceSearchValue
         '
-        Me.lstBatchReplaceSearchValue.Name = "lstBatchReplaceSearchValue"
+        DirectCast(Me.lstBatchReplaceSearchValue, System.Windows.Forms.Control).Name = "lstBatchReplaceSearchValue"
         '
         'cmdBatchReplaceSearchValueDel
         '
@@ -1080,7 +1080,7 @@ Partial Class frmWPIPTC
         '
         'SeekMaster
         '
-        Me.SeekMaster.Name = "SeekMaster"
+        DirectCast(Me.SeekMaster, System.Windows.Forms.Control).Name = "SeekMaster"
         Me.SeekMaster.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'grpSearchItems
@@ -1106,7 +1106,7 @@ Partial Class frmWPIPTC
         '
         'lstSearch
         '
-        Me.lstSearch.Name = "lstSearch"
+        DirectCast(Me.lstSearch, System.Windows.Forms.Control).Name = "lstSearch"
         '
         'cmdSearchDelete
         '
@@ -1248,7 +1248,7 @@ Partial Class frmWPIPTC
         '
         'TabPageFTP
         '
-        Me.TabPageFTP.Name = "tabExport"
+        DirectCast(Me.TabPageFTP, System.Windows.Forms.Control).Name = "tabExport"
         Me.TabPageFTP.Text = "FTP"
         '
         'tsbExifCollapseGrid
@@ -1319,12 +1319,12 @@ Partial Class frmWPIPTC
         '
         'TabPageInfo
         '
-        Me.TabPageInfo.Name = "Information"
+        DirectCast(Me.TabPageInfo, System.Windows.Forms.Control).Name = "Information"
         Me.TabPageInfo.Text = "Info"
         '
         'PictureInfo
         '
-        Me.PictureInfo.Name = "Info"
+        DirectCast(Me.PictureInfo, System.Windows.Forms.Control).Name = "Info"
         Me.PictureInfo.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'tssToolZeile1
@@ -1356,7 +1356,7 @@ Partial Class frmWPIPTC
         '
         'TabPageXMP
         '
-        Me.TabPageXMP.Name = "XMP"
+        DirectCast(Me.TabPageXMP, System.Windows.Forms.Control).Name = "XMP"
         Me.TabPageXMP.Text = "XMP"
         '
         'XMPToolStripContainer
@@ -1366,7 +1366,7 @@ Partial Class frmWPIPTC
         '
         'XMPSplitContainerMaster
         '
-        Me.XMPSplitContainerMaster.Name = "XMPSplitContainerMaster"
+        DirectCast(Me.XMPSplitContainerMaster, System.Windows.Forms.Control).Name = "XMPSplitContainerMaster"
         Me.XMPSplitContainerMaster.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'txtXMP
@@ -1378,12 +1378,12 @@ Partial Class frmWPIPTC
         '
         'XMPSubSplitContainer
         '
-        Me.XMPSubSplitContainer.Name = "XMPSubSplitContainer"
+        DirectCast(Me.XMPSubSplitContainer, System.Windows.Forms.Control).Name = "XMPSubSplitContainer"
         Me.XMPSubSplitContainer.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'GridXMP
         '
-        Me.GridXMP.Name = "GridXMP"
+        DirectCast(Me.GridXMP, System.Windows.Forms.Control).Name = "GridXMP"
         Me.GridXMP.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'TreeViewXMP
@@ -1479,7 +1479,7 @@ Partial Class frmWPIPTC
         '
         'TabPageContact
         '
-        Me.TabPageContact.Name = "Kontakt"
+        DirectCast(Me.TabPageContact, System.Windows.Forms.Control).Name = "Kontakt"
         Me.TabPageContact.Text = "Kontakt"
         '
         'ContactToolStripContainer
@@ -1540,7 +1540,7 @@ Partial Class frmWPIPTC
         '
         'SplitBatch
         '
-        Me.SplitBatch.Name = "SplitBatch"
+        DirectCast(Me.SplitBatch, System.Windows.Forms.Control).Name = "SplitBatch"
         Me.SplitBatch.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'tsmViewMenuAppendStart
@@ -1578,7 +1578,7 @@ Partial Class frmWPIPTC
         '
         'lstBatchXMPActionType
         '
-        Me.lstBatchXMPActionType.Name = "lstBatchXMPActionType"
+        DirectCast(Me.lstBatchXMPActionType, System.Windows.Forms.Control).Name = "lstBatchXMPActionType"
         '
         'labBatchXMPActionVariable
         '
@@ -1587,7 +1587,7 @@ Partial Class frmWPIPTC
         '
         'lstBatchXMPActionVariable
         '
-        Me.lstBatchXMPActionVariable.Name = "lstBatchXMPActionVariable"
+        DirectCast(Me.lstBatchXMPActionVariable, System.Windows.Forms.Control).Name = "lstBatchXMPActionVariable"
         '
         'labBatchXMPActionType
         '
@@ -1606,7 +1606,7 @@ Partial Class frmWPIPTC
         '
         'TabPageBatchMisc
         '
-        Me.TabPageBatchMisc.Name = "TabPageBatchMisc"
+        DirectCast(Me.TabPageBatchMisc, System.Windows.Forms.Control).Name = "TabPageBatchMisc"
         Me.TabPageBatchMisc.Text = "Sonstiges"
         '
         'TableLayoutBatchMisc
@@ -1621,7 +1621,7 @@ Partial Class frmWPIPTC
         '
         'lstBatchMiscAction
         '
-        Me.lstBatchMiscAction.Name = "lstBatchMiscAction"
+        DirectCast(Me.lstBatchMiscAction, System.Windows.Forms.Control).Name = "lstBatchMiscAction"
         '
         'labBatchMiscValue
         '
@@ -1660,7 +1660,7 @@ Partial Class frmWPIPTC
         '
         'TabPageICC
         '
-        Me.TabPageICC.Name = "ICCProfil"
+        DirectCast(Me.TabPageICC, System.Windows.Forms.Control).Name = "ICCProfil"
         Me.TabPageICC.Text = "ICC-Profil"
         '
         'tsContainerICC
@@ -1670,17 +1670,17 @@ Partial Class frmWPIPTC
         '
         'IPTCMaster
         '
-        Me.IPTCMaster.Name = "IPTCMaster"
+        DirectCast(Me.IPTCMaster, System.Windows.Forms.Control).Name = "IPTCMaster"
         Me.IPTCMaster.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'tlpIPTCLeft
         '
-        Me.tlpIPTCLeft.Name = "tlpIPTCLeft"
+        DirectCast(Me.tlpIPTCLeft, System.Windows.Forms.Control).Name = "tlpIPTCLeft"
         Me.tlpIPTCLeft.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'grpHerkunft
         '
-        Me.grpHerkunft.Name = "grpHerkunft"
+        DirectCast(Me.grpHerkunft, System.Windows.Forms.Control).Name = "grpHerkunft"
         Me.grpHerkunft.Text = "Herkunft"
         '
         'labProvinceState
@@ -1795,18 +1795,18 @@ Partial Class frmWPIPTC
         '
         'datDateCreated
         '
-        Me.datDateCreated.Name = "datDateCreated"
+        DirectCast(Me.datDateCreated, System.Windows.Forms.Control).Name = "datDateCreated"
         Me.datDateCreated.Dock = System.Windows.Forms.DockStyle.Top
         '
         'btnDateCreatedExif
         '
-        Me.btnDateCreatedExif.Name = "btnDateCreatedExif"
+        DirectCast(Me.btnDateCreatedExif, System.Windows.Forms.Control).Name = "btnDateCreatedExif"
         Me.btnDateCreatedExif.Text = "Date Created Exif"
         Me.btnDateCreatedExif.Dock = System.Windows.Forms.DockStyle.Top
         '
         'btnTimeCreatedExif
         '
-        Me.btnTimeCreatedExif.Name = "btnTimeCreatedExif"
+        DirectCast(Me.btnTimeCreatedExif, System.Windows.Forms.Control).Name = "btnTimeCreatedExif"
         Me.btnTimeCreatedExif.Text = "Time Created Exif"
         Me.btnTimeCreatedExif.Dock = System.Windows.Forms.DockStyle.Top
         '
@@ -1852,12 +1852,12 @@ Partial Class frmWPIPTC
         '
         'datTimeCreated
         '
-        Me.datTimeCreated.Name = "datTimeCreated"
+        DirectCast(Me.datTimeCreated, System.Windows.Forms.Control).Name = "datTimeCreated"
         Me.datTimeCreated.Dock = System.Windows.Forms.DockStyle.Top
         '
         'grpObject
         '
-        Me.grpObject.Name = "grpObject"
+        DirectCast(Me.grpObject, System.Windows.Forms.Control).Name = "grpObject"
         Me.grpObject.Text = "Object"
         '
         'chkByLineEx
@@ -1908,7 +1908,7 @@ Partial Class frmWPIPTC
         '
         'btnHeadLineExif
         '
-        Me.btnHeadLineExif.Name = "btnHeadLineExif"
+        DirectCast(Me.btnHeadLineExif, System.Windows.Forms.Control).Name = "btnHeadLineExif"
         Me.btnHeadLineExif.Text = "Head Line Exif"
         Me.btnHeadLineExif.Dock = System.Windows.Forms.DockStyle.Top
         '
@@ -1943,7 +1943,7 @@ Partial Class frmWPIPTC
         '
         'btnCaptionAbstractExif
         '
-        Me.btnCaptionAbstractExif.Name = "btnCaptionAbstractExif"
+        DirectCast(Me.btnCaptionAbstractExif, System.Windows.Forms.Control).Name = "btnCaptionAbstractExif"
         Me.btnCaptionAbstractExif.Text = "Caption Abstract Exif"
         Me.btnCaptionAbstractExif.Dock = System.Windows.Forms.DockStyle.Top
         '
@@ -1955,7 +1955,7 @@ Partial Class frmWPIPTC
         '
         'grdByLineEx
         '
-        Me.grdByLineEx.Name = "grdByLineEx"
+        DirectCast(Me.grdByLineEx, System.Windows.Forms.Control).Name = "grdByLineEx"
         Me.grdByLineEx.Dock = System.Windows.Forms.DockStyle.Top
         '
         'btnCaptionAbstractSave
@@ -1988,12 +1988,12 @@ Partial Class frmWPIPTC
         '
         'tlpIPTCRight
         '
-        Me.tlpIPTCRight.Name = "tlpIPTCRight"
+        DirectCast(Me.tlpIPTCRight, System.Windows.Forms.Control).Name = "tlpIPTCRight"
         Me.tlpIPTCRight.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'grpRights
         '
-        Me.grpRights.Name = "grpRights"
+        DirectCast(Me.grpRights, System.Windows.Forms.Control).Name = "grpRights"
         Me.grpRights.Text = "Rights"
         '
         'btnOriginalTransmissionReferenceDel
@@ -2080,7 +2080,7 @@ Partial Class frmWPIPTC
         '
         'btnWriterEditorExif
         '
-        Me.btnWriterEditorExif.Name = "btnWriterEditorExif"
+        DirectCast(Me.btnWriterEditorExif, System.Windows.Forms.Control).Name = "btnWriterEditorExif"
         Me.btnWriterEditorExif.Text = "Writer Editor Exif"
         Me.btnWriterEditorExif.Dock = System.Windows.Forms.DockStyle.Top
         '
@@ -2161,7 +2161,7 @@ Partial Class frmWPIPTC
         '
         'grpCategory
         '
-        Me.grpCategory.Name = "grpCategory"
+        DirectCast(Me.grpCategory, System.Windows.Forms.Control).Name = "grpCategory"
         Me.grpCategory.Text = "Category"
         '
         'labFavoritesCategory
@@ -2223,7 +2223,7 @@ Partial Class frmWPIPTC
         '
         'lstSupplementalCategories
         '
-        Me.lstSupplementalCategories.Name = "lstSupplementalCategories"
+        DirectCast(Me.lstSupplementalCategories, System.Windows.Forms.Control).Name = "lstSupplementalCategories"
         Me.lstSupplementalCategories.Dock = System.Windows.Forms.DockStyle.Top
         '
         'btnFavoritesCategoryDel
@@ -2257,13 +2257,13 @@ Partial Class frmWPIPTC
         '
         'btnSearchAddSCategories
         '
-        Me.btnSearchAddSCategories.Name = "btnSearchAddSCategories"
+        DirectCast(Me.btnSearchAddSCategories, System.Windows.Forms.Control).Name = "btnSearchAddSCategories"
         Me.btnSearchAddSCategories.Text = "Search Add SCategories"
         Me.btnSearchAddSCategories.Dock = System.Windows.Forms.DockStyle.Top
         '
         'grpSeek
         '
-        Me.grpSeek.Name = "grpSeek"
+        DirectCast(Me.grpSeek, System.Windows.Forms.Control).Name = "grpSeek"
         Me.grpSeek.Text = "Seek"
         '
         'labKeywords
@@ -2280,7 +2280,7 @@ Partial Class frmWPIPTC
         '
         'grpSubjectCode
         '
-        Me.grpSubjectCode.Name = "grpSubjectCode"
+        DirectCast(Me.grpSubjectCode, System.Windows.Forms.Control).Name = "grpSubjectCode"
         Me.grpSubjectCode.Text = "Subject Code"
         '
         'chkSubjectCode
@@ -2296,12 +2296,12 @@ Partial Class frmWPIPTC
         '
         'lstSubjectReference
         '
-        Me.lstSubjectReference.Name = "lstSubjectReference"
+        DirectCast(Me.lstSubjectReference, System.Windows.Forms.Control).Name = "lstSubjectReference"
         Me.lstSubjectReference.Dock = System.Windows.Forms.DockStyle.Top
         '
         'treeSubjectCode
         '
-        Me.treeSubjectCode.Name = "treeSubjectCode"
+        DirectCast(Me.treeSubjectCode, System.Windows.Forms.Control).Name = "treeSubjectCode"
         Me.treeSubjectCode.Dock = System.Windows.Forms.DockStyle.Top
         '
         'btnSubjectCodeDel
@@ -2312,7 +2312,7 @@ Partial Class frmWPIPTC
         '
         'btnSearchSubjectCode
         '
-        Me.btnSearchSubjectCode.Name = "btnSearchSubjectCode"
+        DirectCast(Me.btnSearchSubjectCode, System.Windows.Forms.Control).Name = "btnSearchSubjectCode"
         Me.btnSearchSubjectCode.Text = "Search Subject Code"
         Me.btnSearchSubjectCode.Dock = System.Windows.Forms.DockStyle.Top
         '
@@ -2347,12 +2347,12 @@ Partial Class frmWPIPTC
         '
         'uscKeywords
         '
-        Me.uscKeywords.Name = "uscKeywords"
+        DirectCast(Me.uscKeywords, System.Windows.Forms.Control).Name = "uscKeywords"
         Me.uscKeywords.Dock = System.Windows.Forms.DockStyle.Top
         '
         'gridICCData
         '
-        Me.gridICCData.Name = "gridICCData"
+        DirectCast(Me.gridICCData, System.Windows.Forms.Control).Name = "gridICCData"
         Me.gridICCData.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'ToolStripICCProfile
@@ -2532,7 +2532,7 @@ Partial Class frmWPIPTC
         '
         'ViewFolder
         '
-        Me.ViewFolder.Name = "ViewFolder"
+        DirectCast(Me.ViewFolder, System.Windows.Forms.Control).Name = "ViewFolder"
         Me.ViewFolder.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'tsmTest
