@@ -334,11 +334,32 @@ Partial Public Class frmTimeSerialEdit
         Next
     End Sub
 
+    ''' <summary>
+    ''' Füllt die Bildliste mit den Dateien und lässt den Bildverwalter ihre Grundinformationen in
+    ''' einem eigenen Thread lesen; die Liste merkt sich den Auftrag im Tag. Destination: die Liste
+    ''' der zu korrigierenden Bilder (sonst die der Referenzbilder).
+    ''' </summary>
+    Private Sub LoadFileList(lstImage As VelmeLix, Files() As RenraRia.File.FileInfo, Destination As Boolean)
+        Dim Job As New Thumbnail.BasicInfoThreadingStructure(Files, DateTime.Now)
+        lstImage.BeginUpdate()
+        Try
+            lstImage.Items.Clear()
+            For Each File As RenraRia.File.FileInfo In Files
+                lstImage.Items.Add(New ReferenceListItem With {.File = File, .GUID = Job.GUID, .ThumbManager = _ThumbManager, .Value = File.DisplayName})
+            Next
+        Finally
+            lstImage.EndUpdate()
+        End Try
+        lstImage.Tag = Job
+        Dim Worker As New Thread(AddressOf _ThumbManager.BasicPictureInfo)
+        Worker.Start(Job)
+    End Sub
+
     Private Sub UpdateListItem(lstImage As VelmeLix, tIndex As Integer, Picture As PictureInfo)
         If tIndex = -1 Then
-            Dim Entry As FileOrderEntry
+            Dim Entry As ReferenceListItem
             For index = 0 To lstImage.Items.Count - 1
-                Entry = DirectCast(lstImage.Items(index), FileOrderEntry)
+                Entry = DirectCast(lstImage.Items(index), ReferenceListItem)
 
                 If Entry.File Is Picture.FileInfo Then
                     tIndex = index
@@ -350,7 +371,7 @@ Partial Public Class frmTimeSerialEdit
         End If
         If tIndex <> -1 Then
             If tIndex <= lstImage.Items.Count - 1 Then
-                Dim Thumb As FileOrderEntry = DirectCast(lstImage.Items(tIndex), FileOrderEntry)
+                Dim Thumb As ReferenceListItem = DirectCast(lstImage.Items(tIndex), ReferenceListItem)
 
                 If Thumb.File Is Picture.FileInfo Then
                     Thumb.Value = Picture.DBInfo.FileName
@@ -392,7 +413,7 @@ Partial Public Class frmTimeSerialEdit
         Dim Files(lstImageDestination.Items.Count - 1) As FileInfo
 
         For idx = 0 To lstImageDestination.Items.Count - 1
-            Files(idx) = DirectCast(lstImageDestination.Items(idx), FileOrderEntry).File
+            Files(idx) = DirectCast(lstImageDestination.Items(idx), ReferenceListItem).File
         Next
 
         Dim TimeTags As Metadata.Exif.Editing.DateTimeEditor.ChangeDateTimeTags

@@ -27,7 +27,7 @@ Partial Public Class frmTimeSerialEdit
 
         myBounds = Rectangle.Inflate(myBounds, -2, -2)
 
-        With DirectCast(DirectCast(sender, VelmeLix).Items(e.Index), _ListboxItem)
+        With DirectCast(DirectCast(sender, VelmeLix).Items(e.Index), ReferenceListItem)
             If .Image IsNot Nothing Then
                 Dim graphRect As Rectangle = myBounds
                 e.Graphics.DrawImage(.Image, DirectCast(sender, VelmeLix).CalculateGraphRect(graphRect, .Image.Size))
@@ -47,7 +47,7 @@ Partial Public Class frmTimeSerialEdit
 
         myBounds = Rectangle.Inflate(myBounds, -2, -2)
 
-        With DirectCast(DirectCast(sender, VelmeLix).Items(e.Index), _ListboxItem)
+        With DirectCast(DirectCast(sender, VelmeLix).Items(e.Index), ReferenceListItem)
             If .Image IsNot Nothing Then
                 Dim graphRect As Rectangle = myBounds
                 e.Graphics.DrawImage(.Image, DirectCast(sender, VelmeLix).CalculateGraphRect(graphRect, .Image.Size))
@@ -77,7 +77,7 @@ Partial Public Class frmTimeSerialEdit
 
             Dim useAlternativeFile As Boolean = If(btnViewDestination.Checked, False, True)
 
-            Using picRaw As New RenraRia.Picture.Picture(DirectCast(lstImageDestination.SelectedItem, _ListboxItem).File, useAlternativeFile, False)
+            Using picRaw As New RenraRia.Picture.Picture(DirectCast(lstImageDestination.SelectedItem, ReferenceListItem).File, useAlternativeFile, False)
 
                 If _ViewDestination IsNot Nothing Then _ViewDestination.SetPicture(picRaw.GDIPicture(0), "", False, Nothing, Nothing)
 
@@ -105,15 +105,15 @@ Partial Public Class frmTimeSerialEdit
                     End With
                 End If
 
-                If DirectCast(lstImageDestination.SelectedItem, _ListboxItem).FileInfo Is Nothing Then
+                If DirectCast(lstImageDestination.SelectedItem, ReferenceListItem).FileInfo Is Nothing Then
                     If TypeOf lstImageDestination.Tag Is Thumbnail.BasicInfoThreadingStructure Then
-                        _ThumbManager.ApplyPictureInfo(DirectCast(lstImageDestination.SelectedItem, _ListboxItem).File,
+                        _ThumbManager.ApplyPictureInfo(DirectCast(lstImageDestination.SelectedItem, ReferenceListItem).File,
                                                        lstImageDestination.SelectedIndex,
                                                        DirectCast(lstImageDestination.Tag, Thumbnail.BasicInfoThreadingStructure).GUID,
                                                        False)
                     End If
                 Else
-                    With DirectCast(lstImageDestination.SelectedItem, _ListboxItem).FileInfo.DBThumb
+                    With DirectCast(lstImageDestination.SelectedItem, ReferenceListItem).FileInfo.DBThumb
                         staArtistDestination.Text = .ExifArtist
                         staMakeDestination.Text = .ExifMake
                         staModelDestination.Text = .ExifModel
@@ -124,8 +124,8 @@ Partial Public Class frmTimeSerialEdit
                         End If
                     End With
 
-                    staFileChangeDestination.Text = DirectCast(lstImageDestination.SelectedItem, _ListboxItem).File.LastWriteTime.ToString
-                    staDirDestination.Text = DirectCast(lstImageDestination.SelectedItem, _ListboxItem).File.DirectoryName
+                    staFileChangeDestination.Text = DirectCast(lstImageDestination.SelectedItem, ReferenceListItem).File.LastWriteTime.ToString
+                    staDirDestination.Text = DirectCast(lstImageDestination.SelectedItem, ReferenceListItem).File.DirectoryName
                 End If
 
                 staStatusDestination.Text = String.Format(_Resources(0), lstImageDestination.SelectedIndex + 1, lstImageDestination.Items.Count)
@@ -165,7 +165,7 @@ Partial Public Class frmTimeSerialEdit
 
             Dim useAlternativeFile As Boolean = If(btnViewReference.Checked, False, True)
 
-            Using picRaw As New RenraRia.Picture.Picture(DirectCast(lstImageReference.SelectedItem, _ListboxItem).File, useAlternativeFile, False)
+            Using picRaw As New RenraRia.Picture.Picture(DirectCast(lstImageReference.SelectedItem, ReferenceListItem).File, useAlternativeFile, False)
 
                 If _ViewReference IsNot Nothing Then _ViewReference.SetPicture(picRaw.GDIPicture(0), "", False, Nothing, Nothing)
 
@@ -189,15 +189,15 @@ Partial Public Class frmTimeSerialEdit
                     End With
                 End If
 
-                If DirectCast(lstImageReference.SelectedItem, _ListboxItem).FileInfo Is Nothing Then
+                If DirectCast(lstImageReference.SelectedItem, ReferenceListItem).FileInfo Is Nothing Then
                     If TypeOf lstImageReference.Tag Is Thumbnail.BasicInfoThreadingStructure Then
-                        _ThumbManager.ApplyPictureInfo(DirectCast(lstImageReference.SelectedItem, _ListboxItem).File,
+                        _ThumbManager.ApplyPictureInfo(DirectCast(lstImageReference.SelectedItem, ReferenceListItem).File,
                                                        lstImageReference.SelectedIndex,
                                                        DirectCast(lstImageReference.Tag, Thumbnail.BasicInfoThreadingStructure).GUID,
                                                        False)
                     End If
                 Else
-                    With DirectCast(lstImageReference.SelectedItem, _ListboxItem).FileInfo.DBThumb
+                    With DirectCast(lstImageReference.SelectedItem, ReferenceListItem).FileInfo.DBThumb
                         staArtistReference.Text = .ExifArtist
                         staMakeReference.Text = .ExifMake
                         staModelReference.Text = .ExifModel
@@ -208,14 +208,14 @@ Partial Public Class frmTimeSerialEdit
                         End If
                     End With
 
-                    staFileChangeReference.Text = DirectCast(lstImageReference.SelectedItem, _ListboxItem).FileInfo.DBInfo.LastWriteTime.ToString
-                    staDirReference.Text = DirectCast(lstImageReference.SelectedItem, _ListboxItem).FileInfo.DBInfo.Folder
+                    staFileChangeReference.Text = DirectCast(lstImageReference.SelectedItem, ReferenceListItem).FileInfo.DBInfo.LastWriteTime.ToString
+                    staDirReference.Text = DirectCast(lstImageReference.SelectedItem, ReferenceListItem).FileInfo.DBInfo.Folder
                 End If
 
                 staStatusReference.Text = String.Format(_Resources(0), lstImageReference.SelectedIndex + 1, lstImageReference.Items.Count)
 
-                If DirectCast(lstImageReference.SelectedItem, _ListboxItem).FileInfo IsNot Nothing Then
-                    staDirReference.Text = DirectCast(lstImageReference.SelectedItem, _ListboxItem).FileInfo.DBInfo.Folder
+                If DirectCast(lstImageReference.SelectedItem, ReferenceListItem).FileInfo IsNot Nothing Then
+                    staDirReference.Text = DirectCast(lstImageReference.SelectedItem, ReferenceListItem).FileInfo.DBInfo.Folder
                 End If
 
                 'staDateTimeDiff, dtpNewExifDateTimeOriginal
@@ -365,7 +365,7 @@ Partial Public Class frmTimeSerialEdit
                             _ViewDestination.Size = _ViewRectangleDestination.Size
                         End If
 
-                        myFile = New RenraRia.Picture.Picture(DirectCast(lstImageDestination.SelectedItem, _ListboxItem).File, False, False)
+                        myFile = New RenraRia.Picture.Picture(DirectCast(lstImageDestination.SelectedItem, ReferenceListItem).File, False, False)
                         Try
                             _ViewDestination.SetPicture(myFile.GDIPicture(0), "", False, Nothing, Nothing)
                         Finally

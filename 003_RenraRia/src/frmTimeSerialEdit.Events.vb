@@ -160,6 +160,8 @@ Partial Public Class frmTimeSerialEdit
 
     Private Delegate Sub RefreshDelegate()
 
+    Private Delegate Sub ShowFormDelegate()
+
     Public Enum ResourceIndex As Integer
         StateImageNr = 0
         BtnTextLess = 1
