@@ -285,6 +285,22 @@ Partial Public Class dlgOptions
 
     End Sub
 
+    ''' <summary>
+    ''' Markiert vor dem Speichern jede Zeichensatz-Zeile, in der ein Pflichtfeld leer ist, mit dem
+    ''' Fehlertext der Zeilenprüfung; SaveChanges speichert solche Zeilen nicht.
+    ''' </summary>
+    Private Sub CheckCodeSets()
+        For Each Row As DataGridViewRow In dgvCodeSet.Rows
+            If Row.IsNewRow Then Continue For
+            For i As Integer = 0 To Row.Cells.Count - 2
+                If Row.Cells(i).Value Is Nothing OrElse Row.Cells(i).Value.ToString.Trim.Length = 0 Then
+                    Row.ErrorText = _Resources(52)
+                    Exit For
+                End If
+            Next
+        Next
+    End Sub
+
     ''' <summary>Event - KeyDown</summary>
     Private Sub dgvCodeSet_KeyDown(ByVal h As Object, ByVal m As KeyEventArgs) Handles dgvCodeSet.KeyDown
         Dim sender As DataGridView = CType(h, DataGridView)
