@@ -51,10 +51,10 @@ Public Class Transfer : Implements BatchListItem, ColorListItem
     Public Function Load(ByVal x As String) As BatchListItem Implements BatchListItem.Load
         If String.IsNullOrEmpty(x) Then Return Nothing
 
-        Dim yy As String() = x.Split("|"c)
+        Dim yy As String() = x.Split("}"c)
         If yy.Length < 4 Then Return Nothing
         Select Case yy(0)
-            Case ""
+            Case "U"
             Case Else : Return Nothing
         End Select
 
@@ -83,7 +83,7 @@ Public Class Transfer : Implements BatchListItem, ColorListItem
     End Function
 
     Public Function [Save]() As String Implements BatchListItem.Save
-        Return "" & IPTC & _
+        Return "U}" & IPTC & _
         "}" & _sDirection(CInt(Direction)) & _
         "}" & EXIF & _
         "}" & IPTCArrayPos.ToString & _

@@ -365,7 +365,7 @@ Public Class TransferXMP : Implements BatchListItem, ColorListItem
     Public Function Load(ByVal Text As String) As BatchListItem Implements BatchListItem.Load
         Dim iStrings() As String = Text.Split("|")
         If iStrings.Length >= 3 Then
-            If iStrings(0) = "" Then
+            If iStrings(0) = "Y" Then
                 _Param.Action = CType(iStrings(1), XMPAction)
                 XMP = iStrings(2)
                 Return Me
@@ -375,7 +375,7 @@ Public Class TransferXMP : Implements BatchListItem, ColorListItem
     End Function
 
     Public Function Save() As String Implements BatchListItem.Save
-        Return "" + CInt(_Param.Action).ToString +
+        Return "Y|" + CInt(_Param.Action).ToString +
                 "|" + _Param.XMPString
     End Function
 

@@ -375,7 +375,7 @@ Namespace Batch
                     Return New ValueReplace().Load(Text)
                 Case "Y"
                     Return New TransferXMP().Load(Text)
-                Case "L"
+                Case "B"
                     Return New Misc().Load(Text)
             End Select
 
