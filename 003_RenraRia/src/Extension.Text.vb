@@ -12,6 +12,7 @@ Public Module TextExtension
     ''' </summary>
     ''' <param name="Text"></param>
     ''' <returns></returns>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function IsCharSetASCII7(ByVal Text As String) As Boolean
         If String.IsNullOrEmpty(Text) Then
             Return (True)

@@ -33,11 +33,11 @@ Partial Public Structure SearchMisc
             _MiscTag = CType(System.Enum.Parse(GetType(SearchMiscEnum), value), SearchMiscEnum)
 
             Select Case mv_Link
-                Case SearchBoolean.None
+                Case SearchBoolean.Unknown
                     mv_Link = SearchBoolean.OR
             End Select
             Select Case mv_FindIt
-                Case SearchFind.None
+                Case SearchFind.Unknown
                     mv_FindIt = SearchFind.True
             End Select
         End Set
@@ -46,11 +46,11 @@ Partial Public Structure SearchMisc
     Public WriteOnly Property Value As String
         Set(ByVal value As String)
             Select Case mv_Link
-                Case SearchBoolean.None
+                Case SearchBoolean.Unknown
                     mv_Link = SearchBoolean.OR
             End Select
             Select Case mv_FindIt
-                Case SearchFind.None
+                Case SearchFind.Unknown
                     mv_FindIt = SearchFind.True
             End Select
 
@@ -211,6 +211,21 @@ Partial Public Structure SearchMisc
 
     Public Function Write() As Boolean Implements SearchListItem.Write
         Return False
+    End Function
+
+    ''' <summary>
+    ''' Liest einen Eintrag, wie ihn Save schreibt: Kennung}Finden}Verknüpfung}Vergleich}Wert
+    ''' </summary>
+    Public Function Load(ByVal Item As String) As Batch.BatchListItem Implements Batch.BatchListItem.Load
+        If String.IsNullOrEmpty(Item) Then Return Nothing
+        Dim Parts() As String = Item.Split(New Char() {"}"c}, 5)
+        If Parts.Length < 5 Then Return Nothing
+        Variable = Parts(0)
+        mv_FindIt = CType([Enum].Parse(GetType(SearchFind), Parts(1)), SearchFind)
+        mv_Link = CType([Enum].Parse(GetType(SearchBoolean), Parts(2)), SearchBoolean)
+        mv_Compare = CType([Enum].Parse(GetType(CompareMethod), Parts(3)), CompareMethod)
+        Value = Parts(4)
+        Return Me
     End Function
 
     Public Function Save() As String Implements SearchListItem.Save
@@ -381,6 +396,14 @@ Public Structure FolderSearchTile
 
     Private mv_Search() As String
     Private mv_Failed As Boolean
+
+    ''' <summary>
+    ''' Ordnername mit * als Platzhalter: die Teile zwischen den * müssen in dieser Reihenfolge im Namen stehen.
+    ''' </summary>
+    Public Sub New(ByVal sFolderName As String)
+        mv_Search = sFolderName.Trim.Split("*"c).Where(Function(t) t.Length > 0).ToArray
+        mv_Failed = sFolderName.Trim.Length = 0
+    End Sub
 
     Public Function Test(ByVal value As String) As Boolean Implements FolderSearchItem.Test
         Dim iMatch As Integer = 1

@@ -353,6 +353,29 @@ Namespace Search
 		Public Function Write() As Boolean Implements SearchListItem.Write
 			Return False
 		End Function
+		''' <summary>
+		''' Liest einen Eintrag, wie ihn Save schreibt: Variable}Finden}Verknüpfung}Vergleich}Wert. Save legt einen Wert
+		''' mit Zeichen außerhalb von ASCII als Base64 (UTF-8) ab; ein Wert, der sich so zu solchen Zeichen entschlüsseln
+		''' lässt, wird entschlüsselt.
+		''' </summary>
+		Public Function Load(ByVal Item As String) As Batch.BatchListItem Implements Batch.BatchListItem.Load
+			If String.IsNullOrEmpty(Item) Then Return Nothing
+			Dim Parts() As String = Item.Split(New Char() {"}"c}, 5)
+			If Parts.Length < 5 Then Return Nothing
+			Variable = Parts(0)
+			mv_FindIt = CType([Enum].Parse(GetType(SearchFind), Parts(1)), SearchFind)
+			mv_Link = CType([Enum].Parse(GetType(SearchBoolean), Parts(2)), SearchBoolean)
+			mv_Compare = CType([Enum].Parse(GetType(CompareMethod), Parts(3)), CompareMethod)
+			Dim sValue As String = Parts(4)
+			Try
+				Dim sDecoded As String = Encoding.UTF8.GetString(System.Convert.FromBase64String(sValue))
+				If Not sDecoded.IsCharSetASCII7 Then sValue = sDecoded
+			Catch ex As FormatException
+			End Try
+			Value = sValue
+			Return Me
+		End Function
+
 		Public Function Save() As String Implements SearchListItem.Save
 			If mv_SearchDefinition.Value.IsCharSetASCII7 Then
 				Dim s As String = StringDecoder.Decode("")
@@ -376,7 +399,7 @@ Namespace Search
 						  StringDecoder.Decode("}"),
 						  Me.mv_Compare.ToString,
 						  StringDecoder.Decode("}"),
-						  Convert.ToBase64String(Encoding.UTF8.GetBytes(mv_SearchDefinition.Value), Base64FormattingOptions.None)})
+						  System.Convert.ToBase64String(Encoding.UTF8.GetBytes(mv_SearchDefinition.Value), Base64FormattingOptions.None)})
 			End If
 		End Function
 

@@ -474,13 +474,30 @@ Namespace Search
             Return False
         End Function
 
+        ''' <summary>
+        ''' Liest einen Eintrag, wie ihn Save schreibt: Tag}Finden}Verknüpfung}Vergleich}Wert, mit einem leeren
+        ''' ersten Feld steht der Wert als Text, sonst als Base64 (UTF-8).
+        ''' </summary>
+        Public Function Load(ByVal Item As String) As Batch.BatchListItem Implements Batch.BatchListItem.Load
+            If String.IsNullOrEmpty(Item) Then Return Nothing
+            Dim Plain As Boolean = Item.StartsWith("}")
+            Dim Parts() As String = If(Plain, Item.Substring(1), Item).Split(New Char() {"}"c}, 5)
+            If Parts.Length < 5 Then Return Nothing
+            Variable = Parts(0)
+            mv_FindIt = CType([Enum].Parse(GetType(SearchFind), Parts(1)), SearchFind)
+            mv_Link = CType([Enum].Parse(GetType(SearchBoolean), Parts(2)), SearchBoolean)
+            mv_Compare = CType([Enum].Parse(GetType(CompareMethod), Parts(3)), CompareMethod)
+            Value = If(Plain, Parts(4), System.Text.Encoding.UTF8.GetString(System.Convert.FromBase64String(Parts(4))))
+            Return Me
+        End Function
+
         Public Function Save() As String Implements SearchListItem.Save
             If mv_SearchDefinition.Value.IsCharSetASCII7 Then
                 Return "" & "}" & mv_IPTCTag.ToString & "}" & mv_FindIt.ToString & "}" & mv_Link.ToString & "}" &
                        mv_Compare.ToString & "}" & mv_SearchDefinition.Value
             End If
             Return "" & mv_IPTCTag.ToString & "}" & mv_FindIt.ToString & "}" & mv_Link.ToString & "}" &
-                   mv_Compare.ToString & "}" & Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(mv_SearchDefinition.Value))
+                   mv_Compare.ToString & "}" & System.Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(mv_SearchDefinition.Value))
         End Function
 
         Public ReadOnly Property Failed As Boolean Implements SearchListItem.Failed

@@ -30,6 +30,16 @@ Public MustInherit Class SearchMaster
         MsgErrorSearchExifTime
         MsgErrorSearchExifValue
         MsgErrorSearchGPSDistance
+        Empty
+        WrongGMTFormat
+        ValueNotValid
+        InValidIPTCTime
+        MsgErrorSearchIPTCTime
+        MsgErrorSearchIPTCDate
+        MsgErrorSearchIPTCSubjectReference
+        MsgErrorSearchUrgency
+        InvalidIPRLength
+        CodeNotNumeric
     End Enum
 
     Private Shared ReadOnly _ResourceClassName As String = NameOf(SearchMaster)
@@ -53,7 +63,11 @@ Public MustInherit Class SearchMaster
                                  "Teil", "Ganz", "Ja", "Ja/Nein", "Bereich",
                                  "Die Auflösung (DPI) kann nicht gesucht werden", "Der Bereich der Auflösung (DPI) kann nicht gesucht werden",
                                  "Der Wert kann nicht gesucht werden", "Die Exif-Zeit kann nicht gesucht werden",
-                                 "Der Exif-Wert kann nicht gesucht werden", "Die GPS-Entfernung kann nicht gesucht werden"}
+                                 "Der Exif-Wert kann nicht gesucht werden", "Die GPS-Entfernung kann nicht gesucht werden",
+                                 "(leer)", "Die GMT-Angabe muss die Form +hh:mm oder -hh:mm haben", "Der Wert ist ungültig",
+                                 "Ungültige IPTC-Zeit", "Die IPTC-Zeit kann nicht gesucht werden", "Das IPTC-Datum kann nicht gesucht werden",
+                                 "Der IPTC-Themencode kann nicht gesucht werden", "Die Dringlichkeit kann nicht gesucht werden",
+                                 "Die Länge des Informationsanbieters ist ungültig", "Der Code ist keine Zahl"}
         End If
         LoadedCultureName = ""
         Return New String() {"Error", "Syntax error", "A value is missing", "The value is not a number",
@@ -62,7 +76,11 @@ Public MustInherit Class SearchMaster
                              "Part", "Full", "Yes", "Yes/No", "Range",
                              "The resolution (DPI) cannot be searched", "The resolution range (DPI) cannot be searched",
                              "The value cannot be searched", "The Exif time cannot be searched",
-                             "The Exif value cannot be searched", "The GPS distance cannot be searched"}
+                             "The Exif value cannot be searched", "The GPS distance cannot be searched",
+                             "(empty)", "The GMT offset must read +hh:mm or -hh:mm", "The value is not valid",
+                             "Invalid IPTC time", "The IPTC time cannot be searched", "The IPTC date cannot be searched",
+                             "The IPTC subject code cannot be searched", "The urgency cannot be searched",
+                             "The length of the information provider is not valid", "The code is not a number"}
     End Function
 
     Private Shared Function LoadResources() As String()
