@@ -1164,6 +1164,21 @@ Partial Public Class dlgCopyCardVariable
         Public Display As String
         Public Value As String
 
+        ''' <summary>
+        ''' Eintrag einer Auswahlliste der Umbenennungsbefehle: "Anzeige|Befehl"; ohne | ist der Text nur die Anzeige.
+        ''' </summary>
+        Public Sub New(ByVal Text As String)
+            If Text Is Nothing Then Text = ""
+            Dim Position As Integer = Text.IndexOf("|"c)
+            If Position < 0 Then
+                Display = Text
+                Value = ""
+            Else
+                Display = Text.Substring(0, Position)
+                Value = Text.Substring(Position + 1)
+            End If
+        End Sub
+
         Public Overrides Function ToString() As String
 
             Dim back As String = Display

@@ -81,7 +81,7 @@ GetTargetFromINI: LinkFileName = ""
                 If (Directory.Exists(System.IO.Path.GetDirectoryName(sl.Target))) Then
 
                     'Ziel ist ein Verzeichnis
-                    KeyValue = ServiceDB.AlternatingIcon & System.IO.Path.GetFileName(sl.Target)
+                    KeyValue = System.IO.Path.DirectorySeparatorChar & System.IO.Path.GetFileName(sl.Target)
                     Dir = System.IO.Path.GetDirectoryName(sl.Target)
 
                     GoTo GetTargetFromINI
@@ -322,6 +322,21 @@ GetTargetFromINI: LinkFileName = ""
         Public Display As String
         Public Value As String
 
+        ''' <summary>
+        ''' Eintrag einer Auswahlliste der Umbenennungsbefehle: "Anzeige|Befehl"; ohne | ist der Text nur die Anzeige.
+        ''' </summary>
+        Public Sub New(ByVal Text As String)
+            If Text Is Nothing Then Text = ""
+            Dim Position As Integer = Text.IndexOf("|"c)
+            If Position < 0 Then
+                Display = Text
+                Value = ""
+            Else
+                Display = Text.Substring(0, Position)
+                Value = Text.Substring(Position + 1)
+            End If
+        End Sub
+
         Public Overloads Overrides Function ToString() As String
             Dim s As String = Display
             If Not (Value.Length = 0) Then s &= "   '" & Value & "'"
@@ -521,7 +536,7 @@ GetTargetFromINI: LinkFileName = ""
             Dim FIN As New IO.FileInfo(dr.Cells(0).Value.ToString)
 
             txtChangeTime.Text = FormatDateTime(FIN.LastWriteTime, DateFormat.GeneralDate)
-            txtFileSize.Text = Rename.FormatBytes(FIN.Length) & "  /  " & FIN.Length.ToString & " bytes"
+            txtFileSize.Text = RenraRia.File.FileSystemInfo.FormatBytes(FIN.Length) & "  /  " & FIN.Length.ToString & " bytes"
             FIN = Nothing
 
         Else
@@ -814,7 +829,7 @@ GetTargetFromINI: LinkFileName = ""
 
             txtPictureSize.Text = CStr(pif.DBThumb.Width) & "x" & CStr(pif.DBThumb.Height)
             txtChangeTime.Text = FormatDateTime(pif.FileInfo.LastWriteTime, DateFormat.GeneralDate)
-            txtFileSize.Text = Rename.FormatBytes(pif.FileInfo.Length) & "  /  " & pif.FileInfo.Length.ToString & " bytes"
+            txtFileSize.Text = RenraRia.File.FileSystemInfo.FormatBytes(pif.FileInfo.Length) & "  /  " & pif.FileInfo.Length.ToString & " bytes"
         Catch
 
         End Try
@@ -956,7 +971,7 @@ GetTargetFromINI: LinkFileName = ""
 
 #Region "File Name"
 
-    Private Sub txtTextSource_TextChanged(sender As Object, e As EventArgs)
+    Private Sub txtTextSource_TextChanged(sender As Object, e As EventArgs) Handles txtTextSource.TextChanged
         If Not _oRename Is Nothing Then _TimerAction = False
         Timer.Stop()
         _oRename.SourceFileName = txtTextSource.Text
@@ -967,6 +982,79 @@ GetTargetFromINI: LinkFileName = ""
 #End Region
 
 #Region "Generate Names"
+    ''' <summary>
+    ''' Benennt die Dateien der Liste nach der zweiten Spalte um, zuerst auf vorläufige Namen, damit sich Dateien, die
+    ''' ihre Namen tauschen, nicht im Weg stehen. Fehlende Ordner eines neuen Namens werden angelegt. Meldet die
+    ''' umbenannten Dateien mit <see cref="RenamedFiles"/>.
+    ''' </summary>
+    ''' <returns>True, wenn alle Dateien umbenannt wurden.</returns>
+    Private Function RenameFiles() As Boolean
+        Dim Sources As New List(Of RenraRia.File.FileInfo)
+        Dim Targets As New List(Of String)
+        Dim Failed As New List(Of String)
+        For Each Row As DataGridViewRow In gridFileList.Rows
+            Dim FI As RenraRia.File.FileInfo = TryCast(Row.Cells(0).Tag, RenraRia.File.FileInfo)
+            Dim NewName As String = CStr(Row.Cells(1).Value)
+            If FI Is Nothing OrElse String.IsNullOrEmpty(NewName) Then Continue For
+            Dim Target As String = If(System.IO.Path.IsPathRooted(NewName), NewName, System.IO.Path.Combine(FI.DirectoryName, NewName))
+            If String.Equals(Target, FI.FullName, StringComparison.Ordinal) Then Continue For
+            If Not System.IO.File.Exists(FI.FullName) Then
+                Failed.Add(FI.FullName & ": " & _Resources(ResourceIndex.ErrorFileNotFound))
+                Continue For
+            End If
+            Sources.Add(FI)
+            Targets.Add(Target)
+        Next
+
+        Dim Temporary(Sources.Count - 1) As String
+        For i As Integer = 0 To Sources.Count - 1
+            Temporary(i) = Sources(i).FullName & "." & _GUID.Ticks.ToString & ".tmp"
+            Try
+                System.IO.File.Move(Sources(i).FullName, Temporary(i))
+            Catch ex As Exception
+                Failed.Add(Sources(i).FullName & ": " & _Resources(ResourceIndex.ErrorRename))
+                Temporary(i) = Nothing
+            End Try
+        Next
+
+        Dim Renamed As New List(Of String)
+        For i As Integer = 0 To Sources.Count - 1
+            If Temporary(i) Is Nothing Then Continue For
+            Try
+                Dim Folder As String = System.IO.Path.GetDirectoryName(Targets(i))
+                If Not System.IO.Directory.Exists(Folder) Then
+                    Try
+                        System.IO.Directory.CreateDirectory(Folder)
+                    Catch ex As Exception
+                        Failed.Add(Targets(i) & ": " & _Resources(ResourceIndex.ErrorCreateDirectory))
+                        System.IO.File.Move(Temporary(i), Sources(i).FullName)
+                        Continue For
+                    End Try
+                End If
+                System.IO.File.Move(Temporary(i), Targets(i))
+                If _Manager IsNot Nothing Then _Manager.Rename(Sources(i).FullName, Targets(i), _GUID)
+                Renamed.Add(Targets(i))
+            Catch ex As Exception
+                Failed.Add(Sources(i).FullName & ": " & _Resources(ResourceIndex.ErrorRename))
+                Try
+                    System.IO.File.Move(Temporary(i), Sources(i).FullName)
+                Catch
+                End Try
+            End Try
+        Next
+
+        RaiseEvent RenamedFiles(Renamed.ToArray)
+
+        If Failed.Count > 0 Then
+            Dim aTopMost As Boolean = TopMost
+            If aTopMost = True Then TopMost = False
+            Message.Show(Me, String.Format(_Resources(ResourceIndex.MessageErrorsNoRename), Environment.NewLine, Failed.Count) & Environment.NewLine & String.Join(Environment.NewLine, Failed), String.Empty, eIcon.Exclamation, eButton.Ok, eButton.None, String.Empty)
+            If aTopMost = True Then TopMost = True
+            Return False
+        End If
+        Return True
+    End Function
+
     Public Sub GenerateFileNames()
         UseWaitCursor = True
 
