@@ -32,6 +32,8 @@ Public Module Skin
         Vista = 0
         Windows8 = 1
         Windows10 = Windows8
+        Office2003 = 2
+        Office2007 = 3
     End Enum
 End Module
 End Namespace

@@ -405,7 +405,7 @@ Partial Public Class VelmeLix
             Return rslt
         End Get
         Set(value As String())
-            For Each str In value
+            For Each str As String In value
                 Me.Items.Add(New RenraRia.Dialog.Routinen.ListBasics.WPListItem With {.Value = str})
             Next
             _Dirty = False
@@ -1541,7 +1541,7 @@ Partial Public Class VelmeLix
 
     Private Sub EditTextBoxTextChangedEvent(sender As Object, e As System.EventArgs) Handles EditTextBox.TextChanged
         Dim cursorPos As Integer
-        With DirectCast(sender, TextBox)
+        With DirectCast(sender, System.Windows.Forms.TextBox)
             If .Text.Contains(vbFormFeed) OrElse .Text.Contains(vbVerticalTab) Then
                 cursorPos = .SelectionStart
                 .Text = String.Join("!", .Text.Split(New String() {"", vbFormFeed, vbVerticalTab}, StringSplitOptions.None))

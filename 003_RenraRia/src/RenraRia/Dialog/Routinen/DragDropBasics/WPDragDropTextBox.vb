@@ -8,9 +8,10 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
 
         Private _CursorHeight As Integer = 0
 
-        Sub New(ctl As TextBox)
+        Sub New(ctl As System.Windows.Forms.TextBox)
 
             MyBase.New(ctl)
+            _CursorHeight = ctl.Font.Height
 
         End Sub
 
@@ -185,7 +186,7 @@ Finish:
 
             End If
 
-            If _DragActive AndAlso fja(p) Then GoTo NoInsertionMark
+            If _DragActive AndAlso InsideClientRect(p) Then GoTo NoInsertionMark
 
             m = GetCharIndexFromPosition(p)
             s = TextRenderer.MeasureText(CStr(GetCharFromPosition(p)), _Control.Font)
@@ -260,7 +261,7 @@ NotSupported:
                     AndAlso (Not _dragBoxFromMouseDown.Contains(e.X, e.Y)) _
                     AndAlso (e.Button <> MouseButtons.None) Then
 
-                With CType(_Control, TextBox)
+                With CType(_Control, System.Windows.Forms.TextBox)
 
                     Dim Text As Rectangle
 
@@ -270,7 +271,7 @@ NotSupported:
 
                     Using img As New Bitmap(Text.Width + 16, Text.Height, PixelFormat.Format24bppRgb)
 
-                        Using gr As Graphics = Graphics.FromImage(img)
+                        Using gr As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(img)
 
                             Text.X = 16
 
@@ -372,47 +373,47 @@ NotSupported:
         End Sub
 
         Public Overrides Function GetPositionFromCharIndex(index As Integer) As Point
-            Return CType(_Control, TextBox).GetPositionFromCharIndex(index)
+            Return CType(_Control, System.Windows.Forms.TextBox).GetPositionFromCharIndex(index)
         End Function
 
         Public Overrides Function GetCharIndexFromPosition(pt As Point) As Integer
-            Return CType(_Control, TextBox).GetCharIndexFromPosition(pt)
+            Return CType(_Control, System.Windows.Forms.TextBox).GetCharIndexFromPosition(pt)
         End Function
 
         Public Overrides Function SelectedText() As String
-            Return CType(_Control, TextBox).SelectedText
+            Return CType(_Control, System.Windows.Forms.TextBox).SelectedText
         End Function
 
         Public Overrides Property SelectionStart As Integer
             Get
-                Return CType(_Control, TextBox).SelectionStart
+                Return CType(_Control, System.Windows.Forms.TextBox).SelectionStart
             End Get
             Set(value As Integer)
-                CType(_Control, TextBox).SelectionStart = value
+                CType(_Control, System.Windows.Forms.TextBox).SelectionStart = value
             End Set
         End Property
 
         Public Overrides Sub [Select](start As Integer, length As Integer)
-            CType(_Control, TextBox).Select(start, length)
+            CType(_Control, System.Windows.Forms.TextBox).Select(start, length)
         End Sub
 
         Public Overrides ReadOnly Property TextLength As Integer
             Get
-                Return CType(_Control, TextBox).TextLength
+                Return CType(_Control, System.Windows.Forms.TextBox).TextLength
             End Get
         End Property
 
         Public Overrides Property SelectionLength As Integer
             Get
-                Return CType(_Control, TextBox).SelectionLength
+                Return CType(_Control, System.Windows.Forms.TextBox).SelectionLength
             End Get
             Set(value As Integer)
-                CType(_Control, TextBox).SelectionLength = value
+                CType(_Control, System.Windows.Forms.TextBox).SelectionLength = value
             End Set
         End Property
 
         Protected Overrides Sub GetSelectionStartAndLength(ByRef SelStart As Integer, ByRef selLength As Integer)
-            With CType(_Control, TextBox)
+            With CType(_Control, System.Windows.Forms.TextBox)
                 SelStart = .SelectionStart
                 selLength = .SelectionLength
             End With
