@@ -39,7 +39,7 @@ Public Class WPSectionGrid
   Protected _FocusApplication As Boolean = True
 
   Protected _FilterTextBoxVisible As Boolean = False
-  Protected WithEvents _FilterTextBox As TextBox
+  Protected WithEvents _FilterTextBox As System.Windows.Forms.TextBox
   Private _ColumnHeadersVisible As Boolean
   Private _ColumnHeadersHeight As Integer
   Private _HeaderSizing As DataGridViewColumnHeadersHeightSizeMode
@@ -128,7 +128,7 @@ Public Class WPSectionGrid
       Me.ColumnHeadersHeight = 23
       Me.ColumnHeadersVisible = True
       _Panel = New Panel
-      _FilterTextBox = New TextBox
+      _FilterTextBox = New System.Windows.Forms.TextBox
       _FilterDelButton = New System.Windows.Forms.Button
 
       With _Panel
@@ -2786,7 +2786,7 @@ Restart:
       If _SaveState And InitSaveState.Expansion AndAlso _
          Sect.KeyExists(Me.Name & "") Then
 
-        Dim s As String = Sect(Me.Name & "").Value
+        Dim s As String = Sect.KeyExt(Me.Name & "")
         Dim sa As String
 
         If Not String.IsNullOrEmpty(s) Then
@@ -2816,7 +2816,7 @@ Restart:
       If _SaveState And InitSaveState.Visible AndAlso _
          Sect.KeyExists(Me.Name & "") Then
 
-        Dim s As String = Sect(Me.Name & "").Value
+        Dim s As String = Sect.KeyExt(Me.Name & "")
         Dim sa As String
 
         If Not String.IsNullOrEmpty(s) Then

@@ -38,7 +38,7 @@ Public Class DataGridSectionEventArgs
 	End Sub
 
 
-	ReadOnly Property Grid As DataGridView
+	ReadOnly Property Grid As System.Windows.Forms.DataGridView
 		Get
 			Return _Section.Grid
 		End Get

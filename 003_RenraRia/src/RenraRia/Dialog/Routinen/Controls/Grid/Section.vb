@@ -315,7 +315,7 @@ Namespace RenraRia.Dialog.Routinen.Controls.Grid
                     End Select
                     Dim e As New DataGridSectionEventArgs(Me, ActSec)
 
-                    _Grid.RaiseEvent_BeforeVisibleSection(e)
+                    _Grid.OnSectionVisibleChanging(e)
 
                     ' A cancelled BeforeVisibleSection leaves the state unchanged and raises no
                     ' After event.
@@ -412,7 +412,7 @@ Namespace RenraRia.Dialog.Routinen.Controls.Grid
                                     Next
                                 End If
                         End Select
-                        _Grid.RaiseEvent_AfterVisibleSection(e)
+                        _Grid.OnSectionVisibleChanged(e)
                     End If
                 End If
             End Set
@@ -470,7 +470,7 @@ Namespace RenraRia.Dialog.Routinen.Controls.Grid
                         Case True
                         Case Else
                             Dim argS As New DataGridSectionEventArgs(Me, Action.LoadData)
-                            _Grid.RaiseLazyLoad(argS)
+                            _Grid.OnLoadSectionData(argS)
                             If argS.Cancel Then
                                 Exit Sub
                             Else
@@ -665,7 +665,7 @@ Namespace RenraRia.Dialog.Routinen.Controls.Grid
         ''' </summary>
         Public Sub LoadData(Optional ByVal DoEvent As Boolean = True)
             Dim e As New DataGridSectionEventArgs(Me, Action.LoadData)
-            _Grid.RaiseLazyLoad(e)
+            _Grid.OnLoadSectionData(e)
 
             If e.Cancel Then
             Else
@@ -685,7 +685,7 @@ Namespace RenraRia.Dialog.Routinen.Controls.Grid
                 Case True
                 Case Else
                     Dim e As New DataGridSectionEventArgs(Me, Action.UnLoadData)
-                    _Grid.RaiseUnLoadData(e)
+                    _Grid.OnUnLoadSectionData(e)
 
                     If e.Cancel Then
                         Exit Sub
@@ -793,11 +793,11 @@ Namespace RenraRia.Dialog.Routinen.Controls.Grid
             End Select
         End Sub
 
-        Friend Sub RaiseEvent_BeforeAddItem(ByVal e As DataGridSectionEventArgs)
+        Friend Sub OnAddingItem(ByVal e As DataGridSectionEventArgs)
             RaiseEvent BeforeAddItem(Me, e)
         End Sub
 
-        Friend Sub RaiseEvent_AfterAddItem(ByVal e As DataGridSectionEventArgs)
+        Friend Sub OnAddedItem(ByVal e As DataGridSectionEventArgs)
             ' The header row is repainted before the host handles AfterAddItem.
             _Grid.InvalidateRow(_Header.Index)
             RaiseEvent AfterAddItem(Me, e)
