@@ -73,6 +73,48 @@ Public Class CoreTests
         Assert.Contains("a=2", IO.File.ReadAllText(file, Latin1))
     End Sub
 
+    ''' <summary>A locale file as LanguageResourceBase reads it (its File property opens the keyed INI.File).</summary>
+    Private Class LocaleFile
+        Inherits RenraRia.Localization.LanguageResourceBase
+        Public Sub New(file As String)
+            _INI = New INI.FileBase(file)
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub LanguageTextsComeFromTheCulturesSection()
+        Dim file As String = TempFile("RenraRia.wpres_ini", String.Join(vbCrLf, {
+            "[Viewer/de]", "Title=Bildbetrachter", "[Viewer]", "Title=Viewer"}))
+        Dim locale As New LocaleFile(file)
+
+        Dim section As INI.Section = locale.LoadResourceDataSection("de-DE", "Viewer")
+        Assert.Equal("Viewer/de", section.Name)
+        Assert.Equal(New String() {"Bildbetrachter", "Schließen"},
+                     RenraRia.Localization.LanguageResourceBase.LoadLocalizationFromSection(section, {"Title", "Close"}, {"Titel", "Schließen"}))
+        Assert.Equal("Viewer", locale.LoadResourceDataSection("fr-FR", "Viewer").Name)
+    End Sub
+
+    <Fact>
+    Public Sub ErrorContainerCollectsAndRaisesErrors()
+        Dim errors As New ErrorContainer("test")
+        Dim raised As New List(Of ErrorSingle)
+        AddHandler errors.OnError, Sub(e) raised.Add(e)
+
+        Dim cfg As New INI.FileBase(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".ini"), errors)
+        Assert.False(cfg.LoadSuccess)
+        Assert.Equal(1, errors.Count())
+        Assert.Same(errors(0), raised.Single())
+        Assert.Equal(-2147221494, errors(0).Number)
+
+        ' an installed handler that answers False keeps the error out of the container
+        errors.InstallErrhandler(Function(e) False)
+        errors.Raise(5, "handled", "", "")
+        errors.ClearErrhandler()
+        Assert.Equal(1, errors.Count())
+        errors.Clear()
+        Assert.Equal(0, errors.Count())
+    End Sub
+
     ''' <summary>A dBASE III file: NAME C(10), AGE N(5); the second record is deleted.</summary>
     Private Shared Function DbfBytes() As Byte()
         Dim b As New List(Of Byte) From {3, 124, 1, 1}
