@@ -48,6 +48,7 @@ Public Enum MiscAction
   PicSuccess2List
   PicError2List
   PicAllways2List
+  TimeShift
 
 End Enum
 

@@ -41,7 +41,7 @@ Namespace Batch
             If TextExtension.IsCharSetASCII7(Value) Then
                 Return "W|" & CType(Me.MetaType, Integer) & "|" & Variable & "|" & Value.Replace(vbCr, Chr(255)).Replace(vbLf, Chr(254))
             Else
-                Return "W|" & CType(Me.MetaType, Integer) & "|" & Variable & "||" & Convert.ToBase64String(Encoding.UTF8.GetBytes(Value))
+                Return "W|" & CType(Me.MetaType, Integer) & "|" & Variable & "||" & System.Convert.ToBase64String(Encoding.UTF8.GetBytes(Value))
             End If
         End Function
 
@@ -55,7 +55,7 @@ Namespace Batch
             MetaType = CType(CInt(Parts(1)), MetaType)
             Variable = Parts(2)
             If Parts.Length > 4 AndAlso Parts(3).Length = 0 Then
-                Value = Encoding.UTF8.GetString(Convert.FromBase64String(Parts(4)))
+                Value = Encoding.UTF8.GetString(System.Convert.FromBase64String(Parts(4)))
             Else
                 Value = Parts(3).Replace(Chr(255), vbCr).Replace(Chr(254), vbLf)
             End If
@@ -184,13 +184,13 @@ Namespace Batch
                     Return "S|" & CType(Me.MetaType, Integer) & "|" & Me.Variable & "|" & String.Join(Chr(31), Me.SearchValue).Replace(vbCr, Chr(255)).Replace(vbLf, Chr(254)) & "|" & Me.ReplaceValue.Replace(vbCr, Chr(255)).Replace(vbLf, Chr(254))
 
                 Else
-                    Return "S|" & CType(Me.MetaType, Integer) & "|" & Me.Variable & "||" & Convert.ToBase64String(Encoding.UTF8.GetBytes(search)) &
-                           "|" & Convert.ToBase64String(Encoding.UTF8.GetBytes(Me.ReplaceValue))
+                    Return "S|" & CType(Me.MetaType, Integer) & "|" & Me.Variable & "||" & System.Convert.ToBase64String(Encoding.UTF8.GetBytes(search)) &
+                           "|" & System.Convert.ToBase64String(Encoding.UTF8.GetBytes(Me.ReplaceValue))
 
                 End If
             Else
-                Return "S|" & CType(Me.MetaType, Integer) & "|" & Me.Variable & "||" & Convert.ToBase64String(Encoding.UTF8.GetBytes(search)) &
-                       "|" & Convert.ToBase64String(Encoding.UTF8.GetBytes(Me.ReplaceValue))
+                Return "S|" & CType(Me.MetaType, Integer) & "|" & Me.Variable & "||" & System.Convert.ToBase64String(Encoding.UTF8.GetBytes(search)) &
+                       "|" & System.Convert.ToBase64String(Encoding.UTF8.GetBytes(Me.ReplaceValue))
             End If
 
         End Function
@@ -206,8 +206,8 @@ Namespace Batch
             Variable = Parts(2)
             Dim Search As String
             If Parts.Length > 5 AndAlso Parts(3).Length = 0 Then
-                Search = Encoding.UTF8.GetString(Convert.FromBase64String(Parts(4)))
-                ReplaceValue = Encoding.UTF8.GetString(Convert.FromBase64String(Parts(5)))
+                Search = Encoding.UTF8.GetString(System.Convert.FromBase64String(Parts(4)))
+                ReplaceValue = Encoding.UTF8.GetString(System.Convert.FromBase64String(Parts(5)))
             Else
                 Search = Parts(3).Replace(Chr(255), vbCr).Replace(Chr(254), vbLf)
                 ReplaceValue = Parts(4).Replace(Chr(255), vbCr).Replace(Chr(254), vbLf)

@@ -1228,6 +1228,10 @@ Namespace Batch
 
     Dim _IsLoadingFromFile As Boolean = False
 
+    ' Dateitypen der Bildlisten (wie IxteRio.Forms.ImportImageListDialogs sie liest) für den Protokolldialog
+    Private Const ImageListFilter As String = " (*.ini,*.meta)|*.ini;*.meta|"
+    Private Const TextListFilter As String = " (*.txt,*.list)|*.txt;*.list"
+
     Public Function Load(ByVal Item As String) As BatchListItem Implements BatchListItem.Load
       Try
         _IsLoadingFromFile = True

@@ -38,6 +38,11 @@ ProtocolFileTitle = 19
 SectionNameTitle = 20
 ImageList = 21
 TextList = 22
+ImportSeparatedFileTitle = 23
+ImportdBASEFileTitle = 24
+DBaseFileAnyFilter = 25
+ProtocolFileName = 26
+BatchProtocolCaption = 27
  End Enum
  
  Public Shared Function ResourceString(ByVal id As ResourceIndex) As String
@@ -73,7 +78,12 @@ TextList = 22
 "Exportieren Protokolldatei benannt.xml", _
 "Exif", _
 "Bildliste:", _
-"Textliste:" _
+"Textliste:", _
+"CSV-Datei importieren", _
+"dBASE-Datei importieren", _
+"*.dbf", _
+"Protokoll.ini", _
+"Batch-Protokoll" _
 }
 
   Case Else
@@ -101,7 +111,12 @@ TextList = 22
 "", _
 "", _
 "CŤɩ͠ѣԥوݪࡱॵ", _
-"" _
+"", _
+"Import CSV file", _
+"Import dBASE file", _
+"*.dbf", _
+"Protocol.ini", _
+"Batch protocol" _
 }
   End Select
  End Function

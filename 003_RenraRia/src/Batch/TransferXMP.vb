@@ -99,7 +99,7 @@ Public Class TransferXMP : Implements BatchListItem, ColorListItem
                     _Param.ExifTags.Add(New ExifTagInfo With {.Tag = ExifTag.YCbCrSubSampling})
                 Case "dc:rights".ToLower
                     _Param.Types.Add(MetaType.IPTC)
-                    _Param.IPTCTags.Add(IPTCApplicationTag.Copyright)
+                    _Param.IPTCTags.Add(IPTCApplicationTag.CopyrightNotice)
                     _Param.Types.Add(MetaType.EXIF)
                     _Param.ExifTags.Add(New ExifTagInfo With {.Tag = ExifTag.Copyright, .ArrayPos = 0})
                 Case "dc:rights0".ToLower
@@ -107,7 +107,7 @@ Public Class TransferXMP : Implements BatchListItem, ColorListItem
                     _Param.ExifTags.Add(New ExifTagInfo With {.Tag = ExifTag.Copyright, .ArrayPos = 1})
                 Case "dc:description".ToLower
                     _Param.Types.Add(MetaType.IPTC)
-                    _Param.IPTCTags.Add(IPTCApplicationTag.Caption)
+                    _Param.IPTCTags.Add(IPTCApplicationTag.CaptionAbstract)
                     _Param.Types.Add(MetaType.EXIF)
                     _Param.ExifTags.Add(New ExifTagInfo With {.Tag = ExifTag.ImageDescription})
                     _Param.ExifTags.Add(New ExifTagInfo With {.Tag = ExifTag.XPTheme})
@@ -123,7 +123,7 @@ Public Class TransferXMP : Implements BatchListItem, ColorListItem
                     _Param.ExifTags.Add(New ExifTagInfo With {.Tag = ExifTag.XPComment})
                 Case "iptc:Headline".ToLower 'ver 005
                     _Param.Types.Add(MetaType.IPTC)
-                    _Param.IPTCTags.Add(IPTCApplicationTag.Title)
+                    _Param.IPTCTags.Add(IPTCApplicationTag.Headline)
                     _Param.Types.Add(MetaType.EXIF)
                     _Param.ExifTags.Add(New ExifTagInfo With {.Tag = ExifTag.XPTitle})
                 Case "photoshop:SourceTransmission".ToLower
@@ -238,10 +238,10 @@ Public Class TransferXMP : Implements BatchListItem, ColorListItem
                     _Param.IPTCTags.Add(IPTCApplicationTag.City)
                 Case "xmp:ExpiryDateTime".ToLower '00512
                     _Param.Types.Add(MetaType.IPTC)
-                    _Param.IPTCTags.Add(IPTCApplicationTag.CountryName)
+                    _Param.IPTCTags.Add(IPTCApplicationTag.CountryPrimaryLocationName)
                 Case "xmp:ExpiryTimeZone".ToLower '00512
                     _Param.Types.Add(MetaType.IPTC)
-                    _Param.IPTCTags.Add(IPTCApplicationTag.CountryCode)
+                    _Param.IPTCTags.Add(IPTCApplicationTag.CountryPrimaryLocationCode)
                 Case "photoshop:City".ToLower '00512
                     _Param.Types.Add(MetaType.IPTC)
                     _Param.IPTCTags.Add(IPTCApplicationTag.Sublocation)
@@ -277,7 +277,7 @@ Public Class TransferXMP : Implements BatchListItem, ColorListItem
                     _Param.IPTCTags.Add(IPTCApplicationTag.Urgency)
                 Case "Iptc4xmpcore:CreatorContactInfoCiAdrExtadr".ToLower '00512
                     _Param.Types.Add(MetaType.IPTC)
-                    _Param.IPTCTags.Add(IPTCApplicationTag.IntellectualGenre)
+                    _Param.IPTCTags.Add(IPTCApplicationTag.ObjectAttributeReference)
                 Case "Iptc4xmpcore:CreatorContactInfoCiAdrPcode".ToLower '00512
                     _Param.Types.Add(MetaType.IPTC)
                     _Param.IPTCTags.Add(IPTCApplicationTag.SubjectReference)
@@ -286,7 +286,7 @@ Public Class TransferXMP : Implements BatchListItem, ColorListItem
                     _Param.IPTCTags.Add(IPTCApplicationTag.Sublocation)
                 Case "Iptc4xmpcore:CreatorContactInfoCiEmailWork".ToLower '00512
                     _Param.Types.Add(MetaType.IPTC)
-                    _Param.IPTCTags.Add(IPTCApplicationTag.CountryCode)
+                    _Param.IPTCTags.Add(IPTCApplicationTag.CountryPrimaryLocationCode)
                 Case "Iptc4xmpcore:CreatorContactInfoCiUrlWork".ToLower '00512
                     _Param.Types.Add(MetaType.IPTC)
                     _Param.IPTCTags.Add(IPTCApplicationTag.SubjectReference)

@@ -180,7 +180,7 @@ ExistCheck:
                 .Items.AddRange(CType(Me.mv_INI.Sections(VariantType.Array Or VariantType.String), String()))
                 .Items.RemoveAt(0)
             End With
-            Call Me.CD(cTooltab53, False)
+            Call Me.LoadSectionPool(cTooltab53, False)
 
             Me.mv_AutoCompleteExifVars = New AutoComplete
             Call Me.mv_AutoCompleteExifVars.InitExif()

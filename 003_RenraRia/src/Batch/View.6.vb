@@ -164,7 +164,7 @@ Namespace Batch
 
         Private Sub mv_ToolStrip_ItemClicked(sender As Object, e As ToolStripItemClickedEventArgs) Handles mv_ToolStrip.ItemClicked
             Select Case e.ClickedItem.Name
-                Case "mv_ToolStripBtn_NEWPool"
+                Case mv_cmdBatchSectionAdd.Name
 
                     With mv_lstBatchSectionList
                         If SavePool(.Text, True) Then
@@ -178,7 +178,7 @@ Namespace Batch
                         End If
                     End With
 
-                Case "mv_ToolStripBtn_DELPool"
+                Case mv_cmdBatchSectionDel.Name
                     With mv_lstBatchSectionList
                         Dim l_Index As Integer = .FindStringExact(.Text)
 
@@ -198,7 +198,7 @@ Namespace Batch
                         End If
                     End With
 
-                Case "mv_ToolStripBtn_SAVEListenAuswahl"
+                Case mv_ToolStrip.Items(cTooltabSaveSelection).Name
                     If mv_lstBatchWork.SelectedItems.Count = 0 Then Exit Sub
 
                     Using l_DLG As New SaveFileDialog
@@ -216,7 +216,7 @@ Namespace Batch
                             End If
 
                             Dim l_File As New INI.FileBase(l_DLG.FileName)
-                            Dim l_SectionName As String = DirectCast(mv_ToolStrip.Items(_Resources(150)), ToolStripWPComboBox).Text.ToString
+                            Dim l_SectionName As String = mv_lstBatchSectionList.Text.ToString
 
                             Do
                                 l_SectionName = InputBox(_Resources(211), _Resources(212), l_SectionName)
@@ -262,7 +262,7 @@ Namespace Batch
                         End If
                     End Using
 
-                Case "mv_ToolStripBtn_LOADListenAuswahl"
+                Case mv_ToolStrip.Items(cTooltabLoadList).Name
                     Dim l_File As INI.FileBase = Nothing
 
                     Using l_DLG As New OpenFileDialog
@@ -381,6 +381,22 @@ Namespace Batch
 
             Return Nothing
         End Function
+
+        ''' <summary>
+        ''' Nach dem Laden oder Verwerfen einer Arbeitsliste: die Liste gilt als unverändert, die Batch-INI wird
+        ''' gesichert, wenn sie geändert wurde.
+        ''' </summary>
+        Private Sub SaveSection()
+            ClearDirty()
+            If mv_INI IsNot Nothing AndAlso mv_INI.IsChanged Then mv_INI.Save(False)
+        End Sub
+
+        ''' <summary>
+        ''' Die Arbeitsliste wurde geändert (hinzugefügt, gelöscht, bearbeitet).
+        ''' </summary>
+        Private Sub Test()
+            Dirty()
+        End Sub
 
         Private Sub mv_cmdBatchDel_Click(sender As Object, e As EventArgs) Handles mv_cmdBatchDel.Click
             With mv_lstBatchWork

@@ -12,10 +12,10 @@ Partial Public Class View
 #End Region
 
     Private Sub mv_lstBatchWork_SelectedIndexChanged(sender As Object, e As System.EventArgs) Handles mv_lstBatchWork.SelectedIndexChanged
-        Dim lb As ListBox
+        Dim lb As System.Windows.Forms.ListBox
         Dim oldEnterListBox As Boolean = _EnterListBox
 
-        lb = DirectCast(sender, ListBox)
+        lb = DirectCast(sender, System.Windows.Forms.ListBox)
         Select Case lb.SelectedIndices.Count
             Case 1
                 If TypeOf lb.SelectedItem Is Transfer Then
@@ -70,7 +70,7 @@ Partial Public Class View
         lb = Nothing
     End Sub
 
-    Public Shared Function GetIndexOfListTranslateItem(lb As ListBox, Name As String) As Integer
+    Public Shared Function GetIndexOfListTranslateItem(lb As System.Windows.Forms.ListBox, Name As String) As Integer
         If lb.Items.Count = 0 Then Return -1
 
         With lb.Items
@@ -360,7 +360,7 @@ Partial Public Class View
                     temp(0) = mv_txtBatchReplaceSearchValue.Text
                 Else
                     ReDim temp(mv_lstBatchReplaceSearchValue.Items.Count - 1)
-                    For run = 0 To temp.GetUpperBound(0)
+                    For run As Integer = 0 To temp.GetUpperBound(0)
                         temp(run) = CStr(mv_lstBatchReplaceSearchValue.Items.Item(run))
                     Next run
                 End If
