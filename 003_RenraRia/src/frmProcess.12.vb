@@ -77,7 +77,7 @@ Partial Public Class frmProcess
     Public Delegate Sub InvokeAusgabe(p0 As String)
     Public Delegate Sub ReadyEventHandler()
 
-    Private Sub TSB_Start_Click(sender As Object, e As EventArgs)
+    Private Sub TSB_Start_Click(sender As Object, e As EventArgs) Handles TSB_Start.Click
         mv_Wait = False
         TSB_Start.Enabled = False
         TSC_Pause.Enabled = True
@@ -89,7 +89,7 @@ Partial Public Class frmProcess
         End If
     End Sub
 
-    Private Sub TSC_Pause_Click(sender As Object, e As EventArgs)
+    Private Sub TSC_Pause_Click(sender As Object, e As EventArgs) Handles TSC_Pause.Click
         mv_Wait = True
         TSB_Start.Enabled = True
         TSC_Pause.Enabled = False
@@ -101,7 +101,7 @@ Partial Public Class frmProcess
         End If
     End Sub
 
-    Private Sub TSC_Stop_Click(sender As Object, e As EventArgs)
+    Private Sub TSC_Stop_Click(sender As Object, e As EventArgs) Handles TSC_Stop.Click
         mv_Stop = True
         TSB_Start.Enabled = False
         TSC_Pause.Enabled = False
@@ -114,7 +114,7 @@ Partial Public Class frmProcess
         End If
     End Sub
 
-    Private Sub TSC_Speed_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub TSC_Speed_SelectedIndexChanged(sender As Object, e As EventArgs) Handles TSC_Speed.SelectedIndexChanged
         If mv_Thread IsNot Nothing Then
             mv_Thread.Priority = CType(TSC_Speed.SelectedIndex, Threading.ThreadPriority)
         End If
@@ -127,7 +127,7 @@ Partial Public Class frmProcess
         GenerateBackgroundImageBarOS(StatusStrip, 0)
     End Sub
 
-    Private Sub txtAusgabe_KeyDown(sender As Object, e As KeyEventArgs)
+    Private Sub txtAusgabe_KeyDown(sender As Object, e As KeyEventArgs) Handles txtAusgabe.KeyDown
         Select Case e.KeyData
             Case Keys.Control Or Keys.A
                 txtAusgabe.SelectAll()

@@ -266,7 +266,7 @@ Partial Public Class frmProcess
                             End With
                         End If
                     Case Batch.XMPAction.ToXMP, Batch.XMPAction.Delete
-                        xmpExecutePart(tagIPTC, tagTIFF, tagXMP, XConv, DirectCast(CurItem, Batch.TransferXMP))
+                        XMPTransfer(tagIPTC, tagTIFF, tagXMP, XConv, DirectCast(CurItem, Batch.TransferXMP))
                 End Select
             End With
         End If

@@ -284,7 +284,7 @@ Partial Public Class frmProcess
 												Return False
 											End If
 											Parts(i) = Parts(i).Replace("-", "/")
-											LensInfo(i) = ParseBruchUInt(Parts(i))
+											LensInfo(i) = ParseFraction(Parts(i))
 										End If
 									Next
 									ExifPage.TagAdd(TagID, LensInfo, Picture.TIFF_IFDType.RATIONAL)
@@ -298,19 +298,19 @@ Partial Public Class frmProcess
 							Parts(1) = RemoveString(Parts(1), "", CompareMethod.Binary).Trim("-"c, " "c).Replace(","c, "."c)
 							If Parts(0).Contains(",") Then
 								Dim MinMax() As String = Parts(0).Split("-"c)
-								LensInfo(0) = ParseBruchUInt(MinMax(0).Trim)
-								LensInfo(1) = ParseBruchUInt(MinMax(1).Trim)
+								LensInfo(0) = ParseFraction(MinMax(0).Trim)
+								LensInfo(1) = ParseFraction(MinMax(1).Trim)
 							Else
-								LensInfo(0) = ParseBruchUInt(Parts(0))
-								LensInfo(1) = ParseBruchUInt(Parts(0))
+								LensInfo(0) = ParseFraction(Parts(0))
+								LensInfo(1) = ParseFraction(Parts(0))
 							End If
 							If Parts(1).Contains(",") Then
 								Dim MinMax() As String = Parts(1).Split("-"c)
-								LensInfo(2) = ParseBruchUInt(MinMax(0).Trim)
-								LensInfo(3) = ParseBruchUInt(MinMax(1).Trim)
+								LensInfo(2) = ParseFraction(MinMax(0).Trim)
+								LensInfo(3) = ParseFraction(MinMax(1).Trim)
 							Else
-								LensInfo(2) = ParseBruchUInt(Parts(1))
-								LensInfo(3) = ParseBruchUInt(Parts(1))
+								LensInfo(2) = ParseFraction(Parts(1))
+								LensInfo(3) = ParseFraction(Parts(1))
 							End If
 							ExifPage.TagAdd(TagID, LensInfo, Picture.TIFF_IFDType.RATIONAL)
 							Return True

@@ -161,7 +161,7 @@ Partial Public Class frmProcess
     End Sub
     Friend WithEvents ToolStrip As System.Windows.Forms.ToolStrip
     Friend WithEvents TableLayoutPanel As System.Windows.Forms.TableLayoutPanel
-    Friend WithEvents txtAusgabe As TextBox
+    Friend WithEvents txtAusgabe As System.Windows.Forms.TextBox
     Friend WithEvents TSB_Start As ToolStripButton
     Friend WithEvents TSC_Pause As ToolStripButton
     Friend WithEvents TSC_Stop As ToolStripButton
@@ -173,7 +173,7 @@ Partial Public Class frmProcess
     Friend WithEvents HelpProvider As System.Windows.Forms.HelpProvider
 
     Private Shared ReadOnly _ResourceClassName As String = ""
-    Private Shared _Resources() As String = InitResources()
+    Private Shared _Resources() As String = LoadResources()
 
     Private mv_aBatchTask() As Batch.BatchListItem
     Private mv_Files() As FileInfo
