@@ -111,7 +111,7 @@ Partial Public Class CopyCard
     Protected Overrides Sub OnLoad(e As System.EventArgs)
         AddHandler RenraRia.MessageBox.Message.MessageShow, AddressOf MessageShow
         Dim Path As String = AppFunctions.PropertyPath() & System.IO.Path.DirectorySeparatorChar & "CopyCard.ini"
-        If File.Exists(Path) = False Then
+        If System.IO.File.Exists(Path) = False Then
             _ProtokollINI = New FileBase
             _ProtokollINI.Create(Path)
             _ProtokollINI = Nothing
@@ -177,12 +177,12 @@ Partial Public Class CopyCard
         If Me.lstDrives.SelectedIndices.Count = 0 Then
             MessageBox.Message.Show(Me, _Resources(ResourceIndex.NoSelection), "", eIcon.Information, eButton.Ok, eButton.None, "")
         Else
-            Me.AllowChanged(False)
+            Me.EnableFileControls(False)
             If StartDownload() Then
                 Me.DialogResult = DialogResult.OK
                 Me.Close()
             Else
-                Me.AllowChanged(True)
+                Me.EnableFileControls(True)
             End If
         End If
     End Sub
@@ -238,7 +238,7 @@ Partial Public Class CopyCard
         _WinInit.Save()
         Try
             If _INI.Save(False) = False Then
-                For Each Err In _INI.Error.Errors
+                For Each Err As ErrorSingle In _INI.Error.Errors
                     AppFunctions.ProtokollAppendText(String.Concat(vbTab, CStr(Err.Number), ", ", Err.Description, ", ", Err.Creator, " (", Err.Cause.ToString, ")"))
                 Next
                 _INI.Error.Clear()

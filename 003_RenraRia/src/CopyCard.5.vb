@@ -46,7 +46,7 @@ Partial Public Class CopyCard
         Dim LinkName As String = String.Empty
         Dim Result As String
         Do
-            If File.Exists(LinkPath & LinkName) = True Then
+            If System.IO.File.Exists(LinkPath & LinkName) = True Then
                 Using NewLink As ShellLink = New ShellLink(LinkPath & LinkName)
                     If Directory.Exists(Path.GetDirectoryName(NewLink.Target)) = False Then
                         Result = LinkPath & FileName
@@ -57,7 +57,7 @@ Partial Public Class CopyCard
                     End If
                 End Using
             Else
-                If File.Exists(LinkPath & FileName) = True Then
+                If System.IO.File.Exists(LinkPath & FileName) = True Then
                     Result = LinkPath & FileName
                 Else
                     Result = LinkPath & FileName
@@ -68,7 +68,7 @@ Partial Public Class CopyCard
 
         Loop
 
-        If File.Exists(Result) = False Then
+        If System.IO.File.Exists(Result) = False Then
             _BatchINI = New INI.FileBase()
             _BatchINI.Create(Result)
             _BatchINI.Save(False)
@@ -119,7 +119,7 @@ Partial Public Class CopyCard
         FileName = String.Empty
         LinkName = String.Empty
         Do
-            If File.Exists(LinkPath & LinkName) = True Then
+            If System.IO.File.Exists(LinkPath & LinkName) = True Then
                 Using NewLink As ShellLink = New ShellLink(LinkPath & LinkName)
                     If Directory.Exists(Path.GetDirectoryName(NewLink.Target)) = False Then
                         Result = LinkPath & FileName
@@ -130,7 +130,7 @@ Partial Public Class CopyCard
                     End If
                 End Using
             Else
-                If File.Exists(LinkPath & FileName) = True Then
+                If System.IO.File.Exists(LinkPath & FileName) = True Then
                     Result = LinkPath & FileName
                 Else
                     Result = LinkPath & FileName
@@ -141,7 +141,7 @@ Partial Public Class CopyCard
 
         Loop
 
-        If File.Exists(Result) = False Then
+        If System.IO.File.Exists(Result) = False Then
             _RenameINI = New INI.FileBase()
             _RenameINI.Create(Result)
             _RenameINI = Nothing

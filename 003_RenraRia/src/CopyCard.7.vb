@@ -219,28 +219,28 @@ Partial Public Class CopyCard
 
       TabControl.SelectedTab = TabPageWork
 
-      If Run() Then
+      If DoEvents() Then
         Return True
       End If
 
       Dim bAgainSearchDrives As Boolean = False
       ' search always new drives
       Do ' while: card is not recognized as a drive
-        ShowMessage(_Resources(18))
-        Dim listScan As List(Of ScanDrive) = ScanCards(strSourcePathRoot, iLinkSorting)
+        UpdateStatus(_Resources(18))
+        Dim listScan As List(Of ScanDrive) = ScanSelectedDrives(strSourcePathRoot, iLinkSorting)
         _ActionList.AddRange(listScan)
 
-        If Run() Then
+        If DoEvents() Then
           Return True
         End If
 
         If Not bCopyCacheAndWait Then Exit Do
 
-        If Not CopyPicturesInCache(listScan, strDefaultFolder, bUseDateFromPicture, listMissingOtherFiles) Then
+        If Not CopyScannedFiles(listScan, strDefaultFolder, bUseDateFromPicture, listMissingOtherFiles) Then
           Return True
         End If
 
-        WriteMultipleFiles()
+        RemoveCopiedFiles()
         lstDrives.Items.Clear()
         HideProgress()
         ' Trying to avoid the used threads, now shows the taskbar
@@ -248,7 +248,7 @@ Partial Public Class CopyCard
         Try
           AddHandler active.MessageEvent, AddressOf ActiveMessageEvent
           TopMost = False
-          ShowMessage(_Resources(57))
+          UpdateStatus(_Resources(57))
           ' DoEvents needs so the program does not have a small button taskbar region, it is displayed here
           System.Windows.Forms.Application.DoEvents()
 
@@ -260,7 +260,7 @@ Partial Public Class CopyCard
                 Dim d As New DriveInfo(sd.Drive)
                 Select Case d.DriveType
                   Case DriveType.Removable, DriveType.CDRom
-                    WaitingCopy(d.Name, active)
+                    EjectSelfHandled(d.Name, active)
                 End Select
               End If
             Next
@@ -283,7 +283,7 @@ Partial Public Class CopyCard
         Dim bBackStep As Boolean
 
         Do ' search always drive until it is correct
-          If Run() Then
+          If DoEvents() Then
             Return True
           End If
           bBackStep = False
@@ -328,7 +328,7 @@ Partial Public Class CopyCard
       If iFilesCount = 0 Then Return True
 
       ' If using only one directory
-      ShowProgress(iFilesCount - 1)
+      InitProgress(iFilesCount - 1)
 
       Dim dtNow As Date = Now
       Dim sPathBatch As String
@@ -336,7 +336,7 @@ Partial Public Class CopyCard
                      dtNow.Hour.ToString("00") & KEY_PLACEHOLDERS & dtNow.Minute.ToString("00") & KEY_PLACEHOLDERS & dtNow.Second.ToString("00")
       HideProgress()
 
-      If Run() Then Return True
+      If DoEvents() Then Return True
       ' generate path param, variables
       Dim bMoreFiles As Boolean = False
       For i As Integer = 0 To listPathParam.Count - 1
@@ -356,7 +356,7 @@ Partial Public Class CopyCard
 
           ' first search for files then copy them
           For Each Source As ScanDrive In _ActionList
-            If Run() Then Return True
+            If DoEvents() Then Return True
             iActionCounter += 1
             Dim strPictureTaken() As String = Source.Folders
             Dim folders(strPictureTaken.GetUpperBound(0)) As Integer
@@ -369,7 +369,7 @@ Partial Public Class CopyCard
             Dim l As Integer = 0
             Dim strBackupFile As String = KEY_PLACEHOLDERS
             For Each fi As FileInfoCard In Source.Files
-              If Run() Then Return True
+              If DoEvents() Then Return True
 
               If fi.PathHashCode <> folders(l) Then
                 For l1 As Integer = 0 To folders.GetUpperBound(0)
@@ -387,7 +387,7 @@ Partial Public Class CopyCard
               ' only for file name
               Dim FileNameSource As String = GetFileNameRoot(fi)
 
-              ShowMessage(_Resources(22), FileNameSource)
+              ShowStatus(_Resources(22), FileNameSource)
 
               If Picture.TestFileType(FileNameSource) Then
 
@@ -399,7 +399,7 @@ Partial Public Class CopyCard
                         Dim fp As FilePositions = fi.FileNames(iIndexCounter)
 
                         ' generate dest. path
-                        GetDestinationPath(listPathParam, strDest, strPathFile, fp.Source.FullName)
+                        GetDirByWildMatch(listPathParam, strDest, strPathFile, fp.Source.FullName)
 
                         Dim strDestFullPath As String = strDest & Path.DirectorySeparatorChar & strFolderFile & Path.DirectorySeparatorChar & strPathFile
 
@@ -430,7 +430,7 @@ Partial Public Class CopyCard
                             Dim fp As FilePositions = fi.FileNames(iIndexCounter)
 
                             ' generate dest. path
-                            GetDestinationPath(listPathParam, strDest, strPathFile, fp.Source.FullName)
+                            GetDirByWildMatch(listPathParam, strDest, strPathFile, fp.Source.FullName)
 
                             ' Rename will also write the meta data,
                             ' we need the filename now, not later.
@@ -464,7 +464,7 @@ Partial Public Class CopyCard
                           Dim fp As FilePositions = fi.FileNames(iIndexCounter)
 
                           ' generate dest. path
-                          GetDestinationPath(listPathParam, strDest, strPathFile, fp.Source.FullName)
+                          GetDirByWildMatch(listPathParam, strDest, strPathFile, fp.Source.FullName)
 
                           ' Rename will also write the meta data.
                           iRenameCasing = Casing.None
@@ -515,7 +515,7 @@ Partial Public Class CopyCard
                         Dim fp As FilePositions = fi.FileNames(iIndexCounter)
 
                         ' generate dest. path
-                        GetDestinationPath(listPathParam, strDest, strPathFile, fp.Source.FullName)
+                        GetDirByWildMatch(listPathParam, strDest, strPathFile, fp.Source.FullName)
 
                         Dim strDestFullPath As String = strDest & Path.DirectorySeparatorChar & strFolderFile &
                                                         Path.DirectorySeparatorChar & strPathFile
@@ -555,7 +555,7 @@ Partial Public Class CopyCard
                       Dim fp As FilePositions = fi.FileNames(iIndexCounter)
 
                       ' generate dest. path
-                      GetDestinationPath(listPathParam, strDest, strPathFile, fp.Source.FullName)
+                      GetDirByWildMatch(listPathParam, strDest, strPathFile, fp.Source.FullName)
                       Dim strDestFullPath As String = strDest & Path.DirectorySeparatorChar & strFolderFile & Path.DirectorySeparatorChar & strPathFile
 
                       iRenameCasing = Casing.None
@@ -584,7 +584,7 @@ Partial Public Class CopyCard
                           Dim fp As FilePositions = fi.FileNames(iIndexCounter)
 
                           ' generate dest. path
-                          GetDestinationPath(listPathParam, strDest, strPathFile, fp.Source.FullName)
+                          GetDirByWildMatch(listPathParam, strDest, strPathFile, fp.Source.FullName)
 
                           Dim strDestFullPath As String = strDest & Path.DirectorySeparatorChar & strFolderFile &
                                                           Path.DirectorySeparatorChar & strPathFile
@@ -616,7 +616,7 @@ Partial Public Class CopyCard
                         Dim fp As FilePositions = fi.FileNames(iIndexCounter)
 
                         ' generate dest. path
-                        GetDestinationPath(listPathParam, strDest, strPathFile, fp.Source.FullName)
+                        GetDirByWildMatch(listPathParam, strDest, strPathFile, fp.Source.FullName)
 
                         iRenameCasing = Casing.None
                         Dim strDestFullPath As String = strDest & Path.DirectorySeparatorChar & strFolderFile &
@@ -665,7 +665,7 @@ Partial Public Class CopyCard
                       Dim fp As FilePositions = fi.FileNames(iIndexCounter)
 
                       ' generate dest. path
-                      GetDestinationPath(listPathParam, strDest, strPathFile, fp.Source.FullName)
+                      GetDirByWildMatch(listPathParam, strDest, strPathFile, fp.Source.FullName)
 
                       Dim strDestFullPath As String = strDest & Path.DirectorySeparatorChar & strFolderFile &
                                                       Path.DirectorySeparatorChar & strPathFile
@@ -739,7 +739,7 @@ Partial Public Class CopyCard
                 End If
               Next
 
-              Dim bWriteOnSameFile As Boolean = MakeMetaDataInfo(fi) IsNot Nothing
+              Dim bWriteOnSameFile As Boolean = _GetSourceXMP(fi) IsNot Nothing
 
               If bCopyCacheAndWait Then
                 For Each fp As FilePositions In fi.FileNames
@@ -752,12 +752,12 @@ Partial Public Class CopyCard
                           Dim file As RenraRia.File.FileInfo = RenraRia.File.FileInfo.Create(strFileNameWithOutExt & KEY_NARROWBRACING & i.ToString & KEY_WIDEBRACING & strExt)
                           If Not file.Exists Then
                             fp.Destination = file
-                            If Not FileWriteFromCache(fp, listFilesFromBatch, bBackup, bMoreFiles, bRepair, bThumbnailCreate, bWriteOnSameFile) Then Return False
+                            If Not CopyVerifyFileXCR(fp, listFilesFromBatch, bBackup, bMoreFiles, bRepair, bThumbnailCreate, bWriteOnSameFile) Then Return False
                             Exit Do
                           End If
                         Next
                       Else
-                        If Not FileWriteFromCache(fp, listFilesFromBatch, bBackup, bMoreFiles, bRepair, bThumbnailCreate, bWriteOnSameFile) Then Return False
+                        If Not CopyVerifyFileXCR(fp, listFilesFromBatch, bBackup, bMoreFiles, bRepair, bThumbnailCreate, bWriteOnSameFile) Then Return False
                         Exit Do
                       End If
 
@@ -773,7 +773,7 @@ Partial Public Class CopyCard
                             Return False
                           Case DialogResult.OK
                             fp.Destination = RenraRia.File.FileInfo.Create(sfd.FileName)
-                            If Not FileWriteFromCache(fp, listFilesFromBatch, bBackup, bMoreFiles, bRepair, bThumbnailCreate, bWriteOnSameFile) Then Return False
+                            If Not CopyVerifyFileXCR(fp, listFilesFromBatch, bBackup, bMoreFiles, bRepair, bThumbnailCreate, bWriteOnSameFile) Then Return False
                             Exit Do
                         End Select
                       End Using
@@ -807,12 +807,12 @@ Partial Public Class CopyCard
                           Dim file As RenraRia.File.FileInfo = RenraRia.File.FileInfo.Create(strFileNameWithOutExt & KEY_NARROWBRACING & i.ToString & KEY_WIDEBRACING & strExt)
                           If Not file.Exists Then
                             fp.Destination = file
-                            If Not FileWrite(fp, listFilesFromBatch, bBackup, bMoreFiles, bRepair, bThumbnailCreate, bWriteOnSameFile) Then Return False
+                            If Not CopyVerifyFile(fp, listFilesFromBatch, bBackup, bMoreFiles, bRepair, bThumbnailCreate, bWriteOnSameFile) Then Return False
                             Exit Do
                           End If
                         Next
                       Else
-                        If Not FileWrite(fp, listFilesFromBatch, bBackup, bMoreFiles, bRepair, bThumbnailCreate, bWriteOnSameFile) Then Return False
+                        If Not CopyVerifyFile(fp, listFilesFromBatch, bBackup, bMoreFiles, bRepair, bThumbnailCreate, bWriteOnSameFile) Then Return False
                         Exit Do
                       End If
 
@@ -828,7 +828,7 @@ Partial Public Class CopyCard
                             Return False
                           Case DialogResult.OK
                             fp.Destination = RenraRia.File.FileInfo.Create(sfd.FileName)
-                            If Not FileWrite(fp, listFilesFromBatch, bBackup, bMoreFiles, bRepair, bThumbnailCreate, bWriteOnSameFile) Then Return False
+                            If Not CopyVerifyFile(fp, listFilesFromBatch, bBackup, bMoreFiles, bRepair, bThumbnailCreate, bWriteOnSameFile) Then Return False
                             Exit Do
                         End Select
                       End Using
@@ -868,14 +868,14 @@ Partial Public Class CopyCard
           End If
 
         Case LinkMode.Sorted, LinkMode.Range
-          If Run() Then Return True
+          If DoEvents() Then Return True
 
           ' list of files followed by sorting
           For Each sd As ScanDrive In _ActionList
             listFiles.AddRange(sd.Files)
           Next
 
-          If Run() Then Return True
+          If DoEvents() Then Return True
 
           ' sort list if searchorder defined
           Select Case iReadLinkMode
@@ -892,14 +892,14 @@ Partial Public Class CopyCard
           For Each fi As FileInfoCard In listFiles
 
             ' check for stop
-            If Run() Then Return True
+            If DoEvents() Then Return True
 
             Dim strTEMP As String = strDestPath
 
             ' collect the destination path (rules)
             Dim strFileName As String = GetFileNameRoot(fi)
 
-            ShowMessage(_Resources(22), strFileName)
+            ShowStatus(_Resources(22), strFileName)
 
             If Picture.TestFileType(strFileName) Then
               Using p As New Picture(strFileName, True, False)
@@ -909,7 +909,7 @@ Partial Public Class CopyCard
                     For iIndexCounter As Integer = 0 To fi.FileNames.Count - 1
                       Dim fp As FilePositions = fi.FileNames(iIndexCounter)
                       iRenameCasing = Casing.None
-                      strTEMP = p.GetRenamedFileName(GetDestinationFileName(listPathParam, fp.Source.FullName), (iStartNumber), True, Nothing, iRenameCasing)
+                      strTEMP = p.GetRenamedFileName(GetDirByWildMatch(listPathParam, fp.Source.FullName), (iStartNumber), True, Nothing, iRenameCasing)
                       Select Case iRenameCasing
                         Case Casing.None
                           fp.Destination = RenraRia.File.FileInfo.Create(Path.ChangeExtension(strTEMP, fp.Source.Extension))
@@ -934,7 +934,7 @@ Partial Public Class CopyCard
                         For iIndexCounter As Integer = 0 To fi.FileNames.Count - 1
                           Dim fp As FilePositions = fi.FileNames(iIndexCounter)
                           iRenameCasing = Casing.None
-                          strTEMP = p.GetRenamedFileName(GetDestinationFileName(listPathParam, fp.Source.FullName), (iCounter), False, Nothing, iRenameCasing)
+                          strTEMP = p.GetRenamedFileName(GetDirByWildMatch(listPathParam, fp.Source.FullName), (iCounter), False, Nothing, iRenameCasing)
                           Select Case iRenameCasing
                             Case Casing.None
                               fp.Destination = RenraRia.File.FileInfo.Create(Path.ChangeExtension(strTEMP, fp.Source.Extension))
@@ -960,7 +960,7 @@ Partial Public Class CopyCard
                       For iIndexCounter As Integer = 0 To fi.FileNames.Count - 1
                         Dim fp As FilePositions = fi.FileNames(iIndexCounter)
                         iRenameCasing = Casing.None
-                        strTEMP = p.GetRenamedFileName(GetDestinationFileName(listPathParam, fp.Source.FullName), 0, True, Nothing, iRenameCasing)
+                        strTEMP = p.GetRenamedFileName(GetDirByWildMatch(listPathParam, fp.Source.FullName), 0, True, Nothing, iRenameCasing)
                         Select Case iRenameCasing
                           Case Casing.None
                             fp.Destination = RenraRia.File.FileInfo.Create(Path.ChangeExtension(strTEMP, fp.Source.Extension))
@@ -1008,7 +1008,7 @@ Partial Public Class CopyCard
                       Dim fp As FilePositions = fi.FileNames(iIndexCounter)
 
                       iRenameCasing = Casing.None
-                      strTEMP = p.GetRenamedFileName(GetDestinationFileName(listPathParam, fp.Source.FullName), (iFolderCount), True, Nothing, iRenameCasing)
+                      strTEMP = p.GetRenamedFileName(GetDirByWildMatch(listPathParam, fp.Source.FullName), (iFolderCount), True, Nothing, iRenameCasing)
                       Select Case iRenameCasing
                         Case Casing.None
                           fp.Destination = RenraRia.File.FileInfo.Create(Path.ChangeExtension(strTEMP, fp.Source.Extension))
@@ -1042,7 +1042,7 @@ Partial Public Class CopyCard
                   For iIndexCounter As Integer = 0 To fi.FileNames.Count - 1
                     Dim fp As FilePositions = fi.FileNames(iIndexCounter)
                     iRenameCasing = Casing.None
-                    strTEMP = Picture.GetRenamedFileName4All(strFileName, GetDestinationFileName(listPathParam, fp.Source.FullName), (iStartNumber), True, Nothing, iRenameCasing, False)
+                    strTEMP = Picture.GetRenamedFileName4All(strFileName, GetDirByWildMatch(listPathParam, fp.Source.FullName), (iStartNumber), True, Nothing, iRenameCasing, False)
                     Select Case iRenameCasing
                       Case Casing.None
                         fp.Destination = RenraRia.File.FileInfo.Create(Path.ChangeExtension(strTEMP, fp.Source.Extension))
@@ -1066,7 +1066,7 @@ Partial Public Class CopyCard
                       For iIndexCounter As Integer = 0 To fi.FileNames.Count - 1
                         Dim fp As FilePositions = fi.FileNames(iIndexCounter)
                         iRenameCasing = Casing.None
-                        strTEMP = Picture.GetRenamedFileName4All(strFileName, GetDestinationFileName(listPathParam, fp.Source.FullName), (iCounter), False, Nothing, iRenameCasing, False)
+                        strTEMP = Picture.GetRenamedFileName4All(strFileName, GetDirByWildMatch(listPathParam, fp.Source.FullName), (iCounter), False, Nothing, iRenameCasing, False)
                         Select Case iRenameCasing
                           Case Casing.None
                             fp.Destination = RenraRia.File.FileInfo.Create(Path.ChangeExtension(strTEMP, fp.Source.Extension))
@@ -1092,7 +1092,7 @@ Partial Public Class CopyCard
                     For iIndexCounter As Integer = 0 To fi.FileNames.Count - 1
                       Dim fp As FilePositions = fi.FileNames(iIndexCounter)
                       iRenameCasing = Casing.None
-                      strTEMP = Picture.GetRenamedFileName4All(strFileName, GetDestinationFileName(listPathParam, fp.Source.FullName), 0, True, Nothing, iRenameCasing, False)
+                      strTEMP = Picture.GetRenamedFileName4All(strFileName, GetDirByWildMatch(listPathParam, fp.Source.FullName), 0, True, Nothing, iRenameCasing, False)
                       Select Case iRenameCasing
                         Case Casing.None
                           fp.Destination = RenraRia.File.FileInfo.Create(Path.ChangeExtension(strTEMP, fp.Source.Extension))
@@ -1134,7 +1134,7 @@ Partial Public Class CopyCard
                     Dim fp As FilePositions = fi.FileNames(iIndexCounter)
 
                     iRenameCasing = Casing.None
-                    strTEMP = Picture.GetRenamedFileName4All(strFileName, GetDestinationFileName(listPathParam, fp.Source.FullName), (iFolderCount), True, Nothing, iRenameCasing, False)
+                    strTEMP = Picture.GetRenamedFileName4All(strFileName, GetDirByWildMatch(listPathParam, fp.Source.FullName), (iFolderCount), True, Nothing, iRenameCasing, False)
                     Select Case iRenameCasing
                       Case Casing.None
                         fp.Destination = RenraRia.File.FileInfo.Create(Path.ChangeExtension(strTEMP, fp.Source.Extension))
@@ -1199,12 +1199,12 @@ Partial Public Class CopyCard
               End If
             Next
 
-            Dim bWriteOnSameFile As Boolean = MakeMetaDataInfo(fi) IsNot Nothing
+            Dim bWriteOnSameFile As Boolean = _GetSourceXMP(fi) IsNot Nothing
 
             If bCopyCacheAndWait Then
               For Each fp As FilePositions In fi.FileNames
                 Dim strExt As String = fp.Destination.Extension
-                ShowMessage(_Resources(22), fp.Destination.FullName)
+                ShowStatus(_Resources(22), fp.Destination.FullName)
                 Do
                   Try
                     If fp.Destination.Exists Then
@@ -1213,12 +1213,12 @@ Partial Public Class CopyCard
                         Dim file As RenraRia.File.FileInfo = RenraRia.File.FileInfo.Create(strFileNameWithOutExt & KEY_NARROWBRACING & i.ToString & KEY_WIDEBRACING & strExt)
                         If Not file.Exists Then
                           fp.Destination = file
-                          If Not FileWriteFromCache(fp, listFilesFromBatch, bBackup, bMoreFiles, bRepair, bThumbnailCreate, bWriteOnSameFile) Then Return False
+                          If Not CopyVerifyFileXCR(fp, listFilesFromBatch, bBackup, bMoreFiles, bRepair, bThumbnailCreate, bWriteOnSameFile) Then Return False
                           Exit Do
                         End If
                       Next
                     Else
-                      If Not FileWriteFromCache(fp, listFilesFromBatch, bBackup, bMoreFiles, bRepair, bThumbnailCreate, bWriteOnSameFile) Then Return False
+                      If Not CopyVerifyFileXCR(fp, listFilesFromBatch, bBackup, bMoreFiles, bRepair, bThumbnailCreate, bWriteOnSameFile) Then Return False
                       Exit Do
                     End If
 
@@ -1234,7 +1234,7 @@ Partial Public Class CopyCard
                           Return False
                         Case DialogResult.OK
                           fp.Destination = RenraRia.File.FileInfo.Create(sfd.FileName)
-                          If Not FileWriteFromCache(fp, listFilesFromBatch, bBackup, bMoreFiles, bRepair, bThumbnailCreate, bWriteOnSameFile) Then Return False
+                          If Not CopyVerifyFileXCR(fp, listFilesFromBatch, bBackup, bMoreFiles, bRepair, bThumbnailCreate, bWriteOnSameFile) Then Return False
                           Exit Do
                       End Select
                     End Using
@@ -1260,7 +1260,7 @@ Partial Public Class CopyCard
 
               For Each fp As FilePositions In fi.FileNames
                 Dim strExt As String = fp.Destination.Extension
-                ShowMessage(_Resources(22), fp.Destination.FullName)
+                ShowStatus(_Resources(22), fp.Destination.FullName)
                 Do
                   Try
                     If fp.Destination.Exists Then
@@ -1269,12 +1269,12 @@ Partial Public Class CopyCard
                         Dim file As RenraRia.File.FileInfo = RenraRia.File.FileInfo.Create(strFileNameWithOutExt & KEY_NARROWBRACING & i.ToString & KEY_WIDEBRACING & strExt)
                         If Not file.Exists Then
                           fp.Destination = file
-                          If Not FileWrite(fp, listFilesFromBatch, bBackup, bMoreFiles, bRepair, bThumbnailCreate, bWriteOnSameFile) Then Return False
+                          If Not CopyVerifyFile(fp, listFilesFromBatch, bBackup, bMoreFiles, bRepair, bThumbnailCreate, bWriteOnSameFile) Then Return False
                           Exit Do
                         End If
                       Next
                     Else
-                      If Not FileWrite(fp, listFilesFromBatch, bBackup, bMoreFiles, bRepair, bThumbnailCreate, bWriteOnSameFile) Then Return False
+                      If Not CopyVerifyFile(fp, listFilesFromBatch, bBackup, bMoreFiles, bRepair, bThumbnailCreate, bWriteOnSameFile) Then Return False
                       Exit Do
                     End If
 
@@ -1290,7 +1290,7 @@ Partial Public Class CopyCard
                           Return False
                         Case DialogResult.OK
                           fp.Destination = RenraRia.File.FileInfo.Create(sfd.FileName)
-                          If Not FileWrite(fp, listFilesFromBatch, bBackup, bMoreFiles, bRepair, bThumbnailCreate, bWriteOnSameFile) Then Return False
+                          If Not CopyVerifyFile(fp, listFilesFromBatch, bBackup, bMoreFiles, bRepair, bThumbnailCreate, bWriteOnSameFile) Then Return False
                           Exit Do
                       End Select
                     End Using
@@ -1329,10 +1329,10 @@ Partial Public Class CopyCard
       Next
       _ActionList.Clear()
 
-      If Run() Then Return True ' exit write metadata
+      If DoEvents() Then Return True ' exit write metadata
 
       If _CopiedFiles.Count <> 0 Then
-        If Not WriteMultipleFiles() Then Return True ' exit write metadata
+        If Not RemoveCopiedFiles() Then Return True ' exit write metadata
       End If
 
       listFiles.Clear()
@@ -1366,10 +1366,10 @@ Partial Public Class CopyCard
 
       Cancel_Button.Enabled = False
 
-      If Run() Then Return True
+      If DoEvents() Then Return True
 
       ' Show batch list (max. one run per time)
-      ShowMessage(_Resources(58))
+      UpdateStatus(_Resources(58))
       If bBatch Then
 
         ' sending to batch
