@@ -75,8 +75,9 @@ Partial Public Class CopyCard
 
     ''' <summary>Schlüssel der zuletzt vergebenen Nummern in der Einstellungssektion</summary>
     Private NotInheritable Class cKey
-        Public Const cDefLastIndex As String = "LastIndex"
-        Public Const cLastIndex As String = "LastIndex"
+        ' dieselben Schlüssel, aus denen StartDownload die nächste Nummer liest
+        Public Const cDefLastIndex As String = KEY_DEST_INDEX
+        Public Const cLastIndex As String = KEY_DESTYEARKEYPRE
     End Class
 
     ''' <summary>Vorgaben: erste Nummer, Zielpfad für die HTML-Ausgabe</summary>
