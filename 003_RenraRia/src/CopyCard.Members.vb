@@ -136,7 +136,7 @@ Partial Public Class CopyCard
     ' Schlüssel in der Einstellungssektion des Dialogs
     Private Const KEY_DEST_INDEX As String = "DestIndex"
     Private Const KEY_DEST_YEAR As String = "DestYear"
-    Private Const KEY_DESTYEARKEYPRE As String = "DestYear"
+    Private Const KEY_DESTYEARKEYPRE As String = KEY_DEST_YEAR & "/"
     Private Const KEY_DEST_DEFAULTDIRPATTERN As String = "DefaultDirPattern"
     Private Const KEY_DEST_DEFAULTDIR As String = "{0:yyyy-MM-dd}"
     Private Const KEY_DEST_EXIF_CREATE_DATE As String = "UseExifDate"
