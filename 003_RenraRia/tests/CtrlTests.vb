@@ -41,4 +41,23 @@ Public Class CtrlTests
         End Using
     End Sub
 
+    ' A rating column of a grid: the cell hands its stars to the rating editor and takes the edited stars back.
+    <Fact>
+    Public Sub RatingCellEditsTheStarsAndGivesThemBack()
+        Using form As New Form, grid As New DataGridView With {.Dock = DockStyle.Fill, .AllowUserToAddRows = False}
+            grid.Columns.Add(New RenraRia.Grid.RatingColumn(5, False, Color.Gold))
+            grid.Rows.Add(New Object() {3})
+            form.Controls.Add(grid)
+            form.Show()
+            grid.CurrentCell = grid(0, 0)
+            Assert.True(grid.BeginEdit(False))
+            Dim editor As Rating = DirectCast(grid.EditingControl, Rating)
+            Assert.Equal(3, editor.Rating)
+            editor.Rating = 5
+            editor.Dirty = True
+            Assert.True(grid.EndEdit())
+            Assert.Equal(5, CInt(grid(0, 0).Value))
+        End Using
+    End Sub
+
 End Class

@@ -86,7 +86,6 @@ Namespace RenraRia.Grid
 
             ' Store a reference to the editing control
             Me._Rating = CType(Me.DataGridView.EditingControl(), Global.c.e.RatingEditingColumn)
-            Me._Panel = Me.DataGridView.EditingPanel
             With _Rating
                 .BorderStyle = BorderStyle.None
                 .StarsCount = _Stars
