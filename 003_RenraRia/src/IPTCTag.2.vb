@@ -21,7 +21,7 @@ Partial Public Class IPTCTag
     Private Shared Function LoadResourceList() As String()
         ' First try to extract the locales from the used external LocalizationModule
         _LocalizationBase = LocalizationBase.LanguageResource
-        Dim currentCultureName As String = The.ThisApp.Application.Culture.Name
+        Dim currentCultureName As String = My.Application.Culture.Name
         With _LocalizationBase
             If _LocalizationBase IsNot Nothing Then
                 ' Then try to extract the resources from our .ini file
@@ -58,7 +58,7 @@ Partial Public Class IPTCTag
         ' Before any culture has been set, it is derived from the application culture. Any culture
         ' not matched falls back to the default name.
         If _CurrentCultureName Is Nothing Then
-            If The.ThisApp.Application.Culture.Name.StartsWith("fŤ") Then
+            If My.Application.Culture.Name.StartsWith("fŤ") Then
                 Return "fŤ"
             Else
                 Return ""

@@ -63,6 +63,35 @@ Namespace RenraRia.Picture.XMP
         Protected Shared _Prefix_XMP As String = ChrW(120) & ChrW(109) & ChrW(112)
         Protected Shared _Def_XMP As String = ChrW(120) & ChrW(109) & ChrW(112)
 
+        ' Names of the XMP packet and its RDF structure (XMP specification, part 1) that the methods below use.
+        Private Const XPacketStart As String = "<?xpacket begin="
+        Private Const XMPToolKit As String = "x:xmpmeta"
+        Private Const Prefix_xmptk As String = "x:"
+        Private Const _Prefix_Sx As String = "tk"
+        Private Const XMPMetaToolKit As String = "rdf:RDF"
+        Private Const RDFDescription As String = "rdf:Description"
+        Private Const RDFAbout As String = "about"
+        Private Const RDFStructure As String = "rdf:Description"
+        Private Const RDFPropertyName As String = "rdf:value"
+        Private Const Prefix_Rdf As String = "rdf"
+        Private Const Prefix_ini As String = "xmlns"
+        Private Const NoPrefix_ini As String = "xmlns:"
+        Private Const Prefix_XMP As String = "xmp"
+        Private Const Prefix_Exif As String = "exif"
+        Private Const Separator As String = ":"
+        Private Const Item As String = "rdf:li"
+        Private Const XMPItem As String = "rdf:Alt"
+        Private Const Seq As String = "rdf:seq"
+        Private Const Bag As String = "rdf:bag"
+        Private Const Alt As String = "rdf:alt"
+        Private Const Type_Sequence As String = "Seq"
+        Private Const Type_Bag As String = "Bag"
+        Private Const Type_Alt As String = "Alt"
+        Private Const Delimiter As String = ", "
+        Private Shared ReadOnly Val_Separator As String = ChrW(1)
+        ''' <summary> Name of a tree node that stands for an attribute (TreeViewContextMenuClickEvent). </summary>
+        Private Const Attribute As String = "Attribute"
+
         Private _oINI As New INI.FileBase
         Private _ActiveSection As Section
         Private _AttributeColor As Color = Color.GreenYellow
@@ -279,16 +308,16 @@ Namespace RenraRia.Picture.XMP
                     Len = Data.Length
                 End If
 
-                Data = Encoding.UTF8.GetString(Encoding.Default.GetBytes(Data.Substring(Pos, Len)))
+                Data = System.Text.Encoding.UTF8.GetString(System.Text.Encoding.Default.GetBytes(Data.Substring(Pos, Len)))
                 While Data.IndexOfAny((ChrW(195) & ChrW(17663)).ToCharArray) > -1
                     sData = Data.Split(ChrW(195))
                     For n As Integer = 1 To sData.GetUpperBound(0)
-                        sData(n) = Encoding.UTF8.GetString(Encoding.Default.GetBytes(ChrW(194) & sData(n)(0))) & sData(n).Substring(1)
+                        sData(n) = System.Text.Encoding.UTF8.GetString(System.Text.Encoding.Default.GetBytes(ChrW(194) & sData(n)(0))) & sData(n).Substring(1)
                     Next
                     Data = String.Join("", sData)
                     sData = Data.Split(ChrW(194))
                     For n As Integer = 1 To sData.GetUpperBound(0)
-                        sData(n) = Encoding.UTF8.GetString(Encoding.Default.GetBytes(ChrW(195) & sData(n)(0))) & sData(n).Substring(1)
+                        sData(n) = System.Text.Encoding.UTF8.GetString(System.Text.Encoding.Default.GetBytes(ChrW(195) & sData(n)(0))) & sData(n).Substring(1)
                     Next
                     Data = String.Join("", sData)
                 End While
@@ -333,12 +362,12 @@ Namespace RenraRia.Picture.XMP
                 While xmlText.Contains(ChrW(194)) OrElse xmlText.Contains(ChrW(195))
                     sData = xmlText.Split(ChrW(195))
                     For n As Integer = 1 To sData.GetUpperBound(0)
-                        sData(n) = Encoding.UTF8.GetString(Encoding.Default.GetBytes(ChrW(194) & sData(n)(0))) & sData(n).Substring(1)
+                        sData(n) = System.Text.Encoding.UTF8.GetString(System.Text.Encoding.Default.GetBytes(ChrW(194) & sData(n)(0))) & sData(n).Substring(1)
                     Next
                     xmlText = String.Join("", sData)
                     sData = xmlText.Split(ChrW(194))
                     For n As Integer = 1 To sData.GetUpperBound(0)
-                        sData(n) = Encoding.UTF8.GetString(Encoding.Default.GetBytes(ChrW(195) & sData(n)(0))) & sData(n).Substring(1)
+                        sData(n) = System.Text.Encoding.UTF8.GetString(System.Text.Encoding.Default.GetBytes(ChrW(195) & sData(n)(0))) & sData(n).Substring(1)
                     Next
                     xmlText = String.Join("", sData)
                 End While
@@ -1319,7 +1348,7 @@ Namespace RenraRia.Picture.XMP
                     Application.ProductName & " Version " & My.Application.Info.Version.ToString & " with librarie @ " & Version
             End If
             Try
-                Dim settings As New XmlWriterSettings With {.Encoding = Encoding.Default}
+                Dim settings As New XmlWriterSettings With {.Encoding = System.Text.Encoding.Default}
 
                 Select Case Optimie
                     Case Optimize.CR
@@ -1352,7 +1381,7 @@ Namespace RenraRia.Picture.XMP
                         settings.IndentChars = Indentation
                         settings.NewLineChars = ""
                         settings.NewLineHandling = NewLineHandling.Entitize
-                        settings.Encoding = Encoding.Unicode
+                        settings.Encoding = System.Text.Encoding.Unicode
                 End Select
                 Using Writer As XmlWriter = XmlWriter.Create(xmpData, settings)
                     _XMP.Save(Writer)
@@ -1374,7 +1403,7 @@ Namespace RenraRia.Picture.XMP
                             Case Optimize.OptimizeIPTC
                                 Found = _XMPPrefix & xmpData.Remove(0, Found.IndexOf(">"c) + 1).ToString & settings.NewLineChars & _XMPPostfix
                             Case Else
-                                Found = _XMPPrefix & Encoding.Default.GetString(Encoding.UTF8.GetBytes(xmpData.Remove(0, Found.IndexOf(">"c) + 1).ToString)) & settings.NewLineChars & _XMPPostfix
+                                Found = _XMPPrefix & System.Text.Encoding.Default.GetString(System.Text.Encoding.UTF8.GetBytes(xmpData.Remove(0, Found.IndexOf(">"c) + 1).ToString)) & settings.NewLineChars & _XMPPostfix
                         End Select
                     Catch
                         Found = ""
@@ -1625,9 +1654,9 @@ Namespace RenraRia.Picture.XMP
                             Return New RenraRia.Types.Bruch_UINT(CUInt(Number(0)), CUInt(Number(1))).ReducedFraction
                         End If
                     End If
-                Case String.Compare(Value, Exif.Def.True, True) = 0
+                Case String.Compare(Value, Boolean.TrueString, True) = 0
                     Return True
-                Case String.Compare(Value, Exif.Def.False, True) = 0
+                Case String.Compare(Value, Boolean.FalseString, True) = 0
                     Return False
                 Case RenraRia.Types.GeoCoordinate.IsXMPValue(Value)
                     Try

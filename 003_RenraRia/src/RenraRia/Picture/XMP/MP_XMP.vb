@@ -22,5 +22,7 @@ Namespace RenraRia.Picture.XMP
         LF
         Space
         Individual
+        ''' <summary> BuildXMP keeps the packet text as it is, without the UTF-8 round trip. </summary>
+        OptimizeIPTC
     End Enum
 End Namespace
