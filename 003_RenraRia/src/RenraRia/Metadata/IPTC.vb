@@ -62,7 +62,7 @@ Public Class IPTC
             Exit Sub
         End If
         L1 = 0
-        IPTCBytes.ByteOrder = ByteOrder.LittleEndian
+        IPTCBytes.ByteOrder = ByteOrder.BigEndian
         _IPTCTags.Capacity = 30
 
         RowID = 0
@@ -88,7 +88,7 @@ Public Class IPTC
                 If ExLength > 0US Then
                     RowTag.BinaryValue = IPTCBytes.getSubBinary(L1, ExLength, "", Nothing)
                 Else
-                    RowTag.BinaryValue = New Binary(Nothing, RenraRia.Types.ByteOrder.LittleEndian, "", BinaryCharSet.Default, -1)
+                    RowTag.BinaryValue = New Binary(Nothing, RenraRia.Types.ByteOrder.BigEndian, "", BinaryCharSet.Default, -1)
                 End If
                 RowTag.BinaryValue.Name = ""
                 L1 += ExLength
@@ -168,7 +168,7 @@ Public Class IPTC
 
             Dim L1 As Integer
             Dim B As Integer
-            Dim Result As New Binary(Nothing, Types.ByteOrder.LittleEndian, "IPTC", mv_CodeSet, -1)
+            Dim Result As New Binary(Nothing, Types.ByteOrder.BigEndian, "IPTC", mv_CodeSet, -1)
             Dim L2 As Integer
 
             If mv_CodeSet = BinaryCharSet.CodePage Then Result.CodePageNumber = mv_CodePage
