@@ -9,6 +9,7 @@ Imports RenraRia.Picture
 
 #End Region
 
+Namespace RenraRia.Picture
 Partial Public Class BMP
 
     Implements MetaPicture
@@ -633,3 +634,4 @@ RLE8_Repeat:
 #End Region
 
 End Class
+End Namespace

@@ -9,6 +9,7 @@ Imports RenraRia.Picture
 ''' <summary>
 ''' Windows bitmap file format class
 ''' </summary>
+Namespace RenraRia.Picture
 Partial Public Class BMP
     Implements MetaPicture
 
@@ -338,3 +339,4 @@ Partial Public Class BMP
 #End Region
 
 End Class
+End Namespace

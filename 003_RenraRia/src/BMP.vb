@@ -5,6 +5,7 @@ Imports System.Windows.Media.Imaging
 Imports RenraRia.Picture
 Imports ZLibNet
 
+Namespace RenraRia.Picture
 Partial Public Class BMP
     Implements MetaPicture
     Protected _Dirty As gg
@@ -542,3 +543,4 @@ Partial Public Class BMP
 #End Region
 
 End Class
+End Namespace

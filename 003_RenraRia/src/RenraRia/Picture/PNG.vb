@@ -25,7 +25,7 @@ Namespace RenraRia.Picture
     Protected _3D As Chunk = Nothing
     Protected _ExifChunk As Chunk = Nothing
     Protected _ExifChunkCompatible As Chunk = Nothing
-    Protected _ExifCompatibility As gx = gx.None
+    Protected _ExifCompatibility As ExifCompatibilityMode = ExifCompatibilityMode.None
     Protected WithEvents _Exif As Tiff = Nothing
     Protected _IPTCChunk As Chunk = Nothing
     Protected _IPTCChunkCompatible As Chunk = Nothing
@@ -127,11 +127,11 @@ Namespace RenraRia.Picture
               Case "tEXt"
                 Select Case ToAdd.ChunkData.getASCIIZ(0, 0)
                   Case "Raw profile type APP1" : _IPTCChunk = ToAdd
-                  Case "Raw profile type exif" : _ExifChunk = ToAdd : _ExifCompatibility = gx.IxteRio
+                  Case "Raw profile type exif" : _ExifChunk = ToAdd : _ExifCompatibility = ExifCompatibilityMode.IxteRio
                 End Select
               Case "zTXt", "eXIf"
                 Select Case ToAdd.ChunkData.getASCIIZ(0, 0)
-                  Case "Raw profile type exif" : _ExifChunkCompatible = ToAdd : _ExifCompatibility = gx.ExifTool
+                  Case "Raw profile type exif" : _ExifChunkCompatible = ToAdd : _ExifCompatibility = ExifCompatibilityMode.ExifTool
                   Case "Raw profile type APP1" : _IPTCChunkCompatible = ToAdd
                   Case "Comment" : _Comment = ToAdd
                 End Select
@@ -214,7 +214,7 @@ Namespace RenraRia.Picture
                 _ExifChunk.Value = New ChunkBinaryMeta("Raw profile type exif", _Exif.Data())
               End If
 
-              _ExifCompatibility = gx.IxteRio
+              _ExifCompatibility = ExifCompatibilityMode.IxteRio
 
             Case PNGSettings.PNGSettingsCompatibility.ExifTool
 
@@ -229,7 +229,7 @@ Namespace RenraRia.Picture
                 _ExifChunkCompatible.Value = New ChunkCompressedTextValue("Raw profile type APP1", ConvertToExifToolProfile("APP1", Profile.toArray()))
               End If
 
-              _ExifCompatibility = gx.ExifTool
+              _ExifCompatibility = ExifCompatibilityMode.ExifTool
 
           End Select
         End If

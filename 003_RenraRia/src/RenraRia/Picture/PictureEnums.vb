@@ -30,10 +30,12 @@ Namespace RenraRia.Picture
     ImageFormat = 4
   End Enum
 
+#If False Then ' repeat of DPIUnit in DPI.vb, which is built
   Public Enum DPIUnit
     Unit
     DPI
     DPCM
     Unknown
   End Enum
+#End If
 End Namespace
