@@ -8,13 +8,19 @@ Imports ZLibNet
 Namespace RenraRia.Picture
 Partial Public Class BMP
     Implements MetaPicture
+#If False Then ' repeat: declared in another file of this class
     Protected _Dirty As gg
+#End If
     Protected _FileHeader As FileHeader
     Protected _InfoHeader As BitmapInfoHeaderCore
     Protected _ImageData As Binary
     Protected _Palette As Int32()
+#If False Then ' repeat: declared in another file of this class
     Protected _DPI As DPI
+#End If
+#If False Then ' repeat: declared in another file of this class
     Public [Error] As ErrorContainer
+#End If
 
 #Region ""
 

@@ -14,12 +14,24 @@ Namespace RenraRia.Picture
 Partial Public Class BMP
     Implements MetaPicture
 #Region "Private"
+#If False Then ' repeat: declared in another file of this class
     Protected _Dirty As gg
+#End If
+#If False Then ' repeat: declared in another file of this class
     Protected _FileHeader As BMP.FileHeader
+#End If
+#If False Then ' repeat: declared in another file of this class
     Protected _InfoHeader As BMP.BitmapInfoHeaderCore
+#End If
+#If False Then ' repeat: declared in another file of this class
     Protected _ImageData As Binary
+#End If
+#If False Then ' repeat: declared in another file of this class
     Protected _Palette As Int32()
+#End If
+#If False Then ' repeat: declared in another file of this class
     Protected _DPI As RenraRia.Picture.DPI
+#End If
 #Region "Methods"
     Private Function FromBitmapSource(BitmapSource As BitmapSource) As Boolean
         Dim bih As BMP.BitmapInfoHeader = Nothing

@@ -15,7 +15,9 @@ Partial Public Class BMP
 #End Region
 
 
+#If False Then ' repeat: declared in another file of this class
     Public [Error] As ErrorContainer
+#End If
 
 #Region "Private Encode"
     Private Function Encode(ByVal Bitmap As Bitmap) As Boolean

@@ -13,8 +13,12 @@ Namespace RenraRia.Picture
 
 #Region "BMP Variables"
 
+#If False Then ' repeat: declared in another file of this class
 		Protected _Init As Boolean
+#End If
+#If False Then ' repeat: declared in another file of this class
 		Protected _UseICCProfile As Boolean
+#End If
 
 #End Region
 

@@ -7,7 +7,9 @@ Namespace RenraRia.Picture
     Partial Public Class BMP
         Implements MetaPicture
 
+#If False Then ' repeat: declared in another file of this class
         Public Event ValueChanged As ValueChangedEventHandler
+#End If
 
 #Region "Properties"
 

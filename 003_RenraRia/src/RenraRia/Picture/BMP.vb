@@ -9,15 +9,25 @@ Namespace RenraRia.Picture
 Partial Public Class BMP
     Implements MetaPicture
 #Region "Public Events"
+#If False Then ' repeat: declared in another file of this class
     Public Event DataChanged As DataChangedEventHandler
+#End If
     Public Event ValueChanged As ValueChangedEventHandler
 #End Region
 #Region "Public Fields"
     Protected _Dirty As gg = gg.None
+#If False Then ' repeat: declared in another file of this class
     Protected _FileHeader As FileHeader
+#End If
+#If False Then ' repeat: declared in another file of this class
     Protected _InfoHeader As BitmapInfoHeaderCore
+#End If
+#If False Then ' repeat: declared in another file of this class
     Protected _ImageData As Binary
+#End If
+#If False Then ' repeat: declared in another file of this class
     Protected _Palette As Integer()
+#End If
     Protected _DPI As DPI = Nothing
     Public Property _ICCData As Binary = Nothing
     Protected _Init As Boolean = False

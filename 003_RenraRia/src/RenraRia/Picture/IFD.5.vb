@@ -10,12 +10,22 @@ Namespace RenraRia.Picture
     Partial Public Class IFD
         Implements UNI_IFD, ILocalizationResource
 
+#If False Then ' repeat: declared in another file of this class
         Public Root As TiffContainer
+#End If
 
+#If False Then ' repeat: declared in another file of this class
         Private mv_Strips() As Binary 'This should contain the data for the pixel rows for this IFD.
+#End If
+#If False Then ' repeat: declared in another file of this class
         Private mv_RowsPerStrip As Int32
+#End If
+#If False Then ' repeat: declared in another file of this class
         Private mv_Tiles() As Binary
+#End If
+#If False Then ' repeat: declared in another file of this class
         Private mv_JPEGThumbnail As Binary
+#End If
 
         Public Function Flip(h As Flip) As Boolean
             Select Case h

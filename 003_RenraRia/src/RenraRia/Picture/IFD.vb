@@ -24,15 +24,23 @@ Namespace RenraRia.Picture
         Private mv_MakerNotesOffset As Integer
         Private mv_MakerNotesAbsolutOffset As UInt32
 
+#If False Then ' repeat: declared in another file of this class
         Protected mv_Tags() As IFDTag = {}
+#End If
+#If False Then ' repeat: declared in another file of this class
         Protected mv_Name As String = ""
+#End If
         Protected mv_IFDStart As UInt32 = 0L
         'used only for TIFF files
         ''' <summary>Image Strips (Blocks). One Strip for each BYTE_COUNTS</summary>
+#If False Then ' repeat: declared in another file of this class
         Private mv_Strips() As Binary = {}
+#End If
         Private mv_RowsPerStrip As Integer = 0
         ''' <summary>Image Tiles (Blocks). One Tile for each BYTE_COUNTS in each Tile.</summary>
+#If False Then ' repeat: declared in another file of this class
         Private mv_Tiles() As Binary = {}
+#End If
         Private mv_RowsPerTile As Integer
         Private mv_ColsPerTile As Integer
         ''' <summary>Only for New Tiff Subfile Type 1 and Old Tiff Subfile Type 2 with JPEG compression. Thumbnail place holder when JPEGInterchangeFormat and JPEGInterchangeFormatLength do not exist JPEG_Thumbnail = Nothing</summary>
@@ -42,7 +50,9 @@ Namespace RenraRia.Picture
         Protected mv_oErr As ErrorSingle
         ''' <summary>different errors count</summary>
         Protected mv_ErrCount As Integer = 0
+#If False Then ' repeat: declared in another file of this class
         Private mv_ID As New Binary(Nothing, Nothing, "", BinaryCharSet.Default, -1)
+#End If
 
         ''' <summary>
         ''' This IFD stores information about Maker Notes.

@@ -11,32 +11,58 @@ Partial Public Class JPEG
 
 #Region " Declarations "
 
+#If False Then ' repeat: declared in another file of this class
     Protected mv_aMarkers As List(Of JPEGMarker)
+#End If
+#If False Then ' repeat: declared in another file of this class
     Protected mv_bDirty As Boolean
+#End If
+#If False Then ' repeat: declared in another file of this class
     Protected mv_bInit As Boolean
+#End If
 
+#If False Then ' repeat: declared in another file of this class
     Protected _Tiff As UNI_Tiff
+#End If
+#If False Then ' repeat: declared in another file of this class
     Protected _MPOJPEGs As List(Of JPEG)
+#End If
+#If False Then ' repeat: declared in another file of this class
     Protected _ExifMarker As JPEGMarker
+#End If
 
     Protected mv_tThumbnail As ThumbType
+#If False Then ' repeat: declared in another file of this class
     Protected mv_ThumbQuality As Byte
+#End If
+#If False Then ' repeat: declared in another file of this class
     Public [Error] As ErrorContainer
+#End If
+#If False Then ' repeat: declared in another file of this class
     Public Type As JPEGType
+#End If
 
+#If False Then ' repeat: declared in another file of this class
     Protected _SubSampling As SubSampling
+#End If
 
     ''' <summary>Indicates that the JPEG image is fully Exif-Compatible JPEGThumbnail and carries a flag indicating 
     ''' this. Meaning: APP0 marker with 'JFIF' identifier, followed by APP1
     ''' marker with 'JFXX' or 'Exif' identifier of the corresponding thumbnail encoding.</summary>
+#If False Then ' repeat: declared in another file of this class
     Public Shared FullExifCompatible As Boolean
+#End If
 
 #End Region
 
 #Region " Localization Declarations "
 
+#If False Then ' repeat: declared in another file of this class
     Private Shared ReadOnly _ResourceClassName As String
+#End If
+#If False Then ' repeat: declared in another file of this class
     Private Shared _Resources As String()
+#End If
     Private Shared _CurrentCultureName As String
 
 #Region " Localization Methods "

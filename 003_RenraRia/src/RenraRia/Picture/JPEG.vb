@@ -21,7 +21,9 @@ Partial Public Class JPEG
     Protected _ExifMarker As JPEGMarker = Nothing
     Protected mv_oSOF As SOFx
     ' Info:
+#If False Then ' repeat: declared in another file of this class
     Protected mv_tThumbnail As ThumbType
+#End If
     Protected mv_ThumbQuality As Byte = 70
     ''' <summary>
     ''' Gets or sets the writing quality.
@@ -57,7 +59,9 @@ Partial Public Class JPEG
     Private Shared ReadOnly _ResourceClassName As String = ""
     Private Shared _Resources As String() = LoadResources()
     Private Shared WithEvents _LocalizationBase As LanguageResourceBase
+#If False Then ' repeat: declared in another file of this class
     Private Shared _CurrentCultureName As String
+#End If
 
     Public ReadOnly Property SubSampling As SubSampling
         Get

@@ -136,6 +136,7 @@ Namespace RenraRia.Picture
             End Get
         End Property
 
+#If False Then ' repeat: JPEGXR.vb holds IDNumber (MetaPicture has no IDNumber)
         Public Property IDNumber As UShort Implements MetaPicture.IDNumber
             Get
                 Return &HBC
@@ -144,6 +145,7 @@ Namespace RenraRia.Picture
                 ' Cannot be changed.
             End Set
         End Property
+#End If
 
         ''' <summary>
         ''' Get or Set the Version of this JPEGXR File
@@ -163,6 +165,7 @@ Namespace RenraRia.Picture
         ''' <summary>
         ''' Get the Byte Order (always Intel)
         ''' </summary>
+#If False Then ' repeat: JPEGXR.vb holds this member with its Implements clause
         Public Overrides Property ByteOrder As String
             Get
                 Return "II"
@@ -170,6 +173,7 @@ Namespace RenraRia.Picture
             Set(value As String)
             End Set
         End Property
+#End If
 
         ''' <summary>
         ''' Get or Set the Orientation of the Picture
@@ -240,6 +244,7 @@ Namespace RenraRia.Picture
         ''' <value>The Picture to Set on the given Page</value>
         ''' <returns>The Picture</returns>
         ''' <remarks></remarks>
+#If False Then ' repeat: JPEGXR.vb holds Picture (MetaPicture has no Picture)
         Public Property Picture(Optional ByVal Page As Int32 = 0) As Bitmap Implements MetaPicture.Picture
             Get
                 Dim Rechnen As Boolean = True
@@ -320,6 +325,7 @@ Namespace RenraRia.Picture
                 Picture(Page, _DefaultQuality, SubSampling.Sampling_4_4_4, False, True) = value
             End Set
         End Property
+#End If
         ''' <summary>
         ''' Set the Picture to Object
         ''' </summary>
@@ -581,9 +587,11 @@ Namespace RenraRia.Picture
         ''' </summary>
         ''' <returns>True if the JPEGXR Data is valid </returns>
         ''' <remarks>This function is used to check if a valid image was loaded.</remarks>
+#If False Then ' repeat: JPEGXR.vb holds this member with its Implements clause
         Public Function Init() As Boolean
             Return _Init
         End Function
+#End If
         ''' <summary>
         ''' Initialize this Object
         ''' </summary>
@@ -1205,6 +1213,7 @@ Namespace RenraRia.Picture
         ''' </summary>
         ''' <returns>True if Yes, False if not</returns>
         ''' <remarks></remarks>
+#If False Then ' repeat: JPEGXR.vb holds this member with its Implements clause
         Public Function GPSExists() As Boolean
             Try
                 Return _Root.TagExists(JPEGXRTAG.GPSMetaData)
@@ -1213,6 +1222,7 @@ Namespace RenraRia.Picture
 
             Return False
         End Function
+#End If
 
         ''' <summary>
         ''' Return the Exif Object of this Picture
@@ -1345,6 +1355,7 @@ Namespace RenraRia.Picture
         ''' <value>The IPTC Data to set</value>
         ''' <returns>The IPTC data in Stream format</returns>
         ''' <remarks></remarks>
+#If False Then ' repeat: JPEGXR.vb holds this member with its Implements clause
         Public Property IPTCData() As Binary
             Get
                 Do Until Not _Init
@@ -1418,6 +1429,7 @@ Namespace RenraRia.Picture
                 End If
             End Set
         End Property
+#End If
         ''' <summary>
         ''' Returns an MD5 Checksum for the Picture Information
         ''' </summary>
@@ -1500,6 +1512,7 @@ Namespace RenraRia.Picture
         ''' </summary>
         ''' <returns>The Width</returns>
         ''' <remarks></remarks>
+#If False Then ' repeat: JPEGXR.vb holds this member with its Implements clause
         Public Overrides Function Width() As Int32
             Try
                 Return _Root.Tag(JPEGXRTAG.ImageWidth).Value
@@ -1508,11 +1521,13 @@ Namespace RenraRia.Picture
 
             Return Nothing
         End Function
+#End If
         ''' <summary>
         ''' Return the Height of the JPEGXR immage
         ''' </summary>
         ''' <returns>The Height</returns>
         ''' <remarks></remarks>
+#If False Then ' repeat: JPEGXR.vb holds this member with its Implements clause
         Public Overrides Function Height() As Int32
             Try
                 Return _Root.Tag(JPEGXRTAG.ImageHeight).Value
@@ -1521,6 +1536,7 @@ Namespace RenraRia.Picture
 
             Return Nothing
         End Function
+#End If
 
         Private _Root As JPEGXRIFD
         Private _DefaultQuality As Single = 95.0F

@@ -20,7 +20,9 @@ Namespace RenraRia.Picture
 
     Public Shared ICCProfileHandling As ICCHandling = ICCHandling.Manuell
 
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Private _DefaultQuality As Single = 95
+#End If
     Private _DefaultSubSampling As SubSampling = SubSampling.Sampling_4_4_4
     Private _XRVersion As Byte = 1
     Private _ByteOrder As String = "II"
@@ -30,11 +32,14 @@ Namespace RenraRia.Picture
 
 #Region "Property"
 
+#If False Then ' repeat: JPEGXR.2.vb holds this constructor
     Sub New()
       UseICCProfile = True
       [Error].Name = ""
     End Sub
+#End If
 
+#If False Then ' repeat: JPEGXR.2.vb holds this constructor
     Sub New(Picture As Bitmap, Optional Quality As Single = 95, Optional _SubSampling As SubSampling = SubSampling.Sampling_4_4_4, Optional Dithering As Boolean = False, Optional AutoDetectGray As Boolean = False)
       UseICCProfile = True
       [Error].Name = ""
@@ -43,6 +48,7 @@ Namespace RenraRia.Picture
         [Error].Raise(1)
       End If
     End Sub
+#End If
 
     Sub New(Picture As BitmapSource, Optional Quality As Single = 95, Optional _SubSampling As SubSampling = SubSampling.Sampling_4_4_4, Optional Dithering As Boolean = False, Optional AutoDetectGray As Boolean = False)
       UseICCProfile = True
@@ -59,22 +65,27 @@ Namespace RenraRia.Picture
       Me.Data(New Binary(Data))
     End Sub
 
+#If False Then ' repeat: JPEGXR.2.vb holds this constructor
     Sub New(Data As Binary)
       UseICCProfile = True
       [Error].Name = ""
       Me.Data(Data)
     End Sub
+#End If
 
+#If False Then ' repeat: JPEGXR.2.vb holds this constructor
     Sub New(Data As IO.Stream)
       UseICCProfile = True
       [Error].Name = ""
       Me.Data(New Binary(Data))
     End Sub
+#End If
 
     ''' <summary>
     ''' Pixel per Inch.
     ''' </summary>
     ''' <remarks></remarks>
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Public Property DPI As DPI Implements MetaPicture.DPI
       Get
         Dim ret As New DPI
@@ -114,7 +125,9 @@ Namespace RenraRia.Picture
         End If
       End Set
     End Property
+#End If
 
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Public ReadOnly Property Pages As Integer
       Get
         Dim r As Integer = 0
@@ -131,6 +144,7 @@ Namespace RenraRia.Picture
         Return r
       End Get
     End Property
+#End If
 
     Public Property IDNumber As UInt16
       Get
@@ -140,6 +154,7 @@ Namespace RenraRia.Picture
       End Set
     End Property
 
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Public Property Version As Byte
       Get
         Return _XRVersion
@@ -148,6 +163,7 @@ Namespace RenraRia.Picture
         _XRVersion = value
       End Set
     End Property
+#End If
 
     Public Overrides Property ByteOrder As String Implements UNI_Tiff.ByteOrder
       Get
@@ -157,6 +173,7 @@ Namespace RenraRia.Picture
       End Set
     End Property
 
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Public Property Orientation As TiffOrientation
       Get
         If _Init = False Then Return TiffOrientation.None
@@ -214,6 +231,7 @@ Namespace RenraRia.Picture
         _Root.TagAdd(New JPEGXRIFDTag(JPEGXRTAG.Transformation, CUInt(Exif), Me, _Root, CType(TIFF_IFDType.LONG, TIFF_IFDType)))
       End Set
     End Property
+#End If
 
 #Region "Thumbnail"
     Public Property BitmapSource(Optional Page As Integer = 0) As BitmapSource
@@ -409,6 +427,7 @@ Namespace RenraRia.Picture
         Me.Picture(Page, _DefaultQuality) = value
       End Set
     End Property
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Public WriteOnly Property Picture(ByVal Page As Integer, ByVal Quality As Single, Optional Sampling As SubSampling = SubSampling.Sampling_4_4_4, Optional Dithering As Boolean = False, Optional AutoDetectGray As Boolean = True) As Bitmap
       Set(Src As Bitmap)
         If Src Is Nothing Then Exit Property
@@ -526,9 +545,11 @@ Namespace RenraRia.Picture
         Dirty = True
       End Set
     End Property
+#End If
 
 #End Region
 
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Public Overrides ReadOnly Property MakerNotes As MakerNotes
       Get
         Dim exIFD = GetIFDByDef(IFDPos.ExifIFD)
@@ -538,6 +559,7 @@ Namespace RenraRia.Picture
         Return TryCast(tag.Value, MakerNotes)
       End Get
     End Property
+#End If
 
 #End Region
 
@@ -550,6 +572,7 @@ Namespace RenraRia.Picture
       Me.Dirty = value
     End Sub
 
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Public Function Data() As Binary
       If Not _Init Then Return Nothing
 
@@ -570,9 +593,11 @@ Namespace RenraRia.Picture
       ts = Nothing
       Return r
     End Function
+#End If
 
 #Region "THM/Thumbnail"
 
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Public ReadOnly Property ThumbnailExists As Boolean
       Get
         For i As Integer = 0 To Me.Pages - 1
@@ -586,7 +611,9 @@ Namespace RenraRia.Picture
         Return False
       End Get
     End Property
+#End If
 
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Public Function Thumbnail() As Bitmap
       For i As Integer = 0 To Me.Pages - 1
         Dim page As JPEGXRIFD = Me.Page(i)
@@ -598,7 +625,9 @@ Namespace RenraRia.Picture
       Next
       Return Nothing
     End Function
+#End If
 
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Public Function ThumbnailCreate(Size As ThumbType, Method As JPEG.ThumbCreate) As Boolean
       Select Case Method
         Case JPEG.ThumbCreate.WithNull
@@ -639,6 +668,7 @@ Namespace RenraRia.Picture
       End If
       Return False
     End Function
+#End If
 
 #End Region
 
@@ -788,6 +818,7 @@ Namespace RenraRia.Picture
       Return ret
     End Function
 
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Public Function Page(ByVal i As Integer) As JPEGXRIFD
       Dim ret As IFD = _Root
       Dim j As Integer = 0
@@ -798,11 +829,15 @@ Namespace RenraRia.Picture
       Loop
       Return DirectCast(ret, JPEGXRIFD)
     End Function
+#End If
 
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Private Function Page1(ByVal i As Integer) As UNI_IFD Implements UNI_Tiff.Page
       Return Page(i)
     End Function
+#End If
 
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Public Overrides Function ExifCreate() As Boolean
       If _Root Is Nothing Then
         _Root = New JPEGXRIFD(Me, Me, "")
@@ -837,7 +872,9 @@ Namespace RenraRia.Picture
       W = Nothing
       Return True
     End Function
+#End If
 
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Public Function ExifImport(ByVal Tiff As Tiff) As Boolean
       If Tiff IsNot Nothing Then
         Try
@@ -870,7 +907,9 @@ Namespace RenraRia.Picture
       End If
       Return False
     End Function
+#End If
 
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Public Overrides Function GetIFDByDef(IFDPosition As IFDPos) As IFD
       Dim w As IFD = _Root
       Dim iPage As UInt32
@@ -918,7 +957,9 @@ Namespace RenraRia.Picture
       Loop
       Return Nothing
     End Function
+#End If
 
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Protected Overridable Function TestImageIFD(ByRef Page As IFD) As Boolean
       If Page Is Nothing Then Return False
 
@@ -933,6 +974,8 @@ Namespace RenraRia.Picture
 
       Return False
     End Function
+#End If
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Protected Overridable Function TestThumbnailIFD(ByRef Page As IFD) As Boolean
       If Page Is Nothing Then Return False
 
@@ -947,7 +990,9 @@ Namespace RenraRia.Picture
 
       Return False
     End Function
+#End If
 
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Protected Overridable Function GetImageIFD(Optional Page As IFD = Nothing) As IFD
       If Page Is Nothing Then Page = _Root
       If Page Is Nothing Then Return Nothing
@@ -955,6 +1000,8 @@ Namespace RenraRia.Picture
       If Page.Child Is Nothing Then Return Nothing
       Return GetImageIFD(Page.Child)
     End Function
+#End If
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Protected Overridable Function GetThumbnailIFD(Optional Page As IFD = Nothing) As IFD
       If Page Is Nothing Then Page = _Root
       If Page Is Nothing Then Return Nothing
@@ -962,7 +1009,9 @@ Namespace RenraRia.Picture
       If Page.Child Is Nothing Then Return Nothing
       Return GetThumbnailIFD(Page.Child)
     End Function
+#End If
 
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Public Function THMExport() As Binary
       If _Init Then
         Dim Thumbnail As JPEGXRIFD = CType(GetThumbnailIFD(_Root), JPEGXRIFD)
@@ -984,9 +1033,11 @@ Namespace RenraRia.Picture
       End If
       Return Nothing
     End Function
+#End If
 
 #Region "ExifTag"
 
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Public Function ExifExists() As Boolean Implements MetaPicture.HasExif, UNI_Tiff.ExifExists
       Try
         Return _Root.TagExists(JPEGXRTAG.ExifMetaData)
@@ -994,10 +1045,12 @@ Namespace RenraRia.Picture
       End Try
       Return False
     End Function
+#End If
 
 #End Region
 
 
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Public Overrides Function ICCExists() As Boolean
       Try
         Return _Root.TagExists(JPEGXRTAG.ICCProfile)
@@ -1005,6 +1058,8 @@ Namespace RenraRia.Picture
       End Try
       Return False
     End Function
+#End If
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Public Overloads Function ICCExists(Page As Integer) As Boolean
       Try
         Return Me.Page(Page).TagExists(JPEGXRTAG.ICCProfile)
@@ -1012,11 +1067,15 @@ Namespace RenraRia.Picture
       End Try
       Return False
     End Function
+#End If
 
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Public Function IPTCExists() As Boolean Implements MetaPicture.HasIPTC, UNI_Tiff.IPTCExists
       Return CType(_Root, IFD).TagExists(ExifTag.IPTC_NAA)
     End Function
+#End If
 
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Public Function XMPExists() As Boolean Implements MetaPicture.HasXMP, UNI_Tiff.XMPExists
       Try
         Return _Root.TagExists(JPEGXRTAG.XMPMetaData)
@@ -1024,6 +1083,7 @@ Namespace RenraRia.Picture
       End Try
       Return False
     End Function
+#End If
 
     Public Function GPSExists() As Boolean Implements UNI_Tiff.GPSExists
       Try
@@ -1033,9 +1093,12 @@ Namespace RenraRia.Picture
       Return False
     End Function
 
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Private Function ExifObjectUni() As UNI_Tiff Implements UNI_Tiff.ExifObject
       Return ExifObject()
     End Function
+#End If
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Private Function ExifIFD() As UNI_IFD Implements UNI_Tiff.ExifIFD
       Try
         Return DirectCast(_Root.Tag(JPEGXRTAG.ExifMetaData).Value, IFD)
@@ -1043,6 +1106,8 @@ Namespace RenraRia.Picture
         Return Nothing
       End Try
     End Function
+#End If
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Private Function GPSIFD() As UNI_IFD Implements UNI_Tiff.GPSIFD
       Try
         Return DirectCast(_Root.Tag(JPEGXRTAG.GPSMetaData).Value, IFD)
@@ -1050,6 +1115,8 @@ Namespace RenraRia.Picture
         Return Nothing
       End Try
     End Function
+#End If
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Private Function IPTCObject() As Binary Implements UNI_Tiff.IPTCObject
       Try
         Return DirectCast(CType(_Root, IFD).Tag(ExifTag.IPTC_NAA).Value, Binary)
@@ -1057,6 +1124,8 @@ Namespace RenraRia.Picture
         Return Nothing
       End Try
     End Function
+#End If
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Private Function GetIFDByDefX(IFDPosition As IFDPos) As UNI_IFD Implements UNI_Tiff.GetIFDByDef
       Dim w As IFD = _Root
       Dim iPage As UInt32
@@ -1104,6 +1173,8 @@ Namespace RenraRia.Picture
       Loop
       Return Nothing
     End Function
+#End If
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Public Property XMPData() As Binary
       Get
         If Me.XMPExists Then
@@ -1123,8 +1194,10 @@ Namespace RenraRia.Picture
         End Select
       End Set
     End Property
+#End If
 
     'ICC Profile Handling
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Public Overrides Property ICCData() As Binary
       Get
         Try
@@ -1143,6 +1216,8 @@ Namespace RenraRia.Picture
         End Select
       End Set
     End Property
+#End If
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Public Overloads Property ICCData(ByVal Page As Integer) As Binary
       Get
         Try
@@ -1164,6 +1239,7 @@ Namespace RenraRia.Picture
         End Try
       End Set
     End Property
+#End If
     'Dirty durch set IPTCData
     Public Property IPTCData() As Binary Implements MetaPicture.IPTCData
       Get
@@ -1232,6 +1308,7 @@ Namespace RenraRia.Picture
       End Set
     End Property
 
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Public Property IPTCCheckSum() As Byte()
       Get
         Dim Photoshop = CType(_Root, IFD).Tag(ExifTag.PhotoshopSettings)
@@ -1278,7 +1355,9 @@ Namespace RenraRia.Picture
         End Try
       End Set
     End Property
+#End If
 
+#If False Then ' repeat: JPEGXR.2.vb holds this member
     Public Overrides Property UseICCProfile() As Boolean
       Get
         Return _UseICCProfile
@@ -1287,6 +1366,7 @@ Namespace RenraRia.Picture
         _UseICCProfile = value
       End Set
     End Property
+#End If
 
 
     Public Overrides Function Width() As Integer Implements MetaPicture.Width
