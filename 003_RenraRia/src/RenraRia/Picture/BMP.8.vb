@@ -205,7 +205,7 @@ Namespace RenraRia.Picture
 
 #End Region
 
-        Protected Sub MarkDirty(ByVal Type As DirtyFlags)
+        Protected Sub MarkDirty(ByVal Type As gg)
             If _Dirty = 0 Then
                 _Dirty = _Dirty Or Type
                 RaiseEvent ValueChanged(Me)

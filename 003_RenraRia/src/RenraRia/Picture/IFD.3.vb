@@ -315,7 +315,7 @@ Namespace RenraRia.Picture
 				Return TIFF_IFDType.Unknown
 			End Try
 		End Function
-		Protected Function TagValue(ByVal TagNr As Exif.ExifTag) As Object Implements UNI_IFD.TagValue
+		Protected Function TagValue(ByVal TagNr As ExifTag) As Object Implements UNI_IFD.TagValue
 			Try
 				Return (Array.Find(Me.mv_Tags, Function(Tag As IFDTag) As Boolean
 												   Return Tag.Tag = TagNr
@@ -356,7 +356,7 @@ Namespace RenraRia.Picture
 			End Try
 		End Function
 		' UNI_IFD Implementation
-		Private Function UTag(ByVal TagNr As Exif.ExifTag) As UNI_Tag Implements UNI_IFD.Tag
+		Private Function UTag(ByVal TagNr As ExifTag) As UNI_Tag Implements UNI_IFD.Tag
 			Dim IFD As IFDTag = Array.Find(Me.mv_Tags, Function(Tag As IFDTag) As Boolean
 														   Return Tag.Tag = TagNr
 													   End Function)
@@ -381,7 +381,7 @@ Namespace RenraRia.Picture
 				Return Nothing
 			End Try
 		End Function
-		Public Overridable Function TagAdd(ByVal TagNr As Exif.ExifTag, Optional ByVal Value As Object = Nothing, Optional ByVal ValueType As TIFF_IFDType = TIFF_IFDType.Unknown) As IFDTag
+		Public Overridable Overloads Function TagAdd(ByVal TagNr As ExifTag, Optional ByVal Value As Object = Nothing, Optional ByVal ValueType As TIFF_IFDType = TIFF_IFDType.Unknown) As IFDTag
 			Dim Tag As New IFDTag(TagNr, Value, Root, Me, ValueType)
 			Dim I As Integer = Me.mv_Tags.GetUpperBound(0)
 			Dim TagIndex As Integer

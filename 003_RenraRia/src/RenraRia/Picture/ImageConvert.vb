@@ -33,6 +33,19 @@ Namespace RenraRia.Picture
 				Return If(_CurrentCultureName, If(My.Application.Culture.Name.StartsWith(c7.CultureDe), c7.CultureDe, c7.CultureDefault))
 			End Function
 
+			Private Sub SetCurrentCultureName(lc As String) Implements Localization.ILocalizationResource.SetCurrentCultureName
+			    Dim sec As INI.Section = Nothing
+			    If _LocalizationBase IsNot Nothing Then sec = _LocalizationBase.LoadResourceDataSection(lc, GetResourceClassName())
+			    If sec IsNot Nothing Then
+			        _Resources = RenraRia.Localization.LanguageResourceBase.LoadLocalizationFromSection(sec, [Enum].GetNames(GetType(ResourceIndex)), GetLocalResources(lc, Nothing))
+			        If _Resources IsNot Nothing Then
+			            _CurrentCultureName = lc
+			            Exit Sub
+			        End If
+			    End If
+			    _Resources = GetLocalResources(lc, _CurrentCultureName)
+			End Sub
+
 			'
 			' Returns the names of the local Resources and their Values
 			' If no Resources are loaded, the Resources of the current Culture will be returned

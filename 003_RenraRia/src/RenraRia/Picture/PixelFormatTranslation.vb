@@ -469,6 +469,18 @@ Public Class PixelFormatTranslation
 
 #End Region
 
+    Private Sub SetCurrentCultureName(lc As String) Implements Localization.ILocalizationResource.SetCurrentCultureName
+        Dim sec As INI.Section = Nothing
+        If _LocalizationBase IsNot Nothing Then sec = _LocalizationBase.LoadResourceDataSection(lc, GetResourceClassName())
+        If sec IsNot Nothing Then
+            _Resources = RenraRia.Localization.LanguageResourceBase.LoadLocalizationFromSection(sec, [Enum].GetNames(GetType(ResourceIndex)), GetLocalResources(lc, Nothing))
+            If _Resources IsNot Nothing Then
+                _CurrentCultureName = lc
+                Exit Sub
+            End If
+        End If
+        _Resources = GetLocalResources(lc, _CurrentCultureName)
+    End Sub
 End Class
 
 End Namespace
