@@ -7,7 +7,7 @@ Namespace RenraRia.Picture
         Implements IEnumerator(Of FastRIFF.FastChunk)
         Implements IDisposable
 
-        Public Shared IConvert As New RenraRia.IConvert
+        Public Shared IConvert As New IConvert
         Protected _Chunks As New List(Of FastChunk)
         Protected _Signature As String = Nothing
         Protected _LastErrCode As ErrCode = ErrCode.NoError
@@ -318,7 +318,7 @@ Namespace RenraRia.Picture
             Public FourCC As String
             Public Offset As Long
             Public Length As Integer
-            Protected Shared IConvert As New RenraRia.IConvert
+            Protected Shared IConvert As New IConvert
 
             Public Sub New(ByVal Stream As System.IO.Stream)
                 Dim rbuff(3) As Byte

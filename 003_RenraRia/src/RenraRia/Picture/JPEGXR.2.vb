@@ -598,7 +598,7 @@ Namespace RenraRia.Picture
         ''' <param name="Picture">The reference to the Picture Memory area</param>
         ''' <returns>True if succesful</returns>
         ''' <remarks></remarks>
-        Protected Function Init(ByVal Picture As Binary) As Boolean
+        Protected Overloads Function Init(ByVal Picture As Binary) As Boolean
             If Picture Is Nothing Then Return False
 
             If Not Picture.getString(0, 2) = "II" Then

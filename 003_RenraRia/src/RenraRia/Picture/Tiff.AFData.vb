@@ -1,0 +1,26 @@
+Namespace RenraRia.Picture
+Partial Public Class Tiff
+    Partial Public Structure AFData
+        ''' <summary>
+        ''' Shape of an autofocus area or region.
+        ''' </summary>
+        Public Enum DrawType
+            Point
+            Rectangle
+            Circle
+        End Enum
+
+        ''' <summary>Centre of the area in pixels of PictureSize.</summary>
+        Public AFCenter As Point
+        ''' <summary>Size of the area in pixels of PictureSize.</summary>
+        Public AFSize As Size
+        ''' <summary>Size of the picture the area refers to.</summary>
+        Public PictureSize As Size
+        ''' <summary>The area was used for focusing.</summary>
+        Public Active As Boolean
+        ''' <summary>The area was chosen by the photographer.</summary>
+        Public Preference As Boolean
+        Friend _Type As DrawType
+    End Structure
+End Class
+End Namespace
