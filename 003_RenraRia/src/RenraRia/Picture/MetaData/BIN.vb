@@ -316,5 +316,11 @@ Namespace RenraRia.Picture.MetaData
             End If
             Return Nothing
         End Function
+        Public Function TagExists(TagNr As ExifTag) As Boolean Implements UNI_IFD.TagExists
+            Return _aTags.FindIndex(Function(tt As FastTag) tt.Tag = TagNr) <> -1
+        End Function
+        Public Function TagExists(TagNr As Integer) As Boolean Implements UNI_IFD.TagExists
+            Return _aTags.FindIndex(Function(tt As FastTag) CInt(tt.Tag) = TagNr) <> -1
+        End Function
     End Class
 End Namespace
