@@ -1,6 +1,143 @@
+Imports System.Text
+Imports System.Threading
+
+' Tests of the main program's core (area 1-CORE): INI files, language texts, error container,
+' dBASE/CSV tables and GPS tracks. Each test writes its own small files into a temp folder.
 Public Class CoreTests
+    Private Shared ReadOnly Latin1 As Encoding = Encoding.GetEncoding(1252)
+
+    Private Shared Function TempFile(name As String, content As String) As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "core-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Dim file As String = Path.Combine(dir, name)
+        If content IsNot Nothing Then IO.File.WriteAllText(file, content, Latin1)
+        Return file
+    End Function
+
     <Fact>
-    Public Sub StringDecoderStandInGivesBackItsInput()
-        Assert.Equal("abc", StringDecoder.Decode("abc"))
+    Public Sub IniFileIsLoadedChangedAndSavedAgain()
+        Dim file As String = TempFile("test.cfg", String.Join(vbCrLf, {
+            "; head", "[Zeta]", "b=2", "a=1 ;first", "[Alpha]", "q=""x;y"""}))
+
+        Dim cfg As New INI.FileBase(file)
+        Assert.True(cfg.LoadSuccess)
+        Dim zeta As INI.Section = cfg.Item("Zeta")
+        Assert.Equal("1", zeta.KeyExt("a", ""))
+        Assert.Equal("first", zeta("a"))
+        Assert.Equal("x;y", cfg.Item("Alpha").KeyExt("q", ""))
+
+        zeta.Key("c") = "3"
+        zeta("b") = "second"
+        zeta.KeySort()
+        cfg.SectionAdd("Mid", True)
+        cfg.Key("m") = "with ;semicolon"
+        cfg.SectionDelete("Alpha")
+        cfg.SectionSort(1)
+        Assert.True(cfg.IsChanged)
+        Assert.True(cfg.Save(False))
+        Assert.False(cfg.IsChanged)
+
+        Dim again As New INI.FileBase(file)
+        Assert.Equal(New String() {"", "Mid", "Zeta"}, CType(again.Sections(), String()))
+        Assert.Equal(New String() {"a", "b", "c"}, again.Item("Zeta").KeyNames())
+        Assert.Equal("second", again.Item("Zeta")("b"))
+        Assert.Equal("with ;semicolon", again.Item("Mid").KeyExt("m", ""))
+        Assert.Equal("; head", again.SaveToMemory().Split({vbCrLf}, StringSplitOptions.None)(0))
+    End Sub
+
+    <Fact>
+    Public Sub KeyFindTakesWildcardsOrRegularExpressions()
+        Dim cfg As INI.FileBase = INI.FileBase.FromString("[S]" & vbCrLf & "EscSeq.A=1" & vbCrLf & "EscSeq.B=2" & vbCrLf & "Other=3")
+        Dim s As INI.Section = cfg.Item("S")
+        Assert.Equal(3, s.KeyFind("*", True).Length)
+        Assert.Equal(2, s.KeyFind("EscSeq.*", True).Length)
+        Assert.Equal(New String() {"Other"}, INI.Key.ConvertToNameArray(s.KeyFind("^O", False)))
+    End Sub
+
+    <Fact>
+    Public Sub AutoSaveWritesAChangedFile()
+        Dim file As String = TempFile("auto.cfg", "[S]" & vbCrLf & "a=1")
+        Dim cfg As New INI.FileBase(file)
+        Dim modified As Boolean = False
+        AddHandler cfg.AutoSaveModified, Sub(s, e) modified = (e.Action = INI.INIEventArgs.EventAction.AutoSaveModified)
+        cfg.SaveInterval = 1
+        cfg.AutoSave = True
+        Assert.True(modified)
+
+        cfg.Item("S").Key("a") = "2"
+        Dim waited As Integer = 0
+        Do While cfg.IsChanged AndAlso waited < 5000
+            Thread.Sleep(100) : waited += 100
+        Loop
+        cfg.AutoSave = False
+        Assert.Contains("a=2", IO.File.ReadAllText(file, Latin1))
+    End Sub
+
+    ''' <summary>A dBASE III file: NAME C(10), AGE N(5); the second record is deleted.</summary>
+    Private Shared Function DbfBytes() As Byte()
+        Dim b As New List(Of Byte) From {3, 124, 1, 1}
+        b.AddRange(BitConverter.GetBytes(2I))
+        b.AddRange(BitConverter.GetBytes(CShort(32 + 2 * 32 + 1)))
+        b.AddRange(BitConverter.GetBytes(CShort(1 + 10 + 5)))
+        b.AddRange(New Byte(19) {})
+        For Each f In {Tuple.Create("NAME", "C"c, 10), Tuple.Create("AGE", "N"c, 5)}
+            Dim d(31) As Byte
+            Encoding.ASCII.GetBytes(f.Item1).CopyTo(d, 0)
+            d(11) = AscW(f.Item2) : d(16) = CByte(f.Item3)
+            b.AddRange(d)
+        Next
+        b.Add(&HD)
+        b.AddRange(Encoding.ASCII.GetBytes(" Anna         42*Bert          7"))
+        b.Add(&H1A)
+        Return b.ToArray()
+    End Function
+
+    <Fact>
+    Public Sub DBaseTableIsReadFoundByKeyAndWritten()
+        Dim file As String = TempFile("people.dbf", Nothing)
+        IO.File.WriteAllBytes(file, DbfBytes())
+
+        Using t As New RenraRia.DataBase.dBASE.dBASETable(file, False, False, True)
+            Assert.Equal(2L, t.RecordCount)
+            Assert.Equal(New String() {"NAME", "AGE"}, t.FieldSet.FieldNames())
+            Assert.Equal("Anna", t(0)("NAME"))
+            Assert.Equal(42L, t(0).ValueExt("AGE", 0L))
+            Assert.True(t(1).IsDeleted)
+            t.InitiateKeyAccess4String(t.FieldSet("NAME").Index, True, True)
+            Assert.Equal(0L, t.FindByKey("anna").Position)
+            t(0)("AGE") = 43
+        End Using
+
+        Using t As New RenraRia.DataBase.dBASE.dBASETable(file, True, True, False)
+            Assert.Equal(43L, t(0)("AGE"))
+            Assert.Equal("Bert", t(1)("NAME"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CsvTableIsRead()
+        Dim file As String = TempFile("people.csv", "Name;Age" & vbCrLf & "Anna;42" & vbCrLf & """Bert; jr."";7" & vbCrLf)
+        Using t As New RenraRia.DataBase.CSV.CSVTable(file, 1252)
+            Assert.Equal(New String() {"Name", "Age"}, t.FieldSet.FieldNames())
+            Assert.Equal(2L, t.RecordCount)
+            Assert.Equal("Anna", t(0).ValueExt("Name", ""))
+            Assert.Equal(7, t(1).ValueExt("Age", 0))
+            Assert.Equal("Bert; jr.", t(1).ValueExt("Name", ""))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AutoLoadReloadsAFileChangedOutside()
+        Dim file As String = TempFile("watch.cfg", "[S]" & vbCrLf & "a=1")
+        Dim cfg As New INI.FileBase(file)
+        Dim loaded As New ManualResetEvent(False)
+        AddHandler cfg.AutoLoaded, Sub(s, e) loaded.Set()
+        cfg.AutoLoad = True
+
+        IO.File.WriteAllText(file, "[S]" & vbCrLf & "a=changed", Latin1)
+        IO.File.SetLastWriteTime(file, Date.Now.AddMinutes(1))
+        Assert.True(loaded.WaitOne(10000))
+        cfg.AutoLoad = False
+        Assert.Equal("changed", cfg.Item("S").KeyExt("a", ""))
     End Sub
 End Class

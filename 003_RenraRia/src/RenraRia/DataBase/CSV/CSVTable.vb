@@ -853,14 +853,14 @@ Namespace RenraRia.DataBase.CSV
 
 					Case Parts(JJ) = Nothing
 
-					Case Value.StartsWith("#")
+					Case Value.StartsWith("""")
 
 						If (Field.ValueType() Is Nothing) Then Field.SetType(GetType(String))
 
 						TextValue = Value.Substring(1)
 
-						If (TextValue.EndsWith("#") = True) Then TextValue = TextValue.Substring(0, TextValue.Length - 1)
-						If (TextValue.Contains(" ģ") = True) Then TextValue = TextValue.Replace(" ģ", "#")
+						If (TextValue.EndsWith("""") = True) Then TextValue = TextValue.Substring(0, TextValue.Length - 1)
+						If (TextValue.Contains("""""") = True) Then TextValue = TextValue.Replace("""""", """")
 
 						Values(JJ) = TextValue
 
@@ -1152,7 +1152,7 @@ Namespace RenraRia.DataBase.CSV
 
 					Dim e As New TableSaveEventArgs(Me, TableSaveEventArgs.TypeAction.GetFile)
 
-					OnGetSaveFileName(Me, e)
+					OnGetFileNameForSaveTable(Me, e)
 
 					If (e.Cancel = True) Then Return False
 
@@ -1166,7 +1166,7 @@ Namespace RenraRia.DataBase.CSV
 
 						Dim e As New TableSaveEventArgs(Me, TableSaveEventArgs.TypeAction.GetFolder)
 
-						OnGetSaveFileName(Me, e)
+						OnGetDirectoryForSaveTable(Me, e)
 
 						If (e.Cancel = True) Then Return False
 
@@ -1533,7 +1533,7 @@ Namespace RenraRia.DataBase.CSV
 
 					Dim Message As String = "" & Name
 
-					Throw New DataBaseException(Message, DataBaseException.ExceptionType.Table_FieldNameEmpty, Me, "", "")
+					Throw New DataBaseException(Message, DataBaseException.ExceptionType.FieldName_IsEmpty, Me, "", "")
 
 				End If
 
@@ -1541,7 +1541,7 @@ Namespace RenraRia.DataBase.CSV
 
 					Dim Message As String = "" & Name
 
-					Throw New DataBaseException(Message, DataBaseException.ExceptionType.Table_FieldNameMidleChars, Me, "" & Name, "")
+					Throw New DataBaseException(Message, DataBaseException.ExceptionType.FieldName_NotValid, Me, "" & Name, "")
 
 				End If
 
@@ -1766,7 +1766,7 @@ Namespace RenraRia.DataBase.CSV
 					Select Case _Type
 
 						Case GetType(String)
-							Return "#" & DirectCast(Value, String).Replace("#", " ģ") & "#"
+							Return """" & DirectCast(Value, String).Replace("""", """""") & """"
 
 						Case GetType(Int32)
 							Return Value
@@ -1833,7 +1833,7 @@ Namespace RenraRia.DataBase.CSV
 							Return DirectCast(Value, Boolean).ToString()
 
 						Case Else
-							Return "#" & CStr(Value).Replace("#", " ģ") & "#"
+							Return """" & CStr(Value).Replace("""", """""") & """"
 
 					End Select
 				Catch

@@ -15,22 +15,6 @@ Namespace RenraRia.Picture.ColorProfile
 Partial Public Class CMS
     Partial Public Class CMSBitmapData
         Implements IDisposable, ICloneable
-        ''' <summary>
-        ''' Pixel rows lie _Stride bytes apart in _PixelArray, and each pixel takes _BitsPerPixel /
-        ''' 8 bytes.
-        ''' </summary>
-        Protected _PixelArray() As Byte
-        Protected _Width As Integer
-        Protected _Height As Integer
-        Protected _Pixelformat As CMSEnum.LCMSPixelFormat
-        Protected _Stride As Integer
-        Protected _BitsPerPixel As Integer
-        ''' <summary>
-        ''' Set on some scaled results to the image and clamped area they came from.
-        ''' </summary>
-        Protected _Parent As CMSBitmapData
-        Protected _ParentArea As Rectangle
-        Protected Shared IConvert As IConvert
 
 #Region "Cropping and Scaling"
         ''' <summary>
@@ -497,7 +481,7 @@ Partial Public Class CMS
                 If Not ConvertToPixelFormat(GetCompatibleFormat4MediaPixelFormat(_Pixelformat)) Then Return Nothing
             End If
             Dim pixstride As Integer
-            Dim pixels = ClientDataPixels(Area, pixstride)
+            Dim pixels = GetClientDataBytes(Area, pixstride)
             Dim st As New TransformedBitmap()
             ' TransformedBitmap takes its Source and Transform between BeginInit and EndInit and
             ' cannot be changed afterwards.
