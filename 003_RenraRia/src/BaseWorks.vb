@@ -394,6 +394,11 @@ Partial Public Class BaseWorks
     End If
   End Sub
 
+  ' Schreibt den Wert des Steuerelements in die bei SetIPTCReferenz übergebenen IPTC- und Exif-Daten.
+  Public Overridable Sub SaveToIPTC() Implements IPTCControlWorks.SaveToIPTC
+    SaveToIPTCByReference(mv_IPTC, mv_Exif)
+  End Sub
+
   Public Overridable Function GetValues(Optional ByVal OnlyChecked As Boolean = False) As String() Implements IPTCControlWorks.GetValues
     If OnlyChecked Then
       If mv_CheckBox Is Nothing OrElse Not mv_CheckBox.Checked Then

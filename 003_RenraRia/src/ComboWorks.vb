@@ -14,12 +14,12 @@ Public Class ComboWorks
     Inherits BaseWorks
 
 
-    Private WithEvents mv_Combo As ComboBox
+    Private WithEvents mv_Combo As System.Windows.Forms.ComboBox
     Private WithEvents mv_DelButton As Button
     Private WithEvents mv_AddButton As Button
     Private mv_Casing As CharacterCasing = CharacterCasing.Normal
     Private mv_bSaveAble As Boolean = True
-    Private mv_SpecialControl As TextBox
+    Private mv_SpecialControl As System.Windows.Forms.TextBox
     Private mv_ISOCountry As Boolean = False
     Private mv_WorkText As Integer = 0
 
@@ -31,7 +31,7 @@ Public Class ComboWorks
 
 
     Public Sub New( _
-        ByVal p_Combo As ComboBox, _
+        ByVal p_Combo As System.Windows.Forms.ComboBox, _
         ByVal p_CheckBox As CheckBox, _
 Optional ByVal p_RemoveButton As Button = Nothing, _
 Optional ByVal p_DelButton As Button = Nothing)
@@ -242,7 +242,7 @@ Optional ByVal p_DelButton As Button = Nothing)
 
     End Sub ' ClearSelection
 
-    Public Sub SetSpecialControl(ByVal p_SpecialControl As TextBox)
+    Public Sub SetSpecialControl(ByVal p_SpecialControl As System.Windows.Forms.TextBox)
 
         mv_SpecialControl = p_SpecialControl
         mv_ISOCountry = True

@@ -25,22 +25,22 @@ Partial Class dlgImport2INI
         Me.components = New System.ComponentModel.Container()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(dlgImport2INI))
         Me.tlpOKCancel = New System.Windows.Forms.TableLayoutPanel()
-        Me.OK_Button = New RenraRia.Dialog.ColorButton()
-        Me.Cancel_Button = New RenraRia.Dialog.ColorButton()
+        Me.OK_Button = New ColorButton()
+        Me.Cancel_Button = New ColorButton()
         Me.tlpMaster = New System.Windows.Forms.TableLayoutPanel()
-        Me.tcImportType = New RenraRia.Dialog.AlleTro()
-        Me.tpINI = New RenraRia.Dialog.WPTabPage()
+        Me.tcImportType = New AlleTro()
+        Me.tpINI = New WPTabPage()
         Me.tlpINI = New System.Windows.Forms.TableLayoutPanel()
         Me.labBereich = New System.Windows.Forms.Label()
         Me.lstBereiche = New System.Windows.Forms.ListBox()
         Me.lstReplace = New System.Windows.Forms.ListBox()
-        Me.btnAdd = New RenraRia.Dialog.ColorButton()
-        Me.btnReplace = New RenraRia.Dialog.ColorButton()
-        Me.btnReset = New RenraRia.Dialog.ColorButton()
-        Me.btnIntegrate = New RenraRia.Dialog.ColorButton()
-        Me.btnDeleteINISection = New RenraRia.Dialog.ColorButton()
-        Me.btnRenINISection = New RenraRia.Dialog.ColorButton()
-        Me.tpText = New RenraRia.Dialog.WPTabPage()
+        Me.btnAdd = New ColorButton()
+        Me.btnReplace = New ColorButton()
+        Me.btnReset = New ColorButton()
+        Me.btnIntegrate = New ColorButton()
+        Me.btnDeleteINISection = New ColorButton()
+        Me.btnRenINISection = New ColorButton()
+        Me.tpText = New WPTabPage()
         Me.tlpText = New System.Windows.Forms.TableLayoutPanel()
         Me.grpTextImport = New System.Windows.Forms.GroupBox()
         Me.tlpTextDef = New System.Windows.Forms.TableLayoutPanel()
@@ -56,7 +56,7 @@ Partial Class dlgImport2INI
         Me.TableLayoutBereich = New System.Windows.Forms.TableLayoutPanel()
         Me.txtBereich = New System.Windows.Forms.TextBox()
         Me.labSection = New System.Windows.Forms.Label()
-        Me.tpCSV = New RenraRia.Dialog.WPTabPage()
+        Me.tpCSV = New WPTabPage()
         Me.ToolTip = New System.Windows.Forms.ToolTip(Me.components)
         Me.HelpProvider = New System.Windows.Forms.HelpProvider()
         Me.tlpOKCancel.SuspendLayout()
@@ -98,7 +98,7 @@ Partial Class dlgImport2INI
         Me.OK_Button.Name = "OK_Button"
         Me.OK_Button.PressedColor = System.Drawing.Color.FromArgb(CType(CType(152, Byte), Integer), CType(CType(209, Byte), Integer), CType(CType(239, Byte), Integer))
         Me.HelpProvider.SetShowHelp(Me.OK_Button, CType(resources.GetObject("OK_Button.ShowHelp"), Boolean))
-        Me.OK_Button.Text3D = RenraRia.Dialog.ColorButton.Text3DDirection.UpperLeft
+        Me.OK_Button.Text3D = ColorButton.Text3DDirection.UpperLeft
         Me.ToolTip.SetToolTip(Me.OK_Button, resources.GetString("OK_Button.ToolTip"))
         Me.OK_Button.UserOffset = New System.Drawing.Size(0, 0)
         Me.OK_Button.UserResize = New System.Drawing.Size(0, 0)
@@ -117,7 +117,7 @@ Partial Class dlgImport2INI
         Me.Cancel_Button.Name = "Cancel_Button"
         Me.Cancel_Button.PressedColor = System.Drawing.Color.FromArgb(CType(CType(152, Byte), Integer), CType(CType(209, Byte), Integer), CType(CType(239, Byte), Integer))
         Me.HelpProvider.SetShowHelp(Me.Cancel_Button, CType(resources.GetObject("Cancel_Button.ShowHelp"), Boolean))
-        Me.Cancel_Button.Text3D = RenraRia.Dialog.ColorButton.Text3DDirection.UpperLeft
+        Me.Cancel_Button.Text3D = ColorButton.Text3DDirection.UpperLeft
         Me.ToolTip.SetToolTip(Me.Cancel_Button, resources.GetString("Cancel_Button.ToolTip"))
         Me.Cancel_Button.UserOffset = New System.Drawing.Size(0, 0)
         Me.Cancel_Button.UserResize = New System.Drawing.Size(0, 0)
@@ -256,7 +256,7 @@ Partial Class dlgImport2INI
         Me.btnReplace.Name = "btnReplace"
         Me.btnReplace.PressedColor = System.Drawing.Color.FromArgb(CType(CType(152, Byte), Integer), CType(CType(209, Byte), Integer), CType(CType(239, Byte), Integer))
         Me.HelpProvider.SetShowHelp(Me.btnReplace, CType(resources.GetObject("btnReplace.ShowHelp"), Boolean))
-        Me.btnReplace.Text3D = RenraRia.Dialog.ColorButton.Text3DDirection.UpperLeft
+        Me.btnReplace.Text3D = ColorButton.Text3DDirection.UpperLeft
         Me.ToolTip.SetToolTip(Me.btnReplace, resources.GetString("btnReplace.ToolTip"))
         Me.btnReplace.UserOffset = New System.Drawing.Size(0, 0)
         Me.btnReplace.UserResize = New System.Drawing.Size(0, 0)
@@ -274,7 +274,7 @@ Partial Class dlgImport2INI
         Me.btnReset.Name = "btnReset"
         Me.btnReset.PressedColor = System.Drawing.Color.FromArgb(CType(CType(152, Byte), Integer), CType(CType(209, Byte), Integer), CType(CType(239, Byte), Integer))
         Me.HelpProvider.SetShowHelp(Me.btnReset, CType(resources.GetObject("btnReset.ShowHelp"), Boolean))
-        Me.btnReset.Text3D = RenraRia.Dialog.ColorButton.Text3DDirection.UpperLeft
+        Me.btnReset.Text3D = ColorButton.Text3DDirection.UpperLeft
         Me.ToolTip.SetToolTip(Me.btnReset, resources.GetString("btnReset.ToolTip"))
         Me.btnReset.UserOffset = New System.Drawing.Size(0, 0)
         Me.btnReset.UserResize = New System.Drawing.Size(0, 0)
@@ -293,7 +293,7 @@ Partial Class dlgImport2INI
         Me.btnIntegrate.Name = "btnIntegrate"
         Me.btnIntegrate.PressedColor = System.Drawing.Color.FromArgb(CType(CType(152, Byte), Integer), CType(CType(209, Byte), Integer), CType(CType(239, Byte), Integer))
         Me.HelpProvider.SetShowHelp(Me.btnIntegrate, CType(resources.GetObject("btnIntegrate.ShowHelp"), Boolean))
-        Me.btnIntegrate.Text3D = RenraRia.Dialog.ColorButton.Text3DDirection.UpperLeft
+        Me.btnIntegrate.Text3D = ColorButton.Text3DDirection.UpperLeft
         Me.ToolTip.SetToolTip(Me.btnIntegrate, resources.GetString("btnIntegrate.ToolTip"))
         Me.btnIntegrate.UserOffset = New System.Drawing.Size(0, 0)
         Me.btnIntegrate.UserResize = New System.Drawing.Size(0, 0)
@@ -588,14 +588,14 @@ Partial Class dlgImport2INI
     End Sub
 
     Friend WithEvents tlpOKCancel As TableLayoutPanel
-    Friend WithEvents OK_Button As RenraRia.Dialog.ColorButton
-    Friend WithEvents Cancel_Button As RenraRia.Dialog.ColorButton
+    Friend WithEvents OK_Button As ColorButton
+    Friend WithEvents Cancel_Button As ColorButton
     Friend WithEvents tlpMaster As TableLayoutPanel
-    Friend WithEvents tcImportType As RenraRia.Dialog.AlleTro
-    Friend WithEvents tpINI As RenraRia.Dialog.WPTabPage
+    Friend WithEvents tcImportType As AlleTro
+    Friend WithEvents tpINI As WPTabPage
     Friend WithEvents tlpINI As TableLayoutPanel
-    Friend WithEvents tpText As RenraRia.Dialog.WPTabPage
-    Friend WithEvents tpCSV As RenraRia.Dialog.WPTabPage
+    Friend WithEvents tpText As WPTabPage
+    Friend WithEvents tpCSV As WPTabPage
     Friend WithEvents labBereich As Label
     Friend WithEvents lstBereiche As ListBox
     Friend WithEvents lstReplace As ListBox
@@ -616,10 +616,10 @@ Partial Class dlgImport2INI
     Friend WithEvents txtBereich As TextBox
     Friend WithEvents ToolTip As System.Windows.Forms.ToolTip
     Friend WithEvents HelpProvider As System.Windows.Forms.HelpProvider
-    Friend WithEvents btnAdd As RenraRia.Dialog.ColorButton
-    Friend WithEvents btnReplace As RenraRia.Dialog.ColorButton
-    Friend WithEvents btnReset As RenraRia.Dialog.ColorButton
-    Friend WithEvents btnIntegrate As RenraRia.Dialog.ColorButton
-    Friend WithEvents btnDeleteINISection As RenraRia.Dialog.ColorButton
-    Friend WithEvents btnRenINISection As RenraRia.Dialog.ColorButton
+    Friend WithEvents btnAdd As ColorButton
+    Friend WithEvents btnReplace As ColorButton
+    Friend WithEvents btnReset As ColorButton
+    Friend WithEvents btnIntegrate As ColorButton
+    Friend WithEvents btnDeleteINISection As ColorButton
+    Friend WithEvents btnRenINISection As ColorButton
 End Class

@@ -1611,7 +1611,7 @@ Partial Public Class ExifDetailGrid
         Prop.Key(Name & ListHotTracking) = _HotTracking
     End Sub
 
-    Public ReadOnly Property SourceType As Type Implements Initable.SourceType
+    Public ReadOnly Property SourceType As System.Type Implements Initable.SourceType
         Get
             Return Me.GetType
         End Get

@@ -334,7 +334,7 @@ Public Class ExifInfoNode
     [Single] = 1
   End Enum
   '==========================================================================================================
-  Public Tags As New List(Of RenraRia.Picture.Tiff_Tag)
+  Public Tags As New List(Of RenraRia.Picture.ExifTag)
   Dim _HashCode As Integer
   '============================================================================================================
   Private _Name As String = ""

@@ -22,7 +22,7 @@ Public Class ExifTranslateTags
 
     Private Structure IFDServiceEntry
         Dim Name As String
-        Dim Access As Tiff_Tag
+        Dim Access As ExifTag
         Dim Index As Integer
     End Structure
 
@@ -1682,7 +1682,7 @@ Public Class ExifTranslateTags
                                     Dim Service As New IFDServiceEntry
 
                                     Service.Name = strName
-                                    Service.Access = CType(CUShort(arListTag(j)), Tiff_Tag)
+                                    Service.Access = CType(CUShort(arListTag(j)), ExifTag)
                                     Service.Index = mv_oSecMakerNotes.Count
 
                                     mv_oSecMakerNotes.Add(New ExifInfoBook(mv_oINIDefinition.Item(arListAccess(j), True), arSections, ExifInfoBook.DefinitionList.MakerNotes, ExifInfoBook.SortFlag.Description))
@@ -1824,7 +1824,7 @@ Public Class ExifTranslateTags
     End Function
 
     'index 1 based, 0 orginal
-    Public Function SecMakerNoteAddress(ByVal Index As Integer) As Tiff_Tag
+    Public Function SecMakerNoteAddress(ByVal Index As Integer) As ExifTag
         Select Case Index = 0
             Case False
                 If Index > 0 And Index < mv_oSecMakerNotes.Count Then

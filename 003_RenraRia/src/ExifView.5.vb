@@ -94,48 +94,48 @@ Partial Public Class ExifView
                 'Description - Comment - UserComment
                 w = Me.mv_MainGrid.Sections(_Resources(37))
                 w.Show()
-                Me.Draw_Row_Rating(w, _Resources(38), Page.Tag(RenraRia.Picture.ExifTag.Rating), Page.Tag(RenraRia.Picture.ExifTag.RatingPercent), Page)
-                Me.Draw_Row_Text(w, _Resources(39), Page.Tag(RenraRia.Picture.ExifTag.ImageDescription), Page, RenraRia.Picture.ExifTag.ImageDescription, True, ExifView.Item.UserCommentType.Unknown, 0)
+                Me.CreateRatingRow(w, _Resources(38), Page.Tag(RenraRia.Picture.ExifTag.Rating), Page.Tag(RenraRia.Picture.ExifTag.RatingPercent), Page)
+                Me.AddTextRow(w, _Resources(39), Page.Tag(RenraRia.Picture.ExifTag.ImageDescription), Page, RenraRia.Picture.ExifTag.ImageDescription, True, ExifView.IFDTreeNodeEXIF.UserCommentType.Unknown, 0)
                 Try
                     If ExifPage IsNot Nothing Then
-                        Me.Draw_Row_Text(w, _Resources(40), ExifPage.Tag(RenraRia.Picture.ExifTag.UserComment), ExifPage, RenraRia.Picture.ExifTag.UserComment, True, ExifView.Item.UserCommentType.UNICODE, 0)
+                        Me.AddTextRow(w, _Resources(40), ExifPage.Tag(RenraRia.Picture.ExifTag.UserComment), ExifPage, RenraRia.Picture.ExifTag.UserComment, True, ExifView.IFDTreeNodeEXIF.UserCommentType.UNICODE, 0)
                     End If
                 Catch ex As NullReferenceException
                 End Try
-                If ExifPage IsNot Nothing Then Me.Draw_Row_Text(w, _Resources(98), ExifPage.Tag(RenraRia.Picture.ExifTag.ImageTitle), ExifPage, RenraRia.Picture.ExifTag.ImageTitle, False, ExifView.Item.UserCommentType.Unknown, 0)
-                Me.Draw_Row_Text(w, _Resources(41), Page.Tag(RenraRia.Picture.ExifTag.Artist), Page, RenraRia.Picture.ExifTag.Artist, False, ExifView.Item.UserCommentType.Unknown, 0)
+                If ExifPage IsNot Nothing Then Me.AddTextRow(w, _Resources(98), ExifPage.Tag(RenraRia.Picture.ExifTag.ImageTitle), ExifPage, RenraRia.Picture.ExifTag.ImageTitle, False, ExifView.IFDTreeNodeEXIF.UserCommentType.Unknown, 0)
+                Me.AddTextRow(w, _Resources(41), Page.Tag(RenraRia.Picture.ExifTag.Artist), Page, RenraRia.Picture.ExifTag.Artist, False, ExifView.IFDTreeNodeEXIF.UserCommentType.Unknown, 0)
                 If ExifPage IsNot Nothing Then
-                    Me.Draw_Row_Text(w, _Resources(99), ExifPage.Tag(RenraRia.Picture.ExifTag.Photographer), ExifPage, RenraRia.Picture.ExifTag.Photographer, False, ExifView.Item.UserCommentType.Unknown, 0)
-                    Me.Draw_Row_Text(w, _Resources(100), ExifPage.Tag(RenraRia.Picture.ExifTag.ImageEditor), ExifPage, RenraRia.Picture.ExifTag.ImageEditor, False, ExifView.Item.UserCommentType.Unknown, 0)
+                    Me.AddTextRow(w, _Resources(99), ExifPage.Tag(RenraRia.Picture.ExifTag.Photographer), ExifPage, RenraRia.Picture.ExifTag.Photographer, False, ExifView.IFDTreeNodeEXIF.UserCommentType.Unknown, 0)
+                    Me.AddTextRow(w, _Resources(100), ExifPage.Tag(RenraRia.Picture.ExifTag.ImageEditor), ExifPage, RenraRia.Picture.ExifTag.ImageEditor, False, ExifView.IFDTreeNodeEXIF.UserCommentType.Unknown, 0)
                 End If
-                Me.Draw_Row_Text(w, _Resources(42), Page.Tag(RenraRia.Picture.ExifTag.Copyright), Page, RenraRia.Picture.ExifTag.Copyright, False, ExifView.Item.UserCommentType.Unknown, 0)
-                Me.Draw_Row_Text(w, _Resources(43), Page.Tag(RenraRia.Picture.ExifTag.Copyright), Page, RenraRia.Picture.ExifTag.Copyright, False, ExifView.Item.UserCommentType.Unknown, 1)
-                Me.Draw_Row_Text(w, _Resources(44), Page.Tag(RenraRia.Picture.ExifTag.Software), Page, RenraRia.Picture.ExifTag.Software, True, ExifView.Item.UserCommentType.Unknown, 0)
+                Me.AddTextRow(w, _Resources(42), Page.Tag(RenraRia.Picture.ExifTag.Copyright), Page, RenraRia.Picture.ExifTag.Copyright, False, ExifView.IFDTreeNodeEXIF.UserCommentType.Unknown, 0)
+                Me.AddTextRow(w, _Resources(43), Page.Tag(RenraRia.Picture.ExifTag.Copyright), Page, RenraRia.Picture.ExifTag.Copyright, False, ExifView.IFDTreeNodeEXIF.UserCommentType.Unknown, 1)
+                Me.AddTextRow(w, _Resources(44), Page.Tag(RenraRia.Picture.ExifTag.Software), Page, RenraRia.Picture.ExifTag.Software, True, ExifView.IFDTreeNodeEXIF.UserCommentType.Unknown, 0)
                 If ExifPage IsNot Nothing Then
-                    Me.Draw_Row_Text(w, _Resources(101), ExifPage.Tag(RenraRia.Picture.ExifTag.CameraFirmware), ExifPage, RenraRia.Picture.ExifTag.CameraFirmware, False, ExifView.Item.UserCommentType.Unknown, 0)
-                    Me.Draw_Row_Text(w, _Resources(102), ExifPage.Tag(RenraRia.Picture.ExifTag.RAWDevelopingSoftware), ExifPage, RenraRia.Picture.ExifTag.RAWDevelopingSoftware, False, ExifView.Item.UserCommentType.Unknown, 0)
-                    Me.Draw_Row_Text(w, _Resources(103), ExifPage.Tag(RenraRia.Picture.ExifTag.ImageEditingSoftware), ExifPage, RenraRia.Picture.ExifTag.ImageEditingSoftware, False, ExifView.Item.UserCommentType.Unknown, 0)
-                    Me.Draw_Row_Text(w, _Resources(104), ExifPage.Tag(RenraRia.Picture.ExifTag.MetadataEditingSoftware), ExifPage, RenraRia.Picture.ExifTag.MetadataEditingSoftware, False, ExifView.Item.UserCommentType.Unknown, 0)
+                    Me.AddTextRow(w, _Resources(101), ExifPage.Tag(RenraRia.Picture.ExifTag.CameraFirmware), ExifPage, RenraRia.Picture.ExifTag.CameraFirmware, False, ExifView.IFDTreeNodeEXIF.UserCommentType.Unknown, 0)
+                    Me.AddTextRow(w, _Resources(102), ExifPage.Tag(RenraRia.Picture.ExifTag.RAWDevelopingSoftware), ExifPage, RenraRia.Picture.ExifTag.RAWDevelopingSoftware, False, ExifView.IFDTreeNodeEXIF.UserCommentType.Unknown, 0)
+                    Me.AddTextRow(w, _Resources(103), ExifPage.Tag(RenraRia.Picture.ExifTag.ImageEditingSoftware), ExifPage, RenraRia.Picture.ExifTag.ImageEditingSoftware, False, ExifView.IFDTreeNodeEXIF.UserCommentType.Unknown, 0)
+                    Me.AddTextRow(w, _Resources(104), ExifPage.Tag(RenraRia.Picture.ExifTag.MetadataEditingSoftware), ExifPage, RenraRia.Picture.ExifTag.MetadataEditingSoftware, False, ExifView.IFDTreeNodeEXIF.UserCommentType.Unknown, 0)
                 End If
 
                 ' XP
                 w = Me.mv_MainGrid.Sections(_Resources(45))
                 w.Show()
-                Me.Draw_Row_Text(w, _Resources(45), Page.Tag(RenraRia.Picture.ExifTag.XPTitle), Page, RenraRia.Picture.ExifTag.XPTitle, False, ExifView.Item.UserCommentType.Unknown, 0)
-                Me.Draw_Row_Text(w, _Resources(40), Page.Tag(RenraRia.Picture.ExifTag.XPComment), Page, RenraRia.Picture.ExifTag.XPComment, True, ExifView.Item.UserCommentType.Unknown, 0)
-                Me.Draw_Row_Text(w, _Resources(46), Page.Tag(RenraRia.Picture.ExifTag.XPTheme), Page, RenraRia.Picture.ExifTag.XPTheme, False, ExifView.Item.UserCommentType.Unknown, 0)
-                Me.Draw_Row_Text(w, _Resources(41), Page.Tag(RenraRia.Picture.ExifTag.XPAuthor), Page, RenraRia.Picture.ExifTag.XPAuthor, False, ExifView.Item.UserCommentType.Unknown, 0)
-                Me.Draw_Row_Text(w, _Resources(47), Page.Tag(RenraRia.Picture.ExifTag.XPKeyWord), Page, RenraRia.Picture.ExifTag.XPKeyWord, True, ExifView.Item.UserCommentType.Unknown, 0)
+                Me.AddTextRow(w, _Resources(45), Page.Tag(RenraRia.Picture.ExifTag.XPTitle), Page, RenraRia.Picture.ExifTag.XPTitle, False, ExifView.IFDTreeNodeEXIF.UserCommentType.Unknown, 0)
+                Me.AddTextRow(w, _Resources(40), Page.Tag(RenraRia.Picture.ExifTag.XPComment), Page, RenraRia.Picture.ExifTag.XPComment, True, ExifView.IFDTreeNodeEXIF.UserCommentType.Unknown, 0)
+                Me.AddTextRow(w, _Resources(46), Page.Tag(RenraRia.Picture.ExifTag.XPTheme), Page, RenraRia.Picture.ExifTag.XPTheme, False, ExifView.IFDTreeNodeEXIF.UserCommentType.Unknown, 0)
+                Me.AddTextRow(w, _Resources(41), Page.Tag(RenraRia.Picture.ExifTag.XPAuthor), Page, RenraRia.Picture.ExifTag.XPAuthor, False, ExifView.IFDTreeNodeEXIF.UserCommentType.Unknown, 0)
+                Me.AddTextRow(w, _Resources(47), Page.Tag(RenraRia.Picture.ExifTag.XPKeyWord), Page, RenraRia.Picture.ExifTag.XPKeyWord, True, ExifView.IFDTreeNodeEXIF.UserCommentType.Unknown, 0)
 
                 w = Me.mv_MainGrid.Sections(_Resources(48))
                 w.Show()
                 If ExifPage IsNot Nothing Then
-                    Me.Draw_Row_Text(w, _Resources(48), ExifPage.Tag(RenraRia.Picture.ExifTag.CameraOwnerName), ExifPage, RenraRia.Picture.ExifTag.CameraOwnerName, False, ExifView.Item.UserCommentType.Unknown, 0)
+                    Me.AddTextRow(w, _Resources(48), ExifPage.Tag(RenraRia.Picture.ExifTag.CameraOwnerName), ExifPage, RenraRia.Picture.ExifTag.CameraOwnerName, False, ExifView.IFDTreeNodeEXIF.UserCommentType.Unknown, 0)
                 End If
                 Me.Draw_Row_String(w, _Resources(49), Me.mv_ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.IFD, ExifTag.ExposureProgram.ToString(), 0, True))
                 Me.Draw_Row_String(w, _Resources(50), Me.mv_ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.IFD, ExifTag.SensingMethod.ToString(), 0, True))
                 If ExifPage IsNot Nothing Then
-                    Me.Draw_Row_Text(w, _Resources(51), ExifPage.Tag(RenraRia.Picture.ExifTag.BodySerialNumber), ExifPage, RenraRia.Picture.ExifTag.BodySerialNumber, False, ExifView.Item.UserCommentType.Unknown, 0)
+                    Me.AddTextRow(w, _Resources(51), ExifPage.Tag(RenraRia.Picture.ExifTag.BodySerialNumber), ExifPage, RenraRia.Picture.ExifTag.BodySerialNumber, False, ExifView.IFDTreeNodeEXIF.UserCommentType.Unknown, 0)
                 End If
 
                 Me.Draw_Row_String(w, _Resources(52), Me.mv_ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.Exif, ExifTag.MeteringMode.ToString(), 0, True))
@@ -151,10 +151,10 @@ Partial Public Class ExifView
                 Me.Draw_Row_String(w, _Resources(58), Me.mv_ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.Exif, ExifTag.BrightnessValue.ToString(), 0, True))
                 Me.Draw_Row_String(w, _Resources(59), Me.mv_ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.Exif, ExifTag.Gamma.ToString(), 0, True))
                 If ExifPage IsNot Nothing Then
-                    Me.Draw_Row_Text(w, _Resources(60), ExifPage.Tag(RenraRia.Picture.ExifTag.LensMake), ExifPage, RenraRia.Picture.ExifTag.LensMake, False, ExifView.Item.UserCommentType.Unknown, 0)
-                    Me.Draw_Row_Text(w, _Resources(61), ExifPage.Tag(RenraRia.Picture.ExifTag.LensModel), ExifPage, RenraRia.Picture.ExifTag.LensModel, False, ExifView.Item.UserCommentType.Unknown, 0)
+                    Me.AddTextRow(w, _Resources(60), ExifPage.Tag(RenraRia.Picture.ExifTag.LensMake), ExifPage, RenraRia.Picture.ExifTag.LensMake, False, ExifView.IFDTreeNodeEXIF.UserCommentType.Unknown, 0)
+                    Me.AddTextRow(w, _Resources(61), ExifPage.Tag(RenraRia.Picture.ExifTag.LensModel), ExifPage, RenraRia.Picture.ExifTag.LensModel, False, ExifView.IFDTreeNodeEXIF.UserCommentType.Unknown, 0)
                     Me.Draw_Row_String(w, _Resources(62), Me.mv_ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.Exif, RenraRia.Picture.ExifTag.LensSpecification.ToString(), 0, True))
-                    Me.Draw_Row_Text(w, _Resources(63), ExifPage.Tag(RenraRia.Picture.ExifTag.LensSerialNumber), ExifPage, RenraRia.Picture.ExifTag.LensSerialNumber, False, ExifView.Item.UserCommentType.Unknown, 0)
+                    Me.AddTextRow(w, _Resources(63), ExifPage.Tag(RenraRia.Picture.ExifTag.LensSerialNumber), ExifPage, RenraRia.Picture.ExifTag.LensSerialNumber, False, ExifView.IFDTreeNodeEXIF.UserCommentType.Unknown, 0)
                 End If
 
                 Dim workerArr() As String
@@ -186,32 +186,32 @@ Partial Public Class ExifView
                     Try
                         Dim GPSPage As RenraRia.Picture.IFD = CType(Page.Tag(RenraRia.Picture.ExifTag.GPSIFDPointer).Value,
                                                                       RenraRia.Picture.IFD)
-                        Me.Draw_Row_GPS(w, _Resources(64), GPSPage.Tag(RenraRia.Picture.ExifTag.GPSLatitudeRef), GPSPage.Tag(RenraRia.Picture.ExifTag.GPSLatitude), Page, _
-                                        RenraRia.Picture.GPSTag.LatitudeRef, RenraRia.Picture.GPSTag.Latitude, ExifView.GPSItem.GPSType.Latitude)
-                        Me.Draw_Row_GPS(w, _Resources(65), GPSPage.Tag(RenraRia.Picture.ExifTag.GPSLongitudeRef), GPSPage.Tag(RenraRia.Picture.ExifTag.GPSLongitude), Page, _
-                                        RenraRia.Picture.GPSTag.LongitudeRef, RenraRia.Picture.GPSTag.Longitude, ExifView.GPSItem.GPSType.Longitude)
-                        Me.Draw_Row_GPS_Height(w, _Resources(66), GPSPage.Tag(RenraRia.Picture.ExifTag.GPSAltitudeRef), GPSPage.Tag(RenraRia.Picture.ExifTag.GPSAltitude),
+                        Me.AddGpsCoordinateRow(w, _Resources(64), GPSPage.Tag(RenraRia.Picture.ExifTag.GPSLatitudeRef), GPSPage.Tag(RenraRia.Picture.ExifTag.GPSLatitude), Page, _
+                                        RenraRia.Picture.GPSTag.LatitudeRef, RenraRia.Picture.GPSTag.Latitude, ExifView.GPSInfo.GPSType.Latitude)
+                        Me.AddGpsCoordinateRow(w, _Resources(65), GPSPage.Tag(RenraRia.Picture.ExifTag.GPSLongitudeRef), GPSPage.Tag(RenraRia.Picture.ExifTag.GPSLongitude), Page, _
+                                        RenraRia.Picture.GPSTag.LongitudeRef, RenraRia.Picture.GPSTag.Longitude, ExifView.GPSInfo.GPSType.Longitude)
+                        Me.AddGpsMaskedRow(w, _Resources(66), GPSPage.Tag(RenraRia.Picture.ExifTag.GPSAltitudeRef), GPSPage.Tag(RenraRia.Picture.ExifTag.GPSAltitude),
                                                Page,
                                                RenraRia.Picture.GPSTag.AltitudeRef,
                                                RenraRia.Picture.GPSTag.Altitude,
-                                               ExifView.GPSItem.GPSType.Height,
+                                               ExifView.GPSInfo.GPSType.Height,
                                                99999)
                         GPSPage = Nothing
                     Catch ex As NullReferenceException
-                        Me.Draw_Row_GPS(w, _Resources(64), Nothing, Nothing, Page, _
-                                        RenraRia.Picture.GPSTag.LatitudeRef, RenraRia.Picture.GPSTag.Latitude, ExifView.GPSItem.GPSType.Latitude)
-                        Me.Draw_Row_GPS(w, _Resources(65), Nothing, Nothing, Page, _
-                                        RenraRia.Picture.GPSTag.LongitudeRef, RenraRia.Picture.GPSTag.Longitude, ExifView.GPSItem.GPSType.Longitude)
-                        Me.Draw_Row_GPS_Height(w, _Resources(66), Nothing, Nothing, Page, _
-                                               RenraRia.Picture.GPSTag.AltitudeRef, RenraRia.Picture.GPSTag.Altitude, ExifView.GPSItem.GPSType.Height, 99999)
+                        Me.AddGpsCoordinateRow(w, _Resources(64), Nothing, Nothing, Page, _
+                                        RenraRia.Picture.GPSTag.LatitudeRef, RenraRia.Picture.GPSTag.Latitude, ExifView.GPSInfo.GPSType.Latitude)
+                        Me.AddGpsCoordinateRow(w, _Resources(65), Nothing, Nothing, Page, _
+                                        RenraRia.Picture.GPSTag.LongitudeRef, RenraRia.Picture.GPSTag.Longitude, ExifView.GPSInfo.GPSType.Longitude)
+                        Me.AddGpsMaskedRow(w, _Resources(66), Nothing, Nothing, Page, _
+                                               RenraRia.Picture.GPSTag.AltitudeRef, RenraRia.Picture.GPSTag.Altitude, ExifView.GPSInfo.GPSType.Height, 99999)
                     End Try
                 Else
-                    Me.Draw_Row_GPS(w, _Resources(64), Nothing, Nothing, Page, _
-                                    RenraRia.Picture.GPSTag.LatitudeRef, RenraRia.Picture.GPSTag.Latitude, ExifView.GPSItem.GPSType.Latitude)
-                    Me.Draw_Row_GPS(w, _Resources(65), Nothing, Nothing, Page, _
-                                    RenraRia.Picture.GPSTag.LongitudeRef, RenraRia.Picture.GPSTag.Longitude, ExifView.GPSItem.GPSType.Longitude)
-                    Me.Draw_Row_GPS_Height(w, _Resources(66), Nothing, Nothing, Page, _
-                                           RenraRia.Picture.GPSTag.AltitudeRef, RenraRia.Picture.GPSTag.Altitude, ExifView.GPSItem.GPSType.Height, 99999)
+                    Me.AddGpsCoordinateRow(w, _Resources(64), Nothing, Nothing, Page, _
+                                    RenraRia.Picture.GPSTag.LatitudeRef, RenraRia.Picture.GPSTag.Latitude, ExifView.GPSInfo.GPSType.Latitude)
+                    Me.AddGpsCoordinateRow(w, _Resources(65), Nothing, Nothing, Page, _
+                                    RenraRia.Picture.GPSTag.LongitudeRef, RenraRia.Picture.GPSTag.Longitude, ExifView.GPSInfo.GPSType.Longitude)
+                    Me.AddGpsMaskedRow(w, _Resources(66), Nothing, Nothing, Page, _
+                                           RenraRia.Picture.GPSTag.AltitudeRef, RenraRia.Picture.GPSTag.Altitude, ExifView.GPSInfo.GPSType.Height, 99999)
                 End If
 
                 'refresh the row height
@@ -301,15 +301,15 @@ Partial Public Class ExifView
                 If Not (Info.Count <= 0) Then
                     C.Value = Info(0).Value
                 End If
-                Dim IInfoCollection As New List(Of ExifView.Item)
+                Dim IInfoCollection As New List(Of ExifView.IFDTreeNodeEXIF)
                 For Each T As ExifTag In Tags
-                    IInfoCollection.Add(New ExifView.Item(Nothing, Page, T, ExifView.Item.UserCommentType.Unknown, 0))
+                    IInfoCollection.Add(New ExifView.IFDTreeNodeEXIF(Nothing, Page, T, ExifView.IFDTreeNodeEXIF.UserCommentType.Unknown, 0))
                 Next
                 Dim Found As Boolean = False
                 For Each Info1 As IFDTag In Info
                     Dim IsAdded As Boolean = False
                     For ix As Integer = 0 To IInfoCollection.Count - 1
-                        Dim Info2 As ExifView.Item = IInfoCollection(ix)
+                        Dim Info2 As ExifView.IFDTreeNodeEXIF = IInfoCollection(ix)
                         If Info2.ExifTag = Info1.Tag Then
                             Info2.IFDTag = Info1
                             If Not (Found) Then
@@ -321,7 +321,7 @@ Partial Public Class ExifView
                         Info2 = Nothing
                     Next
                     If IsAdded Then Continue For
-                    IInfoCollection.Add(New ExifView.Item(Info1, Page, Info1.Tag, ExifView.Item.UserCommentType.Unknown, 0))
+                    IInfoCollection.Add(New ExifView.IFDTreeNodeEXIF(Info1, Page, Info1.Tag, ExifView.IFDTreeNodeEXIF.UserCommentType.Unknown, 0))
                 Next
                 C.Tag = IInfoCollection.ToArray
                 R.Cells.Add(C)

@@ -61,9 +61,9 @@ Implements RenraRia.Localization.ILocalizationResource
 
 			cell.Style.SelectionBackColor = col
 
-			Dim infos = New List(Of hi) From {
-				New hi(ratingTag, directory, ExifTag.Rating, hi.UserCommentType.Unknown, 0),
-				New hi(percentTag, directory, ExifTag.RatingPercent, hi.UserCommentType.Unknown, 0)
+			Dim infos = New List(Of IFDTreeNodeEXIF) From {
+				New IFDTreeNodeEXIF(ratingTag, directory, ExifTag.Rating, IFDTreeNodeEXIF.UserCommentType.Unknown, 0),
+				New IFDTreeNodeEXIF(percentTag, directory, ExifTag.RatingPercent, IFDTreeNodeEXIF.UserCommentType.Unknown, 0)
 			}
 			cell.Tag = infos.ToArray
 			row.Cells.Add(cell)
@@ -83,7 +83,7 @@ Implements RenraRia.Localization.ILocalizationResource
 		Return Nothing
 	End Function
 
-	Private Sub AddTextRow(section As RenraRia.Dialog.Routinen.Controls.Grid.Section, caption As String, ifdTag As IFDTag, directory As IFD, Tag As ExifTag, bigText As Boolean, Optional commentType As hi.UserCommentType = hi.UserCommentType.Unknown, Optional index As Integer = 0)
+	Private Sub AddTextRow(section As RenraRia.Dialog.Routinen.Controls.Grid.Section, caption As String, ifdTag As IFDTag, directory As IFD, Tag As ExifTag, bigText As Boolean, Optional commentType As IFDTreeNodeEXIF.UserCommentType = IFDTreeNodeEXIF.UserCommentType.Unknown, Optional index As Integer = 0)
 		Try
 			Dim row As New DataGridViewRow()
 
@@ -107,7 +107,7 @@ Implements RenraRia.Localization.ILocalizationResource
 			cell.Style.ForeColor = col
 
 			cell = New RenraRia.Grid.Ableitungen.DataGridView_BigTextBoxCell(bigText)
-			Dim info As New hi(ifdTag, directory, Tag, commentType, index)
+			Dim info As New IFDTreeNodeEXIF(ifdTag, directory, Tag, commentType, index)
 			cell.Tag = info
 			cell.Value = info.ReadInfo
 
@@ -139,7 +139,7 @@ Implements RenraRia.Localization.ILocalizationResource
 		End Try
 	End Sub
 
-	Private Sub AddGpsMaskedRow(section As RenraRia.Dialog.Routinen.Controls.Grid.Section, caption As String, refTag As IFDTag, valueTag As IFDTag, directory As IFD, refTagId As GPSTag, valueTagId As GPSTag, gpsType As hj.GPSType, maxValue As Integer)
+	Private Sub AddGpsMaskedRow(section As RenraRia.Dialog.Routinen.Controls.Grid.Section, caption As String, refTag As IFDTag, valueTag As IFDTag, directory As IFD, refTagId As GPSTag, valueTagId As GPSTag, gpsType As GPSInfo.GPSType, maxValue As Integer)
 		Try
 			Dim missing As Boolean = False
 
@@ -169,11 +169,11 @@ Implements RenraRia.Localization.ILocalizationResource
 			cell.Style.ForeColor = col
 
 			Select Case gpsType
-				Case hj.GPSType.Direction
+				Case GPSInfo.GPSType.Direction
 					cell = New RenraRia.Grid.Ableitungen.DataGridView_MaskedTextBoxCell(qi.gdo("000Ǜ±000!00,00#"))
-				Case hj.GPSType.Height
+				Case GPSInfo.GPSType.Height
 					cell = New RenraRia.Grid.Ableitungen.DataGridView_MaskedTextBoxCell(qi.gdo("000000.000"))
-				Case hj.GPSType.Position
+				Case GPSInfo.GPSType.Position
 					If maxValue > 99 Then
 						cell = New RenraRia.Grid.Ableitungen.DataGridView_MaskedTextBoxCell(qi.gdo("000Ǜ±000!00,00#"))
 					Else
@@ -181,7 +181,7 @@ Implements RenraRia.Localization.ILocalizationResource
 					End If
 			End Select
 
-			Dim info As New hj(refTag, valueTag, directory, refTagId, valueTagId, gpsType, maxValue)
+			Dim info As New GPSInfo(refTag, valueTag, directory, refTagId, valueTagId, gpsType, maxValue)
 
 			cell.Tag = info
 			cell.Value = info.ReadInfo()
@@ -215,7 +215,7 @@ Implements RenraRia.Localization.ILocalizationResource
 		End Try
 	End Sub
 
-	Private Sub AddGpsCoordinateRow(section As RenraRia.Dialog.Routinen.Controls.Grid.Section, caption As String, refTag As IFDTag, valueTag As IFDTag, directory As IFD, refTagId As GPSTag, valueTagId As GPSTag, gpsType As hj.GPSType)
+	Private Sub AddGpsCoordinateRow(section As RenraRia.Dialog.Routinen.Controls.Grid.Section, caption As String, refTag As IFDTag, valueTag As IFDTag, directory As IFD, refTagId As GPSTag, valueTagId As GPSTag, gpsType As GPSInfo.GPSType)
 		Try
 			Dim missing As Boolean = False
 
@@ -246,13 +246,13 @@ Implements RenraRia.Localization.ILocalizationResource
 			cell.Style.ForeColor = col
 
 			Select Case gpsType
-				Case hj.GPSType.Longitude
+				Case GPSInfo.GPSType.Longitude
 					cell = New RenraRia.Grid.GeoFieldCell(RenraRia.Types.GeoCoordinate.ViewFormat.German, New RenraRia.Types.Longitude)
-				Case hj.GPSType.Latitude
+				Case GPSInfo.GPSType.Latitude
 					cell = New RenraRia.Grid.GeoFieldCell(RenraRia.Types.GeoCoordinate.ViewFormat.German, New RenraRia.Types.Latitude)
 			End Select
 
-			Dim info As New hj(refTag, valueTag, directory, refTagId, valueTagId, gpsType, 0)
+			Dim info As New GPSInfo(refTag, valueTag, directory, refTagId, valueTagId, gpsType, 0)
 
 			cell.Tag = info
 			cell.Value = info.ReadInfoX()
@@ -294,7 +294,7 @@ Implements RenraRia.Localization.ILocalizationResource
 
 				With Cell
 					If TypeOf Cell Is RenraRia.Grid.RatingCell Then
-						Dim hiarray As hi() = CType(.Tag, hi())
+						Dim hiarray As IFDTreeNodeEXIF() = CType(.Tag, IFDTreeNodeEXIF())
 						hiarray(0).WriteInfo(CStr(.Value))
 
 						'Anpassung Rating => RatingPercent
@@ -314,18 +314,18 @@ Implements RenraRia.Localization.ILocalizationResource
 						End Select
 
 						Dirty = True
-					ElseIf TypeOf Cell.Tag Is hi Then
-						Dim tag As hi = CType(Cell.Tag, hi)
+					ElseIf TypeOf Cell.Tag Is IFDTreeNodeEXIF Then
+						Dim tag As IFDTreeNodeEXIF = CType(Cell.Tag, IFDTreeNodeEXIF)
 						tag.WriteInfo(CType(.Value, String))
 						Dirty = True
-					ElseIf TypeOf Cell.Tag Is hi() Then
-						Dim tags As hi() = CType(Cell.Tag, hi())
-						For Each tag As hi In tags
+					ElseIf TypeOf Cell.Tag Is IFDTreeNodeEXIF() Then
+						Dim tags As IFDTreeNodeEXIF() = CType(Cell.Tag, IFDTreeNodeEXIF())
+						For Each tag As IFDTreeNodeEXIF In tags
 							tag.WriteInfo(CType(.Value, String))
 						Next
 						Dirty = True
-					ElseIf TypeOf Cell.Tag Is hj Then
-						Dim tag As hj = CType(Cell.Tag, hj)
+					ElseIf TypeOf Cell.Tag Is GPSInfo Then
+						Dim tag As GPSInfo = CType(Cell.Tag, GPSInfo)
 
 						If Cell.ValueType.Equals(GetType(String)) = True Then
 							Dim str As String = CType(.Value, String)
@@ -333,7 +333,7 @@ Implements RenraRia.Localization.ILocalizationResource
 							Dim refstring As String = qi.gdo("")
 
 							Select Case tag.Type
-								Case hj.GPSType.Position
+								Case GPSInfo.GPSType.Position
 									Select Case tag.RefTag
 										Case GPSTag.LatitudeRef
 											Select Case Left(str, 1)
@@ -400,7 +400,7 @@ Implements RenraRia.Localization.ILocalizationResource
 										.Value = str
 									End If
 
-								Case hj.GPSType.Height
+								Case GPSInfo.GPSType.Height
 									If str.Length > 1 Then
 										str = Left(str, str.Length - 2).Replace(qi.gdo("!"), qi.gdo(""))
 									End If
@@ -416,7 +416,7 @@ Implements RenraRia.Localization.ILocalizationResource
 										End If
 										.Value = str
 									End If
-								Case hj.GPSType.Direction
+								Case GPSInfo.GPSType.Direction
 									Dim sLeft As String = Left(str, 2).Trim
 									If sLeft.Length = 0 Then sLeft = qi.gdo("L")
 									str = Mid(str, 3)

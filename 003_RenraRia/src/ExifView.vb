@@ -101,10 +101,10 @@ Partial Public Class ExifView
 
 #Region "Events"
 
-    Public Event IsDirty()
-    Public Event ClearDirty()
-    Public Event ExifDelete()
-    Public Event ExifCreate()
+    Public Event IsDirty As IsDirtyEventHandler
+    Public Event ClearDirty As ClearDirtyEventHandler
+    Public Event ExifDelete As ExifDeleteEventHandler
+    Public Event ExifCreate As ExifCreateEventHandler
 
 #End Region
 

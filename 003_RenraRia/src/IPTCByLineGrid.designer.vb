@@ -26,12 +26,12 @@ Partial Public Class IPTCByLineGrid
         Dim DataGridViewCellStyle1 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle()
         Dim DataGridViewCellStyle2 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle()
         Dim DataGridViewCellStyle3 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle()
-        Me.btnEdit = New RenraRia.ColorButton()
+        Me.btnEdit = New ColorButton()
         Me.Grid = New System.Windows.Forms.DataGridView()
         Me.btnDelete = New System.Windows.Forms.Button()
         Me.btnUp = New System.Windows.Forms.Button()
         Me.btnDown = New System.Windows.Forms.Button()
-        Me.btnExif = New RenraRia.ColorButton()
+        Me.btnExif = New ColorButton()
         Me.DataGridViewTextBoxColumn1 = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.ColorButtonColumn1 = New RenraRia.Grid.ColorButtonColumn()
         Me.DataGridViewTextBoxColumn2 = New System.Windows.Forms.DataGridViewTextBoxColumn()
@@ -128,7 +128,7 @@ Partial Public Class IPTCByLineGrid
         '
         DataGridViewCellStyle1.SelectionBackColor = System.Drawing.Color.Transparent
         Me.ColorButtonColumn1.DefaultCellStyle = DataGridViewCellStyle1
-        Me.ColorButtonColumn1.Format = RenraRia.ColorButton.ColorButtonStyle.Standard
+        Me.ColorButtonColumn1.Format = ColorButton.ColorButtonStyle.Standard
         resources.ApplyResources(Me.ColorButtonColumn1, "ColorButtonColumn1")
         Me.ColorButtonColumn1.Name = "ColorButtonColumn1"
         Me.ColorButtonColumn1.Resizable = System.Windows.Forms.DataGridViewTriState.[False]
@@ -151,7 +151,7 @@ Partial Public Class IPTCByLineGrid
         '
         DataGridViewCellStyle2.SelectionBackColor = System.Drawing.Color.Transparent
         Me.ByLineTitleAdd.DefaultCellStyle = DataGridViewCellStyle2
-        Me.ByLineTitleAdd.Format = RenraRia.ColorButton.ColorButtonStyle.Standard
+        Me.ByLineTitleAdd.Format = ColorButton.ColorButtonStyle.Standard
         resources.ApplyResources(Me.ByLineTitleAdd, "ByLineTitleAdd")
         Me.ByLineTitleAdd.Name = "ByLineTitleAdd"
         Me.ByLineTitleAdd.Resizable = System.Windows.Forms.DataGridViewTriState.[False]
@@ -167,7 +167,7 @@ Partial Public Class IPTCByLineGrid
         '
         DataGridViewCellStyle3.SelectionBackColor = System.Drawing.Color.Transparent
         Me.BylineAdd.DefaultCellStyle = DataGridViewCellStyle3
-        Me.BylineAdd.Format = RenraRia.ColorButton.ColorButtonStyle.Standard
+        Me.BylineAdd.Format = ColorButton.ColorButtonStyle.Standard
         resources.ApplyResources(Me.BylineAdd, "BylineAdd")
         Me.BylineAdd.Name = "BylineAdd"
         Me.BylineAdd.Resizable = System.Windows.Forms.DataGridViewTriState.[False]
@@ -190,8 +190,8 @@ Partial Public Class IPTCByLineGrid
     Friend WithEvents DataGridViewTextBoxColumn2 As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents btnUp As System.Windows.Forms.Button
     Friend WithEvents btnDown As System.Windows.Forms.Button
-    Protected WithEvents btnExif As RenraRia.ColorButton
-    Protected WithEvents btnEdit As RenraRia.ColorButton
+    Protected WithEvents btnExif As ColorButton
+    Protected WithEvents btnEdit As ColorButton
     Friend WithEvents ColorButtonColumn1 As RenraRia.Grid.ColorButtonColumn
     Friend WithEvents ByLineTitle As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents ByLineTitleAdd As RenraRia.Grid.ColorButtonColumn

@@ -132,6 +132,19 @@ Partial Public Class IPTCByLineGrid
         _Resources = NewResources
         Return True
     End Function
+
+    Private Sub SetCurrentCultureName(ByVal CultureName As String) Implements RenraRia.Localization.ILocalizationResource.SetCurrentCultureName
+        Dim Section As INI.Section = Nothing
+        If _LocalizationBase IsNot Nothing Then Section = _LocalizationBase.LoadResourceDataSection(CultureName, GetResourceClassName())
+        If Section IsNot Nothing Then
+            _Resources = RenraRia.Localization.LanguageResourceBase.LoadLocalizationFromSection(Section, [Enum].GetNames(GetType(ResourceIndex)), GetLocalResources(CultureName, Nothing))
+            If _Resources IsNot Nothing Then
+                _CurrentCultureName = CultureName
+                Exit Sub
+            End If
+        End If
+        _Resources = GetLocalResources(CultureName, _CurrentCultureName)
+    End Sub
 #End Region
 
     Public Sub New()
@@ -354,7 +367,7 @@ Partial Public Class IPTCByLineGrid
     End Sub
 
     Private Sub btnEdit_CheckedChanged(sender As Object, e As EventArgs) Handles btnEdit.CheckedChanged
-        If DirectCast(sender, RenraRia.ColorButton).Checked Then
+        If DirectCast(sender, ColorButton).Checked Then
             Grid.Columns(1).Visible = True
             Grid.Columns(3).Visible = True
         Else

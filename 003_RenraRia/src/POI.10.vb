@@ -115,6 +115,7 @@ Partial Public Class POI
         End Select
     End Sub
 
+#If False Then ' repeat: declared in another file of this class
     Private Sub SectionHeaderEdit_Result(ByVal grid As DataGridView, ByVal row As DataGridViewRow, ByVal headerText As String, ByVal headerForeColor As System.Drawing.Color, ByVal headerBackColor As System.Drawing.Color)
         Dim g As WPSectionGrid = CType(grid, WPSectionGrid)
         Try
@@ -131,9 +132,10 @@ Partial Public Class POI
             g.ResumeLayout()
         End Try
     End Sub
+#End If
 
     Private Sub GrdPOIList_CellValueChanged(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles grdPOIList.CellValueChanged
-        If Not Me._LoadingData Then dnl()
+        If Not Me._LoadingData Then MarkDirty()
     End Sub
     Private Sub ShowSelectedPOI(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
         If Me.geoLatitude.Dirty OrElse Me.geoLongitude.Dirty Then

@@ -5,7 +5,6 @@ Imports RenraRia.Generic
 Imports RenraRia.Grid
 Imports RenraRia.Initialization
 Imports RenraRia.Controls
-Imports Thumbnail = RenraRia.Windows.Thumbnail
 
 <Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Public Class POI

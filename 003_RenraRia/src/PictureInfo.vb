@@ -91,7 +91,7 @@ Partial Public Class PictureInfo
 	Private _InitHotTracking As Boolean
 	Private _InitToggleFullRowClick As Boolean
 
-	Private _LeftFilter As jm
-	Private _RightFilter As jm
+	Private _LeftFilter As GridFilter
+	Private _RightFilter As GridFilter
 
 End Class

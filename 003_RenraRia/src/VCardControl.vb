@@ -46,8 +46,10 @@ Partial Public Class VCardControl
     ''' <summary>
     ''' Declared on the control so hosting forms can react to edits of the card.
     ''' </summary>
+#If False Then ' repeat: declared in another file of this class
     <Description("Tritt auf, wenn sich die Daten in der Visitenkarte geändert haben.")>
     Public Event DataChanged As DataChangedEventHandler
+#End If
 
 #End Region
 

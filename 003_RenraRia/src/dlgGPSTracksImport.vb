@@ -174,6 +174,19 @@ Public Class dlgGPSTracksImport
         Return True
     End Function
 
+    Private Sub SetCurrentCultureName(ByVal CultureName As String) Implements RenraRia.Localization.ILocalizationResource.SetCurrentCultureName
+        Dim Section As INI.Section = Nothing
+        If _LocalizationBase IsNot Nothing Then Section = _LocalizationBase.LoadResourceDataSection(CultureName, GetResourceClassName())
+        If Section IsNot Nothing Then
+            _Resources = RenraRia.Localization.LanguageResourceBase.LoadLocalizationFromSection(Section, [Enum].GetNames(GetType(ResourceIndex)), GetLocalResources(CultureName, Nothing))
+            If _Resources IsNot Nothing Then
+                _CurrentCultureName = CultureName
+                Exit Sub
+            End If
+        End If
+        _Resources = GetLocalResources(CultureName, _CurrentCultureName)
+    End Sub
+
 #End Region
 
 #End Region

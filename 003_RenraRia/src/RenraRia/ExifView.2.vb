@@ -2,20 +2,28 @@ Imports System.Drawing.Imaging
 Imports System.Text
 Imports RenraRia.Picture
 
-Namespace RenraRia
+Namespace Global
     Partial Public Class ExifView
 
+#If False Then ' repeat: declared in another file of this class
         Private WithEvents mv_TreeView As TreeView
         Private WithEvents mv_ContextClipboardMenu As ToolStripMenuItem
         Private WithEvents mv_ContextClpBrdInsertMenu As ToolStripMenuItem
         Private mv_Node As TreeNode
+#End If
 
+#If False Then ' repeat: declared in another file of this class
         Private Property _CurrentTiffObject As Tiff
+#End If
 
+#If False Then ' repeat: declared in another file of this class
         Private mv_bDrawedMain As Boolean, mv_bDrawedDetail As Boolean
         Private mv_Edit As Boolean
+#End If
 
+#If False Then ' repeat: declared in another file of this class
         Public Property Dirty As Boolean
+#End If
 
 
         Private Sub mv_TreeView_KeyDown(h As Object, m As KeyEventArgs) Handles mv_TreeView.KeyDown

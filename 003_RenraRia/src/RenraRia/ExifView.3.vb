@@ -2,24 +2,30 @@ Imports Microsoft.WindowsAPICodePack.Dialogs
 Imports System.Text
 Imports RenraRia.Picture
 
-Namespace RenraRia
+Namespace Global
 Partial Public Class ExifView
+#If False Then ' repeat: declared in another file of this class
     Implements Localization.ILocalizationResource
+#End If
 
-    Partial Private Class hi
+    Partial Private Class IFDTreeNodeEXIF
         Public Delegate Sub DirtyEventHandler()
+#If False Then ' repeat: declared in another file of this class
         Public Event Dirty As DirtyEventHandler
+#End If
         Public Enum UserCommentType
             Unknown = 0
             ASCII = 1   '' Char code "ASCII\0\0\0"
             UNICODE = 2 '' Char code "UNICODE\0"
             JIS = 3     '' Char code "JIS\0\0\0\0\0"
         End Enum
+#If False Then ' repeat: declared in another file of this class
         Private _oTag As IFDTag
         Private _oIFD As IFD
         Private _TagNr As ExifTag
         Private _Type As UserCommentType
         Private _Index As Integer
+#End If
         Public Function ReadInfo() As String
             If _oTag Is Nothing Then Return ""
             Select Case _oTag.Tag

@@ -1,13 +1,17 @@
 Imports RenraRia.Picture
 Imports PT = RenraRia.Picture
 
-Namespace RenraRia
+Namespace Global
     Partial Public Class ExifView
+#If False Then ' repeat: declared in another file of this class
         Implements Localization.ILocalizationResource
+#End If
 
 #Region "Module Globals"
+#If False Then ' repeat: declared in another file of this class
         Private Shared _Resources() As String
         Private WithEvents mv_ContextMenu As ContextMenuStrip
+#End If
 
 #End Region
 

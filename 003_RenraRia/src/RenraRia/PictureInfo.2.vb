@@ -5,7 +5,7 @@ Imports RenraRia.Initialization
 Imports RenraRia.Localization
 Imports RenraRia.Algorithms
 
-Namespace RenraRia
+Namespace Global
 Partial Public Class PictureInfo
   Inherits System.Windows.Forms.UserControl
   Implements Initable, ILocalizationResource

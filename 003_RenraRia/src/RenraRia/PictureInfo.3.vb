@@ -5,19 +5,23 @@ Imports System.Windows.Forms
 Imports SoldeLio
 Imports RenraRia.Imaging
 Imports RenraRia.Localization
-Namespace RenraRia
+Namespace Global
 Partial Public Class PictureInfo
   Inherits System.Windows.Forms.UserControl
+#If False Then ' repeat: declared in another file of this class
   Implements RenraRia.Initialization.Initable, Localization.ILocalizationResource
+#End If
 
-  Partial Private Class jm
+  Partial Private Class GridFilter
     Implements IDisposable
 
+#If False Then ' repeat: declared in another file of this class
     Protected _FilterTextBoxVisible As Boolean
     Friend _Filtertext As String
     Private _SendKeys As Boolean
     Private _FilterIntern As Boolean
     Private _IsDisposed As Boolean
+#End If
 
     ''' <summary>
     ''' Rows whose first cell is tagged HeaderItems are never hidden. Each one sets whether the rows
@@ -75,8 +79,10 @@ Partial Public Class PictureInfo
 #Region "Filter "
 
 
+#If False Then ' repeat: declared in another file of this class
     Private WithEvents _FilterDelButton As Button
     Private _FilterDelButtonState As VisualStyles.PushButtonState
+#End If
     Private Sub _FilterDelButton_Click(sender As Object, e As EventArgs) Handles _FilterDelButton.Click
       ToggleFilterTextBox()
     End Sub
@@ -156,10 +162,14 @@ Partial Public Class PictureInfo
         _FilterDelButtonState = VisualStyles.PushButtonState.Normal
       End If
     End Sub
+#If False Then ' repeat: declared in another file of this class
     Protected WithEvents _FilterTextBox As TextBox
     Private _TextboxState As VisualStyles.TextBoxState
+#End If
 
+#If False Then ' repeat: declared in another file of this class
     Private WithEvents _Panel As Panel
+#End If
     Private Sub Panel_Paint(sender As Object, e As PaintEventArgs) Handles _Panel.Paint
       TextBoxRenderer.DrawTextBox(e.Graphics, e.ClipRectangle, _TextboxState)
     End Sub
@@ -172,7 +182,9 @@ Partial Public Class PictureInfo
       _FilterDelButton.Invalidate()
     End Sub
 
+#If False Then ' repeat: declared in another file of this class
     Private WithEvents _Grid As DataGridView
+#End If
     Private Sub _FilterTextBox_Enter(sender As Object, e As EventArgs) Handles _FilterTextBox.Enter
       _TextboxState = VisualStyles.TextBoxState.Selected
       _Panel.Invalidate()

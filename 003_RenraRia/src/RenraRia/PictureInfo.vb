@@ -1,15 +1,21 @@
 Imports INI
 Imports RenraRia.Picture
 
-Namespace RenraRia
+Namespace Global
     Partial Public Class PictureInfo
         Inherits UserControl
+#If False Then ' repeat: declared in another file of this class
 		Implements Initialization.Initable
 		Implements Localization.ILocalizationResource
+#End If
 
+#If False Then ' repeat: declared in another file of this class
         Private _Picture As RenraRia.Picture.Picture
+#End If
 
+#If False Then ' repeat: declared in another file of this class
 		Private Shared _Resources() As String
+#End If
 
 #Region "Methods"
         Private Sub CreateGrid(ByVal Grid As DataGridView, ByVal Items As Section)

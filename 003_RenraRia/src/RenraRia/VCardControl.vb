@@ -1,23 +1,32 @@
-Namespace RenraRia
+Namespace Global
   Partial Public Class VCardControl
     Inherits System.Windows.Forms.UserControl
+#If False Then ' repeat: declared in another file of this class
     Implements Initialization.Initable, Localization.ILocalizationResource
+#End If
 
     ''' <summary>
     ''' Aktuell verarbeitetes VCard-Dokument
     ''' </summary>
+#If False Then ' repeat: declared in another file of this class
     Private _VCard As Data.Address.VCard.Document
+#End If
 
     ''' <summary>
     ''' Merker für geänderten Inhalt eines der Felder
     ''' </summary>
+#If False Then ' repeat: declared in another file of this class
     Private _Dirty As Boolean
+#End If
 
     ''' <summary>
     ''' Merker, daß das Geschlecht selbst oder der Geschlechtsstring geändert wurde
     ''' </summary>
+#If False Then ' repeat: declared in another file of this class
     Private _GenderDirty As Boolean
+#End If
 
+#If False Then ' repeat: declared in another file of this class
     Private WithEvents txtNote As WPTextBox
     Private WithEvents imgPerson As System.Windows.Forms.PictureBox
     Friend WithEvents ToolTip As System.Windows.Forms.ToolTip
@@ -53,6 +62,7 @@ Namespace RenraRia
     Private WithEvents txtPersonGenderInfo As WPTextBox
     Private WithEvents txtPersonGroup As WPTextBox
     Private WithEvents txtWorkState As WPTextBox
+#End If
 
 #Region "Firmendaten übertragen"
 

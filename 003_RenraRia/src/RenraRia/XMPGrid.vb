@@ -16,7 +16,7 @@ Namespace RenraRia
 ''' </summary>
 <Description("Anzeige von XMP-Daten in einer Bereichs-Liste")>
 Partial Public Class XMPGrid
-   Inherits DataGridView
+   Inherits System.Windows.Forms.DataGridView
    Implements Localization.ILocalizationResource
    Implements Initialization.Initable
 
@@ -126,11 +126,11 @@ Partial Public Class XMPGrid
    ''' Liste der geladenen Sections.
    ''' </summary>
    Private _Sections As List(Of di)
-   Private _ListMinus As Drawing.Image
-   Private _ListPlus As Drawing.Image
+   Private _ListMinus As System.Drawing.Image
+   Private _ListPlus As System.Drawing.Image
    Private _Dirty As Boolean
-   Private _FirstCellPosition As Drawing.Point
-   Private _FocusedCellPosition As Drawing.Point
+   Private _FirstCellPosition As System.Drawing.Point
+   Private _FocusedCellPosition As System.Drawing.Point
    ''' <summary>
    ''' Kontextmenü.
    ''' </summary>
@@ -176,7 +176,7 @@ Partial Public Class XMPGrid
    ''' <summary>
    ''' Die Filter-Textbox zur Filterung des Inhaltes der Grid.
    ''' </summary>
-   Protected WithEvents _FilterTextBox As TextBox
+   Protected WithEvents _FilterTextBox As System.Windows.Forms.TextBox
 
    ''' <summary>
    ''' Zeigt an, ob Spaltenüberschriften sichtbar sind.
@@ -557,7 +557,7 @@ Partial Public Class XMPGrid
             Next
          ElseIf value = bOn Then
             Dim xe = DefaultCellStyle.Clone()
-            xe.Font = New Drawing.Font(xe.Font, FontStyle.Bold)
+            xe.Font = New System.Drawing.Font(xe.Font, FontStyle.Bold)
             For Each x As DataGridViewRow In Rows
                Dim y As di = TryCast(x.Cells(0).Tag, di)
                If Not y Is Nothing Then
@@ -615,8 +615,8 @@ Partial Public Class XMPGrid
 
 #Region "Static functions"
 
-   Private Function AddItem(ByVal h_Field As String, ByVal h_FieldColor As Drawing.Color, _
-                            ByVal h_ValueColor As Drawing.Color, h_Section As di) As Integer
+   Private Function AddItem(ByVal h_Field As String, ByVal h_FieldColor As System.Drawing.Color, _
+                            ByVal h_ValueColor As System.Drawing.Color, h_Section As di) As Integer
 
       Dim Row As New DataGridViewRow
       Dim Cell As DataGridViewTextBoxCell
@@ -798,14 +798,14 @@ Partial Public Class XMPGrid
             .Cells(0).ReadOnly = True
             .Cells(1).ReadOnly = True
             With .Cells(0).Style
-               .BackColor = Drawing.Color.LightGray
-               .SelectionBackColor = Drawing.Color.DarkGray
-               .SelectionForeColor = Drawing.Color.White
+               .BackColor = System.Drawing.Color.LightGray
+               .SelectionBackColor = System.Drawing.Color.DarkGray
+               .SelectionForeColor = System.Drawing.Color.White
             End With
             With .Cells(1).Style
-               .BackColor = Drawing.Color.LightGray
-               .SelectionBackColor = Drawing.Color.DarkGray
-               .SelectionForeColor = Drawing.Color.White
+               .BackColor = System.Drawing.Color.LightGray
+               .SelectionBackColor = System.Drawing.Color.DarkGray
+               .SelectionForeColor = System.Drawing.Color.White
             End With
          End With
          Return Row
@@ -853,7 +853,7 @@ Partial Public Class XMPGrid
                   Case .ValueType Is GetType(System.Object) : CType(.Tag, Xml.XmlNode).Value = .Value.ToString()
                End Select
                _bInternValue = False
-               .Style.Font = New Drawing.Font(Font, FontStyle.Bold)
+               .Style.Font = New System.Drawing.Font(Font, FontStyle.Bold)
                SetDirty()
             End If
          End With
@@ -915,7 +915,7 @@ Partial Public Class XMPGrid
       Dim w_Brush As SolidBrush
       Dim w_Rect As Rectangle
       Dim ms As Integer
-      Dim Grid As DataGridView = CType(sender, DataGridView)
+      Dim Grid As System.Windows.Forms.DataGridView = CType(sender, System.Windows.Forms.DataGridView)
       If e.RowIndex = -1 Then
          e.Paint(e.ClipBounds, e.PaintParts)
          Return
@@ -974,7 +974,7 @@ Partial Public Class XMPGrid
 
    <DebuggerStepThrough()>
    Protected Overrides Sub OnCellPainting(ByVal e As System.Windows.Forms.DataGridViewCellPaintingEventArgs)
-      Dim w_grpFont, w_SpaceChar, w_EmptyChar As Drawing.Color
+      Dim w_grpFont, w_SpaceChar, w_EmptyChar As System.Drawing.Color
       Try
          Select Case e.RowIndex
             Case -1 : e.Paint(e.ClipBounds, e.PaintParts)
@@ -1034,21 +1034,21 @@ Partial Public Class XMPGrid
                                  Graphics.DrawVistaBar(r, e.Graphics, BarType.Hover, Nothing)
                               End If
                         End Select
-                        w_rowFontBrush = New SolidBrush(Drawing.Color.Black)
+                        w_rowFontBrush = New SolidBrush(System.Drawing.Color.Black)
                         r.Y -= 1
                         r.Height += 1
                      ElseIf e.RowIndex = w_CurrentRow AndAlso _FocusControl AndAlso _FocusForm Then
                         w_isSelectedRow = True
                         If w_SectionRow.Selected Then
-                           Graphics.DrawGlassBarLight(r, Drawing.Color.Gold, e.Graphics)
+                           Graphics.DrawGlassBarLight(r, System.Drawing.Color.Gold, e.Graphics)
                         Else
-                           Graphics.DrawGlassBarLight(r, Drawing.Color.Silver, e.Graphics)
+                           Graphics.DrawGlassBarLight(r, System.Drawing.Color.Silver, e.Graphics)
                         End If
-                        w_rowFontBrush = New SolidBrush(Drawing.Color.Black)
+                        w_rowFontBrush = New SolidBrush(System.Drawing.Color.Black)
                      Else
                         Graphics.DrawBarOS(r, e.CellStyle.BackColor, e.Graphics)
                         If w_SectionRow.Selected Then
-                           Dim w_Fill = Drawing.Color.FromArgb(128, Drawing.SystemColors.Highlight)
+                           Dim w_Fill = System.Drawing.Color.FromArgb(128, System.Drawing.SystemColors.Highlight)
                            Using w_Selection As New SolidBrush(w_Fill)
                               e.Graphics.FillRectangle(w_Selection, r)
                            End Using
@@ -1098,25 +1098,25 @@ Partial Public Class XMPGrid
                   If e.RowIndex = w_CurrentRow AndAlso _FocusControl AndAlso _FocusForm Then
                      If [ReadOnly] Then
                         If w_SectionRow.Selected Then
-                           Graphics.DrawGlassBarLight(w_Rect, Drawing.Color.Gold, e.Graphics)
+                           Graphics.DrawGlassBarLight(w_Rect, System.Drawing.Color.Gold, e.Graphics)
                         Else
-                           Graphics.DrawGlassBarLight(w_Rect, Drawing.Color.Silver, e.Graphics)
+                           Graphics.DrawGlassBarLight(w_Rect, System.Drawing.Color.Silver, e.Graphics)
                         End If
                      Else
                         If e.ColumnIndex = w_CurrentCellColumn Then
-                           Graphics.DrawGlassBarLight(w_Rect, Drawing.Color.Gold, e.Graphics)
+                           Graphics.DrawGlassBarLight(w_Rect, System.Drawing.Color.Gold, e.Graphics)
                         Else
-                           Graphics.DrawGlassBarLight(w_Rect, Drawing.Color.Silver, e.Graphics)
+                           Graphics.DrawGlassBarLight(w_Rect, System.Drawing.Color.Silver, e.Graphics)
                         End If
                      End If
                      w_SpaceChar = e.CellStyle.SelectionForeColor
-                     e.CellStyle.SelectionForeColor = Drawing.Color.Black
+                     e.CellStyle.SelectionForeColor = System.Drawing.Color.Black
                      e.Paint(e.CellBounds, DataGridViewPaintParts.Border Or DataGridViewPaintParts.ContentForeground)
                      e.CellStyle.SelectionForeColor = w_SpaceChar
                   ElseIf _MouseRow = e.RowIndex Then
                      w_Rect.Y += 1
                      w_Rect.Height -= 1
-                     w_grpFont = Drawing.Color.Black
+                     w_grpFont = System.Drawing.Color.Black
                      Select Case Skin.Skin.SkinStyle
                         Case Skin.Skin.SkinStyleMember.System
                            If Not CurrentCell Is Nothing AndAlso _
@@ -1674,13 +1674,13 @@ Partial Public Class XMPGrid
             Case Keys.Apps
                Dim iCoord As Point = CurrentCellAddress
                If iCoord.Equals(_PointEmpty) Then Return
-               Dim cellRect As Drawing.Rectangle
+               Dim cellRect As System.Drawing.Rectangle
                Do
                   cellRect = GetCellDisplayRectangle(iCoord.X, iCoord.Y, False)
                   If cellRect.IsEmpty Then _
                       FirstDisplayedCell = CurrentCell Else Exit Do
                Loop
-               Dim topLeft As Drawing.Point = cellRect.Location
+               Dim topLeft As System.Drawing.Point = cellRect.Location
                topLeft.Offset(0, cellRect.Height)
                _GridCellOfContextMenu = CurrentCellAddress
                If CurrentCell.IsInEditMode = False Then _
@@ -1910,7 +1910,7 @@ Partial Public Class XMPGrid
          ColumnHeadersVisible = True
          ' Panel erzeugen
          _Panel = New Panel()
-         _FilterTextBox = New TextBox()
+         _FilterTextBox = New System.Windows.Forms.TextBox()
          _FilterDelButton = New Button()
          ' und aufbereiten
          With _Panel
@@ -2058,13 +2058,13 @@ Partial Public Class XMPGrid
    End Sub
 
    Private Sub OnClearFilterButtonPaint(ByVal h_Sender As Object, ByVal e As PaintEventArgs) Handles _FilterDelButton.Paint
-      Dim w_Rect = Drawing.Rectangle.Inflate(e.ClipRectangle, -4, -4)
+      Dim w_Rect = System.Drawing.Rectangle.Inflate(e.ClipRectangle, -4, -4)
       Select Case _FilterDelButtonState
          Case Windows.Forms.VisualStyles.PushButtonState.Pressed
             w_Rect.X += 1
             w_Rect.Y += 1
       End Select
-      e.Graphics.CompositingQuality = Drawing.Drawing2D.CompositingQuality.HighQuality
+      e.Graphics.CompositingQuality = System.Drawing.Drawing2D.CompositingQuality.HighQuality
       Select Case True
          Case _FilterDelButton.Focused
             ButtonRenderer.DrawButton(e.Graphics, e.ClipRectangle, _FilterDelButtonState)
@@ -2073,11 +2073,11 @@ Partial Public Class XMPGrid
          Case Else
             ButtonRenderer.DrawButton(e.Graphics, e.ClipRectangle, _FilterDelButtonState)
       End Select
-      Using GradiantPen As New Drawing.Pen(Drawing.Color.Red, 2.0F)
+      Using GradiantPen As New System.Drawing.Pen(System.Drawing.Color.Red, 2.0F)
          e.Graphics.DrawLine(GradiantPen, w_Rect.X, w_Rect.Y, w_Rect.Right - 1, w_Rect.Bottom - 1)
-         e.Graphics.DrawLine(Drawing.Pens.Maroon, w_Rect.X, w_Rect.Y, w_Rect.Right - 1, w_Rect.Bottom - 1)
+         e.Graphics.DrawLine(System.Drawing.Pens.Maroon, w_Rect.X, w_Rect.Y, w_Rect.Right - 1, w_Rect.Bottom - 1)
          e.Graphics.DrawLine(GradiantPen, w_Rect.X, w_Rect.Bottom - 1, w_Rect.Right - 1, w_Rect.Y)
-         e.Graphics.DrawLine(Drawing.Pens.Maroon, w_Rect.X, w_Rect.Bottom - 1, w_Rect.Right - 1, w_Rect.Y)
+         e.Graphics.DrawLine(System.Drawing.Pens.Maroon, w_Rect.X, w_Rect.Bottom - 1, w_Rect.Right - 1, w_Rect.Y)
       End Using
    End Sub
 

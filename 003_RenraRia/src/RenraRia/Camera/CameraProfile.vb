@@ -6,7 +6,7 @@ Namespace RenraRia.Camera
         Protected _INIFile As INI.FileBase = Nothing
         Protected _CameraDefs As New List(Of CameraDefinition)
 
-        Public Sub New(ByVal Filename As String, Optional ByVal ExifTranslate As RenraRia.ExifTranslateTags = Nothing)
+        Public Sub New(ByVal Filename As String, Optional ByVal ExifTranslate As ExifTranslateTags = Nothing)
             Dim Section As INI.Section
             Dim Keys As List(Of CameraDefinition.Key)
             Dim CameraDef As CameraDefinition

@@ -1,8 +1,9 @@
-Namespace RenraRia.Picture
+Namespace Global
 Partial Public Class ExifView
     Implements RenraRia.Localization.ILocalizationResource
 
 #Region "Property Variables"
+#If False Then ' repeat: declared in another file of this class
     Private WithEvents mv_TreeView As TreeView 'Holds the Tree View object
     Private WithEvents mv_MainGrid As WPSectionGrid 'Holds the grid control WPSectionGrid
     Private WithEvents mv_Grid As DataGridView
@@ -18,6 +19,7 @@ Partial Public Class ExifView
     Private mv_ExifTreeKey As String
     Private mv_Edit As Boolean
     Private mv_DetailGrid As ExifDetailGrid
+#End If
 #End Region
 
 #Region "Declarations - Public"
@@ -256,7 +258,9 @@ Partial Public Class ExifView
 
 #Region "Resources"
     ' The id number of each resource string corresponds to the index into this array.
+#If False Then ' repeat: declared in another file of this class
     Private Shared _Resources() As String
+#End If
 #End Region
 
 End Class

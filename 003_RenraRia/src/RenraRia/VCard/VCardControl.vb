@@ -6,7 +6,7 @@ Imports RenraRia.Initialization
 Imports RenraRia.Localization
 Imports RenraRia.Windows.Forms
 
-Namespace RenraRia.VCard
+Namespace Global
 ''' <summary>
 ''' VCardControl
 ''' </summary>
@@ -21,11 +21,17 @@ Partial Public Class VCardControl
     End Enum
 
     ''' <summary> Flag for recursion </summary>
+#If False Then ' repeat: declared in another file of this class
     Private _Intern As Boolean
+#End If
 
+#If False Then ' repeat: declared in another file of this class
     Private Shared _Resources As String()
+#End If
 
+#If False Then ' repeat: declared in another file of this class
     Private WithEvents TabControlVCard As AlleTro
+#End If
 
 #Region "Steuerelemente"
 
@@ -33,14 +39,18 @@ Partial Public Class VCardControl
 
 #Region "Aktuelles Profil"
 
+#If False Then ' repeat: declared in another file of this class
     Private WithEvents lstPersonEMail As VelmeLix
+#End If
 
 #End Region
 
 #Region "Anrede und Ausbildungstitel"
 
     ''' <summary> Ist True, wenn die Anrede explizit gesetzt wurde </summary>
+#If False Then ' repeat: declared in another file of this class
     Private _GenderDirty As Boolean
+#End If
 
 #End Region
 
@@ -48,8 +58,10 @@ Partial Public Class VCardControl
 
 #Region "Private Daten"
 
+#If False Then ' repeat: declared in another file of this class
     Private WithEvents lstPrivateTel As VelmeLix
     Private WithEvents lstPrivateEMail As VelmeLix
+#End If
 
 #End Region
 
@@ -57,8 +69,10 @@ Partial Public Class VCardControl
 
 #Region "Globale Einstellungen"
 
+#If False Then ' repeat: declared in another file of this class
     Private WithEvents lstWorkTel As VelmeLix
     Private WithEvents lstWorkEMail As VelmeLix
+#End If
 
 #End Region
 
@@ -68,9 +82,11 @@ Partial Public Class VCardControl
 
 #Region "Konfiguration"
 
+#If False Then ' repeat: declared in another file of this class
     Private _InitHotTracking As Boolean
     Private _InitToggleFullRowClick As Boolean
     Private _DoInit As Boolean
+#End If
 
 #End Region
 

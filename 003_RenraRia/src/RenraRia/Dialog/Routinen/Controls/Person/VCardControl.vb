@@ -17,18 +17,21 @@ Imports RenraRia.Dialog.Routinen.Controls
 
 #End Region
 
-Namespace RenraRia.Dialog.Routinen.Controls.Person
+Namespace Global
 Partial Public Class VCardControl
     Inherits System.Windows.Forms.UserControl
     Implements RenraRia.Initialization.Initable, RenraRia.Localization.ILocalizationResource
 
 #Region "Eigenschaften"
+#If False Then ' repeat: declared in another file of this class
     Private _VCard As Document
     Private _Intern As Boolean
     Private _MaxImagePixelSize As Integer
     Private _PrivateTelIntern As Boolean
     Private Shared _Resources As String()
+#End If
 
+#If False Then ' repeat: declared in another file of this class
     Private WithEvents imgPerson As PictureBox
     Friend WithEvents ToolTip As ToolTip
     Private WithEvents txtPersonAdditionalName As WPTextBox
@@ -53,6 +56,7 @@ Partial Public Class VCardControl
     Friend WithEvents chkPrivateFaxOption As CheckBox
     Friend WithEvents chkPrivateSpeechOption As CheckBox
     Private WithEvents imgWorkLogo As PictureBox
+#End If
 #End Region
 
 #Region "Methoden"
