@@ -40,3 +40,16 @@ Public Module qi
         Return value
     End Function
 End Module
+
+Public Module lgDecoder
+    Public Function lg(ByVal value As String) As String
+        Return value
+    End Function
+End Module
+
+Public Module PHSDecoder
+    ' Takes the index of a hidden string and gives back the index as text; nothing is decoded.
+    Public Function PHS(ByVal index As Integer) As String
+        Return CStr(index)
+    End Function
+End Module

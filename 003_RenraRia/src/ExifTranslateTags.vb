@@ -6,6 +6,10 @@ Imports RenraRia.Picture
 Public Class ExifTranslateTags
     Implements Localization.ILocalizationResource
 
+    ' Namen der Einträge im Kontextmenü des Exif-Baums (Zwischenablage und deren Untermenü "Einfügen")
+    Public Const ClipboardMenuKey As String = "cmiClipboard"
+    Public Const ClpBrdInsertMenuKey As String = "cmiClipboardInsert"
+
     Private Shared WithEvents _LocalizationBase As Localization.LanguageResourceBase
 
     Private Shared _CurrentCultureName As String

@@ -305,6 +305,13 @@ Partial Public Class ExifView
     Private Sub mv_TreeView_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles mv_TreeView.AfterSelect
         ListChange()
     End Sub
+
+    ' Der gewählte Knoten ist der, auf den Kontextmenü und Zwischenablage wirken; sein Pfad wird
+    ' gemerkt, damit er nach dem Neuaufbau des Baums wieder gewählt wird.
+    Private Sub ListChange()
+        mv_Node = mv_TreeView.SelectedNode
+        If mv_Node IsNot Nothing Then mv_ExifTreeKey = GenerateFullTreeNodePath(mv_Node)
+    End Sub
 #End Region
 
 End Class

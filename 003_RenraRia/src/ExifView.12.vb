@@ -145,6 +145,11 @@ Partial Public Class ExifView
         ''' Adding new keys after this member keeps every existing number unchanged.
         ''' </summary>
         MsgBoxDoesNoWorking
+        CmdExifMainView
+        CmdExifDetailView
+        CmdExifTreeView
+        MnuExifRemove
+        MnuExifRemoveAll
     End Enum
 
 #End Region

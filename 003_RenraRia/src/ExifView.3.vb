@@ -473,7 +473,7 @@ Partial Public Class ExifView
         End If
 
         mv_bDrawedTree = False
-        mv_TreeView.Invoke(New Action(Sub() mv_TreeView_SelectedIndexChanged(Me, Nothing)))
+        mv_TreeView.Invoke(New Action(Sub() ListChange()))
     End Sub
 
 #End Region

@@ -86,9 +86,9 @@ Partial Public Class ExifView
         Else
             If _CurrentTiffObject.ExifExists Then mv_ToolStrip.Items("1").Enabled = False Else mv_ToolStrip.Items("1").Enabled = True
         End If
-        If mv_cmdExifMainView.Checked Then Me.edg(_CurrentTiffObject)
+        If mv_cmdExifMainView.Checked Then Me.DrawMainGrid(_CurrentTiffObject)
         If mv_cmdExifTreeView.Checked Then CreateTreeView()
-        If mv_cmdExifDetailView.Checked Then Me.edh(_CurrentTiffObject)
+        If mv_cmdExifDetailView.Checked Then Me.DrawDetailGrid(_CurrentTiffObject)
     End Sub
     Private Sub CreateTreeView()
         While Not (_Picture Is Nothing)
@@ -147,6 +147,16 @@ Partial Public Class ExifView
             Exit While
         End While
     End Sub
+    ' Hängt einen Tiff-Knoten (mit Seite) unter ParentNode; das erste IFD wird in ihn gefaltet, die
+    ' weiteren IFDs der Kette folgen als eigene Knoten (ExifNodeAdd).
+    Private Sub CreateTreeView(ByVal ParentNode As TreeNode, ByVal Tiff As RenraRia.Picture.Tiff, ByVal Page As Integer)
+        If Tiff Is Nothing Then Return
+        Dim TiffNode As New IFDTreeNode(Tiff.IDName, Tiff, Page) With {.ContextMenuStrip = mv_ContextMenu}
+        ParentNode.Nodes.Add(TiffNode)
+        ExifNodeAdd(TiffNode.Nodes, Tiff.Page(0), Page)
+        If mv_TreeOpen Then TiffNode.Expand()
+    End Sub
+
     Public Function MPOEntryTypeCodeTranslation(ByVal MPTypeCode As RenraRia.Picture.MPTypeCode) As String
         Select Case MPTypeCode
             Case RenraRia.Picture.MPTypeCode.MultiViewImage

@@ -361,7 +361,7 @@ Implements RenraRia.Localization.ILocalizationResource
 
 									Dim errorcounter As Integer = 0
 
-									For c = 0 To tmparray.GetUpperBound(0)
+									For c As Integer = 0 To tmparray.GetUpperBound(0)
 										tmparray(c) = tmparray(c).Trim
 										If tmparray(c).Length = 0 OrElse tmparray(c) = qi.gdo("-") Then
 											tmparray(c) = qi.gdo("1")

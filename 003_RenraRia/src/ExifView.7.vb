@@ -11,7 +11,7 @@ Partial Public Class ExifView
         If Not m_IFD Is Nothing Then
             Dim tnExifNode As TreeNode
 
-            tnExifNode = New IFDTreeNode(m_IFD.Name, m_IFD, m_ImageIFD)
+            tnExifNode = New EXIFTreeNode(m_IFD.Name, m_IFD, m_ImageIFD)
             tnExifNode.Tag = m_IFD
             tnExifNode.ContextMenuStrip = mv_ContextMenu
 
@@ -27,8 +27,8 @@ Partial Public Class ExifView
                 ' belong to a node, not to the TreeView root, or Parent is Nothing and this
                 ' throws.
                 With tnExifNode.Parent
-                    .Text = .Text & Resources(47) & m_IFD.Name & "("
-                    .Name = Resources(64) & m_IFD.Name & "("
+                    .Text = .Text & _Resources(47) & m_IFD.Name & "("
+                    .Name = _Resources(64) & m_IFD.Name & "("
                     .Tag = m_IFD
                 End With
 
@@ -40,7 +40,7 @@ Partial Public Class ExifView
                     ' Substring(0, 3) throws when the IFD name is shorter than three characters.
                     ' Only the lowercased prefix picks the colours.
                     Select Case m_IFD.Name.Substring(0, 3).ToLower
-                        Case Resources(48)
+                        Case _Resources(48)
                             ' Maker-note IFDs show their tags without names. Clearing
                             ' WithTagValues here also sends them through the numeric-label branch
                             ' below and passes that choice into every recursive call.
@@ -50,19 +50,19 @@ Partial Public Class ExifView
                             .ForeColor = Color.White
                             .BackColor = Color.Green
                             .Name = m_IFD.Name
-                        Case Resources(49)
+                        Case _Resources(49)
                             .ForeColor = Color.White
                             .BackColor = Color.Red
                             .Name = m_IFD.Name
-                        Case Resources(50)
+                        Case _Resources(50)
                             .ForeColor = Color.White
                             .BackColor = Color.Green
                             .Name = m_IFD.Name
-                        Case Resources(51), Resources(65)
+                        Case _Resources(51), _Resources(65)
                             .ForeColor = Color.Black
                             .BackColor = Color.Yellow
                             .Name = m_IFD.Name
-                        Case Resources(52)
+                        Case _Resources(52)
                             .ForeColor = Color.Black
                             .BackColor = Color.LightCyan
                             .Name = m_IFD.Name
@@ -82,17 +82,17 @@ Partial Public Class ExifView
             ' This second Select must use the same prefixes as the colour Select above, because
             ' both decide how one IFD is shown.
             Select Case m_IFD.Name.Substring(0, 3).ToLower
-                Case Resources(48), Resources(51), Resources(65)
+                Case _Resources(48), _Resources(51), _Resources(65)
                     If WithTagValues Then
                         Dim Index As Integer
 
                         For Index = 0 To m_Tags.GetUpperBound(0)
-                            With tnTagNode.Nodes.Add(m_Tags(Index).TiffName & Resources(53) & CStr(m_Tags(Index).Tag) & Resources(54) & _Resources(70) & Resources(62) & m_Tags(Index).ValueType.ToString & Resources(63) & _Resources(71) & Resources(62) & m_Tags(Index).Length & "(")
+                            With tnTagNode.Nodes.Add(m_Tags(Index).TiffName & _Resources(53) & CStr(m_Tags(Index).Tag) & _Resources(54) & _Resources(70) & _Resources(62) & m_Tags(Index).ValueType.ToString & _Resources(63) & _Resources(71) & _Resources(62) & m_Tags(Index).Length & "(")
                                 If WithTagValues Then
                                     .Name = m_Tags(Index).TiffName
                                 Else
                                     .Name = CInt(m_Tags(Index).Tag).ToString
-                                    .ToolTipText = CInt(m_Tags(Index).Tag).ToString(Resources(66)) & Resources(57)
+                                    .ToolTipText = CInt(m_Tags(Index).Tag).ToString(_Resources(66)) & _Resources(57)
                                 End If
 
                                 ' Tags of type ImportIFDTag get their own background so they stand
@@ -112,12 +112,12 @@ Partial Public Class ExifView
                         Dim Index As Integer
 
                         For Index = 0 To m_Tags.GetUpperBound(0)
-                            With tnTagNode.Nodes.Add(CStr(m_Tags(Index).Tag) & Resources(53) & CStr(m_Tags(Index).Tag) & Resources(54) & _Resources(70) & Resources(62) & m_Tags(Index).ValueType.ToString & Resources(63) & _Resources(71) & Resources(62) & m_Tags(Index).Length & "(")
+                            With tnTagNode.Nodes.Add(CStr(m_Tags(Index).Tag) & _Resources(53) & CStr(m_Tags(Index).Tag) & _Resources(54) & _Resources(70) & _Resources(62) & m_Tags(Index).ValueType.ToString & _Resources(63) & _Resources(71) & _Resources(62) & m_Tags(Index).Length & "(")
                                 If WithTagValues Then
                                     .Name = m_Tags(Index).TiffName
                                 Else
                                     .Name = CInt(m_Tags(Index).Tag).ToString
-                                    .ToolTipText = CInt(m_Tags(Index).Tag).ToString(Resources(66)) & Resources(57)
+                                    .ToolTipText = CInt(m_Tags(Index).Tag).ToString(_Resources(66)) & _Resources(57)
                                 End If
 
                                 If TypeOf m_Tags(Index) Is RenraRia.Picture.XMP.ConvertTo.ImportIFDTag Then
@@ -130,21 +130,21 @@ Partial Public Class ExifView
                             End With
                         Next
                     End If
-                Case Resources(49)
+                Case _Resources(49)
                     ' Names of six characters or fewer get TiffName labels. Longer names in this
                     ' group are labelled by tag number.
                     If m_IFD.Name.Length <= 6 Then
                         Dim Index As Integer
 
                         For Index = 0 To m_Tags.GetUpperBound(0)
-                            With tnTagNode.Nodes.Add(m_Tags(Index).TiffName & Resources(53) & CStr(m_Tags(Index).Tag) & Resources(54) & _Resources(70) & Resources(62) & m_Tags(Index).ValueType.ToString & Resources(63) & _Resources(71) & Resources(62) & m_Tags(Index).Length & "(")
+                            With tnTagNode.Nodes.Add(m_Tags(Index).TiffName & _Resources(53) & CStr(m_Tags(Index).Tag) & _Resources(54) & _Resources(70) & _Resources(62) & m_Tags(Index).ValueType.ToString & _Resources(63) & _Resources(71) & _Resources(62) & m_Tags(Index).Length & "(")
                                 If WithTagValues Then
                                     .Name = m_Tags(Index).TiffName
                                 Else
                                     .Name = CInt(m_Tags(Index).Tag).ToString
                                 End If
 
-                                .ToolTipText = CInt(m_Tags(Index).Tag).ToString(Resources(66)) & Resources(57)
+                                .ToolTipText = CInt(m_Tags(Index).Tag).ToString(_Resources(66)) & _Resources(57)
                                 .Tag = m_Tags(Index)
                                 .ContextMenuStrip = mv_ContextMenu
                                 ExifNodeAdd(.Nodes, m_Tags(Index), m_ImageIFD, WithTagValues)
@@ -154,27 +154,27 @@ Partial Public Class ExifView
                         Dim Index As Integer
 
                         For Index = 0 To m_Tags.GetUpperBound(0)
-                            With tnTagNode.Nodes.Add(CStr(m_Tags(Index).Tag) & Resources(53) & CStr(m_Tags(Index).Tag) & Resources(54) & _Resources(70) & Resources(62) & m_Tags(Index).ValueType.ToString & Resources(63) & _Resources(71) & Resources(62) & m_Tags(Index).Length & "(")
+                            With tnTagNode.Nodes.Add(CStr(m_Tags(Index).Tag) & _Resources(53) & CStr(m_Tags(Index).Tag) & _Resources(54) & _Resources(70) & _Resources(62) & m_Tags(Index).ValueType.ToString & _Resources(63) & _Resources(71) & _Resources(62) & m_Tags(Index).Length & "(")
                                 If WithTagValues Then
                                     .Name = m_Tags(Index).TiffName
                                 Else
                                     .Name = CInt(m_Tags(Index).Tag).ToString
                                 End If
 
-                                .ToolTipText = CInt(m_Tags(Index).Tag).ToString(Resources(66)) & Resources(57)
+                                .ToolTipText = CInt(m_Tags(Index).Tag).ToString(_Resources(66)) & _Resources(57)
                                 .Tag = m_Tags(Index)
                                 .ContextMenuStrip = mv_ContextMenu
                                 ExifNodeAdd(.Nodes, m_Tags(Index), m_ImageIFD, WithTagValues)
                             End With
                         Next
                     End If
-                Case Resources(52)
+                Case _Resources(52)
                     Dim Index As Integer
 
                     For Index = 0 To m_Tags.GetUpperBound(0)
                         ' GPS tags show GPSName in the text, but the node Name stays TiffName, so
                         ' lookups by key use the TIFF name.
-                        With tnTagNode.Nodes.Add(m_Tags(Index).GPSName & Resources(53) & CStr(m_Tags(Index).Tag) & Resources(54) & _Resources(70) & Resources(62) & m_Tags(Index).ValueType.ToString & Resources(63) & _Resources(71) & Resources(62) & m_Tags(Index).Length & "(")
+                        With tnTagNode.Nodes.Add(m_Tags(Index).GPSName & _Resources(53) & CStr(m_Tags(Index).Tag) & _Resources(54) & _Resources(70) & _Resources(62) & m_Tags(Index).ValueType.ToString & _Resources(63) & _Resources(71) & _Resources(62) & m_Tags(Index).Length & "(")
                             If WithTagValues Then
                                 .Name = m_Tags(Index).TiffName
                             Else
@@ -194,14 +194,14 @@ Partial Public Class ExifView
                     Dim Index As Integer
 
                     For Index = 0 To m_Tags.GetUpperBound(0)
-                        With tnTagNode.Nodes.Add(CStr(m_Tags(Index).Tag) & Resources(53) & CStr(m_Tags(Index).Tag) & Resources(54) & _Resources(70) & Resources(62) & m_Tags(Index).ValueType.ToString & Resources(63) & _Resources(71) & Resources(62) & m_Tags(Index).Length & "(")
+                        With tnTagNode.Nodes.Add(CStr(m_Tags(Index).Tag) & _Resources(53) & CStr(m_Tags(Index).Tag) & _Resources(54) & _Resources(70) & _Resources(62) & m_Tags(Index).ValueType.ToString & _Resources(63) & _Resources(71) & _Resources(62) & m_Tags(Index).Length & "(")
                             If WithTagValues Then
                                 .Name = m_Tags(Index).TiffName
                             Else
                                 .Name = CInt(m_Tags(Index).Tag).ToString
                             End If
 
-                            .ToolTipText = CInt(m_Tags(Index).Tag).ToString(Resources(66)) & Resources(57)
+                            .ToolTipText = CInt(m_Tags(Index).Tag).ToString(_Resources(66)) & _Resources(57)
                             .Tag = m_Tags(Index)
                             .ContextMenuStrip = mv_ContextMenu
                             ExifNodeAdd(.Nodes, m_Tags(Index), m_ImageIFD, WithTagValues)
@@ -220,34 +220,34 @@ Partial Public Class ExifView
 
     ''' <summary>
     ''' Divides by 1024 at most three times, so GB is the largest unit. For example, 1536 gives 1.50
-    ''' with Resources(59), and 2 TB still shows as 2,048.00 in GB. Values below 1024, negatives
+    ''' with _Resources(59), and 2 TB still shows as 2,048.00 in GB. Values below 1024, negatives
     ''' included, stay in bytes with no decimals.
     ''' </summary>
     Public Function FormatBytes(ByVal Size As Long) As String
         Dim Symbol As String = ""
         Dim Val As Double = Size
 
-        Symbol = Resources(58)
+        Symbol = _Resources(58)
 
         If Val >= 1024 Then
             Val /= 1024
 
-            Symbol = Resources(59)
+            Symbol = _Resources(59)
         End If
 
         If Val >= 1024 Then
             Val /= 1024
 
-            Symbol = Resources(60)
+            Symbol = _Resources(60)
         End If
 
         If Val >= 1024 Then
             Val /= 1024
 
-            Symbol = Resources(61)
+            Symbol = _Resources(61)
         End If
 
-        If Symbol = Resources(58) Then
+        If Symbol = _Resources(58) Then
             ' FormatNumber gets a leading zero, a minus sign instead of parentheses for negatives,
             ' and the system default digit grouping.
             Return FormatNumber(Val, 0, TriState.True, TriState.False, TriState.UseDefault) & Symbol

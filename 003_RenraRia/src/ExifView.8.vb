@@ -21,20 +21,20 @@ Partial Public Class ExifView
       mv_cmdExifDetailView.Checked = True
       mv_ToolStrip.Items("#ViewDetailsMode").Enabled = False
       mv_ToolStrip.Items("#ViewHexMode").Enabled = True
-      Format_IFD_Tiff(_CurrentTiffObject)
+      DrawDetailGrid(_CurrentTiffObject)
     ElseIf mv_DetailContainer.Panel2Collapsed = True Then
       mv_cmdExifMainView.Checked = True
       mv_cmdExifDetailView.Checked = False
       mv_ToolStrip.Items("#ViewDetailsMode").Enabled = True
       mv_ToolStrip.Items("#ViewHexMode").Enabled = False
-      Format_Hex_Tiff(_CurrentTiffObject)
+      DrawMainGrid(_CurrentTiffObject)
     Else
       mv_cmdExifMainView.Checked = True
       mv_cmdExifDetailView.Checked = True
       mv_ToolStrip.Items("#ViewDetailsMode").Enabled = True
       mv_ToolStrip.Items("#ViewHexMode").Enabled = True
-      Format_IFD_Tiff(_CurrentTiffObject)
-      Format_Hex_Tiff(_CurrentTiffObject)
+      DrawDetailGrid(_CurrentTiffObject)
+      DrawMainGrid(_CurrentTiffObject)
     End If
   End Sub
 
@@ -46,7 +46,7 @@ Partial Public Class ExifView
       mv_ToolStrip.Items("#ViewDetailsMode").Enabled = False
       mv_ToolStrip.Items("#ViewHexMode").Enabled = False
       mv_ToolStrip.Items("#ViewTreeMode").Enabled = True
-      LoadTree()
+      CreateTreeView()
       Exit Sub
     ElseIf mv_MainContainer.Panel2Collapsed = True Then
       mv_cmdExifTreeView.Checked = False
@@ -54,7 +54,7 @@ Partial Public Class ExifView
     Else
       mv_cmdExifTreeView.Checked = True
       mv_ToolStrip.Items("#ViewTreeMode").Enabled = True
-      LoadTree()
+      CreateTreeView()
     End If
 
     If mv_DetailContainer.Panel1Collapsed = True Then
@@ -63,21 +63,21 @@ Partial Public Class ExifView
       mv_cmdExifDetailView.Checked = True
       mv_ToolStrip.Items("#ViewDetailsMode").Enabled = False
       mv_ToolStrip.Items("#ViewHexMode").Enabled = True
-      Format_IFD_Tiff(_CurrentTiffObject)
+      DrawDetailGrid(_CurrentTiffObject)
     ElseIf mv_DetailContainer.Panel2Collapsed = True Then
       mv_cmdExifMainView.Checked = True
       mv_cmdExifDetailView.Checked = False
       mv_ToolStrip.Items("#ViewDetailsMode").Enabled = True
       mv_ToolStrip.Items("#ViewHexMode").Enabled = False
-      Format_Hex_Tiff(_CurrentTiffObject)
+      DrawMainGrid(_CurrentTiffObject)
     Else
       mv_cmdExifMainView.Checked = True
       mv_cmdExifDetailView.Checked = True
       CType(mv_ToolStrip.Items("#ViewTreeMode"), ToolStripButton).Checked = True
       mv_ToolStrip.Items("#ViewDetailsMode").Enabled = True
       mv_ToolStrip.Items("#ViewHexMode").Enabled = True
-      Format_IFD_Tiff(_CurrentTiffObject)
-      Format_Hex_Tiff(_CurrentTiffObject)
+      DrawDetailGrid(_CurrentTiffObject)
+      DrawMainGrid(_CurrentTiffObject)
     End If
   End Sub
 

@@ -131,7 +131,7 @@ Partial Public Class ExifView
                             Dirty = True
                             mv_bDrawedTree = False
 
-                            RebuildTree()
+                            CreateTreeView()
                     End Select
                     t = Nothing
                 ElseIf TypeOf mv_Node.Tag Is Picture.IFD Then
@@ -154,7 +154,7 @@ Partial Public Class ExifView
                                                     Dirty = True
                                                     mv_bDrawedTree = False
 
-                                                    RebuildTree()
+                                                    CreateTreeView()
                                                 End If
                                             Case Else
                                                 For i = 0 To CType(tS.Value, Picture.IFD()).GetUpperBound(0)
@@ -165,7 +165,7 @@ Partial Public Class ExifView
                                                             Dirty = True
                                                             mv_bDrawedTree = False
 
-                                                            RebuildTree()
+                                                            CreateTreeView()
                                                         Else
                                                             Dim sA() As Picture.IFD = CType(tS.Value, Picture.IFD())
                                                             Dim sN(sA.Length - 2) As Picture.IFD
@@ -182,7 +182,7 @@ Partial Public Class ExifView
                                                             Dirty = True
                                                             mv_bDrawedTree = False
 
-                                                            RebuildTree()
+                                                            CreateTreeView()
                                                         End If
                                                         Exit For
                                                     End If
@@ -199,19 +199,19 @@ Partial Public Class ExifView
                                         Dirty = True
                                         mv_bDrawedTree = False
 
-                                        RebuildTree()
+                                        CreateTreeView()
                                     Case "mak"
                                         CType(ifd.Parent, Picture.IFD).TagDelete(&HA005)
                                         Dirty = True
                                         mv_bDrawedTree = False
 
-                                        RebuildTree()
+                                        CreateTreeView()
                                     Case "int"
                                         CType(ifd.Parent, Picture.IFD).TagDelete(&H8825)
                                         Dirty = True
                                         mv_bDrawedTree = False
 
-                                        RebuildTree()
+                                        CreateTreeView()
                                     Case "ifd"
                                         Dim pNode As Windows.Forms.TreeNode = n.Parent
                                         Dim pIFD As Picture.IFD = TryCast(pNode.Tag, Picture.IFD)
@@ -221,7 +221,7 @@ Partial Public Class ExifView
                                             CType(pNode.Tag, Picture.IFD).TagDelete(CUShort(n.Text.Split("("c)(0)))
                                             Dirty = True
                                             mv_bDrawedTree = False
-                                            RebuildTree()
+                                            CreateTreeView()
                                         Catch
                                         End Try
                                     Case Else
@@ -229,7 +229,7 @@ Partial Public Class ExifView
                                         Dirty = True
                                         mv_bDrawedTree = False
 
-                                        RebuildTree()
+                                        CreateTreeView()
                                 End Select
                             ElseIf TypeOf ifd.Parent Is Picture.Tiff Then
                                 Select Case _Picture.ImageType
@@ -244,14 +244,14 @@ Partial Public Class ExifView
                                         mv_bDrawedTree = False
                                         mv_bDrawedMain = False
                                         mv_bDrawedDetail = False
-                                        RebuildTree()
-                                        SetViewIFD(Nothing)
-                                        SetViewIFDDetail(Nothing)
+                                        CreateTreeView()
+                                        DrawMainGrid(Nothing)
+                                        DrawDetailGrid(Nothing)
 
                                     Case Picture.Type.MPO
-                                        Dim pn As IFDTreeNode = TryCast(n, IFDTreeNode)
+                                        Dim pn As EXIFTreeNode = TryCast(n, EXIFTreeNode)
                                         If pn IsNot Nothing Then
-                                            Dim pageNode As IFDTreeNode = CType(n, IFDTreeNode)
+                                            Dim pageNode As EXIFTreeNode = CType(n, EXIFTreeNode)
                                             Dim rootTiff As Picture.Tiff = CType(pageNode.IFD.Root, Picture.Tiff)
                                             If CType(pageNode.IFD.Parent, Picture.Tiff) Is _CurrentTiffObject Then
                                                 _CurrentTiffObject = Nothing
@@ -280,10 +280,10 @@ Partial Public Class ExifView
                                             If pageNode.IFD.Root Is _CurrentTiffObject Then
                                                 mv_bDrawedMain = False
                                                 mv_bDrawedDetail = False
-                                                SetViewIFD(_CurrentTiffObject)
-                                                SetViewIFDDetail(_CurrentTiffObject)
+                                                DrawMainGrid(_CurrentTiffObject)
+                                                DrawDetailGrid(_CurrentTiffObject)
                                             End If
-                                            RebuildTree()
+                                            CreateTreeView()
                                             pageNode = Nothing
                                         Else
                                             MessageBox.Message.Show(mv_TreeView, _Resources(83), "", MessageBox.eIcon.Exclamation, MessageBox.eButton.Ok, MessageBox.eButton.None, "")
@@ -300,9 +300,9 @@ Partial Public Class ExifView
                                         mv_bDrawedTree = False
                                         mv_bDrawedMain = False
                                         mv_bDrawedDetail = False
-                                        RebuildTree()
-                                        SetViewIFD(Nothing)
-                                        SetViewIFDDetail(Nothing)
+                                        CreateTreeView()
+                                        DrawMainGrid(Nothing)
+                                        DrawDetailGrid(Nothing)
 
                                     Case Else
                                         MessageBox.Message.Show(mv_TreeView, _Resources(84), "", MessageBox.eIcon.Exclamation, MessageBox.eButton.Ok, MessageBox.eButton.None, "")
@@ -325,11 +325,11 @@ Partial Public Class ExifView
                                     If t.Root Is _CurrentTiffObject Then
                                         mv_bDrawedMain = False
                                         mv_bDrawedDetail = False
-                                        SetViewIFD(_CurrentTiffObject)
-                                        SetViewIFDDetail(_CurrentTiffObject)
+                                        DrawMainGrid(_CurrentTiffObject)
+                                        DrawDetailGrid(_CurrentTiffObject)
                                     End If
 
-                                    RebuildTree()
+                                    CreateTreeView()
                                 End If
                                 t = Nothing
                             End If

@@ -74,6 +74,9 @@ Partial Public Class ExifView
     Private mv_Dirty As Boolean = False
     Private mv_Edit As Boolean = False
     Private mv_DetailGrid As ExifDetailGrid
+    ' Name der Detail-Liste (Präfix ihrer Einstellungen) und Schlüssel für die Hauptansicht in den Einstellungen
+    Private Const GAR_DETAILVIEW As String = "ExifDetailView"
+    Private Const FI_EXIFMAIN As String = "ExifMainView"
 
 #End Region
 
@@ -95,7 +98,7 @@ Partial Public Class ExifView
 
     Private Shared ReadOnly _ResourceClassName As String = ""
 
-    Private Shared _Resources As String() = InitResources()
+    Private Shared _Resources As String() = LoadResources()
 
 #End Region
 
@@ -146,8 +149,8 @@ Partial Public Class ExifView
 
                     'Context Menu holen
                     mv_ContextMenu = mv_TreeView.ContextMenuStrip
-                    mv_ContextClipboardMenu = CType(mv_ContextMenu.Items(RenraRia.Exif.ExifTranslate.ClipboardMenuKey), ToolStripMenuItem)
-                    mv_ContextClpBrdInsertMenu = CType(mv_ContextClipboardMenu.DropDownItems(RenraRia.Exif.ExifTranslate.ClpBrdInsertMenuKey), ToolStripMenuItem)
+                    mv_ContextClipboardMenu = CType(mv_ContextMenu.Items(ExifTranslateTags.ClipboardMenuKey), ToolStripMenuItem)
+                    mv_ContextClpBrdInsertMenu = CType(mv_ContextClipboardMenu.DropDownItems(ExifTranslateTags.ClpBrdInsertMenuKey), ToolStripMenuItem)
 
                     'Standard-ContextMenu entfernen
                     mv_TreeView.ContextMenuStrip = Nothing
@@ -213,7 +216,7 @@ Partial Public Class ExifView
 
         mv_Status = CType(ToolStripManager.FindToolStrip(AppFunctions.TOOLSTRIPNAME).Items("tsProgramState"), ToolStripStatusLabel)
 
-        InitialTree()
+        CreateTreeView()
 
     End Sub
 

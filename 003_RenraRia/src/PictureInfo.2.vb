@@ -32,7 +32,7 @@ Partial Public Class PictureInfo
 
     'localization
     Private Shared ReadOnly _ResourceClassName As String = ""
-    Private Shared _Resources() As String = GetResources()
+    Private Shared _Resources() As String = LocResource()
 
     ' to gain access to the grid
     Protected _AttachMouseWheelRedirector As Boolean = False
@@ -116,7 +116,7 @@ Partial Public Class PictureInfo
         _staDPIContextMenu.Items.Insert(3, New ToolStripSeparator())
         staDPI.ContextMenuStrip = _staDPIContextMenu
 
-        Dim definitions As File = AppFunctions.DefinitionFile()
+        Dim definitions As INI.File = AppFunctions.DefinitionFile()
         _ExifTranslate = New ExifTranslateTags(definitions)
 
         Dim viewFile As String = AppFunctions.PropertyPath() & ""
@@ -130,13 +130,13 @@ Partial Public Class PictureInfo
         Dim viewFile As String = CStr(state)
 
         If Not System.IO.File.Exists(viewFile) Then
-            _ViewINI = New FileBase()
+            _ViewINI = New INI.FileBase()
             _ViewINI.Create(viewFile)
             _ViewINI.Save(False)
             _ViewINI = Nothing
         End If
 
-        _ViewINI = New FileBase(viewFile)
+        _ViewINI = New INI.FileBase(viewFile)
 
         If Not _ViewINI.SectionExists("") Then
             _ViewINI.SectionAdd("", True)

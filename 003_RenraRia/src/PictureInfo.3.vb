@@ -72,7 +72,7 @@ Partial Public Class PictureInfo
         'Die Resourcen des Standortes laden
         _LocalizationBase = LocalizationBase.LanguageResource
         Dim Section As INI.Section = Nothing
-        Dim cultName As String = RenraRia.Application.Culture.Name
+        Dim cultName As String = My.Application.Culture.Name
         If _LocalizationBase IsNot Nothing Then
             Section = _LocalizationBase.LoadResourceDataSection(cultName, _ResourceClassName)
             If Section IsNot Nothing Then
@@ -97,7 +97,7 @@ Partial Public Class PictureInfo
         If _CurrentCultureName IsNot Nothing Then
             Return _CurrentCultureName
         Else
-            If RenraRia.Application.Culture.Name.StartsWith("de") Then
+            If My.Application.Culture.Name.StartsWith("de") Then
                 Return "de"
             Else
                 Return ""

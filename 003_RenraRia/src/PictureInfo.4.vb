@@ -104,8 +104,8 @@ Partial Public Class PictureInfo
                     _IPTC = Nothing
                     _FileName = _Picture.FileName
                     If Not String.IsNullOrEmpty(_FileName) Then
-                        staFileName.Text = Path.GetFileName(_FileName)
-                        staFilePath.Text = Path.GetDirectoryName(_FileName)
+                        staFileName.Text = System.IO.Path.GetFileName(_FileName)
+                        staFilePath.Text = System.IO.Path.GetDirectoryName(_FileName)
                     Else
                         staFileName.Text = ""
                         staFilePath.Text = ""
@@ -121,7 +121,7 @@ Partial Public Class PictureInfo
                     End Try
                     With value
                         staSize.Text = .Width() & "×" & .Height()
-                        SetSizeUnitTextsDelayed()
+                        showDPI()
                         _Tiff = .ExifObject
                         'XMP-Erweiterung prüfen, evt. Exif-Daten einbinden
                         If XMP.ConvertData.ImportExif AndAlso value.HasXMP AndAlso (_Tiff Is Nothing OrElse _Tiff.IDName <> "") Then
@@ -292,7 +292,7 @@ Partial Public Class PictureInfo
                         If tb IsNot Nothing Then
                             tb = Picture.FastResize(tb, New Size(160, 160))
                             If btnAFShow.Checked Then
-                                tb = ImageAFBitPoints(tb)
+                                tb = DrawAFInfoOnExif(tb)
                             End If
                         End If
                         If tb Is Nothing Then
@@ -320,7 +320,7 @@ Partial Public Class PictureInfo
                 _ExifGrid.SetExif(_Tiff)
             Else
                 If grdLeft.ReadOnly OrElse (_LeftFilter IsNot Nothing AndAlso _LeftFilter.Active) Then
-                    FillExifDataGrid(grdLeft, _Tiff, _IPTC, _FileName)
+                    ReplaceTags(grdLeft, _Tiff, _IPTC, _FileName)
                     If _LeftFilter IsNot Nothing Then
                         _LeftFilter.Filter()
                     End If
@@ -330,7 +330,7 @@ Partial Public Class PictureInfo
                 _IPTCGrid.SetIPTC(_IPTC)
             Else
                 If grdRight.ReadOnly OrElse (_RightFilter IsNot Nothing AndAlso _RightFilter.Active) Then
-                    FillExifDataGrid(grdRight, _Tiff, _IPTC, _FileName)
+                    ReplaceTags(grdRight, _Tiff, _IPTC, _FileName)
                     If _RightFilter IsNot Nothing Then
                         _RightFilter.Filter()
                     End If

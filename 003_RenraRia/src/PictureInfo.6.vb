@@ -88,10 +88,10 @@ Partial Public Class PictureInfo
 					' The handler is removed in Finally so the dialog holds no reference to this
 					' control after it closes, even if ShowDialog throws.
 					Try
-						AddHandler dialog.Result, AddressOf fgz
+						AddHandler dialog.Result, AddressOf SectionHeaderEdit_Result
 						dialog.ShowDialog(Me)
 					Finally
-						RemoveHandler dialog.Result, AddressOf fgz
+						RemoveHandler dialog.Result, AddressOf SectionHeaderEdit_Result
 					End Try
 				End Using
 				editGrid.InvalidateRow(e.RowIndex)
@@ -354,11 +354,35 @@ Partial Public Class PictureInfo
 	End Sub
 
 	Private Sub LeftGridCellPainting(sender As Object, e As System.Windows.Forms.DataGridViewCellPaintingEventArgs) Handles grdLeft.CellPainting
-		fgo(DirectCast(sender, System.Windows.Forms.DataGridView), e, _CurrentLeftRow, _MouseLeftRow, _FocusLeftGrid)
+		PaintGridCell(DirectCast(sender, System.Windows.Forms.DataGridView), e, _CurrentLeftRow, _MouseLeftRow, _FocusLeftGrid)
 	End Sub
 
 	Private Sub RightGridCellPainting(sender As Object, e As System.Windows.Forms.DataGridViewCellPaintingEventArgs) Handles grdRight.CellPainting
-		fgo(DirectCast(sender, System.Windows.Forms.DataGridView), e, _CurrentRightRow, _MouseRightRow, _FocusRightGrid)
+		PaintGridCell(DirectCast(sender, System.Windows.Forms.DataGridView), e, _CurrentRightRow, _MouseRightRow, _FocusRightGrid)
+	End Sub
+
+	' Kopfzeilen (HeaderItems) werden über die ganze Zeile in ihren Farben gezeichnet, die Zeile unter
+	' der Maus und die aktuelle Zeile des fokussierten Grids hervorgehoben; alles andere zeichnet das Grid.
+	Private Sub PaintGridCell(grid As System.Windows.Forms.DataGridView, e As System.Windows.Forms.DataGridViewCellPaintingEventArgs, currentRow As Integer, mouseRow As Integer, focus As Boolean)
+		If e.RowIndex < 0 OrElse e.ColumnIndex < 0 Then Return
+		Dim header As HeaderItems = TryCast(grid.Rows(e.RowIndex).Cells(0).Tag, HeaderItems)
+		If header IsNot Nothing Then
+			Dim rowRect As Rectangle = grid.GetRowDisplayRectangle(e.RowIndex, False)
+			Using back As New SolidBrush(header.BackColor)
+				e.Graphics.FillRectangle(back, e.CellBounds)
+			End Using
+			If e.ColumnIndex = 0 Then
+				TextRenderer.DrawText(e.Graphics, CStr(grid.Rows(e.RowIndex).Cells(0).FormattedValue), grid.Font, rowRect, header.ForeColor, TextFormatFlags.Left Or TextFormatFlags.VerticalCenter Or TextFormatFlags.EndEllipsis)
+			End If
+			e.Handled = True
+		ElseIf (_HotTracking AndAlso e.RowIndex = mouseRow) OrElse (focus AndAlso e.RowIndex = currentRow) Then
+			e.PaintBackground(e.CellBounds, False)
+			Using highlight As New SolidBrush(Color.FromArgb(64, If(e.RowIndex = mouseRow, SystemColors.HotTrack, Color.Gold)))
+				e.Graphics.FillRectangle(highlight, e.CellBounds)
+			End Using
+			e.PaintContent(e.CellBounds)
+			e.Handled = True
+		End If
 	End Sub
 
 	Private Sub GridEnter(sender As Object, e As System.EventArgs) Handles grdLeft.Enter, grdRight.Enter

@@ -134,14 +134,14 @@ Partial Public Class PictureInfo
                         For i As Integer = iBegin + iToNext To .RowCount - 1
                             If Strings.Left(CType(.Rows(i).Cells(0).Value, String), sLower.Length).ToLower =
                                sLower AndAlso
-                               fgv(CType(sender, DataGridView), i, False) Then
+                               SelectGridRow(CType(sender, DataGridView), i, False) Then
                                 Exit Sub
                             End If
                         Next
                         For i As Integer = 0 To iBegin
                             If Strings.Left(CType(.Rows(i).Cells(0).Value, String), sLower.Length).ToLower =
                                sLower AndAlso
-                               fgv(CType(sender, DataGridView), i, False) Then
+                               SelectGridRow(CType(sender, DataGridView), i, False) Then
                                 Exit Sub
                             End If
                         Next
@@ -194,10 +194,10 @@ Partial Public Class PictureInfo
                             .ResumeLayout()
                         End Try
                     ElseIf bVisible = False Then
-                        fhb(grdLeftRight)
+                        SaveViewINI(grdLeftRight)
                         If .RowCount = 0 Then Exit Sub
                         .ReadOnly = True
-                        ffw(.Rows(0).DataGridView, _Tiff, _IPTC, _FileName)
+                        ReplaceTags(.Rows(0).DataGridView, _Tiff, _IPTC, _FileName)
                     End If
                 End With
             Case tsExifMoveUp, tsIptcMoveUp
@@ -224,10 +224,10 @@ Partial Public Class PictureInfo
                 End If
                 Dim oDlg As New dlgExifVariable(_Tiff)
                 Try
-                    AddHandler oDlg.TransferVariable, AddressOf fha
+                    AddHandler oDlg.TransferVariable, AddressOf CreateHeader
                     oDlg.ShowDialog()
                 Finally
-                    RemoveHandler oDlg.TransferVariable, AddressOf fha
+                    RemoveHandler oDlg.TransferVariable, AddressOf CreateHeader
                     _ActiveGrid4Event = Nothing
                     oDlg.Dispose()
                 End Try
@@ -236,7 +236,7 @@ Partial Public Class PictureInfo
                     SplitLeft.Panel2Collapsed = True
                     btnLeftEdit.Visible = True
                     If grdLeft.ReadOnly OrElse _LeftFilter.Active Then
-                        ffw(grdLeft, _Tiff, _IPTC, _FileName)
+                        ReplaceTags(grdLeft, _Tiff, _IPTC, _FileName)
                         _LeftFilter.Filter()
                     End If
                 Else
@@ -249,7 +249,7 @@ Partial Public Class PictureInfo
                     SplitRight.Panel2Collapsed = True
                     btnRightEdit.Visible = True
                     If grdRight.ReadOnly OrElse _RightFilter.Active Then
-                        ffw(grdRight, _Tiff, _IPTC, _FileName)
+                        ReplaceTags(grdRight, _Tiff, _IPTC, _FileName)
                         _RightFilter.Filter()
                     End If
                 Else

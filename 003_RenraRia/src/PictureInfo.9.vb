@@ -149,7 +149,7 @@ Partial Public Class PictureInfo
             Case ColorButton.CheckedEventArgs.Cause.Click
                 Select Case btnAFShow.Checked
                     Case CheckedValue
-                        pbThumbnail.Image = ShowAFbutton(CType(pbThumbnail.Image, Bitmap))
+                        pbThumbnail.Image = DrawAFInfoOnExif(CType(pbThumbnail.Image, Bitmap))
                     Case False
                         'Reset Thumbnail
                         Dim ThumbImage As Bitmap = Nothing

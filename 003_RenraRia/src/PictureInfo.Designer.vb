@@ -1213,7 +1213,7 @@ Partial Class PictureInfo
         resources.ApplyResources(Me, "$this")
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.Controls.Add(TableLayoutPanel1)
-        Me.Name = "PictureInfo"
+        MyBase.Name = "PictureInfo"
         Me.HelpProvider.SetShowHelp(Me, CType(resources.GetObject("$this.ShowHelp"), Boolean))
         TableLayoutPanel1.ResumeLayout(False)
         TableLayoutPanel1.PerformLayout()

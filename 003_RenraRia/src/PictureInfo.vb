@@ -28,10 +28,10 @@ Partial Public Class PictureInfo
 			' Runs only on explicit disposal and after the designer components are gone; a
 			' finalizer pass, where disposing is False, skips it.
 			If disposing Then
-				ffs(disposing)
+				DisposeFilters(disposing)
 			End If
 		Finally
-			' In Finally, so the base disposal always runs, even when components.Dispose or ffs
+			' In Finally, so the base disposal always runs, even when components.Dispose or DisposeFilters
 			' throws.
 			MyBase.Dispose(disposing)
 		End Try
@@ -56,6 +56,22 @@ Partial Public Class PictureInfo
 	Private _Picture As RenraRia.Picture.Picture
 	Private _FileName As String
 	Private _IPTC As IPTC
+	Private _Tiff As RenraRia.Picture.Tiff
+	' Namen der Schaltflächen in den Werkzeugleisten über dem Exif- (links) und dem IPTC-Grid (rechts)
+	Private Const tsExifVariable As String = "btnLeftEdit"
+	Private Const tsExifMoveUp As String = "btnSort1"
+	Private Const tsExifMoveDn As String = "btnSort2"
+	Private Const tsExifDelIt As String = "btnSort3"
+	Private Const tsExifSec As String = "btnSort4"
+	Private Const tsExifVar As String = "btnSort5"
+	Private Const tsExifHideShow As String = "tsbExif"
+	Private Const tsIptcVariable As String = "btnRightEdit"
+	Private Const tsIptcMoveUp As String = "btnSort6"
+	Private Const tsIptcMoveDn As String = "btnSort7"
+	Private Const tsIptcDelIt As String = "btnSort8"
+	Private Const tsIptcSec As String = "btnSort9"
+	Private Const tsIptcVar As String = "btnSort10"
+	Private Const tsIptcHideShow As String = "tsbIPTC"
 	Private _ViewINI As INI.FileBase
 	Private _EscapeSequences() As EscapeSequence
 	Private _ExifPicture As Image

@@ -127,9 +127,9 @@ Namespace Global
                             Case TIFF_IFDType.ASCII, TIFF_IFDType.ASCIIZ
                                 Select Case _IfdTag.Tag
                                     Case ExifTag.ImageUniqueID
-                                        MessageBox.Message.Show(_Resources(107), _Resources(105), MessageBox.eIcon.Information, MessageBox.eButton.Ok, MessageBox.eButton.None, "")
+                                        RenraRia.MessageBox.Message.Show(_Resources(107), _Resources(105), RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
                                     Case ExifTag.Software, ExifTag.ImageHistory, ExifTag.ImageDescription, ExifTag.Copyright
-                                        MessageBox.Message.Show(_Resources(106), _Resources(105), MessageBox.eIcon.Information, MessageBox.eButton.Ok, MessageBox.eButton.None, "")
+                                        RenraRia.MessageBox.Message.Show(_Resources(106), _Resources(105), RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
                                     Case ExifTag.DateTime, ExifTag.DateTimeDigitized, ExifTag.DateTimeOriginal
                                         Dim dialog As New dlgDateTime(CType(_IfdTag.Value, String))
                                         Dim _Datetime As String
@@ -143,8 +143,8 @@ Namespace Global
                                                 If _IfdTag.Root Is _CurrentTiffObject Then
                                                     mv_bDrawedDetail = False
                                                     mv_bDrawedMain = False
-                                                    DisplayTagList(_CurrentTiffObject)
-                                                    ShowDetailData(_CurrentTiffObject)
+                                                    DrawMainGrid(_CurrentTiffObject)
+                                                    DrawDetailGrid(_CurrentTiffObject)
                                                 End If
                                         End Select
                                         dialog.Dispose()
@@ -202,8 +202,8 @@ Namespace Global
                     If _IfdTag.Root Is _CurrentTiffObject Then
                         mv_bDrawedDetail = False
                         mv_bDrawedMain = False
-                        DisplayTagList(_CurrentTiffObject)
-                        ShowDetailData(_CurrentTiffObject)
+                        DrawMainGrid(_CurrentTiffObject)
+                        DrawDetailGrid(_CurrentTiffObject)
                     End If
 
                     _IfdTag = Nothing

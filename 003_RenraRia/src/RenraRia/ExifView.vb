@@ -276,7 +276,7 @@ Namespace Global
                     Return
                 Case Else
             End Select
-            Dim tnl As TreeNode = tnc.Add(Picture.MakerNotes.ListNumberArray(DirectCast(tg.Value, Array), len, False))
+            Dim tnl As TreeNode = tnc.Add(RenraRia.Picture.MakerNotes.ListNumberArray(DirectCast(tg.Value, Array), len, False))
             tnl.ToolTipText = tnl.Text
             tnl.Text = tnl.Text.Replace(" ", "!")
             tnl = Nothing

@@ -290,7 +290,7 @@ Partial Public Class PictureInfo
 
   End Class
 
-  Private Delegate Sub jl(ByVal grid As DataGridView, ByVal rows As List(Of DataGridViewRow))
+  Private Delegate Sub SetMetaCallback(ByVal grid As DataGridView, ByVal rows As List(Of DataGridViewRow))
 
   Public Delegate Sub IsDirtyEventHandler()
 

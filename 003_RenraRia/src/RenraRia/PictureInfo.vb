@@ -49,7 +49,7 @@ Namespace Global
                     Try
                         Me.Invoke(New SetMetaCallback(AddressOf SetMeta), Grid, Rows)
                     Catch ex2 As Exception
-                        MessageBox.Message.Show(_Resources(0), Grid.Name, MessageBox.eIcon.Exclamation, MessageBox.eButton.Ok, MessageBox.eButton.None)
+                        RenraRia.MessageBox.Message.Show(_Resources(0), Grid.Name, RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None)
                     End Try
                 End Try
             End If
@@ -125,7 +125,7 @@ Namespace Global
 				If TypeOf _Picture.SourceClass Is JPEG Then
 					JPEG = _Picture.SourceClass
 					If JPEG.MarkerExists(JPEG_Marker.COM) Then
-						Dim Markers() As Picture.JPEGMarker = JPEG.Markers(JPEG_Marker.COM)
+						Dim Markers() As RenraRia.Picture.JPEGMarker = JPEG.Markers(JPEG_Marker.COM)
 						Dim Buffer As String = ""
 						Dim i As Integer
 						For i = 0 To Markers.GetUpperBound(0)
@@ -145,7 +145,7 @@ Namespace Global
 				Dim JPEG As JPEG
 				If TypeOf _Picture.SourceClass Is JPEG Then
 					JPEG = _Picture.SourceClass
-					Dim App0 As Picture.App0
+					Dim App0 As RenraRia.Picture.App0
 					App0 = JPEG.App0Read
 					If App0 IsNot Nothing Then
 						Return App0.VersionMajor & "/" & App0.VersionMinor
@@ -181,26 +181,26 @@ Namespace Global
 			If _Picture IsNot Nothing Then
 				If TypeOf _Picture.SourceClass Is JPEG Then
 					Dim JPEG As JPEG = _Picture.SourceClass
-					If JPEG.ThumbnailExists() = ThumbType.None Then
+					If JPEG.ThumbnailExists() = ThumbType.NoThumb Then
 						Return ""
 					End If
 					Try
 						Dim Thumb As ThumbType = JPEG.ThumbnailExists
-						If Thumb = ThumbType.Any Then
+						If Thumb = ThumbType.Auto Then
 							If JPEG.HasExif Then
 								Thumb = ThumbType.Exif
 							Else
-								Thumb = ThumbType.JFIF
+								Thumb = ThumbType.JPEG
 							End If
 						End If
 						Select Case Thumb
-							Case ThumbType.None
+							Case ThumbType.NoThumb
 								Return ""
 							Case ThumbType.Exif
-								Dim JPGThumb As Picture.JPEG, IFD As Picture.IFD = JPEG.ExifObject.Page(1)
+								Dim JPGThumb As RenraRia.Picture.JPEG, IFD As RenraRia.Picture.IFD = JPEG.ExifObject.Page(1)
 								If IFD.ThumbNailExists Then
 									Try
-										JPGThumb = New Picture.JPEG(IFD.ThumbNail)
+										JPGThumb = New RenraRia.Picture.JPEG(IFD.ThumbNail)
 										Return "Exif: (" & JPGThumb.SubSampling.ToString.Substring(9, 5).Replace("^", "/")
 									Finally
 										JPGThumb = Nothing
@@ -208,13 +208,13 @@ Namespace Global
 								Else
 									Return ""
 								End If
-							Case ThumbType.JFIF
-								Dim Markers() As Picture.JPEGMarker = JPEG.Markers(JPEG_Marker.APP0), App0 As Picture.App0, JPEGThumb As Picture.JPEG
+							Case ThumbType.JPEG
+								Dim Markers() As RenraRia.Picture.JPEGMarker = JPEG.Markers(JPEG_Marker.APP0), App0 As RenraRia.Picture.App0, JPEGThumb As RenraRia.Picture.JPEG
 								For Idx As Integer = 0 To Markers.GetUpperBound(0)
 									If Markers(Idx).Data.getASCIIZ(0, 0) = "JFIF" Then
-										App0 = New Picture.App0(Markers(Idx).Data)
+										App0 = New RenraRia.Picture.App0(Markers(Idx).Data)
 										Try
-											JPEGThumb = New Picture.JPEG(App0.ThumbData)
+											JPEGThumb = New RenraRia.Picture.JPEG(App0.ThumbData)
 											Return "JFIF: (" & JPEGThumb.SubSampling.ToString.Substring(9, 5).Replace("^", "/")
 										Finally
 											App0 = Nothing
@@ -225,10 +225,12 @@ Namespace Global
 								Return ""
 							Case ThumbType.MPO
 								Return "MPO (" & JPEG.GetMPOThumbnail(RenraRia.Picture.JPEG.MPOThumbnailType.Any).SubSampling.ToString.Substring(9, 5).Replace("^", "/")
+#If False Then ' ThumbType kennt die Vorschauarten EXV und EMB nicht (beide gaben nur einen leeren Text)
 							Case ThumbType.EXV
 								Return ""
 							Case ThumbType.EMB
 								Return ""
+#End If
 						End Select
 					Catch ex As Exception
 						Return "" & JPEG.ThumbnailExists.ToString

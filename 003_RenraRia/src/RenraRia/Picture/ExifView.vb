@@ -76,18 +76,18 @@ Partial Public Class ExifView
                 grid.BeginEdit(selectAll:=False)
             Case CInt(If(TypeOf grid.Rows(e.RowIndex).Cells(e.ColumnIndex) Is RenraRia.Grid.RatingCell, 1, 0))
                 grid.BeginEdit(False)
-            Case CInt(If(TypeOf grid.Rows(e.RowIndex).Cells(1).Tag Is IFDTag, 1, 0))
+            Case CInt(If(TypeOf grid.Rows(e.RowIndex).Cells(1).Tag Is RenraRia.Picture.IFDTag, 1, 0))
                 If mv_Edit = False Then Exit Sub
-                Dim ifdTag As IFDTag = DirectCast(grid.Rows(e.RowIndex).Cells(1).Tag, IFDTag)
+                Dim ifdTag As RenraRia.Picture.IFDTag = DirectCast(grid.Rows(e.RowIndex).Cells(1).Tag, RenraRia.Picture.IFDTag)
                 Select Case ifdTag.Tag
-                    Case ExifTag.DateTime, ExifTag.DateTimeOriginal, ExifTag.DateTimeDigitized
+                    Case RenraRia.Picture.ExifTag.DateTime, RenraRia.Picture.ExifTag.DateTimeOriginal, RenraRia.Picture.ExifTag.DateTimeDigitized
                         DirectCast(sender, DataGridView).BeginEdit(selectAll:=False)
                 End Select
                 ifdTag = Nothing
-            Case CInt(If(TypeOf grid.Rows(e.RowIndex).Cells(1).Tag Is IFDTag(), 1, 0))
-                Dim mvt() As IFDTag = DirectCast(grid.Rows(e.RowIndex).Cells(1).Tag, IFDTag())
+            Case CInt(If(TypeOf grid.Rows(e.RowIndex).Cells(1).Tag Is RenraRia.Picture.IFDTag(), 1, 0))
+                Dim mvt() As RenraRia.Picture.IFDTag = DirectCast(grid.Rows(e.RowIndex).Cells(1).Tag, RenraRia.Picture.IFDTag())
                 If mvt.Length = 0 Then Exit Sub
-                Dim ifdTag As IFDTag = Nothing
+                Dim ifdTag As RenraRia.Picture.IFDTag = Nothing
                 For i As Integer = 0 To mvt.GetUpperBound(0)
                     If mvt(i) Is Nothing Then Continue For
                     ifdTag = mvt(i)
@@ -95,26 +95,26 @@ Partial Public Class ExifView
                 Next
                 If ifdTag Is Nothing Then Exit Sub
                 Select Case ifdTag.Tag
-                    Case ExifTag.DateTime, ExifTag.DateTimeOriginal, ExifTag.DateTimeDigitized
+                    Case RenraRia.Picture.ExifTag.DateTime, RenraRia.Picture.ExifTag.DateTimeOriginal, RenraRia.Picture.ExifTag.DateTimeDigitized
                         If mv_Edit = False Then Exit Sub
                         DirectCast(sender, DataGridView).BeginEdit(selectAll:=False)
                         Dim td As New dlgDateTime(CStr(ifdTag.Value))
                 End Select
-            Case CInt(If(TypeOf grid.Rows(e.RowIndex).Cells(1).Tag Is IFD, 1, 0))
+            Case CInt(If(TypeOf grid.Rows(e.RowIndex).Cells(1).Tag Is RenraRia.Picture.IFD, 1, 0))
                 Dim td As New dlgDateTime(Now)
                 Select Case td.ShowDialog(mv_TreeView)
                     Case DialogResult.OK
-                        Dim oIFD As IFD = DirectCast(grid.Rows(e.RowIndex).Cells(1).Tag, IFD)
-                        oIFD.TagAdd(ExifTag.DateTimeOriginal, td.GetExifDateTime)
-                        oIFD.TagAdd(ExifTag.DateTimeDigitized, td.GetExifDateTime)
+                        Dim oIFD As RenraRia.Picture.IFD = DirectCast(grid.Rows(e.RowIndex).Cells(1).Tag, RenraRia.Picture.IFD)
+                        oIFD.TagAdd(RenraRia.Picture.ExifTag.DateTimeOriginal, td.GetExifDateTime)
+                        oIFD.TagAdd(RenraRia.Picture.ExifTag.DateTimeDigitized, td.GetExifDateTime)
                         oIFD = Nothing
                         Dirty = True
                         mv_bDrawedDetail = False
                         mv_bDrawedMain = False
                         mv_bDrawedTree = False
-                        InputTagTree(_CurrentTiffObject)
-                        DrawSubIFDGrid(_CurrentTiffObject)
-                        DrawGridAll()
+                        CreateTreeView()
+                        DrawDetailGrid(_CurrentTiffObject)
+                        DrawMainGrid(_CurrentTiffObject)
                 End Select
                 td.Dispose()
             Case CInt(If(TypeOf grid.Rows(e.RowIndex).Cells(e.ColumnIndex) Is DataGridViewTextBoxCell, 1, 0))

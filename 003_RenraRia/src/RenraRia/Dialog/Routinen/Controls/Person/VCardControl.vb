@@ -128,7 +128,7 @@ Partial Public Class VCardControl
                         Process.Start(GetLinkUri(_Value).AbsoluteUri)
                     End If
                 Catch ex As Exception
-                    MessageBox.Message.Show(ex.Message, "Fehler beim Öffnen", MessageBox.eIcon.Exclamation, MessageBox.eButton.Ok, MessageBox.eButton.None)
+                    RenraRia.MessageBox.Message.Show(ex.Message, "Fehler beim Öffnen", RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None)
                 End Try
                 c = Nothing
             End If
@@ -206,7 +206,7 @@ Partial Public Class VCardControl
                             ToolTip.SetToolTip(imgPerson, GetImageInfo(imgPerson.Image))
                             SetVCardCollection()
                         Catch ex As Exception
-                            MessageBox.Message.Show(Me, _Resources(22) & Environment.NewLine & ex.Message, _Resources(21), MessageBox.eIcon.Exclamation, MessageBox.eButton.Ok, MessageBox.eButton.None)
+                            RenraRia.MessageBox.Message.Show(Me, _Resources(22) & Environment.NewLine & ex.Message, _Resources(21), RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None)
                         End Try
                     Case DialogResult.Cancel
                     Case DialogResult.Abort
@@ -244,7 +244,7 @@ Partial Public Class VCardControl
                             ToolTip.SetToolTip(imgWorkLogo, GetImageInfo(imgWorkLogo.Image))
                             SetVCardCollection()
                         Catch ex As Exception
-                            MessageBox.Message.Show(Me, _Resources(22) & Environment.NewLine & ex.Message, _Resources(21), MessageBox.eIcon.Exclamation, MessageBox.eButton.Ok, MessageBox.eButton.None)
+                            RenraRia.MessageBox.Message.Show(Me, _Resources(22) & Environment.NewLine & ex.Message, _Resources(21), RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None)
                         End Try
                     Case DialogResult.Cancel
                     Case DialogResult.Abort
@@ -397,7 +397,7 @@ Partial Public Class VCardControl
     Private Sub btnPrivateTelAdd_Click(sender As Object, e As EventArgs) Handles btnPrivateTelAdd.Click
         If txtPrivateTel.TextLength = 0 Then Return
         If cmbPrivateTelType.SelectedIndex = -1 Then
-            MessageBox.Message.Show(Me, _Resources(25), _Resources(24), MessageBox.eIcon.Information, MessageBox.eButton.Ok, MessageBox.eButton.None)
+            RenraRia.MessageBox.Message.Show(Me, _Resources(25), _Resources(24), RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None)
             Return
         End If
         Dim _ContactInfo As New ContactInfo(txtPrivateTel.Text, False, GetPhoneTypeResourceIDbyName(CStr(cmbPrivateTelType.SelectedItem)), Destination.home,
@@ -450,7 +450,7 @@ Partial Public Class VCardControl
             End If
             Process.Start(GetLinkUri(_Value).AbsoluteUri)
         Catch ex As Exception
-            MessageBox.Message.Show(Me, ex.Message, _Resources(26), MessageBox.eIcon.Exclamation, MessageBox.eButton.Ok, MessageBox.eButton.None)
+            RenraRia.MessageBox.Message.Show(Me, ex.Message, _Resources(26), RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None)
         End Try
     End Sub
 
