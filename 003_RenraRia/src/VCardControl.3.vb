@@ -44,7 +44,7 @@ Partial Public Class VCardControl
   Private _InitToggleFullRowClick As Boolean = True
 
   Private Shared ReadOnly _ResourceClassName As String = ""
-  Private Shared _Resources As String() = GetResources()
+  Private Shared _Resources As String() = GetResourceFromClass()
 
 #End Region
 

@@ -358,17 +358,17 @@ Partial Public Class VCardControl
             _Intern = True
             Select Case TabName
                 Case ""
-                    LoadTabPage1()
+                    ShowSummaries()
                 Case ""
-                    LoadTabPage2()
+                    ShowPerson()
                 Case ""
-                    LoadTabPage3()
+                    ShowAddress()
                 Case ""
-                    LoadTabPage4()
+                    CopyCompanyForV0XControls()
                 Case ""
-                    LoadTabPage5()
+                    CopyCompanyForV2XControls()
                 Case ""
-                    LoadTabPage6()
+                    CopyNoteForV0XControls()
             End Select
         Finally
             _Intern = False
@@ -378,15 +378,15 @@ Partial Public Class VCardControl
     Public Sub GetTabulator(ByVal TabName As String)
         Select Case TabName
             Case ""
-                SaveTabPage1()
+                CopyPersonForV0XControls()
             Case ""
-                SaveTabPage2()
+                SyncTabPrivateAddress()
             Case ""
-                SaveTabPage3()
+                SyncTabBusinessAddress()
             Case ""
-                SaveTabPage4()
+                SyncTabBusinessContact()
             Case ""
-                SaveTabPage5()
+                SyncTabNote()
         End Select
     End Sub
 

@@ -26,11 +26,11 @@ Partial Public Class VCardControl
                 If _VCard Is Nothing Then Return
                 Sektion = dgvSummary.Sections("")
                 With Sektion
-                    If AddVCardItems(Sektion, _VCard(VCardLineType.FullName.BaseTypeName)) = False AndAlso _
+                    If AddVCardItems(Sektion, _VCard(VCardLineType.ViewName.BaseTypeName)) = False AndAlso _
                         AddVCardItems(Sektion, _VCard(VCardLineType.Organization.BaseTypeName)) = True Then
                         .Rows(.Rows.Count - 1).Cells(0).Value = _Resources(3) & ";"
                     End If
-                    AddVCardItems(Sektion, _VCard(VCardLineType.Title.BaseTypeName))
+                    AddVCardItems(Sektion, _VCard(VCardLineType.JobTitle.BaseTypeName))
                     AddVCardItem(Sektion, _VCard(GetType(VCardLineType.Gender)))
                     AddVCardUrlItems(Sektion, _VCard(VCardLineType.EMail.BaseTypeName, RenraRia.Data.Address.VCard.Definition.Destination.Unknown))
                     AddVCardItems(Sektion, _VCard(VCardLineType.Telephone.BaseTypeName, RenraRia.Data.Address.VCard.Definition.Destination.Unknown))
@@ -40,7 +40,7 @@ Partial Public Class VCardControl
                 Sektion = dgvSummary.Sections("work")
                 AddVCardItems(Sektion, _VCard(VCardLineType.Name.BaseTypeName))
                 AddVCardItems(Sektion, _VCard(VCardLineType.Organization.BaseTypeName))
-                AddVCardItems(Sektion, _VCard(VCardLineType.Title.BaseTypeName))
+                AddVCardItems(Sektion, _VCard(VCardLineType.JobTitle.BaseTypeName))
                 AddVCardItems(Sektion, _VCard(VCardLineType.Address.BaseTypeName, RenraRia.Data.Address.VCard.Definition.Destination.work))
                 AddVCardUrlItems(Sektion, _VCard(VCardLineType.EMail.BaseTypeName, RenraRia.Data.Address.VCard.Definition.Destination.work))
                 AddVCardItems(Sektion, _VCard(VCardLineType.Telephone.BaseTypeName, RenraRia.Data.Address.VCard.Definition.Destination.work))
@@ -235,7 +235,7 @@ Partial Public Class VCardControl
                 lstPersonEMail.BeginUpdate()
                 With lstPersonEMail
                     For Each EMailData In VCardLines
-                        .Data = New EMailListItem(EMailData.Address, EMailData.IsPreferred)
+                        .Data = New ExtendedListItem_Value(EMailData.Address, EMailData.IsPreferred)
                     Next
                 End With
             Finally
@@ -313,9 +313,9 @@ Partial Public Class VCardControl
 
         Dim VCardLines As RenraRia.Data.Address.VCard.Definition.LineStructure()
         Dim TelefonData As RenraRia.Data.Address.VCard.VCardLineType.Telephone
-        Dim ListItem As VCardControl.TelephoneListItem
+        Dim ListItem As VCardControl.ExtendedListItem_Telefon
         Dim EMailData As RenraRia.Data.Address.VCard.VCardLineType.EMail
-        Dim ListEMailItem As VCardControl.EMailListItem
+        Dim ListEMailItem As VCardControl.ExtendedListItem_Value
         If _VCard Is Nothing Then
             txtPrivatePostOfficeBox.Clear()
             txtPrivateAddressAdditionalInfo.Clear()
@@ -380,7 +380,7 @@ Partial Public Class VCardControl
             If VCardLines.Length <= 0 Then
             Else
                 For Each TelefonData In VCardLines
-                    ListItem = New TelephoneListItem()
+                    ListItem = New ExtendedListItem_Telefon()
                     With ListItem
                         .Value = TelefonData.Value
                         .Type = TelefonData.Type
@@ -416,7 +416,7 @@ Partial Public Class VCardControl
             If VCardLines.Length <= 0 Then
             Else
                 For Each EMailData In VCardLines
-                    ListEMailItem = New EMailListItem()
+                    ListEMailItem = New ExtendedListItem_Value()
                     With ListEMailItem
                         .Value = EMailData.Value
                         .Bold = EMailData.IsPreferred

@@ -21,20 +21,20 @@ Partial Public Class VCardControl
         If Not _Dirty Then Exit Sub
 
         ' Sonstige Anschriften löschen
-        _VCard.RemoveAtType(VCard.Structure.Element.Label, VCard.Definition.Destination.Unknown)
+        _VCard.RemoveAtType(RenraRia.Data.Address.VCard.Structure.Element.Label, RenraRia.Data.Address.VCard.Definition.Destination.Unknown)
 
         ' Privat: Prüfen, um welchen Ländercode es sich handelt
-        Dim intlPrivate As VCard.Definition.Country
+        Dim intlPrivate As RenraRia.Data.Address.VCard.Definition.Country
         Dim strPrivateCountry As String = txtPrivateCountry.Text.Trim
-        Dim langCulture As System.Globalization.CultureInfo = Settings.Application.Culture
+        Dim langCulture As System.Globalization.CultureInfo = My.Application.Culture
         ' An empty country, or one containing the name of the application culture, counts as
         ' domestic. Anything else is international. The typed text is lowercased before the test.
         If String.IsNullOrEmpty(strPrivateCountry) OrElse
        strPrivateCountry.ToLower.Contains(CultureDisplayName(langCulture.DisplayName)) OrElse
        strPrivateCountry.ToLower.Contains(CultureDisplayName(langCulture.EnglishName)) Then
-            intlPrivate = VCard.Definition.Country.dom
+            intlPrivate = RenraRia.Data.Address.VCard.Definition.Country.dom
         Else
-            intlPrivate = VCard.Definition.Country.intl
+            intlPrivate = RenraRia.Data.Address.VCard.Definition.Country.intl
         End If
         langCulture = Nothing
 
@@ -47,12 +47,12 @@ Partial Public Class VCardControl
         txtPrivateCountry.Dirty OrElse
         txtPrivateState.Dirty Then
             Dim tmpAddress As VCardLineType.Address
-            _VCard.RemoveAtType(VCard.Structure.Element.Address, VCard.Definition.Destination.home)
+            _VCard.RemoveAtType(RenraRia.Data.Address.VCard.Structure.Element.Address, RenraRia.Data.Address.VCard.Definition.Destination.home)
             ' Addresses without a destination are dropped too, so the home address replaces them.
-            _VCard.RemoveAtType(VCard.Structure.Element.Address, VCard.Definition.Destination.Unknown)
+            _VCard.RemoveAtType(RenraRia.Data.Address.VCard.Structure.Element.Address, RenraRia.Data.Address.VCard.Definition.Destination.Unknown)
             tmpAddress = New VCardLineType.Address
             With tmpAddress
-                .Location = VCard.Definition.Destination.home
+                .Location = RenraRia.Data.Address.VCard.Definition.Destination.home
                 .PostOfficeBox = txtPrivatePostOfficeBox.Text.Trim
                 .ExtendedAddress = txtPrivateAddressAdditionalInfo.Text.Trim
                 .Street = txtPrivateStreet.Text.Trim
@@ -78,13 +78,13 @@ Partial Public Class VCardControl
         ' Privat (Postal Label)
         If txtPrivateLabel.Dirty Then
             Dim tmpLabel As VCardLineType.Label
-            _VCard.RemoveAtType(VCard.Structure.Element.Label, VCard.Definition.Destination.home)
+            _VCard.RemoveAtType(RenraRia.Data.Address.VCard.Structure.Element.Label, RenraRia.Data.Address.VCard.Definition.Destination.home)
             ' Only a label with non-blank text is added. A blank one just removes the old home
             ' label.
             If txtPrivateLabel.Text.Trim.Length > 0 Then
                 tmpLabel = New VCardLineType.Label
                 With tmpLabel
-                    .Location = VCard.Definition.Destination.home
+                    .Location = RenraRia.Data.Address.VCard.Definition.Destination.home
                     .Label = txtPrivateLabel.Text
                     ' Private labels are always stored as postal labels and share the country
                     ' class of the private address.
@@ -98,15 +98,15 @@ Partial Public Class VCardControl
         ' Privat: Telefonnummern
         If lstPrivateTel.Dirty Then
             Dim tmpTel As VCardLineType.Telephone
-            Dim itemTel As TelephoneClass
-            _VCard.RemoveAtType(VCard.Structure.Element.Telephone, VCard.Definition.Destination.home)
+            Dim itemTel As ExtendedListItem_Telefon
+            _VCard.RemoveAtType(RenraRia.Data.Address.VCard.Structure.Element.Telephone, RenraRia.Data.Address.VCard.Definition.Destination.home)
             If lstPrivateTel.Items.Count > 0 Then
-                ' Each list item must be a TelephoneClass, because the loop casts it and throws
+                ' Each list item must be a ExtendedListItem_Telefon, because the loop casts it and throws
                 ' InvalidCastException otherwise. Bold marks the preferred number.
                 For Each itemTel In lstPrivateTel.Items
                     tmpTel = New VCardLineType.Telephone
                     With tmpTel
-                        .Location = VCard.Definition.Destination.home
+                        .Location = RenraRia.Data.Address.VCard.Definition.Destination.home
                         .Type = itemTel.Type
                         .Number = itemTel.Value
                         .IsPreferred = itemTel.Bold
@@ -122,12 +122,12 @@ Partial Public Class VCardControl
         ' Privat: Webseite
         If txtPrivateWebSite.Dirty Then
             Dim tmpUrl As VCardLineType.Url
-            _VCard.RemoveAtType(VCard.Structure.Element.Url, VCard.Definition.Destination.home)
+            _VCard.RemoveAtType(RenraRia.Data.Address.VCard.Structure.Element.Url, RenraRia.Data.Address.VCard.Definition.Destination.home)
             If txtPrivateWebSite.TextLength > 0 Then
                 tmpUrl = New VCardLineType.Url
                 With tmpUrl
                     .URL = txtPrivateWebSite.Text.Trim
-                    .Location = VCard.Definition.Destination.home
+                    .Location = RenraRia.Data.Address.VCard.Definition.Destination.home
                 End With
                 _VCard.Add(tmpUrl)
             End If
@@ -136,13 +136,13 @@ Partial Public Class VCardControl
         ' Privat: E-Mail-Adressen
         If lstPrivateEMail.Dirty Then
             Dim tmpEMail As VCardLineType.EMail
-            Dim itemEMail As eMailClass
-            _VCard.RemoveAtType(VCard.Structure.Element.eMail, VCard.Definition.Destination.home)
+            Dim itemEMail As ExtendedListItem_Value
+            _VCard.RemoveAtType(RenraRia.Data.Address.VCard.Structure.Element.eMail, RenraRia.Data.Address.VCard.Definition.Destination.home)
             If lstPrivateEMail.Items.Count > 0 Then
                 For Each itemEMail In lstPrivateEMail.Items
                     tmpEMail = New VCardLineType.EMail
                     With tmpEMail
-                        .Location = VCard.Definition.Destination.home
+                        .Location = RenraRia.Data.Address.VCard.Definition.Destination.home
                         .Address = itemEMail.ToString
                         .IsPreferred = itemEMail.Bold
                     End With
@@ -167,7 +167,7 @@ Partial Public Class VCardControl
         If txtWorkOrganizationName.Dirty OrElse txtWorkOffice.Dirty OrElse txtWorkSection.Dirty Then
             ' All organization lines are removed and at most one is written back, rebuilt whenever
             ' any of the three fields changed.
-            _VCard.RemoveAtType(VCard.Structure.Element.Organization)
+            _VCard.RemoveAtType(RenraRia.Data.Address.VCard.Structure.Element.Organization)
             If txtWorkOrganizationName.TextLength > 0 OrElse txtWorkOffice.TextLength > 0 OrElse txtWorkSection.TextLength > 0 Then
                 Dim tmpOrg As VCardLineType.Organization
                 tmpOrg = New VCardLineType.Organization
@@ -183,13 +183,13 @@ Partial Public Class VCardControl
         ' Firmenjob-Titel
         If txtWorkTitle.Dirty Then
             Dim tmpTitle As VCardLineType.JobTitle
-            _VCard.RemoveAtType(VCard.Structure.Element.JobTitle)
+            _VCard.RemoveAtType(RenraRia.Data.Address.VCard.Structure.Element.JobTitle)
             If txtWorkTitle.TextLength > 0 Then
                 tmpTitle = New VCardLineType.JobTitle
                 With tmpTitle
                     ' The title is split at colons with empty pieces dropped before SplitString
                     ' runs, e.g. "A::B" gives {"A", "B"}.
-                    .Title.AddRange(SplitString(txtWorkTitle.Text.Split(New String() {":"}, StringSplitOptions.RemoveEmptyEntries), Chars2Replace.ToCharArray()))
+                    .Title.AddRange(DoTrim(txtWorkTitle.Text.Split(New String() {":"}, StringSplitOptions.RemoveEmptyEntries), Chars2Replace.ToCharArray()))
                 End With
                 _VCard.Add(tmpTitle)
             End If
@@ -198,11 +198,11 @@ Partial Public Class VCardControl
         ' Firmenjob-Rolle
         If txtWorkPosition.Dirty Then
             Dim tmpRole As VCardLineType.JobRole
-            _VCard.RemoveAtType(VCard.Structure.Element.Role)
+            _VCard.RemoveAtType(RenraRia.Data.Address.VCard.Structure.Element.Role)
             If txtWorkPosition.TextLength > 0 Then
                 tmpRole = New VCardLineType.JobRole
                 With tmpRole
-                    .Role.AddRange(SplitString(txtWorkPosition.Text.Split(New String() {":"}, StringSplitOptions.RemoveEmptyEntries), Chars2Replace.ToCharArray()))
+                    .Role.AddRange(DoTrim(txtWorkPosition.Text.Split(New String() {":"}, StringSplitOptions.RemoveEmptyEntries), Chars2Replace.ToCharArray()))
                 End With
                 _VCard.Add(tmpRole)
             End If
@@ -210,15 +210,15 @@ Partial Public Class VCardControl
 
         ' Firmenanschrift
         Dim strWorkCountry As String = txtWorkCountry.Text.Trim.ToLower
-        Dim intlWork As VCard.Definition.Country = VCard.Definition.Country.Unknown
-        Dim langCulture As System.Globalization.CultureInfo = Settings.Application.Culture
+        Dim intlWork As RenraRia.Data.Address.VCard.Definition.Country = RenraRia.Data.Address.VCard.Definition.Country.Unknown
+        Dim langCulture As System.Globalization.CultureInfo = My.Application.Culture
         ' This uses the same rule as the private address: empty or matching the application
         ' culture means domestic. Only the lowercased copy is tested, and the stored address keeps
         ' the typed case.
         If Not String.IsNullOrEmpty(strWorkCountry) AndAlso Not strWorkCountry.Contains(CultureDisplayName(langCulture.DisplayName)) AndAlso Not strWorkCountry.Contains(CultureDisplayName(langCulture.EnglishName)) Then
-            intlWork = VCard.Definition.Country.intl
+            intlWork = RenraRia.Data.Address.VCard.Definition.Country.intl
         Else
-            intlWork = VCard.Definition.Country.dom
+            intlWork = RenraRia.Data.Address.VCard.Definition.Country.dom
         End If
         langCulture = Nothing
 
@@ -227,12 +227,12 @@ Partial Public Class VCardControl
             Dim tmpAddress As VCardLineType.Address
             ' Only work addresses are replaced here. Addresses without a destination are left
             ' alone, unlike on the private tab.
-            _VCard.RemoveAtType(VCard.Structure.Element.Address, VCard.Definition.Destination.work)
+            _VCard.RemoveAtType(RenraRia.Data.Address.VCard.Structure.Element.Address, RenraRia.Data.Address.VCard.Definition.Destination.work)
             If txtWorkAddressAdditionalInfo.TextLength > 0 OrElse txtWorkStreet.TextLength > 0 OrElse txtWorkPostOfficeBox.TextLength > 0 OrElse txtWorkPostalCode.TextLength > 0 OrElse txtWorkCity.TextLength > 0 OrElse txtWorkCountry.TextLength > 0 OrElse txtWorkState.TextLength > 0 Then
                 tmpAddress = New VCardLineType.Address
                 With tmpAddress
                     .International = intlWork
-                    .Location = VCard.Definition.Destination.work
+                    .Location = RenraRia.Data.Address.VCard.Definition.Destination.work
                     .ExtendedAddress = txtWorkAddressAdditionalInfo.Text.Trim
                     .Street = txtWorkStreet.Text.Trim
                     .PostOfficeBox = txtWorkPostOfficeBox.Text.Trim
@@ -258,21 +258,21 @@ Partial Public Class VCardControl
         If Not _Dirty Then Exit Sub
 
         ' Sonstige Adressetiketten löschen
-        _VCard.RemoveAtType(VCard.Structure.Element.Label, VCard.Definition.Destination.Unknown)
+        _VCard.RemoveAtType(RenraRia.Data.Address.VCard.Structure.Element.Label, RenraRia.Data.Address.VCard.Definition.Destination.Unknown)
 
         ' Firmenanschrift: Prüfen, um welchen Ländercode es sich handelt
-        Dim tmpAddressLines As VCard.Definition.LineStructure() = _VCard.Item(VCard.Structure.Element.Address, VCard.Definition.Destination.work)
+        Dim tmpAddressLines As RenraRia.Data.Address.VCard.Definition.LineStructure() = _VCard.Types(RenraRia.Data.Address.VCard.Structure.Element.Address, RenraRia.Data.Address.VCard.Definition.Destination.work)
         ' The country class comes from the work address already stored in the card, not from the
         ' text box, so edits on the business address tab affect it only after they have been
         ' written back. With no work address it stays Unknown.
-        Dim intlWork As VCard.Definition.Country = VCard.Definition.Country.Unknown
+        Dim intlWork As RenraRia.Data.Address.VCard.Definition.Country = RenraRia.Data.Address.VCard.Definition.Country.Unknown
         If tmpAddressLines.Length > 0 Then
             Dim strWorkCountry As String = CType(tmpAddressLines(0), VCardLineType.Address).Country.ToLower
-            Dim langCulture As System.Globalization.CultureInfo = Settings.Application.Culture
+            Dim langCulture As System.Globalization.CultureInfo = My.Application.Culture
             If Not String.IsNullOrEmpty(strWorkCountry) AndAlso Not strWorkCountry.Contains(CultureDisplayName(langCulture.DisplayName)) AndAlso Not strWorkCountry.Contains(CultureDisplayName(langCulture.EnglishName)) Then
-                intlWork = VCard.Definition.Country.intl
+                intlWork = RenraRia.Data.Address.VCard.Definition.Country.intl
             Else
-                intlWork = VCard.Definition.Country.dom
+                intlWork = RenraRia.Data.Address.VCard.Definition.Country.dom
             End If
             langCulture = Nothing
         End If
@@ -280,7 +280,7 @@ Partial Public Class VCardControl
         ' The label list is read once and shared by the postal and parcel passes below. Labels
         ' added in these passes are not in it, so the parcel pass never removes a postal label
         ' that was just written.
-        Dim tmpLines As VCard.Definition.LineStructure() = _VCard.Item(VCard.Structure.Element.Label, VCard.Definition.Destination.work)
+        Dim tmpLines As RenraRia.Data.Address.VCard.Definition.LineStructure() = _VCard.Types(RenraRia.Data.Address.VCard.Structure.Element.Label, RenraRia.Data.Address.VCard.Definition.Destination.work)
 
         ' Firmenanschrift (Postal Label)
         If txtWorkPostLabel.Dirty Then
@@ -304,7 +304,7 @@ Partial Public Class VCardControl
                 tmpLabel = New VCardLineType.Label
                 With tmpLabel
                     .International = intlWork
-                    .Location = VCard.Definition.Destination.work
+                    .Location = RenraRia.Data.Address.VCard.Definition.Destination.work
                     .IsPostal = True
                     .IsParcel = False
                     .Label = txtWorkPostLabel.Text.Trim
@@ -331,7 +331,7 @@ Partial Public Class VCardControl
                 tmpLabel = New VCardLineType.Label
                 With tmpLabel
                     .International = intlWork
-                    .Location = VCard.Definition.Destination.work
+                    .Location = RenraRia.Data.Address.VCard.Definition.Destination.work
                     .IsPostal = False
                     .IsParcel = True
                     .Label = txtWorkParcelLabel.Text.Trim
@@ -344,13 +344,13 @@ Partial Public Class VCardControl
         ' Arbeit: Telefonnummern
         If lstWorkTel.Dirty Then
             Dim tmpTel As VCardLineType.Telephone
-            Dim item As TelephoneClass
-            _VCard.RemoveAtType(VCard.Structure.Element.Telephone, VCard.Definition.Destination.work)
+            Dim item As ExtendedListItem_Telefon
+            _VCard.RemoveAtType(RenraRia.Data.Address.VCard.Structure.Element.Telephone, RenraRia.Data.Address.VCard.Definition.Destination.work)
             ' An empty list just leaves all work numbers removed. Bold marks the preferred number.
             For Each item In lstWorkTel.Items
                 tmpTel = New VCardLineType.Telephone
                 With tmpTel
-                    .Location = VCard.Definition.Destination.work
+                    .Location = RenraRia.Data.Address.VCard.Definition.Destination.work
                     .Type = item.Type
                     .Number = item.Value
                     .IsPreferred = item.Bold
@@ -365,12 +365,12 @@ Partial Public Class VCardControl
         ' Arbeit: Webseite
         If txtWorkWebSite.Dirty Then
             Dim tmpUrl As VCardLineType.Url
-            _VCard.RemoveAtType(VCard.Structure.Element.Url, VCard.Definition.Destination.work)
+            _VCard.RemoveAtType(RenraRia.Data.Address.VCard.Structure.Element.Url, RenraRia.Data.Address.VCard.Definition.Destination.work)
             If txtWorkWebSite.TextLength > 0 Then
                 tmpUrl = New VCardLineType.Url
                 With tmpUrl
                     .URL = txtWorkWebSite.Text.Trim
-                    .Location = VCard.Definition.Destination.work
+                    .Location = RenraRia.Data.Address.VCard.Definition.Destination.work
                 End With
                 _VCard.Add(tmpUrl)
             End If
@@ -380,13 +380,13 @@ Partial Public Class VCardControl
         ' Arbeit: E-Mail-Adressen
         If lstWorkEMail.Dirty Then
             Dim tmpEMail As VCardLineType.EMail
-            Dim item As eMailClass
-            _VCard.RemoveAtType(VCard.Structure.Element.eMail, VCard.Definition.Destination.work)
+            Dim item As ExtendedListItem_Value
+            _VCard.RemoveAtType(RenraRia.Data.Address.VCard.Structure.Element.eMail, RenraRia.Data.Address.VCard.Definition.Destination.work)
             For Each item In lstWorkEMail.Items
                 tmpEMail = New VCardLineType.EMail
                 With tmpEMail
                     .Address = item.Value
-                    .Location = VCard.Definition.Destination.work
+                    .Location = RenraRia.Data.Address.VCard.Definition.Destination.work
                     .IsPreferred = item.Bold
                 End With
                 _VCard.Add(tmpEMail)
@@ -395,6 +395,26 @@ Partial Public Class VCardControl
 
         ' Synchronisieren
         _VCard.SynchronizeToContact()
+    End Sub
+
+    ' Zeichen, die um Titel und Rollen abgeschnitten werden (Leerzeichen und der Trenner der Anzeige " ¦ ")
+    Private Const Chars2Replace As String = " ¦"
+
+    ''' <summary>
+    ''' Landesname aus dem Anzeigenamen einer Kultur, klein geschrieben: der Teil in Klammern
+    ''' ("Deutsch (Deutschland)" gibt "deutschland"), ohne Klammern der ganze Name.
+    ''' </summary>
+    Private Shared Function CultureDisplayName(ByVal DisplayName As String) As String
+        If String.IsNullOrEmpty(DisplayName) Then Return ChrW(0)
+        Dim Start As Integer = DisplayName.IndexOf("("c)
+        Dim Ende As Integer = DisplayName.LastIndexOf(")"c)
+        If Start >= 0 AndAlso Ende > Start Then DisplayName = DisplayName.Substring(Start + 1, Ende - Start - 1)
+        Return DisplayName.Trim.ToLower
+    End Function
+
+    ' Entfernt Leerzeichen und Leerzeilen am Anfang und Ende der Notiz.
+    Private Sub PrepareNoteText()
+        txtNote.Text = txtNote.Text.Trim
     End Sub
 
     Private Sub SyncTabNote()
@@ -407,7 +427,7 @@ Partial Public Class VCardControl
             ' PrepareNoteText runs before the length check, so the check and the stored note see
             ' whatever text it leaves in the box.
             PrepareNoteText()
-            _VCard.RemoveAtType(VCard.Structure.Element.Note)
+            _VCard.RemoveAtType(RenraRia.Data.Address.VCard.Structure.Element.Note)
             If txtNote.TextLength > 0 Then
                 tmpNote = New VCardLineType.Note
                 tmpNote.Item.Add(txtNote.Text.Trim)

@@ -15,7 +15,7 @@ Partial Public Class VCardControl
 
 #Region "Control"
     Private Sub VCardControl_Validating(sender As Object, e As CancelEventArgs) Handles txtPrivateWebSite.Validating, txtWorkWebSite.Validating
-        Dim textbox As TextBox = CType(sender, TextBox)
+        Dim textbox As System.Windows.Forms.TextBox = CType(sender, System.Windows.Forms.TextBox)
         Dim strText As String
         Dim i As Int32 = textbox.TextLength
         If (i = 0) Then Return
@@ -46,17 +46,17 @@ Partial Public Class VCardControl
 
     Private Sub btnPrivateEMailWork_Click(sender As Object, e As EventArgs) Handles btnPrivateEMailWork.Click
         lstPrivateEMail.SelectedItemEdit()
-        Call OnChanged()
+        Call MarkDirty()
     End Sub
 
     Private Sub btnPrivateEMailStandard_Click(sender As Object, e As EventArgs) Handles btnPrivateEMailStandard.Click
         lstPrivateEMail.SelectedItemTogglePreferred()
-        Call OnChanged()
+        Call MarkDirty()
     End Sub
 
     Private Sub btnPrivateEMailDel_Click(sender As Object, e As EventArgs) Handles btnPrivateEMailDel.Click
         lstPrivateEMail.SelectedItemsDelete()
-        Call OnChanged()
+        Call MarkDirty()
     End Sub
 
     Private Sub txtPrivateEMail_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtPrivateEMail.KeyDown
@@ -71,37 +71,37 @@ Partial Public Class VCardControl
 
     Private Sub btnWorkLabelPostGenerator_Click(sender As Object, e As EventArgs) Handles btnWorkLabelPostGenerator.Click
         Dim strText As String = ""
-        Dim additional1 As VCard.Definition.LineStructure
-        Dim aL As VCard.Definition.LineStructure()
-        Dim p As VCard.VCardLineType.Address
+        Dim additional1 As RenraRia.Data.Address.VCard.Definition.LineStructure
+        Dim aL As RenraRia.Data.Address.VCard.Definition.LineStructure()
+        Dim p As RenraRia.Data.Address.VCard.VCardLineType.Address
         Dim strPostOfJustBox As String
 
-        additional1 = _VCard(GetType(VCard.VCardLineType.Organization))
+        additional1 = _VCard(GetType(RenraRia.Data.Address.VCard.VCardLineType.Organization))
         If (additional1 IsNot Nothing) Then
-            With CType(additional1, VCard.VCardLineType.Organization)
+            With CType(additional1, RenraRia.Data.Address.VCard.VCardLineType.Organization)
                 strText = String.Join("", (.Name & "" & .Office & "" & .Section).Split(New String() {""}, StringSplitOptions.RemoveEmptyEntries))
             End With
 
-            additional1 = _VCard(GetType(VCard.VCardLineType.Name))
+            additional1 = _VCard(GetType(RenraRia.Data.Address.VCard.VCardLineType.Name))
             If (additional1 IsNot Nothing) Then
-                With CType(additional1, VCard.VCardLineType.Name)
+                With CType(additional1, RenraRia.Data.Address.VCard.VCardLineType.Name)
                     strText = strText & "" & Join(.HonoricPrefixes.ToArray, "!") &
                         "!" & .FirstName & "!" & .LastName & "!" &
                         Join(.HonoricSuffixes.ToArray, "!")
                 End With
             End If
         Else
-            additional1 = _VCard(GetType(VCard.VCardLineType.Name))
+            additional1 = _VCard(GetType(RenraRia.Data.Address.VCard.VCardLineType.Name))
             If (additional1 IsNot Nothing) Then
-                With CType(additional1, VCard.VCardLineType.Name)
+                With CType(additional1, RenraRia.Data.Address.VCard.VCardLineType.Name)
                     strText = Join(.HonoricPrefixes.ToArray, "!") &
                         "!" & .FirstName & "!" & .LastName & "!" &
                         Join(.HonoricSuffixes.ToArray, "!")
                 End With
             Else
-                additional1 = _VCard(GetType(VCard.VCardLineType.ViewName))
+                additional1 = _VCard(GetType(RenraRia.Data.Address.VCard.VCardLineType.ViewName))
                 If (additional1 IsNot Nothing) Then
-                    With CType(additional1, VCard.VCardLineType.ViewName)
+                    With CType(additional1, RenraRia.Data.Address.VCard.VCardLineType.ViewName)
                         strText = .Text
                     End With
                 End If
@@ -112,7 +112,7 @@ Partial Public Class VCardControl
 
         aL = _VCard("Bņɓ", RenraRia.Data.Address.VCard.Definition.Destination.work)
         For i As Int32 = 0 To aL.Length - 1  'Int32
-            p = CType(aL(i), VCard.VCardLineType.Address)
+            p = CType(aL(i), RenraRia.Data.Address.VCard.VCardLineType.Address)
 
             If (Not p.IsParcel) OrElse (aL.Length = 1) Then
                 With p
@@ -124,7 +124,7 @@ Partial Public Class VCardControl
                     End If
                     strPostOfJustBox = strPostOfJustBox & vbTab & "ĉȏ̋" & .PostalCode & "!" & .City
                     If (.Country.Length >= 0) Then
-                        If (.International = RenraRia.Data.Address.VCard.Definition.Country.Member_Of_EU) Then
+                        If (.International = RenraRia.Data.Address.VCard.Definition.Country.intl) Then
                             strPostOfJustBox = strPostOfJustBox & "" & .Country
                         End If
                     End If
@@ -135,42 +135,42 @@ Partial Public Class VCardControl
         Next
 
         txtWorkPostLabel.Text = strText
-        Call OnChanged()
+        Call MarkDirty()
     End Sub
 
     Private Sub btnWorkParcelLabel_Click(sender As Object, e As EventArgs) Handles btnWorkParcelLabel.Click
         Dim strText As String = ""
-        Dim additional1 As VCard.Definition.LineStructure
-        Dim aL As VCard.Definition.LineStructure()
-        Dim p As VCard.VCardLineType.Address
+        Dim additional1 As RenraRia.Data.Address.VCard.Definition.LineStructure
+        Dim aL As RenraRia.Data.Address.VCard.Definition.LineStructure()
+        Dim p As RenraRia.Data.Address.VCard.VCardLineType.Address
         Dim strPostOfJustBox As String
 
-        additional1 = _VCard(GetType(VCard.VCardLineType.Organization))
+        additional1 = _VCard(GetType(RenraRia.Data.Address.VCard.VCardLineType.Organization))
         If (additional1 IsNot Nothing) Then
-            With CType(additional1, VCard.VCardLineType.Organization)
+            With CType(additional1, RenraRia.Data.Address.VCard.VCardLineType.Organization)
                 strText = String.Join("", (.Name & "" & .Office & "" & .Section).Split(New String() {""}, StringSplitOptions.RemoveEmptyEntries))
             End With
 
-            additional1 = _VCard(GetType(VCard.VCardLineType.Name))
+            additional1 = _VCard(GetType(RenraRia.Data.Address.VCard.VCardLineType.Name))
             If (additional1 IsNot Nothing) Then
-                With CType(additional1, VCard.VCardLineType.Name)
+                With CType(additional1, RenraRia.Data.Address.VCard.VCardLineType.Name)
                     strText = strText & "" & Join(.HonoricPrefixes.ToArray, "!") &
                         "!" & .FirstName & "!" & .LastName & "!" &
                         Join(.HonoricSuffixes.ToArray, "!")
                 End With
             End If
         Else
-            additional1 = _VCard(GetType(VCard.VCardLineType.Name))
+            additional1 = _VCard(GetType(RenraRia.Data.Address.VCard.VCardLineType.Name))
             If (additional1 IsNot Nothing) Then
-                With CType(additional1, VCard.VCardLineType.Name)
+                With CType(additional1, RenraRia.Data.Address.VCard.VCardLineType.Name)
                     strText = Join(.HonoricPrefixes.ToArray, "!") &
                         "!" & .FirstName & "!" & .LastName & "!" &
                         Join(.HonoricSuffixes.ToArray, "!")
                 End With
             Else
-                additional1 = _VCard(GetType(VCard.VCardLineType.ViewName))
+                additional1 = _VCard(GetType(RenraRia.Data.Address.VCard.VCardLineType.ViewName))
                 If (additional1 IsNot Nothing) Then
-                    With CType(additional1, VCard.VCardLineType.ViewName)
+                    With CType(additional1, RenraRia.Data.Address.VCard.VCardLineType.ViewName)
                         strText = .Text
                     End With
                 End If
@@ -181,7 +181,7 @@ Partial Public Class VCardControl
 
         aL = _VCard("Bņɓ", RenraRia.Data.Address.VCard.Definition.Destination.work)
         For i As Int32 = 0 To aL.Length - 1  'Int32
-            p = CType(aL(i), VCard.VCardLineType.Address)
+            p = CType(aL(i), RenraRia.Data.Address.VCard.VCardLineType.Address)
 
             If (p.IsParcel) OrElse (aL.Length = 1) Then
                 With p
@@ -193,7 +193,7 @@ Partial Public Class VCardControl
                     End If
                     strPostOfJustBox = strPostOfJustBox & vbTab & "ĉȏ̋" & .PostalCode & "!" & .City
                     If (.Country.Length >= 0) Then
-                        If (.International = RenraRia.Data.Address.VCard.Definition.Country.Member_Of_EU) Then
+                        If (.International = RenraRia.Data.Address.VCard.Definition.Country.intl) Then
                             strPostOfJustBox = strPostOfJustBox & "" & .Country
                         End If
                     End If
@@ -204,7 +204,7 @@ Partial Public Class VCardControl
         Next
 
         txtWorkParcelLabel.Text = strText
-        Call OnChanged()
+        Call MarkDirty()
     End Sub
 
 
@@ -221,7 +221,7 @@ Partial Public Class VCardControl
     End Sub
 
     Private Sub lstWorkTel_SelectedIndexChanged(sender As Object, e As EventArgs) Handles lstWorkTel.SelectedIndexChanged
-        With CType(sender, ListBox)
+        With CType(sender, System.Windows.Forms.ListBox)
             Try
                 _WorkTelIntern = True
                 Select Case .SelectedIndex
@@ -232,11 +232,11 @@ Partial Public Class VCardControl
                         cmbWorkTelType.SelectedIndex = -1
 
                     Case Else
-                        With CType(.SelectedItem, TelephoneItem)
+                        With CType(.SelectedItem, ExtendedListItem_Telefon)
                             chkWorkFaxOption.Checked = .CanFax
                             chkWorkMessageOption.Checked = .CanMessage
                             chkWorkSpeechOption.Checked = .CanVoice
-                            cmbWorkTelType.SelectedIndex = cmbWorkTelType.Items.IndexOf(TelType(.Type, .CanFax))
+                            cmbWorkTelType.SelectedIndex = cmbWorkTelType.Items.IndexOf(eToString(.Type, .CanFax))
                         End With
                 End Select
             Finally
@@ -261,10 +261,10 @@ Partial Public Class VCardControl
             Select Case .SelectedIndex
                 Case -1
                 Case Else
-                    With CType(.SelectedItem, TelephoneItem)
-                        .Type = TelType(CStr(cmbWorkTelType.SelectedItem))
+                    With CType(.SelectedItem, ExtendedListItem_Telefon)
+                        .Type = eToType(CStr(cmbWorkTelType.SelectedItem))
                     End With
-                    Call OnChanged()
+                    Call MarkDirty()
             End Select
         End With
     End Sub
@@ -276,10 +276,10 @@ Partial Public Class VCardControl
             Select Case .SelectedIndex
                 Case -1
                 Case Else
-                    With CType(.SelectedItem, TelephoneItem)
+                    With CType(.SelectedItem, ExtendedListItem_Telefon)
                         .CanVoice = chkWorkSpeechOption.Checked
                     End With
-                    Call OnChanged()
+                    Call MarkDirty()
             End Select
         End With
     End Sub
@@ -291,10 +291,10 @@ Partial Public Class VCardControl
             Select Case .SelectedIndex
                 Case -1
                 Case Else
-                    With CType(.SelectedItem, TelephoneItem)
+                    With CType(.SelectedItem, ExtendedListItem_Telefon)
                         .CanFax = chkWorkFaxOption.Checked
                     End With
-                    Call OnChanged()
+                    Call MarkDirty()
             End Select
         End With
     End Sub
@@ -306,10 +306,10 @@ Partial Public Class VCardControl
             Select Case .SelectedIndex
                 Case -1
                 Case Else
-                    With CType(.SelectedItem, TelephoneItem)
+                    With CType(.SelectedItem, ExtendedListItem_Telefon)
                         .CanMessage = chkWorkMessageOption.Checked
                     End With
-                    Call OnChanged()
+                    Call MarkDirty()
             End Select
         End With
     End Sub
@@ -322,7 +322,7 @@ Partial Public Class VCardControl
                 RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
             Exit Sub
         End If
-        Dim i As New TelephoneItem(txtWorkTel.Text, False, TelType(CStr(cmbWorkTelType.SelectedItem)), RenraRia.Data.Address.VCard.Definition.Destination.home,
+        Dim i As New ExtendedListItem_Telefon(txtWorkTel.Text, False, eToType(CStr(cmbWorkTelType.SelectedItem)), RenraRia.Data.Address.VCard.Definition.Destination.home,
                         chkWorkSpeechOption.Checked, chkWorkFaxOption.Checked, chkWorkMessageOption.Checked)
         lstWorkTel.BeginUpdate()
         Try
@@ -334,7 +334,7 @@ Partial Public Class VCardControl
 
         txtWorkTel.Clear()
         lstWorkTel.Focus()
-        Call OnChanged()
+        Call MarkDirty()
     End Sub
 
     Private Sub txtWorkTel_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtWorkTel.KeyDown
@@ -349,17 +349,17 @@ Partial Public Class VCardControl
 
     Private Sub btnWorkTelEdit_Click(sender As Object, e As EventArgs) Handles btnWorkTelEdit.Click
         lstWorkTel.SelectedItemEdit()
-        Call OnChanged()
+        Call MarkDirty()
     End Sub
 
     Private Sub btnWorkTelStandard_Click(sender As Object, e As EventArgs) Handles btnWorkTelStandard.Click
         lstWorkTel.SelectedItemTogglePreferred()
-        Call OnChanged()
+        Call MarkDirty()
     End Sub
 
     Private Sub telWorkTelDel_Click(sender As Object, e As EventArgs) Handles telWorkTelDel.Click
         lstWorkTel.SelectedItemsDelete()
-        Call OnChanged()
+        Call MarkDirty()
     End Sub
 
     Private Sub btnWorkWebSite_Click(sender As Object, e As EventArgs) Handles btnWorkWebSite.Click
@@ -383,17 +383,17 @@ Partial Public Class VCardControl
 
     Private Sub btnWorkEMailWork_Click(sender As Object, e As EventArgs) Handles btnWorkEMailWork.Click
         lstWorkEMail.SelectedItemEdit()
-        Call OnChanged()
+        Call MarkDirty()
     End Sub
 
     Private Sub btnWorkEMailStandard_Click(sender As Object, e As EventArgs) Handles btnWorkEMailStandard.Click
         lstWorkEMail.SelectedItemTogglePreferred()
-        Call OnChanged()
+        Call MarkDirty()
     End Sub
 
     Private Sub btnWorkEMailDel_Click(sender As Object, e As EventArgs) Handles btnWorkEMailDel.Click
         lstWorkEMail.SelectedItemsDelete()
-        Call OnChanged()
+        Call MarkDirty()
     End Sub
 
     Private Sub txtWorkEMail_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtWorkEMail.KeyDown
@@ -406,7 +406,7 @@ Partial Public Class VCardControl
         End Select
     End Sub
 
-    Private Overloads Sub lstAddMail(ByVal lst As VelmeLix, ByVal txt As TextBox)
+    Private Overloads Sub lstAddMail(ByVal lst As VelmeLix, ByVal txt As System.Windows.Forms.TextBox)
         Dim strValue As String = txt.Text
         If (strValue = Nothing) Then Exit Sub
         strValue = strValue.Trim()
@@ -419,9 +419,9 @@ Partial Public Class VCardControl
             Exit Sub
         End If
 
-        Dim item As New EMailItem(strValue, False)
+        Dim item As New ExtendedListItem_Value(strValue, False)
         Dim bExists As Boolean = False
-        For Each mailItem As EMailItem In lst.Items
+        For Each mailItem As ExtendedListItem_Value In lst.Items
             If (String.Compare(mailItem.Value, strValue, True) = 0) Then
                 bExists = True
                 Exit For
@@ -431,7 +431,7 @@ Partial Public Class VCardControl
             lst.SelectedIndex = lst.Add(item)
             txt.Clear()
             lst.Focus()
-            Call OnChanged()
+            Call MarkDirty()
         Else
             RenraRia.MessageBox.Message.Show(Me, CStr(_Resources(30)), CStr(_Resources(31)), RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
             item = Nothing

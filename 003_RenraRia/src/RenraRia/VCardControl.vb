@@ -9,7 +9,7 @@ Namespace Global
     ''' Aktuell verarbeitetes VCard-Dokument
     ''' </summary>
 #If False Then ' repeat: declared in another file of this class
-    Private _VCard As Data.Address.VCard.Document
+    Private _VCard As RenraRia.Data.Address.VCard.Document
 #End If
 
     ''' <summary>
@@ -70,7 +70,7 @@ Namespace Global
     ''' Daten, die sich auf (1 VCF=)1 Firma beziehen, übertragen
     ''' </summary>
     Private Sub CopyCompanyForV0XControls()
-      Dim l As Data.Address.VCard.Definition.LineStructure
+      Dim l As RenraRia.Data.Address.VCard.Definition.LineStructure
 
       If _VCard Is Nothing Then
         txtWorkOrganizationName.Clear()
@@ -91,20 +91,20 @@ Namespace Global
         ' Anzeige des Headerbildes
         imgWorkLogo.Image = Nothing
         ' Hints setzen
-        ToolTip.SetToolTip(imgWorkLogo, GetFileTooltip(imgPerson.Image))
+        ToolTip.SetToolTip(imgWorkLogo, GetToolTip(imgPerson.Image))
 
         Exit Sub
       End If
 
       ' Organisation
-      l = _VCard(GetType(Data.Address.VCard.VCardLineType.Organization))
+      l = _VCard(GetType(RenraRia.Data.Address.VCard.VCardLineType.Organization))
       If l Is Nothing Then
         txtWorkOrganizationName.Clear()
         txtWorkOffice.Clear()
         txtWorkSection.Clear()
 
       Else
-        With DirectCast(l, Data.Address.VCard.VCardLineType.Organization)
+        With DirectCast(l, RenraRia.Data.Address.VCard.VCardLineType.Organization)
           txtWorkOrganizationName.Data = .Name
           txtWorkOffice.Data = .Office
           txtWorkSection.Data = .Section
@@ -113,23 +113,23 @@ Namespace Global
       End If
 
       ' Titel und Rolle(n)
-      l = _VCard(GetType(Data.Address.VCard.VCardLineType.JobTitle))
+      l = _VCard(GetType(RenraRia.Data.Address.VCard.VCardLineType.JobTitle))
       If l Is Nothing Then
         txtWorkTitle.Clear()
       Else
-        txtWorkTitle.Data = String.Join(" ¦ ", DirectCast(l, Data.Address.VCard.VCardLineType.JobTitle).Title.ToArray())
+        txtWorkTitle.Data = String.Join(" ¦ ", DirectCast(l, RenraRia.Data.Address.VCard.VCardLineType.JobTitle).Title.ToArray())
       End If
-      l = _VCard(GetType(Data.Address.VCard.VCardLineType.JobRole))
+      l = _VCard(GetType(RenraRia.Data.Address.VCard.VCardLineType.JobRole))
       If l Is Nothing Then
         txtWorkPosition.Clear()
       Else
-        txtWorkPosition.Data = String.Join(" ¦ ", DirectCast(l, Data.Address.VCard.VCardLineType.JobRole).Role.ToArray())
+        txtWorkPosition.Data = String.Join(" ¦ ", DirectCast(l, RenraRia.Data.Address.VCard.VCardLineType.JobRole).Role.ToArray())
       End If
 
       ' '' Anschrift
-      Dim la() As Data.Address.VCard.Definition.LineStructure
-      Dim laa As Data.Address.VCard.VCardLineType.Address
-      la = _VCard("adr", Data.Address.VCard.Definition.Destination.work)
+      Dim la() As RenraRia.Data.Address.VCard.Definition.LineStructure
+      Dim laa As RenraRia.Data.Address.VCard.VCardLineType.Address
+      la = _VCard("adr", RenraRia.Data.Address.VCard.Definition.Destination.work)
       If la.Length = 0 Then
         txtWorkAddressAdditionalInfo.Clear()
         txtWorkStreet.Clear()
@@ -163,11 +163,11 @@ Namespace Global
       End If
 
       ' Logo
-      Dim la2() As Data.Address.VCard.Definition.LineStructure = _VCard("logo")
+      Dim la2() As RenraRia.Data.Address.VCard.Definition.LineStructure = _VCard("logo")
 
       If la2.Length > 0 Then
-        Dim lo As Data.Address.VCard.VCardLineType.Logo
-        lo = DirectCast(la2(0), Data.Address.VCard.VCardLineType.Logo)
+        Dim lo As RenraRia.Data.Address.VCard.VCardLineType.Logo
+        lo = DirectCast(la2(0), RenraRia.Data.Address.VCard.VCardLineType.Logo)
 
         imgWorkLogo.Image = lo.Image
 
@@ -177,7 +177,7 @@ Namespace Global
       End If
 
       ' Hints setzen
-      ToolTip.SetToolTip(imgWorkLogo, GetFileTooltip(imgPerson.Image))
+      ToolTip.SetToolTip(imgWorkLogo, GetToolTip(imgPerson.Image))
 
     End Sub
 
@@ -185,14 +185,14 @@ Namespace Global
     ''' Daten, die sich auf (1 VCF=)1 Firma beziehen, übertragen
     ''' </summary>
     Private Sub CopyCompanyForV2XControls()
-      Dim llist() As Data.Address.VCard.Definition.LineStructure
-      Dim lth As Data.Address.VCard.VCardLineType.Address
-      Dim ltt As Data.Address.VCard.VCardLineType.Telephone
-      Dim ltel As ExtendedListItemWithValueAndType
-      Dim ltu As Data.Address.VCard.VCardLineType.Url
-      Dim lte As Data.Address.VCard.VCardLineType.EMail
-      Dim lte2 As ExtendedListItemWithValue
-      Dim lttl As Data.Address.VCard.VCardLineType.Label
+      Dim llist() As RenraRia.Data.Address.VCard.Definition.LineStructure
+      Dim lth As RenraRia.Data.Address.VCard.VCardLineType.Address
+      Dim ltt As RenraRia.Data.Address.VCard.VCardLineType.Telephone
+      Dim ltel As ExtendedListItem_Telefon
+      Dim ltu As RenraRia.Data.Address.VCard.VCardLineType.Url
+      Dim lte As RenraRia.Data.Address.VCard.VCardLineType.EMail
+      Dim lte2 As ExtendedListItem_Value
+      Dim lttl As RenraRia.Data.Address.VCard.VCardLineType.Label
 
       If _VCard Is Nothing Then
         txtWorkPostOfficeBox.Clear()
@@ -212,7 +212,7 @@ Namespace Global
       End If
 
       ' '' Anschrift
-      llist = _VCard("adr", Data.Address.VCard.Definition.Destination.work)
+      llist = _VCard("adr", RenraRia.Data.Address.VCard.Definition.Destination.work)
       If llist.Length = 0 Then
         txtWorkPostOfficeBox.Clear()
         txtWorkAddressAdditionalInfo.Clear()
@@ -223,7 +223,7 @@ Namespace Global
         txtWorkCountry.Clear()
 
       Else
-        lth = DirectCast(llist(0), Data.Address.VCard.VCardLineType.Address)
+        lth = DirectCast(llist(0), RenraRia.Data.Address.VCard.VCardLineType.Address)
 
         txtWorkPostOfficeBox.Data = lth.PostOfficeBox
         txtWorkAddressAdditionalInfo.Data = lth.ExtendedAddress
@@ -236,12 +236,12 @@ Namespace Global
       End If
 
       ' Label
-      llist = _VCard("label", Data.Address.VCard.Definition.Destination.work)
+      llist = _VCard("label", RenraRia.Data.Address.VCard.Definition.Destination.work)
 
       txtWorkPostLabel.Clear()
       txtWorkParcelLabel.Clear()
-      For Each lx As Data.Address.VCard.Definition.LineStructure In llist
-        lttl = DirectCast(lx, Data.Address.VCard.VCardLineType.Label)
+      For Each lx As RenraRia.Data.Address.VCard.Definition.LineStructure In llist
+        lttl = DirectCast(lx, RenraRia.Data.Address.VCard.VCardLineType.Label)
         If lttl.IsPostal = True Then
           txtWorkPostLabel.Data = lttl.Label
         ElseIf lttl.IsParcel = True Then
@@ -250,7 +250,7 @@ Namespace Global
       Next
 
       ' '' Telefonnummern
-      llist = _VCard("tel", Data.Address.VCard.Definition.Destination.work)
+      llist = _VCard("tel", RenraRia.Data.Address.VCard.Definition.Destination.work)
 
       txtWorkTel.Clear()
       cmbWorkTelType.SelectedIndex = -1
@@ -259,7 +259,7 @@ Namespace Global
         lstWorkTel.BeginUpdate()
         lstWorkTel.Clear()
         For Each ltt In llist
-          ltel = New ExtendedListItemWithValueAndType
+          ltel = New ExtendedListItem_Telefon
           With ltel
             .Value = ltt.Value()
 
@@ -278,22 +278,22 @@ Namespace Global
       End Try
 
       ' ''  Webseite
-      llist = _VCard("url", Data.Address.VCard.Definition.Destination.work)
+      llist = _VCard("url", RenraRia.Data.Address.VCard.Definition.Destination.work)
       If llist.Length = 0 Then
         txtWorkWebSite.Clear()
       Else
-        ltu = DirectCast(llist(0), Data.Address.VCard.VCardLineType.Url)
+        ltu = DirectCast(llist(0), RenraRia.Data.Address.VCard.VCardLineType.Url)
         txtWorkWebSite.Data = ltu.URL
       End If
 
       ' '' email
-      llist = _VCard("email", Data.Address.VCard.Definition.Destination.work)
+      llist = _VCard("email", RenraRia.Data.Address.VCard.Definition.Destination.work)
       Try
         lstWorkEMail.BeginUpdate()
         lstWorkEMail.Clear()
-        For Each le As Data.Address.VCard.Definition.LineStructure In llist
-          lte2 = New ExtendedListItemWithValue
-          lte = DirectCast(le, Data.Address.VCard.VCardLineType.EMail)
+        For Each le As RenraRia.Data.Address.VCard.Definition.LineStructure In llist
+          lte2 = New ExtendedListItem_Value
+          lte = DirectCast(le, RenraRia.Data.Address.VCard.VCardLineType.EMail)
 
           lte2.Value = lte.Value
           lte2.Bold = lte.IsPreferred
@@ -310,7 +310,7 @@ Namespace Global
     ''' Daten, die sich auf (max.) 1 Person beziehen
     ''' </summary>
     Private Sub CopyNoteForV0XControls()
-      Dim ln() As Data.Address.VCard.Definition.LineStructure
+      Dim ln() As RenraRia.Data.Address.VCard.Definition.LineStructure
 
       ' Note
       If _VCard Is Nothing Then
@@ -323,7 +323,7 @@ Namespace Global
         txtNote.Clear()
       Else
         Try
-          txtNote.Data = DirectCast(ln(0), Data.Address.VCard.VCardLineType.Note).Item(0)
+          txtNote.Data = DirectCast(ln(0), RenraRia.Data.Address.VCard.VCardLineType.Note).Item(0)
         Catch
           txtNote.Clear()
         End Try
@@ -336,14 +336,14 @@ Namespace Global
 #Region "Daten zurückschreiben"
 
     Private Sub CopyPersonForV0XControls()
-      Dim loViewName As Data.Address.VCard.VCardLineType.ViewName
-      Dim loName As Data.Address.VCard.VCardLineType.Name
-      Dim loNick As Data.Address.VCard.VCardLineType.NickName
-      Dim loBDay As Data.Address.VCard.VCardLineType.Birthday
-      Dim loG As Data.Address.VCard.VCardLineType.Gender
-      Dim loC As Data.Address.VCard.VCardLineType.Categories
-      Dim lte As Data.Address.VCard.VCardLineType.EMail
-      Dim lte2 As ExtendedListItemWithValue
+      Dim loViewName As RenraRia.Data.Address.VCard.VCardLineType.ViewName
+      Dim loName As RenraRia.Data.Address.VCard.VCardLineType.Name
+      Dim loNick As RenraRia.Data.Address.VCard.VCardLineType.NickName
+      Dim loBDay As RenraRia.Data.Address.VCard.VCardLineType.Birthday
+      Dim loG As RenraRia.Data.Address.VCard.VCardLineType.Gender
+      Dim loC As RenraRia.Data.Address.VCard.VCardLineType.Categories
+      Dim lte As RenraRia.Data.Address.VCard.VCardLineType.EMail
+      Dim lte2 As ExtendedListItem_Value
 
       If _VCard Is Nothing Then Exit Sub
 
@@ -356,7 +356,7 @@ Namespace Global
 
         _VCard.RemoveAtType("n")
 
-        loName = New Data.Address.VCard.VCardLineType.Name
+        loName = New RenraRia.Data.Address.VCard.VCardLineType.Name
         With loName
           .LastName = txtPersonLastName.Text.Trim()
           .FirstName = txtPersonFirstName.Text.Trim()
@@ -369,7 +369,7 @@ Namespace Global
       End If
 
       ' Description
-      loViewName = DirectCast(_VCard(GetType(Data.Address.VCard.VCardLineType.ViewName)), Data.Address.VCard.VCardLineType.ViewName)
+      loViewName = DirectCast(_VCard(GetType(RenraRia.Data.Address.VCard.VCardLineType.ViewName)), RenraRia.Data.Address.VCard.VCardLineType.ViewName)
       If cmbPersonDescription.Text.Length = 0 Then
         If loViewName IsNot Nothing Then
           _VCard.Remove(loViewName)
@@ -377,7 +377,7 @@ Namespace Global
       Else
         If loViewName Is Nothing Then
           ' Bei "alten" VCards ggf. die Anzeige-/Textzeile außerhalb der großen Kontrollgruppe ergänzen
-          loViewName = New Data.Address.VCard.VCardLineType.ViewName()
+          loViewName = New RenraRia.Data.Address.VCard.VCardLineType.ViewName()
           loViewName.Text = txtPersonLastName.Text.Trim() & "!" & txtPersonFirstName.Text.Trim()
           _VCard.Add(loViewName)
         ElseIf loViewName.Text <> cmbPersonDescription.Text Then
@@ -391,7 +391,7 @@ Namespace Global
         _VCard.RemoveAtType("nickname")
         If txtPersonNickName.TextLength > 0 Then
           If txtPersonNickName.Dirty Then
-            loNick = New Data.Address.VCard.VCardLineType.NickName
+            loNick = New RenraRia.Data.Address.VCard.VCardLineType.NickName
             loNick.NickNames.AddRange(txtPersonNickName.Text.Split({":", "-", "!"}, StringSplitOptions.RemoveEmptyEntries))
             _VCard.Add(loNick)
           End If
@@ -402,18 +402,18 @@ Namespace Global
       If dtPersonBirthday.Dirty = True Then
         _VCard.RemoveAtType("bday")
         If dtPersonBirthday.IsEmpty() = False Then
-          loBDay = New Data.Address.VCard.VCardLineType.Birthday()
-          loBDay.TimeValue = New Types.UTCDateTime(dtPersonBirthday.Value.Date, Nothing)
+          loBDay = New RenraRia.Data.Address.VCard.VCardLineType.Birthday()
+          loBDay.TimeValue = New RenraRia.Types.UTCDateTime(dtPersonBirthday.Value.Date, Nothing)
           _VCard.Add(loBDay)
         End If
       End If
 
       ' Geschlecht
       If _GenderDirty = True OrElse txtPersonGenderInfo.Dirty = True Then
-        _VCard.RemoveAtType(GetType(Data.Address.VCard.VCardLineType.Gender))
+        _VCard.RemoveAtType(GetType(RenraRia.Data.Address.VCard.VCardLineType.Gender))
         If txtPersonGenderInfo.TextLength > 0 OrElse cmbPersonGender.SelectedIndex > 0 Then
-          loG = New Data.Address.VCard.VCardLineType.Gender()
-          loG.Sex = CType(cmbPersonGender.SelectedIndex, Data.Address.VCard.Definition.Gender)
+          loG = New RenraRia.Data.Address.VCard.VCardLineType.Gender()
+          loG.Sex = CType(cmbPersonGender.SelectedIndex, RenraRia.Data.Address.VCard.Definition.Gender)
           loG.Text = Me.txtPersonGenderInfo.Text
           _VCard.Add(loG)
         End If
@@ -423,9 +423,9 @@ Namespace Global
 
       ' Gruppen
       If txtPersonGroup.Dirty = True Then
-        _VCard.RemoveAtType(GetType(Data.Address.VCard.VCardLineType.Categories))
+        _VCard.RemoveAtType(GetType(RenraRia.Data.Address.VCard.VCardLineType.Categories))
         If txtPersonGroup.TextLength > 0 Then
-          loC = New Data.Address.VCard.VCardLineType.Categories
+          loC = New RenraRia.Data.Address.VCard.VCardLineType.Categories
           loC.Items.AddRange(txtPersonGroup.Text.Split({"-", ":", "!"}, StringSplitOptions.RemoveEmptyEntries))
 
           _VCard.Add(loC)
@@ -434,13 +434,13 @@ Namespace Global
 
       ' email
       If lstPersonEMail.Dirty = True Then
-        _VCard.RemoveAtType("email", Data.Address.VCard.Definition.Destination.Unknown)
+        _VCard.RemoveAtType("email", RenraRia.Data.Address.VCard.Definition.Destination.Unknown)
         If lstPersonEMail.Items.Count > 0 Then
           For Each lte2 In lstPersonEMail.Items
-            lte = New Data.Address.VCard.VCardLineType.EMail()
+            lte = New RenraRia.Data.Address.VCard.VCardLineType.EMail()
             lte.Address = lte2.Value
             lte.IsPreferred = lte2.Bold
-            lte.Location = Data.Address.VCard.Definition.Destination.Unknown
+            lte.Location = RenraRia.Data.Address.VCard.Definition.Destination.Unknown
 
             _VCard.Add(lte)
           Next lte2

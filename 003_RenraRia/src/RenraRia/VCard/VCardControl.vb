@@ -90,6 +90,10 @@ Partial Public Class VCardControl
 
 #End Region
 
+    ' Endungen der Schlüssel, unter denen die Darstellung der Übersicht gespeichert wird
+    Private Const KEY_APPEND_TOGGLEFULLROWCLICK As String = ".ToggleFullRowClick"
+    Private Const KEY_APPEND_HOTTRACKING As String = ".HotTracking"
+
     Private Function eToType(ByVal Text As String) As Definition.TelefonType
 
         If Text = _Resources(ResourceIndex.Phone) Then
@@ -191,19 +195,19 @@ Partial Public Class VCardControl
 
         If _Intern Then Exit Sub
 
-        Call vBuild()
+        Call MarkDirty()
     End Sub
 
     Private Sub cmbXxxx_TextChanged(sender As Object, e As EventArgs) Handles cmbPersonDescription.SelectedIndexChanged, cmbPersonDescription.TextChanged
         If _Intern Then Exit Sub
 
-        Call vBuild()
+        Call MarkDirty()
     End Sub
 
     Private Sub cmbPersonGender_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbPersonGender.SelectedIndexChanged
         If _Intern Then Exit Sub
 
-        Call vBuild()
+        Call MarkDirty()
 
         _GenderDirty = True
     End Sub
@@ -224,7 +228,7 @@ Partial Public Class VCardControl
                 lstPrivateTel.Remove(item)
             Next
 
-            Call vBuild()
+            Call MarkDirty()
 
         Finally
             lstPrivateTel.EndUpdate()
@@ -268,7 +272,7 @@ Partial Public Class VCardControl
                 lstPrivateEMail.Remove(item)
             Next
 
-            Call vBuild()
+            Call MarkDirty()
 
         Finally
             lstPrivateEMail.endUPDATE()
@@ -312,7 +316,7 @@ Partial Public Class VCardControl
                 lstWorkTel.Remove(item)
             Next
 
-            Call vBuild()
+            Call MarkDirty()
 
         Finally
             lstWorkTel.EndUpdate()
@@ -353,7 +357,7 @@ Partial Public Class VCardControl
                 lstWorkEMail.Remove(item)
             Next
 
-            Call vBuild()
+            Call MarkDirty()
 
         Finally
             lstWorkEMail.EndUpdate()
@@ -396,7 +400,7 @@ Partial Public Class VCardControl
                 lstPersonEMail.Remove(item)
             Next
 
-            Call vBuild()
+            Call MarkDirty()
 
         Finally
             lstPersonEMail.EndUpdate()
@@ -437,7 +441,7 @@ Partial Public Class VCardControl
                 lstPersonEMail.Remove(item)
             Next
 
-            Call vBuild()
+            Call MarkDirty()
 
         Finally
             lstPersonEMail.EndUpdate()
@@ -478,7 +482,7 @@ Partial Public Class VCardControl
                 lstWorkEMail.Remove(item)
             Next
 
-            Call vBuild()
+            Call MarkDirty()
 
         Finally
             lstWorkEMail.EndUpdate()
@@ -519,7 +523,7 @@ Partial Public Class VCardControl
                 lstPrivateEMail.Remove(item)
             Next
 
-            Call vBuild()
+            Call MarkDirty()
 
         Finally
             lstPrivateEMail.EndUpdate()

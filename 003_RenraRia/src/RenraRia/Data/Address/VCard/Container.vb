@@ -55,7 +55,7 @@ Public Class Container
     ''' This is useful if the VCards have changed/deleted from this file.
     ''' </summary>
     Public Overrides Sub Reload()
-        If File.Exists(_FileName) Then
+        If System.IO.File.Exists(_FileName) Then
             _VCards.Clear()
             _Version = "0Ĭȱ"
             _Dirty = False
@@ -101,6 +101,20 @@ Public Class Container
         Dim DefObj As New WithDisplayName(DisplayName)
         Dim Doc As Document = _VCards.Find(AddressOf DefObj.FindDescription)
         Return Doc
+    End Function
+
+    ''' <summary>
+    ''' Gibt an, ob eine Visitenkarte mit dem Anzeigenamen vorhanden ist.
+    ''' </summary>
+    Public Overrides Function HasContact(ByVal DisplayName As String) As Boolean
+        Return FindByDescription(DisplayName) IsNot Nothing
+    End Function
+
+    ''' <summary>
+    ''' Sucht die Visitenkarte mit dem Anzeigenamen; Nothing, wenn keine passt.
+    ''' </summary>
+    Public Function FindByDescription(ByVal DisplayName As String) As Document
+        Return CType(GetContact(DisplayName), Document)
     End Function
 
     Protected Function Parse(ByVal Text As String) As Boolean
@@ -229,7 +243,7 @@ Public Class Container
     ''' </summary>
     ''' <param name="Item">The VCard to be removed.</param>
     ''' <returns>True if successfully removed, false otherwise.</returns>
-    Public Function Remove(ByVal Item As Document) As Boolean
+    Public Overloads Function Remove(ByVal Item As Document) As Boolean
         Return _VCards.Remove(Item)
     End Function
 
@@ -279,7 +293,7 @@ Public Class Container
     ''' </summary>
     ''' <param name="Item">The VCard.</param>
     ''' <returns>The index of the VCard in the address book, -1 on fail.</returns>
-    Public Function IndexOf(ByVal Item As Document) As Integer
+    Public Overloads Function IndexOf(ByVal Item As Document) As Integer
         Return _VCards.IndexOf(Item)
     End Function
 

@@ -42,10 +42,10 @@ Partial Public Class Document
     End Sub
 
     Public Function Open(FileName As String) As Boolean
-        If File.Exists(FileName) = False Then Return False
+        If System.IO.File.Exists(FileName) = False Then Return False
         _FileName = FileName
 
-        Dim Temp As String = File.ReadAllText(_FileName, System.Text.Encoding.Default)
+        Dim Temp As String = System.IO.File.ReadAllText(_FileName, System.Text.Encoding.Default)
         Return Parse(Temp)
 
     End Function
@@ -336,7 +336,7 @@ Partial Public Class Document
         If String.IsNullOrEmpty(FileName) Then Return False
 
         Try
-            File.WriteAllText(FileName, Raw, System.Text.Encoding.Default)
+            System.IO.File.WriteAllText(FileName, Raw, System.Text.Encoding.Default)
             Return True
         Catch ex As Exception
             Return False
@@ -351,7 +351,7 @@ Partial Public Class Document
         If String.IsNullOrEmpty(FileName) Then Return False
 
         Try
-            File.WriteAllText(FileName, Raw2, System.Text.Encoding.Default)
+            System.IO.File.WriteAllText(FileName, Raw2, System.Text.Encoding.Default)
             Return True
         Catch ex As Exception
             Return False
@@ -947,6 +947,92 @@ Redo:
 
     End Sub
 
+    ''' <summary>
+    ''' Überträgt die Zeilen der Visitenkarte in die Felder des Kontakts (Gegenstück zu
+    ''' SynchronizeFromContact): Namen, Firma, Tätigkeit, Notiz, Bilder und je Ort Anschrift,
+    ''' Telefon, E-Mail, Webseite und Anschriftenetikett.
+    ''' </summary>
+    Public Sub SynchronizeToContact()
+        Dim NameLine As VCardLineType.Name = DirectCast(Types(GetType(VCardLineType.Name)), VCardLineType.Name)
+        If NameLine Is Nothing Then
+            MyBase.LastName = ""
+            MyBase.FirstName = ""
+            MyBase.AdditionalName = ""
+            MyBase.HonoricPrefix = ""
+            MyBase.HonoricSuffix = ""
+        Else
+            MyBase.LastName = NameLine.LastName
+            MyBase.FirstName = NameLine.FirstName
+            MyBase.AdditionalName = String.Join(" ", NameLine.AdditionalNames.ToArray)
+            MyBase.HonoricPrefix = String.Join(" ", NameLine.HonoricPrefixes.ToArray)
+            MyBase.HonoricSuffix = String.Join(" ", NameLine.HonoricSuffixes.ToArray)
+        End If
+
+        Dim ViewNameLine As VCardLineType.ViewName = DirectCast(Types(GetType(VCardLineType.ViewName)), VCardLineType.ViewName)
+        MyBase.DisplayName = If(ViewNameLine Is Nothing, "", ViewNameLine.Text)
+
+        Dim OrganizationLine As VCardLineType.Organization = DirectCast(Types(GetType(VCardLineType.Organization)), VCardLineType.Organization)
+        MyBase.Organization = If(OrganizationLine Is Nothing, "", OrganizationLine.Name)
+        MyBase.Section = If(OrganizationLine Is Nothing, "", OrganizationLine.Section)
+        MyBase.Office = If(OrganizationLine Is Nothing, "", OrganizationLine.Office)
+
+        Dim JobTitleLine As VCardLineType.JobTitle = DirectCast(Types(GetType(VCardLineType.JobTitle)), VCardLineType.JobTitle)
+        MyBase.JobTitle = If(JobTitleLine Is Nothing, "", String.Join(", ", JobTitleLine.Title.ToArray))
+        Dim JobRoleLine As VCardLineType.JobRole = DirectCast(Types(GetType(VCardLineType.JobRole)), VCardLineType.JobRole)
+        MyBase.JobRole = If(JobRoleLine Is Nothing, "", String.Join(", ", JobRoleLine.Role.ToArray))
+
+        Dim NoteLine As VCardLineType.Note = DirectCast(Types(GetType(VCardLineType.Note)), VCardLineType.Note)
+        MyBase.Note = If(NoteLine Is Nothing, "", String.Join(", ", NoteLine.Item.ToArray))
+
+        Dim PhotoLine As VCardLineType.Photo = DirectCast(Types(GetType(VCardLineType.Photo)), VCardLineType.Photo)
+        MyBase.Photo = If(PhotoLine Is Nothing, Nothing, PhotoLine.Image)
+        Dim LogoLine As VCardLineType.Logo = DirectCast(Types(GetType(VCardLineType.Logo)), VCardLineType.Logo)
+        MyBase.Logo = If(LogoLine Is Nothing, Nothing, LogoLine.Image)
+
+        ImportLstLocationData(_Work, Destination.work)
+        ImportLstLocationData(_Home, Destination.home)
+        ImportLstTelephone(_Work, Destination.work)
+        ImportLstTelephone(_Home, Destination.home)
+        If Not ImportLstLabel(_Work, Destination.work) Then _Work.AddressLabel = ""
+        If Not ImportLstLabel(_Home, Destination.home) Then _Home.AddressLabel = ""
+        _Work.EMail = JoinLocationValues(GetType(VCardLineType.EMail), Destination.work)
+        _Home.EMail = JoinLocationValues(GetType(VCardLineType.EMail), Destination.home)
+        _Work.URL = JoinLocationValues(GetType(VCardLineType.Url), Destination.work)
+        _Home.URL = JoinLocationValues(GetType(VCardLineType.Url), Destination.home)
+    End Sub
+
+    ''' <summary>
+    ''' Name, nach dem Visitenkarten sortiert werden: der Familienname, ohne ihn der Anzeigename.
+    ''' </summary>
+    Public ReadOnly Property LastOrFullName As String
+        Get
+            Dim NameLine As VCardLineType.Name = DirectCast(Types(GetType(VCardLineType.Name)), VCardLineType.Name)
+            If NameLine IsNot Nothing AndAlso NameLine.LastName.Length > 0 Then Return NameLine.LastName
+            Return Description()
+        End Get
+    End Property
+
+    Protected Function ImportLstLocationData(ByVal context As Contact.LocationData, ByVal Location As Destination) As Boolean
+        Dim Finder As New LineFinder(GetType(VCardLineType.Address), Location)
+        Dim Address As VCardLineType.Address = DirectCast(_Types.Find(AddressOf Finder.FindByTypeWithLocation), VCardLineType.Address)
+        With context
+            .Street = If(Address Is Nothing, "", Address.Street)
+            .ExtendedAddress = If(Address Is Nothing, "", Address.ExtendedAddress)
+            .PostalCode = If(Address Is Nothing, "", Address.PostalCode)
+            .PostOfficeBox = If(Address Is Nothing, "", Address.PostOfficeBox)
+            .City = If(Address Is Nothing, "", Address.City)
+            .Region = If(Address Is Nothing, "", Address.Region)
+            .Country = If(Address Is Nothing, "", Address.Country)
+        End With
+        Return Address IsNot Nothing
+    End Function
+
+    ' Werte (E-Mail, Webseite) eines Orts, durch "-" getrennt wie in SynchronizeFromContact gelesen
+    Private Function JoinLocationValues(ByVal LineType As Type, ByVal Location As Destination) As String
+        Dim Finder As New LineFinder(LineType, Location)
+        Return String.Join("-", _Types.FindAll(AddressOf Finder.FindByTypeWithLocation).ConvertAll(Function(l) l.Value()).ToArray)
+    End Function
+
 #Region "Location Transmissions"
 
     Protected Function ExportLstLocationData(ByVal context As Contact.LocationData, ByVal Location As Destination) As Boolean
@@ -1042,7 +1128,7 @@ Redo:
             Else
                 Dim tEmail() As String = .EMail.Split({"-"}, StringSplitOptions.RemoveEmptyEntries)
                 Dim tItem As VCardLineType.EMail = Nothing
-                For Each Address In tEmail
+                For Each Address As String In tEmail
                     tItem = New VCardLineType.EMail
                     tItem.Address = Address.Trim
                     tItem.Location = Location
@@ -1064,7 +1150,7 @@ Redo:
             Else
                 Dim tUrl() As String = .URL.Split({"-"}, StringSplitOptions.RemoveEmptyEntries)
                 Dim tItem As New VCardLineType.Url
-                For Each Address In tUrl
+                For Each Address As String In tUrl
                     tItem = New VCardLineType.Url
                     tItem.URL = Address.Trim
                     tItem.Location = Location

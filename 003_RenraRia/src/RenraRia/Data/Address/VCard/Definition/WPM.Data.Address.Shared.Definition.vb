@@ -100,13 +100,13 @@ Namespace RenraRia.Data.Address.VCard.Definition
         Protected _Type As String = ""
         Protected Sub SetTextualContentFromImage()
             If _Image Is Nothing Then Exit Sub
-            Dim bIata = New RenraRia.Picture.JPEG(CType(_Image, Bitmap), 80L, RenraRia.Picture.SubSampling.Ratio420, False)
-            _ImageTextContent = Convert.ToBase64String(bIata.Data().toArray(), Base64FormattingOptions.None)
+            Dim bIata = New RenraRia.Picture.JPEG(CType(_Image, Bitmap), 80L, RenraRia.Picture.SubSampling.Sampling_4_2_0, False)
+            _ImageTextContent = System.Convert.ToBase64String(bIata.Data().toArray(), Base64FormattingOptions.None)
 
         End Sub
         Protected Sub SetImageFromTextualContent()
             If String.IsNullOrEmpty(_ImageTextContent) = True Then Exit Sub
-            Using Data As New IO.MemoryStream(Convert.FromBase64String(_ImageTextContent))
+            Using Data As New IO.MemoryStream(System.Convert.FromBase64String(_ImageTextContent))
                 Try
                     _Image = Image.FromStream(Data)
                 Catch
@@ -217,7 +217,7 @@ Namespace RenraRia.Data.Address.VCard.Definition
                 End If
                 If String.IsNullOrEmpty(_ImageTextContent) Then Return Nothing
                 Try
-                    Using ImageStream As New IO.MemoryStream(Convert.FromBase64String(_ImageTextContent))
+                    Using ImageStream As New IO.MemoryStream(System.Convert.FromBase64String(_ImageTextContent))
                         Try
                             _Image = Image.FromStream(ImageStream)
                             Return _Image
@@ -234,8 +234,8 @@ Namespace RenraRia.Data.Address.VCard.Definition
             Set(value As Image)
                 _Uri = Nothing
                 _Image = value
-                Dim bIata = New RenraRia.Picture.JPEG(CType(value, Bitmap), 80L, RenraRia.Picture.SubSampling.Ratio420, False)
-                _ImageTextContent = Convert.ToBase64String(bIata.Data().toArray(), Base64FormattingOptions.None)
+                Dim bIata = New RenraRia.Picture.JPEG(CType(value, Bitmap), 80L, RenraRia.Picture.SubSampling.Sampling_4_2_0, False)
+                _ImageTextContent = System.Convert.ToBase64String(bIata.Data().toArray(), Base64FormattingOptions.None)
                 _Type = "Nœɇ͆"
             End Set
         End Property
@@ -255,7 +255,7 @@ Namespace RenraRia.Data.Address.VCard.Definition
             End Select
             _Image = Nothing
             _Uri = Nothing
-            _ImageTextContent = Convert.ToBase64String(ImageData, Base64FormattingOptions.None)
+            _ImageTextContent = System.Convert.ToBase64String(ImageData, Base64FormattingOptions.None)
         End Sub
         Public Overrides Function Value() As String
             If _Image Is Nothing Then Return ""

@@ -137,7 +137,7 @@ Partial Public Class VCardControl
     End Sub
 
     Private Sub dtPersonBirthday_DataChanged(sender As Object) Handles dtPersonBirthday.DataChanged
-        If _Intern = False Then SetVCardCollection()
+        If _Intern = False Then MarkDirty()
     End Sub
 
 #End Region
@@ -149,22 +149,22 @@ Partial Public Class VCardControl
 #Region "Person"
 
     Private Sub btnEMailPersonAdd_Click(sender As Object, e As EventArgs) Handles btnEMailPersonAdd.Click
-        ListBox_AddEMail(lstPersonEMail, txtPersonEMail)
+        lstAddMail(lstPersonEMail, txtPersonEMail)
     End Sub
 
     Private Sub btnEMailPersonWork_Click(sender As Object, e As EventArgs) Handles btnEMailPersonWork.Click
         lstPersonEMail.SelectedItemEdit()
-        SetVCardCollection()
+        MarkDirty()
     End Sub
 
     Private Sub btnEMailPersonStandard_Click(sender As Object, e As EventArgs) Handles btnEMailPersonStandard.Click
         lstPersonEMail.SelectedItemTogglePreferred()
-        SetVCardCollection()
+        MarkDirty()
     End Sub
 
     Private Sub btnEMailPersonDel_Click(sender As Object, e As EventArgs) Handles btnEMailPersonDel.Click
         lstPersonEMail.SelectedItemsDelete()
-        SetVCardCollection()
+        MarkDirty()
     End Sub
 
     Private Sub txtPersonEMail_KeyDown(sender As Object, e As KeyEventArgs) Handles txtPersonEMail.KeyDown
@@ -172,7 +172,7 @@ Partial Public Class VCardControl
             Case Keys.Enter, Keys.Control Or Keys.Enter
                 e.SuppressKeyPress = True
                 txtPersonEMail.AutoCompleteCustomSource.Add(txtPersonEMail.Text.Trim)
-                ListBox_AddEMail(lstPersonEMail, txtPersonEMail)
+                lstAddMail(lstPersonEMail, txtPersonEMail)
                 txtPersonEMail.Focus()
         End Select
     End Sub
@@ -195,7 +195,7 @@ Partial Public Class VCardControl
                             Dim _VCardImage As New VCardLineType.Photo
                             Dim _Image As Bitmap = CType(Image.FromFile(.FileName), Bitmap)
                             If _Image.Width > _MaxImagePixelSize OrElse _Image.Height > _MaxImagePixelSize Then
-                                _Image = FastResize(_Image, New Size(_MaxImagePixelSize, _MaxImagePixelSize))
+                                _Image = RenraRia.Picture.Picture.FastResize(_Image, New Size(_MaxImagePixelSize, _MaxImagePixelSize))
                                 _VCardImage.Image = _Image
                             Else
                                 _VCardImage.SetImageData(File.ReadAllBytes(.FileName), IO.Path.GetExtension(.FileName))
@@ -203,8 +203,8 @@ Partial Public Class VCardControl
                             imgPerson.Image = _Image
                             _VCard.RemoveAtType(VCardLineType.Photo.VCardName)
                             _VCard.Add(_VCardImage)
-                            ToolTip.SetToolTip(imgPerson, GetImageInfo(imgPerson.Image))
-                            SetVCardCollection()
+                            ToolTip.SetToolTip(imgPerson, GetToolTip(imgPerson.Image))
+                            MarkDirty()
                         Catch ex As Exception
                             RenraRia.MessageBox.Message.Show(Me, _Resources(22) & Environment.NewLine & ex.Message, _Resources(21), RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None)
                         End Try
@@ -233,7 +233,7 @@ Partial Public Class VCardControl
                             Dim _VCardImage As New VCardLineType.Logo
                             Dim _Image As Bitmap = CType(Image.FromFile(.FileName), Bitmap)
                             If _Image.Width > _MaxImagePixelSize OrElse _Image.Height > _MaxImagePixelSize Then
-                                _Image = FastResize(_Image, New Size(_MaxImagePixelSize, _MaxImagePixelSize))
+                                _Image = RenraRia.Picture.Picture.FastResize(_Image, New Size(_MaxImagePixelSize, _MaxImagePixelSize))
                                 _VCardImage.Image = _Image
                             Else
                                 _VCardImage.SetImageData(File.ReadAllBytes(.FileName), IO.Path.GetExtension(.FileName))
@@ -241,8 +241,8 @@ Partial Public Class VCardControl
                             imgWorkLogo.Image = _Image
                             _VCard.RemoveAtType(VCardLineType.Logo.VCardName)
                             _VCard.Add(_VCardImage)
-                            ToolTip.SetToolTip(imgWorkLogo, GetImageInfo(imgWorkLogo.Image))
-                            SetVCardCollection()
+                            ToolTip.SetToolTip(imgWorkLogo, GetToolTip(imgWorkLogo.Image))
+                            MarkDirty()
                         Catch ex As Exception
                             RenraRia.MessageBox.Message.Show(Me, _Resources(22) & Environment.NewLine & ex.Message, _Resources(21), RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None)
                         End Try
@@ -259,11 +259,11 @@ Partial Public Class VCardControl
             Try
                 .BeginUpdate()
                 .Items.Clear()
-                ComboBox.AddItem(cmbPersonDescription, (CStr(txtPersonLastName.Text) & "!" & CStr(txtPersonFirstName.Text)).Trim)
-                ComboBox.AddItem(cmbPersonDescription, CStr(txtPersonLastName.Text & "!" & CStr(txtPersonFirstName.Text & "!" & CStr(txtPersonAdditionalName.Text.Replace(","c, " "c).Replace(":", "!").Replace(">", "!")))).Trim)
-                ComboBox.AddItem(cmbPersonDescription, CStr(txtPersonFirstName.Text & "!" & CStr(txtPersonLastName.Text)).Trim)
-                ComboBox.AddItem(cmbPersonDescription, CStr(txtPersonFirstName.Text & "!" & CStr(txtPersonAdditionalName.Text.Replace(","c, " "c).Replace(":", "!").Replace(">", "!")) & "!" & CStr(txtPersonLastName.Text)).Trim)
-                ComboBox.AddItem(cmbPersonDescription, CStr(txtPersonNickName.Text.Replace(","c, " "c).Replace(":", "!").Replace(">", "!")).Trim)
+                RenraRia.Dialog.Routinen.ComboBox.AddItem(cmbPersonDescription, (CStr(txtPersonLastName.Text) & "!" & CStr(txtPersonFirstName.Text)).Trim)
+                RenraRia.Dialog.Routinen.ComboBox.AddItem(cmbPersonDescription, CStr(txtPersonLastName.Text & "!" & CStr(txtPersonFirstName.Text & "!" & CStr(txtPersonAdditionalName.Text.Replace(","c, " "c).Replace(":", "!").Replace(">", "!")))).Trim)
+                RenraRia.Dialog.Routinen.ComboBox.AddItem(cmbPersonDescription, CStr(txtPersonFirstName.Text & "!" & CStr(txtPersonLastName.Text)).Trim)
+                RenraRia.Dialog.Routinen.ComboBox.AddItem(cmbPersonDescription, CStr(txtPersonFirstName.Text & "!" & CStr(txtPersonAdditionalName.Text.Replace(","c, " "c).Replace(":", "!").Replace(">", "!")) & "!" & CStr(txtPersonLastName.Text)).Trim)
+                RenraRia.Dialog.Routinen.ComboBox.AddItem(cmbPersonDescription, CStr(txtPersonNickName.Text.Replace(","c, " "c).Replace(":", "!").Replace(">", "!")).Trim)
             Finally
                 .EndUpdate()
             End Try
@@ -273,11 +273,11 @@ Partial Public Class VCardControl
             With _VCardEntry
                 cmbPersonDescription.BeginUpdate()
                 Try
-                    ComboBox.AddItem(cmbPersonDescription, CStr(.Name).Trim)
-                    ComboBox.AddItem(cmbPersonDescription, CStr(txtPersonLastName.Text & "!" & CStr(txtPersonFirstName.Text) & ">" & CStr(.Name) & "(").Trim)
-                    ComboBox.AddItem(cmbPersonDescription, CStr(txtPersonFirstName.Text & "!" & CStr(txtPersonLastName.Text) & ">" & CStr(.Name) & "(").Trim)
-                    ComboBox.AddItem(cmbPersonDescription, (CStr(.Name) & ">" & CStr(txtPersonLastName.Text) & "!" & CStr(txtPersonFirstName.Text) & "(").Trim)
-                    ComboBox.AddItem(cmbPersonDescription, (CStr(.Name) & ">" & CStr(txtPersonFirstName.Text) & "!" & CStr(txtPersonLastName.Text) & "(").Trim)
+                    RenraRia.Dialog.Routinen.ComboBox.AddItem(cmbPersonDescription, CStr(.Name).Trim)
+                    RenraRia.Dialog.Routinen.ComboBox.AddItem(cmbPersonDescription, CStr(txtPersonLastName.Text & "!" & CStr(txtPersonFirstName.Text) & ">" & CStr(.Name) & "(").Trim)
+                    RenraRia.Dialog.Routinen.ComboBox.AddItem(cmbPersonDescription, CStr(txtPersonFirstName.Text & "!" & CStr(txtPersonLastName.Text) & ">" & CStr(.Name) & "(").Trim)
+                    RenraRia.Dialog.Routinen.ComboBox.AddItem(cmbPersonDescription, (CStr(.Name) & ">" & CStr(txtPersonLastName.Text) & "!" & CStr(txtPersonFirstName.Text) & "(").Trim)
+                    RenraRia.Dialog.Routinen.ComboBox.AddItem(cmbPersonDescription, (CStr(.Name) & ">" & CStr(txtPersonFirstName.Text) & "!" & CStr(txtPersonLastName.Text) & "(").Trim)
                 Finally
                     cmbPersonDescription.EndUpdate()
                 End Try
@@ -311,7 +311,7 @@ Partial Public Class VCardControl
             End If
         End With
         txtPrivateLabel.Text = _Label
-        SetVCardCollection()
+        MarkDirty()
     End Sub
 
     Private Sub txtPrivateTel_Enter(sender As Object, e As EventArgs) Handles txtPrivateTel.Enter
@@ -336,11 +336,11 @@ Partial Public Class VCardControl
                         chkPrivateSpeechOption.Checked = False
                         cmbPrivateTelType.SelectedIndex = -1
                     Case Else
-                        Dim _ContactInfo As ContactInfo = CType(.SelectedItem, ContactInfo)
+                        Dim _ContactInfo As ExtendedListItem_Telefon = CType(.SelectedItem, ExtendedListItem_Telefon)
                         chkPrivateFaxOption.Checked = _ContactInfo.CanFax
                         chkPrivateMessageOption.Checked = _ContactInfo.CanMessage
                         chkPrivateSpeechOption.Checked = _ContactInfo.CanVoice
-                        cmbPrivateTelType.SelectedIndex = cmbPrivateTelType.Items.IndexOf(GetTelDescription(_ContactInfo.Type, _ContactInfo.CanFax))
+                        cmbPrivateTelType.SelectedIndex = cmbPrivateTelType.Items.IndexOf(eToString(_ContactInfo.Type, _ContactInfo.CanFax))
                         _ContactInfo = Nothing
                 End Select
             Finally
@@ -361,37 +361,37 @@ Partial Public Class VCardControl
         End Select
         If _PrivateTelIntern = True Then Return
         If lstPrivateTel.SelectedIndex = -1 Then Return
-        With CType(lstPrivateTel.SelectedItem, ContactInfo)
-            .Type = GetPhoneTypeResourceIDbyName(CStr(cmbPrivateTelType.SelectedItem))
+        With CType(lstPrivateTel.SelectedItem, ExtendedListItem_Telefon)
+            .Type = eToType(CStr(cmbPrivateTelType.SelectedItem))
         End With
-        SetVCardCollection()
+        MarkDirty()
     End Sub
 
     Private Sub chkPrivateSpeechOption_CheckedChanged(sender As Object, e As EventArgs) Handles chkPrivateSpeechOption.CheckedChanged
         If _PrivateTelIntern = True Then Return
         If lstPrivateTel.SelectedIndex = -1 Then Return
-        With CType(lstPrivateTel.SelectedItem, ContactInfo)
+        With CType(lstPrivateTel.SelectedItem, ExtendedListItem_Telefon)
             .CanVoice = chkPrivateSpeechOption.Checked
         End With
-        SetVCardCollection()
+        MarkDirty()
     End Sub
 
     Private Sub chkPrivateFaxOption_CheckedChanged(sender As Object, e As EventArgs) Handles chkPrivateFaxOption.CheckedChanged
         If _PrivateTelIntern = True Then Return
         If lstPrivateTel.SelectedIndex = -1 Then Return
-        With CType(lstPrivateTel.SelectedItem, ContactInfo)
+        With CType(lstPrivateTel.SelectedItem, ExtendedListItem_Telefon)
             .CanFax = chkPrivateFaxOption.Checked
         End With
-        SetVCardCollection()
+        MarkDirty()
     End Sub
 
     Private Sub chkPrivateMessageOption_CheckedChanged(sender As Object, e As EventArgs) Handles chkPrivateMessageOption.CheckedChanged
         If _PrivateTelIntern = True Then Return
         If lstPrivateTel.SelectedIndex = -1 Then Return
-        With CType(lstPrivateTel.SelectedItem, ContactInfo)
+        With CType(lstPrivateTel.SelectedItem, ExtendedListItem_Telefon)
             .CanMessage = chkPrivateMessageOption.Checked
         End With
-        SetVCardCollection()
+        MarkDirty()
     End Sub
 
     Private Sub btnPrivateTelAdd_Click(sender As Object, e As EventArgs) Handles btnPrivateTelAdd.Click
@@ -400,7 +400,7 @@ Partial Public Class VCardControl
             RenraRia.MessageBox.Message.Show(Me, _Resources(25), _Resources(24), RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None)
             Return
         End If
-        Dim _ContactInfo As New ContactInfo(txtPrivateTel.Text, False, GetPhoneTypeResourceIDbyName(CStr(cmbPrivateTelType.SelectedItem)), Destination.home,
+        Dim _ContactInfo As New ExtendedListItem_Telefon(txtPrivateTel.Text, False, eToType(CStr(cmbPrivateTelType.SelectedItem)), Destination.home,
                                  chkPrivateSpeechOption.Checked, chkPrivateFaxOption.Checked, chkPrivateMessageOption.Checked)
         lstPrivateTel.BeginUpdate()
         Try
@@ -410,7 +410,7 @@ Partial Public Class VCardControl
         End Try
         txtPrivateTel.Clear()
         lstPrivateTel.Focus()
-        SetVCardCollection()
+        MarkDirty()
     End Sub
 
     Private Sub txtPrivateTel_KeyDown(sender As Object, e As KeyEventArgs) Handles txtPrivateTel.KeyDown
@@ -425,17 +425,17 @@ Partial Public Class VCardControl
 
     Private Sub btnPrivateTelEdit_Click(sender As Object, e As EventArgs) Handles btnPrivateTelEdit.Click
         lstPrivateTel.SelectedItemEdit()
-        SetVCardCollection()
+        MarkDirty()
     End Sub
 
     Private Sub btnPrivateTelStandard_Click(sender As Object, e As EventArgs) Handles btnPrivateTelStandard.Click
         lstPrivateTel.SelectedItemTogglePreferred()
-        SetVCardCollection()
+        MarkDirty()
     End Sub
 
     Private Sub telPrivateTelDel_Click(sender As Object, e As EventArgs) Handles telPrivateTelDel.Click
         lstPrivateTel.SelectedItemsDelete()
-        SetVCardCollection()
+        MarkDirty()
     End Sub
 
     Private Sub btnPrivateWebSite_Click(sender As Object, e As EventArgs) Handles btnPrivateWebSite.Click
