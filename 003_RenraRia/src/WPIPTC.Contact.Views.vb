@@ -28,6 +28,39 @@ Public Class ContactView
 
     Private _Intern As Boolean = False
 
+    ' Namen der Einträge in der Werkzeugleiste des Kontakt-Reiters (ToolStripContactView)
+    Private NotInheritable Class ContactViewStripItems
+        Public Const VCardAddress As String = "tscContactChoice"
+        Public Const AddContact As String = "tsbContactAdd"
+        Public Const RemoveContact As String = "tsbContactRemove"
+        Public Const ContactExport As String = "tsbContactExport"
+        Public Const ResetContactDefaults As String = "tsbContactApply"
+        Public Const SetContactDefaults As String = "tsbContactDefaultApply"
+        Public Const ContactImport As String = "btnContactStandardWriteThrough"
+        Public Const ContactImportSelected As String = "btnContactWriteThrough"
+        Public Const DefaultLabel As String = "tslContactDefault"
+    End Class
+
+    ' Abschnitt und Schlüssel der Kontakt-Einstellungen
+    Private NotInheritable Class IPTCSections
+        Public Const Contact As String = "Contact"
+    End Class
+
+    Private NotInheritable Class IPTCKeys
+        Public Const ContactIndex As String = "ContactIndex"
+        Public Const ContactDefault As String = "ContactDefault"
+    End Class
+
+    ' Abschnitt und Schlüssel des zuletzt für Visitenkarten benutzten Ordners
+    Private NotInheritable Class INIFiles
+        Public NotInheritable Class IPTC
+            Public NotInheritable Class Main
+                Public Const Section As String = "IPTC"
+                Public Const DoublePath As String = "VCardPath"
+            End Class
+        End Class
+    End Class
+
     Public Sub New(ByVal Page As TabPage, ByVal INI As INI.FileBase, ByVal Source As Thumbnail.View)
 
         _TabPage = Page
@@ -951,7 +984,7 @@ Public Class ContactView
 
                             _Convert.Import(False, False, True)
 
-                            If RenraRia.Picture.Picture.IsFileTypeMetaWriteable(_Picture.ImageType) AndAlso RenraRia.Picture.XMP.ConvertData.ReadWriteType = RenraRia.Picture.XMP.ConvertData.XMPType.XMPFiled Then
+                            If RenraRia.Picture.Picture.IsFileTypeMetaWriteable(_Picture.ImageType) AndAlso RenraRia.Picture.XMP.ConvertData.ReadWriteType = RenraRia.Picture.XMP.ConvertData.XMPType.InPicture Then
 
                                 _Convert.SetCreatorTool()
 

@@ -93,63 +93,84 @@ Partial Public Class XMPView
         End With
     End Sub
 
+    ''' <summary>
+    ''' Liest die Einstellungen, die SaveAll schreibt: Aufbau und Optimierung der Ausgabe, die
+    ''' Import-Schalter und die Listen der übernommenen Exif-, GPS- und IPTC-Felder.
+    ''' </summary>
+    Public Sub InitAll()
+        Dim defName As String = _TabPage.FindForm.Name
+        If _INI Is Nothing OrElse Not _INI.SectionExists(defName) Then Return
+        With _INI.Item(defName, True)
+            XMP.ConvertData.ExportLayout = CType(.KeyExt("XMPView_ExportLayout", CInt(XMP.ConvertData.ExportLayout)), XMP.ConvertData.Layout)
+            XMP.Control.Optimize = CType(.KeyExt("XMPView_Optimize", CInt(XMP.Control.Optimize)), XMP.Optimize)
+            _btnExifImport.Checked = CBool(.KeyExt("XMPView_ImportExif", _btnExifImport.Checked))
+            _btnIPTCImport.Checked = CBool(.KeyExt("XMPView_ImportIPTC", _btnIPTCImport.Checked))
+            _btnAddressImport.Checked = CBool(.KeyExt("XMPView_ImportAddress", _btnAddressImport.Checked))
+            XMP.ConvertData.Exif.LoadConvertListFromString(CStr(.KeyExt("XMPView_ImportList_Exif", XMP.ConvertData.Exif.SaveConvertListToString)))
+            XMP.ConvertData.GPS.LoadConvertListFromString(CStr(.KeyExt("XMPView_ImportList_GPS", XMP.ConvertData.GPS.SaveConvertListToString)))
+            XMP.ConvertData.IPTC.LoadConvertListFromString(CStr(.KeyExt("XMPView_ImportList_IPTC", XMP.ConvertData.IPTC.SaveConvertListToString)))
+        End With
+    End Sub
+
 #Region " Localization "
     Private Shared WithEvents _LocalizationBase As LanguageResourceBase
     Public Shared Function GetLocalResources(ByVal CultureName As String, ByRef CurrentCultureName As String) As String()
+        Dim Resources() As String = Nothing
         Select Case CultureName.Substring(0, 2)
             Case "de"
                 Select Case CurrentCultureName
                     Case Else
-                        ReDim Preserve GetLocalResources(21)
-                        GetLocalResources(0) = "&Source:"
-                        GetLocalResources(1) = "&Information anzeigen"
-                        GetLocalResources(2) = "Information als &Tree ansehen"
-                        GetLocalResources(3) = "Alle einklappen"
-                        GetLocalResources(4) = "Alle aufklappen"
-                        GetLocalResources(5) = "Speichern XMP-Sidecar"
-                        GetLocalResources(6) = "Fehler beim Speichern der Datei:"
-                        GetLocalResources(7) = "Suche in "
-                        GetLocalResources(8) = "Bitte Suchtext eingeben:"
-                        GetLocalResources(9) = "Der gesuchte Text wurde nicht bis zum Ende des Dokuments gefunden."
-                        GetLocalResources(10) = "XMP-Sidecar auslesen"
-                        GetLocalResources(11) = "Fehler beim Auslesen der Datei:" & vbNewLine & "%s"
-                        GetLocalResources(12) = "Fehler"
-                        GetLocalResources(13) = "Fehler beim Auslesen der XMP-Informationen:"
-                        GetLocalResources(14) = "XMP-Fragment öffnen"
-                        GetLocalResources(15) = "Alle Dateien"
-                        GetLocalResources(16) = "XMP-Sidecar Dateien"
-                        GetLocalResources(17) = "XML-Dateien"
-                        GetLocalResources(18) = "Textdateien"
-                        GetLocalResources(19) = "Fehler beim Lesen der Datei: %s"
-                        GetLocalResources(20) = "Fehler beim Erstellen neuer Einträge. Wurde das Dokument verändert?"
-                        GetLocalResources(21) = "Fehler beim Importieren:"
+                        ReDim Preserve Resources(21)
+                        Resources(0) = "&Source:"
+                        Resources(1) = "&Information anzeigen"
+                        Resources(2) = "Information als &Tree ansehen"
+                        Resources(3) = "Alle einklappen"
+                        Resources(4) = "Alle aufklappen"
+                        Resources(5) = "Speichern XMP-Sidecar"
+                        Resources(6) = "Fehler beim Speichern der Datei:"
+                        Resources(7) = "Suche in "
+                        Resources(8) = "Bitte Suchtext eingeben:"
+                        Resources(9) = "Der gesuchte Text wurde nicht bis zum Ende des Dokuments gefunden."
+                        Resources(10) = "XMP-Sidecar auslesen"
+                        Resources(11) = "Fehler beim Auslesen der Datei:" & vbNewLine & "%s"
+                        Resources(12) = "Fehler"
+                        Resources(13) = "Fehler beim Auslesen der XMP-Informationen:"
+                        Resources(14) = "XMP-Fragment öffnen"
+                        Resources(15) = "Alle Dateien"
+                        Resources(16) = "XMP-Sidecar Dateien"
+                        Resources(17) = "XML-Dateien"
+                        Resources(18) = "Textdateien"
+                        Resources(19) = "Fehler beim Lesen der Datei: %s"
+                        Resources(20) = "Fehler beim Erstellen neuer Einträge. Wurde das Dokument verändert?"
+                        Resources(21) = "Fehler beim Importieren:"
                 End Select
             Case Else
-                ReDim Preserve GetLocalResources(21)
-                GetLocalResources(0) = "&Source:"
-                GetLocalResources(1) = "Show information"
-                GetLocalResources(2) = "View information as &Tree"
-                GetLocalResources(3) = "Collapse all"
-                GetLocalResources(4) = "Expand all"
-                GetLocalResources(5) = "Export XMP-Sidecar"
-                GetLocalResources(6) = "Error on export file:"
-                GetLocalResources(7) = "Search in"
-                GetLocalResources(8) = "Please enter the search text:"
-                GetLocalResources(9) = "Search text not found up to the end of the document."
-                GetLocalResources(10) = "Read XMP-Sidecar"
-                GetLocalResources(11) = "Errormessage on read file:" & vbNewLine & "%s"
-                GetLocalResources(12) = "Error"
-                GetLocalResources(13) = "The XMP informations can't read or found."
-                GetLocalResources(14) = "Open XMP Fragment"
-                GetLocalResources(15) = "All files"
-                GetLocalResources(16) = "XMP-sidecar files"
-                GetLocalResources(17) = "XML-files"
-                GetLocalResources(18) = "Text files"
-                GetLocalResources(19) = "Error on read file: %s"
-                GetLocalResources(20) = "Error on create new entrys. Does the document changed?"
-                GetLocalResources(21) = "Error on import:"
+                ReDim Preserve Resources(21)
+                Resources(0) = "&Source:"
+                Resources(1) = "Show information"
+                Resources(2) = "View information as &Tree"
+                Resources(3) = "Collapse all"
+                Resources(4) = "Expand all"
+                Resources(5) = "Export XMP-Sidecar"
+                Resources(6) = "Error on export file:"
+                Resources(7) = "Search in"
+                Resources(8) = "Please enter the search text:"
+                Resources(9) = "Search text not found up to the end of the document."
+                Resources(10) = "Read XMP-Sidecar"
+                Resources(11) = "Errormessage on read file:" & vbNewLine & "%s"
+                Resources(12) = "Error"
+                Resources(13) = "The XMP informations can't read or found."
+                Resources(14) = "Open XMP Fragment"
+                Resources(15) = "All files"
+                Resources(16) = "XMP-sidecar files"
+                Resources(17) = "XML-files"
+                Resources(18) = "Text files"
+                Resources(19) = "Error on read file: %s"
+                Resources(20) = "Error on create new entrys. Does the document changed?"
+                Resources(21) = "Error on import:"
         End Select
         CurrentCultureName = "en"
+        Return Resources
     End Function
     Public Enum ResourceIndex
         mnuSource
