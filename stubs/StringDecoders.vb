@@ -53,3 +53,9 @@ Public Module PHSDecoder
         Return CStr(index)
     End Function
 End Module
+
+Public NotInheritable Class MaskLite
+    Public Shared Function Decrypt(ByVal value As String) As String
+        Return value
+    End Function
+End Class

@@ -15,6 +15,14 @@ Partial Public Class ExifDetailGrid
 
     Private WithEvents _Grid As Windows.Forms.DataGridView
     Private _ExifTranslation As ExifTranslateTags
+    Private _Tiff As Tiff
+    ' Endungen der Schlüssel, unter denen die Liste ihre Darstellung speichert (vor ihnen steht ihr Name)
+    Private Const ListVisible As String = ".Visible"
+    Private Const ListFilterActive As String = ".FilterActive"
+    Private Const ListFilter As String = ".Filter"
+    Private Const ListFirstDisplayed As String = ".FirstDisplayed"
+    Private Const ListFullRowClick As String = ".FullRowClick"
+    Private Const ListHotTracking As String = ".HotTracking"
     Private _IPTC As IPTC
     Private _Pages As New List(Of GridSection)
     Private _Exif As New List(Of GridSection)
@@ -1880,7 +1888,7 @@ Partial Public Class ExifDetailGrid
 
     Public Sub Filter(ByVal Value As String)
         _Filtertext = Value
-        Dim _TType As Type = GetType(String)
+        Dim _TType As System.Type = GetType(String)
         Value = Value.ToLower
         Dim v As Boolean = False
 

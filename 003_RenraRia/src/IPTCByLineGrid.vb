@@ -1296,7 +1296,7 @@ Partial Public Class IPTCByLineGrid
                                 If String.IsNullOrEmpty(Camera) Then
                                     Parts(i) = ""
                                 Else
-                                    Dim LensData As INI.Section = ProgramSettings.LensData()
+                                    Dim LensData As INI.Section = c.g.LensDataSettings.LensData()
                                     CropFactor = LensData.KeyExt(Camera.Trim(), "")
                                     If String.IsNullOrEmpty(CropFactor) Then
                                         Parts(i) = ""

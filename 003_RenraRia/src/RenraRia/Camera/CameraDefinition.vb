@@ -88,6 +88,16 @@ Public Class CameraDefinition
         End With
     End Function
 
+    ' Ersatz einer Variablen, deren Wert im Bild fehlt oder nicht lesbar ist
+    Private Const ErrorString As String = "?"
+
+    ' Übersetzter Text eines Exif-Eintrags über die Exif-Definitionen; Nothing ohne Übersetzung
+    Private Function TranslateExif2String(ByVal Image As Picture.Tiff, ByVal Node As String, ByVal Page As Integer) As String
+        If _ExifTranslate Is Nothing OrElse Image Is Nothing Then Return Nothing
+        _ExifTranslate.MakeSet(Image)
+        Return _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.Exif, Node, Math.Max(Page, 0), True)
+    End Function
+
     Public Function ReplaceTagVars(ByVal Text As String, Optional ByVal Image As Picture.Tiff = Nothing, Optional ByVal IptcInfo As IPTC = Nothing, _
        Optional ByVal sCurrentPage As String = "") As String
         Dim bExif, bIPTC As Boolean
@@ -272,7 +282,7 @@ Public Class CameraDefinition
                             If String.IsNullOrEmpty(sCam) Then
                                 tmp(I) = ErrorString
                             Else
-                                Dim cam As INI.Section = Cfg.Data.LensData
+                                Dim cam As INI.Section = c.g.LensDataSettings.LensData()
                                 sLens = cam.KeyExt(sCam.Trim, "")
                                 If String.IsNullOrEmpty(sLens) Then
                                     tmp(I) = ""

@@ -15,7 +15,7 @@ Namespace RenraRia.Camera
             Dim StrKeyName As String
             Dim StrKeyValue As String
 
-            If File.Exists(Filename) = False Then Exit Sub
+            If System.IO.File.Exists(Filename) = False Then Exit Sub
 
             _INIFile = New INI.FileBase(Filename)
 
