@@ -7,7 +7,9 @@ Namespace RenraRia.Picture
     Partial Public Class BMP
         Implements MetaPicture
 
+#If False Then ' repeat: declared in another file of this class
         Public Event ValueChanged As ValueChangedEventHandler
+#End If
 
 #Region "Properties"
 
@@ -203,7 +205,7 @@ Namespace RenraRia.Picture
 
 #End Region
 
-        Protected Sub MarkDirty(ByVal Type As DirtyFlags)
+        Protected Sub MarkDirty(ByVal Type As gg)
             If _Dirty = 0 Then
                 _Dirty = _Dirty Or Type
                 RaiseEvent ValueChanged(Me)
