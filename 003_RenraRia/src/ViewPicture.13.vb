@@ -23,7 +23,7 @@ Partial Public Class ViewPicture
     ''' Exports each figure in h as a separate cropped file in the format chosen in the save-format
     ''' dialog. Every item in h must be an MWGFigureItem, or the cast in the loop throws.
     ''' </summary>
-    Private Sub din(ByVal h As List(Of FigureItem))
+    Private Sub din(ByVal h As List(Of WPImage.FigureItem))
         ' Runs before the format dialog appears, so it happens even if the user then cancels.
         Save()
         ' The dialog stays alive for the whole export because its controls are read again for

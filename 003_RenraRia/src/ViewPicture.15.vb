@@ -7,8 +7,10 @@ Partial Public Class ViewPicture
 	Implements Localization.ILocalizationResource
 
 #Region "Events"
+#If False Then ' repeat: declared in another file of this class
     Private Sub ImageView_ImageChanged(ByVal sender As Object, ByVal e As WPImage.WPImageEventArgs) Handles ImageView.ImageChanged
     End Sub
+#End If
 
     Private Sub tsmHighlightingSelectedFigure_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles tsmHighlightingSelectedFigure.CheckedChanged
         ImageView.HighLightingSelectedFigure = tsmHighlightingSelectedFigure.Checked

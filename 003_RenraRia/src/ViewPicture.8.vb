@@ -125,11 +125,13 @@ Partial Public Class ViewPicture
         ImageView_ZoomFactorChanged1(True)
     End Sub
 
+#If False Then ' repeat: declared in another file of this class
     Private Enum ResizeType
         DiagonaleDefault
         WidthDefault
         HeigthDefault
     End Enum
+#End If
 
     Private Function ResizeView(Optional ImageSize As Size = Nothing, Optional RType As ResizeType = ResizeType.DiagonaleDefault) As Boolean
         Dim s_image As Size

@@ -6,29 +6,61 @@ Partial Public Class WPImage
     Partial Public Class PictureFigure
         Inherits FigureItem
 
+#If False Then ' repeat: declared in another file of this class
         Protected _Aspect As Double
+#End If
+#If False Then ' repeat: declared in another file of this class
         Protected _Bitmap As Image
+#End If
+#If False Then ' repeat: declared in another file of this class
         <NonSerialized()>
         Protected _CacheBitmap As Image
+#End If
+#If False Then ' repeat: declared in another file of this class
         <NonSerialized()>
         Protected _CacheBitmapSize As Size
+#End If
+#If False Then ' repeat: declared in another file of this class
         <NonSerialized()>
         Protected _Picture As Picture
+#End If
+#If False Then ' repeat: declared in another file of this class
         <NonSerialized()>
         Protected _ParentDPIX As Double ' cache DPI to recalculate at change
+#End If
+#If False Then ' repeat: declared in another file of this class
         <NonSerialized()>
         Protected _ParentDPIY As Double
+#End If
+#If False Then ' repeat: declared in another file of this class
         Protected _FileName As String
+#End If
+#If False Then ' repeat: declared in another file of this class
         Protected _Flags As FrameFlags
+#End If
+#If False Then ' repeat: declared in another file of this class
         Protected _ImageXDPI As Single
+#End If
+#If False Then ' repeat: declared in another file of this class
         Protected _ImageYDPI As Single
+#End If
+#If False Then ' repeat: declared in another file of this class
         Protected _Angle As Integer
+#End If
+#If False Then ' repeat: declared in another file of this class (backing field of the auto property)
         Private _CropValue As Integer
+#End If
+#If False Then ' repeat: declared in another file of this class
         Protected _Intern As Boolean
+#End If
+#If False Then ' repeat: declared in another file of this class
         <NonSerialized()>
         Protected _MetaDataRead As Boolean
+#End If
+#If False Then ' repeat: declared in another file of this class
         <NonSerialized()>
         Protected _IPTC As IPTC
+#End If
 
         Public Overrides Sub DrawFigure(imageView As WPImage, graph As Graphics)
 

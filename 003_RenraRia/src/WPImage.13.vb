@@ -11,7 +11,9 @@ Partial Public Class WPImage
 
 #Region "Declaration"
 
+#If False Then ' repeat: declared in another file of this class
         Public MarkSelection As Boolean
+#End If
 
 #End Region
 

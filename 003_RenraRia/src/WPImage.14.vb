@@ -12,11 +12,17 @@ Partial Public Class WPImage
         Implements FigureTextServer
 
         ' *** Private Properties ***
+#If False Then ' repeat: declared in another file of this class
         <NonSerialized()> _
         Protected _CreationTime As Date
+#End If
+#If False Then ' repeat: declared in another file of this class
         Protected _TempSaveAspect As Boolean
+#End If
+#If False Then ' repeat: declared in another file of this class
         <NonSerialized()> _
         Protected _CloneFrom As FigureTextServer
+#End If
 
         Public Overrides ReadOnly Property CanScaleWork() As Boolean
             Get
@@ -158,6 +164,21 @@ Partial Public Class WPImage
             Dim r As New Rectangle(Point.Round(_Origin), Size.Ceiling(_Dimensions))
             Return New Region(Window.RectangleToView(r))
         End Function
+
+        ''' <summary>
+        ''' Dreht das Bild auf dem Blatt um 90, 180 oder 270 Grad: die Mitte wandert mit, bei 90/270
+        ''' tauschen Breite und Höhe, das Bild selbst dreht über Angle mit.
+        ''' </summary>
+        Public Overrides Sub Rotate(ViewDimensions As SizeF, Degrees As Integer)
+            Select Case Degrees
+                Case 90, 180, 270
+                    Dim relpos As PointF = CalcOriginToViewPosition(_Origin, ContentAlignment.MiddleCenter)
+                    relpos = RotatePointRel(ViewDimensions, Degrees, relpos)
+                    If Degrees <> 180 Then _Dimensions = New SizeF(_Dimensions.Height, _Dimensions.Width)
+                    _Origin = CalcViewPositionToOrigin(relpos)
+                    Angle = (_Angle + Degrees) Mod 360
+            End Select
+        End Sub
     End Class
 
     <Serializable()> _
@@ -345,6 +366,45 @@ Partial Public Class WPImage
         End Property
 
         ' *** Public Methods ***
+        ''' <summary>
+        ''' Zeichnet den Rahmen: gedreht um die Mitte (Angle), innen mit FillColor gefüllt, der Stift
+        ''' je nach FrameType außen (Flat), auf der Linie (Window) oder außen und innen (Symmetric).
+        ''' Mit RelativePenWidth wächst die Stiftbreite mit der Ansicht.
+        ''' </summary>
+        Public Overrides Sub DrawFigure(ByVal Window As WPImage, ByVal g As Graphics)
+            Dim r As Rectangle = Window.RectangleToView(New Rectangle(Point.Round(_Origin), Size.Ceiling(_Dimensions)))
+            Dim state As Drawing2D.GraphicsState = g.Save()
+            Try
+                If _Angle <> 0 Then
+                    Dim c As New PointF(r.X + r.Width / 2.0F, r.Y + r.Height / 2.0F)
+                    g.TranslateTransform(c.X, c.Y)
+                    g.RotateTransform(_Angle)
+                    g.TranslateTransform(-c.X, -c.Y)
+                End If
+                If Not _FillColor.IsEmpty Then
+                    Using FillBrush As New SolidBrush(_FillColor)
+                        g.FillRectangle(FillBrush, r)
+                    End Using
+                End If
+                If _Pen Is Nothing Then Exit Sub
+                Using FramePen As Pen = CType(_Pen.Pen.Clone(), Pen)
+                    If _RelativePenWidth AndAlso _Dimensions.Width > 0 Then FramePen.Width = FramePen.Width * r.Width / _Dimensions.Width
+                    Dim w As Single = FramePen.Width
+                    Select Case _FrameType
+                        Case RectangleFrameType.Flat
+                            g.DrawRectangle(FramePen, r.X - w / 2.0F, r.Y - w / 2.0F, r.Width + w, r.Height + w)
+                        Case RectangleFrameType.Symmetric
+                            FramePen.Width = w * 2
+                            g.DrawRectangle(FramePen, r)
+                        Case Else
+                            g.DrawRectangle(FramePen, r)
+                    End Select
+                End Using
+            Finally
+                g.Restore(state)
+            End Try
+        End Sub
+
         Public Overrides Sub DrawSelectedFigure(ByVal Window As WPImage, ByVal g As Graphics, ByVal SelectedBrush As Brush, ByVal LineWidth As Integer)
             If _RelativePenWidth = True Then
                 DrawFigure(Window, g)

@@ -378,6 +378,28 @@ Partial Public Class WPImage
 
         End Sub
 
+        ''' <summary>
+        ''' Dreht das Basisobjekt um 90, 180 oder 270 Grad: bei 90/270 tauschen Breite und Höhe,
+        ''' die eigenen Figuren drehen mit, Degrees zählt die Drehung mit.
+        ''' </summary>
+        Public Overrides Sub Rotate(newSize As SizeF, degrees As Integer)
+
+            Select Case degrees
+                Case 90, 270
+                    _Dimensions = New SizeF(_Dimensions.Height, _Dimensions.Width)
+                Case 180
+                Case Else
+                    Exit Sub
+            End Select
+
+            For i As Integer = 0 To _Figures.Count - 1
+                _Figures(i).Rotate(newSize, degrees)
+            Next
+
+            _Degrees = (_Degrees + degrees) Mod 360
+
+        End Sub
+
 #End Region
 
 #Region "Public Methods"

@@ -127,10 +127,13 @@ Partial Public Class WPImage
         ''' Computed straight from _Origin and _Dimensions, so overrides of Bounds or Origin do not
         ''' move it.
         ''' </summary>
-        Public Overridable ReadOnly Property Center As PointF
+        Public Overridable Property Center As PointF
             Get
                 Return New PointF(_Origin.X + _Dimensions.Width / 2.0F, _Origin.Y + _Dimensions.Height / 2.0F)
             End Get
+            Set(value As PointF) ' GroupFigure overrides it with a setter
+                _Origin = New PointF(value.X - _Dimensions.Width / 2.0F, value.Y - _Dimensions.Height / 2.0F)
+            End Set
         End Property 'Center
 
         Public Overridable Property ClientRectangle As RectangleF

@@ -338,7 +338,7 @@ Public Class dlgMWGRegion
 
 #Region "TextBox"
 
-    Private Sub MWG_TextBoxen_DataChanged(ByVal ctl As Control) Handles _
+    Private Sub MWG_TextBoxen_DataChanged(ByVal ctl As System.Windows.Forms.Control) Handles _
         txtName.DataChanged, txtTitle.DataChanged, txtDescription.DataChanged, txtBarCodeValue.DataChanged
         _Dirty = True
         Dim o As WPTextBox = DirectCast(ctl, WPTextBox)

@@ -6,7 +6,9 @@ Partial Public Class dlgPictureSaveFormat
 
 #Region "Declares"
 
+#If False Then ' repeat: declared in another file of this class
     Protected _BitmapData As RenraRia.Picture.ColorProfile.CMS.CMSBitmapData
+#End If
     Protected _NewExtension As String
 
 #End Region 'Declares

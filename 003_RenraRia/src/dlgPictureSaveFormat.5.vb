@@ -8,7 +8,9 @@ Partial Public Class dlgPictureSaveFormat
     Inherits System.Windows.Forms.Form
     Implements ILocalizationResource
 
+#If False Then ' repeat: declared in another file of this class
     Protected _FileName As String
+#End If
 
     Public Function SplitImage(pic As Picture, ByRef Master As Drawing.Bitmap, ByRef Opacity As Drawing.Bitmap) As Boolean
 

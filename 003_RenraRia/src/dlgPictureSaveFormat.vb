@@ -97,6 +97,18 @@ Partial Public Class dlgPictureSaveFormat
         _Resources = NewResources
         Return True
     End Function
+
+    Private Sub SetCurrentCultureName(ByVal CultureName As String) Implements ILocalizationResource.SetCurrentCultureName
+        If _LocalizationBase IsNot Nothing Then
+            Dim LangData As INI.Section = _LocalizationBase.LoadResourceDataSection(CultureName, _ResourceClassName)
+            If LangData IsNot Nothing Then
+                _Resources = LanguageResourceBase.LoadLocalizationFromSection(LangData, [Enum].GetNames(GetType(ResourceIndex)), GetLocalResources(CultureName, Nothing))
+                _CurrentCultureName = CultureName
+                Return
+            End If
+        End If
+        _Resources = GetLocalResources(CultureName, _CurrentCultureName)
+    End Sub
 #End Region
 
 End Class

@@ -532,7 +532,7 @@ SelectLastFigure:
         End Try
     End Sub
 
-    Private Sub radOrigin_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub radOriginAlignment_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles radOL.CheckedChanged, radOM.CheckedChanged, radOR.CheckedChanged, radML.CheckedChanged, radMM.CheckedChanged, radMR.CheckedChanged, radUL.CheckedChanged, radUM.CheckedChanged, radUR.CheckedChanged
         ' The first checked button in this order decides the origin.
         Select Case True
             Case Me.radOL.Checked

@@ -103,10 +103,12 @@ Partial Public Class frmWorkImage
         ''' <summary>
         ''' The size is read-only here; it changes only through SetSizePoint.
         ''' </summary>
-        Public Overrides ReadOnly Property Dimensions() As SizeF
+        Public Overrides Property Dimensions() As SizeF
             Get
                 Return _Dimensions
             End Get
+            Set(ByVal value As SizeF) ' the base property has a setter; a size set here is ignored
+            End Set
         End Property
 
         Public Overrides Property Origin As PointF

@@ -8,18 +8,27 @@ Imports System.Windows.Media.Imaging
 
 #End Region ' Imports
 
-Namespace RenraRia
 Partial Public Class dlgPictureSaveFormat
     Inherits System.Windows.Forms.Form
 
 #Region " Member Variables "
 
+#If False Then ' repeat: declared in another file of this class
     Protected _FileName As String
+#End If
 
+#If False Then ' repeat: declared in another file of this class
     Friend WithEvents numHeight As System.Windows.Forms.NumericUpDown
+#End If
+#If False Then ' repeat: declared in another file of this class
     Friend WithEvents numWidth As System.Windows.Forms.NumericUpDown
+#End If
+#If False Then ' repeat: declared in another file of this class
     Friend WithEvents chkICCCopy As System.Windows.Forms.CheckBox
+#End If
+#If False Then ' repeat: declared in another file of this class
     Friend WithEvents cmbPixelFormat As RenraRia.WPComboBox
+#End If
 
 #End Region ' Member Variables
 
@@ -199,7 +208,7 @@ Partial Public Class dlgPictureSaveFormat
         Return Nothing
     End Function
 
-    Public Function ScaleBitmap(ByVal P As Picture.Picture, ByRef bmp As Drawing.Bitmap, ByRef bmpICC As Drawing.Bitmap, Optional ApplyColorProfiles As Boolean = True) As Boolean
+    Public Function ScaleBitmap(ByVal P As RenraRia.Picture.Picture, ByRef bmp As Drawing.Bitmap, ByRef bmpICC As Drawing.Bitmap, Optional ApplyColorProfiles As Boolean = True) As Boolean
         Try
             Dim useICCProfile_Orig As Boolean = P.UseICCProfile
             P.UseICCProfile = Not chkICCCopy.Checked
@@ -277,7 +286,7 @@ Partial Public Class dlgPictureSaveFormat
         End Try
     End Function
 
-    Public Function ScaleBitmap(ByVal P As Picture.Picture, ByRef bmp As BitmapSource, ByRef bmpICC As BitmapSource, Optional ApplyColorProfiles As Boolean = True) As Boolean
+    Public Function ScaleBitmap(ByVal P As RenraRia.Picture.Picture, ByRef bmp As BitmapSource, ByRef bmpICC As BitmapSource, Optional ApplyColorProfiles As Boolean = True) As Boolean
         Try
             Dim useICCProfile_Orig As Boolean = P.UseICCProfile
             P.UseICCProfile = Not chkICCCopy.Checked
@@ -380,4 +389,3 @@ Partial Public Class dlgPictureSaveFormat
 #End Region ' Methods
 
 End Class
-End Namespace

@@ -2,7 +2,6 @@ Imports System.Drawing.Printing
 Imports RenraRia.IxteRio.Antialias
 Imports RenraRia.IxteRio.Graphics
 
-Namespace RenraRia.IxteRio
 Partial Public Class frmPrint
     Inherits System.Windows.Forms.Form
     Implements RenraRia.Localization.ILocalizationResource
@@ -113,4 +112,3 @@ Partial Public Class frmPrint
 #End Region
 
 End Class
-End Namespace

@@ -1,11 +1,12 @@
-Namespace RenraRia.Picture
     Partial Public Class WPImage
         Inherits UserControl
 
         Partial Public Class CircleFigure
             Inherits FigureItem
 
+#If False Then ' repeat: declared in another file of this class (backing field of the auto property)
             Dim _IsCircle As Boolean
+#End If
 
             Public Overrides Sub DrawFigure(sender As WPImage, g As Graphics)
                 ' The origin is rounded and the size rounded up, so a width of 10.2 is drawn as 11
@@ -413,4 +414,3 @@ Namespace RenraRia.Picture
         End Class
 
     End Class
-End Namespace

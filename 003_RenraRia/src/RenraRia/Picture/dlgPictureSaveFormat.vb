@@ -4,7 +4,6 @@ Imports RenraRia.Progress
 
 Imports misc = RenraRia.Misc
 
-Namespace RenraRia.Picture
 
     ''' <summary>
     ''' Picture Save Format
@@ -15,35 +14,77 @@ Namespace RenraRia.Picture
 
 #Region " Declarations "
 
+#If False Then ' repeat: declared in another file of this class
         Protected _Picture As Picture
+#End If
 
+#If False Then ' repeat: declared in another file of this class
         Protected _BitmapData As ColorProfile.CMS.CMSBitmapData
+#End If
 
+#If False Then ' repeat: declared in another file of this class
         Protected _FileName As String
+#End If
 
+#If False Then ' repeat: declared in another file of this class
         Protected _NewExtension As String
+#End If
 
+#If False Then ' repeat: declared in another file of this class
         Protected _CropRectangles As List(Of Rectangle)
+#End If
 
+#If False Then ' repeat: declared in another file of this class
         Protected _NewTags As IFDTag()
+#End If
 
+#If False Then ' repeat: declared in another file of this class
         Protected _UseExifUTF8 As Boolean
+#End If
 
+#If False Then ' repeat: declared in another file of this class
         Private Shared _Resources As String()
+#End If
 
+#If False Then ' repeat: declared in another file of this class
         Friend WithEvents cmbJPEGSubSampling As WPComboBox
+#End If
+#If False Then ' repeat: declared in another file of this class
         Friend WithEvents chkJPEGThumbnail As System.Windows.Forms.CheckBox
+#End If
+#If False Then ' repeat: declared in another file of this class
         Friend WithEvents chkJPEGExif As System.Windows.Forms.CheckBox
+#End If
+#If False Then ' repeat: declared in another file of this class
         Friend WithEvents chkJPEGXMP As System.Windows.Forms.CheckBox
+#End If
+#If False Then ' repeat: declared in another file of this class
         Friend WithEvents chkJPEGIPTC As System.Windows.Forms.CheckBox
+#End If
+#If False Then ' repeat: declared in another file of this class
         Friend WithEvents chkJPEGEXIFThumbnail As System.Windows.Forms.CheckBox
+#End If
+#If False Then ' repeat: declared in another file of this class
         Friend WithEvents chkJPEGMPOVGAThumbnail As System.Windows.Forms.CheckBox
+#End If
+#If False Then ' repeat: declared in another file of this class
         Friend WithEvents numHeight As System.Windows.Forms.NumericUpDown
+#End If
+#If False Then ' repeat: declared in another file of this class
         Friend WithEvents numWidth As System.Windows.Forms.NumericUpDown
+#End If
+#If False Then ' repeat: declared in another file of this class
         Friend WithEvents chkJPEGMPOFullHDThumb As System.Windows.Forms.CheckBox
+#End If
+#If False Then ' repeat: declared in another file of this class
         Friend WithEvents numJPEGQuality As System.Windows.Forms.NumericUpDown
+#End If
+#If False Then ' repeat: declared in another file of this class
         Friend WithEvents chkICCCopy As System.Windows.Forms.CheckBox
+#End If
+#If False Then ' repeat: declared in another file of this class
         Friend WithEvents cmbPixelFormat As WPComboBox
+#End If
 
 #End Region
 
@@ -55,7 +96,7 @@ Namespace RenraRia.Picture
         ''' <param name="Picture">Picture</param>
         ''' <param name="file">FileInfo</param>
         ''' <param name="Scale">Scale Bitmap</param>
-        Public Function SaveJPEG(Optional ByVal Picture As Picture = Nothing, Optional ByVal file As File.FileInfo = Nothing, Optional ByVal Scale As Boolean = True) As Boolean
+        Public Function SaveJPEG(Optional ByVal Picture As Picture = Nothing, Optional ByVal file As RenraRia.File.FileInfo = Nothing, Optional ByVal Scale As Boolean = True) As Boolean
 
             Dim fileEx As String = Me._NewExtension
 
@@ -416,4 +457,3 @@ Namespace RenraRia.Picture
 
     End Class
 
-End Namespace
