@@ -40,3 +40,9 @@ Public Module qi
         Return value
     End Function
 End Module
+
+Public NotInheritable Class Cleanup
+    Public Shared Function xEnt(ByVal value As String) As String
+        Return value
+    End Function
+End Class

@@ -33,10 +33,10 @@ Partial Public Class ViewPicture
                 End If
                 Dim ScaleSize As Size = ImageView.Image.Size
                 If mnuViewAFFields.Checked Then
-                    DrawExifAFData(_Exif.GetAFData, mnuViewActiveAFFields.Checked, Orient, "", ScaleSize, _AFGoodPen, _AFBadPen, New Pen(Color.FromArgb(&H80, Color.White), 2), _AFPreDefinedGoodPen, _AFPreDefinedBadPen)
+                    DrawFocusFields(_Exif.GetAFData, mnuViewActiveAFFields.Checked, Orient, "", ScaleSize, _AFGoodPen, _AFBadPen, New Pen(Color.FromArgb(&H80, Color.White), 2), _AFPreDefinedGoodPen, _AFPreDefinedBadPen)
                 End If
                 If mnuViewFaceDetect.Checked Then
-                    DrawExifAFData(_Exif.GetFaceData, False, Orient, "", ScaleSize, _AFGoodPen, _AFBadPen, _FacePen, _AFPreDefinedGoodPen, _AFPreDefinedBadPen)
+                    DrawFocusFields(_Exif.GetFaceData, False, Orient, "", ScaleSize, _AFGoodPen, _AFBadPen, _FacePen, _AFPreDefinedGoodPen, _AFPreDefinedBadPen)
                 End If
             End If
             If _XMP IsNot Nothing Then
@@ -163,7 +163,7 @@ Partial Public Class ViewPicture
     Private Sub NewRegion(item As WPImage.FigureItem)
         If item Is Nothing Then Exit Sub
 
-        If item.Name <> SR.MWG_NewNameRegion() Then Exit Sub
+        If item.Name <> Tags.ExifSubjectArea Then Exit Sub
         If _Exif Is Nothing Then Exit Sub
         Dim ExifIFD As IFD = _Exif.GetIFDByDef(IFDPos.ExifIFD)
         If ExifIFD Is Nothing Then
@@ -189,7 +189,7 @@ Partial Public Class ViewPicture
             ElseIf TypeOf item Is WPImage.CircleFigure Then
                 NewSubjectAreaVal = {CUShort(center.X), CUShort(center.Y), CUShort(item.Dimensions.Width)}
             End If
-            If ArraysEqual(SubjectAreaVal, NewSubjectAreaVal) Then
+            If _AreEqual(SubjectAreaVal, NewSubjectAreaVal) Then
                 'Already exists
                 Exit Sub
             End If
@@ -352,6 +352,52 @@ Partial Public Class ViewPicture
                             ImageView.AddFigure(New MWGFigureItem(Me, BarCodePen, MWGData(r), "", _XMLRegionUpdateMethod))
                     End Select
                 End With
+            Next
+        Finally
+            ImageView.OriginPosition = SavedPosition
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Zeichnet AF- oder Gesichtsfelder aus den Exif-Daten als schreibgeschützte Figuren: gespiegelt
+    ''' und gedreht nach Menü und Exif-Ausrichtung, auf die Größe des angezeigten Bildes gebracht.
+    ''' Vorgewählte Felder bekommen PreDefinedGoodPen (aktiv) oder PreDefinedBadPen, aktive GoodPen,
+    ''' die übrigen FieldPen; mit OnlyActive nur die aktiven.
+    ''' </summary>
+    Private Sub DrawFocusFields(ByVal Fields As Tiff.AFData(), ByVal OnlyActive As Boolean, ByVal Orientation As Integer, ByVal Name As String, ByVal ViewSize As Size,
+                                ByVal GoodPen As Pen, ByVal BadPen As Pen, ByVal FieldPen As Pen, ByVal PreDefinedGoodPen As Pen, ByVal PreDefinedBadPen As Pen)
+        If Fields Is Nothing Then Exit Sub
+        Dim Rotation As JPEG.RotateDegrees = JPEG.RotateDegrees.Rotate_0
+        Select Case Orientation
+            Case 3 : Rotation = JPEG.RotateDegrees.Rotate_180
+            Case 6 : Rotation = JPEG.RotateDegrees.Rotate_90
+            Case 8 : Rotation = JPEG.RotateDegrees.Rotate_270
+        End Select
+        If mnuAFDataRotate180Degrees.Checked Then Rotation = CType((CInt(Rotation) + 180) Mod 360, JPEG.RotateDegrees)
+        Dim FlipDirection As Tiff.AFData.eFlip = Tiff.AFData.eFlip.None
+        If mnuAFDataMirrorVertical.Checked Then FlipDirection = Tiff.AFData.eFlip.FlipY
+        Dim SavedPosition As ContentAlignment = ImageView.OriginPosition
+        ImageView.OriginPosition = ContentAlignment.MiddleCenter
+        Try
+            For Each Field As Tiff.AFData In Fields
+                If OnlyActive AndAlso Not Field.Active Then Continue For
+                Dim FieldPenUsed As Pen
+                If Field.Preference Then
+                    FieldPenUsed = If(Field.Active, PreDefinedGoodPen, PreDefinedBadPen)
+                ElseIf Field.Active Then
+                    FieldPenUsed = GoodPen
+                Else
+                    FieldPenUsed = FieldPen
+                End If
+                Dim Data As Tiff.AFData = Field.Flip(FlipDirection).Rotate(Rotation).Scale(ViewSize)
+                Select Case Data.Type
+                    Case Tiff.AFData.DrawType.Circle
+                        ImageView.AddFigure(New WPImage.CircleFigure(Data.AFCenter, New Size(Data.Diameter, Data.Diameter), FieldPenUsed, Name, True))
+                    Case Tiff.AFData.DrawType.Point
+                        ImageView.AddFigure(New WPImage.CircleFigure(Data.AFCenter, New Size(10, 10), FieldPenUsed, Name, True))
+                    Case Else
+                        ImageView.AddFigure(New WPImage.RectangleFigure(Data.AFCenter, Data.AFSize, FieldPenUsed, Name, True))
+                End Select
             Next
         Finally
             ImageView.OriginPosition = SavedPosition

@@ -125,7 +125,7 @@ Partial Public Class ViewPicture
 		Try
 			Dim BackupFileName As String = If(_Picture IsNot Nothing, _Picture.FileName, "")
 			If String.IsNullOrEmpty(BackupFileName) Then BackupFileName = ""
-			_SaveAs(TryCast(ImageView.Image, Bitmap), _CreateTempFileName(BackupFileName, "WIP"), Nothing)
+			SaveImageAs(TryCast(ImageView.Image, Bitmap), GetSuffixedFileName(BackupFileName, "WIP"), Nothing)
 		Catch ex As Exception
 			RenraRia.MessageBox.Message.Show(ex.Message, "", RenraRia.MessageBox.eIcon.None, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
 		End Try
@@ -150,7 +150,7 @@ Partial Public Class ViewPicture
 				End Select
 			End Using
 
-			_SaveAs(ImageView.WorkedImage(), _CreateTempFileName(_Picture.FileName, ""), Nothing)
+			SaveImageAs(ImageView.WorkedImage(), GetSuffixedFileName(_Picture.FileName, ""), Nothing)
 		Catch ex As Exception
 			RenraRia.MessageBox.Message.Show(ex.Message, "", RenraRia.MessageBox.eIcon.None, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
 		End Try
@@ -208,13 +208,13 @@ Partial Public Class ViewPicture
 									Return
 							End Select
 							If String.IsNullOrWhiteSpace(.Name) = False Then
-								FileName = _CreateTempFileName(_Picture.FileName, "^" & .Name)
+								FileName = GetSuffixedFileName(_Picture.FileName, "^" & .Name)
 							ElseIf String.IsNullOrWhiteSpace(.Title) = False Then
-								FileName = _CreateTempFileName(_Picture.FileName, "^" & .Title)
+								FileName = GetSuffixedFileName(_Picture.FileName, "^" & .Title)
 							ElseIf String.IsNullOrWhiteSpace(.BarCodeValue) = False Then
-								FileName = _CreateTempFileName(_Picture.FileName, "^" & .BarCodeValue)
+								FileName = GetSuffixedFileName(_Picture.FileName, "^" & .BarCodeValue)
 							Else
-								FileName = _CreateTempFileName(_Picture.FileName, "^" & ImageFigure.Name)
+								FileName = GetSuffixedFileName(_Picture.FileName, "^" & ImageFigure.Name)
 							End If
 							If objIPTC IsNot Nothing Then
 								If String.IsNullOrWhiteSpace(.Title) = False Then objIPTC.TagAdd(IPTCApplicationTag.Keywords, .Title)
@@ -222,10 +222,10 @@ Partial Public Class ViewPicture
 							End If
 						End With
 					Else
-						FileName = _CreateTempFileName(_Picture.FileName, "^" & ImageFigure.Name)
+						FileName = GetSuffixedFileName(_Picture.FileName, "^" & ImageFigure.Name)
 					End If
 				Case Else
-					FileName = _CreateTempFileName(_Picture.FileName, "^" & ImageFigure.Name)
+					FileName = GetSuffixedFileName(_Picture.FileName, "^" & ImageFigure.Name)
 			End Select
 
 			Dim bmp As New Bitmap(Data.Width, Data.Height, Imaging.PixelFormat.Format32bppArgb)
@@ -246,7 +246,7 @@ Partial Public Class ViewPicture
 				End Select
 			End Using
 
-			_SaveAs(bmp, FileName, objIPTC)
+			SaveImageAs(bmp, FileName, objIPTC)
 		Catch ex As Exception
 		End Try
 	End Sub
@@ -267,7 +267,7 @@ Partial Public Class ViewPicture
 		Next
 
 		If Figures.Count <= 0 Then Exit Sub
-		_ExportAndRemove(Figures)
+		din(Figures)
 	End Sub
 
 	Private Sub ViewMWGPetFieldsToolStripeExptAndDeleteAll(sender As Object, e As EventArgs)
@@ -286,7 +286,7 @@ Partial Public Class ViewPicture
 		Next
 
 		If Figures.Count <= 0 Then Exit Sub
-		_ExportAndRemove(Figures)
+		din(Figures)
 	End Sub
 
 End Class

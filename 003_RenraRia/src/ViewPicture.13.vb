@@ -99,7 +99,7 @@ Partial Public Class ViewPicture
                         End Select
                     End Using
                     ' strHash is put in front of every region label that is passed to dio.
-                    Dim strHash As String = INI.GethashString
+                    Dim strHash As String = "_"
                     Dim counter As Integer = 0
                     Dim SourceAsBitmap As Bitmap = CType(ImageView.Image, Bitmap)
                     Dim SourceRectangle As Rectangle = New Rectangle(Point.Empty, SourceAsBitmap.Size)
@@ -124,11 +124,11 @@ Partial Public Class ViewPicture
                             ' BarCodeValue. Only when all three are blank is "_crop" appended to
                             ' the base path.
                             If String.IsNullOrWhiteSpace(.Name) = False Then
-                                targetImageFile = dio(targetImageFile, strHash & .Name)
+                                targetImageFile = GetSuffixedFileName(targetImageFile, strHash & .Name)
                             ElseIf String.IsNullOrWhiteSpace(.Title) = False Then
-                                targetImageFile = dio(targetImageFile, strHash & .Title)
+                                targetImageFile = GetSuffixedFileName(targetImageFile, strHash & .Title)
                             ElseIf String.IsNullOrWhiteSpace(.BarCodeValue) = False Then
-                                targetImageFile = dio(targetImageFile, strHash & .BarCodeValue)
+                                targetImageFile = GetSuffixedFileName(targetImageFile, strHash & .BarCodeValue)
                             Else
                                 targetImageFile = targetImageFile & "_crop"
                             End If
@@ -159,7 +159,7 @@ Partial Public Class ViewPicture
                         Using g As Graphics = Graphics.FromImage(targetbmp)
                             g.CompositingMode = Drawing2D.CompositingMode.SourceOver
                             Dim isDone As Boolean = False
-                            If TypeOf mwgfi.ParentFigure Is RectangleFigure Then
+                            If TypeOf mwgfi.ParentFigure Is WPImage.RectangleFigure Then
                                 ' The destination has the same size as cropRect, so pixels are
                                 ' copied 1:1 without scaling.
                                 g.DrawImage(SourceAsBitmap, New Rectangle(Point.Empty, targetbmp.Size), cropRect, GraphicsUnit.Pixel)
@@ -167,7 +167,7 @@ Partial Public Class ViewPicture
                             End If
                             ' isDone makes sure a figure is drawn only once, even if it matched
                             ' the rectangle case.
-                            If TypeOf mwgfi.ParentFigure Is CircleFigure AndAlso isDone = False Then
+                            If TypeOf mwgfi.ParentFigure Is WPImage.CircleFigure AndAlso isDone = False Then
                                 'START ellipse crop
                                 Using circlepath As New Drawing2D.GraphicsPath()
                                     ' The ellipse is inscribed in the crop bounds, and the clip

@@ -165,13 +165,13 @@ Partial Class ViewPicture
             End Select
 
             If (Me._Dirty And (ChangeType.Exif Or ChangeType.IPTC)) > 0 Then
-                Me.dhf()
+                RaiseEvent DataChanged(Me, Me._Dirty And (ChangeType.Exif Or ChangeType.IPTC))
             End If
 
             If (Me._Dirty And ChangeType.XMP) > 0 Then
                 Dim figures As List(Of WPImage.FigureItem) = Me.ImageView.GetFiguresByName("", True)
                 If figures.Count > 0 Then
-                    Me.dhg(figures(figures.Count - 1))
+                    Me.NewRegion(figures(figures.Count - 1))
                 End If
             End If
 
@@ -204,21 +204,21 @@ Partial Class ViewPicture
                 .Origin = value.Location
                 .Dimensions = value.Size
             End With
-            Me.dhg(fig)
+            Me.NewRegion(fig)
             Me.SetDirty(ChangeType.Exif)
-        ElseIf fig.Name.StartsWith(IxteRio.IxteRioFigureItemPrefix) Then
+        ElseIf fig.Name.StartsWith(_MWGMarkerPrefix) Then
             If TypeOf fig Is MWGFigureItem Then
                 With DirectCast(fig, MWGFigureItem).ParentFigure
                     .Origin = value.Location
                     .Dimensions = value.Size
                 End With
-                Me.dgp(DirectCast(fig, MWGFigureItem))
+                Me.SetCoordinatesMWGFigureItem(DirectCast(fig, MWGFigureItem))
             Else
                 With fig
                     .Origin = value.Location
                     .Dimensions = value.Size
                 End With
-                Me.dgq(fig)
+                Me._ChangeMeta_RotateMirror(fig)
             End If
             Me.SetDirty(ChangeType.XMP)
         Else
@@ -238,8 +238,8 @@ Partial Class ViewPicture
             If Me._dlgMWGRegion.IsDisposed Then Me._dlgMWGRegion = New dlgMWGRegion(Me, Nothing)
             If Not Me._dlgMWGRegion.Visible Then Me._dlgMWGRegion.Show(Me)
             Me._dlgMWGRegion.Location = Me.ImageView.PointToScreen(Me.ImageView.Location + RenraRia.Dialog.Routinen.Graphics.SizeDivision(Me.ImageView.Size, 2) - RenraRia.Dialog.Routinen.Graphics.SizeDivision(Me._dlgMWGRegion.Size, 2))
-        ElseIf fig.Name.StartsWith(IxteRio.IxteRioFigureItemPrefix) Then
-            Dim frame As WPImage.LabelFigure = Me.dgs(fig)
+        ElseIf fig.Name.StartsWith(_MWGMarkerPrefix) Then
+            Dim frame As WPImage.LabelFigure = Me._GetFirmLabelByDraw(fig)
 
             Dim fig2 As MWGFigureItem = Me._GetMWGFigure(fig)
             If fig2 Is Nothing Then Return

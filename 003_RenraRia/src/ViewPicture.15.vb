@@ -7,10 +7,8 @@ Partial Public Class ViewPicture
 	Implements Localization.ILocalizationResource
 
 #Region "Events"
-#If False Then ' repeat: declared in another file of this class
     Private Sub ImageView_ImageChanged(ByVal sender As Object, ByVal e As WPImage.WPImageEventArgs) Handles ImageView.ImageChanged
     End Sub
-#End If
 
     Private Sub tsmHighlightingSelectedFigure_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles tsmHighlightingSelectedFigure.CheckedChanged
         ImageView.HighLightingSelectedFigure = tsmHighlightingSelectedFigure.Checked
@@ -117,6 +115,51 @@ Partial Public Class ViewPicture
             tsbFaceDetectMaster.Image = .Image
         End With
         tsmFaceAutomatic.PerformClick()
+    End Sub
+
+    ''' <summary>
+    ''' Sucht Gesichter im angezeigten Bild (Settings: gespeicherte Suchparameter, "" = Vorgabe) und
+    ''' legt für jedes gefundene eine MWG-Gesichtsregion an.
+    ''' </summary>
+    Private Sub tslSelectionAdd_DoFaceDetection(ByVal Settings As String)
+        Dim Source As Bitmap = TryCast(ImageView.Image, Bitmap)
+        If Source Is Nothing Then Return
+        Save()
+        Try
+            ThreadSaveUseWaitCursor(True)
+            Dim Detector As RenraRia.Picture.FaceDetection.FaceDetection
+            If String.IsNullOrEmpty(Settings) Then
+                Detector = New RenraRia.Picture.FaceDetection.FaceDetection()
+            Else
+                Detector = New RenraRia.Picture.FaceDetection.FaceDetection(Settings)
+            End If
+            Dim Faces As Rectangle() = Detector.Detect(Source)
+            If Faces.Length = 0 Then Return
+            If _XMP Is Nothing AndAlso _Picture IsNot Nothing Then
+                _XMP = New XMP.Document
+                _XMP.hasXMPHeader = True
+                _Picture.XMPDocument = _XMP
+            End If
+            ImageView.BeginUpdate()
+            Dim SavedPosition As ContentAlignment = ImageView.OriginPosition
+            ImageView.OriginPosition = ContentAlignment.MiddleCenter
+            Try
+                For Each Face As Rectangle In Faces
+                    Dim Center As New Point(Face.X + Face.Width \ 2, Face.Y + Face.Height \ 2)
+                    Dim Figure As New WPImage.RectangleFigure(Center, Face.Size, _FacePenMWG, _MWGMarkerPrefix, False)
+                    Dim Region As New XMP.MWGRegion(New RenraRia.Picture.Tiff.AFData With {.PictureSize = Source.Size, .AFCenter = Center, .AFSize = Face.Size, ._Type = RenraRia.Picture.Tiff.AFData.DrawType.Rectangle})
+                    Region.Type = XMP.MWGRegionType.Face
+                    ImageView.AddFigure(Figure)
+                    ImageView.AddFigure(New MWGFigureItem(Me, Figure, Region, _MWGMarkerPrefix & "1", _XMLRegionUpdateMethod))
+                Next
+            Finally
+                ImageView.OriginPosition = SavedPosition
+                ImageView.EndUpdate(True)
+            End Try
+            SetDirty(ChangeType.IPTC Or ChangeType.XMP)
+        Finally
+            ThreadSaveUseWaitCursor(False)
+        End Try
     End Sub
 
     Private Sub tsmFaceAutomatic_Click(sender As Object, e As EventArgs) Handles tsmFaceAutomatic.Click
@@ -227,7 +270,7 @@ Partial Public Class ViewPicture
         Dim q = ImageView.SelectedFigure
         If q Is Nothing Then
             If ImageView.ExistFigureByName("##ItemActionCopyTo", False) Then
-                If (Control.ModifierKeys And Keys.Control) = 0 Then
+                If (System.Windows.Forms.Control.ModifierKeys And Keys.Control) = 0 Then
                     If RenraRia.MessageBox.Message.Show(Me, _Resources(11), _Resources(10), RenraRia.MessageBox.eIcon.Question, RenraRia.MessageBox.eButton.YesNo, RenraRia.MessageBox.eButton.No, "CopyTo") = RenraRia.MessageBox.eButton.Yes Then
                     Else
                         Exit Sub
@@ -237,7 +280,7 @@ Partial Public Class ViewPicture
             End If
         ElseIf q.Name = "##ItemActionCopyTo" Then
             If ImageView.ExistFigureByName("##ItemActionCopyTo", False) Then
-                If (Control.ModifierKeys And Keys.Control) = 0 Then
+                If (System.Windows.Forms.Control.ModifierKeys And Keys.Control) = 0 Then
                     If RenraRia.MessageBox.Message.Show(Me, _Resources(11), _Resources(10), RenraRia.MessageBox.eIcon.Question, RenraRia.MessageBox.eButton.YesNo, RenraRia.MessageBox.eButton.No, "CopyTo") = RenraRia.MessageBox.eButton.Yes Then
                     Else
                         Exit Sub
@@ -248,7 +291,7 @@ Partial Public Class ViewPicture
         ElseIf q.Name.StartsWith("##ItemMWGXMPRegion:") Then
             Dim SelectDirection As Integer = ImageView.GetIndexOfFigure(q)
             Dim _XMPFigure As MWGFigureItem = _GetMWGFigure(q)
-            If (Control.ModifierKeys And Keys.Control) = 0 Then
+            If (System.Windows.Forms.Control.ModifierKeys And Keys.Control) = 0 Then
                 If RenraRia.MessageBox.Message.Show(Me, _Resources(11) & " (" & (_XMPFigure.Region.Title & " " & _XMPFigure.Region.Name).Trim, _Resources(10), RenraRia.MessageBox.eIcon.Question, RenraRia.MessageBox.eButton.YesNo, RenraRia.MessageBox.eButton.None, "MWG") = RenraRia.MessageBox.eButton.Yes Then
                 Else
                     Exit Sub
@@ -308,7 +351,7 @@ Partial Public Class ViewPicture
         Else
             If TypeOf q Is GroupFigure Then
                 Dim SelectDirection As Integer = ImageView.GetIndexOfFigure(q)
-                If (Control.ModifierKeys And Keys.Control) = 0 Then
+                If (System.Windows.Forms.Control.ModifierKeys And Keys.Control) = 0 Then
                     If RenraRia.MessageBox.Message.Show(Me, _Resources(11), _Resources(10), RenraRia.MessageBox.eIcon.Question, RenraRia.MessageBox.eButton.YesNo, RenraRia.MessageBox.eButton.None, "MWG") = RenraRia.MessageBox.eButton.Yes Then
                     Else
                         Exit Sub

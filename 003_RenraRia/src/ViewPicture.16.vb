@@ -21,9 +21,11 @@ Partial Public Class ViewPicture
     Inherits System.Windows.Forms.Form
     Implements RenraRia.Localization.ILocalizationResource
 
+#If False Then ' repeat: declared in another file of this class (calls dgw, which no file holds)
     Private Sub ImageView_ImageChanged(ByVal sender As Object, ByVal e As WPImage.WPImageEventArgs) Handles ImageView.ImageChanged
         dgw()
     End Sub
+#End If
 
 #Region "Events"
 

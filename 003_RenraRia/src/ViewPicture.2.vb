@@ -15,7 +15,7 @@ Partial Public Class ViewPicture
         HelpProvider.HelpNamespace = AppFunctions.HelpProvider
         CreateMarkPen()
         InitRenderQuality()
-        AddHandler RenraRia.MessageBox.Message.MessageShow, AddressOf MessageEventShow
+        AddHandler RenraRia.MessageBox.Message.MessageShow, AddressOf Event_MessageShow
         _INIProperty = AppFunctions.PropertyFile()
         AddHandle()
     End Sub
@@ -50,16 +50,57 @@ Partial Public Class ViewPicture
             'Set ScaleQuality after Load
             ImageView.ScaleQuality = CType(tscRenderQuality.SelectedItem, ResizeMethod)
             With mv_WinProperty.PropertySection
-                ImageView.WorkPenWidth = CSng(.KeyExt(CStr(""), CDbl(10)))
-                ImageView.WorkFontSize = CSng(.KeyExt(CStr(""), CDbl(80)))
-                ImageView.WorkFont = .KeyExt(CStr(""), CStr(""))
+                ImageView.WorkPenWidth = CSng(.KeyExt(_PenWidthKey, CDbl(10)))
+                ImageView.WorkFontSize = CSng(.KeyExt(_FontSizeKey, CDbl(80)))
+                ImageView.WorkFont = .KeyExt(_FontKey, CStr(""))
             End With
         End If
         _Title = Me.Text
         CreateMarkPen()
-        AddHandler RenraRia.MessageBox.Message.MessageShow, AddressOf MessageEventShow
+        AddHandler RenraRia.MessageBox.Message.MessageShow, AddressOf Event_MessageShow
         _INIProperty = AppFunctions.PropertyFile()
         AddHandle()
+    End Sub
+
+    ''' <summary>
+    ''' Verbindet die Menüs und Schaltflächen, deren Methoden keine Handles-Klausel tragen.
+    ''' </summary>
+    Private Sub AddHandle()
+        AddHandler tsmRectSelection.Click, AddressOf tsmSelectionRect_Click
+        AddHandler tsmCircleSelection.Click, AddressOf tsmSelectionCriculo_Click
+        AddHandler tsmAddExifSubjectArea.Click, AddressOf tsmSelectionTipoClick
+        AddHandler tsmAddMWGFace.Click, AddressOf tsmAddMWGFace_Click
+        AddHandler tsmAddMWGPet.Click, AddressOf tsmAddMWGPet_Click
+        AddHandler tsmAddMWGBarcode.Click, AddressOf tsmAddMWGBarcode_Click
+        AddHandler btnSaveSpecial.ButtonClick, AddressOf btnSaveSpecial_ButtonClick
+        AddHandler mnuSaveViewPicture.Click, AddressOf EditSave
+        AddHandler mnuSaveViewPictureWithAreas.Click, AddressOf FilePrcImage
+        AddHandler mnuSaveSelectedAreaAsPicture.Click, AddressOf ViewMWGFaceFieldsToolStripExport
+        AddHandler mnuSaveAllFacesAsPicture.Click, AddressOf ViewMWGFaceFieldsToolStripExptAndDeleteAll
+        AddHandler mnuSaveAllPetAreasAsPicture.Click, AddressOf ViewMWGPetFieldsToolStripeExptAndDeleteAll
+        AddHandler mnuCopyPicture.Click, AddressOf Event_Click_mnuCopyPicture
+        AddHandler mnuCopyFigures.Click, AddressOf tsbCopyCircle
+        AddHandler mnuCopySelectedAreas.Click, AddressOf tsbCopyCircleInRegion
+        AddHandler mnuCopyFacialAreas.Click, AddressOf tsbCopyPersonDisplayName_Click
+        AddHandler mnuCopyPetAreas.Click, AddressOf tsbCopyPetOrAnimal_Click
+        AddHandler ctsmStartDialog.Click, AddressOf SelectionDialogFromContextMenu
+        AddHandler ctsmDeleteSelection.Click, AddressOf cmnuDeleteSelection_Click
+        AddHandler ctsmSaveSelection2ImageFile.Click, AddressOf mnuSelectionAsPicture_Click
+        AddHandler ctsmSaveSelectionImage2Clipboard.Click, AddressOf mnuCopyAsPicture_Click
+        AddHandler tsmSelectionDialog.Click, AddressOf ShowRegionDialog
+        AddHandler tslSelection.MouseUp, AddressOf tslSelection_MouseClick
+        AddHandler mnuViewSelection.CheckedChanged, AddressOf mnuViewSelection_CheckedChanged
+        AddHandler tscHighLightingValue.SelectedIndexChanged, AddressOf tscHighLightingValue_SelectedIndexChanged
+        AddHandler tsmViewAllFiguresInfo.CheckedChanged, AddressOf tsmViewAllFiguresInfo_CheckedChanged
+        AddHandler InFensterEinpassenToolStripMenuItem.Click, AddressOf tsmMenuZoomReset_Click
+        AddHandler Zoom1.Click, AddressOf tsmMenuZoom_Click
+        AddHandler Zoom2.Click, AddressOf tsmMenuZoom_Click
+        AddHandler Zoom3.Click, AddressOf tsmMenuZoom_Click
+        AddHandler Zoom4.Click, AddressOf tsmMenuZoom_Click
+        AddHandler Zoom5.Click, AddressOf tsmMenuZoom_Click
+        AddHandler DropDownZoom.DropDownOpening, AddressOf tsmMenuZoom_DropDownOpening
+        AddHandler tscRenderQuality.SelectedIndexChanged, AddressOf RenderQualityChanged
+        AddHandler tsbTopMost.Click, AddressOf ShowModalToggle
     End Sub
 
     Private Sub InitRenderQuality()

@@ -51,7 +51,7 @@ Partial Public Class ViewPicture
                     ' locked while this image is alive.
                     Dim temp As Image = Image.FromFile(m, True)
                     ImageView.BeginUpdate()
-                    ResizeToImage(temp.Size, ResizeType.DiagonaleDefault)
+                    ResizeView(temp.Size, ResizeType.DiagonaleDefault)
                     ImageView.Image = temp
                     ImageView.EndUpdate(True)
                     temp = Nothing
@@ -63,7 +63,7 @@ Partial Public Class ViewPicture
                                                ex.Message),
                                  m,
                                  eIcon.Exclamation, eButton.Ok, eButton.None,
-                                 MessageStyle.GetDefault(""))
+                                 "")
                     ' On a load failure the window is hidden, and rating, orientation and the
                     ' status text are left untouched.
                     Me.Hide()
@@ -85,7 +85,7 @@ Partial Public Class ViewPicture
                 Try
                     Me.SuspendLayout()
                     ImageView.BeginUpdate()
-                    ResizeToImage(h.Size, ResizeType.DiagonaleDefault)
+                    ResizeView(h.Size, ResizeType.DiagonaleDefault)
                     ImageView.Image = h
                     ImageView.EndUpdate(True)
                 Catch ex As Exception
@@ -94,7 +94,7 @@ Partial Public Class ViewPicture
                                                ex.Message),
                                  m,
                                  eIcon.Exclamation, eButton.Ok, eButton.None,
-                                 MessageStyle.GetDefault(""))
+                                 "")
                     Me.Hide()
                     Return
                 Finally
@@ -150,7 +150,7 @@ Partial Public Class ViewPicture
                 ' Rotation is applied only while the selection view is checked.
                 If mnuViewSelection.Checked Then
                     ' xmp and exif rotate detect.
-                    rotate_decision(i)
+                    ImportMWGRegionsXMP(i)
                 End If
             End If
 

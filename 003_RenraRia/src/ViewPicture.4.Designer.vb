@@ -38,7 +38,7 @@ Partial Class ViewPicture
 
     'Extra resource string definitions
     Private Shared _ResourceClassName As String = ""
-    Private Shared _Resources As String() = LoadStringResources()
+    Private Shared _Resources As String() = LoadResource()
 
     Public Event ShowView As ViewPicture.ShowViewEventHandler
 

@@ -34,7 +34,7 @@ Partial Public Class ViewPicture
 
             _ReadOnly = m
 
-            If h Is Nothing OrElse h.ImageType = Type.None OrElse h.ImageType = Type.Unknown Then
+            If h Is Nothing OrElse h.ImageType = Type.[Nothing] OrElse h.ImageType = Type.IOError Then
                 ImageView.Image = Nothing
                 If h Is Nothing Then
                     staFile.Text = "-"
@@ -74,7 +74,7 @@ Partial Public Class ViewPicture
                     _Changed = True
                     _BitmapSource = _Picture.BitmapSource(0)
                     _ActualSize = New Size(_BitmapSource.PixelWidth, _BitmapSource.PixelHeight)
-                    ResizeToImage(_ActualSize, ResizeType.DiagonaleDefault)
+                    ResizeView(_ActualSize, ResizeType.DiagonaleDefault)
                     ImageView.BitmapSource = _BitmapSource
                 Catch ex As Exception
                     Message.Show(String.Format(_Resources(0), Environment.NewLine, ex.Message), h.FileName, eIcon.Exclamation, eButton.Ok, eButton.None, "")
@@ -86,7 +86,7 @@ Partial Public Class ViewPicture
                     _Value = Image.FromFile(h.FileName, True)
                     ImageView.BeginUpdate()
                     _Changed = True
-                    ResizeToImage(_Value.Size, ResizeType.DiagonaleDefault)
+                    ResizeView(_Value.Size, ResizeType.DiagonaleDefault)
                     ImageView.Image = _Value
                     _Value = Nothing
                 Catch ex As Exception
@@ -109,7 +109,7 @@ Partial Public Class ViewPicture
                 Try
                     ImageView.BeginUpdate()
                     _Changed = True
-                    ResizeToImage(_Value.Size, ResizeType.DiagonaleDefault)
+                    ResizeView(_Value.Size, ResizeType.DiagonaleDefault)
                     ImageView.Image = _Value
                 Catch ex As Exception
                     Message.Show(String.Format(_Resources(0), Environment.NewLine, ex.Message), h.FileName, eIcon.Exclamation, eButton.Ok, eButton.None, "")
@@ -133,7 +133,7 @@ Partial Public Class ViewPicture
                 End If
 
                 staSize.Text = String.Format(_Resources(1), _ActualSize.Width, _ActualSize.Height, Thumbnail.View.FormatPixelSize(_ActualSize.Width * _ActualSize.Height), _Value_Temp)
-                UpdateView(False)
+                ImageView_ZoomFactorChanged(False)
             End If
 
             Rating.Rating = 0
@@ -165,8 +165,8 @@ Partial Public Class ViewPicture
                             _src = CStr(mo.Value).Trim({Chr(0)})
                             mo = ifd0.Tag(ExifTag.Model)
                             If Not mo Is Nothing Then
-                                _src = _src & MOD_STRING & CStr(mo.Value).Trim({Chr(0)})
-                                _src = _src.Replace(Chr(0), "°"c).Replace(ChrW(12), "").Replace(ChrW(11), "") & ""
+                                _src = _src & _4_7DiagonalSlash & CStr(mo.Value).Trim({Chr(0)})
+                                _src = _src.Replace(Chr(0), "°"c).Replace(_DFs, "").Replace(_DFv, "") & _4_7DiagonalSlash
                             End If
                         End If
                         If String.IsNullOrEmpty(_src) = False Then
@@ -209,7 +209,7 @@ Partial Public Class ViewPicture
 
                 If w = False Then
                     Dim _E As IFD = _Exif.GetIFDByDef(IFDPos.ExifIFD)
-                    If _E Is Nothing = False AndAlso mnuViewSubjectArea.Checked = True Then DrawSubjectArea()
+                    If _E Is Nothing = False AndAlso mnuViewSubjectArea.Checked = True Then DrawSubjectAreaData()
 
                     Dim _Mark As IFDTag = _Exif.GetIFDByDef(IFDPos.Page0).Tag(ExifTag.Orientation)
                     Dim _se As Integer = 1
@@ -236,7 +236,7 @@ Partial Public Class ViewPicture
 
             'Selection
             If Not _XMP Is Nothing AndAlso mnuViewSelection.Checked = True Then
-                DrawRegions(h.Orientation)
+                ImportMWGRegionsXMP(h.Orientation)
             End If
 
 
@@ -247,15 +247,15 @@ Partial Public Class ViewPicture
                         tscImagePage.Items.Clear()
                         If w = True Then
                             With tscImagePage.Items
-                                .Add(New PageItem(_Resources(3), PageItem.ItemType.SpezializeColorAnaglyph, -1))
-                                .Add(New PageItem(_Resources(4), PageItem.ItemType.OptimizedColorAnaglyph, -1))
-                                .Add(New PageItem(_Resources(5), PageItem.ItemType.HalfColorAnaglyph, -1))
-                                .Add(New PageItem(_Resources(6), PageItem.ItemType.ColorAnaglyph, -1))
-                                .Add(New PageItem(_Resources(7), PageItem.ItemType.GrayAnaglyph, -1))
-                                .Add(New PageItem(_Resources(8), PageItem.ItemType.RBAnaglyph, -1))
+                                .Add(New PictureListItem(_Resources(3), PictureListItem.ItemType.SpezializeColorAnaglyph, -1))
+                                .Add(New PictureListItem(_Resources(4), PictureListItem.ItemType.OptimizedColorAnaglyph, -1))
+                                .Add(New PictureListItem(_Resources(5), PictureListItem.ItemType.HalfColorAnaglyph, -1))
+                                .Add(New PictureListItem(_Resources(6), PictureListItem.ItemType.ColorAnaglyph, -1))
+                                .Add(New PictureListItem(_Resources(7), PictureListItem.ItemType.GrayAnaglyph, -1))
+                                .Add(New PictureListItem(_Resources(8), PictureListItem.ItemType.RBAnaglyph, -1))
                             End With
                             With _Picture
-                                tscImagePage.Items.Add(New PageItem(String.Format(_Resources(2), 1, _Picture.Width, _Picture.Height), PageItem.ItemType.Picture, 0))
+                                tscImagePage.Items.Add(New PictureListItem(String.Format(_Resources(2), 1, _Picture.Width, _Picture.Height), PictureListItem.ItemType.Picture, 0))
                                 tscImagePage.SelectedIndex = -1
                                 tscImagePage.Visible = True
                             End With
@@ -267,7 +267,7 @@ Partial Public Class ViewPicture
                                     Dim _JPEG As JPEG
                                     For u As Integer = 0 To .Pages - 1
                                         _JPEG = .Page(u)
-                                        tscImagePage.Items.Add(New PageItem(String.Format(_Resources(2), u + 1, _JPEG.Width(), _JPEG.Height()), PageItem.ItemType.Picture, u))
+                                        tscImagePage.Items.Add(New PictureListItem(String.Format(_Resources(2), u + 1, _JPEG.Width(), _JPEG.Height()), PictureListItem.ItemType.Picture, u))
                                     Next
                                     tscImagePage.Visible = True
                                     tscImagePage.SelectedIndex = 0
@@ -292,14 +292,14 @@ Partial Public Class ViewPicture
                                 Dim SizeOriginal As Size
                                 For u As Integer = 0 To _Tiff.Pages - 1
                                     _IFD = _Tiff.Page(u)
-                                    lType = CInt(_IFD.Tag(TIFFTAG_COMPRESSION).Value)
+                                    lType = CInt(_IFD.Tag(ExifTag.Compression).Value)
                                     If lType = 6 Then
                                         SizeOriginal = JPEG.JPEGSizeFromByteArray(_IFD.ThumbNail.toArray)
                                     Else
-                                        SizeOriginal.Width = CInt(_IFD.Tag(TIFFTAG_IMAGEWIDTH).Value)
-                                        SizeOriginal.Height = CInt(_IFD.Tag(TIFFTAG_IMAGELENGTH).Value)
+                                        SizeOriginal.Width = CInt(_IFD.Tag(ExifTag.ImageWidth).Value)
+                                        SizeOriginal.Height = CInt(_IFD.Tag(ExifTag.ImageLength).Value)
                                     End If
-                                    tscImagePage.Items.Add(New PageItem(String.Format(_Resources(2), u + 1, SizeOriginal.Width, SizeOriginal.Height), PageItem.ItemType.Picture, u))
+                                    tscImagePage.Items.Add(New PictureListItem(String.Format(_Resources(2), u + 1, SizeOriginal.Width, SizeOriginal.Height), PictureListItem.ItemType.Picture, u))
                                 Next
                                 tscImagePage.Visible = True
                                 tscImagePage.SelectedIndex = 0
@@ -324,7 +324,7 @@ Partial Public Class ViewPicture
                                 For u As Integer = 0 To _JPEGXR.Pages - 1
                                     _JPEGXRIFD = _JPEGXR.Page(u)
                                     _Size = New Size(CInt(_JPEGXRIFD.Tag(JPEGXRTag.ImageWidth).Value), CInt(_JPEGXRIFD.Tag(JPEGXRTag.ImageHeight).Value))
-                                    tscImagePage.Items.Add(New PageItem(String.Format(_Resources(2), u + 1, _Size.Width, _Size.Height), PageItem.ItemType.Picture, u))
+                                    tscImagePage.Items.Add(New PictureListItem(String.Format(_Resources(2), u + 1, _Size.Width, _Size.Height), PictureListItem.ItemType.Picture, u))
                                 Next
                                 tscImagePage.Visible = True
                                 tscImagePage.SelectedIndex = 0
@@ -343,12 +343,12 @@ Partial Public Class ViewPicture
                         tscImagePage.Items.Clear()
                         If w = True Then
                             With tscImagePage.Items
-                                .Add(New PageItem(_Resources(3), PageItem.ItemType.SpezializeColorAnaglyph, -1))
-                                .Add(New PageItem(_Resources(4), PageItem.ItemType.OptimizedColorAnaglyph, -1))
-                                .Add(New PageItem(_Resources(5), PageItem.ItemType.HalfColorAnaglyph, -1))
-                                .Add(New PageItem(_Resources(6), PageItem.ItemType.ColorAnaglyph, -1))
-                                .Add(New PageItem(_Resources(7), PageItem.ItemType.GrayAnaglyph, -1))
-                                .Add(New PageItem(_Resources(8), PageItem.ItemType.RBAnaglyph, -1))
+                                .Add(New PictureListItem(_Resources(3), PictureListItem.ItemType.SpezializeColorAnaglyph, -1))
+                                .Add(New PictureListItem(_Resources(4), PictureListItem.ItemType.OptimizedColorAnaglyph, -1))
+                                .Add(New PictureListItem(_Resources(5), PictureListItem.ItemType.HalfColorAnaglyph, -1))
+                                .Add(New PictureListItem(_Resources(6), PictureListItem.ItemType.ColorAnaglyph, -1))
+                                .Add(New PictureListItem(_Resources(7), PictureListItem.ItemType.GrayAnaglyph, -1))
+                                .Add(New PictureListItem(_Resources(8), PictureListItem.ItemType.RBAnaglyph, -1))
                             End With
                         End If
                         With CType(h.SourceClass, JPEG)
@@ -356,7 +356,7 @@ Partial Public Class ViewPicture
                                 Dim _JPEG As JPEG
                                 For u As Integer = 0 To .Pages - 1
                                     _JPEG = .Page(u)
-                                    tscImagePage.Items.Add(New PageItem(String.Format(_Resources(2), u + 1, _JPEG.Width(), _JPEG.Height()), PageItem.ItemType.Picture, u))
+                                    tscImagePage.Items.Add(New PictureListItem(String.Format(_Resources(2), u + 1, _JPEG.Width(), _JPEG.Height()), PictureListItem.ItemType.Picture, u))
                                 Next
                                 tscImagePage.Visible = True
                                 If w = False Then tscImagePage.SelectedIndex = 0
@@ -385,7 +385,7 @@ Partial Public Class ViewPicture
                             For u As Integer = 0 To _SubIFDs.GetUpperBound(0)
                                 _IFD = _SubIFDs(u)
                                 If CInt(_IFD.Tag(ExifTag.NewSubfileType).Value) = 1 AndAlso CInt(CType(_IFD.Tag(ExifTag.BitsPerSample).Value, Array).GetValue(0)) = 8 Then
-                                    tscImagePage.Items.Add(New PageItem(String.Format(_Resources(2), u, CInt(_IFD.Tag(ExifTag.ImageWidth).Value), CInt(_IFD.Tag(ExifTag.ImageLength).Value)), PageItem.ItemType.Picture, u))
+                                    tscImagePage.Items.Add(New PictureListItem(String.Format(_Resources(2), u, CInt(_IFD.Tag(ExifTag.ImageWidth).Value), CInt(_IFD.Tag(ExifTag.ImageLength).Value)), PictureListItem.ItemType.Picture, u))
                                 End If
                             Next
 
@@ -408,11 +408,11 @@ Partial Public Class ViewPicture
                             tscImagePage.Items.Clear()
                             Try
                                 Dim _TrakHeader As ISO.BoxTrakHeader = CType(.FindBox("moov", 0, 0).FindBox("trak", 0, 0, -1, 0).FindBox("", 0, 0, -1, 0), ISO.BoxTrakHeader)
-                                tscImagePage.Items.Add(New PageItem(String.Format(_Resources(2), 1, _TrakHeader.Width, _TrakHeader.Height), PageItem.ItemType.Picture, 0))
+                                tscImagePage.Items.Add(New PictureListItem(String.Format(_Resources(2), 1, _TrakHeader.Width, _TrakHeader.Height), PictureListItem.ItemType.Picture, 0))
                                 Dim _ThumnailSmall As CR3.CR3BoxThumbnail = CType(.FindBox("uuid", 1, 0).FindBox("thmb", 0, 0, -1, 0), CR3.CR3BoxThumbnail)
-                                tscImagePage.Items.Add(New PageItem(String.Format(_Resources(2), 2, _ThumnailSmall.Width, _ThumnailSmall.Height), PageItem.ItemType.Picture, 1))
+                                tscImagePage.Items.Add(New PictureListItem(String.Format(_Resources(2), 2, _ThumnailSmall.Width, _ThumnailSmall.Height), PictureListItem.ItemType.Picture, 1))
                                 Dim _ThumbnailBig As CR3.CR3BoxThumbnail = CType(CType(.FindBox("moov", 0, 0).FindBox("uuid", 0, 0, -1, 0).FindBox("thmb", 0, 0, -1, 0), CR3.CR3BoxThumbnail), CR3.CR3BoxThumbnail)
-                                tscImagePage.Items.Add(New PageItem(String.Format(_Resources(2), 3, _ThumbnailBig.Width, _ThumbnailBig.Height), PageItem.ItemType.Picture, 2))
+                                tscImagePage.Items.Add(New PictureListItem(String.Format(_Resources(2), 3, _ThumbnailBig.Width, _ThumbnailBig.Height), PictureListItem.ItemType.Picture, 2))
                                 tscImagePage.Visible = True
                                 tscImagePage.SelectedIndex = 0
                             Catch
@@ -432,7 +432,7 @@ Partial Public Class ViewPicture
                                 Try
                                     Dim _ImageSize As Size() = .ImageSizes
                                     For u As Integer = 0 To .Pages - 1
-                                        tscImagePage.Items.Add(New PageItem(String.Format(_Resources(2), u + 1, _ImageSize(u).Width, _ImageSize(u).Height), PageItem.ItemType.Picture, u))
+                                        tscImagePage.Items.Add(New PictureListItem(String.Format(_Resources(2), u + 1, _ImageSize(u).Width, _ImageSize(u).Height), PictureListItem.ItemType.Picture, u))
                                     Next
                                     tscImagePage.Visible = True
                                     tscImagePage.SelectedIndex = tscImagePage.Items.Count - 1
@@ -462,15 +462,15 @@ Partial Public Class ViewPicture
                             tscImagePage.Control.SuspendLayout()
                             tscImagePage.Items.Clear()
                             With tscImagePage.Items
-                                .Add(New PageItem(_Resources(3), PageItem.ItemType.SpezializeColorAnaglyph, -1))
-                                .Add(New PageItem(_Resources(4), PageItem.ItemType.OptimizedColorAnaglyph, -1))
-                                .Add(New PageItem(_Resources(5), PageItem.ItemType.HalfColorAnaglyph, -1))
-                                .Add(New PageItem(_Resources(6), PageItem.ItemType.ColorAnaglyph, -1))
-                                .Add(New PageItem(_Resources(7), PageItem.ItemType.GrayAnaglyph, -1))
-                                .Add(New PageItem(_Resources(8), PageItem.ItemType.RBAnaglyph, -1))
+                                .Add(New PictureListItem(_Resources(3), PictureListItem.ItemType.SpezializeColorAnaglyph, -1))
+                                .Add(New PictureListItem(_Resources(4), PictureListItem.ItemType.OptimizedColorAnaglyph, -1))
+                                .Add(New PictureListItem(_Resources(5), PictureListItem.ItemType.HalfColorAnaglyph, -1))
+                                .Add(New PictureListItem(_Resources(6), PictureListItem.ItemType.ColorAnaglyph, -1))
+                                .Add(New PictureListItem(_Resources(7), PictureListItem.ItemType.GrayAnaglyph, -1))
+                                .Add(New PictureListItem(_Resources(8), PictureListItem.ItemType.RBAnaglyph, -1))
                             End With
                             With _Picture
-                                tscImagePage.Items.Add(New PageItem(String.Format(_Resources(2), 1, _Picture.Width, _Picture.Height), PageItem.ItemType.Picture, 0))
+                                tscImagePage.Items.Add(New PictureListItem(String.Format(_Resources(2), 1, _Picture.Width, _Picture.Height), PictureListItem.ItemType.Picture, 0))
                                 tscImagePage.SelectedIndex = -1
                                 tscImagePage.Visible = True
                             End With
@@ -494,12 +494,12 @@ Partial Public Class ViewPicture
                 End Try
 
                 If Me.IsHandleCreated Then
-                    _ViewThread = New Thread(AddressOf RenderPicture)
+                    _ViewThread = New Thread(AddressOf Thread3DSelectedIndexChanged)
                     _ViewThread.CurrentCulture = My.Application.Culture
                     _ViewThread.Priority = ThreadPriority.Highest
                     _ViewThread.Start(tscImagePage.SelectedIndex)
                 Else
-                    RenderPicture(tscImagePage.SelectedIndex)
+                    Thread3DSelectedIndexChanged(tscImagePage.SelectedIndex)
                 End If
             End If
 

@@ -175,7 +175,7 @@ Partial Public Class ViewPicture
 					.TagAdd(ExifTag.MicrosoftRatingPercentage, CInt(Me.Rating.RatingPercent), Nothing)
 				End If
 
-				RaiseEvent DataChanged(Me, ChangeType.Metadata)
+				RaiseEvent DataChanged(Me, ChangeType.Exif)
 			End With
 		End If
 	End Sub
@@ -248,7 +248,7 @@ Partial Public Class ViewPicture
 
 	Private Sub Event_KeyDown_ImageView(ByVal sender As Object, ByVal e As KeyEventArgs) Handles ImageView.KeyDown
 		Select Case ImageView.ActionType
-			Case MouseActionType.Select
+			Case MouseActionType.FrameResize
 				Select Case e.KeyData
 					Case Keys.Delete
 						ctsmDeleteSelection.PerformClick()

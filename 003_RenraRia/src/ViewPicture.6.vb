@@ -83,13 +83,13 @@ Partial Public Class ViewPicture
                         End If
 
                         If (Not String.IsNullOrWhiteSpace(i.Region.Description)) Then
-                            .Key(g & qi.gdo(2739)) = Convert.ToBase64String(Encoding.UTF8.GetBytes(i.Region.Description))
+                            .Key(g & qi.gdo(2739)) = System.Convert.ToBase64String(Encoding.UTF8.GetBytes(i.Region.Description))
                         End If
 
                         If (Not i.Region Is Nothing) Then
                             If (Not i.Region.Extensions Is Nothing) Then
                                 If (Not String.IsNullOrWhiteSpace(i.Region.Extensions.ToString())) Then
-                                    .Key(g & qi.gdo(2738)) = Convert.ToBase64String(Encoding.UTF8.GetBytes(i.Region.Extensions.ToString()))
+                                    .Key(g & qi.gdo(2738)) = System.Convert.ToBase64String(Encoding.UTF8.GetBytes(i.Region.Extensions.ToString()))
                                 End If
                             End If
                         End If
@@ -241,13 +241,13 @@ Partial Public Class ViewPicture
                     End If
 
                     If (Not String.IsNullOrWhiteSpace(i.Region.Description)) Then
-                        .Key(g & qi.gdo(2719)) = Convert.ToBase64String(Encoding.UTF8.GetBytes(i.Region.Description))
+                        .Key(g & qi.gdo(2719)) = System.Convert.ToBase64String(Encoding.UTF8.GetBytes(i.Region.Description))
                     End If
 
                     If (Not i.Region Is Nothing) Then
                         If (Not i.Region.Extensions Is Nothing) Then
                             If (Not String.IsNullOrWhiteSpace(i.Region.Extensions.ToString())) Then
-                                .Key(g & qi.gdo(2718)) = Convert.ToBase64String(Encoding.UTF8.GetBytes(i.Region.Extensions.ToString()))
+                                .Key(g & qi.gdo(2718)) = System.Convert.ToBase64String(Encoding.UTF8.GetBytes(i.Region.Extensions.ToString()))
                             End If
                         End If
                     End If
@@ -330,13 +330,13 @@ Partial Public Class ViewPicture
                         End If
 
                         If (Not String.IsNullOrWhiteSpace(i.Region.Description)) Then
-                            .Key(g & qi.gdo(2739)) = Convert.ToBase64String(Encoding.UTF8.GetBytes(i.Region.Description))
+                            .Key(g & qi.gdo(2739)) = System.Convert.ToBase64String(Encoding.UTF8.GetBytes(i.Region.Description))
                         End If
 
                         If (Not i.Region Is Nothing) Then
                             If (Not i.Region.Extensions Is Nothing) Then
                                 If (Not String.IsNullOrWhiteSpace(i.Region.Extensions.ToString())) Then
-                                    .Key(g & qi.gdo(2738)) = Convert.ToBase64String(Encoding.UTF8.GetBytes(i.Region.Extensions.ToString()))
+                                    .Key(g & qi.gdo(2738)) = System.Convert.ToBase64String(Encoding.UTF8.GetBytes(i.Region.Extensions.ToString()))
                                 End If
                             End If
                         End If
@@ -418,13 +418,13 @@ Partial Public Class ViewPicture
                         End If
 
                         If (Not String.IsNullOrWhiteSpace(i.Region.Description)) Then
-                            .Key(g & qi.gdo(2739)) = Convert.ToBase64String(Encoding.UTF8.GetBytes(i.Region.Description))
+                            .Key(g & qi.gdo(2739)) = System.Convert.ToBase64String(Encoding.UTF8.GetBytes(i.Region.Description))
                         End If
 
                         If (Not i.Region Is Nothing) Then
                             If (Not i.Region.Extensions Is Nothing) Then
                                 If (Not String.IsNullOrWhiteSpace(i.Region.Extensions.ToString())) Then
-                                    .Key(g & qi.gdo(2738)) = Convert.ToBase64String(Encoding.UTF8.GetBytes(i.Region.Extensions.ToString()))
+                                    .Key(g & qi.gdo(2738)) = System.Convert.ToBase64String(Encoding.UTF8.GetBytes(i.Region.Extensions.ToString()))
                                 End If
                             End If
                         End If
@@ -454,7 +454,7 @@ Partial Public Class ViewPicture
         If (Me.IsHandleCreated = True) Then
 
             Try
-                Me.Invoke(New fu(AddressOf Do_ThreadSaveUseWaitCursor), New Object() {value})
+                Me.Invoke(New Action(Of Boolean)(AddressOf Do_ThreadSaveUseWaitCursor), New Object() {value})
             Catch
 
             End Try

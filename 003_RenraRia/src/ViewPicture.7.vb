@@ -31,8 +31,8 @@ Partial Public Class ViewPicture
         ' The index arrives as Object so the method fits a parameterized thread start. It must be
         ' a valid position in tscImagePage.
         Dim ViewIndex As Integer = CInt(index)
-        ' Entries that are not ImageViewInfo are ignored and change nothing on screen.
-        Dim imgvi As ImageViewInfo = TryCast(tscImagePage.Items.Item(ViewIndex), ImageViewInfo)
+        ' Entries that are not PictureListItem are ignored and change nothing on screen.
+        Dim imgvi As PictureListItem = TryCast(tscImagePage.Items.Item(ViewIndex), PictureListItem)
         If imgvi Is Nothing Then Return
         Try
             Try
@@ -44,7 +44,7 @@ Partial Public Class ViewPicture
                 Rating.Rating = 0
 
                 Select Case imgvi.Type
-                    Case ImageViewInfo.ItemType.ColorAnaglyph
+                    Case PictureListItem.ItemType.ColorAnaglyph
 #Region " Farbe "
                         _Exif = MyPicture.ExifObject
 
@@ -57,21 +57,21 @@ Partial Public Class ViewPicture
                         If MyPicture.Get3DSingleImages(ImageArray, ImageOriginal, Rotate0, Rotate1) Then
                             Try
                                 Dim DIV3DImage As Image = Work3D.Convert2ColorView(ImageArray, ImageOriginal)
-                                SetPictureToImageView(DIV3DImage)
+                                StartView(DIV3DImage)
                             Catch exA As ThreadAbortException
                                 Exit Sub
                             Catch ex3D As Exception3D
                                 MessageBox.Message.Show(ex3D.Message, _Resources(12), eIcon.Exclamation)
                             Catch ex As Exception
-                                MessageBox.Message.Show(_Resources(13) & NullString & ex.Message, NullString)
+                                MessageBox.Message.Show(_Resources(13) & vbNullString & ex.Message, vbNullString)
                             End Try
                         Else
-                            MessageBox.Message.Show(_Resources(13) & " ", NullString, eIcon.None)
+                            MessageBox.Message.Show(_Resources(13) & " ", vbNullString, eIcon.None)
                             Return
                         End If
 
 #End Region
-                    Case ImageViewInfo.ItemType.HalfColorAnaglyph
+                    Case PictureListItem.ItemType.HalfColorAnaglyph
 #Region " Farbe "
                         _Exif = MyPicture.ExifObject
 
@@ -82,21 +82,21 @@ Partial Public Class ViewPicture
                         If MyPicture.Get3DSingleImages(ImageArray, ImageOriginal, Rotate1, Rotate0) Then
                             Try
                                 Dim DIV3DImage As Image = Work3D.Convert2HalfColorView(ImageArray, ImageOriginal)
-                                SetPictureToImageView(DIV3DImage)
+                                StartView(DIV3DImage)
                             Catch exA As ThreadAbortException
                                 Exit Sub
                             Catch ex3D As Exception3D
                                 MessageBox.Message.Show(ex3D.Message, _Resources(12), eIcon.Exclamation)
                             Catch ex As Exception
-                                MessageBox.Message.Show(_Resources(13) & NullString & ex.Message, NullString)
+                                MessageBox.Message.Show(_Resources(13) & vbNullString & ex.Message, vbNullString)
                             End Try
                         Else
-                            MessageBox.Message.Show(_Resources(13) & " ", NullString, eIcon.None)
+                            MessageBox.Message.Show(_Resources(13) & " ", vbNullString, eIcon.None)
                             Return
                         End If
 
 #End Region
-                    Case ImageViewInfo.ItemType.OptimizedColorAnaglyph
+                    Case PictureListItem.ItemType.OptimizedColorAnaglyph
 #Region " Optimierte farbige "
                         _Exif = MyPicture.ExifObject
 
@@ -107,21 +107,21 @@ Partial Public Class ViewPicture
                         If MyPicture.Get3DSingleImages(ImageArray, ImageOriginal, Rotate1, Rotate0) Then
                             Try
                                 Dim DIV3DImage As Image = Work3D.Convert2OptimizeColorView(ImageArray, ImageOriginal)
-                                SetPictureToImageView(DIV3DImage)
+                                StartView(DIV3DImage)
                             Catch exA As ThreadAbortException
                                 Exit Sub
                             Catch ex3D As Exception3D
                                 MessageBox.Message.Show(ex3D.Message, _Resources(12), eIcon.Exclamation)
                             Catch ex As Exception
-                                MessageBox.Message.Show(_Resources(13) & NullString & ex.Message, NullString)
+                                MessageBox.Message.Show(_Resources(13) & vbNullString & ex.Message, vbNullString)
                             End Try
                         Else
-                            MessageBox.Message.Show(_Resources(13) & " ", NullString, eIcon.None)
+                            MessageBox.Message.Show(_Resources(13) & " ", vbNullString, eIcon.None)
                             Return
                         End If
 
 #End Region
-                    Case ImageViewInfo.ItemType.SpezializeColorAnaglyph
+                    Case PictureListItem.ItemType.SpezializeColorAnaglyph
 #Region " Optimierte farbige "
                         _Exif = MyPicture.ExifObject
 
@@ -132,21 +132,21 @@ Partial Public Class ViewPicture
                         If MyPicture.Get3DSingleImages(ImageArray, ImageOriginal, Rotate1, Rotate0) Then
                             Try
                                 Dim DIV3DImage As Image = Work3D.Convert2MyOptimizeColorView(ImageArray, ImageOriginal)
-                                SetPictureToImageView(DIV3DImage)
+                                StartView(DIV3DImage)
                             Catch exA As ThreadAbortException
                                 Exit Sub
                             Catch ex3D As Exception3D
                                 MessageBox.Message.Show(ex3D.Message, _Resources(12), eIcon.Exclamation)
                             Catch ex As Exception
-                                MessageBox.Message.Show(_Resources(13) & NullString & ex.Message, NullString)
+                                MessageBox.Message.Show(_Resources(13) & vbNullString & ex.Message, vbNullString)
                             End Try
                         Else
-                            MessageBox.Message.Show(_Resources(13) & " ", NullString, eIcon.None)
+                            MessageBox.Message.Show(_Resources(13) & " ", vbNullString, eIcon.None)
                             Return
                         End If
 
 #End Region
-                    Case ImageViewInfo.ItemType.RBAnaglyph
+                    Case PictureListItem.ItemType.RBAnaglyph
 #Region " Optimierte farbige "
                         _Exif = MyPicture.ExifObject
 
@@ -157,20 +157,20 @@ Partial Public Class ViewPicture
                         If MyPicture.Get3DSingleImages(ImageArray, ImageOriginal, Rotate1, Rotate0) Then
                             Try
                                 Dim DIV3DImage As Image = Work3D.Convert2RedBlueView(ImageArray, ImageOriginal)
-                                SetPictureToImageView(DIV3DImage)
+                                StartView(DIV3DImage)
                             Catch exA As ThreadAbortException
                                 Exit Sub
                             Catch ex3D As Exception3D
                                 MessageBox.Message.Show(ex3D.Message, _Resources(12), eIcon.Exclamation)
                             Catch ex As Exception
-                                MessageBox.Message.Show(_Resources(13) & NullString & ex.Message, NullString)
+                                MessageBox.Message.Show(_Resources(13) & vbNullString & ex.Message, vbNullString)
                             End Try
                         Else
-                            MessageBox.Message.Show(_Resources(13) & " ", NullString, eIcon.None)
+                            MessageBox.Message.Show(_Resources(13) & " ", vbNullString, eIcon.None)
                             Return
                         End If
 #End Region
-                    Case ImageViewInfo.ItemType.GrayAnaglyph
+                    Case PictureListItem.ItemType.GrayAnaglyph
 #Region " Schwarz/Weiss "
                         _Exif = MyPicture.ExifObject
 
@@ -181,20 +181,20 @@ Partial Public Class ViewPicture
                         If MyPicture.Get3DSingleImages(ImageArray, ImageOriginal, Rotate1, Rotate0) Then
                             Try
                                 Dim DIV3DImage As Image = Work3D.Convert2GrayView(ImageArray, ImageOriginal)
-                                SetPictureToImageView(DIV3DImage)
+                                StartView(DIV3DImage)
                             Catch exA As ThreadAbortException
                                 Exit Sub
                             Catch ex3D As Exception3D
                                 MessageBox.Message.Show(ex3D.Message, _Resources(12), eIcon.Exclamation)
                             Catch ex As Exception
-                                MessageBox.Message.Show(_Resources(13) & NullString & ex.Message, NullString)
+                                MessageBox.Message.Show(_Resources(13) & vbNullString & ex.Message, vbNullString)
                             End Try
                         Else
-                            MessageBox.Message.Show(_Resources(13) & " ", NullString, eIcon.None)
+                            MessageBox.Message.Show(_Resources(13) & " ", vbNullString, eIcon.None)
                             Return
                         End If
 #End Region
-                    Case ImageViewInfo.ItemType.Picture
+                    Case PictureListItem.ItemType.Picture
 
                         ' A negative ImageNo means there is no page to load. In that case no
                         ' picture is set and the rating stays hidden.
@@ -214,7 +214,7 @@ Partial Public Class ViewPicture
                                         End If
                                         Dim pTmp As IFD = jSource.Page(CUInt(imgvi.ImageNo))
                                         Try
-                                            SetPictureToImageView(pTmp.Picture)
+                                            StartView(pTmp.Picture)
                                         Catch ex As Exception
                                             MessageBox.Message.Show(String.Concat(_Resources(14), Environment.NewLine, ex.Message))
                                             Return
@@ -239,7 +239,7 @@ Partial Public Class ViewPicture
                                             _Exif = Nothing
                                         End If
                                         Try
-                                            SetPictureToImageView(jSource.Picture(imgvi.ImageNo))
+                                            StartView(jSource.Picture(imgvi.ImageNo))
                                         Catch ex As Exception
                                             MessageBox.Message.Show(String.Concat(_Resources(14), Environment.NewLine, ex.Message))
                                             Return
@@ -269,7 +269,7 @@ Partial Public Class ViewPicture
                                             ' The orientation of the whole file is applied to the
                                             ' page bitmap before it is shown.
                                             Picture.ExifRotate(TmpPic, CInt(_Picture.Orientation))
-                                            SetPictureToImageView(TmpPic)
+                                            StartView(TmpPic)
                                         Catch exA As ThreadAbortException
                                             ' A ThreadAbortException is raised again by the
                                             ' runtime at the end of this Catch, so Exit Sub only
@@ -285,8 +285,10 @@ Partial Public Class ViewPicture
                                     End If
                                     jSource = Nothing
 #End Region
+#If False Then ' no PSD picture type in this version (RenraRia.Picture.Type)
                                 Case RenraRia.Picture.Type.PSD
-                                    SetPictureToImageView(MyPicture.GetPicture(CUInt(imgvi.ImageNo)))
+                                    StartView(MyPicture.GetPicture(CUInt(imgvi.ImageNo)))
+#End If
                                 Case RenraRia.Picture.Type.CR3
 #Region " CR3 "
                                     Dim jSource As CR3 = CType(MyPicture.SourceClass, CR3)
@@ -298,7 +300,7 @@ Partial Public Class ViewPicture
                                             _Exif = Nothing
                                         End If
                                         Try
-                                            SetPictureToImageView(MyPicture.GetPicture(CUInt(imgvi.ImageNo)))
+                                            StartView(MyPicture.GetPicture(CUInt(imgvi.ImageNo)))
                                         Catch ex As Exception
                                             MessageBox.Message.Show(String.Concat(_Resources(14), Environment.NewLine, ex.Message))
                                             Return
@@ -315,7 +317,7 @@ Partial Public Class ViewPicture
                                     Try
                                         ' ImageNo was checked to be non-negative above, so CUInt
                                         ' cannot receive a negative value here.
-                                        SetPictureToImageView(_Picture.GetPicture(CUInt(imgvi.ImageNo)))
+                                        StartView(_Picture.GetPicture(CUInt(imgvi.ImageNo)))
                                     Catch ex As Exception
                                         MessageBox.Message.Show(String.Concat(_Resources(14), Environment.NewLine, ex.Message))
                                         Return
@@ -329,7 +331,7 @@ Partial Public Class ViewPicture
                                     ' not used.
                                     Try
                                         _Exif = MyPicture.ExifObject
-                                        SetPictureToImageView(MyPicture.GetPicture(0UI))
+                                        StartView(MyPicture.GetPicture(0UI))
                                     Catch exA As ThreadAbortException
                                         Exit Sub
                                     Catch ex As Exception
@@ -400,7 +402,7 @@ Partial Public Class ViewPicture
                 ' Format item 0 is the width, 1 is the height, 2 is the pixel count as formatted
                 ' by FormatPixelSize, and 3 is the aspect text built above.
                 SetText(String.Format(_Resources(1), TmpImage.Width, TmpImage.Height, Thumbnail.View.FormatPixelSize(TmpImage.Width * TmpImage.Height), tStr))
-                AdjustImage(False)
+                ImageView_ZoomFactorChanged(False)
                 TmpImage = Nothing
                 Exit Sub
             Catch exA As ThreadAbortException

@@ -80,8 +80,8 @@ Partial Public Class ViewPicture
 
     Private Sub tscImagePage_SelectionChangeCommitted(ByVal sender As Object, ByVal e As System.EventArgs) Handles tscImagePage.SelectionChangeCommitted
         If _ViewThread IsNot Nothing AndAlso _ViewThread.IsAlive Then _ViewThread.Abort()
-        _ViewThread = New Threading.Thread(AddressOf ShowImagePage)
-        _ViewThread.CurrentCulture = RenraRia.Core.Application.Culture
+        _ViewThread = New Threading.Thread(AddressOf Thread3DSelectedIndexChanged)
+        _ViewThread.CurrentCulture = My.Application.Culture
         _ViewThread.Priority = ThreadPriority.Highest
         _ViewThread.Start(tscImagePage.SelectedIndex)
     End Sub
@@ -312,10 +312,10 @@ Partial Public Class ViewPicture
                 ImageView.RemoveFigure(figure, False)
                 ImageView.AddFigure(New WPImage.CircleFigure(Point.Round(figure.Origin), New Size(10, 10), _MarkPen, "", False))
 
-                LoadRegions(figure)
+                NewRegion(figure)
             Else
                 figure.SetName("") ' Ergänzt zum Hinzufügen des Punktes zum Bild
-                LoadRegions(figure)
+                NewRegion(figure)
             End If
         ElseIf figure.Name.StartsWith("NŕɆ") OrElse figure.Name.Equals("QŐɇ͓") AndAlso Not String.IsNullOrEmpty(_DrawElement) AndAlso _DrawElement.StartsWith("NŕɆ") Then
             If _XMP Is Nothing Then
@@ -349,7 +349,7 @@ Partial Public Class ViewPicture
                 Dim MWGRegion As New AFData With {.PictureSize = _RefSize, .AFCenter = Point.Ceiling(figure.Center), .AFSize = Size.Ceiling(figure.Dimensions)}
                 MWGRegion = MWGRegion.Rotate(_Rotation)
 
-                If TypeOf figure Is WPImage.CircleFigure Then MWGRegion.Diameter = CInt(figure.Dimensions.Width)
+                If TypeOf figure Is WPImage.CircleFigure Then MWGRegion.AFSize = New Size(CInt(figure.Dimensions.Width), CInt(figure.Dimensions.Width)) : MWGRegion._Type = AFData.DrawType.Circle
 
                 Dim reg_X As XMP.MWGRegion = New XMP.MWGRegion(MWGRegion)
 
@@ -426,7 +426,7 @@ Partial Public Class ViewPicture
                     End If
                 Next
             End If
-        ElseIf _Dirty <> ChangeType.Unknown Then
+        ElseIf _Dirty <> ChangeType.Nothing Then
             SaveTimer.Start()
         End If
 

@@ -94,6 +94,13 @@ Partial Public Class ViewPicture
         Next
     End Sub
 
+    ''' <summary>
+    ''' Nach dem Auflösen einer Gruppe: die MWG-Region der Figur folgt ihrer Lage im Bild.
+    ''' </summary>
+    Private Sub _RestoreMWGFigure(fig As WPImage.FigureItem)
+        _ChangeMeta_RotateMirror(fig)
+    End Sub
+
     Private Shared Function _AreEqual(arr1 As UShort(), arr2 As UShort()) As Boolean
         Dim n1 As Integer = arr1.Length, n2 As Integer = arr2.Length
 
@@ -153,8 +160,8 @@ Partial Public Class ViewPicture
 
         staFigure.Text = Figure.Name & "; " & Figure.Origin.X & "-" & Figure.Origin.Y & "; " & Figure.Dimensions.Width & "×" & Figure.Dimensions.Height
 
-        If (EvS And WPImage.EventSource.CTRLKey) <> 0 Then GoTo LabelNext
-        If (Control.ModifierKeys And Keys.Control) = 0 Then GoTo LabelNext
+        If (EvS And WPImage.EventSource.KeyDown) <> 0 Then GoTo LabelNext
+        If (System.Windows.Forms.Control.ModifierKeys And Keys.Control) = 0 Then GoTo LabelNext
 
         Const GB As Boolean = True
 
@@ -250,8 +257,8 @@ LabelNext:
     End Sub
 
     Private Sub _FigureDeSelected(ByVal sender As Object, ByVal Figure As WPImage.FigureItem, ByVal EvS As WPImage.EventSource) Handles ImageView.FigureDeSelected
-        If TypeOf Figure Is WPImage.GroupFigure AndAlso (Control.ModifierKeys And Keys.Control) <> 0 Then
-            If (EvS And WPImage.EventSource.Mouse) <> 0 Then Return
+        If TypeOf Figure Is WPImage.GroupFigure AndAlso (System.Windows.Forms.Control.ModifierKeys And Keys.Control) <> 0 Then
+            If (EvS And WPImage.EventSource.MouseClick) <> 0 Then Return
         End If
 
         staFigure.Text = ""
@@ -261,7 +268,7 @@ LabelNext:
 
         Const GB As Boolean = True
 
-        If (TypeOf Figure Is WPImage.GroupFigure AndAlso EvS <> WPImage.EventSource.Deactivate) = GB Then
+        If (TypeOf Figure Is WPImage.GroupFigure AndAlso EvS <> WPImage.EventSource.EndFrameWork) = GB Then
             Dim gr As WPImage.GroupFigure
 
             'Gruppe einzeln hinzufügen
@@ -377,7 +384,7 @@ jumpNext:
 
 
         If TypeOf fig Is WPImage.GroupFigure Then
-            If Control.ModifierKeys = Keys.Control Then
+            If System.Windows.Forms.Control.ModifierKeys = Keys.Control Then
                 Dim gr As WPImage.GroupFigure = CType(fig, WPImage.GroupFigure)
                 Dim ft As WPImage.FigureItem = gr.GetChildAtPoint(ImageView.PointToImage(e.Location))
                 If ft IsNot Nothing Then

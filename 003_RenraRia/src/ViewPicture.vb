@@ -84,6 +84,53 @@ Partial Public Class ViewPicture
     ''' directly. Reassigning the field rewires its Handles methods.
     ''' </summary>
     Private WithEvents SaveTimer As System.Windows.Forms.Timer
+    ''' <summary>
+    ''' Exif-Daten des angezeigten Bildes (Nothing ohne Exif).
+    ''' </summary>
+    Private _Exif As RenraRia.Picture.Tiff
+    ''' <summary>
+    ''' TopMost des Fensters, solange eine Meldung über ihm steht.
+    ''' </summary>
+    Private _TopMost As Boolean
+
+    ' Einstellungen: Abschnitt für gespiegelte AF-Felder je Kamera, Schlüssel "Hersteller/Modell/".
+    Private Const _IFD1 As String = "AFDataMirrorVertical"
+    Private Const MOD_STRING As String = _IFD1
+    Private Const MOD_AUTHOR As String = "IxteRio"
+    Private Const _4_7DiagonalSlash As String = "/"
+    Private Shared ReadOnly _DFs As String = ChrW(12)
+    Private Shared ReadOnly _DFv As String = ChrW(11)
+    ' Einstellungen des Fensters: Schlüssel für Stift, Schriftgröße und Schrift der Bearbeitung.
+    Private Const _PenWidthKey As String = "WorkPenWidth"
+    Private Const _FontSizeKey As String = "WorkFontSize"
+    Private Const _FontKey As String = "WorkFont"
+    ' Namen der Figuren: MWG-Regionen beginnen mit _MWGMarkerPrefix (so auch in ImageView_FigureReady).
+    Private Const _MWGMarkerPrefix As String = "NŕɆ"
+    Private Const _InternalName As String = _MWGMarkerPrefix & "1"
+    Private Const TAG_NAME_MARKER As String = "Marker"
+    Private Const WdSz As String = "AF"
+    Private Const WdPrsn As String = "Face"
+
+    ''' <summary>
+    ''' Namen der Figuren, die die Ansicht selbst anlegt.
+    ''' </summary>
+    Private NotInheritable Class Tags
+        ''' <summary>Exif-SubjectArea: die Figur ohne Namen (siehe NewRegion, Save).</summary>
+        Public Const ExifSubjectArea As String = ""
+        ''' <summary>_DrawElement beim Zeichnen der SubjectArea.</summary>
+        Public Const NonEditableFigure As String = ""
+        Public Const MWG_AF_Points As String = _MWGMarkerPrefix & "AF"
+        Public Const MWG_AF_Figure As String = _MWGMarkerPrefix & "AF1"
+    End Class
+
+    ''' <summary>
+    ''' Titel der Informationsmeldungen.
+    ''' </summary>
+    Private ReadOnly Property CAPTION_INFORMATION As String
+        Get
+            Return _Resources(ResourceIndex.TitleDisplayInformation)
+        End Get
+    End Property
 #End Region
 
     ''' <summary>

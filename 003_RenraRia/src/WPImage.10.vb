@@ -186,7 +186,7 @@ Partial Public Class WPImage
 						' Grid positions are in _Unit and go through the vertical resolution for
 						' rows and the horizontal one for columns; e.g. 0.5 inch at 96 dpi is
 						' every 48 image px before scaling.
-						_end = CInt(ConvertToPixel(_pos, _Unit, Image._BaseItem.VerticalResolution) * rate) + _start
+						_end = CInt(WPImage.ConvertToPixel(_pos, _Unit, Image._BaseItem.VerticalResolution) * rate) + _start
 						_pos += Me.GridSize
 						' The position is advanced before the check, so the loop ends as soon as a
 						' line would fall past the last visible pixel.
@@ -200,7 +200,7 @@ Partial Public Class WPImage
 					pos2 = _Measure.Height + pos1
 					_pos = 0
 					Do
-						_end = CInt(ConvertToPixel(_pos, _Unit, Image._BaseItem.HorizontalResolution) * rate) + _start
+						_end = CInt(WPImage.ConvertToPixel(_pos, _Unit, Image._BaseItem.HorizontalResolution) * rate) + _start
 						_pos += Me.GridSize
 						If _end > _endPos Then Exit Do
 						graphics.DrawLine(_Pen.Pen, _end, pos1, _end, pos2)

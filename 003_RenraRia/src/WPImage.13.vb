@@ -263,7 +263,7 @@ waitload:
         Public Overrides Function WorkMouseDown(cursor As Cursor, mode As ChangeFigureMode) As ChangeFigureMode
 
             Select Case mode
-                Case ChangeFigureMode.Whole
+                Case ChangeFigureMode.None
                     Select Case cursor
                         Case Cursors.SizeAll
                             Return ChangeFigureMode.Move

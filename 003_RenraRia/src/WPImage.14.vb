@@ -215,6 +215,31 @@ Partial Public Class WPImage
         ' *** Private Properties ***
         Protected _WorkBounds As RectangleF
 
+        ''' <summary>
+        ''' Hält den Rahmen innerhalb von _WorkBounds (leer: keine Grenze).
+        ''' </summary>
+        Protected Sub EnforceWorkBounds()
+            If _WorkBounds.IsEmpty Then Return
+            If _Dimensions.Width > _WorkBounds.Width Then _Dimensions.Width = _WorkBounds.Width
+            If _Dimensions.Height > _WorkBounds.Height Then _Dimensions.Height = _WorkBounds.Height
+            If _Origin.X < _WorkBounds.Left Then _Origin.X = _WorkBounds.Left
+            If _Origin.Y < _WorkBounds.Top Then _Origin.Y = _WorkBounds.Top
+            If _Origin.X + _Dimensions.Width > _WorkBounds.Right Then _Origin.X = _WorkBounds.Right - _Dimensions.Width
+            If _Origin.Y + _Dimensions.Height > _WorkBounds.Bottom Then _Origin.Y = _WorkBounds.Bottom - _Dimensions.Height
+        End Sub
+
+        ''' <summary>
+        ''' Nach dem Setzen von Origin. Figuren haben hier kein Ereignis dafür, niemand hört zu.
+        ''' </summary>
+        Protected Overridable Sub RaiseOriginChangedEvent()
+        End Sub
+
+        ''' <summary>
+        ''' Nach dem Setzen von Dimensions. Figuren haben hier kein Ereignis dafür, niemand hört zu.
+        ''' </summary>
+        Protected Overridable Sub RaiseDimensionChangedEvent()
+        End Sub
+
         ' *** Public Properties ***
         Public Overrides Property Origin() As PointF
             Get
@@ -361,7 +386,7 @@ Partial Public Class WPImage
                 Return _Angle
             End Get
             Set(ByVal value As Integer)
-                _Angle = CorrectAngle(value)
+                _Angle = ang(value)
             End Set
         End Property
 
@@ -436,7 +461,7 @@ Partial Public Class WPImage
                 Case 90
                     ' Rotate frame origin and dimensions
                     relpos = CalcOriginToViewPosition(_Origin, ContentAlignment.MiddleCenter)
-                    relpos = CalcRotationToViewPosition(ViewDimensions, Degrees, relpos)
+                    relpos = RotatePointRel(ViewDimensions, Degrees, relpos)
                     Dim t As Single = _Dimensions.Width
                     _Dimensions.Width = _Dimensions.Height
                     _Dimensions.Height = t
@@ -444,7 +469,7 @@ Partial Public Class WPImage
                 Case 270
                     ' Rotate frame origin and dimensions
                     relpos = CalcOriginToViewPosition(_Origin, ContentAlignment.MiddleCenter)
-                    relpos = CalcRotationToViewPosition(ViewDimensions, Degrees, relpos)
+                    relpos = RotatePointRel(ViewDimensions, Degrees, relpos)
                     Dim t As Single = _Dimensions.Width
                     _Dimensions.Width = _Dimensions.Height
                     _Dimensions.Height = t
@@ -452,11 +477,11 @@ Partial Public Class WPImage
                 Case 180
                     ' Rotate frame origin and dimensions
                     relpos = CalcOriginToViewPosition(_Origin, ContentAlignment.MiddleCenter)
-                    relpos = CalcRotationToViewPosition(ViewDimensions, Degrees, relpos)
+                    relpos = RotatePointRel(ViewDimensions, Degrees, relpos)
                     _Origin = CalcViewPositionToOrigin(relpos)
             End Select
             ' Adjust angle
-            _Angle = CorrectAngle(_Angle + Degrees)
+            _Angle = ang(_Angle + Degrees)
         End Sub
 
         Public Overrides Function WorkMouseDown(ByVal Cursor As Cursor, ByVal ChangeFigure As ChangeFigureMode) As ChangeFigureMode

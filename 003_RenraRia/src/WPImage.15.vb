@@ -192,7 +192,7 @@ Partial Public Class WPImage
                     ' The centre is rotated rather than the origin, because the origin corner
                     ' moves to another side when the page turns.
                     Dim loc As PointF = CalcOriginToViewPosition(_Origin, ContentAlignment.MiddleCenter)
-                    loc = RotatePositionOnSheet(size, degrees, loc)
+                    loc = RotatePointRel(size, degrees, loc)
                     ' For quarter turns, width and height are swapped before the rotated centre is
                     ' turned back into an origin.
                     Dim d As Single = _Dimensions.Width
@@ -201,11 +201,11 @@ Partial Public Class WPImage
                     _Origin = CalcViewPositionToOrigin(loc)
                 Case 180
                     Dim loc As PointF = CalcOriginToViewPosition(_Origin, ContentAlignment.MiddleCenter)
-                    loc = RotatePositionOnSheet(size, degrees, loc)
+                    loc = RotatePointRel(size, degrees, loc)
                     _Origin = CalcViewPositionToOrigin(loc)
                 Case 270
                     Dim loc As PointF = CalcOriginToViewPosition(_Origin, ContentAlignment.MiddleCenter)
-                    loc = RotatePositionOnSheet(size, degrees, loc)
+                    loc = RotatePointRel(size, degrees, loc)
                     Dim d As Single = _Dimensions.Width
                     _Dimensions.Width = _Dimensions.Height
                     _Dimensions.Height = d

@@ -166,7 +166,7 @@ Partial Public Class WPImage : Inherits UserControl
             _Degrees = (_Degrees + Degrees) Mod 360
             ' Only the step in degrees is applied to the anchor, not the new total, because
             ' _Origin already holds the earlier rotations.
-            _Origin = RotatePoint(center, Degrees, _Origin)
+            _Origin = RotatePointRel(center, Degrees, _Origin)
         End Sub
         ''' <summary>
         ''' A mode is chosen from the cursor only when no change is running yet. This relies on

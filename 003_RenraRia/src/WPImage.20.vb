@@ -41,12 +41,12 @@ Partial Public Class WPImage
 
         Public Overrides Property Dimensions() As System.Drawing.SizeF
             Get
-                Return getBoundsRectangle().Size
+                Return R_box().Size
             End Get
             Set(ByVal value As System.Drawing.SizeF)
                 If _Figures Is Nothing Then Exit Property
-                Dim CurrentRect As RectangleF = getBoundsRectangle()
-                Dim OrigOrigin As PointF = getOrigin()
+                Dim CurrentRect As RectangleF = R_box()
+                Dim OrigOrigin As PointF = OriginGruppo()
                 ' Each member's offset from the group origin and its size are scaled by the same
                 ' ratio, so the layout stretches around that origin. For example, going from width
                 ' 100 to 150 gives a ratio of 1.5, so a member 40 to the right becomes 60 and a
@@ -237,20 +237,20 @@ Partial Public Class WPImage
                     Using br As New SolidBrush(Color.Red), sp As New Pen(br, SelectPenWidth)
                         ' Rectangle.Ceiling rounds the float frame up to whole pixels before it is
                         ' mapped to the view.
-                        g.DrawRectangle(sp, WP.RectangleToView(Rectangle.Ceiling(getSelectRectangle())))
+                        g.DrawRectangle(sp, WP.RectangleToView(Rectangle.Ceiling(R_box())))
                     End Using
                 Case TypeOf SelectBrush Is HatchBrush
                     With DirectCast(SelectBrush, HatchBrush)
                         ' Keeps the caller's hatch style but recolours it red on white.
                         Using br As New HatchBrush(.HatchStyle, Color.Red, Color.White), sp As New Pen(br, SelectPenWidth)
-                            g.DrawRectangle(sp, WP.RectangleToView(Rectangle.Ceiling(getSelectRectangle())))
+                            g.DrawRectangle(sp, WP.RectangleToView(Rectangle.Ceiling(R_box())))
                         End Using
                     End With
                 Case Else
                     ' A clone is used because the Using block disposes it, which leaves the
                     ' caller's brush alive.
                     Using br As Brush = DirectCast(SelectBrush.Clone, Brush), sp As New Pen(br, SelectPenWidth)
-                        g.DrawRectangle(sp, WP.RectangleToView(Rectangle.Ceiling(getSelectRectangle())))
+                        g.DrawRectangle(sp, WP.RectangleToView(Rectangle.Ceiling(R_box())))
                     End Using
             End Select
 

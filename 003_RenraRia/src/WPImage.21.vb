@@ -41,26 +41,26 @@ Partial Public Class WPImage
                 Case Drawing.ContentAlignment.TopLeft, Drawing.ContentAlignment.TopRight, Drawing.ContentAlignment.BottomLeft, Drawing.ContentAlignment.BottomRight
                     Select Case Type
                         Case ChangeFigureMode.Resize : Dimensions = size
-                        Case ChangeFigureMode.ResizeX : Dimensions = New SizeF(size.Width, Dimensions.Height)
-                        Case ChangeFigureMode.ResizeY : Dimensions = New SizeF(Dimensions.Width, size.Height)
+                        Case ChangeFigureMode.ResizeHorizontal : Dimensions = New SizeF(size.Width, Dimensions.Height)
+                        Case ChangeFigureMode.ResizeVertical : Dimensions = New SizeF(Dimensions.Width, size.Height)
                     End Select
                 Case Drawing.ContentAlignment.TopCenter, Drawing.ContentAlignment.BottomCenter
                     Select Case Type
                         Case ChangeFigureMode.Resize : Dimensions = size
-                        Case ChangeFigureMode.ResizeX : Dimensions = New SizeF(size.Width * 2, Dimensions.Height)
-                        Case ChangeFigureMode.ResizeY : Dimensions = New SizeF(Dimensions.Width, size.Height)
+                        Case ChangeFigureMode.ResizeHorizontal : Dimensions = New SizeF(size.Width * 2, Dimensions.Height)
+                        Case ChangeFigureMode.ResizeVertical : Dimensions = New SizeF(Dimensions.Width, size.Height)
                     End Select
                 Case Drawing.ContentAlignment.MiddleLeft, Drawing.ContentAlignment.MiddleRight
                     Select Case Type
                         Case ChangeFigureMode.Resize : Dimensions = size
-                        Case ChangeFigureMode.ResizeX : Dimensions = New SizeF(size.Width, Dimensions.Height)
-                        Case ChangeFigureMode.ResizeY : Dimensions = New SizeF(Dimensions.Width, size.Height * 2)
+                        Case ChangeFigureMode.ResizeHorizontal : Dimensions = New SizeF(size.Width, Dimensions.Height)
+                        Case ChangeFigureMode.ResizeVertical : Dimensions = New SizeF(Dimensions.Width, size.Height * 2)
                     End Select
                 Case Drawing.ContentAlignment.MiddleCenter
                     Select Case Type
                         Case ChangeFigureMode.Resize : Dimensions = New SizeF(size.Width * 2, size.Height * 2)
-                        Case ChangeFigureMode.ResizeX : Dimensions = New SizeF(size.Width * 2, Dimensions.Height)
-                        Case ChangeFigureMode.ResizeY : Dimensions = New SizeF(Dimensions.Width, size.Height * 2)
+                        Case ChangeFigureMode.ResizeHorizontal : Dimensions = New SizeF(size.Width * 2, Dimensions.Height)
+                        Case ChangeFigureMode.ResizeVertical : Dimensions = New SizeF(Dimensions.Width, size.Height * 2)
                     End Select
             End Select
             Return True

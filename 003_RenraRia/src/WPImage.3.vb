@@ -531,6 +531,18 @@ Partial Public Class WPImage
 #End Region
 #Region "Rectangel"
     ''' <summary>
+    ''' merkt sich die Lage des Bildes in der Ansicht
+    ''' </summary>
+    Protected Sub SetOrigin()
+        _Origin = _PositionRectangle.Location
+    End Sub
+    ''' <summary>
+    ''' der Bereich der Ansicht, in dem das Bild gezeichnet wird
+    ''' </summary>
+    Private Function iGetFrame() As Rectangle
+        Return _DrawRectangle
+    End Function
+    ''' <summary>
     ''' setzt die Bildmaße auf Grundwerte
     ''' </summary>
     ''' <remarks></remarks>

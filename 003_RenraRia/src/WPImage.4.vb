@@ -175,8 +175,8 @@ Partial Public Class WPImage
         ' Normal
         _PositionRectangle.Size = New Size(_BaseItem.Dimensions.Width * _ZoomFaktor, _BaseItem.Dimensions.Height * _ZoomFaktor)
         ' Anzeigerechteck putzen
-        Dim viewArea As Rectangle = GetViewArea()
-        _DrawRectangle = ClipToView(viewArea)
+        Dim viewArea As Rectangle = GetPositionRectangle()
+        _DrawRectangle = GetTwipsRectangle(viewArea)
         ' auf Anzeigegröße
         If Not _DrawRectangle.Width = _PositionRectangle.Width Then
             ' Keeps the image edge from leaving a gap inside the view. An image smaller than the
@@ -279,7 +279,7 @@ Partial Public Class WPImage
             Dim c As FigureItem = _CurrentFrame
             ' Cleared before raising the event, so handlers already see no current frame.
             _CurrentFrame = Nothing
-            RaiseEvent FigureDeSelected(Me, c, EventSource.FrameScale)
+            RaiseEvent FigureDeSelected(Me, c, EventSource.EndFrameWork)
         End If
         ' While updates are suspended, repainting is left to whoever ends the suspension.
         If _UpdateCount <> 0 Then Return
@@ -471,7 +471,7 @@ Partial Public Class WPImage
                             Return
                         End If
                     Next
-                    DeselectFrame(True, EventSource.MouseClick)
+                    SetCurrentFrameToNothing(True, EventSource.MouseClick)
                     Return
                 End If
                 For i As Integer = _Figures.Count - 1 To 0 Step -1

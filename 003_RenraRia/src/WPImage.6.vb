@@ -45,14 +45,23 @@ Partial Public Class WPImage
         Return 0
     End Function
 
+    ''' <summary>
+    ''' Abstand zweier Punkte.
+    ''' </summary>
+    Protected Shared Function GetDist(initialPoint As Point, targetPoint As Point) As Double
+        Dim dx As Double = targetPoint.X - initialPoint.X
+        Dim dy As Double = targetPoint.Y - initialPoint.Y
+        Return Math.Sqrt(dx * dx + dy * dy)
+    End Function
+
 
     Protected Overrides Sub OnMouseEnter(e As EventArgs)
         MyBase.OnMouseEnter(e)
 
-        ' Only the Drawing3 action type changes the cursor; other types leave it as it is.
+        ' Only the Move action type changes the cursor; other types leave it as it is.
         Select Case MyClass._ActionType
 
-            Case MouseActionType.Drawing3
+            Case MouseActionType.Move
                 ' During a picture move the cursor is left as the move set it.
                 If MyClass._bPictureMove Then Exit Sub
                 ' The Hand cursor appears only when a scroll bar is shown and the mouse is over
@@ -80,7 +89,7 @@ Partial Public Class WPImage
 
         Select Case MyClass._ActionType
 
-            Case MouseActionType.Drawing3
+            Case MouseActionType.Move
                 If MyClass._bPictureMove Then Exit Sub
                 If Me.Cursor <> Cursors.Default Then Me.Cursor = Cursors.Default
         End Select

@@ -7,14 +7,14 @@ Partial Public Class WPImage
         Select Case e.KeyData
             Case Keys.Escape
                 Select Case Me._ActionType
-                    Case MouseActionType.DrawRect
+                    Case MouseActionType.FrameDraw
                         ' Escape during drawing throws away the unfinished frame and returns to
                         ' move mode.
                         Dim fi = Me._CurrentFrame
 
                         If Not Me._CurrentFrame Is Nothing Then
                             Me._ActionType = MouseActionType.Move
-                            Me.SetEditHandler(True, EventSource.KeyDown)
+                            Me.SetCurrentFrameToNothing(True, EventSource.KeyDown)
 
                             Me._Figures.Remove(fi)
                             e.Handled = True
@@ -37,7 +37,7 @@ Partial Public Class WPImage
                         End If
 
                         ' Edit mode is left whether or not a frame is current.
-                        SetEditHandler(True, EventSource.KeyDown)
+                        SetCurrentFrameToNothing(True, EventSource.KeyDown)
                         Me.Invalidate()
                         If Me._UpdateCount = 0 Then
                             Me.Update()

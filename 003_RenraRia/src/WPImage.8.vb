@@ -9,7 +9,7 @@ Partial Public Class WPImage ' Weitere relevante Ereignisse, Klassen und Funktio
 
     ''' <summary>
     ''' Arrow keys move the current frame by 1 unit, or by 10 with Ctrl; adding Shift resizes it
-    ''' instead. Only keys handled in Figures mode reach the repaint and events at the end, and
+    ''' instead. Only keys handled in FrameResize mode reach the repaint and events at the end, and
     ''' every other key returns from the base handler at once.
     ''' </summary>
     Protected Overrides Function ProcessCmdKey(ByRef h As Message, m As Keys) As Boolean
@@ -18,7 +18,7 @@ Partial Public Class WPImage ' Weitere relevante Ereignisse, Klassen und Funktio
 
 
         Select Case _ActionType
-            Case MouseActionType.Figures
+            Case MouseActionType.FrameResize
                 ' Each case matches the whole key value including modifiers, so Alt+Left, for
                 ' example, falls to Case Else.
                 Select Case m
@@ -384,6 +384,18 @@ Partial Public Class WPImage ' Weitere relevante Ereignisse, Klassen und Funktio
 
             BitmapSource = Image
 
+        End Sub
+
+        ''' <summary>
+        ''' Verwirft den Bufferinhalt nach einem neuen Quellbild.
+        ''' </summary>
+        Private Sub ResetBufferMemory()
+            If _BufferBitmap IsNot Nothing Then
+                _BufferBitmap.Dispose()
+                _BufferBitmap = Nothing
+            End If
+            _BufferImageRectangle = Rectangle.Empty
+            If _BitmapSource IsNot Nothing Then UpdateBufferPixelFormat()
         End Sub
 
         ''' <summary>

@@ -742,6 +742,37 @@ Partial Public Class WPImage
 
 #End Region
 
+        ''' <summary>
+        ''' Der Stift. Nach Update oder nach dem Laden (der Stift wird nicht serialisiert) wird er
+        ''' aus den gespeicherten Feldern neu gebaut.
+        ''' </summary>
+        Public ReadOnly Property Pen As Pen
+            Get
+                If _Pen Is Nothing Then
+                    Dim b As Brush
+                    Select Case Me.Type
+                        Case BrushType.TextureBrush
+                            Dim tb As New TextureBrush(Me.Image, Me.WrapMode)
+                            If Me.Matrix IsNot Nothing Then tb.Transform = Me.Matrix.Matrix
+                            b = tb
+                        Case BrushType.HatchBrush
+                            b = New HatchBrush(Me.HatchStyle, Me.ForeColor, Me.BackColor)
+                        Case BrushType.LinearGradientBrush
+                            Dim lb As New LinearGradientBrush(Me.Rectangle, Me.Colors(0), Me.Colors(1), 0.0F)
+                            lb.GammaCorrection = Me.GammaCorrection
+                            If Me.Blend IsNot Nothing Then lb.Blend = Me.Blend.Blend
+                            If Me.Matrix IsNot Nothing Then lb.Transform = Me.Matrix.Matrix
+                            lb.WrapMode = Me.WrapMode
+                            b = lb
+                        Case Else
+                            b = New SolidBrush(Me.ForeColor)
+                    End Select
+                    _Pen = New Pen(b, Me.Width)
+                End If
+                Return _Pen
+            End Get
+        End Property
+
 #Region "Public Properties"
 
         Public Type As BrushType = BrushType.None

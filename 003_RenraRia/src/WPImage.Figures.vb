@@ -326,6 +326,15 @@ Partial Public Class WPImage
             Return New PointF(CSng(zoom * _ScaleFactor), CSng(zoom * _ScaleFactor))
         End Function 'ScaleCalcFactors
 
+        ''' <summary>
+        ''' Gegenstück zu ScaledToViewRectangle: setzt ScaleOrigin aus einer Position in der Ansicht.
+        ''' </summary>
+        Public Overridable Sub SetScaledOriginByView(ByVal wp As WPImage, ByVal p As Point)
+            Dim f As PointF = ScaleCalcFactors(wp)
+            If f.X = 0 OrElse f.Y = 0 Then Return
+            _ScaleOrigin = New Point(CInt(p.X / f.X), CInt(p.Y / f.Y))
+        End Sub 'SetScaledOriginByView
+
         Public Overridable Function SetSizePoint(ByVal Value As Point, Optional ByVal Type As ChangeFigureMode = ChangeFigureMode.Resize, Optional down As Boolean = False) As Boolean
             Return False
         End Function 'SetSizePoint

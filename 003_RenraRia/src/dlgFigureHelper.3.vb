@@ -219,8 +219,8 @@ Partial Public Class dlgFigureHelper
     End Function
 
     Private Sub cmbUnit_SelectedIndexChanged(sender As Object, e As EventArgs)
-        Dim FrameWidth As Double = Convert.ToDouble(numFrameWidth.Value)
-        Dim PrevioustWidth As Double = Convert.ToDouble(numPassepartoutWidth.Value)
+        Dim FrameWidth As Double = System.Convert.ToDouble(numFrameWidth.Value)
+        Dim PrevioustWidth As Double = System.Convert.ToDouble(numPassepartoutWidth.Value)
         Dim mycmb As ComboBox = CType(sender, ComboBox)
 
         'Convert to pixel

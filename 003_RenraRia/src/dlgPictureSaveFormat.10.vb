@@ -66,7 +66,7 @@ Partial Public Class dlgPictureSaveFormat
                     If bmp Is Nothing Then
                         If Not CMSBitmapData.CanMediaPixelFormat(scaledData.PixelFormat) AndAlso Not scaledData.ConvertToPixelFormat(CMSBitmapData.GetCompatibleFormat4MediaPixelFormat(scaledData.PixelFormat)) Then Return False
                         Dim mediaFormat As System.Windows.Media.PixelFormat = CMSBitmapData.GetMediaPixelFormat(scaledData.PixelFormat)
-                        source = BitmapSource.Create(scaledData.Width, scaledData.Height, resolution, resolution, mediaFormat, Nothing, scaledData.PixelArray(), scaledData.Stride)
+                        source = System.Windows.Media.Imaging.BitmapSource.Create(scaledData.Width, scaledData.Height, resolution, resolution, mediaFormat, Nothing, scaledData.PixelArray(), scaledData.Stride)
                     End If
                 End Using
             Else
@@ -74,7 +74,7 @@ Partial Public Class dlgPictureSaveFormat
                 If bmp Is Nothing Then
                     If Not CMSBitmapData.CanMediaPixelFormat(_BitmapData.PixelFormat) AndAlso Not _BitmapData.ConvertToPixelFormat(CMSBitmapData.GetCompatibleFormat4MediaPixelFormat(_BitmapData.PixelFormat)) Then Return False
                     Dim mediaFormat As System.Windows.Media.PixelFormat = CMSBitmapData.GetMediaPixelFormat(_BitmapData.PixelFormat)
-                    source = BitmapSource.Create(_BitmapData.Width, _BitmapData.Height, resolution, resolution, mediaFormat, Nothing, _BitmapData.PixelArray(), _BitmapData.Stride)
+                    source = System.Windows.Media.Imaging.BitmapSource.Create(_BitmapData.Width, _BitmapData.Height, resolution, resolution, mediaFormat, Nothing, _BitmapData.PixelArray(), _BitmapData.Stride)
                 End If
             End If
 
@@ -150,18 +150,18 @@ Partial Public Class dlgPictureSaveFormat
                 End Select
 
                 For i As Integer = 0 To _CropRectangles.Count - 1
-                    Picture.CropExifInfo(jxr.ExifObject(), cropSize, _CropRectangles(i))
+                    RenraRia.Picture.Picture.CropExifInfo(jxr.ExifObject(), cropSize, _CropRectangles(i))
                     cropSize = _CropRectangles(i).Size
                 Next
             End If
 
             Select Case jxr.Orientation
                 Case TiffOrientation.Rotate90
-                    Picture.ScaleExifInfo(jxr.ExifObject(), New Size(sourceHeight, sourceWidth), New Size(newWidth, newHeight))
+                    RenraRia.Picture.Picture.ScaleExifInfo(jxr.ExifObject(), New Size(sourceHeight, sourceWidth), New Size(newWidth, newHeight))
                 Case TiffOrientation.Rotate270
-                    Picture.ScaleExifInfo(jxr.ExifObject(), New Size(sourceHeight, sourceWidth), New Size(newWidth, newHeight))
+                    RenraRia.Picture.Picture.ScaleExifInfo(jxr.ExifObject(), New Size(sourceHeight, sourceWidth), New Size(newWidth, newHeight))
                 Case TiffOrientation.Rotate180
-                    Picture.ScaleExifInfo(jxr.ExifObject(), New Size(sourceWidth, sourceHeight), New Size(newWidth, newHeight))
+                    RenraRia.Picture.Picture.ScaleExifInfo(jxr.ExifObject(), New Size(sourceWidth, sourceHeight), New Size(newWidth, newHeight))
             End Select
 
             jxr.Orientation = TiffOrientation.Normal
@@ -195,11 +195,11 @@ Partial Public Class dlgPictureSaveFormat
                     xmlData = xmpDoc.DataBase()
                     Select Case SourcePicture.Orientation()
                         Case TiffOrientation.Rotate90
-                            xmpChanged = Picture.RotateXMPInfo(xmlData, TiffOrientation.Rotate90)
+                            xmpChanged = RenraRia.Picture.Picture.RotateXMPInfo(xmlData, TiffOrientation.Rotate90)
                         Case TiffOrientation.Rotate270
-                            xmpChanged = Picture.RotateXMPInfo(xmlData, TiffOrientation.Rotate270)
+                            xmpChanged = RenraRia.Picture.Picture.RotateXMPInfo(xmlData, TiffOrientation.Rotate270)
                         Case TiffOrientation.Rotate180
-                            xmpChanged = Picture.RotateXMPInfo(xmlData, TiffOrientation.Rotate180)
+                            xmpChanged = RenraRia.Picture.Picture.RotateXMPInfo(xmlData, TiffOrientation.Rotate180)
                     End Select
                 End If
             End If
@@ -210,7 +210,7 @@ Partial Public Class dlgPictureSaveFormat
                     xmlData = xmpDoc.DataBase()
                     Dim xmpSize As New Size(sourceWidth, sourceHeight)
                     For i As Integer = 0 To _CropRectangles.Count - 1
-                        xmpChanged = xmpChanged Or Picture.CropXMPInfo(xmlData, xmpSize, _CropRectangles(i))
+                        xmpChanged = xmpChanged Or RenraRia.Picture.Picture.CropXMPInfo(xmlData, xmpSize, _CropRectangles(i))
                     Next
                 End If
             End If
@@ -276,7 +276,7 @@ Partial Public Class dlgPictureSaveFormat
                     If bmp Is Nothing Then
                         If Not CMSBitmapData.CanMediaPixelFormat(scaledData.PixelFormat) AndAlso Not scaledData.ConvertToPixelFormat(CMSBitmapData.GetCompatibleFormat4MediaPixelFormat(scaledData.PixelFormat)) Then Return False
                         Dim mediaFormat As System.Windows.Media.PixelFormat = CMSBitmapData.GetMediaPixelFormat(scaledData.PixelFormat)
-                        source = BitmapSource.Create(scaledData.Width, scaledData.Height, resolution, resolution, mediaFormat, Nothing, scaledData.PixelArray(), scaledData.Stride)
+                        source = System.Windows.Media.Imaging.BitmapSource.Create(scaledData.Width, scaledData.Height, resolution, resolution, mediaFormat, Nothing, scaledData.PixelArray(), scaledData.Stride)
                     End If
                 End Using
             Else
@@ -284,7 +284,7 @@ Partial Public Class dlgPictureSaveFormat
                 If bmp Is Nothing Then
                     If Not CMSBitmapData.CanMediaPixelFormat(_BitmapData.PixelFormat) AndAlso Not _BitmapData.ConvertToPixelFormat(CMSBitmapData.GetCompatibleFormat4MediaPixelFormat(_BitmapData.PixelFormat)) Then Return False
                     Dim mediaFormat As System.Windows.Media.PixelFormat = CMSBitmapData.GetMediaPixelFormat(_BitmapData.PixelFormat)
-                    source = BitmapSource.Create(_BitmapData.Width, _BitmapData.Height, resolution, resolution, mediaFormat, Nothing, _BitmapData.PixelArray(), _BitmapData.Stride)
+                    source = System.Windows.Media.Imaging.BitmapSource.Create(_BitmapData.Width, _BitmapData.Height, resolution, resolution, mediaFormat, Nothing, _BitmapData.PixelArray(), _BitmapData.Stride)
                 End If
             End If
 

@@ -32,16 +32,16 @@ Partial Public Class dlgPictureSaveFormat
 
                Select Case cmbJPEGSubFormat.SelectedIndex
                   Case -1, 0
-                     store.ImageType = Type.JPEG
+                     store.ImageType = RenraRia.Picture.Type.JPEG
                      store.Extension = "*.jpg"
                   Case 1
-                     store.ImageType = Type.MPO
+                     store.ImageType = RenraRia.Picture.Type.MPO
                      store.Extension = "*.mpo"
                   Case 2
-                     store.ImageType = Type.JPS
+                     store.ImageType = RenraRia.Picture.Type.JPS
                      store.Extension = "*.jps"
                   Case 3
-                     store.ImageType = Type.SSI
+                     store.ImageType = RenraRia.Picture.Type.SSI
                      store.Extension = "*.ssi"
                End Select
 
@@ -52,13 +52,13 @@ Partial Public Class dlgPictureSaveFormat
                Select Case _NewExtension
 
                   Case "*.jpg"
-                     store.ImageType = Type.JPEG
+                     store.ImageType = RenraRia.Picture.Type.JPEG
                   Case "*.mpo"
-                     store.ImageType = Type.MPO
+                     store.ImageType = RenraRia.Picture.Type.MPO
                   Case "*.jps"
-                     store.ImageType = Type.JPS
+                     store.ImageType = RenraRia.Picture.Type.JPS
                   Case "*.ssi"
-                     store.ImageType = Type.SSI
+                     store.ImageType = RenraRia.Picture.Type.SSI
 
                End Select
 
@@ -68,15 +68,15 @@ Partial Public Class dlgPictureSaveFormat
 
             Select Case cmbJPEGSubSampling.SelectedIndex
                Case -1, 0
-                  store.SubSampling = SubSampling.Sampling_4_4_4
+                  store.SubSampling = RenraRia.Picture.SubSampling.Sampling_4_4_4
                Case 1
-                  store.SubSampling = SubSampling.Sampling_4_2_2
+                  store.SubSampling = RenraRia.Picture.SubSampling.Sampling_4_2_2
                Case 2
-                  store.SubSampling = SubSampling.Sampling_4_2_0
+                  store.SubSampling = RenraRia.Picture.SubSampling.Sampling_4_2_0
                Case 3
-                  store.SubSampling = SubSampling.Sampling_4_4_0
+                  store.SubSampling = RenraRia.Picture.SubSampling.Sampling_4_4_0
                Case 4
-                  store.SubSampling = SubSampling.Sampling_4_4_4
+                  store.SubSampling = RenraRia.Picture.SubSampling.Sampling_4_4_4
             End Select
             store.UseExif = chkJPEGExif.Checked
             store.UseIPTCIIM = chkJPEGIPTC.Checked
@@ -93,7 +93,7 @@ Partial Public Class dlgPictureSaveFormat
 
             storeTiff = New ImageConvert.ParamTIFF
 
-            storeTiff.ImageType = Type.TIFF
+            storeTiff.ImageType = RenraRia.Picture.Type.TIFF
             storeTiff.Extension = "*.tif"
             storeTiff.Quality = numTIFFQuality.Value
             Select Case cmbTIFFCompression.SelectedIndex
@@ -132,10 +132,10 @@ Partial Public Class dlgPictureSaveFormat
 
                Select Case cmbPNGSubFormat.SelectedIndex
                   Case 1
-                     storePNG.ImageType = Type.PNS
+                     storePNG.ImageType = RenraRia.Picture.Type.PNS
                      storePNG.Extension = "*.pns"
                   Case Else
-                     storePNG.ImageType = Type.PNG
+                     storePNG.ImageType = RenraRia.Picture.Type.PNG
                      storePNG.Extension = "*.png"
                End Select
 
@@ -146,9 +146,9 @@ Partial Public Class dlgPictureSaveFormat
                Select Case _NewExtension
 
                   Case "*.pns"
-                     storePNG.ImageType = Type.PNS
+                     storePNG.ImageType = RenraRia.Picture.Type.PNS
                   Case Else
-                     storePNG.ImageType = Type.PNG
+                     storePNG.ImageType = RenraRia.Picture.Type.PNG
 
                End Select
 
@@ -178,7 +178,7 @@ Partial Public Class dlgPictureSaveFormat
 
             storeWebP = New ImageConvert.ParamWebP
 
-            storeWebP.ImageType = Type.WEBP
+            storeWebP.ImageType = RenraRia.Picture.Type.WEBP
             storeWebP.Extension = "*.webp"
             storeWebP.Quality = numWebPQuality.Value
             Select Case cmbWebPCompression.SelectedIndex
@@ -202,7 +202,7 @@ Partial Public Class dlgPictureSaveFormat
             storeJXR = New ImageConvert.ParamJPEGXR
             With storeJXR
 
-               .ImageType = Type.JPEGXR
+               .ImageType = RenraRia.Picture.Type.JPEGXR
 
                If String.IsNullOrEmpty(_NewExtension) AndAlso String.IsNullOrEmpty(_FileName) Then
 
@@ -228,13 +228,13 @@ Partial Public Class dlgPictureSaveFormat
                   Case -1, 0
                      .LossLess = True
                   Case 1
-                     .SubSampling = SubSampling.Sampling_4_4_4
+                     .SubSampling = RenraRia.Picture.SubSampling.Sampling_4_4_4
                   Case 2
-                     .SubSampling = SubSampling.Sampling_4_2_2
+                     .SubSampling = RenraRia.Picture.SubSampling.Sampling_4_2_2
                   Case 3
-                     .SubSampling = SubSampling.Sampling_4_2_0
+                     .SubSampling = RenraRia.Picture.SubSampling.Sampling_4_2_0
                   Case 4
-                     .SubSampling = SubSampling.Sampling_4_4_0
+                     .SubSampling = RenraRia.Picture.SubSampling.Sampling_4_4_0
                   Case Else
                      .LossLess = True
                End Select
@@ -254,17 +254,17 @@ Partial Public Class dlgPictureSaveFormat
             storeBMP = New ImageConvert.ParamBMP
             With storeBMP
                .Extension = "*.bmp"
-               .ImageType = Type.BMP
+               .ImageType = RenraRia.Picture.Type.BMP
                .Quality = numBMPQuality.Value
                Select Case cmbBMPSubSampling.SelectedIndex
                   Case -1, 0
-                     .SubSampling = SubSampling.Sampling_4_4_4
+                     .SubSampling = RenraRia.Picture.SubSampling.Sampling_4_4_4
                   Case 1
-                     .SubSampling = SubSampling.Sampling_4_2_2
+                     .SubSampling = RenraRia.Picture.SubSampling.Sampling_4_2_2
                   Case 2
-                     .SubSampling = SubSampling.Sampling_4_2_0
+                     .SubSampling = RenraRia.Picture.SubSampling.Sampling_4_2_0
                   Case 3
-                     .SubSampling = SubSampling.Sampling_4_4_0
+                     .SubSampling = RenraRia.Picture.SubSampling.Sampling_4_4_0
                End Select
                .Compression = cmbBMPCompression.SelectedIndex = 1
                .UseTransparency = chkBMPTransparency.Checked
@@ -279,7 +279,7 @@ Partial Public Class dlgPictureSaveFormat
             storePPM = New ImageConvert.ParamPPM
             With storePPM
                .Extension = "*.ppm"
-               .ImageType = Type.PPM
+               .ImageType = RenraRia.Picture.Type.PPM
                ApplyCommonParameters(storePPM)
             End With
 
@@ -290,7 +290,7 @@ Partial Public Class dlgPictureSaveFormat
             storePCX = New ImageConvert.ParamPCX
             With storePCX
                .Extension = ""
-               .ImageType = Type.PCX
+               .ImageType = RenraRia.Picture.Type.PCX
                ApplyCommonParameters(storePCX)
                .Compression = CType(cmbPCXCompression.SelectedIndex, PCX.PCXHeader.PCXCompression)
                .UseTransparency = chkPCXTransparency.Checked
@@ -336,7 +336,7 @@ Partial Public Class dlgPictureSaveFormat
 
          If _Picture IsNot Nothing Then
             Select Case _Picture.ImageType
-               Case Type.JPS, Type.SSI, Type.PNS
+               Case RenraRia.Picture.Type.JPS, RenraRia.Picture.Type.SSI, RenraRia.Picture.Type.PNS
                   ScaleValue >>= 1
             End Select
          End If
@@ -469,8 +469,8 @@ Partial Public Class dlgPictureSaveFormat
       labTIFFQuality.Enabled = False
 
       If _Picture IsNot Nothing AndAlso
-         (_Picture.ImageType = Type.TD0 OrElse _Picture.ImageType = Type.G31AF OrElse
-          _Picture.ImageType = Type.DIB OrElse _Picture.ImageType = Type.PCD) Then
+         (_Picture.ImageType = RenraRia.Picture.Type.TD0 OrElse _Picture.ImageType = RenraRia.Picture.Type.G31AF OrElse
+          _Picture.ImageType = RenraRia.Picture.Type.DIB OrElse _Picture.ImageType = RenraRia.Picture.Type.PCD) Then
 
          Dim bm As Bitmap = _Picture.bam(0)
 

@@ -29,11 +29,11 @@ Partial Public Class dlgPictureSaveFormat
     Dim mOrgWidth As Int32
     Dim mOrgHeight As Int32
     Dim mSourceBMP As IntPtr
-    Dim mSize As Drawing.Size
+    Dim mSize As System.Drawing.Size
     Dim mWidth As Int32
     Dim mHeight As Int32
     Dim mBmp As System.Drawing.Bitmap = Nothing
-    Dim mBmpRes As Drawing.Bitmap = Nothing
+    Dim mBmpRes As System.Drawing.Bitmap = Nothing
     Dim mExport As Boolean
     Dim mThumb As Binary
     Dim TIFER As Tiff
@@ -53,7 +53,7 @@ Partial Public Class dlgPictureSaveFormat
       mOrgHeight = _BitmapData.Height
 
       If (Scale) AndAlso (mOrgWidth <> CInt(numWidth.Value)) Then
-        Using mData = _BitmapData.ScaledClientDataEx(Drawing.Rectangle.Empty, New Drawing.Size(CInt(numWidth.Value), CInt(numHeight.Value)), CMSBitmapData.ScaleType.Bicubic)
+        Using mData = _BitmapData.ScaledClientDataEx(System.Drawing.Rectangle.Empty, New System.Drawing.Size(CInt(numWidth.Value), CInt(numHeight.Value)), CMSBitmapData.ScaleType.Bicubic)
 
           mWidth = mData.Width
           mHeight = mData.Height
@@ -220,13 +220,13 @@ Partial Public Class dlgPictureSaveFormat
       Select Case cmbTIFFCompression.SelectedIndex
         Case 0, 1, 4
           Dim mSource As BitmapSource
-          If (mBmp.PixelFormat = Drawing.Imaging.PixelFormat.Format32bppCmyk) Then
+          If (mBmp.PixelFormat = System.Drawing.Imaging.PixelFormat.Format32bppCmyk) Then
             mSource = New WriteableBitmap(mBmp.Width, mBmp.Height, mBmp.HorizontalResolution, mBmp.VerticalResolution, PixelFormats.Cmyk32, Nothing)
 
-            Dim rect = New Drawing.Rectangle(Drawing.Point.Empty, mBmp.Size)
-            Dim data As Drawing.Imaging.BitmapData = Nothing
+            Dim rect = New System.Drawing.Rectangle(System.Drawing.Point.Empty, mBmp.Size)
+            Dim data As System.Drawing.Imaging.BitmapData = Nothing
             Try
-              data = mBmp.LockBits(rect, Drawing.Imaging.ImageLockMode.ReadWrite, mBmp.PixelFormat)
+              data = mBmp.LockBits(rect, System.Drawing.Imaging.ImageLockMode.ReadWrite, mBmp.PixelFormat)
               Dim stride = Math.Abs(data.Stride)
               Dim ptr = data.Scan0
               Dim sourceRect = New System.Windows.Int32Rect(0, 0, mBmp.Width, mBmp.Height)
@@ -254,16 +254,16 @@ Partial Public Class dlgPictureSaveFormat
           Try
             Select Case mBmp.PixelFormat
 
-              Case Drawing.Imaging.PixelFormat.Format24bppRgb, Drawing.Imaging.PixelFormat.Format32bppRgb
+              Case System.Drawing.Imaging.PixelFormat.Format24bppRgb, System.Drawing.Imaging.PixelFormat.Format32bppRgb
                 mSource = New FormatConvertedBitmap(mSource, PixelFormats.Bgr24, Nothing, 0)
 
-              Case Drawing.Imaging.PixelFormat.Format16bppRgb555
+              Case System.Drawing.Imaging.PixelFormat.Format16bppRgb555
                 mSource = New FormatConvertedBitmap(mSource, PixelFormats.Bgr555, Nothing, 0)
 
-              Case Drawing.Imaging.PixelFormat.Format16bppRgb565
+              Case System.Drawing.Imaging.PixelFormat.Format16bppRgb565
                 mSource = New FormatConvertedBitmap(mSource, PixelFormats.Bgr565, Nothing, 0)
 
-              Case Drawing.Imaging.PixelFormat.Format1bppIndexed
+              Case System.Drawing.Imaging.PixelFormat.Format1bppIndexed
 
                 Dim colors(mBmp.Palette.Entries.Count() - 1) As Color
                 With mBmp.Palette
@@ -278,7 +278,7 @@ Partial Public Class dlgPictureSaveFormat
                 Dim myBWPalette As New BitmapPalette(colors)
                 mSource = New FormatConvertedBitmap(mSource, PixelFormats.Indexed1, myBWPalette, 0)
 
-              Case Drawing.Imaging.PixelFormat.Format4bppIndexed
+              Case System.Drawing.Imaging.PixelFormat.Format4bppIndexed
 
                 Dim colors(mBmp.Palette.Entries.Count() - 1) As Color
                 With mBmp.Palette
@@ -293,7 +293,7 @@ Partial Public Class dlgPictureSaveFormat
                 Dim my16ColorPalette As New BitmapPalette(colors)
                 mSource = New FormatConvertedBitmap(mSource, PixelFormats.Indexed4, my16ColorPalette, 0)
 
-              Case Drawing.Imaging.PixelFormat.Format8bppIndexed
+              Case System.Drawing.Imaging.PixelFormat.Format8bppIndexed
 
                 Dim colors(mBmp.Palette.Entries.Count() - 1) As Color
                 With mBmp.Palette
@@ -308,19 +308,19 @@ Partial Public Class dlgPictureSaveFormat
                 Dim my256ColorsPalette As New BitmapPalette(colors)
                 mSource = New FormatConvertedBitmap(mSource, PixelFormats.Indexed8, my256ColorsPalette, 0)
 
-              Case (Drawing.Imaging.PixelFormat.Format48bppRgb)
+              Case (System.Drawing.Imaging.PixelFormat.Format48bppRgb)
                 mSource = New FormatConvertedBitmap(mSource, PixelFormats.Rgb48, Nothing, 0)
 
-              Case (Drawing.Imaging.PixelFormat.Format64bppArgb)
+              Case (System.Drawing.Imaging.PixelFormat.Format64bppArgb)
                 mSource = New FormatConvertedBitmap(mSource, PixelFormats.Rgba64, Nothing, 0)
 
-              Case (Drawing.Imaging.PixelFormat.Format64bppPArgb)
+              Case (System.Drawing.Imaging.PixelFormat.Format64bppPArgb)
                 mSource = New FormatConvertedBitmap(mSource, PixelFormats.Prgba64, Nothing, 0)
 
-              Case (Drawing.Imaging.PixelFormat.Format32bppCmyk)
+              Case (System.Drawing.Imaging.PixelFormat.Format32bppCmyk)
                 mSource = New FormatConvertedBitmap(mSource, PixelFormats.Cmyk32, Nothing, 0)
 
-              Case Drawing.Imaging.PixelFormat.Format32bppArgb, Drawing.Imaging.PixelFormat.Format32bppPArgb
+              Case System.Drawing.Imaging.PixelFormat.Format32bppArgb, System.Drawing.Imaging.PixelFormat.Format32bppPArgb
               Case Else
                 mSource = New FormatConvertedBitmap(mSource, PixelFormats.Bgr24, Nothing, 0)
             End Select
@@ -393,16 +393,16 @@ Partial Public Class dlgPictureSaveFormat
       If (_CropRectangles.Count > 0) Then
         Select Case TIFER.Orientation
           Case TiffOrientation.Normal
-            mSize = New Drawing.Size(mOrgWidth, mOrgHeight)
+            mSize = New System.Drawing.Size(mOrgWidth, mOrgHeight)
 
           Case TiffOrientation.Rotate90
-            mSize = New Drawing.Size(mOrgHeight, mOrgWidth)
+            mSize = New System.Drawing.Size(mOrgHeight, mOrgWidth)
 
           Case TiffOrientation.Rotate270
-            mSize = New Drawing.Size(mOrgHeight, mOrgWidth)
+            mSize = New System.Drawing.Size(mOrgHeight, mOrgWidth)
 
           Case TiffOrientation.Rotate180
-            mSize = New Drawing.Size(mOrgWidth, mOrgHeight)
+            mSize = New System.Drawing.Size(mOrgWidth, mOrgHeight)
 
           Case TiffOrientation.MirrorHorizontal, TiffOrientation.MirrorVertical, TiffOrientation.MirrorHorizontalRotate270, TiffOrientation.MirrorHorizontalRotate90
 
@@ -416,13 +416,13 @@ Partial Public Class dlgPictureSaveFormat
 
       Select Case TIFER.Orientation
         Case TiffOrientation.Rotate90
-          Picture.ScaleExifInfo(TIFER, New Drawing.Size(mOrgHeight, mOrgWidth), New Drawing.Size(mWidth, mHeight))
+          Picture.ScaleExifInfo(TIFER, New System.Drawing.Size(mOrgHeight, mOrgWidth), New System.Drawing.Size(mWidth, mHeight))
 
         Case TiffOrientation.Rotate270
-          Picture.ScaleExifInfo(TIFER, New Drawing.Size(mOrgHeight, mOrgWidth), New Drawing.Size(mWidth, mHeight))
+          Picture.ScaleExifInfo(TIFER, New System.Drawing.Size(mOrgHeight, mOrgWidth), New System.Drawing.Size(mWidth, mHeight))
 
         Case TiffOrientation.Rotate180
-          Picture.ScaleExifInfo(TIFER, New Drawing.Size(mOrgWidth, mOrgHeight), New Drawing.Size(mWidth, mHeight))
+          Picture.ScaleExifInfo(TIFER, New System.Drawing.Size(mOrgWidth, mOrgHeight), New System.Drawing.Size(mWidth, mHeight))
 
         Case TiffOrientation.MirrorVertical, TiffOrientation.MirrorHorizontalRotate270, TiffOrientation.MirrorHorizontalRotate90
 
@@ -481,7 +481,7 @@ Partial Public Class dlgPictureSaveFormat
 
         If (mXMP IsNot Nothing) Then
           mXml = mXMP.DataBase()
-          Dim mXMPSize As New Drawing.Size(mOrgWidth, mOrgHeight)
+          Dim mXMPSize As New System.Drawing.Size(mOrgWidth, mOrgHeight)
 
           For i As Integer = 0 To _CropRectangles.Count - 1
             mChanged = mChanged Or Picture.CropXMPInfo(mXml, mXMPSize, _CropRectangles(i))

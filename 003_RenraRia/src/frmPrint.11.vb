@@ -321,7 +321,7 @@ Partial Public Class frmPrint
 	  Handles _FigureDeSelectTimer.Tick
 
 		_FigureDeSelectTimer.Stop()
-		If treeElements.SelectedNode Is Nothing AndAlso PrintPreview.ActionType <> WPImage.MouseActionType.Draw Then treeElements.SelectedNode = _FigureDeSelectPage
+		If treeElements.SelectedNode Is Nothing AndAlso PrintPreview.ActionType <> WPImage.MouseActionType.FrameDraw Then treeElements.SelectedNode = _FigureDeSelectPage
 		_FigureDeSelectPage = Nothing
 
 	End Sub

@@ -149,7 +149,7 @@ Partial Class frmPrint
                 staProgress.PerformStep()
                 Dim Img As New RenraRia.Picture.Picture(Files(n), False, False)
                 Select Case Img.ImageType
-                    Case RenraRia.Picture.Type.None
+                    Case RenraRia.Picture.Type.[Nothing]
                         ErrorText.AppendLine(Files(n))
                         With Img.Error
                             For n2 As Integer = 0 To .Count - 1
@@ -452,7 +452,7 @@ _SelectFigure:
         If Figure Is Nothing Then Exit Sub
         Try
             _ElementsIntern = True
-            Figure.FontSize = Convert.ToSingle(numTextFontSize.Value)
+            Figure.FontSize = System.Convert.ToSingle(numTextFontSize.Value)
 
             PrintPreview.Invalidate()
             PrintPreview.Update()

@@ -224,7 +224,7 @@ TryAgain:
                 labSkaleFactor.Visible = False
                 numPictureScale.Visible = False
             Case 3 'Zoom
-                pictureFigure.Flags = WPImage.FrameFlags.Scaling
+                pictureFigure.Flags = WPImage.FrameFlags.Scale
                 labSkaleFactor.Visible = True
                 numPictureScale.Visible = True
         End Select

@@ -265,13 +265,13 @@ SelectLastFigure:
                 End If
                 If sender Is numWidth Then
                     Try
-                        Me.numHeight.Value = Convert.ToDecimal(Me.numWidth.Value / NewValue)
+                        Me.numHeight.Value = System.Convert.ToDecimal(Me.numWidth.Value / NewValue)
                     Catch
                         Me.numHeight.Value = 0
                     End Try
                 ElseIf sender Is numHeight Then
                     Try
-                        Me.numWidth.Value = Convert.ToDecimal(Me.numHeight.Value * NewValue)
+                        Me.numWidth.Value = System.Convert.ToDecimal(Me.numHeight.Value * NewValue)
                     Catch
                         Me.numWidth.Value = 0
                     End Try

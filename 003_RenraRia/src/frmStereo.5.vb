@@ -65,7 +65,7 @@ Partial Public Class frmStereo
                                         Select Case _LeftImage.ImageType
                                             Case RenraRia.Picture.Type.JPG
                                                 If (btnSideBySide.Checked) Then
-                                                    leftJpeg = New JPEG(imgLeft.Image, Convert.ToInt32(numQuality.Value), SubSampling.RGB, False)
+                                                    leftJpeg = New JPEG(imgLeft.Image, System.Convert.ToInt32(numQuality.Value), SubSampling.RGB, False)
                                                     leftJpeg.ExifImport(_LeftImage.ExifObject)
                                                     leftJpeg.IPTCData = _LeftImage.IPTCObject
                                                     leftJpeg.XMPData = _LeftImage.XMPDataEx
@@ -89,7 +89,7 @@ Partial Public Class frmStereo
                                                 leftJpeg.ClearAll3DData()
 
                                             Case Else
-                                                leftJpeg = New JPEG(imgLeft.Image, Convert.ToInt32(numQuality.Value), SubSampling.RGB, False)
+                                                leftJpeg = New JPEG(imgLeft.Image, System.Convert.ToInt32(numQuality.Value), SubSampling.RGB, False)
                                                 leftJpeg.ExifImport(_LeftImage.ExifObject)
                                                 leftJpeg.IPTCData = _LeftImage.IPTCObject
                                                 leftJpeg.XMPData = _LeftImage.XMPDataEx
@@ -99,7 +99,7 @@ Partial Public Class frmStereo
 
                                         End Select
                                     Else
-                                        leftJpeg = New JPEG(imgLeft.Image, Convert.ToInt32(numQuality.Value), SubSampling.RGB, False)
+                                        leftJpeg = New JPEG(imgLeft.Image, System.Convert.ToInt32(numQuality.Value), SubSampling.RGB, False)
                                         leftJpeg.ExifImport(_LeftImage.ExifObject)
                                         leftJpeg.IPTCData = _LeftImage.IPTCObject
                                         leftJpeg.XMPData = _LeftImage.XMPDataEx
@@ -113,7 +113,7 @@ Partial Public Class frmStereo
                                         Select Case _RightImage.ImageType
                                             Case RenraRia.Picture.Type.JPG
                                                 If (btnSideBySide.Checked) Then
-                                                    rightJpeg = New JPEG(imgRight.Image, Convert.ToInt32(numQuality.Value), SubSampling.RGB, False)
+                                                    rightJpeg = New JPEG(imgRight.Image, System.Convert.ToInt32(numQuality.Value), SubSampling.RGB, False)
                                                     rightJpeg.ExifImport(_RightImage.ExifObject)
                                                     If (rightJpeg.HasExif) Then
                                                         rightJpeg.ThumbnailCreate(ThumbType.Exif, JPEG.ThumbCreate.Allways)
@@ -139,7 +139,7 @@ Partial Public Class frmStereo
                                                 End With
 
                                             Case Else
-                                                rightJpeg = New JPEG(imgRight.Image, Convert.ToInt32(numQuality.Value), SubSampling.RGB, False)
+                                                rightJpeg = New JPEG(imgRight.Image, System.Convert.ToInt32(numQuality.Value), SubSampling.RGB, False)
                                                 rightJpeg.ExifImport(_RightImage.ExifObject)
                                                 If (rightJpeg.HasExif) Then
                                                     rightJpeg.ThumbnailCreate(ThumbType.Exif, JPEG.ThumbCreate.Allways)
@@ -147,14 +147,14 @@ Partial Public Class frmStereo
 
                                         End Select
                                     Else
-                                        rightJpeg = New JPEG(imgRight.Image, Convert.ToInt32(numQuality.Value), SubSampling.RGB, False)
+                                        rightJpeg = New JPEG(imgRight.Image, System.Convert.ToInt32(numQuality.Value), SubSampling.RGB, False)
                                         rightJpeg.ExifImport(_RightImage.ExifObject)
                                         If (rightJpeg.HasExif) Then
                                             rightJpeg.ThumbnailCreate(ThumbType.Exif, JPEG.ThumbCreate.Allways)
                                         End If
                                     End If
                                     Try
-                                        Dim mpoPicture As RenraRia.Picture.Picture = RenraRia.Picture.Picture.Create3DPicture(leftJpeg, rightJpeg, RenraRia.Picture.Type.MPO, -1, New Bruch_INT(Convert.ToDouble(Me.numLeftAngle.Value)), New Bruch_INT(Convert.ToDouble(Me.numRightAngle.Value)), New Bruch_UINT(Convert.ToDouble(Me.numDistance.Value)))
+                                        Dim mpoPicture As RenraRia.Picture.Picture = RenraRia.Picture.Picture.Create3DPicture(leftJpeg, rightJpeg, RenraRia.Picture.Type.MPO, -1, New Bruch_INT(System.Convert.ToDouble(Me.numLeftAngle.Value)), New Bruch_INT(System.Convert.ToDouble(Me.numRightAngle.Value)), New Bruch_UINT(System.Convert.ToDouble(Me.numDistance.Value)))
                                         mpoPicture.FileName = .FileName
                                         If (Not mpoPicture.Save("")) Then
                                             RenraRia.MessageBox.Message.Show(String.Format(_Resources(11), .FileName), .Title, RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
@@ -182,7 +182,7 @@ Partial Public Class frmStereo
                                         If (Me.numSeparation.Value > Decimal.Zero) Then
                                             viewType = viewType Or RenraRia.Picture.Picture.StereoViewType.Separation
                                         End If
-                                        Dim pic As RenraRia.Picture.Picture = RenraRia.Picture.Picture.Create3DPicture(imgLeft.Image, imgRight.Image, RenraRia.Picture.Type.JPS, Convert.ToInt32(Me.numQuality.Value), Nothing, Nothing, Nothing, viewType, Convert.ToInt32(Me.numSeparation.Value))
+                                        Dim pic As RenraRia.Picture.Picture = RenraRia.Picture.Picture.Create3DPicture(imgLeft.Image, imgRight.Image, RenraRia.Picture.Type.JPS, System.Convert.ToInt32(Me.numQuality.Value), Nothing, Nothing, Nothing, viewType, System.Convert.ToInt32(Me.numSeparation.Value))
 
                                         If (_LeftImage.HasExif(False)) Then
                                             Dim thumbnail As Binary = pic.ExifObject.Page(1).ThumbNail
@@ -210,7 +210,7 @@ Partial Public Class frmStereo
                                     Exit Select
                                 Case 3 '' JPEG im SBS Parallel
                                     Try
-                                        Dim pic As RenraRia.Picture.Picture = RenraRia.Picture.Picture.Create3DPicture(imgLeft.Image, imgRight.Image, RenraRia.Picture.Type.JPEG3DSBSParallel, Convert.ToInt32(Me.numQuality.Value), Nothing, Nothing, Nothing, RenraRia.Picture.Picture.StereoViewType.Unknown, 0)
+                                        Dim pic As RenraRia.Picture.Picture = RenraRia.Picture.Picture.Create3DPicture(imgLeft.Image, imgRight.Image, RenraRia.Picture.Type.JPEG3DSBSParallel, System.Convert.ToInt32(Me.numQuality.Value), Nothing, Nothing, Nothing, RenraRia.Picture.Picture.StereoViewType.Unknown, 0)
                                         pic.FileName = .FileName
                                         If (Not pic.Save("")) Then
                                             RenraRia.MessageBox.Message.Show(String.Format(_Resources(11), .FileName), .Title, RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
@@ -221,7 +221,7 @@ Partial Public Class frmStereo
                                     Exit Select
                                 Case 4 '' JPEG im SBS HDTV
                                     Try
-                                        Dim pic As RenraRia.Picture.Picture = RenraRia.Picture.Picture.Create3DPicture(imgLeft.Image, imgRight.Image, RenraRia.Picture.Type.JPEG3DSBSHDTV, Convert.ToInt32(Me.numQuality.Value), Nothing, Nothing, Nothing, RenraRia.Picture.Picture.StereoViewType.Unknown, 0)
+                                        Dim pic As RenraRia.Picture.Picture = RenraRia.Picture.Picture.Create3DPicture(imgLeft.Image, imgRight.Image, RenraRia.Picture.Type.JPEG3DSBSHDTV, System.Convert.ToInt32(Me.numQuality.Value), Nothing, Nothing, Nothing, RenraRia.Picture.Picture.StereoViewType.Unknown, 0)
                                         pic.FileName = .FileName
                                         If (Not pic.Save("")) Then
                                             RenraRia.MessageBox.Message.Show(String.Format(_Resources(11), .FileName), .Title, RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
@@ -232,7 +232,7 @@ Partial Public Class frmStereo
                                     Exit Select
                                 Case 5 '' PNS
                                     Try
-                                        Dim pic As RenraRia.Picture.Picture = RenraRia.Picture.Picture.Create3DPicture(imgLeft.Image, imgRight.Image, RenraRia.Picture.Type.PNS, Convert.ToInt32(Me.numQuality.Value), Nothing, Nothing, Nothing, RenraRia.Picture.Picture.StereoViewType.Unknown, 0)
+                                        Dim pic As RenraRia.Picture.Picture = RenraRia.Picture.Picture.Create3DPicture(imgLeft.Image, imgRight.Image, RenraRia.Picture.Type.PNS, System.Convert.ToInt32(Me.numQuality.Value), Nothing, Nothing, Nothing, RenraRia.Picture.Picture.StereoViewType.Unknown, 0)
                                         pic.FileName = .FileName
                                         If (Not pic.Save("")) Then
                                             RenraRia.MessageBox.Message.Show(String.Format(_Resources(11), .FileName), .Title, RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
@@ -253,7 +253,7 @@ Partial Public Class frmStereo
                                         If (Me.chkHalfSize.Checked) Then
                                             viewType = viewType Or RenraRia.Picture.Picture.StereoViewType.HalfSize
                                         End If
-                                        Dim pic As RenraRia.Picture.Picture = RenraRia.Picture.Picture.Create3DPicture(imgLeft.Image, imgRight.Image, RenraRia.Picture.Type.SSI, Convert.ToInt32(Me.numQuality.Value), New Bruch_INT(Convert.ToDouble(Me.numLeftAngle.Value)), New Bruch_INT(Convert.ToDouble(Me.numRightAngle.Value)), New Bruch_UINT(Convert.ToDouble(Me.numDistance.Value)), viewType, 0)
+                                        Dim pic As RenraRia.Picture.Picture = RenraRia.Picture.Picture.Create3DPicture(imgLeft.Image, imgRight.Image, RenraRia.Picture.Type.SSI, System.Convert.ToInt32(Me.numQuality.Value), New Bruch_INT(System.Convert.ToDouble(Me.numLeftAngle.Value)), New Bruch_INT(System.Convert.ToDouble(Me.numRightAngle.Value)), New Bruch_UINT(System.Convert.ToDouble(Me.numDistance.Value)), viewType, 0)
                                         If (_LeftImage IsNot Nothing) Then
                                             pic.ExifImport(_LeftImage.ExifObject)
                                             pic.IPTCObject = _LeftImage.IPTCObject

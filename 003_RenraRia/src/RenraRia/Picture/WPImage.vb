@@ -33,14 +33,14 @@
                     ' converting back, so the new origin comes from the rotated size. A 40 by 20
                     ' figure becomes 20 by 40 around the same rotated center.
                     Dim t As PointF = CalcOriginToViewPosition(_Origin, ContentAlignment.MiddleCenter)
-                    t = RotatePoint(CroppingSize, degree, t)
+                    t = RotatePointRel(CroppingSize, degree, t)
                     Dim Width As Single = _Dimensions.Width
                     _Dimensions.Width = _Dimensions.Height
                     _Dimensions.Height = Width
                     _Origin = CalcViewPositionToOrigin(t)
                 ElseIf degree = 180 Then
                     Dim t As PointF = CalcOriginToViewPosition(_Origin, ContentAlignment.MiddleCenter)
-                    t = RotatePoint(CroppingSize, degree, t)
+                    t = RotatePointRel(CroppingSize, degree, t)
                     _Origin = CalcViewPositionToOrigin(t)
                 End If
             End Sub
@@ -162,6 +162,8 @@
             Protected _MetaDataRead As Boolean = False
             <NonSerialized>
             Protected _IPTC As IPTC = Nothing
+            <NonSerialized>
+            Protected _Exif As RenraRia.Picture.Tiff = Nothing
             <NonSerialized>
             Protected _CloneFrom As FigureTextServer
 
@@ -325,12 +327,12 @@
                                 Else
                                     _Dimensions = Size.Round(PlanSize)
                                 End If
-                            Case ChangeFigureMode.ResizeWidth
+                            Case ChangeFigureMode.ResizeHorizontal
                                 _Dimensions.Width = CInt(PlanSize.Width)
                                 If ratio Then
                                     _Dimensions.Height = CInt(PlanSize.Width / _Aspect)
                                 End If
-                            Case ChangeFigureMode.ResizeHeight
+                            Case ChangeFigureMode.ResizeVertical
                                 _Dimensions.Height = CInt(PlanSize.Height)
                                 If ratio Then
                                     _Dimensions.Width = CInt(PlanSize.Height * _Aspect)
@@ -348,12 +350,12 @@
                                 Else
                                     _Dimensions.Height = CInt(PlanSize.Height * 2)
                                 End If
-                            Case ChangeFigureMode.ResizeWidth
+                            Case ChangeFigureMode.ResizeHorizontal
                                 _Dimensions.Width = CInt(PlanSize.Width * 2)
                                 If ratio Then
                                     _Dimensions.Height = CInt(PlanSize.Width * 2 / _Aspect)
                                 End If
-                            Case ChangeFigureMode.ResizeHeight
+                            Case ChangeFigureMode.ResizeVertical
                                 _Dimensions.Height = CInt(PlanSize.Height * 2)
                                 If ratio Then
                                     _Dimensions.Width = CInt(PlanSize.Height * 2 * _Aspect)
@@ -368,12 +370,12 @@
                                 Else
                                     _Dimensions = Size.Round(PlanSize)
                                 End If
-                            Case ChangeFigureMode.ResizeWidth
+                            Case ChangeFigureMode.ResizeHorizontal
                                 _Dimensions.Width = CInt(PlanSize.Width)
                                 If ratio Then
                                     _Dimensions.Height = CInt(PlanSize.Width / _Aspect)
                                 End If
-                            Case ChangeFigureMode.ResizeHeight
+                            Case ChangeFigureMode.ResizeVertical
                                 ' A middle-side anchor sits at half the height, so height changes
                                 ' are doubled here, while width changes are not.
                                 _Dimensions.Height = CInt(PlanSize.Height * 2)
@@ -391,12 +393,12 @@
                                     _Dimensions.Width = CInt(PlanSize.Width * 2)
                                     _Dimensions.Height = CInt(PlanSize.Height * 2)
                                 End If
-                            Case ChangeFigureMode.ResizeWidth
+                            Case ChangeFigureMode.ResizeHorizontal
                                 _Dimensions.Width = CInt(PlanSize.Width * 2)
                                 If ratio Then
                                     _Dimensions.Height = CInt(PlanSize.Width * 2 / _Aspect)
                                 End If
-                            Case ChangeFigureMode.ResizeHeight
+                            Case ChangeFigureMode.ResizeVertical
                                 ' A top or bottom center anchor sits on the edge vertically, so
                                 ' height is taken as is, while width is doubled.
                                 _Dimensions.Height = CInt(PlanSize.Height)

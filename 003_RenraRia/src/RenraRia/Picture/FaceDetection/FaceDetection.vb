@@ -311,6 +311,25 @@ Namespace RenraRia.Picture.FaceDetection
             End Set
         End Property
 
+        ''' <summary>
+        ''' Sucht Gesichter: das Bild wird auf ImageMaxSideLength (längste Seite) verkleinert, die
+        ''' gefundenen Rechtecke in Bildkoordinaten zurückgegeben; mit FilterResults ohne Dubletten.
+        ''' </summary>
+        Public Function Detect(ByVal Image As Bitmap) As Rectangle()
+            If Image Is Nothing Then Return {}
+            Dim Factor As Double = Math.Max(Image.Width, Image.Height) / _ImageMaxSideLength
+            If Factor < 1 Then Factor = 1
+            Dim Found As Rectangle()
+            Using Small As New Bitmap(Image, Math.Max(1, CInt(Image.Width / Factor)), Math.Max(1, CInt(Image.Height / Factor)))
+                Found = _Detector.ProcessFrame(Small)
+            End Using
+            For i As Integer = 0 To Found.GetUpperBound(0)
+                Found(i) = New Rectangle(CInt(Found(i).X * Factor), CInt(Found(i).Y * Factor), CInt(Found(i).Width * Factor), CInt(Found(i).Height * Factor))
+            Next
+            If _FilterDublettes Then Found = EleminateDuplettes(Found)
+            Return Found
+        End Function
+
     End Class
 
 End Namespace
