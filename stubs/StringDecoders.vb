@@ -39,6 +39,17 @@ Public Module qi
     Public Function gdo(ByVal value As String) As String
         Return value
     End Function
+
+    ' Hidden resource text by its number: gives the number back as text.
+    Public Function ResStr(ByVal id As Integer) As String
+        Return CStr(id)
+    End Function
+End Module
+
+Public Module nlsDecoder
+    Public Function nls(ByVal value As String) As String
+        Return value
+    End Function
 End Module
 
 Public NotInheritable Class Cleanup
