@@ -62,10 +62,10 @@ Partial Public Class frmPrint
                         .AutoUpgradeEnabled = True
                         .CheckFileExists = True
                         .CheckPathExists = True
-                        .DefaultExt = "*" & DefinePublicConstants.PrintTemplateFileExtension
+                        .DefaultExt = "*" & ResManager.RStr("prVal_12")
                         .DereferenceLinks = True
                         .FileName = ""
-                        .Filter = Me._Resources(6) & " (*" & DefinePublicConstants.PrintTemplateFileExtension & ")|*" & DefinePublicConstants.PrintTemplateFileExtension
+                        .Filter = Me._Resources(6) & " (*" & ResManager.RStr("prVal_12") & ")|*" & ResManager.RStr("prVal_12")
                         .InitialDirectory = Me._PrintDirectory
                         .FilterIndex = 1
                         .Multiselect = False
@@ -141,10 +141,10 @@ Partial Public Class frmPrint
 
                 For i As Integer = 0 To Me._Pages.Count - 1
                     Dim p As Page = Me._Pages(i)
-                    p.PlotSheet = New PaperFigure(Me._Document.DefaultPageSettings)
+                    p.PageItem = New PaperFigure(Me._Document.DefaultPageSettings)
                 Next
-                Dim x As Double = Me._Pages(0).PlotSheet.HorizontalResolution
-                Dim y As Double = Me._Pages(0).PlotSheet.VerticalResolution
+                Dim x As Double = Me._Pages(0).PageItem.HorizontalResolution
+                Dim y As Double = Me._Pages(0).PageItem.VerticalResolution
                 pd.ConvertToPixel(x, y)
 
                 Me._Pages.Clear()
@@ -172,7 +172,7 @@ Partial Public Class frmPrint
             End Try
 
             If Me._Document.PrinterSettings.IsValid = False Then Me.tsbPrintProperties.PerformClick()
-            Me.RefreshPage(Me._Document.PrinterSettings.PrinterName)
+            Me.UpdatePrinter(Me._Document.PrinterSettings.PrinterName)
 
         Catch ipe As InvalidPrinterException
             MessageBox.Message.Show(ipe.Message, Me.tsbPrintLoad.Text, MessageBox.eIcon.Exclamation, MessageBox.eButton.Ok, MessageBox.eButton.None, "")
@@ -220,7 +220,7 @@ Partial Public Class frmPrint
             Case Else : Me._IsPreview = False : FigureItem.IsPreviewPrint = Not Me._CompatiblePrint
         End Select
 
-        Me.AppFunctions.ProtokollAppendText(String.Empty & Me._Document.DocumentName & " - " & Now.ToString)
+        AppFunctions.ProtokollAppendText(String.Empty & Me._Document.DocumentName & " - " & Now.ToString)
 
     End Sub
 
@@ -235,7 +235,7 @@ Partial Public Class frmPrint
         Me._IsPreview = False
         FigureItem.IsPreviewPrint = Not Me._CompatiblePrint
 
-        Me.AppFunctions.ProtokollAppendText(String.Empty & Me._Document.DocumentName & " - " & Now.ToString)
+        AppFunctions.ProtokollAppendText(String.Empty & Me._Document.DocumentName & " - " & Now.ToString)
 
     End Sub
 
@@ -248,20 +248,20 @@ Partial Public Class frmPrint
     Private Sub _Document_PrintPage(sender As Object, e As PrintPageEventArgs) Handles _Document.PrintPage
         e.Graphics.PageUnit = GraphicsUnit.Pixel
 
-        Me.AppFunctions.ProtokollAppendText(String.Empty & Me._PrintPage + 1 & " - " & Now.ToString)
+        AppFunctions.ProtokollAppendText(String.Empty & Me._PrintPage + 1 & " - " & Now.ToString)
 
         With Me._Pages(Me._PrintPage)
-            Dim degree As Integer = .PlotSheet.Degrees
+            Dim degree As Integer = .PageItem.Degrees
             Try
                 If degree <> 0 Then
                     Dim _Degree As Integer = Me._degreeMod(-degree)
                     For nr As Integer = 0 To .Figures.GetUpperBound(0)
-                        .Figures(nr).Rotate(.PlotSheet.Dimensions, _Degree)
+                        .Figures(nr).Rotate(.PageItem.Dimensions, _Degree)
                     Next
-                    .PlotSheet.Rotate(.PlotSheet.Dimensions, _Degree)
+                    .PageItem.Rotate(.PageItem.Dimensions, _Degree)
                 End If
             Catch ex As Exception
-                Me.AppFunctions.ProtokollAppendText(String.Empty & Me._PrintPage.ToString & ": " & ex.Message & String.Empty)
+                AppFunctions.ProtokollAppendText(String.Empty & Me._PrintPage.ToString & ": " & ex.Message & String.Empty)
             End Try
 
             Try
@@ -270,26 +270,26 @@ Partial Public Class frmPrint
                     Try
                         fig.PrintFigure(e.PageSettings, e.Graphics)
                     Catch aex As ArgumentException
-                        Me.AppFunctions.ProtokollAppendText(String.Empty & fig.Name & ": " & aex.ParamName)
+                        AppFunctions.ProtokollAppendText(String.Empty & fig.Name & ": " & aex.ParamName)
                     Catch ex As Exception
-                        Me.AppFunctions.ProtokollAppendText(String.Empty & fig.Name & ": " & ex.Message)
+                        AppFunctions.ProtokollAppendText(String.Empty & fig.Name & ": " & ex.Message)
                     End Try
                     fig.ClearMemory()
                     GC.Collect()
                 Next 'fig
             Catch ex As Exception
-                Me.AppFunctions.ProtokollAppendText(String.Empty & Me._PrintPage.ToString & ": " & ex.Message & String.Empty)
+                AppFunctions.ProtokollAppendText(String.Empty & Me._PrintPage.ToString & ": " & ex.Message & String.Empty)
             End Try
 
             Try
                 If degree <> 0 Then
                     For nr As Integer = 0 To .Figures.GetUpperBound(0)
-                        .Figures(nr).Rotate(.PlotSheet.Dimensions, degree)
+                        .Figures(nr).Rotate(.PageItem.Dimensions, degree)
                     Next
-                    .PlotSheet.Rotate(.PlotSheet.Dimensions, degree)
+                    .PageItem.Rotate(.PageItem.Dimensions, degree)
                 End If
             Catch ex As Exception
-                Me.AppFunctions.ProtokollAppendText(String.Empty & Me._PrintPage.ToString & ": " & ex.Message & String.Empty)
+                AppFunctions.ProtokollAppendText(String.Empty & Me._PrintPage.ToString & ": " & ex.Message & String.Empty)
             End Try
         End With
 
@@ -303,7 +303,7 @@ Partial Public Class frmPrint
                 e.HasMorePages = False
             End If
         Catch ex As Exception
-            Me.AppFunctions.ProtokollAppendText(String.Empty & Me._PrintPage.ToString & ": " & ex.Message & String.Empty)
+            AppFunctions.ProtokollAppendText(String.Empty & Me._PrintPage.ToString & ": " & ex.Message & String.Empty)
         End Try
 
     End Sub

@@ -26,7 +26,7 @@ Partial Public Class frmPrint
 			Case TypeOf figure Is WPImage.PictureFigure
 				mName = "Picture"
 			Case Else
-				mName = _Resources.GetString(54) 'Figure
+				mName = _Resources(54) 'Figure
 		End Select
 		mInst = PrintPreview.Figures.FindIndex(Function(ByVal x) x.Name.Equals(mName))
 
@@ -34,7 +34,7 @@ Partial Public Class frmPrint
 			Dim name2 As String
 			mNumber = 2
 			While True
-				name2 = mName & _Resources.GetString(56) & mNumber.ToString & _Resources.GetString(57)
+				name2 = mName & _Resources(56) & mNumber.ToString & _Resources(57)
 				mInst = PrintPreview.Figures.FindIndex(Function(ByVal x) x.Name.Equals(name2))
 				If mInst < 0 Then
 					mName = name2
@@ -185,7 +185,7 @@ Partial Public Class frmPrint
 						numTextFontSize.Value = CDec(Math.Max(Math.Min(txtFig.FontSize, CSng(numTextFontSize.Maximum)), CSng(numTextFontSize.Minimum)))
 						cmbTextFont.SelectedIndex = cmbTextFont.FindStringExact(txtFig.FontFamilyName)
 						trkTextAngle.Value = CInt(txtFig.Angle * 10)
-						labTextRotate.Text = CStr(txtFig.Angle) & _Resources.GetString(58) 'Winkel Unit (°)
+						labTextRotate.Text = CStr(txtFig.Angle) & _Resources(58) 'Winkel Unit (°)
 						trkTextTransparency.Value = txtFig.Transparency
 						labTextTransparency.Text = _Resources(13) & ": " & CStr(txtFig.Transparency)
 						btnTextBold.Checked = txtFig.Bold
@@ -297,11 +297,11 @@ Partial Public Class frmPrint
 				Case 2 'Point
 					pos = MillimeterToPoint(pos)
 					figSize = MillimeterToPoint(figSize)
-					staFigureSize.Text = String.Format(_Resources.GetString(59), pos.X, pos.Y, figSize.Width, figSize.Height)
+					staFigureSize.Text = String.Format(_Resources(59), pos.X, pos.Y, figSize.Width, figSize.Height)
 					If figure.Pen IsNot Nothing Then numRectanlgeThickness.Value = CDec(MillimeterToPoint(CDbl(figure.Pen.Width)))
 				Case 3 'Pixel
 					pos = Point.Truncate(pos) : figSize = Size.Ceiling(figSize)
-					staFigureSize.Text = String.Format(_Resources.GetString(59), pos.X, pos.Y, figure.Dimensions.Width, figure.Dimensions.Height)
+					staFigureSize.Text = String.Format(_Resources(59), pos.X, pos.Y, figure.Dimensions.Width, figure.Dimensions.Height)
 					If figure.Pen IsNot Nothing Then numRectanlgeThickness.Value = Math.Max(CDec(figure.Pen.Width), 0D)
 			End Select
 
@@ -309,7 +309,7 @@ Partial Public Class frmPrint
 			numPosY.Value = CDec(pos.Y)
 			numWidth.Value = CDec(Math.Max(figSize.Width, 0F))
 			numHeight.Value = CDec(Math.Max(figSize.Height, 0F))
-			staFigureSize.Text = String.Format(_Resources.GetString(59), pos.X, pos.Y, figSize.Width, figSize.Height)
+			staFigureSize.Text = String.Format(_Resources(59), pos.X, pos.Y, figSize.Width, figSize.Height)
 			staFigureSize.GetCurrentParent.Update()
 		Finally
 			_ElementsIntern = False
@@ -395,7 +395,7 @@ Partial Public Class frmPrint
 	Private Sub _PrintPreview_MousePositionAtPicture(sender As Object, e As MouseEventArgs) _
 	 Handles PrintPreview.MousePositionAtPicture
 
-		Dim pos = CStr(e.Location.X) & _Resources.GetString(18) & CStr(e.Location.Y)
+		Dim pos = CStr(e.Location.X) & _Resources(18) & CStr(e.Location.Y)
 		If staMousePos.Text.Equals(pos) Then Return
 		staMousePos.Text = pos
 
@@ -421,9 +421,9 @@ Partial Public Class frmPrint
 			Dim zf = PrintPreview.ZoomFactor
 			Select Case zf
 				Case -1
-					staZoom.Text = _Resources.GetString(21) & CStr(Math.Round(PrintPreview.GetZoomFactor * 100, 1)) & _Resources.GetString(22)
+					staZoom.Text = _Resources(21) & CStr(Math.Round(PrintPreview.GetZoomFactor * 100, 1)) & _Resources(22)
 				Case Else
-					staZoom.Text = CStr(Math.Round(zf * 100, 1)) & _Resources.GetString(19)
+					staZoom.Text = CStr(Math.Round(zf * 100, 1)) & _Resources(19)
 			End Select
 		Catch ex As Exception
 		End Try
@@ -437,7 +437,7 @@ Partial Public Class frmPrint
 	Private Sub _PrintPreview_DragEnter(ByVal sender As Object, ByVal e As DragEventArgs) _
 	 Handles PrintPreview.DragEnter
 
-		Dim strFiles = Dialog.Routinen.DragDrop.DragFiles(e)
+		Dim strFiles = RenraRia.Dialog.Routinen.DragDrop.DragFiles(e)
 		Dim eff = DragDropEffects.None
 		For index As Integer = 0 To strFiles.GetUpperBound(0)
 			If Picture.Picture.TestFileType(strFiles(index)) = False Then Continue For
@@ -452,7 +452,7 @@ Partial Public Class frmPrint
 
 		Select Case e.Effect
 			Case DragDropEffects.None
-				Dim strFiles = Dialog.Routinen.DragDrop.DragFiles(e)
+				Dim strFiles = RenraRia.Dialog.Routinen.DragDrop.DragFiles(e)
 				Dim eff = DragDropEffects.None
 				For index As Integer = 0 To strFiles.GetUpperBound(0)
 					If Picture.Picture.TestFileType(strFiles(index)) = False Then Continue For

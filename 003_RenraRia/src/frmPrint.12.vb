@@ -12,7 +12,7 @@ Partial Class frmPrint
 
 #Region "Drag and Drop"
 
-    Private Sub PrintPreview_DragDrop(ByVal sender As Object, ByVal e As DragEventArgs)
+    Private Sub PrintPreview_DragDrop(ByVal sender As Object, ByVal e As DragEventArgs) Handles PrintPreview.DragDrop
         Dim Files() As String = RenraRia.Dialog.Routinen.DragDrop.DragFiles(e)
         Dim Effect As DragDropEffects = DragDropEffects.None
 
@@ -22,7 +22,7 @@ Partial Class frmPrint
         Try
             PrintPreview.BeginUpdate()
 
-            Me.ThreadSaveUseWaitCursor(True)
+            Me.SetWaitCursor(True)
 
             staProgress.Minimum = 0
             staProgress.Maximum = Files.Length
@@ -184,7 +184,7 @@ _SelectFigure:
         Finally
             staProgress.Visible = False
 
-            Me.ThreadSaveUseWaitCursor(False)
+            Me.SetWaitCursor(False)
 
             PrintPreview.EndUpdate(True)
             PrintPreview.Invalidate()
@@ -207,23 +207,23 @@ _SelectFigure:
 
 #Region "Toolstrip"
 
-    Private Sub tsbPrevPage_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub tsbPrevPage_Click(ByVal sender As Object, ByVal e As EventArgs) Handles tsbPrevPage.Click
         Page = _CurrentPage
     End Sub
 
-    Private Sub tsbNextPage_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub tsbNextPage_Click(ByVal sender As Object, ByVal e As EventArgs) Handles tsbNextPage.Click
         Page = _CurrentPage + 2
     End Sub
 
-    Private Sub tsbPageAdd_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub tsbPageAdd_Click(ByVal sender As Object, ByVal e As EventArgs) Handles tsbPageAdd.Click
         PageAdd()
     End Sub
 
-    Private Sub tsbPageDelete_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub tsbPageDelete_Click(ByVal sender As Object, ByVal e As EventArgs) Handles tsbPageDelete.Click
         PageDelete(tscPage.SelectedIndex + 1)
     End Sub
 
-    Private Sub tscPage_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub tscPage_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles tscPage.SelectedIndexChanged
         Select Case tscPage.SelectedIndex
             Case -1
                 tsbPageDelete.Enabled = False
@@ -269,7 +269,7 @@ _SelectFigure:
 
 #Region "Elemente"
 
-    Private Sub btnFigureEdit_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub btnFigureEdit_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnFigureEdit.Click
         If treeElements.SelectedNode Is Nothing Then
             btnFigureEdit.Enabled = False
         Else

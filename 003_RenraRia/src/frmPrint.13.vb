@@ -162,7 +162,7 @@ Partial Public Class frmPrint
         _BoundType = BoundType.Origin
         Try
             _ElementsIntern = True
-            GetElementBounding(PrintPreview.SelectedFigure())
+            _ShowFigureBounds(PrintPreview.SelectedFigure())
         Finally
             _ElementsIntern = False
         End Try
@@ -172,7 +172,7 @@ Partial Public Class frmPrint
         _BoundType = BoundType.Bounds
         Try
             _ElementsIntern = True
-            GetElementBounding(PrintPreview.SelectedFigure())
+            _ShowFigureBounds(PrintPreview.SelectedFigure())
         Finally
             _ElementsIntern = False
         End Try
@@ -182,7 +182,7 @@ Partial Public Class frmPrint
         _BoundType = BoundType.Client
         Try
             _ElementsIntern = True
-            GetElementBounding(PrintPreview.SelectedFigure())
+            _ShowFigureBounds(PrintPreview.SelectedFigure())
         Finally
             _ElementsIntern = False
         End Try
@@ -331,7 +331,7 @@ Partial Public Class frmPrint
                         mFigures.RemoveRange(mTemp, mFigures.Count - mTemp)
                     End If
                     Dim mPageObj As New Page()
-                    mPageObj.BaseFigure = New PaperFigure(_Document.DefaultPageSettings)
+                    mPageObj.PageItem = New PaperFigure(_Document.DefaultPageSettings)
                     _Pages.Add(mPageObj)
                     tscPage.Items.Add(_Pages.Count.ToString)
                     Try
@@ -372,7 +372,7 @@ Partial Public Class frmPrint
                         _ElementsIntern = True
                         _CurrentPage = 0
                         .BeginUpdate()
-                        .BaseFigure = _Pages(_CurrentPage).BaseFigure
+                        .BaseFigure = _Pages(_CurrentPage).PageItem
                         .Figures.Clear()
                         .Figures.AddRange(_Pages(_CurrentPage).Figures)
                     Finally

@@ -297,6 +297,16 @@ Partial Public Class frmPrint
 
         Public MustOverride Sub Print(EncodeBytes As PrintPageEventArgs)
 
+        ''' <summary>
+        ''' Auflösung des Druckers (Punkte je Zoll).
+        ''' </summary>
+        Protected Function den() As PointF
+            With _Document.DefaultPageSettings.PrinterResolution
+                If .X > 0 AndAlso .Y > 0 Then Return New PointF(.X, .Y)
+            End With
+            Return New PointF(300.0F, 300.0F)
+        End Function
+
         Public Function PrintWindowToPixel() As Rectangle
             If _Document Is Nothing Then Return Rectangle.Truncate(PrintWindow)
             Dim pixels As New Rectangle

@@ -24,7 +24,7 @@ Partial Public Class frmPrint
 
     Private Shared ReadOnly _ResourceClassName As String = GetType(ResourceIndex).Name
 
-    Private Shared _Resources As String() = GetDefaultResources()
+    Private Shared _Resources As String() = LoadResources()
 
     Public Shared Function ResourceString(index As ResourceIndex) As String
         Return _Resources(index)

@@ -261,7 +261,7 @@ Partial Public Class frmPrint
             R.Size = New SizeF(CType(Pic.Width / 300.0 * 25.4, Single),
                                CType(Pic.Height / 300.0 * 25.4, Single))
         End If
-        Dim multiplicator As PointF = GetMultiplicator()
+        Dim multiplicator As PointF = GetDPI()
         R.Size = New SizeF(CType(R.Width * multiplicator.X / 25.4, Single),
                            CType(R.Height * multiplicator.Y / 25.4, Single))
         Return R
@@ -274,7 +274,7 @@ Partial Public Class frmPrint
         Dim location As Rectangle = Rectangle.Round(GetPictureFigureRectangle(Pic))
         Dim multiplicator As PointF
         With _Document.DefaultPageSettings.PaperSize
-            multiplicator = GetMultiplicator()
+            multiplicator = GetDPI()
             If _Document.DefaultPageSettings.Landscape Then
                 location.X = CType(.Height * multiplicator.X / 200.0F, Integer)
                 location.Y = CType(.Width * multiplicator.Y / 200.0F, Integer)
@@ -303,6 +303,17 @@ Partial Public Class frmPrint
 #End Region
 
 #Region "Print Toolsbar Buttons"
+
+    ''' <summary>
+    ''' Gleicher Ursprung: alle Figuren der Seite bekommen den Ursprung, der unter Ursprung gewählt ist.
+    ''' </summary>
+    Private Sub tsbEqualOrigin_Click(sender As Object, e As EventArgs) Handles tsbEqualOrigin.Click
+        If _Document Is Nothing Then Return
+        PrintPreview.UpdateOriginPosition()
+        _ShowFigureBounds(PrintPreview.SelectedFigure())
+        PrintPreview.Invalidate()
+        PrintPreview.Update()
+    End Sub
 
     Private Sub tsbClone_Click(sender As Object, e As EventArgs) Handles tsbClone.Click
         If _Document Is Nothing Then Return
@@ -381,7 +392,7 @@ Partial Public Class frmPrint
             newGroup.Origin = pt
             newGroup.OriginPosition = alignment
             newGroup.Figures.Clear()
-            LineProperties(PrintPreview.SelectedFigure)
+            _ShowFigureBounds(PrintPreview.SelectedFigure)
             PrintPreview.Invalidate()
             PrintPreview.Update()
         ElseIf TryCast(treeElementsSelectedNodes(0), PageTreeNode) IsNot Nothing Then
@@ -396,15 +407,15 @@ Partial Public Class frmPrint
                 End If
                 Dim groupFigure As New WPImage.GroupFigure
                 groupFigure.Figures.AddRange(figure.Figures)
-                groupFigure.Rotate(figure.ahm.Dimensions, 90)
+                groupFigure.Rotate(figure.PageItem.Dimensions, 90)
                 groupFigure.Figures.Clear()
-                figure.ahm.Rotate(figure.ahm.Dimensions, 90)
+                figure.PageItem.Rotate(figure.PageItem.Dimensions, 90)
             Next
             If selected Then
                 Page = _CurrentPage + 1
                 PrintPreview.ZoomFactor = -1.0
             End If
-            LineProperties(PrintPreview.SelectedFigure)
+            _ShowFigureBounds(PrintPreview.SelectedFigure)
             PrintPreview.Invalidate()
             PrintPreview.Update()
         End If

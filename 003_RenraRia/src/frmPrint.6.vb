@@ -36,12 +36,12 @@ Partial Public Class frmPrint
                 pagegroup.Figures.AddRange(pg.Figures)
                 ' The figures are turned against the page's dimensions as they are before the page
                 ' itself is rotated below.
-                pagegroup.Rotate(pg.BaseFigure.Dimensions, 270)
+                pagegroup.Rotate(pg.PageItem.Dimensions, 270)
                 ' The temporary group only carries the rotation. Clearing it leaves the figures
                 ' owned by the page.
                 pagegroup.Figures.Clear()
                 pagegroup = Nothing
-                pg.BaseFigure.Rotate(pg.BaseFigure.Dimensions, 270)
+                pg.PageItem.Rotate(pg.PageItem.Dimensions, 270)
                 pg = Nothing
             Next
 
@@ -51,7 +51,7 @@ Partial Public Class frmPrint
                 PrintPreview.ZoomFactor = -1
             End If
 
-            UpdateFigureControls(PrintPreview.SelectedFigure())
+            _ShowFigureBounds(PrintPreview.SelectedFigure())
 
             PrintPreview.Invalidate()
             PrintPreview.Update()
@@ -76,7 +76,7 @@ Partial Public Class frmPrint
         group.Figures.Clear()
         group = Nothing
 
-        UpdateFigureControls(PrintPreview.SelectedFigure())
+        _ShowFigureBounds(PrintPreview.SelectedFigure())
 
         PrintPreview.Invalidate()
         PrintPreview.Update()
@@ -120,7 +120,7 @@ out:
         treeElements.Update()
     End Sub
 
-    Private Sub _Elements_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
+    Private Sub _Elements_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles treeElements.AfterSelect
         Dim selnode As TreeNode = treeElements.SelectedNode
 
         If selnode Is Nothing Then
@@ -266,7 +266,7 @@ out:
         Return Nothing
     End Function
 
-    Private Sub btnFigureDn_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub btnFigureDn_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnFigureDn.Click
 
         Dim currenttreenode As TreeNode = treeElements.SelectedNode
         Dim node As TreeNode = currenttreenode
@@ -376,7 +376,7 @@ out:
         End Try
     End Sub
 
-    Private Sub btnFigureUp_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub btnFigureUp_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnFigureUp.Click
 
         Dim currenttreenode As TreeNode = treeElements.SelectedNode
         Dim node As TreeNode = currenttreenode
@@ -477,7 +477,7 @@ out:
 
     End Sub
 
-    Private Sub btnGroup_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub btnGroup_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnGroup.Click
         If _ElementsIntern Then Exit Sub
 
         Try

@@ -85,12 +85,12 @@ Partial Public Class frmPrint
 
                 _Document.DocumentName = Name
                 Dim docPage As New WPImage.Page() With {
-                    .Paper = New WPImage.PaperFigure(_Document.DefaultPageSettings)
+                    .PageItem = New WPImage.PaperFigure(_Document.DefaultPageSettings)
                 }
                 _Pages.Add(docPage)
 
                 _CurrentPage = 0
-                PrintPreview.BaseFigure = _Pages(_CurrentPage).Paper
+                PrintPreview.BaseFigure = _Pages(_CurrentPage).PageItem
                 PrintPreview.Figures.AddRange(_Pages(_CurrentPage).Figures)
                 PrintPreview.UpdateOriginPosition()
                 tscPage.Items.Add(_Pages.Count.ToString)
@@ -144,12 +144,12 @@ Partial Public Class frmPrint
 
             'Salvataggio settings pagina precedente.
             If _CurrentPage >= 0 AndAlso _CurrentPage < _Pages.Count Then
-                _Pages(_CurrentPage).Paper = PrintPreview.BaseFigure
+                _Pages(_CurrentPage).PageItem = PrintPreview.BaseFigure
                 _Pages(_CurrentPage).Figures = PrintPreview.Figures.ToArray
             End If
 
             Dim newPage As New WPImage.Page() With {
-                .Paper = New WPImage.PaperFigure(_Document.DefaultPageSettings)
+                .PageItem = New WPImage.PaperFigure(_Document.DefaultPageSettings)
             }
 
             _Pages.Add(newPage)
@@ -157,7 +157,7 @@ Partial Public Class frmPrint
             With PrintPreview
                 Try
                     .BeginUpdate()
-                    .BaseFigure = newPage.Paper
+                    .BaseFigure = newPage.PageItem
                     .Figures.AddRange(newPage.Figures)
                 Finally
                     .EndUpdate(True)
@@ -244,7 +244,7 @@ Partial Public Class frmPrint
             End If
 
             If _CurrentPage >= 0 AndAlso _CurrentPage < _Pages.Count Then
-                _Pages(_CurrentPage).Paper = PrintPreview.BaseFigure
+                _Pages(_CurrentPage).PageItem = PrintPreview.BaseFigure
                 _Pages(_CurrentPage).Figures = PrintPreview.Figures.ToArray
             End If
 
@@ -259,7 +259,7 @@ Partial Public Class frmPrint
             With PrintPreview
                 Try
                     .BeginUpdate()
-                    .BaseFigure = _Pages(_CurrentPage).Paper
+                    .BaseFigure = _Pages(_CurrentPage).PageItem
                     .Figures.AddRange(_Pages(_CurrentPage).Figures)
                 Finally
                     .EndUpdate(True)
@@ -281,7 +281,7 @@ Partial Public Class frmPrint
         End Set
     End Property
 
-    Private Sub Print(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub Print(ByVal sender As Object, ByVal e As EventArgs) Handles tsbPrint.Click
         Try
             _FromPage = _Document.PrinterSettings.FromPage - 1
             _ToPage = _Document.PrinterSettings.ToPage - 1
@@ -299,7 +299,7 @@ Partial Public Class frmPrint
         End Try
     End Sub
 
-    Private Sub RemoveSelectedFigures(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub RemoveSelectedFigures(ByVal sender As Object, ByVal e As EventArgs) Handles btnRemoveElement.Click
         Dim treenodes As TreeNode() = treeElements.SelectedNodes
 
         If treenodes Is Nothing Then
@@ -338,7 +338,7 @@ Partial Public Class frmPrint
         End Try
     End Sub
 
-    Private Sub CreatePrint(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub CreatePrint(ByVal sender As Object, ByVal e As EventArgs) Handles tsbPrintProperties.Click
         If _Document Is Nothing Then
             CreateDocument(Nothing)
         End If
@@ -381,10 +381,10 @@ Partial Public Class frmPrint
                     'Ridimensiona il foglio di tutte le pagine.
                     For i As Integer = 0 To _Pages.Count - 1
                         With _Pages(i)
-                            .Paper = New WPImage.PaperFigure(_Document.DefaultPageSettings)
+                            .PageItem = New WPImage.PaperFigure(_Document.DefaultPageSettings)
                             'Converte coordinate mondo in pixel.
-                            hresol = .Paper.HorizontalResolution
-                            vresol = .Paper.VerticalResolution
+                            hresol = .PageItem.HorizontalResolution
+                            vresol = .PageItem.VerticalResolution
 
                             If .Figures IsNot Nothing Then
                                 For Esploratore As Integer = 0 To .Figures.GetUpperBound(0)
@@ -397,7 +397,7 @@ Partial Public Class frmPrint
                     With PrintPreview
                         Try
                             .BeginUpdate()
-                            .BaseFigure = _Pages(_CurrentPage).Paper
+                            .BaseFigure = _Pages(_CurrentPage).PageItem
                             .Figures.AddRange(_Pages(_CurrentPage).Figures)
                         Finally
                             .Invalidate()
@@ -433,7 +433,7 @@ Partial Public Class frmPrint
 #End Region
     End Sub
 
-    Private Sub PrintPreview_Control(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub PrintPreview_Control(ByVal sender As Object, ByVal e As EventArgs) Handles tsbPreview.Click
         Dim preview As New PrintPreviewDialog
 
         Try
@@ -453,7 +453,7 @@ Partial Public Class frmPrint
         End Try
     End Sub
 
-    Private Sub PageSetup(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub PageSetup(ByVal sender As Object, ByVal e As EventArgs) Handles tsbPageSetup.Click
         If _Document Is Nothing Then
             CreateDocument(Nothing)
         End If
@@ -472,14 +472,14 @@ Partial Public Class frmPrint
 
                     For i As Integer = 0 To _Pages.Count - 1
                         With _Pages(i)
-                            .Paper = New WPImage.PaperFigure(_Document.DefaultPageSettings)
+                            .PageItem = New WPImage.PaperFigure(_Document.DefaultPageSettings)
                         End With
                     Next
 
                     With PrintPreview
                         Try
                             .BeginUpdate()
-                            .BaseFigure = _Pages(_CurrentPage).Paper
+                            .BaseFigure = _Pages(_CurrentPage).PageItem
                             .Figures.AddRange(_Pages(_CurrentPage).Figures)
                         Finally
                             .Invalidate()
@@ -497,7 +497,7 @@ Partial Public Class frmPrint
     End Sub
 
 
-    Private Sub TemplateLoad(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub TemplateLoad(ByVal sender As Object, ByVal e As EventArgs) Handles tsbPrintLoad.Click
         LoadTemplate(Nothing)
     End Sub
 

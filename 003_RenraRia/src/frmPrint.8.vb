@@ -5,7 +5,7 @@ Partial Public Class frmPrint
     ''' When checked, asks for a grid size and turns the grid on; when unchecked, only hides the
     ''' grid. An empty entry or Cancel leaves the grid setting unchanged.
     ''' </summary>
-    Private Sub tsbPrintGrid_Click(sender As Object, e As EventArgs)
+    Private Sub tsbPrintGrid_Click(sender As Object, e As EventArgs) Handles tsbPrintGrid.Click
         If tsbPrintGrid.Checked = True Then
             Dim gridSize As WPImage.Measure = PrintPreview.FigureGridSize
             Dim sGridThisCaption As String = gridSize.Value.ToString() & gridSize.Unit.ToString()
@@ -79,7 +79,7 @@ TryAgain:
         PrintPreview.DrawFigure(New WPImage.RectangleFigure(Point.Empty, Size.Empty, PrintPreview.GetNewDrawPen, _Resources(20), False))
     End Sub
 
-    Private Sub tsbDrawText_Click(sender As Object, e As EventArgs)
+    Private Sub tsbDrawText_Click(sender As Object, e As EventArgs) Handles tsbDrawText.Click
         If _Document Is Nothing Then CreateDocument(Nothing)
         ' DirectCast throws if DrawFigure returns anything other than a TextFigure.
         Dim textFigure As WPImage.TextFigure = DirectCast(PrintPreview.DrawFigure(New WPImage.TextFigure("", Point.Empty, New Size(10, 10), ContentAlignment.TopLeft, Color.Black, _Resources(18), 10, _Resources(19))), WPImage.TextFigure)
@@ -101,7 +101,7 @@ TryAgain:
         numHeight.Increment = skaler
     End Sub
 
-    Private Sub treeElements_Click(sender As Object, e As EventArgs)
+    Private Sub treeElements_Click(sender As Object, e As EventArgs) Handles treeElements.Click
         Try
             _ElementsIntern = True
             Dim figureNode As FigureTreeNode = TryCast(treeElements.SelectedNode, FigureTreeNode)
@@ -119,7 +119,7 @@ TryAgain:
                 Case 3
                     SetSkalerarray(1D)
             End Select
-            PropertiesTreeViewNodesSet(figureNode.Figure)
+            _ShowFigureBounds(figureNode.Figure)
         Finally
             _ElementsIntern = False
         End Try
@@ -181,7 +181,7 @@ TryAgain:
         End Try
     End Sub
 
-    Private Sub FigureLock_Checked(sender As Object, e As ColorButton.CheckedEventArgs)
+    Private Sub FigureLock_Checked(sender As Object, e As ColorButton.CheckedEventArgs) Handles btnSizeLock.CheckedChanged
         Dim ClickedButton As ColorButton = DirectCast(sender, ColorButton)
         Select Case ClickedButton.Checked
             Case False
@@ -191,7 +191,7 @@ TryAgain:
         End Select
     End Sub
 
-    Private Sub cmbViewStyle_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub cmbViewStyle_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbViewStyle.SelectedIndexChanged
         Dim pictureFigure As WPImage.PictureFigure
         Dim sNode As FigureTreeNode = TryCast(treeElements.SelectedNode, FigureTreeNode)
         If sNode Is Nothing Then Exit Sub
@@ -232,7 +232,7 @@ TryAgain:
         PrintPreview.Invalidate()
         PrintPreview.Update()
     End Sub
-    Private Sub cmbFormat_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub cmbFormat_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbFormat.SelectedIndexChanged
         Try
             _ElementsIntern = True
             Dim currFigure As WPImage.FigureItem = PrintPreview.SelectedFigure()
@@ -349,7 +349,7 @@ TryAgain:
                         currFigure.ClientOrigin = pointypNorm
                     End If
             End Select
-            PropertiesTreeViewNodesSet(currFigure)
+            _ShowFigureBounds(currFigure)
         Finally
             _ElementsIntern = False
         End Try
@@ -419,7 +419,7 @@ TryAgain:
         End Try
     End Sub
 
-    Private Sub chkRectangleTemplate_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub chkRectangleTemplate_CheckedChanged(sender As Object, e As EventArgs) Handles chkRectangleTemplate.CheckedChanged
         ' Runs before the flag check so the delete button follows the checkbox even when the form
         ' sets it.
         btnPictureDelete.Enabled = chkRectangleTemplate.Checked
@@ -447,7 +447,7 @@ TryAgain:
             _ElementsIntern = False
         End Try
     End Sub
-    Private Sub btnRectangleDelete_Click(sender As Object, e As EventArgs)
+    Private Sub btnRectangleDelete_Click(sender As Object, e As EventArgs) Handles btnPictureDelete.Click
         Dim sCurrFigure As WPImage.PictureFigure = TryCast(PrintPreview.SelectedFigure(), WPImage.PictureFigure)
         ' Runs at most once. It falls back to a selected group's primary picture.
         While sCurrFigure Is Nothing

@@ -37,7 +37,7 @@ Partial Public Class frmPrint
         If Files Is Nothing Then Return False
         Try
             Me.PrintPreview.BeginUpdate()
-            Me.ThreadSaveUseWaitCursor(True)
+            Me.SetWaitCursor(True)
             staProgress.Minimum = 0
             staProgress.Maximum = Files.Length
             staProgress.Step = 1
@@ -166,9 +166,9 @@ Partial Public Class frmPrint
                 Me.staProgress.PerformStep()
                 Dim Picture As RenraRia.Picture.Picture
                 Picture = New RenraRia.Picture.Picture(Files(x), False, False)
-                ' A type below BitMap counts as a failed load. The file name and each of its
+                ' A type below JPEG (the first picture type) counts as a failed load. The file name and each of its
                 ' errors are collected, and the picture is disposed instead of added.
-                If Picture.ImageType < RenraRia.Picture.Type.BitMap Then
+                If Picture.ImageType < RenraRia.Picture.Type.JPEG Then
                     Errors.AppendLine(Files(x).Name)
                     Dim mErrors As ErrorContainer
                     mErrors = Picture.Error
@@ -206,7 +206,7 @@ SelectLastFigure:
             ' Runs on every exit from the Try, including Exit Try and GoTo. This ends the batch
             ' update and restores the cursor and progress bar.
             Me.staProgress.Visible = False
-            Me.ThreadSaveUseWaitCursor(False)
+            Me.SetWaitCursor(False)
             Me.PrintPreview.EndUpdate(True)
             Me.PrintPreview.Invalidate()
             Me.PrintPreview.Update()
@@ -291,7 +291,7 @@ SelectLastFigure:
         End If
     End Sub
 
-    Private Sub chkReadOnly_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub chkReadOnly_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles chkReadOnly.CheckedChanged
         If Me._ElementsIntern = True Then Return
 
         Try
@@ -317,7 +317,7 @@ SelectLastFigure:
 
     End Sub
 
-    Private Sub cmbForeColor_SelectionChangeCommitted(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub cmbForeColor_SelectionChangeCommitted(ByVal sender As Object, ByVal e As EventArgs) Handles cmbForeColor.SelectionChangeCommitted
         If Me._ElementsIntern = True Then Exit Sub
         Try
             Me._ElementsIntern = True
@@ -338,7 +338,7 @@ SelectLastFigure:
         End Try
     End Sub
 
-    Private Sub cmbBackColor_SelectionChangeCommitted(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub cmbBackColor_SelectionChangeCommitted(ByVal sender As Object, ByVal e As EventArgs) Handles cmbBackColor.SelectionChangeCommitted
         If Me._ElementsIntern = True Then Exit Sub
         Try
             Me._ElementsIntern = True
@@ -395,7 +395,7 @@ SelectLastFigure:
         End Try
     End Sub
 
-    Private Sub cmbRectangleFrameType_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub cmbRectangleFrameType_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cmbRectangleFrameType.SelectedIndexChanged
         ' Visibility is updated before the flag check, so the hatch and gradient lists also follow
         ' a selection made by code.
         If Me.cmbRectangleFrameType.SelectedItem Is Nothing Then Exit Sub
@@ -450,7 +450,7 @@ SelectLastFigure:
         End Try
     End Sub
 
-    Private Sub cmbHatchType_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub cmbHatchType_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cmbHatchType.SelectedIndexChanged
         If Me._ElementsIntern = True Then Exit Sub
         Try
             Me._ElementsIntern = True
@@ -473,7 +473,7 @@ SelectLastFigure:
         End Try
     End Sub
 
-    Private Sub cmbGradientType_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub cmbGradientType_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cmbGradientType.SelectedIndexChanged
         If Me._ElementsIntern = True Then Exit Sub
         Try
             Me._ElementsIntern = True
@@ -494,7 +494,7 @@ SelectLastFigure:
         End Try
     End Sub
 
-    Private Sub cmbFillColor_SelectionChangeCommitted(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub cmbFillColor_SelectionChangeCommitted(ByVal sender As Object, ByVal e As EventArgs) Handles cmbFillColor.SelectionChangeCommitted
         If Me._ElementsIntern = True Then Exit Sub
         Try
             Me._ElementsIntern = True
@@ -557,7 +557,7 @@ SelectLastFigure:
         ' CheckedChanged also fires on the button being cleared. Only the newly checked one
         ' triggers the recalculation, so the position is recalculated once per switch.
         If CType(sender, RadioButton).Checked Then
-            FigureCalcPos(Me.PrintPreview.SelectedFigure)
+            _ShowFigureBounds(Me.PrintPreview.SelectedFigure)
         End If
     End Sub
 

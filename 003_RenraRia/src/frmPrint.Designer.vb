@@ -279,7 +279,9 @@ Partial Class frmPrint
         Me.splitData.CanCollapseByMouse = True
         Me.splitData.Cursor = System.Windows.Forms.Cursors.Default
         Me.splitData.DoInit = False
+#If False Then ' WPSplitContainer.Name is read-only
         Me.splitData.Name = ""
+#End If
         'splitData.Panel1
         resources.ApplyResources(Me.splitData.Panel1, "splitData.Panel1")
         Me.splitData.Panel1.Controls.Add(Me.tlpElements)

@@ -95,6 +95,109 @@ Partial Public Class frmPrint
     Private _PageLabelEdit As Boolean = False
     Private _PageLabelNode As TreeNode
 #End Region
+
+    ''' <summary>
+    ''' Namen und Dateinamen des Druckdialogs (Dateien der Einstellungen, Abschnitt, Vorlagen).
+    ''' </summary>
+    Private NotInheritable Class ResManager
+        Public Shared Function RStr(ByVal Name As String, Optional ByVal Index As Integer = 0) As String
+            Select Case Name
+                Case "CaptionDocument" : Return If(Index = 1, "", " - ")
+                Case "prVal_1" : Return "PrinterSettings.bin"
+                Case "prVal_2" : Return "PageSettings.bin"
+                Case "prVal_3" : Return "Print"
+                Case "prVal_12" : Return ".tmpl"
+                Case "prVal_13" : Return "*.tmpl"
+                Case "prVal_32" : Return "..."
+            End Select
+            Return ""
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' Auflösung der angezeigten Seite in Punkten je Zoll; ohne Seite die des Druckers.
+    ''' </summary>
+    Private Function GetDPI() As PointF
+        Dim Paper As WPImage.BaseItem = PrintPreview.BaseFigure
+        If Paper IsNot Nothing AndAlso Paper.HorizontalResolution > 0 Then Return New PointF(CSng(Paper.HorizontalResolution), CSng(Paper.VerticalResolution))
+        If _Document IsNot Nothing Then
+            With _Document.DefaultPageSettings.PrinterResolution
+                If .X > 0 AndAlso .Y > 0 Then Return New PointF(.X, .Y)
+            End With
+        End If
+        Return New PointF(300.0F, 300.0F)
+    End Function
+
+    ' Umrechnungen zwischen Millimeter, Zoll, Punkt (1/72 Zoll) und Bildpunkten der Seite.
+    Private Function CalcMmToPixel(ByVal Value As PointF) As PointF
+        Dim DPI As PointF = GetDPI()
+        Return New PointF(CSng(Value.X / 25.4 * DPI.X), CSng(Value.Y / 25.4 * DPI.Y))
+    End Function
+    Private Function CalcMmToPixel(ByVal Value As SizeF) As SizeF
+        Dim DPI As PointF = GetDPI()
+        Return New SizeF(CSng(Value.Width / 25.4 * DPI.X), CSng(Value.Height / 25.4 * DPI.Y))
+    End Function
+    Private Function CalcInchToPixel(ByVal Value As PointF) As PointF
+        Dim DPI As PointF = GetDPI()
+        Return New PointF(Value.X * DPI.X, Value.Y * DPI.Y)
+    End Function
+    Private Function CalcInchToPixel(ByVal Value As SizeF) As SizeF
+        Dim DPI As PointF = GetDPI()
+        Return New SizeF(Value.Width * DPI.X, Value.Height * DPI.Y)
+    End Function
+    Private Shared Function MillimeterToInch(ByVal Value As Double) As Double
+        Return Value / 25.4
+    End Function
+    Private Shared Function MillimeterToInch(ByVal Value As PointF) As PointF
+        Return New PointF(CSng(Value.X / 25.4), CSng(Value.Y / 25.4))
+    End Function
+    Private Shared Function MillimeterToInch(ByVal Value As SizeF) As SizeF
+        Return New SizeF(CSng(Value.Width / 25.4), CSng(Value.Height / 25.4))
+    End Function
+    Private Shared Function MillimeterToPoint(ByVal Value As Double) As Double
+        Return Value / 25.4 * 72.0
+    End Function
+    Private Shared Function MillimeterToPoint(ByVal Value As PointF) As PointF
+        Return New PointF(CSng(Value.X / 25.4 * 72.0), CSng(Value.Y / 25.4 * 72.0))
+    End Function
+    Private Shared Function MillimeterToPoint(ByVal Value As SizeF) As SizeF
+        Return New SizeF(CSng(Value.Width / 25.4 * 72.0), CSng(Value.Height / 25.4 * 72.0))
+    End Function
+    Private Shared Function PointToMillimeter(ByVal Value As Double) As Single
+        Return CSng(Value / 72.0 * 25.4)
+    End Function
+    Private Function GetWorldPointFromMillimeter(ByVal Value As Double) As Single
+        Return CSng(Value / 25.4 * GetDPI().X)
+    End Function
+    Private Function GetWorldPointFromMicrometer(ByVal Value As Double) As Single
+        Return GetWorldPointFromMillimeter(Value / 1000.0)
+    End Function
+
+    ''' <summary>
+    ''' Rahmen der Seitenränder (Druckbereich) und des druckbaren Bereichs (randlos) der Seite.
+    ''' </summary>
+    Private Function IsPrintAreaFigure(ByVal Figure As WPImage.FigureItem) As Boolean
+        Dim Paper As WPImage.PaperFigure = TryCast(PrintPreview.BaseFigure, WPImage.PaperFigure)
+        Return Paper IsNot Nothing AndAlso TypeOf Figure Is WPImage.RectangleFigure AndAlso Figure.Pen IsNot Nothing AndAlso Figure.Pen.Color.ToArgb = Paper.MarginColor.ToArgb
+    End Function
+    Private Function IsBorderlessAreaFigure(ByVal Figure As WPImage.FigureItem) As Boolean
+        Dim Paper As WPImage.PaperFigure = TryCast(PrintPreview.BaseFigure, WPImage.PaperFigure)
+        Return Paper IsNot Nothing AndAlso TypeOf Figure Is WPImage.RectangleFigure AndAlso Figure.Pen IsNot Nothing AndAlso Figure.Pen.Color.ToArgb = Paper.HardMarginColor.ToArgb
+    End Function
+
+    ''' <summary>
+    ''' Reihenfolge der Knoten im Baum der Elemente.
+    ''' </summary>
+    Private Function SortNodes(ByVal x As TreeNode, ByVal y As TreeNode) As Integer
+        Return x.Index.CompareTo(y.Index)
+    End Function
+
+    ''' <summary>
+    ''' Bildlauflage der Vorschau.
+    ''' </summary>
+    Private Function GetScrollPosition() As PointF
+        Return PrintPreview.AutoScrollPosition
+    End Function
     '##########################################################################
 #Region "File Paths"
     ' Directory for printing
