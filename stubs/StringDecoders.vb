@@ -57,3 +57,9 @@ Public NotInheritable Class Cleanup
         Return value
     End Function
 End Class
+
+Public NotInheritable Class StringResource
+    Public Shared Function Decode(ByVal value As String) As String
+        Return value
+    End Function
+End Class

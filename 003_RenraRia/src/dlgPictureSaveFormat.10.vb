@@ -62,7 +62,7 @@ Partial Public Class dlgPictureSaveFormat
 
             If Scale AndAlso sourceWidth <> CInt(numWidth.Value) Then
                 Using scaledData As CMSBitmapData = _BitmapData.ScaledClientData(Rectangle.Empty, New Size(CInt(numWidth.Value), CInt(numHeight.Value)))
-                    bmp = CreateBitmap(scaledData)
+                    bmp = ConvertBitmap(scaledData)
                     If bmp Is Nothing Then
                         If Not CMSBitmapData.CanMediaPixelFormat(scaledData.PixelFormat) AndAlso Not scaledData.ConvertToPixelFormat(CMSBitmapData.GetCompatibleFormat4MediaPixelFormat(scaledData.PixelFormat)) Then Return False
                         Dim mediaFormat As System.Windows.Media.PixelFormat = CMSBitmapData.GetMediaPixelFormat(scaledData.PixelFormat)
@@ -70,7 +70,7 @@ Partial Public Class dlgPictureSaveFormat
                     End If
                 End Using
             Else
-                bmp = CreateBitmap(_BitmapData)
+                bmp = ConvertBitmap(_BitmapData)
                 If bmp Is Nothing Then
                     If Not CMSBitmapData.CanMediaPixelFormat(_BitmapData.PixelFormat) AndAlso Not _BitmapData.ConvertToPixelFormat(CMSBitmapData.GetCompatibleFormat4MediaPixelFormat(_BitmapData.PixelFormat)) Then Return False
                     Dim mediaFormat As System.Windows.Media.PixelFormat = CMSBitmapData.GetMediaPixelFormat(_BitmapData.PixelFormat)
@@ -81,15 +81,15 @@ Partial Public Class dlgPictureSaveFormat
             If bmp Is Nothing Then
                 Select Case cmbJXRCompression.SelectedIndex
                     Case 0
-                        jxr = New JPEGXR(source, 95.0F, SubSampling.YCbCr444, True, chkJXRTransparency.Checked)
+                        jxr = New JPEGXR(source, 95.0F, SubSampling.Sampling_4_4_4, True, chkJXRTransparency.Checked)
                     Case 1
-                        jxr = New JPEGXR(source, CSng(numJXRQuality.Value), SubSampling.YCbCr444, False, chkJXRTransparency.Checked)
+                        jxr = New JPEGXR(source, CSng(numJXRQuality.Value), SubSampling.Sampling_4_4_4, False, chkJXRTransparency.Checked)
                     Case 2
-                        jxr = New JPEGXR(source, CSng(numJXRQuality.Value), SubSampling.YCbCr422, False, chkJXRTransparency.Checked)
+                        jxr = New JPEGXR(source, CSng(numJXRQuality.Value), SubSampling.Sampling_4_2_2, False, chkJXRTransparency.Checked)
                     Case 3
-                        jxr = New JPEGXR(source, CSng(numJXRQuality.Value), SubSampling.YCbCr420, False, chkJXRTransparency.Checked)
+                        jxr = New JPEGXR(source, CSng(numJXRQuality.Value), SubSampling.Sampling_4_2_0, False, chkJXRTransparency.Checked)
                     Case 4
-                        jxr = New JPEGXR(source, CSng(numJXRQuality.Value), SubSampling.YCbCr440, False, chkJXRTransparency.Checked)
+                        jxr = New JPEGXR(source, CSng(numJXRQuality.Value), SubSampling.Sampling_4_4_0, False, chkJXRTransparency.Checked)
                     Case Else
                         Return False
                 End Select
@@ -118,15 +118,15 @@ Partial Public Class dlgPictureSaveFormat
 
             Select Case cmbJXRCompression.SelectedIndex
                 Case 0
-                    jxr = New JPEGXR(bmp, 95.0F, SubSampling.YCbCr444, True, chkJXRTransparency.Checked)
+                    jxr = New JPEGXR(bmp, 95.0F, SubSampling.Sampling_4_4_4, True, chkJXRTransparency.Checked)
                 Case 1
-                    jxr = New JPEGXR(bmp, CSng(numJXRQuality.Value), SubSampling.YCbCr444, False, chkJXRTransparency.Checked)
+                    jxr = New JPEGXR(bmp, CSng(numJXRQuality.Value), SubSampling.Sampling_4_4_4, False, chkJXRTransparency.Checked)
                 Case 2
-                    jxr = New JPEGXR(bmp, CSng(numJXRQuality.Value), SubSampling.YCbCr422, False, chkJXRTransparency.Checked)
+                    jxr = New JPEGXR(bmp, CSng(numJXRQuality.Value), SubSampling.Sampling_4_2_2, False, chkJXRTransparency.Checked)
                 Case 3
-                    jxr = New JPEGXR(bmp, CSng(numJXRQuality.Value), SubSampling.YCbCr420, False, chkJXRTransparency.Checked)
+                    jxr = New JPEGXR(bmp, CSng(numJXRQuality.Value), SubSampling.Sampling_4_2_0, False, chkJXRTransparency.Checked)
                 Case 4
-                    jxr = New JPEGXR(bmp, CSng(numJXRQuality.Value), SubSampling.YCbCr440, False, chkJXRTransparency.Checked)
+                    jxr = New JPEGXR(bmp, CSng(numJXRQuality.Value), SubSampling.Sampling_4_4_0, False, chkJXRTransparency.Checked)
                 Case Else
                     Return False
             End Select
@@ -272,7 +272,7 @@ Partial Public Class dlgPictureSaveFormat
 
             If Scale AndAlso _BitmapData.Width <> CInt(numWidth.Value) Then
                 Using scaledData As CMSBitmapData = _BitmapData.ScaledClientData(Rectangle.Empty, New Size(CInt(numWidth.Value), CInt(numHeight.Value)))
-                    bmp = CreateBitmap(scaledData)
+                    bmp = ConvertBitmap(scaledData)
                     If bmp Is Nothing Then
                         If Not CMSBitmapData.CanMediaPixelFormat(scaledData.PixelFormat) AndAlso Not scaledData.ConvertToPixelFormat(CMSBitmapData.GetCompatibleFormat4MediaPixelFormat(scaledData.PixelFormat)) Then Return False
                         Dim mediaFormat As System.Windows.Media.PixelFormat = CMSBitmapData.GetMediaPixelFormat(scaledData.PixelFormat)
@@ -280,7 +280,7 @@ Partial Public Class dlgPictureSaveFormat
                     End If
                 End Using
             Else
-                bmp = CreateBitmap(_BitmapData)
+                bmp = ConvertBitmap(_BitmapData)
                 If bmp Is Nothing Then
                     If Not CMSBitmapData.CanMediaPixelFormat(_BitmapData.PixelFormat) AndAlso Not _BitmapData.ConvertToPixelFormat(CMSBitmapData.GetCompatibleFormat4MediaPixelFormat(_BitmapData.PixelFormat)) Then Return False
                     Dim mediaFormat As System.Windows.Media.PixelFormat = CMSBitmapData.GetMediaPixelFormat(_BitmapData.PixelFormat)

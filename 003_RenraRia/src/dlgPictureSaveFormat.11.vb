@@ -120,7 +120,7 @@ Partial Public Class dlgPictureSaveFormat
         If _InternScale Then Exit Sub
         Try
             _InternScale = True
-            If _ScaleType = bScaleType.WidthHeight Then trkScale.Value = numWidth.Value
+            If _ScaleType = bScaleType.Width Then trkScale.Value = numWidth.Value
             numHeight.Value = Math.Max(CDec(numWidth.Value / _Aspect), numHeight.Minimum)
         Finally
             _InternScale = False
@@ -131,7 +131,7 @@ Partial Public Class dlgPictureSaveFormat
         If _InternScale Then Exit Sub
         Try
             _InternScale = True
-            If _ScaleType = bScaleType.HeightWidth Then trkScale.Value = numHeight.Value
+            If _ScaleType = bScaleType.Height Then trkScale.Value = numHeight.Value
             numWidth.Value = Math.Max(CDec(numHeight.Value * _Aspect), numWidth.Minimum)
         Finally
             _InternScale = False
@@ -192,7 +192,7 @@ Partial Public Class dlgPictureSaveFormat
 
     Private Sub trkScale_Enter(sender As Object, e As EventArgs) Handles trkScale.Enter
         Select Case _ScaleType
-            Case bScaleType.WidthHeight
+            Case bScaleType.Width
                 numHeight.BackColor = SystemColors.Control
             Case Else
                 numWidth.BackColor = SystemColors.Control
@@ -201,7 +201,7 @@ Partial Public Class dlgPictureSaveFormat
 
     Private Sub trkScale_Leave(sender As Object, e As EventArgs) Handles trkScale.Leave
         Select Case _ScaleType
-            Case bScaleType.WidthHeight
+            Case bScaleType.Width
                 numHeight.BackColor = SystemColors.Window
             Case Else
                 numWidth.BackColor = SystemColors.Window
@@ -284,7 +284,7 @@ Partial Public Class dlgPictureSaveFormat
             _InternScale = True
             trkScale.Value = GetScaleValue(trkScale.Value, trkScale.Maximum)
             Select Case _ScaleType
-                Case bScaleType.WidthHeight
+                Case bScaleType.Width
                     numWidth.Value = trkScale.Value
                     numHeight.Value = Math.Max(CInt(CDec(trkScale.Value / _Aspect)), numHeight.Minimum)
                 Case Else

@@ -337,7 +337,7 @@ Partial Public Class dlgPictureSaveFormat
 
                 ElseIf .SelectedTab Is tabWebP = True Then
 
-                    ColorList = Picture.WebP.SupportedPixelFormats
+                    ColorList = RenraRia.Picture.WebP.SupportedPixelFormats
 
                 ElseIf .SelectedTab Is tabJPEGXR = True Then
 
@@ -349,7 +349,7 @@ Partial Public Class dlgPictureSaveFormat
 
                 ElseIf .SelectedTab Is tabPPM = True Then
 
-                    ColorList = Picture.PPM.SupportedPixelFormats
+                    ColorList = RenraRia.Picture.PPM.SupportedPixelFormats
 
                 ElseIf .SelectedTab Is tabPCX = True Then
 

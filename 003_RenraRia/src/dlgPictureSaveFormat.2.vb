@@ -99,7 +99,7 @@ Partial Public Class dlgPictureSaveFormat
 
 		InitializeControls()
 
-		If JPEGCodec = eJPEGCodec.LibJpeg_Turbo Then
+		If JPEGCodec = eJPEGCodec.JPEGTurbo Then
 			With cmbJPEGSubSampling
 				Try
 					.BeginUpdate()

@@ -58,7 +58,7 @@ Partial Public Class dlgPictureSaveFormat
           mWidth = mData.Width
           mHeight = mData.Height
 
-          mBmp = BitmapFromCMS(mData)
+          mBmp = ConvertBitmap(mData)
           If mBmp Is Nothing Then
             If (CMSBitmapData.CanMediaPixelFormat(mData.PixelFormat) = False) Then
               If (mData.ConvertToPixelFormat(CMSBitmapData.GetCompatibleFormat4MediaPixelFormat(mData.PixelFormat)) = False) Then
@@ -75,7 +75,7 @@ Partial Public Class dlgPictureSaveFormat
         mWidth = _BitmapData.Width
         mHeight = _BitmapData.Height
 
-        mBmp = BitmapFromCMS(_BitmapData)
+        mBmp = ConvertBitmap(_BitmapData)
         If mBmp Is Nothing Then
           If (CMSBitmapData.CanMediaPixelFormat(_BitmapData.PixelFormat) = False) Then
             If (_BitmapData.ConvertToPixelFormat(CMSBitmapData.GetCompatibleFormat4MediaPixelFormat(_BitmapData.PixelFormat)) = False) Then
@@ -112,13 +112,13 @@ Partial Public Class dlgPictureSaveFormat
             End Using
 
           Case 2
-            Dim mJpg As New JPEG(mSource, CInt(numTIFFQuality.Value), SubSampling.e1x1x1, False)
+            Dim mJpg As New JPEG(mSource, CInt(numTIFFQuality.Value), SubSampling.Sampling_4_4_4, False)
 
             mThumb = mJpg.Data()
             mExport = True
 
           Case 3
-            Dim mJpg As New JPEG(mSource, CInt(numTIFFQuality.Value), SubSampling.e1x2x2, False)
+            Dim mJpg As New JPEG(mSource, CInt(numTIFFQuality.Value), SubSampling.Sampling_4_2_0, False)
 
             mThumb = mJpg.Data()
             mExport = True
@@ -143,7 +143,7 @@ Partial Public Class dlgPictureSaveFormat
         mWidth = mSource.PixelWidth
         mHeight = mSource.PixelHeight
 
-        If Tiff.SupportedPixelFormats.Contains(ToDrawingPixelFormat(mSource.Format)) = False Then
+        If Tiff.SupportedPixelFormats.Contains(translateMediaPixelFormat(mSource.Format)) = False Then
           RenraRia.MessageBox.Message.Show(String.Format(_Resources(5), "TIFF"), "Unsupported Picture", eIcon.Information, eButton.Ok, eButton.None, String.Empty)
           Return False
         End If
@@ -171,7 +171,7 @@ Partial Public Class dlgPictureSaveFormat
 
           Case 2
             Try
-              Dim mJpg As New JPEG(mSource, CInt(numTIFFQuality.Value), SubSampling.e1x1x1, False)
+              Dim mJpg As New JPEG(mSource, CInt(numTIFFQuality.Value), SubSampling.Sampling_4_4_4, False)
 
               mThumb = mJpg.Data()
               mExport = True
@@ -182,7 +182,7 @@ Partial Public Class dlgPictureSaveFormat
 
           Case 3
             Try
-              Dim mJpg As New JPEG(mSource, CInt(numTIFFQuality.Value), SubSampling.e1x2x2, False)
+              Dim mJpg As New JPEG(mSource, CInt(numTIFFQuality.Value), SubSampling.Sampling_4_2_0, False)
 
               mThumb = mJpg.Data()
               mExport = True
@@ -350,7 +350,7 @@ Partial Public Class dlgPictureSaveFormat
 
         Case 2
           Try
-            Dim mJpg As New JPEG(mBmp, CInt(numTIFFQuality.Value), SubSampling.e1x1x1, False)
+            Dim mJpg As New JPEG(mBmp, CInt(numTIFFQuality.Value), SubSampling.Sampling_4_4_4, False)
 
             mThumb = mJpg.Data()
             mExport = True
@@ -361,7 +361,7 @@ Partial Public Class dlgPictureSaveFormat
 
         Case 3
           Try
-            Dim mJpg As New JPEG(mBmp, CInt(numTIFFQuality.Value), SubSampling.e1x2x2, False)
+            Dim mJpg As New JPEG(mBmp, CInt(numTIFFQuality.Value), SubSampling.Sampling_4_2_0, False)
 
             mThumb = mJpg.Data()
             mExport = True

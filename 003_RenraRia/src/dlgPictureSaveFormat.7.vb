@@ -37,14 +37,14 @@ Partial Public Class dlgPictureSaveFormat
             Dim SourceWidth As Integer = _BitmapData.Width, SourceHeight As Integer = _BitmapData.Height
             If Scale AndAlso SourceWidth <> CInt(numWidth.Value) Then
                 Using CMSData As ColorProfile.CMS.CMSBitmapData = _BitmapData.ScaledClientDataEx(Rectangle.Empty, New Size(CInt(numWidth.Value), CInt(numHeight.Value)), ColorProfile.CMS.CMSBitmapData.ScaleType.Bicubic)
-                    Bitmap = ToBitmap(CMSData)
+                    Bitmap = ConvertBitmap(CMSData)
                     If Bitmap IsNot Nothing Then GoTo SaveBitmap
                     If ColorProfile.CMS.CMSBitmapData.CanMediaPixelFormat(CMSData.PixelFormat) = False AndAlso CMSData.ConvertToPixelFormat(ColorProfile.CMS.CMSBitmapData.GetCompatibleFormat4MediaPixelFormat(CMSData.PixelFormat)) = False Then Return False
                     Dim MediaPixelFormat As System.Windows.Media.PixelFormat = ColorProfile.CMS.CMSBitmapData.GetMediaPixelFormat(CMSData.PixelFormat)
                     BitmapSource = BitmapSource.Create(CMSData.Width, CMSData.Height, DPI, DPI, MediaPixelFormat, Nothing, CMSData.PixelArray, CMSData.Stride)
                 End Using
             Else
-                Bitmap = ToBitmap(_BitmapData)
+                Bitmap = ConvertBitmap(_BitmapData)
                 If Bitmap IsNot Nothing Then GoTo SaveBitmap
                 If ColorProfile.CMS.CMSBitmapData.CanMediaPixelFormat(_BitmapData.PixelFormat) = False AndAlso _BitmapData.ConvertToPixelFormat(ColorProfile.CMS.CMSBitmapData.GetCompatibleFormat4MediaPixelFormat(_BitmapData.PixelFormat)) = False Then Return False
                 Dim MediaPixelFormat As System.Windows.Media.PixelFormat = ColorProfile.CMS.CMSBitmapData.GetMediaPixelFormat(_BitmapData.PixelFormat)
@@ -87,7 +87,7 @@ Partial Public Class dlgPictureSaveFormat
                 End If
 
                 If BitmapSource Is Nothing Then Return False
-                If BMP.SupportedPixelFormats().Contains(ConvertPixelFormat(BitmapSource.Format)) = False Then
+                If BMP.SupportedPixelFormats().Contains(translateMediaPixelFormat(BitmapSource.Format)) = False Then
                     RenraRia.MessageBox.Message.Show(String.Format(_Resources(5), ""), "ImageMagick", RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
                     Return False
                 End If

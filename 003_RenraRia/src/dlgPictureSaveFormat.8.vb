@@ -57,7 +57,7 @@ Partial Public Class dlgPictureSaveFormat
                 'Daten skalieren und in ein Bitmap umwandeln
                 mScaledData = _BitmapData.ScaledClientData(Rectangle.Empty, New Size(CInt(numWidth.Value), CInt(numHeight.Value)))
                 Try
-                    mPngPicture = cbg((mScaledData))
+                    mPngPicture = ConvertBitmap((mScaledData))
                     If mPngPicture Is Nothing Then mPngPicture = mScaledData.toBitmap
 
                 Finally
@@ -67,7 +67,7 @@ Partial Public Class dlgPictureSaveFormat
             Else
 
                 'Daten in ein Bitmap umwandeln
-                mPngPicture = cbg(_BitmapData)
+                mPngPicture = ConvertBitmap(_BitmapData)
                 If mPngPicture Is Nothing Then mPngPicture = _BitmapData.toBitmap
 
             End If

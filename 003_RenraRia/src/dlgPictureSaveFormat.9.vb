@@ -40,13 +40,13 @@ Partial Public Class dlgPictureSaveFormat
             End If
             If Scale AndAlso _BitmapData.Width <> CInt(numWidth.Value) Then
                 Using tmpData As CMSBitmapData = _BitmapData.ScaledClientData(Drawing.Rectangle.Empty, New Drawing.Size(CInt(numWidth.Value), CInt(numHeight.Value)))
-                    myImage = GetBitmap(tmpData)
+                    myImage = ConvertBitmap(tmpData)
                     If myImage Is Nothing Then
                         myImage = tmpData.toBitmap
                     End If
                 End Using
             Else
-                myImage = GetBitmap(_BitmapData)
+                myImage = ConvertBitmap(_BitmapData)
                 If myImage Is Nothing Then
                     myImage = _BitmapData.toBitmap
                 End If

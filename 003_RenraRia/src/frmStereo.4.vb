@@ -91,7 +91,7 @@ Partial Public Class frmStereo
                             If _Compression = -1 Then _Compression = 97
                             ' Other source types are encoded fresh with 4:2:0 subsampling, and all
                             ' metadata is copied across.
-                            Dim JPegPic As New JPEG(bmpPicture, _Compression, SubSampling.S420, False)
+                            Dim JPegPic As New JPEG(bmpPicture, _Compression, SubSampling.Sampling_4_2_0, False)
                             Dim saveFile As New Picture(JPegPic, Type.JPEG)
                             JPegPic.ExifImport(Pic.ExifObject)
                             saveFile.IPTCObject = Pic.IPTCObject
@@ -104,7 +104,7 @@ Partial Public Class frmStereo
                     End Select
                 Else
                     If _Compression = -1 Then _Compression = 97
-                    Dim JPegPic As New JPEG(bmpPicture, _Compression, SubSampling.S420, False)
+                    Dim JPegPic As New JPEG(bmpPicture, _Compression, SubSampling.Sampling_4_2_0, False)
                     Dim saveFile As New Picture(JPegPic, Type.JPEG)
                     JPegPic.ExifImport(Pic.ExifObject)
                     saveFile.IPTCObject = Pic.IPTCObject

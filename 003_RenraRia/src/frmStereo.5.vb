@@ -65,7 +65,7 @@ Partial Public Class frmStereo
                                         Select Case _LeftImage.ImageType
                                             Case RenraRia.Picture.Type.JPG
                                                 If (btnSideBySide.Checked) Then
-                                                    leftJpeg = New JPEG(imgLeft.Image, System.Convert.ToInt32(numQuality.Value), SubSampling.RGB, False)
+                                                    leftJpeg = New JPEG(imgLeft.Image, System.Convert.ToInt32(numQuality.Value), SubSampling.Sampling_4_4_4, False)
                                                     leftJpeg.ExifImport(_LeftImage.ExifObject)
                                                     leftJpeg.IPTCData = _LeftImage.IPTCObject
                                                     leftJpeg.XMPData = _LeftImage.XMPDataEx
@@ -89,7 +89,7 @@ Partial Public Class frmStereo
                                                 leftJpeg.ClearAll3DData()
 
                                             Case Else
-                                                leftJpeg = New JPEG(imgLeft.Image, System.Convert.ToInt32(numQuality.Value), SubSampling.RGB, False)
+                                                leftJpeg = New JPEG(imgLeft.Image, System.Convert.ToInt32(numQuality.Value), SubSampling.Sampling_4_4_4, False)
                                                 leftJpeg.ExifImport(_LeftImage.ExifObject)
                                                 leftJpeg.IPTCData = _LeftImage.IPTCObject
                                                 leftJpeg.XMPData = _LeftImage.XMPDataEx
@@ -99,7 +99,7 @@ Partial Public Class frmStereo
 
                                         End Select
                                     Else
-                                        leftJpeg = New JPEG(imgLeft.Image, System.Convert.ToInt32(numQuality.Value), SubSampling.RGB, False)
+                                        leftJpeg = New JPEG(imgLeft.Image, System.Convert.ToInt32(numQuality.Value), SubSampling.Sampling_4_4_4, False)
                                         leftJpeg.ExifImport(_LeftImage.ExifObject)
                                         leftJpeg.IPTCData = _LeftImage.IPTCObject
                                         leftJpeg.XMPData = _LeftImage.XMPDataEx
@@ -113,7 +113,7 @@ Partial Public Class frmStereo
                                         Select Case _RightImage.ImageType
                                             Case RenraRia.Picture.Type.JPG
                                                 If (btnSideBySide.Checked) Then
-                                                    rightJpeg = New JPEG(imgRight.Image, System.Convert.ToInt32(numQuality.Value), SubSampling.RGB, False)
+                                                    rightJpeg = New JPEG(imgRight.Image, System.Convert.ToInt32(numQuality.Value), SubSampling.Sampling_4_4_4, False)
                                                     rightJpeg.ExifImport(_RightImage.ExifObject)
                                                     If (rightJpeg.HasExif) Then
                                                         rightJpeg.ThumbnailCreate(ThumbType.Exif, JPEG.ThumbCreate.Allways)
@@ -139,7 +139,7 @@ Partial Public Class frmStereo
                                                 End With
 
                                             Case Else
-                                                rightJpeg = New JPEG(imgRight.Image, System.Convert.ToInt32(numQuality.Value), SubSampling.RGB, False)
+                                                rightJpeg = New JPEG(imgRight.Image, System.Convert.ToInt32(numQuality.Value), SubSampling.Sampling_4_4_4, False)
                                                 rightJpeg.ExifImport(_RightImage.ExifObject)
                                                 If (rightJpeg.HasExif) Then
                                                     rightJpeg.ThumbnailCreate(ThumbType.Exif, JPEG.ThumbCreate.Allways)
@@ -147,7 +147,7 @@ Partial Public Class frmStereo
 
                                         End Select
                                     Else
-                                        rightJpeg = New JPEG(imgRight.Image, System.Convert.ToInt32(numQuality.Value), SubSampling.RGB, False)
+                                        rightJpeg = New JPEG(imgRight.Image, System.Convert.ToInt32(numQuality.Value), SubSampling.Sampling_4_4_4, False)
                                         rightJpeg.ExifImport(_RightImage.ExifObject)
                                         If (rightJpeg.HasExif) Then
                                             rightJpeg.ThumbnailCreate(ThumbType.Exif, JPEG.ThumbCreate.Allways)
@@ -275,7 +275,7 @@ Partial Public Class frmStereo
                                     If (Me.cmb3DView.SelectedIndex >= 11) Then
                                         Me.btnCrop.PerformClick()
                                     End If
-                                    Dim pic As New RenraRia.Picture.Picture(New JPEG(img3DView.Image, 97, SubSampling.RGB, False), RenraRia.Picture.Type.JPEG)
+                                    Dim pic As New RenraRia.Picture.Picture(New JPEG(img3DView.Image, 97, SubSampling.Sampling_4_4_4, False), RenraRia.Picture.Type.JPEG)
                                     If (_LeftImage IsNot Nothing) Then
                                         pic.ExifImport(_LeftImage.ExifObject)
                                         pic.IPTCObject = _LeftImage.IPTCObject

@@ -73,7 +73,7 @@ Partial Public Class dlgPictureSaveFormat
                     bmp = BitmapConverter.ConvertBitmapToSpecified(bmp, bgPixelFormat, Nothing)
                 End If
             Catch ex As Exception
-                MessageBox.Message.Show(Me, ex.Message, "Conversion failed", MessageBox.eIcon.None, MessageBox.eButton.Ok, MessageBox.eButton.None, "")
+                RenraRia.MessageBox.Message.Show(Me, ex.Message, "Conversion failed", RenraRia.MessageBox.eIcon.None, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
                 Return Nothing
             End Try
             ' GIF's return 0 res, others may return 0 res too.
@@ -96,7 +96,7 @@ Partial Public Class dlgPictureSaveFormat
                     g.DrawImageUnscaled(bg, New Drawing.Rectangle(Drawing.Point.Empty, bmp.Size))
                 End Using
             Catch ex As Exception
-                MessageBox.Message.Show(Me, ex.Message, "Conversion failed", MessageBox.eIcon.None, MessageBox.eButton.Ok, MessageBox.eButton.None, "")
+                RenraRia.MessageBox.Message.Show(Me, ex.Message, "Conversion failed", RenraRia.MessageBox.eIcon.None, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
                 bmp.Dispose()
                 Return Nothing
             End Try
@@ -194,7 +194,7 @@ Partial Public Class dlgPictureSaveFormat
                     g.DrawImageUnscaled(bg, New Drawing.Rectangle(Drawing.Point.Empty, bmp.Size))
                 End Using
             Catch ex As Exception
-                MessageBox.Message.Show(Me, ex.Message, "Conversion failed", MessageBox.eIcon.None, MessageBox.eButton.Ok, MessageBox.eButton.None, "")
+                RenraRia.MessageBox.Message.Show(Me, ex.Message, "Conversion failed", RenraRia.MessageBox.eIcon.None, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
                 bmp.Dispose()
                 Return Nothing
             End Try
@@ -214,7 +214,7 @@ Partial Public Class dlgPictureSaveFormat
             P.UseICCProfile = Not chkICCCopy.Checked
 
             If P.Is3D Then
-                P.Get3DSingleImages(bmp, bmpICC, -1, -1, Picture.Type.[Nothing], -1)
+                P.Get3DSingleImages(bmp, bmpICC, -1, -1, RenraRia.Picture.Type.[Nothing], -1)
             Else
                 bmp = P.Bitmap(P.PageMaxRes)
             End If
@@ -261,9 +261,9 @@ Partial Public Class dlgPictureSaveFormat
                 End If
             End If
 
-            bmp = Picture.Picture.HQScale(bmp, newSize, ApplyColorProfiles, Drawing.Drawing2D.InterpolationMode.HighQualityBicubic)
+            bmp = RenraRia.Picture.Picture.HQScale(bmp, newSize, ApplyColorProfiles, Drawing.Drawing2D.InterpolationMode.HighQualityBicubic)
             If (bmpICC IsNot Nothing) Then
-                bmpICC = Picture.Picture.HQScale(bmpICC, newSize, ApplyColorProfiles, Drawing.Drawing2D.InterpolationMode.HighQualityBicubic)
+                bmpICC = RenraRia.Picture.Picture.HQScale(bmpICC, newSize, ApplyColorProfiles, Drawing.Drawing2D.InterpolationMode.HighQualityBicubic)
             End If
 
             If (Not bitmapBitDepthChanged) Then
@@ -281,7 +281,7 @@ Partial Public Class dlgPictureSaveFormat
             End If
             Return True
         Catch ex As Exception
-            MessageBox.Message.Show(ex.Message, "Error saving " & _FileName, MessageBox.eIcon.[Error], MessageBox.eButton.Ok, MessageBox.eButton.None, "")
+            RenraRia.MessageBox.Message.Show(ex.Message, "Error saving " & _FileName, RenraRia.MessageBox.eIcon.[Error], RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
             Return False
         End Try
     End Function
@@ -292,7 +292,7 @@ Partial Public Class dlgPictureSaveFormat
             P.UseICCProfile = Not chkICCCopy.Checked
 
             If P.Is3D Then
-                P.Get3DSingleImages(bmp, bmpICC, -1, -1, Picture.Type.[Nothing], -1)
+                P.Get3DSingleImages(bmp, bmpICC, -1, -1, RenraRia.Picture.Type.[Nothing], -1)
             Else
                 bmp = P.BitmapSource(P.PageMaxRes)
             End If
@@ -308,7 +308,7 @@ Partial Public Class dlgPictureSaveFormat
 
             Dim outPixelFormat As Drawing.Imaging.PixelFormat = PixelFormat
             If (newSize = New Drawing.Size(bmp.PixelWidth, bmp.PixelHeight)) Then
-                If (outPixelFormat = GetPixelFormat(bmp.Format)) Then
+                If (outPixelFormat = translateMediaPixelFormat(bmp.Format)) Then
                     Return True
                 End If
 
@@ -325,9 +325,9 @@ Partial Public Class dlgPictureSaveFormat
             End If
 
             Dim bitmapBitDepthChanged As Boolean = False
-            If IsPaletteIndexed(GetPixelFormat(bmp.Format)) Then
+            If IsPaletteIndexed(translateMediaPixelFormat(bmp.Format)) Then
                 bitmapBitDepthChanged = True
-                If outPixelFormat <> Drawing.Imaging.PixelFormat.Undefined AndAlso outPixelFormat <> GetPixelFormat(bmp.Format) Then
+                If outPixelFormat <> Drawing.Imaging.PixelFormat.Undefined AndAlso outPixelFormat <> translateMediaPixelFormat(bmp.Format) Then
                     Dim newBmp As BitmapSource = ConvertBitmap(bmp, True)
                     If (newBmp IsNot Nothing) Then
                         bmp = newBmp
@@ -368,7 +368,7 @@ Partial Public Class dlgPictureSaveFormat
 
             If (Not bitmapBitDepthChanged) Then
                 ' Only if we've not already been changed, and no resize previously.
-                If outPixelFormat <> Drawing.Imaging.PixelFormat.Undefined AndAlso outPixelFormat <> GetPixelFormat(bmp.Format) Then
+                If outPixelFormat <> Drawing.Imaging.PixelFormat.Undefined AndAlso outPixelFormat <> translateMediaPixelFormat(bmp.Format) Then
                     Dim newBmp As BitmapSource = ConvertBitmap(bmp, True)
                     If (newBmp IsNot Nothing) Then
                         bmp = newBmp
@@ -381,7 +381,7 @@ Partial Public Class dlgPictureSaveFormat
             End If
             Return True
         Catch ex As Exception
-            MessageBox.Message.Show(ex.Message, "Error saving " & _FileName, MessageBox.eIcon.[Error], MessageBox.eButton.Ok, MessageBox.eButton.None, "")
+            RenraRia.MessageBox.Message.Show(ex.Message, "Error saving " & _FileName, RenraRia.MessageBox.eIcon.[Error], RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
             Return False
         End Try
     End Function

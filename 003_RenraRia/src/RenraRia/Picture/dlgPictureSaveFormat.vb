@@ -139,7 +139,7 @@ Imports misc = RenraRia.Misc
                         End If
                     End Using
                 Else
-                    myBitmap = BitmapDataToBitmap(Me._BitmapData)
+                    myBitmap = ConvertBitmap(Me._BitmapData)
                 End If
                 If myBitmap Is Nothing Then
                     If Scale AndAlso myWidth <> CInt(Me.numWidth.Value) Then
@@ -177,7 +177,7 @@ Imports misc = RenraRia.Misc
             End If
 
             Select Case JPEG.JPEGCodec
-                Case JPEG.eJPEGCodec._Default
+                Case JPEG.eJPEGCodec.DotNet
 
                     Select Case Me.cmbJPEGSubSampling.SelectedIndex
                         Case 1
