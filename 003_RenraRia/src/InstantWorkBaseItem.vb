@@ -34,7 +34,7 @@ Public Class InstantWorkBaseItem
     ''' <summary>
     ''' Size and DPI apply until an image is assigned; Image then replaces them.
     ''' </summary>
-    Public Sub New(ByVal Size As Size, Optional ByVal DPIX As Double = 96, Optional ByVal DPIY As Double = 96)
+    Public Sub New(Optional ByVal Size As Size = Nothing, Optional ByVal DPIX As Double = 96, Optional ByVal DPIY As Double = 96)
         MyBase.New()
         _ImageSize = Size
         _DPIX = DPIX

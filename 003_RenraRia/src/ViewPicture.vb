@@ -105,7 +105,7 @@ Partial Public Class ViewPicture
     Private Const _FontSizeKey As String = "WorkFontSize"
     Private Const _FontKey As String = "WorkFont"
     ' Namen der Figuren: MWG-Regionen beginnen mit _MWGMarkerPrefix (so auch in ImageView_FigureReady).
-    Private Const _MWGMarkerPrefix As String = "NŕɆ"
+    Friend Const _MWGMarkerPrefix As String = "NŕɆ"
     Private Const _InternalName As String = _MWGMarkerPrefix & "1"
     Private Const TAG_NAME_MARKER As String = "Marker"
     Private Const WdSz As String = "AF"

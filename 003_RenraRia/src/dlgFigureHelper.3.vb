@@ -308,8 +308,8 @@ Partial Public Class dlgFigureHelper
 
                     If _InitLoad = True Then Exit Select
                     Do
-                        ret = InputBox(_Resources(ResourceIndex.informUserDefinedFormatWidthMsg),
-                                       _Resources(ResourceIndex.informUserDefinedFormatTitle), ret)
+                        ret = InputBox(_Resources(ResourceIndex.InputLongSide),
+                                       _Resources(ResourceIndex.InputLongSideTitle), ret)
                         If String.IsNullOrEmpty(ret) = True Then
                             If _LastFormatIndex = 13 Then
                                 .SelectedIndex = 3
@@ -326,14 +326,14 @@ Partial Public Class dlgFigureHelper
 
                             End Try
                         Else
-                            RenraRia.MessageBox.Message.Show(Me, _Resources(ResourceIndex.informInvalidDataMsg),
-                                                    _Resources(ResourceIndex.informUserDefinedFormatTitle), RenraRia.MessageBox.eIcon.Information,
+                            RenraRia.MessageBox.Message.Show(Me, _Resources(ResourceIndex.IncorrectInput),
+                                                    _Resources(ResourceIndex.InputLongSideTitle), RenraRia.MessageBox.eIcon.Information,
                                                     RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
                         End If
                     Loop   'Loop until input is numeric
                     Do
-                        ret = InputBox(_Resources(ResourceIndex.informUserDefinedFormatHeightMsg),
-                                       _Resources(ResourceIndex.informUserDefinedFormatHeightTitle), ret)
+                        ret = InputBox(_Resources(ResourceIndex.InputShortSide),
+                                       _Resources(ResourceIndex.InputShortSideTitle), ret)
                         If String.IsNullOrEmpty(ret) = True Then
                             If _LastFormatIndex = 13 Then
                                 .SelectedIndex = 3
@@ -350,8 +350,8 @@ Partial Public Class dlgFigureHelper
 
                             End Try
                         Else
-                            RenraRia.MessageBox.Message.Show(Me, _Resources(ResourceIndex.informInvalidDataMsg),
-                                                        _Resources(ResourceIndex.informUserDefinedFormatHeightTitle), RenraRia.MessageBox.eIcon.Information,
+                            RenraRia.MessageBox.Message.Show(Me, _Resources(ResourceIndex.IncorrectInput),
+                                                        _Resources(ResourceIndex.InputShortSideTitle), RenraRia.MessageBox.eIcon.Information,
                                                         RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
                         End If
                     Loop   'Loop until input is numeric

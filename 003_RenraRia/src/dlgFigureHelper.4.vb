@@ -19,6 +19,46 @@ Partial Public Class dlgFigureHelper
         IncorrectInput
     End Enum
 
+    ''' <summary>
+    ''' Namen der Figuren, die der Assistent auf der Seite anlegt.
+    ''' </summary>
+    Public Enum FigureType
+        Empty
+        Explicit
+        SimpleText
+        DefaultImage
+        Passepartout
+        Background
+        [Date]
+        Copyright
+        UserText
+        MonospaceFont
+    End Enum
+
+    ''' <summary>
+    ''' Auflösung der Seite in Punkten je Zoll; die Maße der Vorlage werden in Bildpunkte der Seite umgerechnet.
+    ''' </summary>
+    Private Function PageDPI() As Double
+        If _BaseFigure IsNot Nothing AndAlso _BaseFigure.HorizontalResolution > 0 Then Return _BaseFigure.HorizontalResolution
+        Return 300.0
+    End Function
+    ''' <summary>Zoll in Bildpunkte der Seite.</summary>
+    Private Function Inch2Mm(ByVal Value As Double) As Integer
+        Return CInt(Value * PageDPI())
+    End Function
+    ''' <summary>Millimeter in Bildpunkte der Seite.</summary>
+    Private Function Px2Mm(ByVal Value As Double) As Integer
+        Return CInt(Value / 25.4 * PageDPI())
+    End Function
+    ''' <summary>Eingabe in Millimeter in Bildpunkte der Seite.</summary>
+    Private Function pt2mm(ByVal Value As Double) As Integer
+        Return Px2Mm(Value)
+    End Function
+    ''' <summary>Eingabe in Zentimeter in Bildpunkte der Seite.</summary>
+    Private Function pt2cm(ByVal Value As Double) As Integer
+        Return Px2Mm(Value * 10.0)
+    End Function
+
     Public Function CreateFigures() As List(Of FigureItem)
         Dim figuresPlcmt As List(Of FigureItem) = New List(Of FigureItem)
 

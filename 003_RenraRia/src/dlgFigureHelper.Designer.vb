@@ -10,10 +10,10 @@ Partial Class dlgFigureHelper
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(dlgFigureHelper))
         Me.tlpMaster = New System.Windows.Forms.TableLayoutPanel
         Me.tlpButtons = New System.Windows.Forms.TableLayoutPanel
-        Me.OK_Button = New RenraRia.Dialog.Routinen.Graphics.ColorButton
-        Me.Cancel_Button = New RenraRia.Dialog.Routinen.Graphics.ColorButton
-        Me.tabControl = New RenraRia.Dialog.Routinen.Graphics.AlleTro
-        Me.tabPicture = New RenraRia.Dialog.Routinen.Graphics.WPTabPage
+        Me.OK_Button = New ColorButton
+        Me.Cancel_Button = New ColorButton
+        Me.tabControl = New AlleTro
+        Me.tabPicture = New WPTabPage
         Me.labFontColor = New System.Windows.Forms.TableLayoutPanel
         Me.labCount = New System.Windows.Forms.Label
         Me.radOrienationPortrait = New System.Windows.Forms.RadioButton
@@ -38,25 +38,25 @@ Partial Class dlgFigureHelper
         Me.labCopyrightFontSize = New System.Windows.Forms.Label
         Me.numCopyrightFontSize = New System.Windows.Forms.NumericUpDown
         Me.labDateTimeFont = New System.Windows.Forms.Label
-        Me.cmbDateFont = New RenraRia.Dialog.Routinen.Graphics.WPComboBox
+        Me.cmbDateFont = New WPComboBox
         Me.labCopyrightFont = New System.Windows.Forms.Label
-        Me.cmbCopyrightFont = New RenraRia.Dialog.Routinen.Graphics.WPComboBox
+        Me.cmbCopyrightFont = New WPComboBox
         Me.labDateColor = New System.Windows.Forms.Label
-        Me.cmbDateColor = New RenraRia.Dialog.Routinen.Graphics.WPColorComboBox
+        Me.cmbDateColor = New WPColorComboBox
         Me.labCopyrightColor = New System.Windows.Forms.Label
-        Me.cmbCopyrightColor = New RenraRia.Dialog.Routinen.Graphics.WPColorComboBox
+        Me.cmbCopyrightColor = New WPColorComboBox
         Me.labFormat = New System.Windows.Forms.Label
         Me.chkPrintByEmptyElement = New System.Windows.Forms.CheckBox
-        Me.tabFrame = New RenraRia.Dialog.Routinen.Graphics.WPTabPage
+        Me.tabFrame = New WPTabPage
         Me.tlpFrame = New System.Windows.Forms.TableLayoutPanel
         Me.labColor = New System.Windows.Forms.Label
-        Me.cmbFrameColor = New RenraRia.Dialog.Routinen.Graphics.WPColorComboBox
+        Me.cmbFrameColor = New WPColorComboBox
         Me.labFrameType = New System.Windows.Forms.Label
         Me.cmbFrameType = New System.Windows.Forms.ComboBox
         Me.labFrameWidth = New System.Windows.Forms.Label
         Me.numFrameWidth = New System.Windows.Forms.NumericUpDown
         Me.labPassepartoutcolor = New System.Windows.Forms.Label
-        Me.cmbPassepartoutColor = New RenraRia.Dialog.Routinen.Graphics.WPColorComboBox
+        Me.cmbPassepartoutColor = New WPColorComboBox
         Me.labPassepartoutWidth = New System.Windows.Forms.Label
         Me.numPassepartoutWidth = New System.Windows.Forms.NumericUpDown
         Me.labFrameSubType = New System.Windows.Forms.Label
@@ -120,7 +120,7 @@ Partial Class dlgFigureHelper
         Me.OK_Button.Name = "OK_Button"
         Me.OK_Button.PressedColor = System.Drawing.Color.FromArgb(CType(CType(152, Byte), Integer), CType(CType(209, Byte), Integer), CType(CType(239, Byte), Integer))
         Me.HelpProvider.SetShowHelp(Me.OK_Button, CType(resources.GetObject("OK_Button.ShowHelp"), Boolean))
-        Me.OK_Button.Text3D = RenraRia.Dialog.Routinen.Graphics.ColorButton.Text3DDirection.UpperLeft
+        Me.OK_Button.Text3D = ColorButton.Text3DDirection.UpperLeft
         Me.ToolTip.SetToolTip(Me.OK_Button, resources.GetString("OK_Button.ToolTip"))
         Me.OK_Button.UserOffset = New System.Drawing.Size(0, 0)
         Me.OK_Button.UserResize = New System.Drawing.Size(0, 0)
@@ -139,7 +139,7 @@ Partial Class dlgFigureHelper
         Me.Cancel_Button.Name = "Cancel_Button"
         Me.Cancel_Button.PressedColor = System.Drawing.Color.FromArgb(CType(CType(152, Byte), Integer), CType(CType(209, Byte), Integer), CType(CType(239, Byte), Integer))
         Me.HelpProvider.SetShowHelp(Me.Cancel_Button, CType(resources.GetObject("Cancel_Button.ShowHelp"), Boolean))
-        Me.Cancel_Button.Text3D = RenraRia.Dialog.Routinen.Graphics.ColorButton.Text3DDirection.UpperLeft
+        Me.Cancel_Button.Text3D = ColorButton.Text3DDirection.UpperLeft
         Me.ToolTip.SetToolTip(Me.Cancel_Button, resources.GetString("Cancel_Button.ToolTip"))
         Me.Cancel_Button.UserOffset = New System.Drawing.Size(0, 0)
         Me.Cancel_Button.UserResize = New System.Drawing.Size(0, 0)

@@ -10,6 +10,8 @@ Public Class dlgMWGRegion
     Private _ViewPicture As ViewPicture
     Private WithEvents _AutoComplete As AutoComplete
     Private _AutoCompleteDelimiter As String = System.String.Empty
+    ' Namen der MWG-Figuren der Ansicht beginnen so.
+    Private Const ITEM_IDENT As String = ViewPicture._MWGMarkerPrefix
 
 #End Region
 
@@ -194,7 +196,7 @@ Public Class dlgMWGRegion
     Protected Overrides Sub OnDeactivate(e As EventArgs)
         If Me.tlpMWG IsNot Nothing Then
             'Focus aktueller Control letzten Entwurf
-            For Each ct As Control In Me.tlpMWG.Controls
+            For Each ct As System.Windows.Forms.Control In Me.tlpMWG.Controls
                 If TypeOf ct Is WPTextBox Then If ct.Focused Then CType(ct, WPTextBox).LeaveAction()
             Next
             'Geänderte Daten

@@ -22,7 +22,7 @@ Partial Public Class frmWorkImage
             End If
             _LoadThread = Nothing
 
-            _Dirty = False : _DirtyZuruecksetzen()
+            _Dirty = False : Dirty = False
             _Picture = value
             tsbSaveAs.Enabled = True
             _WaitCursor.On()
@@ -59,7 +59,7 @@ Partial Public Class frmWorkImage
                 _WorkImage = _SourceBitmap.ClientData(Rectangle.Empty)
                 _ViewImage = _WorkImage.Clone()
                 If Thread Then
-                    LoadBmp(_ViewImage)
+                    applyColorProfile(_ViewImage)
                 End If
             Finally
                 _WaitCursor.Off()
@@ -67,7 +67,7 @@ Partial Public Class frmWorkImage
 
             If imgHistogramm.Enabled Then
                 Using Clp = _HistogrammImageSrc.Clone()
-                    LoadBmp(Clp) 'Color Profile
+                    applyColorProfile(Clp) 'Color Profile
                     Select Case Clp.BitsPerPixel
                         Case 48
                             Clp.ConvertToPixelFormat(RenraRia.Picture.ColorProfile.CMS.CMSEnum.LCMSPixelFormat.BGR_8)
@@ -115,7 +115,7 @@ Partial Public Class frmWorkImage
         _SourcePixelFormat = _SourceBitmap.PixelFormat
         _ViewImage = _WorkImage.Clone()
 
-        LoadBmp(_ViewImage)
+        applyColorProfile(_ViewImage)
 
         Image.BeginUpdate()
         _WorkFigure.Dimensions = New SizeF(_SourceBitmap.Width, _SourceBitmap.Height)
@@ -127,7 +127,7 @@ Partial Public Class frmWorkImage
 
         If imgHistogramm.Enabled Then
             Using Clp = _HistogrammImageSrc.Clone
-                LoadBmp(Clp) 'Color Profile
+                applyColorProfile(Clp) 'Color Profile
                 Select Case Clp.BitsPerPixel
                     Case 48
                         Clp.ConvertToPixelFormat(RenraRia.Picture.ColorProfile.CMS.CMSEnum.LCMSPixelFormat.BGR_8)
@@ -226,7 +226,7 @@ Partial Public Class frmWorkImage
             Return _SourceImage
         End Get
         Set(ByVal value As Bitmap)
-            _Dirty = False : _DirtyZuruecksetzen()
+            _Dirty = False : Dirty = False
             tsbSaveAs.Enabled = True
             _SourceImage = value
             _SourceBitmap = New RenraRia.Picture.ColorProfile.CMS.CMSBitmapData(value)
@@ -238,7 +238,7 @@ Partial Public Class frmWorkImage
 
             _WorkImage = _SourceBitmap.ClientData(Rectangle.Empty)
             _ViewImage = _WorkImage.Clone()
-            LoadBmp(_ViewImage)
+            applyColorProfile(_ViewImage)
 
             Image.BeginUpdate()
             _WorkFigure.Dimensions = New SizeF(value.Width, value.Height)
@@ -259,7 +259,7 @@ Partial Public Class frmWorkImage
             Return _SourceBitmapSource
         End Get
         Set(ByVal value As System.Windows.Media.Imaging.BitmapSource)
-            _Dirty = False : _DirtyZuruecksetzen()
+            _Dirty = False : Dirty = False
             tsbSaveAs.Enabled = True
             _SourceBitmapSource = value
             _SourceBitmap = New RenraRia.Picture.ColorProfile.CMS.CMSBitmapData(value)
@@ -271,7 +271,7 @@ Partial Public Class frmWorkImage
 
             _WorkImage = _SourceBitmap.ClientData(Rectangle.Empty)
             _ViewImage = _WorkImage.Clone()
-            LoadBmp(_ViewImage)
+            applyColorProfile(_ViewImage)
 
             Image.BeginUpdate()
             _WorkFigure.Dimensions = New SizeF(value.PixelWidth, value.PixelHeight)
@@ -293,7 +293,7 @@ Partial Public Class frmWorkImage
     Public ReadOnly Property DestImage As Bitmap
         Get
             Dim a As RenraRia.Picture.ColorProfile.CMS.CMSBitmapData = _SourceBitmap.Clone
-            LoadBmp(a) 'Color Profile
+            applyColorProfile(a) 'Color Profile
             If a.PixelFormat <> _SourcePixelFormat Then a.ConvertToPixelFormat(_SourcePixelFormat)
             Try
                 Return a.toBitmap
@@ -401,6 +401,75 @@ Partial Public Class frmWorkImage
 
 
 #End Region
+
+''' <summary>
+    ''' Baut das Arbeitsbild neu aus dem Quellbild: die angehakten Schritte der Arbeitsliste werden der
+    ''' Reihe nach angewandt (Farbe, Ausschnitt, Filter); Index/NewValue ist die Änderung, die gerade
+    ''' an einem Haken geschieht (Index -1: keine).
+    ''' </summary>
+    Private Sub RebuildWork(ByVal Index As Integer, ByVal NewValue As CheckState)
+        If _SourceBitmap Is Nothing Then Exit Sub
+        Dim Work As RenraRia.Picture.ColorProfile.CMS.CMSBitmapData = _SourceBitmap.ClientData(Rectangle.Empty)
+        For i As Integer = 0 To lstWork.Items.Count - 1
+            Dim Active As Boolean = If(i = Index, NewValue = CheckState.Checked, lstWork.GetItemChecked(i))
+            If Not Active Then Continue For
+            Dim Item As WorkListBoxItem = CType(lstWork.Items(i), WorkListBoxItem)
+            Select Case Item.Action
+                Case WorkType.ColorAdjustment : _AdjustBitmap(Work, Item.Parameter)
+                Case WorkType.Crop : _CropIt(Work, Item.Parameter)
+                Case WorkType.FilterMatrix : FilterBild(Work, Item.Parameter)
+            End Select
+        Next
+        If _WorkImage IsNot Nothing Then _WorkImage.Dispose()
+        _WorkImage = Work
+        If _ViewImage IsNot Nothing Then _ViewImage.Dispose()
+        _ViewImage = _WorkImage.Clone()
+        applyColorProfile(_ViewImage)
+        Image.BeginUpdate()
+        _WorkFigure.Dimensions = New SizeF(_WorkImage.Width, _WorkImage.Height)
+        _WorkFigure.Image = _ViewImage.toBitmap()
+        _WorkFigure.CropImage = Nothing
+        Image.ValidateBounds()
+        Image.EndUpdate(True)
+        Image.Invalidate()
+        _DirtyBeenden()
+    End Sub
+
+    ''' <summary>
+    ''' Nach einem Filter: das Bild gilt als geändert.
+    ''' </summary>
+    Private Sub RebuildImage()
+        _DirtyBeenden()
+    End Sub
+
+    ''' <summary>
+    ''' Wendet das eingebettete Farbprofil des Bildes auf die Anzeige an (ohne Profil bleibt sie, wie sie ist).
+    ''' </summary>
+    Private Sub applyColorProfile(ByVal Bm As RenraRia.Picture.ColorProfile.CMS.CMSBitmapData)
+        If Bm Is Nothing OrElse _Picture Is Nothing OrElse Not _Picture.HasICC() Then Exit Sub
+        Try
+            RenraRia.Picture.ColorProfile.CMS.ApplyICCProfile(Bm, _Picture.ICCObject)
+        Catch ex As Exception
+            AppFunctions.ProtokollAppendText(ex.Message)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Schaltflächen nach dem Stand des Dialogs.
+    ''' </summary>
+    Private Sub UpdateControlStates()
+        tsbSaveAs.Enabled = _Picture IsNot Nothing
+        btnDeleteWorkList.Enabled = lstWork.Items.Count > 0
+    End Sub
+
+    ''' <summary>
+    ''' Texte außerhalb der Sprachdateien: ohne Übersetzungstabelle bleibt der Text, wie er ist.
+    ''' </summary>
+    Private NotInheritable Class Internationalization
+        Public Shared Function Translate(ByVal Text As String) As String
+            Return Text
+        End Function
+    End Class
 
 #Region "component Visuell"
 

@@ -49,12 +49,12 @@ Partial Public Class frmWorkImage
             cBmpData.Stride = clonedBild.Stride
 
             ' 4. now call the PictureBox image-filter
-            Dim FilterMatrix As MatrixFilters.FilterMatrix
+            Dim FilterMatrix As c.g.j.gl.FilterMatrix
             Dim FilterMatrixOffset() As Integer
 
             Try
-                Dim y As Tuple(Of MatrixFilters.FilterMatrix, Integer())
-                y = MatrixFilters.FilterMatrizen(DirectCast(System.Enum.Parse(GetType(MatrixFilters.FilterMatrixType), MatrixType), MatrixFilters.FilterMatrixType))
+                Dim y As Tuple(Of c.g.j.gl.FilterMatrix, Integer())
+                y = c.g.j.gl.FilterMatrizen(DirectCast(System.Enum.Parse(GetType(c.g.j.gl.FilterMatrixType), MatrixType), c.g.j.gl.FilterMatrixType))
                 FilterMatrix = y.Item1
                 FilterMatrixOffset = y.Item2
             Catch ex As Exception
@@ -64,7 +64,7 @@ Partial Public Class frmWorkImage
 
             ' now filter-gods do the work... has to be done within un/locking
             Try
-                MatrixFilters.MatrixFilter(BmpData, cBmpData, FilterMatrixOffset, FilterMatrix)
+                c.g.j.gl.MatrixFilter(BmpData, cBmpData, FilterMatrixOffset, FilterMatrix)
             Catch ex As Exception
                 AppFunctions.ProtokollAppendText(Internationalization.Translate("Matrix konnte nicht angewendet werden: ") & MatrixType & Internationalization.Translate("#įȡ") & ex.Message)
             End Try
@@ -336,10 +336,10 @@ Partial Public Class frmWorkImage
             End Using
         End If
 
-        BildAnpassen()
+        _DirtyBeenden()
     End Sub
     Private Sub RebuildHelligkeit(B As CMSBitmapData)
-        If Not ColorAdjustmentChanged() Then Exit Sub
+        If Not Color_Favorite_Value_IsChanged() Then Exit Sub
 
         ' Temperatur anpassen
         If numSrcGamma.Value <> numDestGamma.Value Then AdjustGamma(B, CInt(numSrcTemperature.Value), CDbl(numSrcGamma.Value), CDbl(numDestGamma.Value), False, 0, False)
@@ -358,7 +358,7 @@ Partial Public Class frmWorkImage
 
             ' Erst mal die Farbe anpassen, wenn sie nicht schon stimmt:
             RebuildHelligkeit(_WorkImage)
-            If ColorAdjustmentChanged() Then AddWorkItem(WorkType.ColorAdjustment, ColorAdjustmentParameter())
+            If Color_Favorite_Value_IsChanged() Then _WorkListBoxAppend(WorkType.ColorAdjustment, Color_Favorite_Value_Get())
 
             Dim clonedImage As CMSBitmapData = _WorkImage.Clone()
             Dim BmpData As New ValteVel.BMPData
@@ -380,19 +380,19 @@ Partial Public Class frmWorkImage
                 cBmpData.ImageBuffer = clonedImage.Scan0
                 cBmpData.Stride = clonedImage.Stride
 
-                AddWorkItem(WorkType.FilterMatrix, CType(.Tag, MatrixFilters.FilterMatrixType).ToString())
+                _WorkListBoxAppend(WorkType.FilterMatrix, CType(.Tag, c.g.j.gl.FilterMatrixType).ToString())
 
                 ' 4. now call the PictureBox image-filter
-                Dim FilterMatrix As MatrixFilters.FilterMatrix
+                Dim FilterMatrix As c.g.j.gl.FilterMatrix
                 Dim FilterMatrixOffset() As Integer
 
-                With MatrixFilters.FilterMatrizen(CType(.Tag, MatrixFilters.FilterMatrixType))
+                With c.g.j.gl.FilterMatrizen(CType(.Tag, c.g.j.gl.FilterMatrixType))
                     FilterMatrix = .Item1
                     FilterMatrixOffset = .Item2
                 End With
 
                 ' now filter-gods do the work... has to be done within un/locking
-                MatrixFilters.MatrixFilter(BmpData, cBmpData, FilterMatrixOffset, FilterMatrix)
+                c.g.j.gl.MatrixFilter(BmpData, cBmpData, FilterMatrixOffset, FilterMatrix)
             Finally
                 ' unlock
                 _WorkImage.Unlock(cBmpDataLock)
@@ -454,8 +454,8 @@ Partial Public Class frmWorkImage
     End Sub
     Private Sub tsbFilter_DropDownOpening(sender As Object, e As EventArgs) Handles tsbFilter.DropDownOpening
         tsbFilter.DropDownItems.Clear()
-        Dim Names() As String = [Enum].GetNames(GetType(MatrixFilters.FilterMatrixType))
-        Dim Values() As MatrixFilters.FilterMatrixType = CType([Enum].GetValues(GetType(MatrixFilters.FilterMatrixType)), MatrixFilters.FilterMatrixType())
+        Dim Names() As String = [Enum].GetNames(GetType(c.g.j.gl.FilterMatrixType))
+        Dim Values() As c.g.j.gl.FilterMatrixType = CType([Enum].GetValues(GetType(c.g.j.gl.FilterMatrixType)), c.g.j.gl.FilterMatrixType())
 
         For I As Integer = 0 To Names.Length - 1
             With tsbFilter.DropDownItems.Add(ConvertCamlCase(Names(I)))

@@ -29,7 +29,7 @@ Partial Public Class frmWorkImage
     Private Sub grpHistogramm_AfterExpand(sender As Object, e As EventArgs) Handles grpHistogramm.AfterExpand
         Try
             Using bmp As ColorProfile.CMS.CMSBitmapData = _HistogrammImageSrc.Clone
-                Me.Graphic_Transformations_StandardMenuImage(bmp)
+                Me.applyColorProfile(bmp)
 
                 Select Case bmp.BitsPerPixel
                     Case 48
@@ -402,7 +402,7 @@ Partial Public Class frmWorkImage
                                 End Select
 
                                 Try
-                                    If Not save(.FileName, _Picture, fpath) Then
+                                    If Not SavePicture(.FileName, _Picture, fpath) Then
                                         Return
                                     End If
                                 Finally

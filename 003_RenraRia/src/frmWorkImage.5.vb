@@ -24,9 +24,9 @@ Partial Public Class frmWorkImage
                  StringCrypt.Decode("*œɒ͌"), StringCrypt.Decode("+œɆ̀ё"), StringCrypt.Decode("*ŉɚ͓"), StringCrypt.Decode("*ŋɆ͑"),
                  StringCrypt.Decode("*ŔɆ͑"), StringCrypt.Decode("*œɁ͙")
                 Using TempBmp As RenraRia.Picture.ColorProfile.CMS.CMSBitmapData = _WorkImage.Clone
-                    If HasColorAdjustment() Then     'must be here after converting to CMYK - luminosity may not be 8 bit
-                        ApplyColorAdjustment(TempBmp)
-                        _addWorkListFigure(frmWorkImage.WorkType.ColorAdjustment, GetColorAdjustmentParameter())
+                    If Color_Favorite_Value_IsChanged() Then     'must be here after converting to CMYK - luminosity may not be 8 bit
+                        RebuildHelligkeit(TempBmp)
+                        _WorkListBoxAppend(frmWorkImage.WorkType.ColorAdjustment, Color_Favorite_Value_Get())
                     End If
                     'must be here to apply ImageTool actions
                     If TempBmp.PixelFormat <> _SourcePixelFormat Then TempBmp.ConvertToPixelFormat(_SourcePixelFormat)
@@ -213,7 +213,7 @@ Partial Public Class frmWorkImage
         If _WorkImage Is Nothing Then Exit Sub
         If _ViewImage IsNot Nothing Then _ViewImage.Dispose()
         _ViewImage = _WorkImage.ScaledClientDataEx(SourceRect, ViewRect.Size, RenraRia.Picture.ColorProfile.CMS.CMSBitmapData.ScaleType.Bicubic)
-        ApplyColorAdjustment(_ViewImage)
+        RebuildHelligkeit(_ViewImage)
         Dim oldBitmap As Bitmap = CType(Image.Image, Bitmap)
         _WorkFigure.CropImage = _ViewImage.toBitmap()
         If oldBitmap IsNot Nothing Then oldBitmap.Dispose()
@@ -280,7 +280,7 @@ Partial Public Class frmWorkImage
         End If
         rel = Image.BaseFigure.Dimensions
         Select Case Image.ActionType
-            Case WPImage.eFigureAction.eFigureResize
+            Case WPImage.MouseActionType.FrameResize
                 If _Figure.Dimensions.Width > rel.Width - rect.X Then
                     _Figure.Dimensions = New Drawing.SizeF(rel.Width - rect.X, _Figure.Dimensions.Height)
                     bMod = True
@@ -293,7 +293,7 @@ Partial Public Class frmWorkImage
                     _Figure.Dimensions = New Drawing.SizeF(rel.Width - rect.X, _Figure.Dimensions.Height)
                     bMod = True
                 End If
-            Case WPImage.eFigureAction.eFigureMove
+            Case WPImage.MouseActionType.Move
                 If Image.Cursor = Cursors.Default Then Exit Select
                 If Image.Cursor = Cursors.SizeAll Then
                     ori = _Figure.Origin

@@ -44,7 +44,7 @@ Partial Public Class frmWorkImage
 		If v.Count > 0 Then
 			Dim f = v(0)
 			Dim s = f.ActionBounds
-			cpe(WorkType.Crop, ")" & s.X & "-" & s.Y & "+ġ" & s.Width & "y" & s.Height)
+			_WorkListBoxAppend(WorkType.Crop, ")" & s.X & "-" & s.Y & "+ġ" & s.Width & "y" & s.Height)
 			' Rectangle.Truncate drops the fractional part of the float bounds, so a frame at
 			' 10.7,20.9 with size 100.6x50.2 crops 10,20,100,50. The clip must be taken before the
 			' old work image is disposed below.

@@ -238,3 +238,15 @@ Partial Public Class frmWorkImage
 #End Region 'RectangleFigure mit Seitenverhältnis
 
 End Class 'frmWorkImage
+
+Namespace RenraRia.Localization
+    ''' <summary>
+    ''' Teile der Statuszeile des Bearbeitungsfensters.
+    ''' </summary>
+    Friend Module Language
+        Public Const str_Aufloesung As String = " x "
+        Public Const str_Pixel As String = " Pixel, "
+        Public Const str_Farbtiefe As String = " Bit"
+        Public Const str_Geaendert As String = "geändert"
+    End Module
+End Namespace

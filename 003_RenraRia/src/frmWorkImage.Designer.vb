@@ -364,7 +364,9 @@ Partial Class frmWorkImage
         Me.tlpGroup.Controls.Add(Me.grpHistogramm, 0, 0)
         Me.tlpGroup.DoInit = False
         Me.tlpGroup.Location = New System.Drawing.Point(394, 60)
+#If False Then ' TableLayoutPanel4Groups.Name is read-only
         Me.tlpGroup.Name = "tlpGroup"
+#End If
         Me.tlpGroup.RowCount = 4
         Me.tlpGroup.RowStyles.Add(New System.Windows.Forms.RowStyle())
         Me.tlpGroup.RowStyles.Add(New System.Windows.Forms.RowStyle())

@@ -24,10 +24,10 @@ Partial Public Class frmWorkImage
             If disposing AndAlso components IsNot Nothing Then
                 components.Dispose()
             End If
-            ' DisposeWorkData runs on both the Dispose and the finalizer paths. It has to cope
+            ' ReleaseSourceBitmap runs on both the Dispose and the finalizer paths. It has to cope
             ' with disposing being False, when other managed objects may already be finalized and
             ' must not be touched.
-            DisposeWorkData(disposing)
+            ReleaseSourceBitmap(disposing)
         Finally
             ' This sits in Finally so the base form still releases its handle when disposing the
             ' components or the work data throws.
