@@ -56,7 +56,7 @@ Partial Public Class frmStereo
 
     Private Function GetCultureData(CultureName As String, ByRef Names As String(), ByRef Values As String()) As Boolean Implements RenraRia.Localization.ILocalizationResource.GetCultureData
 
-        Names = [Enum].GetNames(GetType(eResource))
+        Names = [Enum].GetNames(GetType(LocalText))
         If _Resources IsNot Nothing Then
             Values = CType(_Resources.Clone, String())
         Else
@@ -68,11 +68,11 @@ Partial Public Class frmStereo
 
     Private Function SetCultureData(CultureName As String, Names As String(), Values As String()) As Boolean Implements RenraRia.Localization.ILocalizationResource.SetCultureData
 
-        Dim AllNames As String() = [Enum].GetNames(GetType(eResource))
+        Dim AllNames As String() = [Enum].GetNames(GetType(LocalText))
         Dim Resources As String() = GetLocalResources(CultureName, Nothing)
         For i As Integer = 0 To Names.GetUpperBound(0)
-            Dim Key As eResource
-            If [Enum].TryParse(Of eResource)(Names(i), Key) Then
+            Dim Key As LocalText
+            If [Enum].TryParse(Of LocalText)(Names(i), Key) Then
                 Resources(Key) = Values(i)
             End If
         Next
@@ -87,7 +87,7 @@ Partial Public Class frmStereo
         If _LocalizationBase IsNot Nothing Then
             Dim Section As INI.Section = _LocalizationBase.LoadResourceDataSection(CultureName, GetResourceClassName())
             If Section IsNot Nothing Then
-                _Resources = RenraRia.Localization.LanguageResourceBase.LoadLocalizationFromSection(Section, [Enum].GetNames(GetType(eResource)), GetLocalResources("", Nothing))
+                _Resources = RenraRia.Localization.LanguageResourceBase.LoadLocalizationFromSection(Section, [Enum].GetNames(GetType(LocalText)), GetLocalResources("", Nothing))
                 If _Resources IsNot Nothing Then
                     _CurrentCultureName = CultureName
                     Return
@@ -122,11 +122,11 @@ Partial Public Class frmStereo
         Me.HelpProvider.HelpNamespace = AppFunctions.HelpProvider
         _Init = New RenraRia.Initialization.InitClasses(Me, AppFunctions.PropertyFile, "", Nothing)
 
-        _Init.Add(grpAll)
-        _Init.Add(grpStereoProperties)
-        _Init.Add(grpJPS)
-        _Init.Add(grpAdjust)
-        _Init.Add(tlpGrpProperties)
+        _Init.Add(DirectCast(grpAll, RenraRia.Initialization.Initable))
+        _Init.Add(DirectCast(grpStereoProperties, RenraRia.Initialization.Initable))
+        _Init.Add(DirectCast(grpJPS, RenraRia.Initialization.Initable))
+        _Init.Add(DirectCast(grpAdjust, RenraRia.Initialization.Initable))
+        _Init.Add(DirectCast(tlpGrpProperties, RenraRia.Initialization.Initable))
         _Init.Add(chkHalfSize)
         _Init.Add(chkJPEGNewCompress)
         _Init.Add(numQuality)
@@ -290,7 +290,7 @@ Partial Public Class frmStereo
                 Right = Nothing
                 _RightImage = _LeftImage
                 _LeftImage.Get3DSingleImages(Left, Right, _LeftImageNr, _RightImageNr,
-                    If(CType(cmbOrientation, ComboBox).SelectedIndex = 1, RenraRia.Picture.Type.JPS, RenraRia.Picture.Type.SideBySide),
+                    If(CType(cmbOrientation, ComboBox).SelectedIndex = 1, RenraRia.Picture.Type.JPS, RenraRia.Picture.Type.StereoSBSParallel),
                     If(btnHalfSide.Checked, 2, 1))
                 imgLeft.Image = Left
                 imgRight.Image = Right
@@ -306,7 +306,7 @@ Partial Public Class frmStereo
 
         End If
 
-        IsModus3D(CType(cmb3DView, ComboBox).SelectedIndex)
+        SetView3D(CType(CType(cmb3DView, ComboBox).SelectedIndex, View3DFaktor))
         CaptionPicture()
 
     End Sub
@@ -450,6 +450,7 @@ Partial Public Class frmStereo
                 FileName &= Extension
                 .FileName = FileName
                 Select Case Type
+#If False Then ' no PSD or TGA picture type in this version (RenraRia.Picture.Type)
                     Case RenraRia.Picture.Type.PSD
                         .Filter = _Resources(6)
                         .FilterIndex = 1
@@ -458,6 +459,7 @@ Partial Public Class frmStereo
                         .Filter = _Resources(7)
                         .FilterIndex = 3
                         .DefaultExt = "psd"
+#End If
                     Case RenraRia.Picture.Type.MPO
                         .Filter = _Resources(6)
                         .DefaultExt = "psd"
@@ -489,7 +491,7 @@ Partial Public Class frmStereo
                 Select Case .ShowDialog(Me)
                     Case DialogResult.OK
                         Select Case Type
-                            Case RenraRia.Picture.Type.PSD, RenraRia.Picture.Type.MPO
+                            Case RenraRia.Picture.Type.MPO
                             Case RenraRia.Picture.Type.WebP
                                 Select Case .FilterIndex
                                     Case 5
@@ -669,9 +671,63 @@ Partial Public Class frmStereo
 
     End Sub
 
+    ''' <summary>
+    ''' Zeigt die 3D-Ansicht aus linkem und rechtem Bild in der gewählten Art.
+    ''' </summary>
+    Private Sub SetView3D(ByVal Mode As View3DFaktor)
+        Dim LeftBitmap As Bitmap = TryCast(imgLeft.Image, Bitmap), RightBitmap As Bitmap = TryCast(imgRight.Image, Bitmap)
+        Select Case Mode
+            Case View3DFaktor.None
+                Exit Sub
+            Case View3DFaktor.Left2D
+                If LeftBitmap IsNot Nothing Then Image3DView(LeftBitmap)
+                Exit Sub
+            Case View3DFaktor.Right2D
+                If RightBitmap IsNot Nothing Then Image3DView(RightBitmap)
+                Exit Sub
+        End Select
+        If LeftBitmap Is Nothing OrElse RightBitmap Is Nothing Then Exit Sub
+        Dim View As Image = Nothing
+            Select Case Mode
+                Case View3DFaktor.Spezial3D : View = RenraRia.Picture.Routinen.Drawing.Work3D.Convert2MyOptimizeColorView(LeftBitmap, RightBitmap)
+                Case View3DFaktor.Optimize3D : View = RenraRia.Picture.Routinen.Drawing.Work3D.Convert2OptimizeColorView(LeftBitmap, RightBitmap)
+                Case View3DFaktor.HalfColor3D : View = RenraRia.Picture.Routinen.Drawing.Work3D.Convert2HalfColorView(LeftBitmap, RightBitmap)
+                Case View3DFaktor.Color3D : View = RenraRia.Picture.Routinen.Drawing.Work3D.Convert2ColorView(LeftBitmap, RightBitmap)
+                Case View3DFaktor.Gray3D : View = RenraRia.Picture.Routinen.Drawing.Work3D.Convert2GrayView(LeftBitmap, RightBitmap)
+                Case View3DFaktor.Real3D : View = RenraRia.Picture.Routinen.Drawing.Work3D.Convert2RedBlueView(LeftBitmap, RightBitmap)
+                Case View3DFaktor.Cross3D : View = RenraRia.Picture.Routinen.Drawing.Work3D.Convert2CrossView(LeftBitmap, RightBitmap)
+                Case View3DFaktor.Parallel3D : View = RenraRia.Picture.Routinen.Drawing.Work3D.Convert2ParallelView(LeftBitmap, RightBitmap)
+                Case View3DFaktor.SideBySide3D : View = RenraRia.Picture.Routinen.Drawing.Work3D.Convert2SideBySideView(LeftBitmap, RightBitmap)
+                Case Else
+                    Image3DView(LeftBitmap, RightBitmap)
+                    Exit Sub
+            End Select
+        If View IsNot Nothing Then Image3DView(View)
+    End Sub
+
+    ''' <summary>
+    ''' Wartecursor, auch aus einem anderen Thread.
+    ''' </summary>
+    Private Sub ThreadSaveUseWaitCursor(ByVal Value As Boolean)
+        If InvokeRequired Then
+            Invoke(New Action(Of Boolean)(AddressOf ThreadSaveUseWaitCursor), Value)
+            Return
+        End If
+        UseWaitCursor = Value
+    End Sub
+
+    ''' <summary>
+    ''' Namen der Figuren in der 3D-Ansicht.
+    ''' </summary>
+    Private NotInheritable Class Captions
+        Public NotInheritable Class Configuration
+            Public Const CropEntry As String = "Fig_Crop"
+        End Class
+    End Class
+
     Private Sub CmbModus3D(sender As Object, e As EventArgs) Handles cmb3DView.SelectedIndexChanged
 
-        IsModus3D(CType(cmb3DView.SelectedIndex, Modus3D))
+        SetView3D(CType(cmb3DView.SelectedIndex, View3DFaktor))
 
     End Sub
 

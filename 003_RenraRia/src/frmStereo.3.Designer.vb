@@ -49,7 +49,7 @@ Partial Class frmStereo
     End Function
 
     Public Shared Function ResourceNames() As String()
-        Return [Enum].GetNames(GetType(frmStereo.LocalResource))
+        Return [Enum].GetNames(GetType(frmStereo.LocalText))
     End Function
 
     Private Shared Function LoadResources() As String()
@@ -60,7 +60,7 @@ Partial Class frmStereo
             Section = _LocalizationBase.LoadResourceDataSection(CultureName, _ResourceClassName)
             If Section IsNot Nothing Then
                 _CurrentCultureName = CultureName
-                Return LanguageResourceBase.LoadLocalizationFromSection(Section, [Enum].GetNames(GetType(frmStereo.LocalResource)), GetLocalResources(CultureName, Nothing))
+                Return LanguageResourceBase.LoadLocalizationFromSection(Section, [Enum].GetNames(GetType(frmStereo.LocalText)), GetLocalResources(CultureName, Nothing))
             End If
         End If
         Return GetLocalResources(CultureName, _CurrentCultureName)

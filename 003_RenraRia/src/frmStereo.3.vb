@@ -315,7 +315,7 @@ Partial Public Class frmStereo
 
         Call CaptionPicture()
 
-        Call Show3DView(cmb3DView.SelectedIndex)
+        Call SetView3D(CType(cmb3DView.SelectedIndex, View3DFaktor))
 
     End Sub
 
@@ -335,7 +335,7 @@ Partial Public Class frmStereo
 
         If _LeftImage IsNot Nothing Then sFile = _LeftImage.FileName
 
-        sFile = DialogOpen(sFile)
+        sFile = SelectFile(sFile)
 
         If String.IsNullOrEmpty(sFile) Then Exit Sub
 
@@ -402,7 +402,7 @@ Partial Public Class frmStereo
 
         CaptionPicture()
 
-        Call Show3DView(cmb3DView.SelectedIndex)
+        Call SetView3D(CType(cmb3DView.SelectedIndex, View3DFaktor))
 
     End Sub
 
@@ -412,7 +412,7 @@ Partial Public Class frmStereo
 
         If _RightImage IsNot Nothing Then sFile = _RightImage.FileName
 
-        sFile = DialogOpen(sFile)
+        sFile = SelectFile(sFile)
 
         If String.IsNullOrEmpty(sFile) Then Exit Sub
 
@@ -479,7 +479,7 @@ Partial Public Class frmStereo
 
         CaptionPicture()
 
-        Call Show3DView(cmb3DView.SelectedIndex)
+        Call SetView3D(CType(cmb3DView.SelectedIndex, View3DFaktor))
 
     End Sub
 

@@ -20,7 +20,7 @@ Partial Public Class frmStereo
         Dim FileOut As String = ""
         If Pic IsNot Nothing Then FileOut = Pic.FileName
         Dim _Compression As Integer
-        FileOut = GetFileSaveName(FileOut, "_" & addName, Pic.ImageType, _Compression)
+        FileOut = SaveAs(FileOut, "_" & addName, Pic.ImageType, _Compression)
         ' An empty name ends the save without writing anything.
         If String.IsNullOrEmpty(FileOut) Then Exit Sub
         'Pic is Class in Form. Only Create new Class in Form and refresh Pic
@@ -71,6 +71,7 @@ Partial Public Class frmStereo
                         Case Type.PNG
                             Pic.Save(FileOut)
                             Pic.FileName = FileOut
+#If False Then ' no MNG picture type in this version (RenraRia.Picture.Type)
                         Case Type.MNG
                             Dim JPegPic As New JPEG(CType(Pic.SourceClass, JPEG).Data)
 
@@ -87,6 +88,7 @@ Partial Public Class frmStereo
                             saveFile.Save("")
                             Pic = saveFile
                             PicNr = -1
+#End If
                         Case Else
                             If _Compression = -1 Then _Compression = 97
                             ' Other source types are encoded fresh with 4:2:0 subsampling, and all

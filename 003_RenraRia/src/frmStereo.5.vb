@@ -63,7 +63,7 @@ Partial Public Class frmStereo
                                     Dim leftJpeg As JPEG
                                     If Not (chkJPEGNewCompress.Checked OrElse _Dirty) Then
                                         Select Case _LeftImage.ImageType
-                                            Case RenraRia.Picture.Type.JPG
+                                            Case RenraRia.Picture.Type.JPEG
                                                 If (btnSideBySide.Checked) Then
                                                     leftJpeg = New JPEG(imgLeft.Image, System.Convert.ToInt32(numQuality.Value), SubSampling.Sampling_4_4_4, False)
                                                     leftJpeg.ExifImport(_LeftImage.ExifObject)
@@ -111,7 +111,7 @@ Partial Public Class frmStereo
                                     Dim rightJpeg As JPEG
                                     If Not (chkJPEGNewCompress.Checked OrElse _Dirty) Then
                                         Select Case _RightImage.ImageType
-                                            Case RenraRia.Picture.Type.JPG
+                                            Case RenraRia.Picture.Type.JPEG
                                                 If (btnSideBySide.Checked) Then
                                                     rightJpeg = New JPEG(imgRight.Image, System.Convert.ToInt32(numQuality.Value), SubSampling.Sampling_4_4_4, False)
                                                     rightJpeg.ExifImport(_RightImage.ExifObject)

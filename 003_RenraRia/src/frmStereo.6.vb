@@ -189,7 +189,7 @@ Partial Public Class frmStereo : Inherits Form : Implements ILocalizationResourc
         align = fig.OriginPosition
         fig.OriginPosition = ContentAlignment.TopLeft
         fig.Origin = New PointF(CSng(numAdjustX.Value), CSng(numAdjustY.Value))
-        fig.OriginPosition = align : RefreshPictureBox(fig)
+        fig.OriginPosition = align : UpdateAnaglyph(fig)
         img3DView.Invalidate() : img3DView.Update()
     End Sub
 

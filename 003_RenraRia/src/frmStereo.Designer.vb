@@ -114,7 +114,9 @@ Partial Class frmStereo
         Me.SplitArea.CanCollapseByMouse = True
         Me.SplitArea.Cursor = System.Windows.Forms.Cursors.Default
         Me.SplitArea.DoInit = False
+#If False Then ' WPSplitContainer.Name is read-only
         Me.SplitArea.Name = "SplitArea"
+#End If
         '
         'SplitArea.Panel1
         '
@@ -501,7 +503,9 @@ Partial Class frmStereo
         Me.tlpGrpProperties.Controls.Add(Me.grpAll, 0, 0)
         Me.tlpGrpProperties.Controls.Add(Me.grpAdjust, 0, 3)
         Me.tlpGrpProperties.DoInit = False
+#If False Then ' TableLayoutPanel4Groups.Name is read-only
         Me.tlpGrpProperties.Name = "tlpGrpProperties"
+#End If
         Me.HelpProvider.SetShowHelp(Me.tlpGrpProperties, CType(resources.GetObject("tlpGrpProperties.ShowHelp"), Boolean))
         '
         'grpStereoProperties
