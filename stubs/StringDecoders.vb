@@ -70,3 +70,15 @@ Public NotInheritable Class MaskLite
         Return value
     End Function
 End Class
+
+Public NotInheritable Class Cleanup
+    Public Shared Function xEnt(ByVal value As String) As String
+        Return value
+    End Function
+End Class
+
+Public NotInheritable Class StringResource
+    Public Shared Function Decode(ByVal value As String) As String
+        Return value
+    End Function
+End Class

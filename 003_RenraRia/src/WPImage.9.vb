@@ -378,6 +378,28 @@ Partial Public Class WPImage
 
         End Sub
 
+        ''' <summary>
+        ''' Dreht das Basisobjekt um 90, 180 oder 270 Grad: bei 90/270 tauschen Breite und Höhe,
+        ''' die eigenen Figuren drehen mit, Degrees zählt die Drehung mit.
+        ''' </summary>
+        Public Overrides Sub Rotate(newSize As SizeF, degrees As Integer)
+
+            Select Case degrees
+                Case 90, 270
+                    _Dimensions = New SizeF(_Dimensions.Height, _Dimensions.Width)
+                Case 180
+                Case Else
+                    Exit Sub
+            End Select
+
+            For i As Integer = 0 To _Figures.Count - 1
+                _Figures(i).Rotate(newSize, degrees)
+            Next
+
+            _Degrees = (_Degrees + degrees) Mod 360
+
+        End Sub
+
 #End Region
 
 #Region "Public Methods"
@@ -719,6 +741,37 @@ Partial Public Class WPImage
         End Function
 
 #End Region
+
+        ''' <summary>
+        ''' Der Stift. Nach Update oder nach dem Laden (der Stift wird nicht serialisiert) wird er
+        ''' aus den gespeicherten Feldern neu gebaut.
+        ''' </summary>
+        Public ReadOnly Property Pen As Pen
+            Get
+                If _Pen Is Nothing Then
+                    Dim b As Brush
+                    Select Case Me.Type
+                        Case BrushType.TextureBrush
+                            Dim tb As New TextureBrush(Me.Image, Me.WrapMode)
+                            If Me.Matrix IsNot Nothing Then tb.Transform = Me.Matrix.Matrix
+                            b = tb
+                        Case BrushType.HatchBrush
+                            b = New HatchBrush(Me.HatchStyle, Me.ForeColor, Me.BackColor)
+                        Case BrushType.LinearGradientBrush
+                            Dim lb As New LinearGradientBrush(Me.Rectangle, Me.Colors(0), Me.Colors(1), 0.0F)
+                            lb.GammaCorrection = Me.GammaCorrection
+                            If Me.Blend IsNot Nothing Then lb.Blend = Me.Blend.Blend
+                            If Me.Matrix IsNot Nothing Then lb.Transform = Me.Matrix.Matrix
+                            lb.WrapMode = Me.WrapMode
+                            b = lb
+                        Case Else
+                            b = New SolidBrush(Me.ForeColor)
+                    End Select
+                    _Pen = New Pen(b, Me.Width)
+                End If
+                Return _Pen
+            End Get
+        End Property
 
 #Region "Public Properties"
 

@@ -103,10 +103,12 @@ Partial Public Class frmWorkImage
         ''' <summary>
         ''' The size is read-only here; it changes only through SetSizePoint.
         ''' </summary>
-        Public Overrides ReadOnly Property Dimensions() As SizeF
+        Public Overrides Property Dimensions() As SizeF
             Get
                 Return _Dimensions
             End Get
+            Set(ByVal value As SizeF) ' the base property has a setter; a size set here is ignored
+            End Set
         End Property
 
         Public Overrides Property Origin As PointF
@@ -236,3 +238,15 @@ Partial Public Class frmWorkImage
 #End Region 'RectangleFigure mit Seitenverhältnis
 
 End Class 'frmWorkImage
+
+Namespace RenraRia.Localization
+    ''' <summary>
+    ''' Teile der Statuszeile des Bearbeitungsfensters.
+    ''' </summary>
+    Friend Module Language
+        Public Const str_Aufloesung As String = " x "
+        Public Const str_Pixel As String = " Pixel, "
+        Public Const str_Farbtiefe As String = " Bit"
+        Public Const str_Geaendert As String = "geändert"
+    End Module
+End Namespace
