@@ -11,7 +11,9 @@ Partial Public Class WPImage
 
 #Region "Declaration"
 
+#If False Then ' repeat: declared in another file of this class
         Public MarkSelection As Boolean
+#End If
 
 #End Region
 
@@ -261,7 +263,7 @@ waitload:
         Public Overrides Function WorkMouseDown(cursor As Cursor, mode As ChangeFigureMode) As ChangeFigureMode
 
             Select Case mode
-                Case ChangeFigureMode.Whole
+                Case ChangeFigureMode.None
                     Select Case cursor
                         Case Cursors.SizeAll
                             Return ChangeFigureMode.Move

@@ -1,11 +1,12 @@
-Namespace RenraRia.Picture
     Partial Public Class WPImage
         Inherits UserControl
 
         Partial Public Class CircleFigure
             Inherits FigureItem
 
+#If False Then ' repeat: declared in another file of this class (backing field of the auto property)
             Dim _IsCircle As Boolean
+#End If
 
             Public Overrides Sub DrawFigure(sender As WPImage, g As Graphics)
                 ' The origin is rounded and the size rounded up, so a width of 10.2 is drawn as 11
@@ -32,14 +33,14 @@ Namespace RenraRia.Picture
                     ' converting back, so the new origin comes from the rotated size. A 40 by 20
                     ' figure becomes 20 by 40 around the same rotated center.
                     Dim t As PointF = CalcOriginToViewPosition(_Origin, ContentAlignment.MiddleCenter)
-                    t = RotatePoint(CroppingSize, degree, t)
+                    t = RotatePointRel(CroppingSize, degree, t)
                     Dim Width As Single = _Dimensions.Width
                     _Dimensions.Width = _Dimensions.Height
                     _Dimensions.Height = Width
                     _Origin = CalcViewPositionToOrigin(t)
                 ElseIf degree = 180 Then
                     Dim t As PointF = CalcOriginToViewPosition(_Origin, ContentAlignment.MiddleCenter)
-                    t = RotatePoint(CroppingSize, degree, t)
+                    t = RotatePointRel(CroppingSize, degree, t)
                     _Origin = CalcViewPositionToOrigin(t)
                 End If
             End Sub
@@ -161,6 +162,8 @@ Namespace RenraRia.Picture
             Protected _MetaDataRead As Boolean = False
             <NonSerialized>
             Protected _IPTC As IPTC = Nothing
+            <NonSerialized>
+            Protected _Exif As RenraRia.Picture.Tiff = Nothing
             <NonSerialized>
             Protected _CloneFrom As FigureTextServer
 
@@ -324,12 +327,12 @@ Namespace RenraRia.Picture
                                 Else
                                     _Dimensions = Size.Round(PlanSize)
                                 End If
-                            Case ChangeFigureMode.ResizeWidth
+                            Case ChangeFigureMode.ResizeHorizontal
                                 _Dimensions.Width = CInt(PlanSize.Width)
                                 If ratio Then
                                     _Dimensions.Height = CInt(PlanSize.Width / _Aspect)
                                 End If
-                            Case ChangeFigureMode.ResizeHeight
+                            Case ChangeFigureMode.ResizeVertical
                                 _Dimensions.Height = CInt(PlanSize.Height)
                                 If ratio Then
                                     _Dimensions.Width = CInt(PlanSize.Height * _Aspect)
@@ -347,12 +350,12 @@ Namespace RenraRia.Picture
                                 Else
                                     _Dimensions.Height = CInt(PlanSize.Height * 2)
                                 End If
-                            Case ChangeFigureMode.ResizeWidth
+                            Case ChangeFigureMode.ResizeHorizontal
                                 _Dimensions.Width = CInt(PlanSize.Width * 2)
                                 If ratio Then
                                     _Dimensions.Height = CInt(PlanSize.Width * 2 / _Aspect)
                                 End If
-                            Case ChangeFigureMode.ResizeHeight
+                            Case ChangeFigureMode.ResizeVertical
                                 _Dimensions.Height = CInt(PlanSize.Height * 2)
                                 If ratio Then
                                     _Dimensions.Width = CInt(PlanSize.Height * 2 * _Aspect)
@@ -367,12 +370,12 @@ Namespace RenraRia.Picture
                                 Else
                                     _Dimensions = Size.Round(PlanSize)
                                 End If
-                            Case ChangeFigureMode.ResizeWidth
+                            Case ChangeFigureMode.ResizeHorizontal
                                 _Dimensions.Width = CInt(PlanSize.Width)
                                 If ratio Then
                                     _Dimensions.Height = CInt(PlanSize.Width / _Aspect)
                                 End If
-                            Case ChangeFigureMode.ResizeHeight
+                            Case ChangeFigureMode.ResizeVertical
                                 ' A middle-side anchor sits at half the height, so height changes
                                 ' are doubled here, while width changes are not.
                                 _Dimensions.Height = CInt(PlanSize.Height * 2)
@@ -390,12 +393,12 @@ Namespace RenraRia.Picture
                                     _Dimensions.Width = CInt(PlanSize.Width * 2)
                                     _Dimensions.Height = CInt(PlanSize.Height * 2)
                                 End If
-                            Case ChangeFigureMode.ResizeWidth
+                            Case ChangeFigureMode.ResizeHorizontal
                                 _Dimensions.Width = CInt(PlanSize.Width * 2)
                                 If ratio Then
                                     _Dimensions.Height = CInt(PlanSize.Width * 2 / _Aspect)
                                 End If
-                            Case ChangeFigureMode.ResizeHeight
+                            Case ChangeFigureMode.ResizeVertical
                                 ' A top or bottom center anchor sits on the edge vertically, so
                                 ' height is taken as is, while width is doubled.
                                 _Dimensions.Height = CInt(PlanSize.Height)
@@ -413,4 +416,3 @@ Namespace RenraRia.Picture
         End Class
 
     End Class
-End Namespace
