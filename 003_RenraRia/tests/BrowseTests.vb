@@ -34,4 +34,38 @@ Public Class BrowseTests
         End With
     End Sub
 
+    ''' <summary>
+    ''' Batch work: a transfer item of a saved work list is read back as it was saved (letter, fields, array positions).
+    ''' </summary>
+    <Fact>
+    Public Sub BatchTransferReadsBackWhatItSaves()
+        Dim saved As New Batch.Transfer With {.IPTC = "Keywords", .EXIF = "XPKeywords", .Direction = Batch.Direction.ToIPTC,
+                                              .IPTCArrayPos = -1, .ExifArrayPos = 2}
+        Dim text As String = saved.Save()
+        Assert.StartsWith("U", text)
+        Dim loaded = DirectCast(New Batch.Transfer().Load(text), Batch.Transfer)
+        Assert.Equal("Keywords", loaded.IPTC)
+        Assert.Equal("XPKeywords", loaded.EXIF)
+        Assert.Equal(Batch.Direction.ToIPTC, loaded.Direction)
+        Assert.Equal(2, loaded.ExifArrayPos)
+    End Sub
+
+    ''' <summary>
+    ''' Batch work: set and replaced values outside ASCII (saved as Base64) and several search values come back unchanged.
+    ''' </summary>
+    <Fact>
+    Public Sub BatchValueItemsReadBackValuesOutsideAscii()
+        Dim setValue As New Batch.ValueSet With {.MetaType = Batch.MetaType.IPTC, .Variable = "City", .Value = "Zürich" & vbCrLf & "Genève"}
+        Dim loadedSet = DirectCast(New Batch.ValueSet().Load(setValue.Save()), Batch.ValueSet)
+        Assert.Equal(setValue.Value, loadedSet.Value)
+        Assert.Equal("City", loadedSet.Variable)
+
+        Dim replace As New Batch.ValueReplace With {.MetaType = Batch.MetaType.EXIF, .Variable = "Artist",
+                                                    .SearchValue = {"Müller", "Mueller"}, .ReplaceValue = "Jane"}
+        Dim loadedReplace = DirectCast(New Batch.ValueReplace().Load(replace.Save()), Batch.ValueReplace)
+        Assert.Equal(replace.SearchValue, loadedReplace.SearchValue)
+        Assert.Equal("Jane", loadedReplace.ReplaceValue)
+        Assert.Equal(Batch.MetaType.EXIF, loadedReplace.MetaType)
+    End Sub
+
 End Class

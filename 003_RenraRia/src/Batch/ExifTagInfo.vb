@@ -14,7 +14,7 @@ Public Class ExifTagInfo
 
  Public Overrides Function ToString() As String
   Select Case IFDPos
-   Case IFDPos.GPS : Return CType(CType(Tag, RenraRia.Picture.GPSTag), System.Enum).ToString
+   Case IFDPos.GPSIFD : Return CType(CType(Tag, RenraRia.Picture.GPSTag), System.Enum).ToString
    Case Else : Return CType(Tag, System.Enum).ToString
   End Select
  End Function

@@ -202,28 +202,28 @@ Public Class TransferXMP : Implements BatchListItem, ColorListItem
                 Case "exif:GPSAltitudeRef".ToLower
                     _Param.Types.Add(MetaType.EXIF)
                     _Param.Types.Add(MetaType.GPS)
-                    _Param.ExifTags.Add(New ExifTagInfo With {.Tag = ExifTag.GPSAltitudeRef})
+                    _Param.ExifTags.Add(New ExifTagInfo With {.Tag = CType(GPSTag.AltitudeRef, ExifTag)})
                 Case "exif:GPSAltitude".ToLower
                     _Param.Types.Add(MetaType.EXIF)
                     _Param.Types.Add(MetaType.GPS)
-                    _Param.ExifTags.Add(New ExifTagInfo With {.Tag = ExifTag.GPSAltitude})
+                    _Param.ExifTags.Add(New ExifTagInfo With {.Tag = CType(GPSTag.Altitude, ExifTag)})
                 Case "exif:GPSLatitude".ToLower
                     _Param.Types.Add(MetaType.EXIF)
                     _Param.Types.Add(MetaType.GPS)
-                    _Param.ExifTags.Add(New ExifTagInfo With {.Tag = ExifTag.GPSLatitude})
+                    _Param.ExifTags.Add(New ExifTagInfo With {.Tag = CType(GPSTag.Latitude, ExifTag)})
                 Case ""
                     _Param.Types.Add(MetaType.EXIF)
                     _Param.Types.Add(MetaType.GPS)
-                    _Param.ExifTags.Add(New ExifTagInfo With {.Tag = ExifTag.GPSLongitude})
+                    _Param.ExifTags.Add(New ExifTagInfo With {.Tag = CType(GPSTag.Longitude, ExifTag)})
                 Case ""
                     _Param.Types.Add(MetaType.EXIF)
                     _Param.Types.Add(MetaType.GPS)
-                    _Param.ExifTags.Add(New ExifTagInfo With {.Tag = ExifTag.GPSTimeStamp})
+                    _Param.ExifTags.Add(New ExifTagInfo With {.Tag = CType(GPSTag.TimeStamp, ExifTag)})
                 Case "exif:GPSLatitudeRef".ToLower
                     _Param.Types.Add(MetaType.EXIF)
                     _Param.Types.Add(MetaType.GPS)
-                    _Param.ExifTags.Add(New ExifTagInfo With {.Tag = ExifTag.GPSLatitudeRef})
-                    _Param.ExifTags.Add(New ExifTagInfo With {.Tag = ExifTag.GPSLongitudeRef})
+                    _Param.ExifTags.Add(New ExifTagInfo With {.Tag = CType(GPSTag.LatitudeRef, ExifTag)})
+                    _Param.ExifTags.Add(New ExifTagInfo With {.Tag = CType(GPSTag.LongitudeRef, ExifTag)})
                 Case "Iptc4xmpcore:IntellectualGenre".ToLower '00512
                     _Param.Types.Add(MetaType.IPTC)
                     _Param.IPTCTags.Add(IPTCApplicationTag.BylineTitle)
