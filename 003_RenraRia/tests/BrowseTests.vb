@@ -68,4 +68,25 @@ Public Class BrowseTests
         Assert.Equal(Batch.MetaType.EXIF, loadedReplace.MetaType)
     End Sub
 
+    ''' <summary>
+    ''' File search dialog: typing in its box hands the text on (search as you type), the forward button searches on.
+    ''' </summary>
+    <Fact>
+    Public Sub FileSearchDialogHandsOnTheTypedText()
+        Using dlg As New dlgFileSearch(Nothing)
+            Dim typed As String = Nothing, searched As String = Nothing, forward As Boolean
+            AddHandler dlg.SearchText, Sub(text As String) typed = text
+            AddHandler dlg.Search, Sub(text As String, fwd As Boolean)
+                                       searched = text
+                                       forward = fwd
+                                   End Sub
+            Dim strip = DirectCast(dlg.Controls.Find("StatusStrip", False)(0), System.Windows.Forms.StatusStrip)
+            strip.Items("txtSearchText").Text = "IMG_"
+            Assert.Equal("IMG_", typed)
+            strip.Items("tsbForward").PerformClick()
+            Assert.Equal("IMG_", searched)
+            Assert.True(forward)
+        End Using
+    End Sub
+
 End Class

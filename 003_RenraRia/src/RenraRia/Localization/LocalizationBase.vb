@@ -8,6 +8,14 @@ Namespace RenraRia.Localization
 
         Public LanguageResource As New LanguageResourceBase
 
+        ''' <summary>
+        ''' Prüfung beim Entwickeln: zu jedem Namen einer Sprachressource gibt es einen eingebauten Text.
+        ''' </summary>
+        Public Sub DoTestTranslation(ByVal Values As String(), ByVal Names As String())
+            System.Diagnostics.Debug.Assert(Values IsNot Nothing AndAlso Names IsNot Nothing AndAlso Values.Length = Names.Length,
+                                            "Sprachressourcen und ihre Namen passen nicht zusammen")
+        End Sub
+
     End Module
 
     Public Class LanguageResourceBase
