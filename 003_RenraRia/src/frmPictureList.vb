@@ -330,7 +330,7 @@ Partial Public Class frmPictureList
         Set(ByVal value As String)
             _ActualListFile = value
             Dim ImageLists As String() = Nothing
-            If PictureListFile.Load(_ListView,
+            If IxteRio.Forms.ImportImageListDialogs.Load(_ListView,
                             _ActualListFile,
                             _ActualSection,
                              ImageLists,
@@ -410,7 +410,7 @@ Partial Public Class frmPictureList
         End Get
         Set(ByVal value As String)
             _ActualSection = value
-            PictureListFile.Load(_ListView,
+            IxteRio.Forms.ImportImageListDialogs.Load(_ListView,
                         _ActualListFile,
                         _ActualSection,
                         Nothing,
@@ -428,7 +428,7 @@ Partial Public Class frmPictureList
 
     Private Sub _ListView_ListUserChanged() Handles _ListView.ListUserChanged
         Dim imageLists As String() = Nothing
-        If PictureListFile.Save(_ListView,
+        If IxteRio.Forms.ImportImageListDialogs.Save(_ListView,
                        _ActualListFile,
                        _ActualSection,
                         imageLists,
@@ -459,7 +459,7 @@ Partial Public Class frmPictureList
 
     Private Sub tsbPicListLoad_Click(ByVal sender As Object, ByVal e As EventArgs) Handles tsbPicListLoad.Click
         Dim imageLists As String() = Nothing
-        If PictureListFile.Load(_ListView,
+        If IxteRio.Forms.ImportImageListDialogs.Load(_ListView,
                        _ActualListFile,
                        _ActualSection,
                        imageLists,
@@ -514,7 +514,7 @@ Partial Public Class frmPictureList
 
     Private Sub tsbPicListSave_Click(ByVal sender As Object, ByVal e As EventArgs) Handles tsbPicListSave.Click
         Dim imageLists As String() = Nothing
-        If PictureListFile.Save(_ListView,
+        If IxteRio.Forms.ImportImageListDialogs.Save(_ListView,
                           _ActualListFile,
                           _ActualSection,
                         imageLists,
@@ -572,7 +572,7 @@ Partial Public Class frmPictureList
 
         _ActualSection = sectionName
         ImageLists = Nothing
-        If PictureListFile.Save(_ListView,
+        If IxteRio.Forms.ImportImageListDialogs.Save(_ListView,
                        _ActualListFile,
                        _ActualSection,
                       ImageLists,
@@ -623,7 +623,7 @@ Partial Public Class frmPictureList
                     End If
                     Select Case .SelectedIndex
                         Case -1
-                            _ListView.CreateItems({}, Nothing)
+                            _ListView.CreateItems(New String() {}, Nothing)
                         Case Else
                             ActualSection = CStr(tscImageList.SelectedItem)
                     End Select
@@ -887,5 +887,18 @@ Partial Public Class frmPictureList
         RemoveHandler DirectCast(xSender, FastDialog).FormClosing, AddressOf infoDlg_FormClosing
     End Sub
 #End Region
+
+    ''' <summary>
+    ''' Abschnitte und Schlüssel in der Eigenschaftendatei: die Eigenschaften der Listenansicht und die zuletzt
+    ''' bearbeitete Bildliste (dieselben Schlüssel, unter denen der Ladedialog der Bildlisten sie sucht).
+    ''' </summary>
+    Private NotInheritable Class Constanten
+        Public Const FilePropertiesSectionMain As String = "frmPictureList"
+        Public Const FilePropertiesSectionImageList As String = IxteRio.Forms.ImportImageListDialogs.ptDialog
+        Public Const FilePropertiesKeyName As String = IxteRio.Forms.ImportImageListDialogs.ptDialogLoadImageList
+        Public Const FilePropertiesKeyImageList As String = IxteRio.Forms.ImportImageListDialogs.ptDialogLoadImageList
+        Public Const FilePropertiesKeyImageListFolder As String = IxteRio.Forms.ImportImageListDialogs.ptDialogLoadImageListPath
+        Public Const FilePropertiesKeyImageListSection As String = IxteRio.Forms.ImportImageListDialogs.ptDialogLoadImageListSection
+    End Class
 
 End Class

@@ -5,6 +5,22 @@ Namespace IxteRio.Forms
     <HideModuleName>
     Friend Module ImportImageListDialogs
 
+        ' Abschnitt und Schlüssel der Dialogeinstellungen in der Eigenschaftendatei
+        Friend Const ptDialog As String = "ImageListDialog"
+        Friend Const ptDialogLoadImageList As String = "LoadImageList"
+        Friend Const ptDialogLoadImageListPath As String = "LoadImageListPath"
+        Friend Const ptDialogLoadImageListSection As String = "LoadImageListSection"
+        Friend Const ptDialogSaveImageList As String = "SaveImageList"
+        Friend Const ptDialogSaveImageListPath As String = "SaveImageListPath"
+        Friend Const ptDialogSaveImageListSection As String = "SaveImageListSection"
+        ' vorgeschlagene Bildlistendatei im Datenverzeichnis
+        Friend Const ptDataPath As String = "ImageLists.ini"
+        ' Schlüssel eines Abschnitts einer Bildliste (wie die Stapelverarbeitung ihre Listen schreibt):
+        ' die Dateien, die Ansicht (ViewMode + 1) und der Ordner einer Ordneransicht
+        Friend Const ptKeySource As String = "File"
+        Friend Const ptKeyFixViewType As String = "Type"
+        Friend Const ptKeyFixDestinationPath As String = "Path"
+
         Private Class ColorizeDialogItem : Implements RenraRia.Dialog.Routinen.ListBasics.ColorListItem
 
             Public Property Value As String
@@ -139,7 +155,7 @@ Namespace IxteRio.Forms
 Import_IniFile:
                                     Dim cIni As New INI.FileBase(m)
 
-                                    If cIni.CodeType = INI.CodeType.Decrypted Then
+                                    If cIni.CodeType = INI.CodeType.UnCoded Then
                                         If String.IsNullOrEmpty(q) OrElse Not cIni.SectionExists(q) Then
                                             If Not String.IsNullOrEmpty(q) Then Section = q
 
@@ -368,7 +384,7 @@ Export_IniFile:
                                         ImageList.Save(False)
                                     End If
                                     ImageList = New INI.FileBase(m)
-                                    If ImageList.CodeType = INI.CodeType.Decrypted Then
+                                    If ImageList.CodeType = INI.CodeType.UnCoded Then
 
                                         Dim SectionNames() As String = DirectCast(ImageList.Sections(VariantType.Array Or VariantType.String), String())
                                         Array.Reverse(SectionNames)
@@ -586,7 +602,7 @@ NoImageList:
                 _LocalizationBase = LocalizationBase.LanguageResource
 
                 Dim sectionResourceData As INI.Section = Nothing
-                Dim currentCultureName As String = _App.Application.Culture.Name
+                Dim currentCultureName As String = My.Application.Culture.Name
                 If Not _LocalizationBase Is Nothing Then
                     sectionResourceData = _LocalizationBase.LoadResourceDataSection(currentCultureName, _ResourceClassName)
                 End If
@@ -613,7 +629,7 @@ NoImageList:
             End Function
 
             Private Function GetCurrentCultureName() As String Implements ILocalizationResource.GetCurrentCultureName
-                If Not _CurrentCultureName Is Nothing Then Return _CurrentCultureName Else If _App.Application.Culture.Name.StartsWith("de") Then Return "de" Else Return ""
+                If Not _CurrentCultureName Is Nothing Then Return _CurrentCultureName Else If My.Application.Culture.Name.StartsWith("de") Then Return "de" Else Return ""
             End Function
 
             Private Function GetCultureData(CultureName As String, ByRef ResourceNames() As String, ByRef Values() As String) As Boolean Implements ILocalizationResource.GetCultureData
