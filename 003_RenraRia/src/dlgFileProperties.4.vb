@@ -177,8 +177,8 @@ Partial Public Class dlgFileProperties
         Else
             staSelectionInfo.Text = String.Format(_Resources(0), Files, Dirs)
         End If
-        staSize.Text = Rename.FormatBytes(TotalSize) & """ĩ" & TotalSize.ToString("5Ĩȳ̲б") & " bytes)"
-        staDataSize.Text = Rename.FormatBytes(SizeOnDisk) & """ĩ" & SizeOnDisk.ToString("5Ĩȳ̲б") & " bytes)"
+        staSize.Text = RenraRia.File.FileSystemInfo.FormatBytes(TotalSize) & """ĩ" & TotalSize.ToString("5Ĩȳ̲б") & " bytes)"
+        staDataSize.Text = RenraRia.File.FileSystemInfo.FormatBytes(SizeOnDisk) & """ĩ" & SizeOnDisk.ToString("5Ĩȳ̲б") & " bytes)"
         If Paths.Count = 1 Then
             staPath.Text = String.Format(_Resources(1), Path)
         Else

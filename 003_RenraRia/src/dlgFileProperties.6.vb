@@ -202,7 +202,7 @@ Partial Public Class dlgFileProperties
           .Add({_Resources(65), _DetailProperties.FilePath.Display}).ReadOnly = True ' Dateipfad
           .Add({_Resources(66), _DetailProperties.FileCreationDate.Display}).ReadOnly = True ' Erstellungsdatum
           .Add({_Resources(67), _DetailProperties.FileChangeDate.Display}).ReadOnly = True ' Änderungsdatum
-          .Add({_Resources(68), FormatBytes(_DetailProperties.FileSize) + " (" + _DetailProperties.FileSize.ToString("#,0") + "Bytes)"}).ReadOnly = True ' Dateigröße
+          .Add({_Resources(68), RenraRia.File.FileSystemInfo.FormatBytes(_DetailProperties.FileSize) + " (" + _DetailProperties.FileSize.ToString("#,0") + "Bytes)"}).ReadOnly = True ' Dateigröße
           .Add({_Resources(69), _DetailProperties.FileAttributes.Display}).ReadOnly = True ' Attribute
         End With
 
