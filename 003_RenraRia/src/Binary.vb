@@ -45,7 +45,7 @@ Public Class Binary
 
                 'Groesser oder gleich 60 MB
             Case Else
-                Return New BigBinary(Size, ByteOrder, Name, CharSet, CodePageNumber, ByteArray.SourceType.Automatic)
+                Return New RenraRia.BigBinary(Size, ByteOrder, Name, CharSet, CodePageNumber, RenraRia.ByteArray.SourceType.Automatic)
 
         End Select
     End Function
@@ -75,12 +75,12 @@ Public Class Binary
                 Case Is < 60000000
                     Return New Binary(Source, ByteOrder, Name, CharSet, CodePageNumber)
                 Case Else
-                    Return New BigBinary(Source, ByteOrder, Name, CharSet, CodePageNumber, ByteArray.SourceType.Automatic)
+                    Return New RenraRia.BigBinary(Source, ByteOrder, Name, CharSet, CodePageNumber, RenraRia.ByteArray.SourceType.Automatic)
             End Select
 
             'System Object Out Of Memory
         Catch ex As OutOfMemoryException
-            Return New BigBinary(Source, ByteOrder, Name, CharSet, CodePageNumber, ByteArray.SourceType.Automatic)
+            Return New RenraRia.BigBinary(Source, ByteOrder, Name, CharSet, CodePageNumber, RenraRia.ByteArray.SourceType.Automatic)
         End Try
     End Function
 
@@ -96,7 +96,7 @@ Public Class Binary
                 Case Is < 60000000L
                     Return New Binary(Stream, ByteOrder, Name, CharSet, CodePageNumber)
                 Case Else
-                    Return New BigBinary(Stream, ByteOrder, Name, CharSet, CodePageNumber, ByteArray.SourceType.Automatic)
+                    Return New RenraRia.BigBinary(Stream, ByteOrder, Name, CharSet, CodePageNumber, RenraRia.ByteArray.SourceType.Automatic)
             End Select
 
 CreateInstance_DefaultCase:
@@ -104,7 +104,7 @@ CreateInstance_DefaultCase:
 
             'System Object Out Of Memory
         Catch ex As OutOfMemoryException
-            Return New BigBinary(Stream, ByteOrder, Name, CharSet, CodePageNumber, ByteArray.SourceType.Automatic)
+            Return New RenraRia.BigBinary(Stream, ByteOrder, Name, CharSet, CodePageNumber, RenraRia.ByteArray.SourceType.Automatic)
         End Try
     End Function
 
@@ -119,7 +119,7 @@ CreateInstance_DefaultCase:
 
             'System Object Out Of Memory
         Catch ex As OutOfMemoryException
-            Return New BigBinary(Text, ByteOrder, Name, CharSet, CodePageNumber, ByteArray.SourceType.Automatic)
+            Return New RenraRia.BigBinary(Text, ByteOrder, Name, CharSet, CodePageNumber, RenraRia.ByteArray.SourceType.Automatic)
         End Try
 
     End Function
