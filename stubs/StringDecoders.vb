@@ -39,4 +39,46 @@ Public Module qi
     Public Function gdo(ByVal value As String) As String
         Return value
     End Function
+
+    ' Hidden resource text by its number: gives the number back as text.
+    Public Function ResStr(ByVal id As Integer) As String
+        Return CStr(id)
+    End Function
 End Module
+
+Public Module nlsDecoder
+    Public Function nls(ByVal value As String) As String
+        Return value
+    End Function
+End Module
+
+Public Module lgDecoder
+    Public Function lg(ByVal value As String) As String
+        Return value
+    End Function
+End Module
+
+Public Module PHSDecoder
+    ' Takes the index of a hidden string and gives back the index as text; nothing is decoded.
+    Public Function PHS(ByVal index As Integer) As String
+        Return CStr(index)
+    End Function
+End Module
+
+Public NotInheritable Class MaskLite
+    Public Shared Function Decrypt(ByVal value As String) As String
+        Return value
+    End Function
+End Class
+
+Public NotInheritable Class Cleanup
+    Public Shared Function xEnt(ByVal value As String) As String
+        Return value
+    End Function
+End Class
+
+Public NotInheritable Class StringResource
+    Public Shared Function Decode(ByVal value As String) As String
+        Return value
+    End Function
+End Class
