@@ -4,6 +4,32 @@ Imports System.Windows.Forms
 ' Tests of the shared controls and dialogs of the main program (area 2-CTRL).
 Public Class CtrlTests
 
+    ' Works the next dialog of type T once it is shown (a timer ticks inside its modal loop); the dialog is
+    ' closed afterwards in any case, so a failing step cannot leave the test waiting.
+    Private Shared Sub WhenShown(Of T As Form)(act As Action(Of T))
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick,
+            Sub()
+                For Each f As Form In Application.OpenForms
+                    Dim dialog As T = TryCast(f, T)
+                    If dialog Is Nothing OrElse Not dialog.Visible Then Continue For
+                    timer.Stop()
+                    timer.Dispose()
+                    Try
+                        act(dialog)
+                    Finally
+                        If Not dialog.IsDisposed AndAlso dialog.Visible Then dialog.Close()
+                    End Try
+                    Exit For
+                Next
+            End Sub
+        timer.Start()
+    End Sub
+
+    Private Shared Function Find(Of T As Control)(parent As Control, name As String) As T
+        Return DirectCast(parent.Controls.Find(name, True)(0), T)
+    End Function
+
     Private Shared Function TempDir() As String
         Dim dir As String = Path.Combine(Path.GetTempPath(), "ctrl-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
@@ -57,6 +83,80 @@ Public Class CtrlTests
             editor.Dirty = True
             Assert.True(grid.EndEdit())
             Assert.Equal(5, CInt(grid(0, 0).Value))
+        End Using
+    End Sub
+
+    ' List choice: the dialog shows the list with the given entry chosen and gives back the entry the user takes.
+    <Fact>
+    Public Sub ListChoiceGivesBackTheChosenEntry()
+        WhenShown(Of dlgListAuswahl)(
+            Sub(dialog)
+                Dim list As ListBox = Find(Of ListBox)(dialog, "lstListe")
+                Assert.Equal("Grün", CStr(list.SelectedItem))
+                list.SelectedIndex = 2
+                Find(Of Button)(dialog, "OK_Button").PerformClick()
+            End Sub)
+        Dim result As String = RenraRia.Dialog.Listen.ListenAuswahl(Nothing, {"Rot", "Grün", "Blau"}, "Farbe", False, "Grün")
+        Assert.Equal("Blau", result)
+    End Sub
+
+    ' Combined values: pairs are shown in the grid, a value missing from its list is marked, the edited pairs come back.
+    <Fact>
+    Public Sub CombinedValuesGiveBackTheEditedPairs()
+        WhenShown(Of dlgCombinedValues)(
+            Sub(dialog)
+                Dim grid As DataGridView = Find(Of DataGridView)(dialog, "grdValues")
+                Assert.Equal("Ort", grid(1, 1).ErrorText)
+                grid(1, 1).Value = "City"
+                Find(Of Button)(dialog, "OK_Button").PerformClick()
+            End Sub)
+        Dim result As Tuple(Of String, String)() = RenraRia.Dialog.CombineValues.MakeCombinedValues(Nothing,
+            {"Name", "Stadt"}, {"Name", "City"}, {Tuple.Create("Name", "Name"), Tuple.Create("Stadt", "Ort")}, False)
+        Assert.Equal(2, result.Length)
+        Assert.Equal(Tuple.Create("Name", "Name"), result(0))
+        Assert.Equal(Tuple.Create("Stadt", "City"), result(1))
+    End Sub
+
+    ' Progress dialog: it starts the work thread with its parameters once shown, counts the steps the work reports
+    ' and is closed by the work when it is done.
+    <Fact>
+    Public Sub ProgressDialogRunsTheWorkAndIsClosedByIt()
+        Dim steps As Integer = 0
+        Dim parameter As New RenraRia.Dialoge.Progress.ProgressBar.ProgressBarParameter With {.Count = 3, .Parameter = "job"}
+        parameter.Thread = New Threading.Thread(
+            Sub(o As Object)
+                Dim p As RenraRia.Dialoge.Progress.ProgressBar.ProgressBarParameter = DirectCast(o, RenraRia.Dialoge.Progress.ProgressBar.ProgressBarParameter)
+                Assert.Equal("job", CStr(p.Parameter))
+                For i As Integer = 1 To p.Count
+                    p.ProgressDialog.ThreadingSave_PerformProgress()
+                    steps += 1
+                Next
+                p.ProgressDialog.ThreadingSave_SetStatusText("fertig")
+                p.ProgressDialog.ThreadingSave_Close()
+            End Sub)
+        Using dialog As New dlgProgress(parameter, "Arbeit")
+            dialog.ShowDialog()
+            Assert.False(dialog.IsStopped)
+        End Using
+        Assert.Equal(3, steps)
+        Assert.False(parameter.Thread.IsAlive)
+    End Sub
+
+    ' Info form: lines appended from another thread end up in its text box, in order.
+    <Fact>
+    Public Sub InfoFormCollectsTheLinesOfAWorkThread()
+        Using info As New frmInfo
+            info.Show()
+            Dim worker As New Threading.Thread(Sub()
+                                                   info.ThreadSaveAppendLine("eins")
+                                                   info.ThreadSaveAppendLine("zwei")
+                                               End Sub)
+            worker.Start()
+            Do While worker.IsAlive
+                Application.DoEvents()
+            Loop
+            Application.DoEvents()
+            Assert.Equal("eins" & Environment.NewLine & "zwei" & Environment.NewLine, info.Info.Text)
         End Using
     End Sub
 

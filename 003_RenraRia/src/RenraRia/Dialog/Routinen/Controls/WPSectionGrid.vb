@@ -2726,10 +2726,13 @@ Restart:
 
   End Sub
 
-  Public Shadows ReadOnly Property Name As String
+  Public Shadows Property Name As String
     Get
       Return MyBase.Name
     End Get
+    Set(value As String)
+      MyBase.Name = value
+    End Set
   End Property
 
   Public Sub ResetProperties() Implements Initable.ResetProperties
