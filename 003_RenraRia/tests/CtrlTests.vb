@@ -86,6 +86,25 @@ Public Class CtrlTests
         End Using
     End Sub
 
+    ' A colour-button column: the cell hands its text to the button editor and takes the editor's text and image back.
+    <Fact>
+    Public Sub ColorButtonCellHandsItsTextToTheButtonAndBack()
+        Using form As New Form, grid As New DataGridView With {.Dock = DockStyle.Fill, .AllowUserToAddRows = False}
+            grid.Columns.Add(New RenraRia.Grid.ColorButtonColumn())
+            grid.Rows.Add(New Object() {"Rot"})
+            form.Controls.Add(grid)
+            form.Show()
+            grid.CurrentCell = grid(0, 0)
+            Assert.True(grid.BeginEdit(False))
+            Dim editor As ColorButton = DirectCast(grid.EditingControl, ColorButton)
+            Assert.Equal("Rot", editor.Text)
+            editor.Text = "Blau"
+            grid.NotifyCurrentCellDirty(True)
+            Assert.True(grid.EndEdit())
+            Assert.Equal("Blau", DirectCast(grid(0, 0).Value, RenraRia.Grid.ColorButtonValue).Text)
+        End Using
+    End Sub
+
     ' List choice: the dialog shows the list with the given entry chosen and gives back the entry the user takes.
     <Fact>
     Public Sub ListChoiceGivesBackTheChosenEntry()
