@@ -72,11 +72,11 @@ Namespace RenraRia.Picture.XMP
 
         If (Add) Then RemoveXMPNode(_Prefix_DC, "") 'Overwrite DC:Creator field
 
-        SetPersonData(DCNode, _Prefix_DC, "", _URI_DC, (_Address.HonoricPrefix & "" & (_Address.FirstName & "" & _Address.LastName).Trim & "" & _Address.HonoricSuffix).Trim)
+        WriteSeq(DCNode, _Prefix_DC, "", _URI_DC, (_Address.HonoricPrefix & "" & (_Address.FirstName & "" & _Address.LastName).Trim & "" & _Address.HonoricSuffix).Trim)
         'Photoshop:AuthorsPosition - Job Role
         If (String.IsNullOrEmpty(_Address.JobRole) = False) Then
           If (Add) Then RemoveXMPNode(_Prefix_PS, "") 'Overwrite field
-          SetAttribute(PSNode, _Prefix_PS, "", _URI_PS, _Address.JobRole)
+          WriteAttribute(PSNode, _Prefix_PS, "", _URI_PS, _Address.JobRole)
         End If
 
         'Creator Contact Info
@@ -97,27 +97,27 @@ Namespace RenraRia.Picture.XMP
           If (.Street.Length > 0) Then
             orgData.Add(.Street)
           End If
-          If (orgData.Count > 0) Then SetAttribute(IPTCContactInfoNode, _Prefix_IPTC, "", _URI_IPTC, String.Join("", orgData.ToArray))
+          If (orgData.Count > 0) Then WriteAttribute(IPTCContactInfoNode, _Prefix_IPTC, "", _URI_IPTC, String.Join("", orgData.ToArray))
           If (.City.Length > 0) Then
-            SetAttribute(IPTCContactInfoNode, _Prefix_IPTC, "", _URI_IPTC, .City)
+            WriteAttribute(IPTCContactInfoNode, _Prefix_IPTC, "", _URI_IPTC, .City)
           End If
           If (.Region.Length > 0) Then
-            SetAttribute(IPTCContactInfoNode, _Prefix_IPTC, "", _URI_IPTC, .Region)
+            WriteAttribute(IPTCContactInfoNode, _Prefix_IPTC, "", _URI_IPTC, .Region)
           End If
           If (.PostalCode.Length > 0) Then
-            SetAttribute(IPTCContactInfoNode, _Prefix_IPTC, "", _URI_IPTC, .PostalCode)
+            WriteAttribute(IPTCContactInfoNode, _Prefix_IPTC, "", _URI_IPTC, .PostalCode)
           End If
           If (.Country.Length > 0) Then
-            SetAttribute(IPTCContactInfoNode, _Prefix_IPTC, "", _URI_IPTC, .Country)
+            WriteAttribute(IPTCContactInfoNode, _Prefix_IPTC, "", _URI_IPTC, .Country)
           End If
           If (.Phone.Length > 0) Then
-            SetAttribute(IPTCContactInfoNode, _Prefix_IPTC, "", _URI_IPTC, .Phone)
+            WriteAttribute(IPTCContactInfoNode, _Prefix_IPTC, "", _URI_IPTC, .Phone)
           End If
           If (.EMail.Length > 0) Then
-            SetAttribute(IPTCContactInfoNode, _Prefix_IPTC, "", _URI_IPTC, .EMail)
+            WriteAttribute(IPTCContactInfoNode, _Prefix_IPTC, "", _URI_IPTC, .EMail)
           End If
           If (.URL.Length > 0) Then
-            SetAttribute(IPTCContactInfoNode, _Prefix_IPTC, "", _URI_IPTC, .URL)
+            WriteAttribute(IPTCContactInfoNode, _Prefix_IPTC, "", _URI_IPTC, .URL)
           End If
 
         End With
@@ -141,7 +141,7 @@ Namespace RenraRia.Picture.XMP
 
       If (Data Is Nothing) Then Data = _Address
 
-      Dim CInfo As Xml.XmlElement = CType(GetEntry(_Prefix_IPTC, ""), Xml.XmlElement)
+      Dim CInfo As Xml.XmlElement = CType(FindProperty(_Prefix_IPTC, ""), Xml.XmlElement)
 
       If (CInfo Is Nothing) Then Return Data
 
@@ -155,7 +155,7 @@ Namespace RenraRia.Picture.XMP
         If (CInfo.HasAttribute("", _URI_IPTC)) Then
           Att = CInfo.Attributes("", _URI_IPTC)
         Else
-          Att = GetEntry(_Prefix_IPTC, "")
+          Att = FindProperty(_Prefix_IPTC, "")
         End If
         If (Not Att Is Nothing) Then
 
@@ -198,21 +198,21 @@ Namespace RenraRia.Picture.XMP
         If (CInfo.HasAttribute("", _URI_IPTC)) Then
           .City = CInfo.Attributes("", _URI_IPTC).Value
         Else
-          Att = GetEntry(_Prefix_IPTC, "")
+          Att = FindProperty(_Prefix_IPTC, "")
           If (Not Att Is Nothing) Then .City = Att.InnerText
         End If
 
         If (CInfo.HasAttribute("", _URI_IPTC)) Then
           .Region = CInfo.Attributes("", _URI_IPTC).Value
         Else
-          Att = GetEntry(_Prefix_IPTC, "")
+          Att = FindProperty(_Prefix_IPTC, "")
           If (Not Att Is Nothing) Then .Region = Att.InnerText
         End If
 
         If (CInfo.HasAttribute("", _URI_IPTC)) Then
           .PostalCode = CInfo.Attributes("", _URI_IPTC).Value
         Else
-          Att = GetEntry(_Prefix_IPTC, "")
+          Att = FindProperty(_Prefix_IPTC, "")
           If (Not Att Is Nothing) Then .PostalCode = Att.InnerText
         End If
 
@@ -220,32 +220,32 @@ Namespace RenraRia.Picture.XMP
         If (CInfo.HasAttribute("", _URI_IPTC)) Then
           .Country = CInfo.Attributes("", _URI_IPTC).Value
         Else
-          Att = GetEntry(_Prefix_IPTC, "")
+          Att = FindProperty(_Prefix_IPTC, "")
           If (Not Att Is Nothing) Then .Country = Att.InnerText
         End If
         'IPTC CITelWork - Phone
         If (CInfo.HasAttribute("", _URI_IPTC)) Then
           .Phone = CInfo.Attributes("", _URI_IPTC).Value
         Else
-          Att = GetEntry(_Prefix_IPTC, "")
+          Att = FindProperty(_Prefix_IPTC, "")
           If (Not Att Is Nothing) Then .Phone = Att.InnerText
         End If
         'IPTC CIEmailWork - Email
         If (CInfo.HasAttribute("", _URI_IPTC)) Then
           .EMail = CInfo.Attributes("", _URI_IPTC).Value
         Else
-          Att = GetEntry(_Prefix_IPTC, "")
+          Att = FindProperty(_Prefix_IPTC, "")
           If (Not Att Is Nothing) Then .EMail = Att.InnerText
         End If
 
         If (CInfo.HasAttribute("", _URI_IPTC)) Then
           .URL = CInfo.Attributes("", _URI_IPTC).Value
         Else
-          Att = GetEntry(_Prefix_IPTC, "")
+          Att = FindProperty(_Prefix_IPTC, "")
           If (Not Att Is Nothing) Then .URL = Att.InnerText
         End If
 
-        Att = GetEntry(_Prefix_DC, "")
+        Att = FindProperty(_Prefix_DC, "")
         If (Not Att Is Nothing) Then
 
           Dim NameVal As String = Att.InnerText
@@ -262,7 +262,7 @@ Namespace RenraRia.Picture.XMP
 
         End If
 
-        Att = GetEntry(_Prefix_PS, "")
+        Att = FindProperty(_Prefix_PS, "")
 
         If (Not Att Is Nothing) Then Data.JobRole = Att.InnerText
 

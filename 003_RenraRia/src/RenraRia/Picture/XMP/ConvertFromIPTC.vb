@@ -30,7 +30,7 @@ Namespace RenraRia.Picture.XMP
 					If HasDefinition(_Def_IPTC) = False Then
 						CreateDefinition(_Def_IPTC, _URI_IPTC)
 					End If
-					_IPTCNode = GetNode("", _Def_IPTC)
+					_IPTCNode = FindNode("", _Def_IPTC)
 				End If
 				Return _IPTCNode
 			End Get
@@ -43,7 +43,7 @@ Namespace RenraRia.Picture.XMP
 					If HasDefinition(_Def_IPTCExt) = False Then
 						CreateDefinition(_Def_IPTCExt, _URI_IPTCExt)
 					End If
-					_IPTCExtNode = GetNode("", _Def_IPTCExt)
+					_IPTCExtNode = FindNode("", _Def_IPTCExt)
 				End If
 				Return _IPTCExtNode
 			End Get
@@ -64,7 +64,7 @@ Namespace RenraRia.Picture.XMP
 					_IPTCContactInfoNode = IPTCNode.AppendChild(_XML.CreateElement(_Prefix_IPTC, "", _URI_IPTC))
 					Select Case ConvertData.ExportLayout
 						Case 0
-							CreateXMPNode(_IPTCContactInfoNode, _Prefix_Rdf, "", _URI_Rdf, "")
+							WriteElement(_IPTCContactInfoNode, _Prefix_Rdf, "", _URI_Rdf, "")
 
 						Case Else
 					End Select
@@ -80,7 +80,7 @@ Namespace RenraRia.Picture.XMP
 					If HasDefinition(_Def_PS) = False Then
 						CreateDefinition(_Def_PS, _URI_PS)
 					End If
-					_PSNode = GetNode("", _Def_PS)
+					_PSNode = FindNode("", _Def_PS)
 				End If
 				Return _PSNode
 			End Get
@@ -125,7 +125,7 @@ Namespace RenraRia.Picture.XMP
 			Dim i, l As Integer
 			l = Arr.GetUpperBound(0)
 			For i = 0 To l
-				Select Case Arr(i)
+				Select Case CInt(Arr(i))
 					Case IPTCApplicationTag.Keywords
 						RemoveXMPNode(_Prefix_DC, "")
 					Case IPTCApplicationTag.CaptionAbstract
@@ -295,25 +295,25 @@ Namespace RenraRia.Picture.XMP
 						Try
 							Select Case it.Tag
 								Case 25  'Keywords
-									AddXMPBagItem(DCNode, _Prefix_DC, "subject", _URI_DC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+									WriteBag(DCNode, _Prefix_DC, "subject", _URI_DC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 								Case 120  'Caption/Abstract
 									If Move = True Then
 										RemoveXMPNode(_Prefix_DC, "description")
 									End If
-									SetXMPAltText(DCNode, _Prefix_DC, "description", _URI_DC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+									WriteAlt(DCNode, _Prefix_DC, "description", _URI_DC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 								Case 116  'Copyright Notice
 									If Move = True Then
 										RemoveXMPNode(_Prefix_DC, "rights")
 									End If
-									SetXMPAltText(DCNode, _Prefix_DC, "rights", _URI_DC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+									WriteAlt(DCNode, _Prefix_DC, "rights", _URI_DC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 								Case 5  'Object Name
 									If Move = True Then
 										RemoveXMPNode(_Prefix_DC, "title")
 									End If
-									SetXMPAltText(DCNode, _Prefix_DC, "title", _URI_DC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+									WriteAlt(DCNode, _Prefix_DC, "title", _URI_DC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 								Case 80  'By-Line (Author)
 									If BylineWritten = True Then Continue For
@@ -321,7 +321,7 @@ Namespace RenraRia.Picture.XMP
 									If Move = True Then
 										RemoveXMPNode(_Prefix_DC, "creator")
 									End If
-									AddXMPSeqItem(DCNode, _Prefix_DC, "creator", _URI_DC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+									WriteSeq(DCNode, _Prefix_DC, "creator", _URI_DC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 								Case 85  'By-Line Title (Author Position)
 									If TitleWritten = True Then Continue For
@@ -329,7 +329,7 @@ Namespace RenraRia.Picture.XMP
 									If Move = True Then
 										RemoveXMPNode(_Prefix_PS, "AuthorsPosition")
 									End If
-									SetXMPProperty(PSNode, _Prefix_PS, "AuthorsPosition", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+									WriteProperty(PSNode, _Prefix_PS, "AuthorsPosition", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 								Case 122  'Writer-Editor (Caption Writer)
 									If CaptionWriterWritten = True Then Continue For
@@ -337,43 +337,43 @@ Namespace RenraRia.Picture.XMP
 									If Move = True Then
 										RemoveXMPNode(_Prefix_PS, "CaptionWriter")
 									End If
-									SetXMPProperty(PSNode, _Prefix_PS, "CaptionWriter", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+									WriteProperty(PSNode, _Prefix_PS, "CaptionWriter", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 								Case 15  'Category
 									If Move = True Then
 										RemoveXMPNode(_Prefix_PS, "Category")
 									End If
-									SetXMPProperty(PSNode, _Prefix_PS, "Category", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+									WriteProperty(PSNode, _Prefix_PS, "Category", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 								Case 90  'City
 									If Move = True Then
 										RemoveXMPNode(_Prefix_PS, "City")
 									End If
-									SetXMPProperty(PSNode, _Prefix_PS, "City", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+									WriteProperty(PSNode, _Prefix_PS, "City", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 								Case 101  'Country/Primary Location Name
 									If Move = True Then
 										RemoveXMPNode(_Prefix_PS, "Country")
 									End If
-									SetXMPProperty(PSNode, _Prefix_PS, "Country", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+									WriteProperty(PSNode, _Prefix_PS, "Country", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 								Case 100  'Country/Primary Location Code
 									If Move = True Then
 										RemoveXMPNode(_Prefix_IPTC, "CountryCode")
 									End If
-									SetXMPProperty(IPTCNode, _Prefix_IPTC, "CountryCode", _URI_IPTC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+									WriteProperty(IPTCNode, _Prefix_IPTC, "CountryCode", _URI_IPTC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 								Case 92  'Sub-Location
 									If Move = True Then
 										RemoveXMPNode(_Prefix_IPTC, "Location")
 									End If
-									SetXMPProperty(IPTCNode, _Prefix_IPTC, "Location", _URI_IPTC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+									WriteProperty(IPTCNode, _Prefix_IPTC, "Location", _URI_IPTC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 								Case 110  'Credit
 									If Move = True Then
 										RemoveXMPNode(_Prefix_PS, "Credit")
 									End If
-									SetXMPProperty(PSNode, _Prefix_PS, "Credit", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+									WriteProperty(PSNode, _Prefix_PS, "Credit", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 								Case 55  'Date Created
 									If Move = True Then
@@ -403,64 +403,64 @@ Namespace RenraRia.Picture.XMP
 									End If
 									If TIdx = -1 Then
 										Dim D As Date = CType(it.Value, Date)
-										SetXMPProperty(PSNode, _Prefix_PS, "DateCreated", _URI_PS, D.Year.ToString("") & "-" & D.Month.ToString("") & "-" & D.Day.ToString(""))
+										WriteProperty(PSNode, _Prefix_PS, "DateCreated", _URI_PS, D.Year.ToString("") & "-" & D.Month.ToString("") & "-" & D.Day.ToString(""))
 									Else
 										Dim DT As UTCDateTime = CType(Tags(TIdx).Value, UTCDateTime)
 										DT.Add(CType(it.Value, Date))
-										SetXMPProperty(PSNode, _Prefix_PS, "DateCreated", _URI_PS, DT.XMPTime)
+										WriteProperty(PSNode, _Prefix_PS, "DateCreated", _URI_PS, DT.XMPTime)
 									End If
 
 								Case 105  'Headline
 									If Move = True Then
 										RemoveXMPNode(_Prefix_PS, "Headline")
 									End If
-									SetXMPProperty(PSNode, _Prefix_PS, "Headline", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+									WriteProperty(PSNode, _Prefix_PS, "Headline", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 								Case 40  'Special Instructions
 									If Move = True Then
 										RemoveXMPNode(_Prefix_PS, "Instructions")
 									End If
-									SetXMPProperty(PSNode, _Prefix_PS, "Instructions", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+									WriteProperty(PSNode, _Prefix_PS, "Instructions", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 								Case 115  'Source
 									If Move = True Then
 										RemoveXMPNode(_Prefix_PS, "Source")
 									End If
-									SetXMPProperty(PSNode, _Prefix_PS, "Source", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+									WriteProperty(PSNode, _Prefix_PS, "Source", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 								Case 95  'Province/State
 									If Move = True Then
 										RemoveXMPNode(_Prefix_PS, "State")
 									End If
-									SetXMPProperty(PSNode, _Prefix_PS, "State", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+									WriteProperty(PSNode, _Prefix_PS, "State", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 								Case 20  'Supplemental Categories
-									AddXMPBagItem(PSNode, _Prefix_PS, "SupplementalCategories", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+									WriteBag(PSNode, _Prefix_PS, "SupplementalCategories", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 								Case 103  'Original Transmission Reference
 									If Move = True Then
 										RemoveXMPNode(_Prefix_PS, "TransmissionReference")
 									End If
-									SetXMPProperty(PSNode, _Prefix_PS, "TransmissionReference", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+									WriteProperty(PSNode, _Prefix_PS, "TransmissionReference", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 								Case 10  'Urgency
 									If Move = True Then
 										RemoveXMPNode(_Prefix_PS, "Urgency")
 									End If
-									SetXMPProperty(PSNode, _Prefix_PS, "Urgency", _URI_PS, CStr(it.Value))
+									WriteProperty(PSNode, _Prefix_PS, "Urgency", _URI_PS, CStr(it.Value))
 
 								Case 4  'Object Attribute Reference
 									If Move = True Then
 										RemoveXMPNode(_Prefix_IPTC, "IntellectualGenre")
 									End If
-									SetXMPProperty(IPTCNode, _Prefix_IPTC, "IntellectualGenre", _URI_IPTC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+									WriteProperty(IPTCNode, _Prefix_IPTC, "IntellectualGenre", _URI_IPTC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 								Case 12  'SubjectReference
 									Dim TempStr As String = DirectCast(it.Value, Binary).getASCIIZ(0, 0)
 									If TempStr.Contains("02:") = True Then
 										TempStr = TempStr.Split(":"c)(1)
 										If IsNumeric(TempStr) = True Then
-											AddXMPBagItem(IPTCNode, _Prefix_IPTC, "SubjectCode", _URI_IPTC, TempStr)
+											WriteBag(IPTCNode, _Prefix_IPTC, "SubjectCode", _URI_IPTC, TempStr)
 										End If
 									End If
 
@@ -488,59 +488,59 @@ Namespace RenraRia.Picture.XMP
 								RemoveXMPNode(_Prefix_DC, "subject")
 								HeadlineWritten = True
 							End If
-							AddXMPBagItem(DCNode, _Prefix_DC, "subject", _URI_DC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+							WriteBag(DCNode, _Prefix_DC, "subject", _URI_DC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 						Case 120  'Caption/Abstract
 							RemoveXMPNode(_Prefix_DC, "description")
-							SetXMPAltText(DCNode, _Prefix_DC, "description", _URI_DC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+							WriteAlt(DCNode, _Prefix_DC, "description", _URI_DC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 						Case 116  'Copyright Notice
 							RemoveXMPNode(_Prefix_DC, "rights")
-							SetXMPAltText(DCNode, _Prefix_DC, "rights", _URI_DC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+							WriteAlt(DCNode, _Prefix_DC, "rights", _URI_DC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 						Case 5  'Object Name
 							RemoveXMPNode(_Prefix_DC, "title")
-							SetXMPAltText(DCNode, _Prefix_DC, "title", _URI_DC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+							WriteAlt(DCNode, _Prefix_DC, "title", _URI_DC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 						Case 80  'By-Line (Author)
 							RemoveXMPNode(_Prefix_DC, "creator")
-							AddXMPSeqItem(DCNode, _Prefix_DC, "creator", _URI_DC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+							WriteSeq(DCNode, _Prefix_DC, "creator", _URI_DC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 						Case 85  'By-Line Title (Author Position)
 							If TitleWritten = True Then Continue For
 							TitleWritten = True
 							RemoveXMPNode(_Prefix_PS, "AuthorsPosition")
-							SetXMPProperty(PSNode, _Prefix_PS, "AuthorsPosition", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+							WriteProperty(PSNode, _Prefix_PS, "AuthorsPosition", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 						Case 122  'Writer-Editor (Caption Writer)
 							If CaptionWriterWritten = True Then Continue For
 							CaptionWriterWritten = True
 							RemoveXMPNode(_Prefix_PS, "CaptionWriter")
-							SetXMPProperty(PSNode, _Prefix_PS, "CaptionWriter", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+							WriteProperty(PSNode, _Prefix_PS, "CaptionWriter", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 						Case 15  'Category
 							RemoveXMPNode(_Prefix_PS, "Category")
-							SetXMPProperty(PSNode, _Prefix_PS, "Category", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+							WriteProperty(PSNode, _Prefix_PS, "Category", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 						Case 90  'City
 							RemoveXMPNode(_Prefix_PS, "City")
-							SetXMPProperty(PSNode, _Prefix_PS, "City", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+							WriteProperty(PSNode, _Prefix_PS, "City", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 						Case 101  'Country/Primary Location Name
 							RemoveXMPNode(_Prefix_PS, "Country")
-							SetXMPProperty(PSNode, _Prefix_PS, "Country", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+							WriteProperty(PSNode, _Prefix_PS, "Country", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 						Case 100  'Country/Primary Location Code
 							RemoveXMPNode(_Prefix_IPTC, "CountryCode")
-							SetXMPProperty(IPTCNode, _Prefix_IPTC, "CountryCode", _URI_IPTC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+							WriteProperty(IPTCNode, _Prefix_IPTC, "CountryCode", _URI_IPTC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 						Case 92  'Sub-Location
 							RemoveXMPNode(_Prefix_IPTC, "Location")
-							SetXMPProperty(IPTCNode, _Prefix_IPTC, "Location", _URI_IPTC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+							WriteProperty(IPTCNode, _Prefix_IPTC, "Location", _URI_IPTC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 						Case 110  'Credit
 							RemoveXMPNode(_Prefix_PS, "Credit")
-							SetXMPProperty(PSNode, _Prefix_PS, "Credit", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+							WriteProperty(PSNode, _Prefix_PS, "Credit", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 						Case 55  'Date Created
 							RemoveXMPNode(_Prefix_PS, "DateCreated")
@@ -548,50 +548,50 @@ Namespace RenraRia.Picture.XMP
 							Dim tarr() As IPTCTag = _IPTC.Tag(IPTCRecord.Application, 60)
 							If tarr Is Nothing OrElse tarr.Length = 0 Then
 								Dim D As Date = CType(it.Value, Date)
-								SetXMPProperty(PSNode, _Prefix_PS, "DateCreated", _URI_PS, D.Year.ToString("") & "-" & D.Month.ToString("") & "-" & D.Day.ToString(""))
+								WriteProperty(PSNode, _Prefix_PS, "DateCreated", _URI_PS, D.Year.ToString("") & "-" & D.Month.ToString("") & "-" & D.Day.ToString(""))
 							Else
 								Dim DT As UTCDateTime = CType(tarr(0).Value, UTCDateTime)
 								DT.Add(CType(it.Value, Date))
-								SetXMPProperty(PSNode, _Prefix_PS, "DateCreated", _URI_PS, DT.XMPTime)
+								WriteProperty(PSNode, _Prefix_PS, "DateCreated", _URI_PS, DT.XMPTime)
 							End If
 
 						Case 105  'Headline
 							RemoveXMPNode(_Prefix_PS, "Headline")
-							SetXMPProperty(PSNode, _Prefix_PS, "Headline", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+							WriteProperty(PSNode, _Prefix_PS, "Headline", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 						Case 40  'Special Instructions
 							RemoveXMPNode(_Prefix_PS, "Instructions")
-							SetXMPProperty(PSNode, _Prefix_PS, "Instructions", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+							WriteProperty(PSNode, _Prefix_PS, "Instructions", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 						Case 115  'Source
 							RemoveXMPNode(_Prefix_PS, "Source")
-							SetXMPProperty(PSNode, _Prefix_PS, "Source", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+							WriteProperty(PSNode, _Prefix_PS, "Source", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 						Case 95  'Province/State
 							RemoveXMPNode(_Prefix_PS, "State")
-							SetXMPProperty(PSNode, _Prefix_PS, "State", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+							WriteProperty(PSNode, _Prefix_PS, "State", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 						Case 20  'Supplemental Categories
 							If HeadlineWritten = False Then
 								RemoveXMPNode(_Prefix_PS, "SupplementalCategories")
 								HeadlineWritten = True
 							End If
-							AddXMPBagItem(PSNode, _Prefix_PS, "SupplementalCategories", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+							WriteBag(PSNode, _Prefix_PS, "SupplementalCategories", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 						Case 103  'Original Transmission Reference
 							RemoveXMPNode(_Prefix_PS, "TransmissionReference")
-							SetXMPProperty(PSNode, _Prefix_PS, "TransmissionReference", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+							WriteProperty(PSNode, _Prefix_PS, "TransmissionReference", _URI_PS, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 						Case 10  'Urgency
 							RemoveXMPNode(_Prefix_PS, "Urgency")
-							SetXMPProperty(PSNode, _Prefix_PS, "Urgency", _URI_PS, CStr(it.Value))
+							WriteProperty(PSNode, _Prefix_PS, "Urgency", _URI_PS, CStr(it.Value))
 
 						Case 4  'Object Attribute Reference
 							If HeadlineWritten = False Then
 								RemoveXMPNode(_Prefix_IPTC, "IntellectualGenre")
 								HeadlineWritten = True
 							End If
-							SetXMPProperty(IPTCNode, _Prefix_IPTC, "IntellectualGenre", _URI_IPTC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
+							WriteProperty(IPTCNode, _Prefix_IPTC, "IntellectualGenre", _URI_IPTC, DirectCast(it.Value, Binary).getASCIIZ(0, 0))
 
 						Case 12  'SubjectReference
 							If HeadlineWritten = False Then
@@ -602,7 +602,7 @@ Namespace RenraRia.Picture.XMP
 							If TempStr.Contains("02:") = True Then
 								TempStr = TempStr.Split(":"c)(1)
 								If IsNumeric(TempStr) = True Then
-									AddXMPBagItem(IPTCNode, _Prefix_IPTC, "SubjectCode", _URI_IPTC, TempStr)
+									WriteBag(IPTCNode, _Prefix_IPTC, "SubjectCode", _URI_IPTC, TempStr)
 								End If
 							End If
 

@@ -72,7 +72,7 @@ Public Class ConvertFromMWG
     Public Overrides Sub Delete(Optional removeAll As Boolean = False)
         If Not HasDefinition() Then Exit Sub
 
-        Dim XMPNode As XmlElement = baz(_Prefix_Regions)
+        Dim XMPNode As XmlElement = FindNode(_Prefix_Regions)
         Dim ParentNode As XmlElement = XMPNode.ParentNode
         RemoveXMPNode(_Prefix_Regions, "xmlns")
         ParentNode.Attributes.RemoveNamedItem(_Def_Regions)
@@ -110,9 +110,9 @@ Public Class ConvertFromMWG
                 Exit Sub
             End If
         End If
-        RNode = baz(_Prefix_Regions)
+        RNode = FindNode(_Prefix_Regions)
         If RNode Is Nothing Then
-            RNode = bay(_Prefix_Regions, _Def_Regions).AppendChild(_XML.CreateElement(_Prefix_Regions, _URI_Regions))
+            RNode = FindNode("rdf:Description", _Def_Regions).AppendChild(_XML.CreateElement(_Prefix_Regions, _URI_Regions))
             RNode.SetAttribute("rdf:parseType", _URI_Rdf, "Resource")
         End If
         If ImportType = eImportType.Adobe Then

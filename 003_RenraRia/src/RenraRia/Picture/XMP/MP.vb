@@ -232,7 +232,7 @@ Namespace RenraRia.Picture.XMP
             If Not HasDefinition() Then Return
 
             ' Find reference node
-            Dim _Node As XmlElement = baz(_Prefix_MP, "y:xmpmeta")
+            Dim _Node As XmlElement = FindNode("y:xmpmeta")
             Dim _Root As XmlElement = _Node.ParentNode
 
             ' Remove Node and empty Parent Node
@@ -274,7 +274,7 @@ Namespace RenraRia.Picture.XMP
                 CreateDefinition()
             End If
 
-            Dim _Node As XmlElement = baz(_Prefix_MPRI, "rdf:Description")
+            Dim _Node As XmlElement = FindNode("rdf:Description", _Def_MPRI)
 
             ' Seach for <rdf:Seq
             Dim _ContentNode As XmlElement = Nothing
