@@ -5,15 +5,22 @@ Imports System.Windows.Media.Imaging
 Imports RenraRia.Picture
 Imports ZLibNet
 
+Namespace RenraRia.Picture
 Partial Public Class BMP
     Implements MetaPicture
+#If False Then ' repeat: declared in another file of this class
     Protected _Dirty As gg
+#End If
     Protected _FileHeader As FileHeader
     Protected _InfoHeader As BitmapInfoHeaderCore
     Protected _ImageData As Binary
     Protected _Palette As Int32()
+#If False Then ' repeat: declared in another file of this class
     Protected _DPI As DPI
+#End If
+#If False Then ' repeat: declared in another file of this class
     Public [Error] As ErrorContainer
+#End If
 
 #Region ""
 
@@ -542,3 +549,4 @@ Partial Public Class BMP
 #End Region
 
 End Class
+End Namespace

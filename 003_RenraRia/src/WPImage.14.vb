@@ -12,11 +12,17 @@ Partial Public Class WPImage
         Implements FigureTextServer
 
         ' *** Private Properties ***
+#If False Then ' repeat: declared in another file of this class
         <NonSerialized()> _
         Protected _CreationTime As Date
+#End If
+#If False Then ' repeat: declared in another file of this class
         Protected _TempSaveAspect As Boolean
+#End If
+#If False Then ' repeat: declared in another file of this class
         <NonSerialized()> _
         Protected _CloneFrom As FigureTextServer
+#End If
 
         Public Overrides ReadOnly Property CanScaleWork() As Boolean
             Get
@@ -158,6 +164,21 @@ Partial Public Class WPImage
             Dim r As New Rectangle(Point.Round(_Origin), Size.Ceiling(_Dimensions))
             Return New Region(Window.RectangleToView(r))
         End Function
+
+        ''' <summary>
+        ''' Dreht das Bild auf dem Blatt um 90, 180 oder 270 Grad: die Mitte wandert mit, bei 90/270
+        ''' tauschen Breite und Höhe, das Bild selbst dreht über Angle mit.
+        ''' </summary>
+        Public Overrides Sub Rotate(ViewDimensions As SizeF, Degrees As Integer)
+            Select Case Degrees
+                Case 90, 180, 270
+                    Dim relpos As PointF = CalcOriginToViewPosition(_Origin, ContentAlignment.MiddleCenter)
+                    relpos = RotatePointRel(ViewDimensions, Degrees, relpos)
+                    If Degrees <> 180 Then _Dimensions = New SizeF(_Dimensions.Height, _Dimensions.Width)
+                    _Origin = CalcViewPositionToOrigin(relpos)
+                    Angle = (_Angle + Degrees) Mod 360
+            End Select
+        End Sub
     End Class
 
     <Serializable()> _
@@ -193,6 +214,31 @@ Partial Public Class WPImage
 
         ' *** Private Properties ***
         Protected _WorkBounds As RectangleF
+
+        ''' <summary>
+        ''' Hält den Rahmen innerhalb von _WorkBounds (leer: keine Grenze).
+        ''' </summary>
+        Protected Sub EnforceWorkBounds()
+            If _WorkBounds.IsEmpty Then Return
+            If _Dimensions.Width > _WorkBounds.Width Then _Dimensions.Width = _WorkBounds.Width
+            If _Dimensions.Height > _WorkBounds.Height Then _Dimensions.Height = _WorkBounds.Height
+            If _Origin.X < _WorkBounds.Left Then _Origin.X = _WorkBounds.Left
+            If _Origin.Y < _WorkBounds.Top Then _Origin.Y = _WorkBounds.Top
+            If _Origin.X + _Dimensions.Width > _WorkBounds.Right Then _Origin.X = _WorkBounds.Right - _Dimensions.Width
+            If _Origin.Y + _Dimensions.Height > _WorkBounds.Bottom Then _Origin.Y = _WorkBounds.Bottom - _Dimensions.Height
+        End Sub
+
+        ''' <summary>
+        ''' Nach dem Setzen von Origin. Figuren haben hier kein Ereignis dafür, niemand hört zu.
+        ''' </summary>
+        Protected Overridable Sub RaiseOriginChangedEvent()
+        End Sub
+
+        ''' <summary>
+        ''' Nach dem Setzen von Dimensions. Figuren haben hier kein Ereignis dafür, niemand hört zu.
+        ''' </summary>
+        Protected Overridable Sub RaiseDimensionChangedEvent()
+        End Sub
 
         ' *** Public Properties ***
         Public Overrides Property Origin() As PointF
@@ -340,11 +386,50 @@ Partial Public Class WPImage
                 Return _Angle
             End Get
             Set(ByVal value As Integer)
-                _Angle = CorrectAngle(value)
+                _Angle = ang(value)
             End Set
         End Property
 
         ' *** Public Methods ***
+        ''' <summary>
+        ''' Zeichnet den Rahmen: gedreht um die Mitte (Angle), innen mit FillColor gefüllt, der Stift
+        ''' je nach FrameType außen (Flat), auf der Linie (Window) oder außen und innen (Symmetric).
+        ''' Mit RelativePenWidth wächst die Stiftbreite mit der Ansicht.
+        ''' </summary>
+        Public Overrides Sub DrawFigure(ByVal Window As WPImage, ByVal g As Graphics)
+            Dim r As Rectangle = Window.RectangleToView(New Rectangle(Point.Round(_Origin), Size.Ceiling(_Dimensions)))
+            Dim state As Drawing2D.GraphicsState = g.Save()
+            Try
+                If _Angle <> 0 Then
+                    Dim c As New PointF(r.X + r.Width / 2.0F, r.Y + r.Height / 2.0F)
+                    g.TranslateTransform(c.X, c.Y)
+                    g.RotateTransform(_Angle)
+                    g.TranslateTransform(-c.X, -c.Y)
+                End If
+                If Not _FillColor.IsEmpty Then
+                    Using FillBrush As New SolidBrush(_FillColor)
+                        g.FillRectangle(FillBrush, r)
+                    End Using
+                End If
+                If _Pen Is Nothing Then Exit Sub
+                Using FramePen As Pen = CType(_Pen.Pen.Clone(), Pen)
+                    If _RelativePenWidth AndAlso _Dimensions.Width > 0 Then FramePen.Width = FramePen.Width * r.Width / _Dimensions.Width
+                    Dim w As Single = FramePen.Width
+                    Select Case _FrameType
+                        Case RectangleFrameType.Flat
+                            g.DrawRectangle(FramePen, r.X - w / 2.0F, r.Y - w / 2.0F, r.Width + w, r.Height + w)
+                        Case RectangleFrameType.Symmetric
+                            FramePen.Width = w * 2
+                            g.DrawRectangle(FramePen, r)
+                        Case Else
+                            g.DrawRectangle(FramePen, r)
+                    End Select
+                End Using
+            Finally
+                g.Restore(state)
+            End Try
+        End Sub
+
         Public Overrides Sub DrawSelectedFigure(ByVal Window As WPImage, ByVal g As Graphics, ByVal SelectedBrush As Brush, ByVal LineWidth As Integer)
             If _RelativePenWidth = True Then
                 DrawFigure(Window, g)
@@ -376,7 +461,7 @@ Partial Public Class WPImage
                 Case 90
                     ' Rotate frame origin and dimensions
                     relpos = CalcOriginToViewPosition(_Origin, ContentAlignment.MiddleCenter)
-                    relpos = CalcRotationToViewPosition(ViewDimensions, Degrees, relpos)
+                    relpos = RotatePointRel(ViewDimensions, Degrees, relpos)
                     Dim t As Single = _Dimensions.Width
                     _Dimensions.Width = _Dimensions.Height
                     _Dimensions.Height = t
@@ -384,7 +469,7 @@ Partial Public Class WPImage
                 Case 270
                     ' Rotate frame origin and dimensions
                     relpos = CalcOriginToViewPosition(_Origin, ContentAlignment.MiddleCenter)
-                    relpos = CalcRotationToViewPosition(ViewDimensions, Degrees, relpos)
+                    relpos = RotatePointRel(ViewDimensions, Degrees, relpos)
                     Dim t As Single = _Dimensions.Width
                     _Dimensions.Width = _Dimensions.Height
                     _Dimensions.Height = t
@@ -392,11 +477,11 @@ Partial Public Class WPImage
                 Case 180
                     ' Rotate frame origin and dimensions
                     relpos = CalcOriginToViewPosition(_Origin, ContentAlignment.MiddleCenter)
-                    relpos = CalcRotationToViewPosition(ViewDimensions, Degrees, relpos)
+                    relpos = RotatePointRel(ViewDimensions, Degrees, relpos)
                     _Origin = CalcViewPositionToOrigin(relpos)
             End Select
             ' Adjust angle
-            _Angle = CorrectAngle(_Angle + Degrees)
+            _Angle = ang(_Angle + Degrees)
         End Sub
 
         Public Overrides Function WorkMouseDown(ByVal Cursor As Cursor, ByVal ChangeFigure As ChangeFigureMode) As ChangeFigureMode

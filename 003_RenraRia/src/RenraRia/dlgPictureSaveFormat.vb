@@ -8,18 +8,27 @@ Imports System.Windows.Media.Imaging
 
 #End Region ' Imports
 
-Namespace RenraRia
 Partial Public Class dlgPictureSaveFormat
     Inherits System.Windows.Forms.Form
 
 #Region " Member Variables "
 
+#If False Then ' repeat: declared in another file of this class
     Protected _FileName As String
+#End If
 
+#If False Then ' repeat: declared in another file of this class
     Friend WithEvents numHeight As System.Windows.Forms.NumericUpDown
+#End If
+#If False Then ' repeat: declared in another file of this class
     Friend WithEvents numWidth As System.Windows.Forms.NumericUpDown
+#End If
+#If False Then ' repeat: declared in another file of this class
     Friend WithEvents chkICCCopy As System.Windows.Forms.CheckBox
+#End If
+#If False Then ' repeat: declared in another file of this class
     Friend WithEvents cmbPixelFormat As RenraRia.WPComboBox
+#End If
 
 #End Region ' Member Variables
 
@@ -64,7 +73,7 @@ Partial Public Class dlgPictureSaveFormat
                     bmp = BitmapConverter.ConvertBitmapToSpecified(bmp, bgPixelFormat, Nothing)
                 End If
             Catch ex As Exception
-                MessageBox.Message.Show(Me, ex.Message, "Conversion failed", MessageBox.eIcon.None, MessageBox.eButton.Ok, MessageBox.eButton.None, "")
+                RenraRia.MessageBox.Message.Show(Me, ex.Message, "Conversion failed", RenraRia.MessageBox.eIcon.None, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
                 Return Nothing
             End Try
             ' GIF's return 0 res, others may return 0 res too.
@@ -87,7 +96,7 @@ Partial Public Class dlgPictureSaveFormat
                     g.DrawImageUnscaled(bg, New Drawing.Rectangle(Drawing.Point.Empty, bmp.Size))
                 End Using
             Catch ex As Exception
-                MessageBox.Message.Show(Me, ex.Message, "Conversion failed", MessageBox.eIcon.None, MessageBox.eButton.Ok, MessageBox.eButton.None, "")
+                RenraRia.MessageBox.Message.Show(Me, ex.Message, "Conversion failed", RenraRia.MessageBox.eIcon.None, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
                 bmp.Dispose()
                 Return Nothing
             End Try
@@ -185,7 +194,7 @@ Partial Public Class dlgPictureSaveFormat
                     g.DrawImageUnscaled(bg, New Drawing.Rectangle(Drawing.Point.Empty, bmp.Size))
                 End Using
             Catch ex As Exception
-                MessageBox.Message.Show(Me, ex.Message, "Conversion failed", MessageBox.eIcon.None, MessageBox.eButton.Ok, MessageBox.eButton.None, "")
+                RenraRia.MessageBox.Message.Show(Me, ex.Message, "Conversion failed", RenraRia.MessageBox.eIcon.None, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
                 bmp.Dispose()
                 Return Nothing
             End Try
@@ -199,13 +208,13 @@ Partial Public Class dlgPictureSaveFormat
         Return Nothing
     End Function
 
-    Public Function ScaleBitmap(ByVal P As Picture.Picture, ByRef bmp As Drawing.Bitmap, ByRef bmpICC As Drawing.Bitmap, Optional ApplyColorProfiles As Boolean = True) As Boolean
+    Public Function ScaleBitmap(ByVal P As RenraRia.Picture.Picture, ByRef bmp As Drawing.Bitmap, ByRef bmpICC As Drawing.Bitmap, Optional ApplyColorProfiles As Boolean = True) As Boolean
         Try
             Dim useICCProfile_Orig As Boolean = P.UseICCProfile
             P.UseICCProfile = Not chkICCCopy.Checked
 
             If P.Is3D Then
-                P.Get3DSingleImages(bmp, bmpICC, -1, -1, Picture.Type.[Nothing], -1)
+                P.Get3DSingleImages(bmp, bmpICC, -1, -1, RenraRia.Picture.Type.[Nothing], -1)
             Else
                 bmp = P.Bitmap(P.PageMaxRes)
             End If
@@ -252,9 +261,9 @@ Partial Public Class dlgPictureSaveFormat
                 End If
             End If
 
-            bmp = Picture.Picture.HQScale(bmp, newSize, ApplyColorProfiles, Drawing.Drawing2D.InterpolationMode.HighQualityBicubic)
+            bmp = RenraRia.Picture.Picture.HQScale(bmp, newSize, ApplyColorProfiles, Drawing.Drawing2D.InterpolationMode.HighQualityBicubic)
             If (bmpICC IsNot Nothing) Then
-                bmpICC = Picture.Picture.HQScale(bmpICC, newSize, ApplyColorProfiles, Drawing.Drawing2D.InterpolationMode.HighQualityBicubic)
+                bmpICC = RenraRia.Picture.Picture.HQScale(bmpICC, newSize, ApplyColorProfiles, Drawing.Drawing2D.InterpolationMode.HighQualityBicubic)
             End If
 
             If (Not bitmapBitDepthChanged) Then
@@ -272,18 +281,18 @@ Partial Public Class dlgPictureSaveFormat
             End If
             Return True
         Catch ex As Exception
-            MessageBox.Message.Show(ex.Message, "Error saving " & _FileName, MessageBox.eIcon.[Error], MessageBox.eButton.Ok, MessageBox.eButton.None, "")
+            RenraRia.MessageBox.Message.Show(ex.Message, "Error saving " & _FileName, RenraRia.MessageBox.eIcon.[Error], RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
             Return False
         End Try
     End Function
 
-    Public Function ScaleBitmap(ByVal P As Picture.Picture, ByRef bmp As BitmapSource, ByRef bmpICC As BitmapSource, Optional ApplyColorProfiles As Boolean = True) As Boolean
+    Public Function ScaleBitmap(ByVal P As RenraRia.Picture.Picture, ByRef bmp As BitmapSource, ByRef bmpICC As BitmapSource, Optional ApplyColorProfiles As Boolean = True) As Boolean
         Try
             Dim useICCProfile_Orig As Boolean = P.UseICCProfile
             P.UseICCProfile = Not chkICCCopy.Checked
 
             If P.Is3D Then
-                P.Get3DSingleImages(bmp, bmpICC, -1, -1, Picture.Type.[Nothing], -1)
+                P.Get3DSingleImages(bmp, bmpICC, -1, -1, RenraRia.Picture.Type.[Nothing], -1)
             Else
                 bmp = P.BitmapSource(P.PageMaxRes)
             End If
@@ -299,7 +308,7 @@ Partial Public Class dlgPictureSaveFormat
 
             Dim outPixelFormat As Drawing.Imaging.PixelFormat = PixelFormat
             If (newSize = New Drawing.Size(bmp.PixelWidth, bmp.PixelHeight)) Then
-                If (outPixelFormat = GetPixelFormat(bmp.Format)) Then
+                If (outPixelFormat = translateMediaPixelFormat(bmp.Format)) Then
                     Return True
                 End If
 
@@ -316,9 +325,9 @@ Partial Public Class dlgPictureSaveFormat
             End If
 
             Dim bitmapBitDepthChanged As Boolean = False
-            If IsPaletteIndexed(GetPixelFormat(bmp.Format)) Then
+            If IsPaletteIndexed(translateMediaPixelFormat(bmp.Format)) Then
                 bitmapBitDepthChanged = True
-                If outPixelFormat <> Drawing.Imaging.PixelFormat.Undefined AndAlso outPixelFormat <> GetPixelFormat(bmp.Format) Then
+                If outPixelFormat <> Drawing.Imaging.PixelFormat.Undefined AndAlso outPixelFormat <> translateMediaPixelFormat(bmp.Format) Then
                     Dim newBmp As BitmapSource = ConvertBitmap(bmp, True)
                     If (newBmp IsNot Nothing) Then
                         bmp = newBmp
@@ -359,7 +368,7 @@ Partial Public Class dlgPictureSaveFormat
 
             If (Not bitmapBitDepthChanged) Then
                 ' Only if we've not already been changed, and no resize previously.
-                If outPixelFormat <> Drawing.Imaging.PixelFormat.Undefined AndAlso outPixelFormat <> GetPixelFormat(bmp.Format) Then
+                If outPixelFormat <> Drawing.Imaging.PixelFormat.Undefined AndAlso outPixelFormat <> translateMediaPixelFormat(bmp.Format) Then
                     Dim newBmp As BitmapSource = ConvertBitmap(bmp, True)
                     If (newBmp IsNot Nothing) Then
                         bmp = newBmp
@@ -372,7 +381,7 @@ Partial Public Class dlgPictureSaveFormat
             End If
             Return True
         Catch ex As Exception
-            MessageBox.Message.Show(ex.Message, "Error saving " & _FileName, MessageBox.eIcon.[Error], MessageBox.eButton.Ok, MessageBox.eButton.None, "")
+            RenraRia.MessageBox.Message.Show(ex.Message, "Error saving " & _FileName, RenraRia.MessageBox.eIcon.[Error], RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
             Return False
         End Try
     End Function
@@ -380,4 +389,3 @@ Partial Public Class dlgPictureSaveFormat
 #End Region ' Methods
 
 End Class
-End Namespace

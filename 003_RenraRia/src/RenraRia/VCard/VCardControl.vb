@@ -6,7 +6,7 @@ Imports RenraRia.Initialization
 Imports RenraRia.Localization
 Imports RenraRia.Windows.Forms
 
-Namespace RenraRia.VCard
+Namespace Global
 ''' <summary>
 ''' VCardControl
 ''' </summary>
@@ -21,11 +21,17 @@ Partial Public Class VCardControl
     End Enum
 
     ''' <summary> Flag for recursion </summary>
+#If False Then ' repeat: declared in another file of this class
     Private _Intern As Boolean
+#End If
 
+#If False Then ' repeat: declared in another file of this class
     Private Shared _Resources As String()
+#End If
 
+#If False Then ' repeat: declared in another file of this class
     Private WithEvents TabControlVCard As AlleTro
+#End If
 
 #Region "Steuerelemente"
 
@@ -33,14 +39,18 @@ Partial Public Class VCardControl
 
 #Region "Aktuelles Profil"
 
+#If False Then ' repeat: declared in another file of this class
     Private WithEvents lstPersonEMail As VelmeLix
+#End If
 
 #End Region
 
 #Region "Anrede und Ausbildungstitel"
 
     ''' <summary> Ist True, wenn die Anrede explizit gesetzt wurde </summary>
+#If False Then ' repeat: declared in another file of this class
     Private _GenderDirty As Boolean
+#End If
 
 #End Region
 
@@ -48,8 +58,10 @@ Partial Public Class VCardControl
 
 #Region "Private Daten"
 
+#If False Then ' repeat: declared in another file of this class
     Private WithEvents lstPrivateTel As VelmeLix
     Private WithEvents lstPrivateEMail As VelmeLix
+#End If
 
 #End Region
 
@@ -57,8 +69,10 @@ Partial Public Class VCardControl
 
 #Region "Globale Einstellungen"
 
+#If False Then ' repeat: declared in another file of this class
     Private WithEvents lstWorkTel As VelmeLix
     Private WithEvents lstWorkEMail As VelmeLix
+#End If
 
 #End Region
 
@@ -68,11 +82,17 @@ Partial Public Class VCardControl
 
 #Region "Konfiguration"
 
+#If False Then ' repeat: declared in another file of this class
     Private _InitHotTracking As Boolean
     Private _InitToggleFullRowClick As Boolean
     Private _DoInit As Boolean
+#End If
 
 #End Region
+
+    ' Endungen der Schlüssel, unter denen die Darstellung der Übersicht gespeichert wird
+    Private Const KEY_APPEND_TOGGLEFULLROWCLICK As String = ".ToggleFullRowClick"
+    Private Const KEY_APPEND_HOTTRACKING As String = ".HotTracking"
 
     Private Function eToType(ByVal Text As String) As Definition.TelefonType
 
@@ -175,19 +195,19 @@ Partial Public Class VCardControl
 
         If _Intern Then Exit Sub
 
-        Call vBuild()
+        Call MarkDirty()
     End Sub
 
     Private Sub cmbXxxx_TextChanged(sender As Object, e As EventArgs) Handles cmbPersonDescription.SelectedIndexChanged, cmbPersonDescription.TextChanged
         If _Intern Then Exit Sub
 
-        Call vBuild()
+        Call MarkDirty()
     End Sub
 
     Private Sub cmbPersonGender_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbPersonGender.SelectedIndexChanged
         If _Intern Then Exit Sub
 
-        Call vBuild()
+        Call MarkDirty()
 
         _GenderDirty = True
     End Sub
@@ -208,7 +228,7 @@ Partial Public Class VCardControl
                 lstPrivateTel.Remove(item)
             Next
 
-            Call vBuild()
+            Call MarkDirty()
 
         Finally
             lstPrivateTel.EndUpdate()
@@ -252,7 +272,7 @@ Partial Public Class VCardControl
                 lstPrivateEMail.Remove(item)
             Next
 
-            Call vBuild()
+            Call MarkDirty()
 
         Finally
             lstPrivateEMail.endUPDATE()
@@ -296,7 +316,7 @@ Partial Public Class VCardControl
                 lstWorkTel.Remove(item)
             Next
 
-            Call vBuild()
+            Call MarkDirty()
 
         Finally
             lstWorkTel.EndUpdate()
@@ -337,7 +357,7 @@ Partial Public Class VCardControl
                 lstWorkEMail.Remove(item)
             Next
 
-            Call vBuild()
+            Call MarkDirty()
 
         Finally
             lstWorkEMail.EndUpdate()
@@ -380,7 +400,7 @@ Partial Public Class VCardControl
                 lstPersonEMail.Remove(item)
             Next
 
-            Call vBuild()
+            Call MarkDirty()
 
         Finally
             lstPersonEMail.EndUpdate()
@@ -421,7 +441,7 @@ Partial Public Class VCardControl
                 lstPersonEMail.Remove(item)
             Next
 
-            Call vBuild()
+            Call MarkDirty()
 
         Finally
             lstPersonEMail.EndUpdate()
@@ -462,7 +482,7 @@ Partial Public Class VCardControl
                 lstWorkEMail.Remove(item)
             Next
 
-            Call vBuild()
+            Call MarkDirty()
 
         Finally
             lstWorkEMail.EndUpdate()
@@ -503,7 +523,7 @@ Partial Public Class VCardControl
                 lstPrivateEMail.Remove(item)
             Next
 
-            Call vBuild()
+            Call MarkDirty()
 
         Finally
             lstPrivateEMail.EndUpdate()
