@@ -14,7 +14,7 @@ Namespace RenraRia.Picture.XMP
                     Return _ExifNode
                 Else
                     If Not HasDefinition(_Def_Exif) Then CreateDefinition(_Def_Exif, _URI_Exif)
-                    _ExifNode = AddDescriptionNode(_Prefix_Exif, _Def_Exif)
+                    _ExifNode = FindNode("rdf:Description", _Def_Exif)
                     _bExif = True
                     Return _ExifNode
                 End If
@@ -27,7 +27,7 @@ Namespace RenraRia.Picture.XMP
                     Return _ExifEXNode
                 Else
                     If Not HasDefinition(_Def_ExifEX) Then CreateDefinition(_Def_ExifEX, _URI_ExifEX)
-                    _ExifEXNode = AddDescriptionNode(_Prefix_ExifEX, _Def_ExifEX)
+                    _ExifEXNode = FindNode("rdf:Description", _Def_ExifEX)
                     _bExif = True
                     Return _ExifEXNode
                 End If
@@ -40,7 +40,7 @@ Namespace RenraRia.Picture.XMP
                     Return _TiffNode
                 Else
                     If Not HasDefinition(_Def_Tiff) Then CreateDefinition(_Def_Tiff, _URI_Tiff)
-                    _TiffNode = AddDescriptionNode(_Prefix_Tiff, _Def_Tiff)
+                    _TiffNode = FindNode("rdf:Description", _Def_Tiff)
                     _bTiff = True
                     Return _TiffNode
                 End If
@@ -53,7 +53,7 @@ Namespace RenraRia.Picture.XMP
                     Return _auxNode
                 Else
                     If Not HasDefinition(_Def_aux) Then CreateDefinition(_Def_aux, _URI_aux)
-                    _auxNode = AddDescriptionNode(_Prefix_aux, _Def_aux)
+                    _auxNode = FindNode("rdf:Description", _Def_aux)
                     _bExif = True
                     Return _auxNode
                 End If
@@ -69,7 +69,7 @@ Namespace RenraRia.Picture.XMP
                     Return EXNodeList(0)
                 End While
                 Dim ExEXNode As XmlNode = (ExifEXNode.AppendChild(_XML.CreateElement(_Prefix_ExifEX, Name, _URI_ExifEX)))
-                AddDescriptionAttribute(ExEXNode, _Prefix_Rdf, "about", _URI_Rdf, "")
+                WriteAttribute(ExEXNode, _Prefix_Rdf, "about", _URI_Rdf, "")
                 Return ExEXNode
             End Get
         End Property
@@ -124,10 +124,10 @@ Namespace RenraRia.Picture.XMP
         End Function
         Public Overrides Sub CreateDefinition()
             If _bTiff AndAlso _bExif Then Exit Sub
-            Dim rdfNode As XmlNode = AddDescriptionNode("rdf", Nothing)
+            Dim rdfNode As XmlNode = FindNode("rdf:RDF")
             Do While rdfNode Is Nothing
-                AddRDFDefinition()
-                rdfNode = AddDescriptionNode("rdf", Nothing)
+                CreateRoot()
+                rdfNode = FindNode("rdf:RDF")
             Loop
             If Not _bTiff Then
                 Dim DescriptionNode As XmlElement = _XML.CreateElement("rdf:Description", _URI_Rdf)
@@ -317,20 +317,20 @@ Namespace RenraRia.Picture.XMP
                 Select Case CType(Tag, ExifTag)
                     Case 315
                         RemoveXMPNode(_Prefix_DC, "creator")
-                        AddDescriptionElement(DCNode, _Prefix_DC, "creator", _URI_DC, .Value)
+                        WriteElement(DCNode, _Prefix_DC, "creator", _URI_DC, .Value)
                     Case 256, 257, 274, 296, 282, 283, 531, 284, 277, 262, 259
                         RemoveXMPNode(_Prefix_Tiff, CType(.Tag, ExifTag).ToString)
-                        AddDescriptionValue(TiffNode, _Prefix_Tiff, CType(.Tag, ExifTag).ToString, _URI_Tiff, .Value)
+                        WriteProperty(TiffNode, _Prefix_Tiff, CType(.Tag, ExifTag).ToString, _URI_Tiff, .Value)
                     Case 258, 319, 532, 318, 529, 530
                         RemoveXMPNode(_Prefix_Tiff, CType(.Tag, ExifTag).ToString)
-                        AddDescriptionElement(TiffNode, _Prefix_Tiff, CType(.Tag, ExifTag).ToString, _URI_Tiff, .Value)
+                        WriteElement(TiffNode, _Prefix_Tiff, CType(.Tag, ExifTag).ToString, _URI_Tiff, .Value)
                     Case 33432
                         RemoveXMPNode(_Prefix_DC, "rights")
                         Dim strArr() As String = CStr(.Value).Trim(New Char() {Chr(0), Chr(32)}).Split(New Char() {Chr(0)})
-                        AddDescriptionAltElement(DCNode, _Prefix_DC, "rights", _URI_DC, strArr(0))
+                        WriteAlt(DCNode, _Prefix_DC, "rights", _URI_DC, strArr(0))
                         If strArr.Length >= 2 Then
                             RemoveXMPNode(_Prefix_DC, "rights")
-                            AddDescriptionAltElement(DCNode, _Prefix_DC, "rights", _URI_DC, strArr(1))
+                            WriteAlt(DCNode, _Prefix_DC, "rights", _URI_DC, strArr(1))
                         End If
                     Case 306
                         RemoveXMPNode(_Prefix_XMP, "CreateDate")
@@ -344,45 +344,45 @@ Namespace RenraRia.Picture.XMP
                         End If
                         Try
                             Dim date_time As Date = Picture.ConvertExifDateTimeToDate(CStr(iTag.Value))
-                            AddDescriptionValue(XMPNode, _Prefix_XMP, "CreateDate", _URI_XMP, _
+                            WriteProperty(XMPNode, _Prefix_XMP, "CreateDate", _URI_XMP, _
                                                   New UTCDateTime(date_time.AddMilliseconds(subSec)).XMPTime)
                         Catch appEx As ApplicationException
 
                         End Try
                     Case 270
                         RemoveXMPNode(_Prefix_DC, "description")
-                        AddDescriptionAltElement(DCNode, _Prefix_DC, "description", _URI_DC, CStr(.Value))
+                        WriteAlt(DCNode, _Prefix_DC, "description", _URI_DC, CStr(.Value))
                     Case 271, 272
                         RemoveXMPNode(_Prefix_Tiff, CType(.Tag, ExifTag).ToString)
-                        AddDescriptionValue(Me.TiffNode, _Prefix_Tiff, CType(.Tag, ExifTag).ToString, _URI_Tiff, CStr(.Value))
+                        WriteProperty(Me.TiffNode, _Prefix_Tiff, CType(.Tag, ExifTag).ToString, _URI_Tiff, CStr(.Value))
                     Case 305
                     Case 301
                     Case 18246
                         RemoveXMPNode(_Prefix_XMP, CType(.Tag, ExifTag).ToString)
-                        AddDescriptionValue(XMPNode, _Prefix_XMP, CType(.Tag, ExifTag).ToString, _URI_XMP, .Value)
+                        WriteProperty(XMPNode, _Prefix_XMP, CType(.Tag, ExifTag).ToString, _URI_XMP, .Value)
                     Case 18249
                         RemoveXMPNode(_Prefix_MSPhoto, "Rating")
-                        AddDescriptionValue(MSPhotoNode, _Prefix_MSPhoto, "Rating", _URI_MSPhoto, .Value)
+                        WriteProperty(MSPhotoNode, _Prefix_MSPhoto, "Rating", _URI_MSPhoto, .Value)
                     Case 40093
                         If _Tiff.GetIFDByDef(IFDPos.Page0).TagExists(ExifTag.Artist) = False Then
                             RemoveXMPNode(_Prefix_Tiff, CType(.Tag, ExifTag).ToString)
                         End If
-                        AddDescriptionElement(DCNode, _Prefix_DC, "title", _URI_DC, Picture.ConvertXPTagToString(iTag))
+                        WriteElement(DCNode, _Prefix_DC, "title", _URI_DC, Picture.ConvertXPTagToString(iTag))
                     Case 40092
                         RemoveXMPNode(_Prefix_Exif, "UserComment")
-                        AddDescriptionAltElement(ExifNode, _Prefix_Exif, "UserComment", _URI_Exif, Picture.ConvertXPTagToString(iTag))
+                        WriteAlt(ExifNode, _Prefix_Exif, "UserComment", _URI_Exif, Picture.ConvertXPTagToString(iTag))
                     Case 40094
                         Dim strArr() As String = Picture.ConvertXPTagToString(iTag).Split(New Char() {";"c})
-                        AddDescriptionBagElements(DCNode, _Prefix_DC, "subject", _URI_DC, strArr)
+                        WriteBag(DCNode, _Prefix_DC, "subject", _URI_DC, strArr)
                     Case 40095
                         RemoveXMPNode(_Prefix_DC, "title")
-                        AddDescriptionAltElement(DCNode, _Prefix_DC, "title", _URI_DC, Picture.ConvertXPTagToString(iTag))
+                        WriteAlt(DCNode, _Prefix_DC, "title", _URI_DC, Picture.ConvertXPTagToString(iTag))
                     Case 40091
                         RemoveXMPNode(_Prefix_DC, "XPAuthor")
-                        AddDescriptionAltElement(DCNode, _Prefix_DC, "XPAuthor", _URI_DC, Picture.ConvertXPTagToString(iTag))
+                        WriteAlt(DCNode, _Prefix_DC, "XPAuthor", _URI_DC, Picture.ConvertXPTagToString(iTag))
                     Case 37393 '0x9211
                         RemoveXMPNode(_Prefix_aux, "ImageNumber")
-                        AddDescriptionValue(auxNode, _Prefix_aux, "ImageNumber", _URI_aux, .Value)
+                        WriteProperty(auxNode, _Prefix_aux, "ImageNumber", _URI_aux, .Value)
                     Case Else
                 End Select
             End With
@@ -398,7 +398,7 @@ Namespace RenraRia.Picture.XMP
                 Select Case CType(.Tag, ExifTag)
                     Case ExifTag.VersionID
                         RemoveXMPNode(_Prefix_Exif, "GPS" & CType(.Tag, GPSTag).ToString)
-                        AddDescriptionValue(ExifNode, _Prefix_Exif, "GPS" & CType(.Tag, GPSTag).ToString, _URI_Exif, Join(CType(.Value, Byte()), "/"))
+                        WriteProperty(ExifNode, _Prefix_Exif, "GPS" & CType(.Tag, GPSTag).ToString, _URI_Exif, Join(CType(.Value, Byte()), "/"))
                     Case ExifTag.InterOperabilityVersion
                         Dim ref As String = ""
                         Dim refTag = gps_ifd.Tag(ExifTag.InterOperabilityIndex)
@@ -407,7 +407,7 @@ Namespace RenraRia.Picture.XMP
                             Dim x As Bruch() = CType(.Value, Bruch())
                             RemoveXMPNode(_Prefix_Exif, "GPS" & CType(.Tag, GPSTag).ToString)
                             Dim gps_coord = New Latitude(x(0).toInteger, x(1).toInteger, x(2).ToDouble, ref)
-                            AddDescriptionValue(ExifNode, _Prefix_Exif, "GPS" & CType(.Tag, GPSTag).ToString, _URI_Exif, gps_coord.ToString(GeoCoordinate.ViewFormat.XMP))
+                            WriteProperty(ExifNode, _Prefix_Exif, "GPS" & CType(.Tag, GPSTag).ToString, _URI_Exif, gps_coord.ToString(GeoCoordinate.ViewFormat.XMP))
                         Catch ex As Exception
 
                         End Try
@@ -419,7 +419,7 @@ Namespace RenraRia.Picture.XMP
                             Dim x As Bruch() = CType(.Value, Bruch())
                             RemoveXMPNode(_Prefix_Exif, "GPS" & CType(.Tag, GPSTag).ToString)
                             Dim gps_coord = New Longitude(x(0).toInteger, x(1).toInteger, x(2).ToDouble, ref)
-                            AddDescriptionValue(ExifNode, _Prefix_Exif, "GPS" & CType(.Tag, GPSTag).ToString, _URI_Exif, gps_coord.ToString(GeoCoordinate.ViewFormat.XMP))
+                            WriteProperty(ExifNode, _Prefix_Exif, "GPS" & CType(.Tag, GPSTag).ToString, _URI_Exif, gps_coord.ToString(GeoCoordinate.ViewFormat.XMP))
                         Catch ex As Exception
 
                         End Try
@@ -431,7 +431,7 @@ Namespace RenraRia.Picture.XMP
                             Dim x As Bruch() = CType(.Value, Bruch())
                             RemoveXMPNode(_Prefix_Exif, "GPS" & CType(.Tag, GPSTag).ToString)
                             Dim gps_coord = New Latitude(x(0).toInteger, x(1).toInteger, x(2).ToDouble, ref)
-                            AddDescriptionValue(ExifNode, _Prefix_Exif, "GPS" & CType(.Tag, GPSTag).ToString, _URI_Exif, gps_coord.ToString(GeoCoordinate.ViewFormat.XMP))
+                            WriteProperty(ExifNode, _Prefix_Exif, "GPS" & CType(.Tag, GPSTag).ToString, _URI_Exif, gps_coord.ToString(GeoCoordinate.ViewFormat.XMP))
                         Catch ex As Exception
 
                         End Try
@@ -443,7 +443,7 @@ Namespace RenraRia.Picture.XMP
                             Dim x As Bruch() = CType(.Value, Bruch())
                             RemoveXMPNode(_Prefix_Exif, "GPS" & CType(.Tag, GPSTag).ToString)
                             Dim gps_coord = New Longitude(x(0).toInteger, x(1).toInteger, x(2).ToDouble, ref)
-                            AddDescriptionValue(ExifNode, _Prefix_Exif, "GPS" & CType(.Tag, GPSTag).ToString, _URI_Exif, gps_coord.ToString(GeoCoordinate.ViewFormat.XMP))
+                            WriteProperty(ExifNode, _Prefix_Exif, "GPS" & CType(.Tag, GPSTag).ToString, _URI_Exif, gps_coord.ToString(GeoCoordinate.ViewFormat.XMP))
                         Catch ex As Exception
 
                         End Try
@@ -461,11 +461,11 @@ Namespace RenraRia.Picture.XMP
                                                  valarr(2).ToDouble.ToString("00.000").Replace(","c, "."c) & "["
                         End If
                         RemoveXMPNode(_Prefix_Exif, "GPSTimeStamp")
-                        AddDescriptionValue(ExifNode, _Prefix_Exif, "GPSTimeStamp", _URI_Exif, gpsDate)
+                        WriteProperty(ExifNode, _Prefix_Exif, "GPSTimeStamp", _URI_Exif, gpsDate)
                     Case GPSTag.TimeStamp
                     Case Else
                         RemoveXMPNode(_Prefix_Exif, "GPS" & CType(.Tag, GPSTag).ToString)
-                        AddDescriptionValue(ExifNode, _Prefix_Exif, "GPS" & CType(.Tag, GPSTag).ToString, _URI_Exif, .Value)
+                        WriteProperty(ExifNode, _Prefix_Exif, "GPS" & CType(.Tag, GPSTag).ToString, _URI_Exif, .Value)
                         Exit Select
                 End Select
             End With

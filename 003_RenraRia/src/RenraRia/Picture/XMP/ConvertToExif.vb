@@ -8,6 +8,7 @@ Namespace RenraRia.Picture.XMP
         Inherits ConvertTo
 
         Protected _INI As INI.FileBase
+        Protected _Tiff As Tiff
 
         Protected _Count As Integer = 0
 
@@ -189,19 +190,19 @@ Namespace RenraRia.Picture.XMP
                     Case "dc:creator", "xmp:author"
                         _Count += 2
                         tPage.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.Artist, tKey.Value, Nothing, Nothing, Nothing))
-                        tPage.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.XPAuthor, Encoding.Unicode.GetBytes(tKey.Value & vbNullChar), Nothing, Nothing, Nothing))
+                        tPage.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.XPAuthor, System.Text.Encoding.Unicode.GetBytes(tKey.Value & vbNullChar), Nothing, Nothing, Nothing))
                     Case "dc:description", "xmp:description"
                         _Count += 2
                         tPage.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.ImageDescription, tKey.Value, Nothing, Nothing, Nothing))
-                        tPage.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.XPSubject, Encoding.Unicode.GetBytes(tKey.Value & vbNullChar), Nothing, Nothing, Nothing))
+                        tPage.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.XPTheme, System.Text.Encoding.Unicode.GetBytes(tKey.Value & vbNullChar), Nothing, Nothing, Nothing))
                     Case "dc:subject", "xmp:keywords"
                         ' Stichwörter
                         _Count += 1
-                        Dim tValues() As String = CleanArray(h.KeyArray("dc:subject"), True)
-                        tPage.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.XPKeywords, Encoding.Unicode.GetBytes(String.Join(";", tValues) & vbNullChar), Nothing, Nothing, Nothing))
+                        Dim tValues() As String = Sort(h.KeyArray("dc:subject"), True)
+                        tPage.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.XPKeyWord, System.Text.Encoding.Unicode.GetBytes(String.Join(";", tValues) & vbNullChar), Nothing, Nothing, Nothing))
                     Case "photoshop:headline", "xmp:headline"
                         _Count += 1
-                        tPage.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.XPTitle, Encoding.Unicode.GetBytes(tKey.Value & vbNullChar), Nothing, Nothing, Nothing))
+                        tPage.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.XPTitle, System.Text.Encoding.Unicode.GetBytes(tKey.Value & vbNullChar), Nothing, Nothing, Nothing))
                 End Select
             Next
             If Not String.IsNullOrEmpty(tSet(0)) OrElse Not String.IsNullOrEmpty(tSet(1)) Then
@@ -239,7 +240,7 @@ Namespace RenraRia.Picture.XMP
                         End If
                     Case "exif:exifversion"
                         _Count += 1
-                        tExif.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.ExifVersion, Encoding.Default.GetBytes(tKey.Value), Nothing, Nothing, Nothing))
+                        tExif.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.ExifVersion, System.Text.Encoding.Default.GetBytes(tKey.Value), Nothing, Nothing, Nothing))
                     Case "exif:datetimeoriginal"
                         _Count += 1
                         tExif.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.DateTimeOriginal, Picture.ConvertDateToExifDateTime(Types.UTCDateTime.FromString(tKey.Value, Dialog.Routinen.TimeBasics.DateTimeType.XMPFull).DateTime), Nothing, Nothing, Nothing))
@@ -275,7 +276,7 @@ Namespace RenraRia.Picture.XMP
                         tExif.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.FocalLength, tKey.Value, Nothing, Nothing, Nothing))
                     Case "exif:flashpixversion"
                         _Count += 1
-                        tExif.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.FlashpixVersion, Encoding.Default.GetBytes(tKey.Value), Nothing, Nothing, Nothing))
+                        tExif.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.FlashpixVersion, System.Text.Encoding.Default.GetBytes(tKey.Value), Nothing, Nothing, Nothing))
                     Case "exif:colorspace"
                         _Count += 1
                         tExif.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.ColorSpace, tKey.Value, Nothing, Nothing, Nothing))
@@ -322,7 +323,7 @@ Namespace RenraRia.Picture.XMP
                     Case "exif:usercomment", "xmp:usercomment"
                         _Count += 2
                         tExif.TagAdd(New ConvertTo.ImportIFDTag(Picture.ConvertStringToUserCommentTag(tKey.Value, Picture.UserCommentType.Unicode, tExif.ByteOrder)))
-                        _Tiff.Page(0).TagAdd(New ConvertTo.ImportIFDTag(ExifTag.XPComment, Encoding.Unicode.GetBytes(tKey.Value & vbNullChar), Nothing, Nothing, Nothing))
+                        _Tiff.Page(0).TagAdd(New ConvertTo.ImportIFDTag(ExifTag.XPComment, System.Text.Encoding.Unicode.GetBytes(tKey.Value & vbNullChar), Nothing, Nothing, Nothing))
                     Case "exifex:isospeedlatitudeyyy", "exif:isospeedlatitudeyyy"
                         _Count += 1
                         tExif.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.ISOSpeedLatitudeyyy, tKey.Value, Nothing, Nothing, Nothing))
@@ -344,7 +345,7 @@ Namespace RenraRia.Picture.XMP
                     Case "exif:longituderef" ' GPS
                         _Count += 1
                         ' Länge des Wertes sicherstellen
-                        Dim tBytes() As Byte = Encoding.Default.GetBytes(tKey.Value.Replace(vbNullChar, ""))
+                        Dim tBytes() As Byte = System.Text.Encoding.Default.GetBytes(tKey.Value.Replace(vbNullChar, ""))
                         If tBytes.Length <> 4 Then ReDim tBytes(3)
                         If tGPS Is Nothing Then
                             ' Vorerst: GPS nur als GPSIFD exportierbar
