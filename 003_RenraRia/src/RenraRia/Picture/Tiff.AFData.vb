@@ -21,6 +21,14 @@ Partial Public Class Tiff
         ''' <summary>The area was chosen by the photographer.</summary>
         Public Preference As Boolean
         Friend _Type As DrawType
+        ''' <summary>The region (MWGRegion, MPRegion) this area belongs to.</summary>
+        Public Parent As Object
+        ''' <summary>The area as a rectangle around AFCenter.</summary>
+        Public ReadOnly Property Bounds As Rectangle
+            Get
+                Return New Rectangle(AFCenter.X - AFSize.Width \ 2, AFCenter.Y - AFSize.Height \ 2, AFSize.Width, AFSize.Height)
+            End Get
+        End Property
     End Structure
 End Class
 End Namespace

@@ -117,7 +117,7 @@ Namespace RenraRia.Picture.XMP
                                     If tmpArray.Length > 3 AndAlso Double.TryParse(tmpArray(3), NumberStyles.AllowTrailingWhite Or NumberStyles.AllowLeadingWhite Or NumberStyles.AllowDecimalPoint, _ConvertCulture, tmpValue) Then
                                         _Data.AFSize.Height = CInt(tmpValue * Height)
                                     Else
-                                        _Data.Diameter = _Data.AFSize.Width
+                                        _Data.AFSize.Height = _Data.AFSize.Width
                                     End If
                                 Catch
                                 End Try

@@ -151,7 +151,7 @@ Namespace RenraRia.Picture.XMP
                                                         Case "stArea:y" : If Double.TryParse(Attribute.Value, Globalization.NumberStyles.AllowDecimalPoint, _ConvertCulture, Dimensions) Then AFData.AFCenter.Y = CInt(ImageSize.Height * Dimensions)
                                                         Case "stArea:w" : If Double.TryParse(Attribute.Value, Globalization.NumberStyles.AllowDecimalPoint, _ConvertCulture, Dimensions) Then AFData.AFSize.Width = CInt(ImageSize.Width * Dimensions)
                                                         Case "stArea:h" : If Double.TryParse(Attribute.Value, Globalization.NumberStyles.AllowDecimalPoint, _ConvertCulture, Dimensions) Then AFData.AFSize.Height = CInt(ImageSize.Height * Dimensions)
-                                                        Case "stArea:d" : If Double.TryParse(Attribute.Value, Globalization.NumberStyles.AllowDecimalPoint, _ConvertCulture, Dimensions) Then AFData.Diameter = CInt(ImageSize.Width * Dimensions)
+                                                        Case "stArea:d" : If Double.TryParse(Attribute.Value, Globalization.NumberStyles.AllowDecimalPoint, _ConvertCulture, Dimensions) Then AFData.AFSize = New Size(CInt(ImageSize.Width * Dimensions), CInt(ImageSize.Width * Dimensions))
                                                     End Select
                                                 Next
 
@@ -175,7 +175,7 @@ Namespace RenraRia.Picture.XMP
                                                         Case "stArea:y" : If Double.TryParse(child2.InnerText, Globalization.NumberStyles.AllowDecimalPoint, _ConvertCulture, Dimensions) Then AFData.AFCenter.Y = CInt(ImageSize.Height * Dimensions)
                                                         Case "stArea:w" : If Double.TryParse(child2.InnerText, Globalization.NumberStyles.AllowDecimalPoint, _ConvertCulture, Dimensions) Then AFData.AFSize.Width = CInt(ImageSize.Width * Dimensions)
                                                         Case "stArea:h" : If Double.TryParse(child2.InnerText, Globalization.NumberStyles.AllowDecimalPoint, _ConvertCulture, Dimensions) Then AFData.AFSize.Height = CInt(ImageSize.Height * Dimensions)
-                                                        Case "stArea:d" : If Double.TryParse(child2.InnerText, Globalization.NumberStyles.AllowDecimalPoint, _ConvertCulture, Dimensions) Then AFData.Diameter = CInt(ImageSize.Width * Dimensions)
+                                                        Case "stArea:d" : If Double.TryParse(child2.InnerText, Globalization.NumberStyles.AllowDecimalPoint, _ConvertCulture, Dimensions) Then AFData.AFSize = New Size(CInt(ImageSize.Width * Dimensions), CInt(ImageSize.Width * Dimensions))
                                                     End Select
 
                                                 Next
@@ -196,7 +196,7 @@ Namespace RenraRia.Picture.XMP
                                                     Case "stArea:y" : If Integer.TryParse(Attribute.Value, PixelValue) Then AFData.AFCenter.Y = PixelValue
                                                     Case "stArea:w" : If Integer.TryParse(Attribute.Value, PixelValue) Then AFData.AFSize.Width = PixelValue
                                                     Case "stArea:h" : If Integer.TryParse(Attribute.Value, PixelValue) Then AFData.AFSize.Height = PixelValue
-                                                    Case "stArea:d" : If Integer.TryParse(Attribute.Value, PixelValue) Then AFData.Diameter = PixelValue
+                                                    Case "stArea:d" : If Integer.TryParse(Attribute.Value, PixelValue) Then AFData.AFSize = New Size(PixelValue, PixelValue)
                                                 End Select
                                             Next
 
@@ -259,7 +259,7 @@ Namespace RenraRia.Picture.XMP
                                                         Case "stArea:y" : If Double.TryParse(Attribute.Value, Globalization.NumberStyles.AllowDecimalPoint, _ConvertCulture, Dimensions) Then AFData.AFCenter.Y = CInt(ImageSize.Height * Dimensions)
                                                         Case "stArea:w" : If Double.TryParse(Attribute.Value, Globalization.NumberStyles.AllowDecimalPoint, _ConvertCulture, Dimensions) Then AFData.AFSize.Width = CInt(ImageSize.Width * Dimensions)
                                                         Case "stArea:h" : If Double.TryParse(Attribute.Value, Globalization.NumberStyles.AllowDecimalPoint, _ConvertCulture, Dimensions) Then AFData.AFSize.Height = CInt(ImageSize.Height * Dimensions)
-                                                        Case "stArea:d" : If Double.TryParse(Attribute.Value, Globalization.NumberStyles.AllowDecimalPoint, _ConvertCulture, Dimensions) Then AFData.Diameter = CInt(ImageSize.Width * Dimensions)
+                                                        Case "stArea:d" : If Double.TryParse(Attribute.Value, Globalization.NumberStyles.AllowDecimalPoint, _ConvertCulture, Dimensions) Then AFData.AFSize = New Size(CInt(ImageSize.Width * Dimensions), CInt(ImageSize.Width * Dimensions))
                                                     End Select
                                                 Next
 
@@ -277,7 +277,7 @@ Namespace RenraRia.Picture.XMP
                                                         Case "stArea:y" : If Integer.TryParse(Attribute.Value, PixelValue) Then AFData.AFCenter.Y = PixelValue
                                                         Case "stArea:w" : If Integer.TryParse(Attribute.Value, PixelValue) Then AFData.AFSize.Width = PixelValue
                                                         Case "stArea:h" : If Integer.TryParse(Attribute.Value, PixelValue) Then AFData.AFSize.Height = PixelValue
-                                                        Case "stArea:d" : If Integer.TryParse(Attribute.Value, PixelValue) Then AFData.Diameter = PixelValue
+                                                        Case "stArea:d" : If Integer.TryParse(Attribute.Value, PixelValue) Then AFData.AFSize = New Size(PixelValue, PixelValue)
                                                     End Select
                                                 Next
 
