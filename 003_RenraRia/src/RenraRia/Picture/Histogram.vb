@@ -1408,7 +1408,7 @@ Namespace RenraRia.Picture
                                                                 ' This is the address of row i from cBmp's default
                                                                 ' property, read with the shared stride. It is valid
                                                                 ' only while the lock above is held.
-                                                                bmpInfo.ImageBuffer = cBmp(i)
+                                                                bmpInfo.ImageBuffer = cBmp.Scan0(i)
                                                                 ValteVel.MeasureColors(bmpInfo, _cyan, _magenta, _yellow, _black, _brightness)
 
                                                                 SyncLock objLock
