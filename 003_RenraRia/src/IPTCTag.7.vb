@@ -9,14 +9,14 @@ Partial Public Class IPTCTag
     Select Case mv_Value.Count
       Case Is >= 11
         Try
-          Return New RenraRia.Types.UTCDateTime(CInt(mv_Value.getString(0, 2)), CInt(mv_Value.getString(2, 2)), CInt(mv_Value.getString(4, 2)), CInt(mv_Value.getString(6, 3)), CInt(mv_Value.getString(9, 2)))
+          Return If(RenraRia.Types.UTCDateTime.FromString(mv_Value.getString(0, 11), RenraRia.Dialog.Routinen.TimeBasics.DateTimeType.IPTCTime), New RenraRia.Types.UTCDateTime)
         Catch
           Return New RenraRia.Types.UTCDateTime
         End Try
       Case 6
         Try
           'TimeZone omitted, so can only return UTC
-          Return New RenraRia.Types.UTCDateTime(CInt(mv_Value.getString(0, 2)), CInt(mv_Value.getString(2, 2)), CInt(mv_Value.getString(4, 2)), Int32.MaxValue, 0)
+          Return If(RenraRia.Types.UTCDateTime.FromString(mv_Value.getString(0, 6), RenraRia.Dialog.Routinen.TimeBasics.DateTimeType.IPTCTime), New RenraRia.Types.UTCDateTime)
         Catch
           Return New RenraRia.Types.UTCDateTime
         End Try
