@@ -237,19 +237,19 @@ CreateInstance_Default_Case:
 
     Public Overridable Property ByteOrder() As String
         Get
-            Return mv_oConv.ByteOrder
+            Return If(TypeOf mv_oConv Is MConvert, "MM", "II")
         End Get
         Set(ByVal Value As String)
             Select Case Value
-                Case mv_oConv.ByteOrder 'no Change
+                Case Me.ByteOrder 'no Change
                 Case Else
                     Select Case Value.ToUpper
-                        Case "INTEL", ""
+                        Case "INTEL", "II", ""
                             mv_oConv = New IConvert
                             Select Case mv_Code
                                 Case BinaryCharSet.Unicode : CharSet = BinaryCharSet.Unicode
                             End Select
-                        Case "MOTOROLA"
+                        Case "MOTOROLA", "MM"
                             mv_oConv = New MConvert
                             Select Case mv_Code
                                 Case BinaryCharSet.Unicode : CharSet = BinaryCharSet.Unicode

@@ -128,8 +128,8 @@ Public MustInherit Class [Convert]
     Public Shared Function CreateInstance(ByVal ByteOrder As String) As Convert
         Select Case ByteOrder
             Case Nothing : Throw New ArgumentNullException("", "")
-            Case "Intel Byte Order" : Return New IConvert
-            Case "Motorola Byte Order" : Return New MConvert
+            Case "Intel Byte Order", "II" : Return New IConvert
+            Case "Motorola Byte Order", "MM" : Return New MConvert
             Case Else : Throw New ArgumentException("" & ByteOrder & " ", "")
         End Select
     End Function

@@ -189,7 +189,7 @@ Namespace RenraRia.Picture
 				imagedataoffset = _FileHeader.Offset
 
 				Try
-					Threading.Thread.BeginCriticalRegion()
+					System.Threading.Thread.BeginCriticalRegion()
 
 					bmpdata = newbitmap.LockBits(rect, Drawing.Imaging.ImageLockMode.WriteOnly, newbitmap.PixelFormat)
 
@@ -209,7 +209,7 @@ Namespace RenraRia.Picture
 					DecodeUncompressed = newbitmap
 				Finally
 					newbitmap.UnlockBits(bmpdata)
-					Threading.Thread.EndCriticalRegion()
+					System.Threading.Thread.EndCriticalRegion()
 				End Try
 			End If
 

@@ -153,5 +153,7 @@ Public Enum DPIUnit
    DPCM = 2
    ''' <summary>Unit not specified. Should be converted to DPI.</summary>
    Unit = 3
+	' Dots per metre (PNG)
+	DPM = 4 ' dots per metre
 End Enum
 End Namespace

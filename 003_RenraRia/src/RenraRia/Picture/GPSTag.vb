@@ -44,5 +44,17 @@ Namespace RenraRia.Picture
         AreaInformation = &H1C '  Name of GPS area
         DateStamp = &H1D '  GPS date
         Differential = &H1E
+        ' Names under which other parts of the program call the same values
+        GPSVersionID = VersionID
+        GPSLatitudeRef = LatitudeRef
+        GPSLatitude = Latitude
+        GPSLongitudeRef = LongitudeRef
+        GPSLongitude = Longitude
+        GPSTimeStamp = TimeStamp
+        GPSDestLatitudeRef = DestLatitudeRef
+        GPSDestLatitude = DestLatitude
+        GPSDestLongitudeRef = DestLongitudeRef
+        GPSDestLongitude = DestLongitude
+        GPSDateStamp = DateStamp
     End Enum
 End Namespace

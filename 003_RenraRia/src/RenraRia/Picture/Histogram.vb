@@ -1459,9 +1459,9 @@ Namespace RenraRia.Picture
                               ByRef G As Byte, _
                               ByRef B As Byte)
 
-            R = Convert.ToByte(Math.Truncate(255 * (1 - cyan) * (1 - (black))))
-            B = Convert.ToByte(Math.Truncate(255 * (1 - magenta) * (1 - (black))))
-            G = Convert.ToByte(Math.Truncate(255 * (1 - yellow) * (1 - (black))))
+            R = System.Convert.ToByte(Math.Truncate(255 * (1 - cyan) * (1 - (black))))
+            B = System.Convert.ToByte(Math.Truncate(255 * (1 - magenta) * (1 - (black))))
+            G = System.Convert.ToByte(Math.Truncate(255 * (1 - yellow) * (1 - (black))))
 
         End Sub
 

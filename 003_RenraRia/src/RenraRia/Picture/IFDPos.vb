@@ -19,5 +19,10 @@ Namespace RenraRia.Picture
         Page3 = 3
         Page4 = 4
         Page5 = 5
+        ' Names under which other parts of the program call the same values
+        None = Unknown
+        ExifGPSIFD = GPSIFD
+        ExifInterOperabilityIFD = IOPIFD
+        InteroperabilityIFD = IOPIFD
     End Enum
 End Namespace

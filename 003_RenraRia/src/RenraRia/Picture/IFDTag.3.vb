@@ -157,7 +157,7 @@ Namespace RenraRia.Picture
                     Return 0UI
                 Case TIFF_IFDType.UTF8
                     If mv_Value IsNot Nothing Then
-                        Return CUInt(Encoding.UTF8.GetByteCount(CStr(mv_Value)) + 1)
+                        Return CUInt(System.Text.Encoding.UTF8.GetByteCount(CStr(mv_Value)) + 1)
                     End If
                     Return 0UI
                 Case Else

@@ -59,7 +59,7 @@ Partial Public Class JPEG
             If CBool(Type And CommentType.XPComment) AndAlso _Tiff IsNot Nothing Then
                 Dim Data As Byte() = CType(_Tiff.Page(0).TagValue(ExifTag.XPComment), Byte())
                 If Data IsNot Nothing Then
-                    Dim TempStr() As String = Encoding.Unicode.GetString(Data).Split(New Char() {ControlChars.NullChar})
+                    Dim TempStr() As String = System.Text.Encoding.Unicode.GetString(Data).Split(New Char() {ControlChars.NullChar})
                     sReturn &= vbCrLf & TempStr(0)
                 End If
             End If
@@ -107,7 +107,7 @@ Partial Public Class JPEG
                 If Value IsNot Nothing Then
                     If _Tiff Is Nothing Then ExifCreate()
                     With CType(Me._Tiff, Tiff).Page(0)
-                        .TagAdd(ExifTag.XPComment, Encoding.Unicode.GetBytes(Value), TIFF_IFDType.Byte)
+                        .TagAdd(ExifTag.XPComment, System.Text.Encoding.Unicode.GetBytes(Value), TIFF_IFDType.Byte)
                         mv_bDirty = True
                     End With
                 ElseIf _Tiff IsNot Nothing Then

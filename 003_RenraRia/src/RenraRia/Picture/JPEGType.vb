@@ -11,5 +11,7 @@ Namespace RenraRia.Picture
         ''' The Thumbnail
         ''' </summary>
         Thumbnail
+        ' A JPEG made for the web (Save for web)
+        Web
     End Enum
 End Namespace

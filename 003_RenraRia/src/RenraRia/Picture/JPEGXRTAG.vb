@@ -144,5 +144,12 @@ Namespace RenraRia.Picture
         ''' Padding is used for re-write suport
         ''' </summary>
         Padding = &HEA1C
+        ' Names under which other parts of the program call the same values
+        Unknown = &H0
+        ExifIFDPointer = ExifMetaData
+        ExifIFDOffset = ExifMetaData
+        GPSInfoIFDPointer = GPSMetaData
+        GPSInfoIFDOffset = GPSMetaData
+        IPTCNAA = &H83BB
     End Enum
 End Namespace

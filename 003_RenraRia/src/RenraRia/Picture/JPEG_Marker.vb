@@ -81,5 +81,9 @@ Namespace RenraRia.Picture
         JPG13 = &HFD
         COM = &HFE ' Comment
         [ERROR] = &HFF ' 255
+        ' Names under which other parts of the program call the same values
+        APPF = APP15
+        Comment = COM
+        BYTE_FILL = &HFF ' fill byte before a marker
     End Enum
 End Namespace

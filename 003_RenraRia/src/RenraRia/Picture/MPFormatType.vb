@@ -43,5 +43,14 @@ Namespace RenraRia.Picture
         ''' Undefined
         ''' </summary>
         Undefined = &H0
+        ' Names under which other parts of the program call the same values
+        Baseline_MPIndex = Baseline_MP_PrimaryImage
+        JPEG_Baseline = Baseline_MP_PrimaryImage
+        JPEG_Large_Thumbnail = LargeThumbnailClass1
+        LargeThumbnail_Class1 = LargeThumbnailClass1
+        LargeThumbnail_Class2 = LargeThumbnailClass2
+        MultiFrame_Panorama = MultiFrameImagePanorama
+        MultiFrame_Disparity = MultiFrameImageDisparity
+        MultiFrame_Separate = MultiFrameImageMultiAngle
     End Enum
 End Namespace

@@ -782,21 +782,21 @@ Public Class PCD : Implements IDisposable, ILocalizationResource, MetaPicture
 	Public Shared Function SearchIPEFile(FileName As String) As String
 
 		If String.IsNullOrEmpty(FileName) Then Return Nothing
-		Dim p As String = Path.GetDirectoryName(FileName)
-		Dim n As String = Path.GetFileNameWithoutExtension(FileName)
+		Dim p As String = System.IO.Path.GetDirectoryName(FileName)
+		Dim n As String = System.IO.Path.GetFileNameWithoutExtension(FileName)
 		Dim d As String
-		If Directory.Exists(Path.Combine(Path.GetDirectoryName(p), "Photo_CD", n, "")) Then
-			d = Path.Combine(Path.GetDirectoryName(p), "Photo_CD", n, "")
-			If File.Exists(Path.Combine(d, "ImageIPE.bin")) Then
-				Return Path.Combine(d, "ImageIPE.bin")
+		If Directory.Exists(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(p), "Photo_CD", n, "")) Then
+			d = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(p), "Photo_CD", n, "")
+			If File.Exists(System.IO.Path.Combine(d, "ImageIPE.bin")) Then
+				Return System.IO.Path.Combine(d, "ImageIPE.bin")
 			End If
-		ElseIf Directory.Exists(Path.Combine(p, n)) Then
-			d = Path.Combine(p, n)
-			If File.Exists(Path.Combine(d, "ImageIPE.bin")) Then
-				Return Path.Combine(d, "ImageIPE.bin")
+		ElseIf Directory.Exists(System.IO.Path.Combine(p, n)) Then
+			d = System.IO.Path.Combine(p, n)
+			If File.Exists(System.IO.Path.Combine(d, "ImageIPE.bin")) Then
+				Return System.IO.Path.Combine(d, "ImageIPE.bin")
 			End If
-		ElseIf File.Exists(Path.Combine(p, n & "-ipe.bin")) Then
-			Return Path.Combine(p, n & "-ipe.bin")
+		ElseIf File.Exists(System.IO.Path.Combine(p, n & "-ipe.bin")) Then
+			Return System.IO.Path.Combine(p, n & "-ipe.bin")
 		End If
 		Return Nothing
 

@@ -54,13 +54,13 @@ Namespace RenraRia.Picture
       Dim buffer As Byte() = New Byte(127) {}
       Dim handle As GCHandle
       Try
-        Threading.Thread.BeginCriticalRegion()
+        System.Threading.Thread.BeginCriticalRegion()
         handle = GCHandle.Alloc(buffer, GCHandleType.Pinned)
         Dim ptr As IntPtr = Marshal.UnsafeAddrOfPinnedArrayElement(buffer, 0)
         Marshal.StructureToPtr(Me._Header, ptr, False)
       Finally
         handle.Free()
-        Threading.Thread.EndCriticalRegion()
+        System.Threading.Thread.EndCriticalRegion()
       End Try
       target.setByteArray(0, buffer, buffer.Length)
     End Sub
@@ -70,13 +70,13 @@ Namespace RenraRia.Picture
         Dim buffer As Byte() = New Byte(767) {}
         Dim handle As GCHandle
         Try
-          Threading.Thread.BeginCriticalRegion()
+          System.Threading.Thread.BeginCriticalRegion()
           handle = GCHandle.Alloc(Me._BigPalette, GCHandleType.Pinned)
           Dim ptr As IntPtr = Marshal.UnsafeAddrOfPinnedArrayElement(Me._BigPalette, 0)
           Marshal.Copy(ptr, buffer, 0, buffer.Length)
         Finally
           handle.Free()
-          Threading.Thread.EndCriticalRegion()
+          System.Threading.Thread.EndCriticalRegion()
         End Try
         target.setByte(offset, &HC)
         offset += 1
@@ -196,7 +196,7 @@ Namespace RenraRia.Picture
           End If
           Dim bmpData As BitmapData = Nothing
           Try
-            Threading.Thread.BeginCriticalRegion()
+            System.Threading.Thread.BeginCriticalRegion()
             bmpData = bmp.LockBits(New Rectangle(0, 0, bmp.Width, bmp.Height), ImageLockMode.ReadWrite, bmp.PixelFormat)
             Dim lineBuffer As Byte() = New Byte(bmpData.Stride - 1) {}
             Dim srcPos As Integer = 0
@@ -211,7 +211,7 @@ Namespace RenraRia.Picture
             Next
           Finally
             bmp.UnlockBits(bmpData)
-            Threading.Thread.EndCriticalRegion()
+            System.Threading.Thread.EndCriticalRegion()
           End Try
           Me._Image = bmp
         Case 4
@@ -234,7 +234,7 @@ Namespace RenraRia.Picture
           End If
           Dim bmpData As BitmapData = Nothing
           Try
-            Threading.Thread.BeginCriticalRegion()
+            System.Threading.Thread.BeginCriticalRegion()
             bmpData = bmp.LockBits(New Rectangle(0, 0, bmp.Width, bmp.Height), ImageLockMode.ReadWrite, bmp.PixelFormat)
             Dim lineBuffer As Byte() = New Byte(bmpData.Stride + Me._Header.Planes * 8 - 1) {}
             Dim srcPos As Integer = 0
@@ -263,7 +263,7 @@ Namespace RenraRia.Picture
             Next row
           Finally
             bmp.UnlockBits(bmpData)
-            Threading.Thread.EndCriticalRegion()
+            System.Threading.Thread.EndCriticalRegion()
           End Try
           Me._Image = bmp
         Case Else
@@ -299,7 +299,7 @@ Namespace RenraRia.Picture
           End If
           Dim bmpData As BitmapData = Nothing
           Try
-            Threading.Thread.BeginCriticalRegion()
+            System.Threading.Thread.BeginCriticalRegion()
             bmpData = bmp.LockBits(New Rectangle(0, 0, bmp.Width, bmp.Height), ImageLockMode.ReadWrite, bmp.PixelFormat)
             Dim lineBuffer As Byte() = New Byte(bmpData.Stride - 1) {}
             Dim srcPos As Integer = 0
@@ -314,7 +314,7 @@ Namespace RenraRia.Picture
             Next
           Finally
             bmp.UnlockBits(bmpData)
-            Threading.Thread.EndCriticalRegion()
+            System.Threading.Thread.EndCriticalRegion()
           End Try
           Me._Image = bmp
         Case Else
@@ -331,7 +331,7 @@ Namespace RenraRia.Picture
           End Select
           Dim rgbData As BitmapData = rgbBmp.LockBits(New Rectangle(0, 0, rgbBmp.Width, rgbBmp.Height), ImageLockMode.ReadWrite, rgbBmp.PixelFormat)
           Try
-            Threading.Thread.BeginCriticalRegion()
+            System.Threading.Thread.BeginCriticalRegion()
             Dim lineBuffer As Byte() = New Byte(rgbData.Stride + Me._Header.Planes * 8 - 1) {}
             Dim srcPos As Integer = 0
             Dim bytesPerLine As Integer = Me._Header.BytesPerLine
@@ -362,7 +362,7 @@ Namespace RenraRia.Picture
             Next row
           Finally
             rgbBmp.UnlockBits(rgbData)
-            Threading.Thread.EndCriticalRegion()
+            System.Threading.Thread.EndCriticalRegion()
           End Try
           Me._Image = rgbBmp
       End Select
@@ -396,7 +396,7 @@ Namespace RenraRia.Picture
           End If
         End With
         Try
-          Threading.Thread.BeginCriticalRegion()
+          System.Threading.Thread.BeginCriticalRegion()
           bmpData = planeBmp.LockBits(New Rectangle(0, 0, planeBmp.Width, planeBmp.Height), ImageLockMode.ReadWrite, planeBmp.PixelFormat)
           Dim stride As Integer = bmpData.Stride
           Dim dest As IntPtr = bmpData.Scan0
@@ -407,7 +407,7 @@ Namespace RenraRia.Picture
           Next
         Finally
           planeBmp.UnlockBits(bmpData)
-          Threading.Thread.EndCriticalRegion()
+          System.Threading.Thread.EndCriticalRegion()
         End Try
         planes(i) = planeBmp
       Next
@@ -497,7 +497,7 @@ Namespace RenraRia.Picture
       bmpData = Nothing
       Try
         Dim srcPos As Integer = 0
-        Threading.Thread.BeginCriticalRegion()
+        System.Threading.Thread.BeginCriticalRegion()
         bmpData = bmp.LockBits(New Rectangle(0, 0, bmp.Width, bmp.Height), ImageLockMode.ReadWrite, bmp.PixelFormat)
         Dim planeOrder As Integer() = New Integer(Me._Header.Planes - 1) {}
         Dim planeCount As Integer = Me._Header.Planes
@@ -540,7 +540,7 @@ Namespace RenraRia.Picture
         Next row
       Finally
         bmp.UnlockBits(bmpData)
-        Threading.Thread.EndCriticalRegion()
+        System.Threading.Thread.EndCriticalRegion()
       End Try
       Me._Image = bmp
     End Sub
@@ -565,7 +565,7 @@ Namespace RenraRia.Picture
           End If
           Dim bmpData As BitmapData = Nothing
           Try
-            Threading.Thread.BeginCriticalRegion()
+            System.Threading.Thread.BeginCriticalRegion()
             bmpData = bmp.LockBits(New Rectangle(0, 0, bmp.Width, bmp.Height), ImageLockMode.ReadWrite, bmp.PixelFormat)
             Dim lineBuffer As Byte() = New Byte(bmpData.Stride - 1) {}
             Dim srcPos As Integer = 0
@@ -616,7 +616,7 @@ Namespace RenraRia.Picture
             Next row
           Finally
             bmp.UnlockBits(bmpData)
-            Threading.Thread.EndCriticalRegion()
+            System.Threading.Thread.EndCriticalRegion()
           End Try
           Me._Image = bmp
         Case 4
@@ -639,7 +639,7 @@ Namespace RenraRia.Picture
           End If
           Dim bmpData As BitmapData = Nothing
           Try
-            Threading.Thread.BeginCriticalRegion()
+            System.Threading.Thread.BeginCriticalRegion()
             bmpData = bmp.LockBits(New Rectangle(0, 0, bmp.Width, bmp.Height), ImageLockMode.ReadWrite, bmp.PixelFormat)
             Dim lineBuffer As Byte() = New Byte(bmpData.Stride + Me._Header.Planes * 8 - 1) {}
             Dim srcPos As Integer = 0
@@ -719,7 +719,7 @@ Namespace RenraRia.Picture
             Next row
           Finally
             bmp.UnlockBits(bmpData)
-            Threading.Thread.EndCriticalRegion()
+            System.Threading.Thread.EndCriticalRegion()
           End Try
           Me._Image = bmp
         Case Else
@@ -757,7 +757,7 @@ Namespace RenraRia.Picture
           End If
           Dim bmpData As BitmapData = Nothing
           Try
-            Threading.Thread.BeginCriticalRegion()
+            System.Threading.Thread.BeginCriticalRegion()
             bmpData = bmp.LockBits(New Rectangle(0, 0, bmp.Width, bmp.Height), ImageLockMode.ReadWrite, bmp.PixelFormat)
             Dim lineBuffer As Byte() = New Byte(bmpData.Stride - 1) {}
             Dim srcPos As Integer = 0
@@ -800,7 +800,7 @@ Namespace RenraRia.Picture
             Next row
           Finally
             bmp.UnlockBits(bmpData)
-            Threading.Thread.EndCriticalRegion()
+            System.Threading.Thread.EndCriticalRegion()
           End Try
           Me._Image = bmp
         Case Else
@@ -817,7 +817,7 @@ Namespace RenraRia.Picture
           End Select
           Dim rgbData As BitmapData = rgbBmp.LockBits(New Rectangle(0, 0, rgbBmp.Width, rgbBmp.Height), ImageLockMode.ReadWrite, rgbBmp.PixelFormat)
           Try
-            Threading.Thread.BeginCriticalRegion()
+            System.Threading.Thread.BeginCriticalRegion()
             Dim lineBuffer As Byte() = New Byte(rgbData.Stride + (Me._Header.Planes << 3) - 1) {}
             Dim srcPos As Integer = 0
             Dim bytesPerLine As Integer = Me._Header.BytesPerLine
@@ -886,7 +886,7 @@ Namespace RenraRia.Picture
             Next row
           Finally
             rgbBmp.UnlockBits(rgbData)
-            Threading.Thread.EndCriticalRegion()
+            System.Threading.Thread.EndCriticalRegion()
           End Try
           Me._Image = rgbBmp
       End Select
@@ -931,7 +931,7 @@ Namespace RenraRia.Picture
       bmpData = Nothing
       Try
         Dim srcPos As Integer = 0
-        Threading.Thread.BeginCriticalRegion()
+        System.Threading.Thread.BeginCriticalRegion()
         bmpData = bmp.LockBits(New Rectangle(0, 0, bmp.Width, bmp.Height), ImageLockMode.ReadWrite, bmp.PixelFormat)
         Dim planeOrder As Integer() = New Integer(Me._Header.Planes - 1) {}
         Dim planeCount As Integer = Me._Header.Planes
@@ -1009,7 +1009,7 @@ Namespace RenraRia.Picture
       Catch ex As AccessViolationException
       Finally
         bmp.UnlockBits(bmpData)
-        Threading.Thread.EndCriticalRegion()
+        System.Threading.Thread.EndCriticalRegion()
       End Try
       Me._Image = bmp
     End Sub
@@ -1153,7 +1153,7 @@ Namespace RenraRia.Picture
       Dim target As New Binary(Nothing, Nothing, "0", BinaryCharSet.Default, -1)
       target.Resize(size)
       Try
-        Threading.Thread.BeginCriticalRegion()
+        System.Threading.Thread.BeginCriticalRegion()
         bmpData = source.LockBits(New Rectangle(0, 0, source.Width, source.Height), ImageLockMode.ReadWrite, source.PixelFormat)
         Dim stride As Integer = bmpData.Stride
         Dim src As IntPtr = bmpData.Scan0
@@ -1170,7 +1170,7 @@ Namespace RenraRia.Picture
         End If
       Finally
         source.UnlockBits(bmpData)
-        Threading.Thread.EndCriticalRegion()
+        System.Threading.Thread.EndCriticalRegion()
       End Try
       Me._ImageData = target
     End Sub
@@ -1183,7 +1183,7 @@ Namespace RenraRia.Picture
       target.Resize(size)
       If Me._Header.Planes = 1 Then
         Try
-          Threading.Thread.BeginCriticalRegion()
+          System.Threading.Thread.BeginCriticalRegion()
           bmpData = source.LockBits(New Rectangle(0, 0, source.Width, source.Height), ImageLockMode.ReadWrite, source.PixelFormat)
           Dim stride As Integer = bmpData.Stride
           Dim src As IntPtr = bmpData.Scan0
@@ -1200,7 +1200,7 @@ Namespace RenraRia.Picture
           End If
         Finally
           source.UnlockBits(bmpData)
-          Threading.Thread.EndCriticalRegion()
+          System.Threading.Thread.EndCriticalRegion()
         End Try
       ElseIf Me._Header.Planes = 3 OrElse Me._Header.Planes = 4 Then
         Dim planeOrder As Integer() = New Integer(3) {}
@@ -1220,7 +1220,7 @@ Namespace RenraRia.Picture
             Exit Sub
         End Select
         Try
-          Threading.Thread.BeginCriticalRegion()
+          System.Threading.Thread.BeginCriticalRegion()
           bmpData = source.LockBits(New Rectangle(0, 0, source.Width, source.Height), ImageLockMode.ReadWrite, source.PixelFormat)
           Dim stride As Integer = bmpData.Stride
           Dim src As IntPtr = bmpData.Scan0
@@ -1243,7 +1243,7 @@ Namespace RenraRia.Picture
           Next row
         Finally
           source.UnlockBits(bmpData)
-          Threading.Thread.EndCriticalRegion()
+          System.Threading.Thread.EndCriticalRegion()
         End Try
       End If
       Me._ImageData = target
@@ -1277,7 +1277,7 @@ Namespace RenraRia.Picture
           Exit Sub
       End Select
       Try
-        Threading.Thread.BeginCriticalRegion()
+        System.Threading.Thread.BeginCriticalRegion()
         bmpData = source.LockBits(New Rectangle(0, 0, source.Width, source.Height), ImageLockMode.ReadWrite, source.PixelFormat)
         Dim stride As Integer = bmpData.Stride
         Dim src As IntPtr = bmpData.Scan0
@@ -1299,7 +1299,7 @@ Namespace RenraRia.Picture
         Next row
       Finally
         source.UnlockBits(bmpData)
-        Threading.Thread.EndCriticalRegion()
+        System.Threading.Thread.EndCriticalRegion()
       End Try
       Me._ImageData = target
     End Sub
@@ -1315,7 +1315,7 @@ Namespace RenraRia.Picture
         target.Resize(size)
         If Me._Header.Planes = 1 Then
           Try
-            Threading.Thread.BeginCriticalRegion()
+            System.Threading.Thread.BeginCriticalRegion()
             bmpData = source.LockBits(New Rectangle(0, 0, source.Width, source.Height), ImageLockMode.ReadWrite, source.PixelFormat)
             Dim stride As Integer = Math.Abs(bmpData.Stride)
             Dim src As IntPtr = bmpData.Scan0
@@ -1411,7 +1411,7 @@ Namespace RenraRia.Picture
             End If
           Finally
             source.UnlockBits(bmpData)
-            Threading.Thread.EndCriticalRegion()
+            System.Threading.Thread.EndCriticalRegion()
             If target IsNot Nothing Then
               target.Error.ClearErrhandler()
             End If
@@ -1431,7 +1431,7 @@ Namespace RenraRia.Picture
         target.Resize(size)
         If Me._Header.Planes = 1 Then
           Try
-            Threading.Thread.BeginCriticalRegion()
+            System.Threading.Thread.BeginCriticalRegion()
             bmpData = source.LockBits(New Rectangle(0, 0, source.Width, source.Height), ImageLockMode.ReadWrite, source.PixelFormat)
             Dim stride As Integer = bmpData.Stride
             Dim src As IntPtr = bmpData.Scan0
@@ -1527,7 +1527,7 @@ Namespace RenraRia.Picture
             End If
           Finally
             source.UnlockBits(bmpData)
-            Threading.Thread.EndCriticalRegion()
+            System.Threading.Thread.EndCriticalRegion()
             If target IsNot Nothing Then
               target.Error.ClearErrhandler()
             End If
@@ -1568,7 +1568,7 @@ Namespace RenraRia.Picture
         target = New Binary(Nothing, Nothing, "0", BinaryCharSet.Default, -1)
         target.Resize(size)
         Try
-          Threading.Thread.BeginCriticalRegion()
+          System.Threading.Thread.BeginCriticalRegion()
           bmpData = source.LockBits(New Rectangle(0, 0, source.Width, source.Height), ImageLockMode.ReadWrite, source.PixelFormat)
           Dim stride As Integer = bmpData.Stride
           Dim src As IntPtr = bmpData.Scan0
@@ -1666,7 +1666,7 @@ Namespace RenraRia.Picture
           target.Resize(outPos)
         Finally
           source.UnlockBits(bmpData)
-          Threading.Thread.EndCriticalRegion()
+          System.Threading.Thread.EndCriticalRegion()
           If target IsNot Nothing Then
             target.Error.ClearErrhandler()
           End If
@@ -2059,13 +2059,13 @@ Namespace RenraRia.Picture
           Else
             Dim length As Integer = Math.Min(value.Length * 3, 16 * 3)
             Try
-              Threading.Thread.BeginCriticalRegion()
+              System.Threading.Thread.BeginCriticalRegion()
               handle = GCHandle.Alloc(value, GCHandleType.Pinned)
               Dim ptr As IntPtr = Marshal.UnsafeAddrOfPinnedArrayElement(value, 0)
               Marshal.Copy(ptr, Me.PaletteBytes, 0, length)
             Finally
               handle.Free()
-              Threading.Thread.EndCriticalRegion()
+              System.Threading.Thread.EndCriticalRegion()
             End Try
           End If
         End Set

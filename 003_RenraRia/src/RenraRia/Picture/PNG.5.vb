@@ -252,7 +252,7 @@ Namespace RenraRia.Picture
         End If
         Dim cdha, chta As Byte()
         cdha = _ChunkData.toArray
-        chta = Encoding.Default.GetBytes(_ChunkType)
+        chta = System.Text.Encoding.Default.GetBytes(_ChunkType)
         Dim n, cdhau, chtau As Integer
         chtau = chta.GetUpperBound(0)
         For n = 0 To chtau

@@ -29,5 +29,7 @@ Namespace RenraRia.Picture
         ConvergenceDistance = &H11 '  ULong
         CameraArrangementInterval = &H12 '  ULong
         ShootingCount = &H13 '  ULong
+        ' Names under which other parts of the program call the same values
+        ViewPointImage = RepresentativeImage
     End Enum
 End Namespace

@@ -13,5 +13,13 @@ Namespace RenraRia.Picture
         Sampling_4_2_1 = &H24
         Sampling_4_1_1 = &H41
         Sampling_4_1_0 = &H42
+        ' Names under which other parts of the program call the same values
+        S411 = Sampling_4_1_1
+        SubSampling_444 = Sampling_4_4_4
+        SubSampling_420 = Sampling_4_2_0
+        YCbCr420 = Sampling_4_2_0
+        _420 = Sampling_4_2_0
+        YCbCr422 = Sampling_4_2_2
+        _422 = Sampling_4_2_2
     End Enum
 End Namespace

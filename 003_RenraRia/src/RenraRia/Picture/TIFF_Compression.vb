@@ -117,5 +117,8 @@ Namespace RenraRia.Picture
         ''' JPEG (new) - Lossy JPEG used in DNG images
         ''' </summary>
         JPEGLossy = 34892
+        ' Names under which other parts of the program call the same values
+        JPEG_old = OldJpeg
+        JPEG_new = Jpeg
     End Enum
 End Namespace

@@ -24,5 +24,35 @@ Namespace RenraRia.Picture
         ' Internaly used
         SUBIFD = 13
         UTF8 = 129 'IPTC UTF-8 new Unicode String
+        ' Names under which other parts of the program call the same types
+        NONE = Unknown
+        Auto = Unknown
+        ASCII = ASCIIZ
+        [STRING] = ASCIIZ
+        Baseline_ASCII = ASCIIZ
+        Baseline_UNDEFINED = UNDEFINED
+        Fraction = RATIONAL
+        UFRAC = RATIONAL
+        uuRATIONAL = RATIONAL
+        SFRAC = SRATIONAL
+        SFraction = SRATIONAL
+        ssRATIONAL = SRATIONAL
+        ssLONG = SLONG
+        IFD = SUBIFD
+        STRING_UTF8 = UTF8
+        TIFF_BYTE = [BYTE]
+        TIFF_ASCII = ASCIIZ
+        TIFF_SHORT = [SHORT]
+        TIFF_LONG = [LONG]
+        TIFF_RATIONAL = RATIONAL
+        TIFF_SBYTE = [SBYTE]
+        TIFF_UNDEFINED = UNDEFINED
+        TIFF_SSHORT = SSHORT
+        TIFF_SLONG = SLONG
+        TIFF_SRATIONAL = SRATIONAL
+        TIFF_FLOAT = [FLOAT]
+        TIFF_DOUBLE = [DOUBLE]
+        TIFF_IFD = SUBIFD
+        TIFF_UTF8 = UTF8
     End Enum
 End Namespace

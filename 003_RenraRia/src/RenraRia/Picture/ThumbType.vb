@@ -24,5 +24,12 @@ Namespace RenraRia.Picture
         ''' Automatic search for a Thumbmail
         ''' </summary>
         Auto = 255
+        ' Names under which other parts of the program call the same values
+        All = Auto
+        EXIFThumbnail = Exif
+        Thumbnail = Exif
+        JXRDirectoryEntry = JXR
+        Preview = 1 << 6
+        LargePreview = 1 << 7
     End Enum
 End Namespace

@@ -48,5 +48,9 @@ Namespace RenraRia.Picture
         ''' Rotate 90 CCW
         ''' </summary>
         Rotate270 = 8
+        ' Names under which other parts of the program call the same values
+        Unknown = None
+        TopLeft = Normal
+        top_left = Normal
     End Enum
 End Namespace

@@ -153,10 +153,10 @@ Namespace RenraRia.Picture
                                 End If
                                 exif.TagDelete(ExifTag.UserComment)
                                 If Not String.IsNullOrEmpty(comment) Then
-                                    If Encoding.UTF8.GetByteCount(comment) > comment.Length Then
-                                        exif.TagAdd(ExifTag.UserComment, Encoding.UTF8.GetBytes("" & comment), TIFF_IFDType.Baseline_UNDEFINED)
+                                    If System.Text.Encoding.UTF8.GetByteCount(comment) > comment.Length Then
+                                        exif.TagAdd(ExifTag.UserComment, System.Text.Encoding.UTF8.GetBytes("" & comment), TIFF_IFDType.Baseline_UNDEFINED)
                                     Else
-                                        exif.TagAdd(ExifTag.UserComment, Encoding.Default.GetBytes("GLOBAL9" & New String(Chr(0), 3) & comment), TIFF_IFDType.Baseline_UNDEFINED)
+                                        exif.TagAdd(ExifTag.UserComment, System.Text.Encoding.Default.GetBytes("GLOBAL9" & New String(Chr(0), 3) & comment), TIFF_IFDType.Baseline_UNDEFINED)
                                     End If
                                 End If
                         End Select

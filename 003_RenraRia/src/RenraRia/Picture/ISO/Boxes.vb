@@ -16,7 +16,7 @@ Namespace RenraRia.Picture.ISO
             Dim pdi = Data
 
             _Version = CInt(pdi(0))
-            _Flags = (Convert.ToInt32(pdi(1)) << 16) Or (Convert.ToInt32(pdi(2)) << 8) Or pdi(3)
+            _Flags = (System.Convert.ToInt32(pdi(1)) << 16) Or (System.Convert.ToInt32(pdi(2)) << 8) Or pdi(3)
             Dim lRate As New List(Of UInteger), lInitialDelay As New List(Of UInteger)
             For I As Integer = 4 To pdi.GetUpperBound(0) Step 8
                 lRate.Add(_Convert.getUInteger(pdi, I))

@@ -493,7 +493,7 @@ Namespace RenraRia.Picture.ISO
             _Version = data(0)
             _Flags = CInt(data(1)) << 16 Or CInt(data(2)) << 8 Or data(3)
             _PreDefined = _Convert.getUInteger(data, 4)
-            _HandlerType = Encoding.ASCII.GetString(data, 8, 4)
+            _HandlerType = System.Text.Encoding.ASCII.GetString(data, 8, 4)
             [Enum].TryParse(Of HandlerType)(_HandlerType, _HType)
             _Name = Convert.getUTF8Z(data, 24)
         End Sub

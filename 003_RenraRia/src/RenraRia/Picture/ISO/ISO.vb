@@ -152,18 +152,18 @@ Public Class BMFF : Implements IDisposable
             Case "smhd" : Return New BoxSoundMediaHeader(Root, Parent, _Stream, Length)
             Case "hmhd" : Return New BoxHintMediaHeader(Root, Parent, _Stream, Length)
             Case "minf"
-                Dim xBox As New BoxContainer(Root, Parent, _Stream, Encoding.ASCII.GetString(FirstinfoABC, 4, 4), Length)
+                Dim xBox As New BoxContainer(Root, Parent, _Stream, System.Text.Encoding.ASCII.GetString(FirstinfoABC, 4, 4), Length)
 
                 Return xBox
 
             Case "stbl"
-                Dim xBox As New BoxContainer(Root, Parent, _Stream, Encoding.ASCII.GetString(FirstinfoABC, 4, 4), Length)
+                Dim xBox As New BoxContainer(Root, Parent, _Stream, System.Text.Encoding.ASCII.GetString(FirstinfoABC, 4, 4), Length)
 
                 Return xBox
 
             Case "stsd" : Return New BoxSampleDescription(Root, Parent, _Stream, Length)
             Case "udta"
-                Dim xBox As New BoxContainer(Root, Parent, _Stream, Encoding.ASCII.GetString(FirstinfoABC, 4, 4), Length)
+                Dim xBox As New BoxContainer(Root, Parent, _Stream, System.Text.Encoding.ASCII.GetString(FirstinfoABC, 4, 4), Length)
 
                 Return xBox
 
@@ -174,12 +174,12 @@ Public Class BMFF : Implements IDisposable
             Case "stco" : Return New BoxChunkOffset(Root, Parent, _Stream, Length)
             Case "co64" : Return New BoxChunkLargeOffset(Root, Parent, _Stream, Length)
             Case Else
-                Brand = ReadBox(Root, Parent, _Stream, Encoding.ASCII.GetString(FirstinfoABC, 4, 4), Length)
+                Brand = ReadBox(Root, Parent, _Stream, System.Text.Encoding.ASCII.GetString(FirstinfoABC, 4, 4), Length)
 
                 If Not Brand Is Nothing Then Return Brand
 
                 Try
-                    Return New FullBox(Root, Parent, _Stream, Encoding.ASCII.GetString(FirstinfoABC, 4, 4), Length)
+                    Return New FullBox(Root, Parent, _Stream, System.Text.Encoding.ASCII.GetString(FirstinfoABC, 4, 4), Length)
 
                 Catch
                     Return Nothing
@@ -297,35 +297,35 @@ Public Class BMFF : Implements IDisposable
         If n = 0 Then Return 1
 
         Dim l As Double = Math.Log10(Math.Abs(n))
-        Return Convert.ToInt32(Math.Floor(l) + 1)
+        Return System.Convert.ToInt32(Math.Floor(l) + 1)
     End Function
 
     Public Shared Function GetDigitCount(ByVal n As UInt16) As Integer
         If n = 0 Then Return 1
 
         Dim l As Double = Math.Log10(n)
-        Return Convert.ToInt32(Math.Floor(l) + 1)
+        Return System.Convert.ToInt32(Math.Floor(l) + 1)
     End Function
 
     Public Shared Function GetDigitCount(ByVal n As Int16) As Integer
         If n = 0 Then Return 1
 
         Dim l As Double = Math.Log10(Math.Abs(CDbl(n)))
-        Return Convert.ToInt32(Math.Floor(l) + 1)
+        Return System.Convert.ToInt32(Math.Floor(l) + 1)
     End Function
 
     Public Shared Function GetDigitCount(ByVal n As UInt32) As Integer
         If n = 0 Then Return 1
 
         Dim l As Double = Math.Log10(n)
-        Return Convert.ToInt32(Math.Floor(l) + 1)
+        Return System.Convert.ToInt32(Math.Floor(l) + 1)
     End Function
 
     Public Shared Function GetDigitCount(ByVal n As Int32) As Integer
         If n = 0 Then Return 1
 
         Dim l As Double = Math.Log10(Math.Abs(CDbl(n)))
-        Return Convert.ToInt32(Math.Floor(l) + 1)
+        Return System.Convert.ToInt32(Math.Floor(l) + 1)
     End Function
 
     Public Shared Function DataDump(ByVal Bytes() As Byte, ByVal CountTo As Integer, Optional ByVal lvl As Int32 = 0, Optional ByVal indent As String = vbTab, Optional ByVal c As Char = Chr(32)) As String
@@ -517,7 +517,7 @@ Public Class BoxFileType : Inherits Box
         Length -= Math.Min(Length, CUInt(Stream.Read(_Buffer, 0, 4)))
 
         ' Convert the buffer to a string.
-        _MajorBrand = Encoding.ASCII.GetString(_Buffer)
+        _MajorBrand = System.Text.Encoding.ASCII.GetString(_Buffer)
 
         ' Read the minor version
         Length -= Math.Min(Length, CUInt(Stream.Read(_Buffer, 0, 4))) : _MinorVersion = _Convert.getInteger(_Buffer, 0)
@@ -531,7 +531,7 @@ Public Class BoxFileType : Inherits Box
             Length -= CUInt(Count)
 
             ' Convert the buffer to a string & add to the list.
-            _CompatibleBrands.Add(Encoding.ASCII.GetString(_Buffer, 0, Count))
+            _CompatibleBrands.Add(System.Text.Encoding.ASCII.GetString(_Buffer, 0, Count))
         Loop
 
         _CompatibleBrands.TrimExcess()

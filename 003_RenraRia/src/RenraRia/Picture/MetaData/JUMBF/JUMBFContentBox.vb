@@ -11,7 +11,7 @@ Public Class JUMBFContentBox : Inherits JUMBFBox
   Public Property UTF8 As String
     Get
       If _Data Is Nothing Then Return ""
-      Return TextExtension.ASCIIZ(_Data.getString(Encoding.UTF8, 0, -1))
+      Return TextExtension.ASCIIZ(_Data.getString(System.Text.Encoding.UTF8, 0, -1))
     End Get
     Set(value As String)
       If _Data Is Nothing Then
