@@ -147,7 +147,7 @@ CreatePreview:
             If bmpToResize.Width > 160 OrElse bmpToResize.Height > 160 Then
                 ' Resize to fixed size, VERY simple for now!!
                 Dim dRatio As Double = bmpToResize.Width / bmpToResize.Height
-                Dim ImageCallback As New Image.GetThumbnailImageAbort(AddressOf ThumbnailResizeCallback)
+                Dim ImageCallback As New Image.GetThumbnailImageAbort(AddressOf ThumbnailCallback)
                 Dim pCallbackData As IntPtr = New IntPtr()
                 If dRatio > 1 Then
                     bReturn = CType(bmpToResize.GetThumbnailImage(160, CInt(160 / dRatio), ImageCallback, pCallbackData), Bitmap)

@@ -266,7 +266,7 @@ Namespace RenraRia.Picture
         Public Shared Function FastResize(SourceBitmap As System.Drawing.Bitmap, Size As Size, Optional KeepSideRelation As Boolean = True) As System.Drawing.Bitmap
             If SourceBitmap.Size = Size Then Return SourceBitmap
 
-            Dim myCallBack As New System.Drawing.Image.GetThumbnailImageAbort(AddressOf ThumbnailCallback1)
+            Dim myCallBack As New System.Drawing.Image.GetThumbnailImageAbort(AddressOf ThumbnailCallback)
             Dim myCallBackptr As New IntPtr
 
             If KeepSideRelation Then
@@ -398,8 +398,8 @@ Namespace RenraRia.Picture
                         With mv_IFD.Tag(ExifTag.PhotoshopSettings)
                             myApp13 = New App13(New Binary(DirectCast(.ValueBySpecialIFDTypeArray(TIFF_IFDType.BYTE), Byte()), Nothing), 0)
                         End With
-                        If myApp13.TagExists(sIPTC_NAA_MD5TagName) Then
-                            myApp13.TagDelete(sIPTC_NAA_MD5TagName)
+                        If myApp13.TagExists(App13.NameResoursesName) Then
+                            myApp13.TagDelete(App13.NameResoursesName)
                             myApp13.Dirty = True
                             Dim AppData As Binary = myApp13.Data
                             If myApp13.Data IsNot Nothing AndAlso myApp13.Data.Count <> 0 Then
@@ -426,11 +426,11 @@ Namespace RenraRia.Picture
                 Else
                     myApp13_ = New App13(New Binary(DirectCast(Tg.ValueBySpecialIFDTypeArray(TIFF_IFDType.BYTE), Byte()), Nothing), 0)
                 End If
-                If myApp13_.TagExists(sIPTC_NAA_MD5TagName) Then
-                    myApp13_(sIPTC_NAA_MD5TagName).Data = New Binary(value.MD5, Nothing)
+                If myApp13_.TagExists(App13.NameResoursesName) Then
+                    myApp13_(App13.NameResoursesName).Data = New Binary(value.MD5, Nothing)
                     myApp13_.Dirty = True
                 Else
-                    myApp13_.TagAdd(sIPTC_NAA_MD5TagName).Data = New Binary(value.MD5, Nothing)
+                    myApp13_.TagAdd(App13.NameResoursesName).Data = New Binary(value.MD5, Nothing)
                 End If
                 If Tg Is Nothing Then
                     mv_IFD.TagAdd(ExifTag.PhotoshopSettings, myApp13_.Data.toArray)
@@ -452,8 +452,8 @@ Namespace RenraRia.Picture
                 If Tg Is Nothing Then Return New Byte() {}
                 Dim myApp13 As New App13(New Binary(DirectCast(Tg.ValueBySpecialIFDTypeArray(TIFF_IFDType.BYTE), Byte()), Nothing), 0)
                 With myApp13
-                    If .TagExists(sIPTC_NAA_MD5TagName) Then
-                        Return .Item(sIPTC_NAA_MD5TagName).Data.toArray()
+                    If .TagExists(App13.NameResoursesName) Then
+                        Return .Item(App13.NameResoursesName).Data.toArray()
                     End If
                 End With
                 Return New Byte() {}
@@ -468,16 +468,16 @@ Namespace RenraRia.Picture
                     myApp13 = New App13(New Binary(DirectCast(Tg.ValueBySpecialIFDTypeArray(TIFF_IFDType.BYTE), Byte()), Nothing), 0)
                 End If
                 With myApp13
-                    If .TagExists(sIPTC_NAA_MD5TagName) Then
+                    If .TagExists(App13.NameResoursesName) Then
                         If value Is Nothing OrElse value.Length = 0 Then
-                            .TagDelete(sIPTC_NAA_MD5TagName)
+                            .TagDelete(App13.NameResoursesName)
                         Else
-                            .Item(sIPTC_NAA_MD5TagName).Data = New Binary(value, Nothing)
+                            .Item(App13.NameResoursesName).Data = New Binary(value, Nothing)
                             .Dirty = True
                         End If
                     Else
                         If value Is Nothing OrElse value.Length = 0 Then Exit Property
-                        .TagAdd(sIPTC_NAA_MD5TagName).Data = New Binary(value, Nothing)
+                        .TagAdd(App13.NameResoursesName).Data = New Binary(value, Nothing)
                         .Dirty = True
                     End If
                 End With

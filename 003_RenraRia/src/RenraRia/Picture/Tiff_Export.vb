@@ -107,15 +107,15 @@ Namespace RenraRia.Picture
                         Dim software As New List(Of String)
                         software.AddRange(softwares.Split(New String() {""}, StringSplitOptions.RemoveEmptyEntries))
                         For i As Integer = software.Count - 1 To 0 Step -1
-                            If software(i).StartsWith(App.Host.Application.Info.AssemblyName & "!") Then
+                            If software(i).StartsWith(My.Application.Info.AssemblyName & "!") Then
                                 software.RemoveAt(i)
                             End If
                         Next
-                        software.Add(App.Host.Application.Info.AssemblyName & "!" & App.Host.Application.Info.Version.ToString)
+                        software.Add(My.Application.Info.AssemblyName & "!" & My.Application.Info.Version.ToString)
                         softwares = String.Join("", software)
                         softs.Value = softwares
                     Else
-                        mv_IFD.TagAdd(ExifTag.Software, App.Host.Application.Info.AssemblyName & "!" & App.Host.Application.Info.Version.ToString)
+                        mv_IFD.TagAdd(ExifTag.Software, My.Application.Info.AssemblyName & "!" & My.Application.Info.Version.ToString)
                     End If
                     Dim exif As IFD = GetIFDByDef(IFDPos.ExifIFD)
                     If Not exif Is Nothing Then
@@ -124,7 +124,7 @@ Namespace RenraRia.Picture
                         If Not exif.TagExists(ExifTag.ImageUniqueID) Then
                             exif.TagAdd(ExifTag.ImageUniqueID, Guid.NewGuid.ToString.Replace("-", "").ToUpper, TIFF_IFDType.Baseline_ASCII)
                         End If
-                        exif.TagAdd(ExifTag.MetadataEditingSoftware, App.Host.Application.Info.AssemblyName & "!" & App.Host.Application.Info.Version.ToString)
+                        exif.TagAdd(ExifTag.MetadataEditingSoftware, My.Application.Info.AssemblyName & "!" & My.Application.Info.Version.ToString)
                     End If
                     tmpTime = Nothing
                 End If
@@ -191,7 +191,7 @@ Namespace RenraRia.Picture
             If IFD Is Nothing Then IFD = mv_IFD
             If IFD Is Nothing Then Return Nothing
             If TestImageIFD(IFD) Then Return IFD
-            Dim tmp2 As IFDTag = IFD.Tag(ImageTag.SubIFDs)
+            Dim tmp2 As IFDTag = IFD.Tag(ExifTag.SubIFDS)
             If Not tmp2 Is Nothing Then
                 Dim tmp3 As UInteger = tmp2.Length
                 If tmp3 = 1 Then
@@ -212,7 +212,7 @@ Namespace RenraRia.Picture
             If IFD Is Nothing Then IFD = mv_IFD
             If IFD Is Nothing Then Return Nothing
             If TestThumbnailIFD(IFD) Then Return IFD
-            Dim tmp2 As IFDTag = IFD.Tag(ImageTag.SubIFDs)
+            Dim tmp2 As IFDTag = IFD.Tag(ExifTag.SubIFDS)
             If Not tmp2 Is Nothing Then
                 Dim tmp3 As UInteger = tmp2.Length
                 If tmp3 = 1 Then
