@@ -543,7 +543,7 @@ Namespace RenraRia.Picture
                                 CheckDataRange(h, m, q, 1)
                                 s = Convert.getString(h, m, q)
                         End Select
-                        If s.EndsWith(Convert.sp) Then
+                        If s.EndsWith(vbNullChar) Then
                             With s
                                 Return .Substring(0, .Length - 1)
                             End With

@@ -338,14 +338,14 @@ Namespace RenraRia.Picture
 		Public Property Orientation() As TiffOrientation
 			Get
 				If _Init Then
-					If _Root.TagExists(Tiff.Tag.Orientation) Then Return CType(CUShort(_Root.TagValue(Tiff.Tag.Orientation)), TiffOrientation)
+					If _Root.TagExists(ExifTag.Orientation) Then Return CType(CUShort(_Root.TagValue(ExifTag.Orientation)), TiffOrientation)
 				End If
 				Return TiffOrientation.Normal
 			End Get
 			Set(value As TiffOrientation)
 				If Not _Init Then Exit Property
-				If _Root.TagExists(Tiff.Tag.Orientation) Then
-					_Root(Tiff.Tag.Orientation, 0) = value
+				If _Root.TagExists(ExifTag.Orientation) Then
+					_Root(ExifTag.Orientation, 0) = value
 					Dirty = True
 				ElseIf value <> TiffOrientation.Normal Then
 					Throw New NotSupportedException()
@@ -731,8 +731,8 @@ Namespace RenraRia.Picture
 					Ifd = Ifd.Child
 					If Ifd Is Nothing Then Return 0
 				Else
-					If Ifd.TagExists(Tiff.Tag.BitsPerSample) Then
-						Dim tag As UNI_Tag = Ifd.Tag(Tiff.Tag.BitsPerSample)
+					If Ifd.TagExists(ExifTag.BitsPerSample) Then
+						Dim tag As UNI_Tag = Ifd.Tag(ExifTag.BitsPerSample)
 						If tag.Length = 1 Then
 							Return CInt(tag.Value)
 						ElseIf tag.Length > 1 Then
