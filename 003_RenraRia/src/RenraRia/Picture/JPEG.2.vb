@@ -83,7 +83,7 @@ Partial Public Class JPEG
                     "Error de metadatos", "No hay miniatura", "Falta marcador JPEG", "Marcador JPEG inválido al final del flujo.",
                     "Los datos de imagen no coinciden entre modos comprimido y no comprimido.",
                     "Número de componentes inválido.", "Error al procesar la imagen comprimida con Huffman.",
-                    "El marcador final está fuera del flujo de imagen.", "Error al sobreescribir metadatos."}
+                    "El marcador final está fuera del flujo de imagen.", "Error al sobreescribir metadatos.", "No thumbnail", "Unknown tag", "Group", "Groups:", "Slice", "Slices:", "APP13 (Photoshop image resources)", "Items:", "Item", "Length:", "Type:", "Array", "Boolean", "True", "False", "Anti-aliasing:", "Colour space (display info):", "RGB", "HSB", "CMYK", "Lab", "Clipping path:", "Display info (obsolete)", "Progressive scans:", "Document ID:", "IPTC-NAA record", "Group count:", "Group ID:", "Image size:", "Number of groups:", "Slice group:", "Slice size:", "Version:", "Path information", "Path name:", "Path number:", "Path selector:", "Rectangle:", "Top, left:", "Bottom, right:", "Stamp", "Thumbnail resource", "Version number:"}
                 lc_auth = "es"
             Case Else
                 res = {"The picture format is incompatible with this method.",
@@ -103,7 +103,7 @@ Partial Public Class JPEG
                     "Number of components are invalid.",
                     "Error processing Huffman compressed image.",
                     "Final Marker outside of the picture stream.",
-                    "Error overwriting metadata."}
+                    "Error overwriting metadata.", "No thumbnail", "Unknown tag", "Group", "Groups:", "Slice", "Slices:", "APP13 (Photoshop image resources)", "Items:", "Item", "Length:", "Type:", "Array", "Boolean", "True", "False", "Anti-aliasing:", "Colour space (display info):", "RGB", "HSB", "CMYK", "Lab", "Clipping path:", "Display info (obsolete)", "Progressive scans:", "Document ID:", "IPTC-NAA record", "Group count:", "Group ID:", "Image size:", "Number of groups:", "Slice group:", "Slice size:", "Version:", "Path information", "Path name:", "Path number:", "Path selector:", "Rectangle:", "Top, left:", "Bottom, right:", "Stamp", "Thumbnail resource", "Version number:"}
                 lc_auth = ""
         End Select
         Return res
