@@ -5,6 +5,8 @@ Namespace RenraRia.Picture
 #Region "APP13 section"
 
   Public Class App13 ' APP13 segment
+    ''' <summary>Name (hex resource number) of the resource with the MD5 digest of the IPTC data.</summary>
+    Public Const NameResoursesName As String = "0425"
     Private mv_a8BIM As New List(Of Adobe8BIM) ' List of actual items
     Private mv_Dirty As Boolean = False ' True if IPTC content has changed
 
@@ -20,7 +22,7 @@ Namespace RenraRia.Picture
       IsJPEG = True
       iLen = bin.Count : i = 14 : iRef = 0 : bin.ByteOrder = ByteOrder.BigEndian ' Initialize the data
       Select Case bin.getASCIIZ(0, 0).ToLower
-        Case JPEG_App13_ID ' JPEG APP13 segment header
+        Case JPEG_App13_ID.ToLower ' JPEG APP13 segment header
           mv_a8BIM = Adobe8BIM.Read(bin, i)
       End Select
     End Sub
@@ -115,7 +117,7 @@ Namespace RenraRia.Picture
     End Function
 
     Public Function Data() As Binary
-      Dim bin As New Binary(Nothing, ByteOrder.BigEndian, BinaryLimits.UTF8, BinaryCharSet.Default, -1), iPos As Integer
+      Dim bin As New Binary(Nothing, ByteOrder.BigEndian, "APP13", BinaryCharSet.Default, -1), iPos As Integer
 
       If IsJPEG Then
         iPos = 14
@@ -271,7 +273,7 @@ Namespace RenraRia.Picture
           Case "Adobe_Photoshop2.5:ThumbnailResource"
             Dim oIPTC As IPTC
             oText.AppendLine(ResourceString(ResourceIndex.StructureApp13IPTC)) : iPos += 1
-            oIPTC = New IPTC(oTag.Data, IPTCEscapeSequences)
+            oIPTC = New RenraRia.Metadata.IPTC(oTag.Data, RenraRia.Metadata.IPTC.DefaultEscapeSequences())
             oText.AppendLine(oIPTC.Structure(iPos, sIndent, cPrefix))
             iPos -= 1
           Case "Adobe_Photoshop2.5:DisplayInfoOld"

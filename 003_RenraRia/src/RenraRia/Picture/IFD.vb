@@ -70,7 +70,7 @@ Namespace RenraRia.Picture
         Friend Shared WithEvents _LocalizationBase As LanguageResourceBase
         Protected Shared _CurrentCultureName As String
         Private Shared ReadOnly _ResourceClassName As String = ""
-        Protected Shared _Resources() As String = LoadResources()
+        Protected Shared _Resources() As String = InitializeResources()
 
 #End Region
 

@@ -614,16 +614,29 @@ Namespace RenraRia.Picture
             Rotate_90 = 90
             Rotate_180 = 180
             Rotate_270 = 270
+            ' Names under which other parts of the program call the same values
+            None = Rotate_0
+            _0 = Rotate_0
+            Degrees90 = Rotate_90
+            _90 = Rotate_90
+            Degrees180 = Rotate_180
+            Degrees270 = Rotate_270
+            _270 = Rotate_270
         End Enum
 
         Public Enum ThumbCreate
             Allways = 0
             IfNotExist = 1
+            ' Names under which other parts of the program call the same values
+            PostEdit = IfNotExist
+            ThumbAuto = IfNotExist
         End Enum
 
         Public Enum eJPEGCodec
             DotNet = 0
             JPEGTurbo = 1
+            ' Names under which other parts of the program call the same values
+            Internal = DotNet
         End Enum
 
     End Class

@@ -114,7 +114,7 @@ Partial Public Class JPEG
         _LocalizationBase = LocalizationBase.LanguageResource
 
         Dim sec As INI.Section = Nothing
-        Dim lc_auth As String = Cfg.Application.Culture.Name
+        Dim lc_auth As String = My.Application.Culture.Name
 
         If _LocalizationBase IsNot Nothing Then sec = _LocalizationBase.LoadResourceDataSection(lc_auth, _ResourceClassName)
         If sec IsNot Nothing Then
@@ -139,7 +139,7 @@ Partial Public Class JPEG
     End Function
 
     Private Function GetCurrentCultureName() As String Implements ILocalizationResource.GetCurrentCultureName
-        Return If(_CurrentCultureName, If(Cfg.Application.Culture.Name.StartsWith("es"), "es", ""))
+        Return If(_CurrentCultureName, If(My.Application.Culture.Name.StartsWith("es"), "es", ""))
     End Function
 
     Private Function GetCultureData(lc As String, ByRef ResourceNames() As String,
@@ -226,7 +226,7 @@ Partial Public Class JPEG
     Default Public Property Marker(M As JPEG_Marker, Optional BytesFromZero As Integer = 0) As JPEGMarker
         Get
             If BytesFromZero < 0 Then BytesFromZero = 0
-            Dim MarkerSearch As New MarkerMatcher(M)
+            Dim MarkerSearch As New MarkerFilter(M)
             Dim MarkerPos As Integer = -1
             Dim pos As Integer
             Try
@@ -242,7 +242,7 @@ Partial Public Class JPEG
         Set(ByVal Value As JPEGMarker)
             If BytesFromZero < 0 Then BytesFromZero = 0
             Try
-                Dim MarkerSearch As New MarkerMatcher(M)
+                Dim MarkerSearch As New MarkerFilter(M)
                 Dim MarkerPos As Integer = -1
                 Try
                     For pos As Integer = 0 To BytesFromZero

@@ -49,7 +49,7 @@ Namespace RenraRia.Picture
                     End With
                 Next
 
-                GetMPEntriesMarker()
+                WriteMPEntries()
             End If
 
             'We need to fix the MPF Marker

@@ -41,7 +41,7 @@ Partial Public Class JPEG
         If CInt(h) = 0 Then Return True
 
         'Get the current picture
-        orig = Save(True)
+        orig = DataMemoryStream(True)
         ' The Bitmap reads from orig for as long as it exists, so orig is closed only after bm has
         ' been saved and disposed.
         bm = New System.Drawing.Bitmap(orig)
@@ -96,7 +96,7 @@ Partial Public Class JPEG
         ' disposed.
         bm.Dispose() : myEncoderParameters.Dispose() : myEncoderParameter.Dispose()
         'Add the thumbnail to the main picture. The best thumbnail size will be automatically selected.
-        If Not newThumb Is Nothing Then ThumbnailSet(newThumb, ThumbnailExists())
+        If Not newThumb Is Nothing Then MakeThumb(newThumb, ThumbnailExists())
 
         'The new flipped JPEG
         newJpeg = New JPEG(New Binary(ms.ToArray, "OŌ", "Nœɇ͆", BinaryCharSet.Default, -1))
@@ -254,7 +254,7 @@ Partial Public Class JPEG
         If CInt(h) = 0 Then Return True
 
         'Get the current picture
-        orig = Save(True)
+        orig = DataMemoryStream(True)
         bm = New System.Drawing.Bitmap(orig)
 
         'Create an Encoder object based on the GUID for the Transformation parameter category.
@@ -301,7 +301,7 @@ Partial Public Class JPEG
         bm.Save(ms, codecInfo, myEncoderParameters)
         bm.Dispose() : myEncoderParameters.Dispose() : myEncoderParameter.Dispose()
         'Add the thumbnail to the main picture. The best thumbnail size will be automatically selected.
-        If Not newThumb Is Nothing Then ThumbnailSet(newThumb, ThumbnailExists())
+        If Not newThumb Is Nothing Then MakeThumb(newThumb, ThumbnailExists())
 
         'The new rotated JPEG
         newJpeg = New JPEG(New Binary(ms.ToArray, "OŌ", "Nœɇ͆", BinaryCharSet.Default, -1))
@@ -445,7 +445,7 @@ Partial Public Class JPEG
         'Create the EXIF IFD if it does not exist yet
         If Not _Tiff.ExifExists() Then
             If TypeOf _Tiff Is SmartTIFF Then
-                DeleteMarkerData(_ExifMarker)
+                ReadExifMarker(_ExifMarker)
             End If
             ' The flag is set again here because _Tiff may have been read from the file rather
             ' than created above.

@@ -12,14 +12,14 @@ Namespace RenraRia.Picture
 
         Public Function ExifImport(ByVal H As Tiff) As Boolean
             If H Is Nothing Then Return False
-            If TryCast(_Tiff, SmartTIFF) IsNot Nothing Then PatchTiff(_ExifMarker)
+            If TryCast(_Tiff, SmartTIFF) IsNot Nothing Then ReadExifMarker(_ExifMarker)
             If Not HasExif() Then ExifCreate()
             CType(_Tiff, Tiff).UseEXIF3UTFTagTypes = Me.UseEXIF3UTFTagTypes
             Return CType(_Tiff, Tiff).ExifImport(H, 42, "EXIF", True)
         End Function
 
         Public Function THMExport() As Binary
-            If TryCast(_Tiff, SmartTIFF) IsNot Nothing Then PatchTiff(_ExifMarker)
+            If TryCast(_Tiff, SmartTIFF) IsNot Nothing Then ReadExifMarker(_ExifMarker)
             If TryCast(_Tiff, Tiff) IsNot Nothing Then Return CType(_Tiff, Tiff).THMExport(Me)
             Return Nothing
         End Function
@@ -101,7 +101,7 @@ Namespace RenraRia.Picture
         ''' </summary>
         ''' <returns></returns>
         Public Function ExifObject() As Tiff
-            If TryCast(_Tiff, SmartTIFF) IsNot Nothing Then PatchTiff(_ExifMarker)
+            If TryCast(_Tiff, SmartTIFF) IsNot Nothing Then ReadExifMarker(_ExifMarker)
             CType(_Tiff, Tiff).UseEXIF3UTFTagTypes = _UseEXIF3UTFTagTypes
             Return CType(_Tiff, Tiff)
         End Function

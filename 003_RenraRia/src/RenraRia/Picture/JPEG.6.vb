@@ -292,7 +292,7 @@ Namespace RenraRia.Picture
         ''' <param name="afterSerial">Marker to delete after serial marker</param>
         ''' <returns>True if successful, False otherwise.</returns>
         Public Function MarkerDelete(fromMarker As JPEG_Marker, Optional toMarker As JPEG_Marker = JPEG_Marker.Data, Optional afterSerial As Integer = -1) As Boolean
-            Dim find As New MarkerPredicate(fromMarker, toMarker)
+            Dim find As New MarkerFilter(fromMarker, toMarker)
             If afterSerial = -1 Then
                 Select Case toMarker
                     Case JPEG_Marker.Data
@@ -358,7 +358,7 @@ Namespace RenraRia.Picture
         ''' <param name="type">The marker to search for</param>
         ''' <returns>True is successful, False otherwise.</returns>
         Public Function MarkerExists(ByVal type As JPEG_Marker) As Boolean
-            Dim find As New MarkerPredicate(type)
+            Dim find As New MarkerFilter(type)
             Try
                 Return mv_aMarkers.FindIndex(AddressOf find.Search) > -1
             Finally
@@ -404,7 +404,7 @@ Namespace RenraRia.Picture
             Dim intCnt As Integer
             Dim intCur As Integer = -1
             Dim i As Integer()
-            Dim arr As New MarkerPredicate(type)
+            Dim arr As New MarkerFilter(type)
 
             ReDim i(mv_aMarkers.Count - 1)
             Do
@@ -430,7 +430,7 @@ Namespace RenraRia.Picture
                 Case JPEG_Marker.Data
                     Return mv_aMarkers.ToArray
                 Case Else
-                    Dim find As New MarkerPredicate(type)
+                    Dim find As New MarkerFilter(type)
                     Return mv_aMarkers.FindAll(AddressOf find.Search).ToArray
             End Select
         End Function

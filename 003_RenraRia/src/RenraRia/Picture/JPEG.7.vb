@@ -43,11 +43,11 @@ Namespace RenraRia.Picture
                      End If
 
                      If bUseICC Then
-                        oStream = GetMemoryStream(True)
+                        oStream = DataMemoryStream(True)
                         bStreamOpen = True
                         oResult = BitmapDecoder.Create(oStream, BitmapCreateOptions.PreservePixelFormat, BitmapCacheOption.OnLoad).Frames(0)
                      Else
-                        oStream = GetMemoryStream(True)
+                        oStream = DataMemoryStream(True)
                         bStreamOpen = True
                         oResult = New JpegBitmapDecoder(oStream, BitmapCreateOptions.PreservePixelFormat Or BitmapCreateOptions.IgnoreColorProfile, BitmapCacheOption.OnLoad).Frames(0)
                      End If
@@ -177,7 +177,7 @@ Namespace RenraRia.Picture
 
             If _Tiff IsNot Nothing AndAlso _Tiff.ExifExists() Then
                If TypeOf _Tiff Is SmartTIFF Then
-                  ExifMarkerUpdate(_ExifMarker)
+                  ReadExifMarker(_ExifMarker)
                End If
 
                Dim oIFD As IFD = CType(_Tiff.GetIFDByDef(IFDPos.ExifIFD), IFD)

@@ -38,12 +38,12 @@ Namespace RenraRia.Picture
 									End If
 								End If
 								'So, we have a ICC profile loaded or the picture can be read without the aid of a ICC profile
-								mi = [Get](True)
+								mi = DataMemoryStream(True)
 								blnMemory = True
 								Return Image.FromStream(mi, False)
 							End If
 HandleICC:
-							mi = [Get](True)
+							mi = DataMemoryStream(True)
 							blnMemory = True
 							Return Image.FromStream(mi, _UseICCProfile)
 						Case Else
@@ -168,7 +168,7 @@ HandleICC:
 				If _Tiff IsNot Nothing Then
 					If _Tiff.ExifExists Then
 						If TypeOf _Tiff Is SmartTIFF Then
-							ExifPurge(_ExifMarker) 'Delete Exif, do not save it
+							ReadExifMarker(_ExifMarker) 'Delete Exif, do not save it
 						End If
 						oIFD = CType(_Tiff.GetIFDByDef(IFDPos.ExifIFD), IFD)
 						oIFD.TagAdd(ExifTag.ColorSpace, 1, TIFF_IFDType.Unknown)
@@ -235,7 +235,7 @@ HandleICC:
 				If _Tiff IsNot Nothing Then
 					If _Tiff.ExifExists Then
 						If TypeOf _Tiff Is SmartTIFF Then
-							ExifPurge(_ExifMarker) 'Delete Exif, do not save it
+							ReadExifMarker(_ExifMarker) 'Delete Exif, do not save it
 						End If
 						oIFD = CType(_Tiff.GetIFDByDef(IFDPos.ExifIFD), IFD)
 						oIFD.TagAdd(ExifTag.ColorSpace, 1, TIFF_IFDType.Unknown)
@@ -308,7 +308,7 @@ HandleICC:
 				If TypeOf _Tiff Is SmartTIFF Then
 					If Not _Tiff.Page(0).TagExists(ExifTag.Orientation) Then
 						If Value <> TiffOrientation.Normal Then
-							ExifPurge(_ExifMarker) 'Do no save this, otherwise the TIFF library will process it again!
+							ReadExifMarker(_ExifMarker) 'Do no save this, otherwise the TIFF library will process it again!
 						End If
 					End If
 				End If
@@ -378,7 +378,7 @@ HandleICC:
 					Try
 						CType(_Tiff, MetaPicture).DPI = Value
 					Catch Ex As NotSupportedException
-						If TypeOf _Tiff Is SmartTIFF Then ExifPurge(_ExifMarker) 'DPI is in Exif and needs to be saved
+						If TypeOf _Tiff Is SmartTIFF Then ReadExifMarker(_ExifMarker) 'DPI is in Exif and needs to be saved
 						CType(_Tiff, Tiff).DPI = Value
 					End Try
 				End If

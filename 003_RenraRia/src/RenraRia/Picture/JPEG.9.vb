@@ -74,12 +74,12 @@ Partial Public Class JPEG
                 If Value IsNot Nothing AndAlso _Tiff Is Nothing Then ExifCreate()
                 If _Tiff IsNot Nothing Then
                     If Value IsNot Nothing Then
-                        If TypeOf _Tiff Is SmartTIFF Then aso(_ExifMarker)
+                        If TypeOf _Tiff Is SmartTIFF Then ReadExifMarker(_ExifMarker)
                         If _Tiff.ExifExists = False Then CType(_Tiff, Tiff).ExifCreate()
                         CType(_Tiff, Tiff).GetIFDByDef(IFDPos.ExifIFD).TagAdd(Global.RenraRia.Picture.Picture.ConvertStringToUserCommentTag(Value, Global.RenraRia.Picture.Picture.UserCommentType.Unicode, _Tiff.ByteOrder))
                         mv_bDirty = True
                     ElseIf _Tiff.ExifExists Then
-                        If TypeOf _Tiff Is SmartTIFF Then aso(_ExifMarker)
+                        If TypeOf _Tiff Is SmartTIFF Then ReadExifMarker(_ExifMarker)
                         With CType(_Tiff, Tiff).GetIFDByDef(IFDPos.ExifIFD)
                             If .TagExists(ExifTag.UserComment) Then
                                 .TagDelete(ExifTag.UserComment)
@@ -103,7 +103,7 @@ Partial Public Class JPEG
                 End If
             End If
             If CBool(Type And CommentType.XPComment) Then
-                If TypeOf _Tiff Is SmartTIFF Then aso(_ExifMarker)
+                If TypeOf _Tiff Is SmartTIFF Then ReadExifMarker(_ExifMarker)
                 If Value IsNot Nothing Then
                     If _Tiff Is Nothing Then ExifCreate()
                     With CType(Me._Tiff, Tiff).Page(0)

@@ -57,7 +57,7 @@ Partial Public Class JPEG
     Public Property UseICCProfile As Boolean = True
 
     Private Shared ReadOnly _ResourceClassName As String = ""
-    Private Shared _Resources As String() = LoadResources()
+    Private Shared _Resources As String() = setLocalResources()
     Private Shared WithEvents _LocalizationBase As LanguageResourceBase
 #If False Then ' repeat: declared in another file of this class
     Private Shared _CurrentCultureName As String
@@ -79,7 +79,7 @@ Partial Public Class JPEG
     Public ReadOnly Property ColorType As JPEG_PhotoMetric
         Get
             If mv_oSOF Is Nothing Then
-                Dim oMarkerSearch As New SearchPredicate("SOF")
+                Dim oMarkerSearch As New MarkerNameFilter("SOF")
                 Dim i As Integer = mv_aMarkers.FindIndex(AddressOf oMarkerSearch.SearchTile)
                 If i >= 0 Then
                     mv_oSOF = New SOFx(mv_aMarkers(i).Marker, mv_aMarkers(i).Data)
@@ -128,7 +128,7 @@ Partial Public Class JPEG
                         JPEGEncoder.EncodeImage(bSrc, CInt(lQual), Me, IsThumbnail)
                         ' Get Image Subsamples:
                         _SubSampling = SubSampling.Sampling_4_4_4
-                        Dim oMarkerSearch As New SearchPredicate("SOF")
+                        Dim oMarkerSearch As New MarkerNameFilter("SOF")
                         Dim i As Integer = mv_aMarkers.FindIndex(AddressOf oMarkerSearch.SearchTile)
                         If i >= 0 Then
                             mv_oSOF = New SOFx(mv_aMarkers(i).Marker, mv_aMarkers(i).Data)
@@ -193,7 +193,7 @@ Partial Public Class JPEG
                         JPEGEncoder.EncodeImage(bSrc, lQual, Me, IsThumbnail)
                         ' Get Image Subsamples:
                         _SubSampling = SubSampling.Sampling_4_4_4
-                        Dim oMarkerSearch As New SearchPredicate("SOF")
+                        Dim oMarkerSearch As New MarkerNameFilter("SOF")
                         Dim i As Integer = mv_aMarkers.FindIndex(AddressOf oMarkerSearch.SearchTile)
                         If i >= 0 Then
                             mv_oSOF = New SOFx(mv_aMarkers(i).Marker, mv_aMarkers(i).Data)

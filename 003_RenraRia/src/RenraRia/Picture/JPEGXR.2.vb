@@ -178,7 +178,7 @@ Namespace RenraRia.Picture
         ''' <summary>
         ''' Get or Set the Orientation of the Picture
         ''' </summary>
-        Public Property Orientation As TiffOrientation
+        Public Property Orientation As TiffOrientation Implements UNI_Tiff.Orientation
             Get
                 If Not _Init Then Return TiffOrientation.None
 

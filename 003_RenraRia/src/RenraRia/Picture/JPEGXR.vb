@@ -174,7 +174,7 @@ Namespace RenraRia.Picture
     End Property
 
 #If False Then ' repeat: JPEGXR.2.vb holds this member
-    Public Property Orientation As TiffOrientation
+    Public Property Orientation As TiffOrientation Implements UNI_Tiff.Orientation
       Get
         If _Init = False Then Return TiffOrientation.None
         Dim Transformation As JPEGXRIFDTag = _Root.Tag(JPEGXRTAG.Transformation)
@@ -1413,7 +1413,7 @@ Namespace RenraRia.Picture
 #End Region
 
 #Region "UseEXIF3UTFTagTypes Variable"
-    Public Overrides Property UseEXIF3UTFTagTypes As Boolean
+    Public Overrides Property UseEXIF3UTFTagTypes As Boolean Implements UNI_Tiff.UseEXIF3UTFTagTypes
       Get
         Return _UseEXIF3UTFTagTypes
       End Get

@@ -84,6 +84,6 @@ Namespace RenraRia.Picture
         ' Names under which other parts of the program call the same values
         APPF = APP15
         Comment = COM
-        BYTE_FILL = &HFF ' fill byte before a marker
+        BYTE_FILL = DATA ' raw bytes (the entropy-coded data after SOS)
     End Enum
 End Namespace

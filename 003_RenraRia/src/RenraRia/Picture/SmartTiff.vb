@@ -335,7 +335,7 @@ Namespace RenraRia.Picture
 			End Try
 		End Function
 
-		Public Property Orientation() As TiffOrientation
+		Public Property Orientation() As TiffOrientation Implements UNI_Tiff.Orientation
 			Get
 				If _Init Then
 					If _Root.TagExists(ExifTag.Orientation) Then Return CType(CUShort(_Root.TagValue(ExifTag.Orientation)), TiffOrientation)
@@ -780,7 +780,7 @@ Namespace RenraRia.Picture
 			Return Global.RenraRia.Picture.SupportedFeatures.None
 		End Function
 
-		Public Property UseEXIF3UTFTagTypes() As Boolean
+		Public Property UseEXIF3UTFTagTypes() As Boolean Implements UNI_Tiff.UseEXIF3UTFTagTypes
 			Get
 				Return _UseEXIF3UTFTagTypes
 			End Get

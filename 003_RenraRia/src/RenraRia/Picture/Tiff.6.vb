@@ -278,7 +278,7 @@ Namespace RenraRia.Picture
             End If
             Return False
         End Function
-        Public Property Orientation As TiffOrientation
+        Public Property Orientation As TiffOrientation Implements UNI_Tiff.Orientation
             Get
                 ' A missing IFD or Orientation tag is reported as Normal.
                 If mv_IFD IsNot Nothing Then

@@ -83,7 +83,7 @@ Partial Public Class Tiff
                             Case ExifTag.IPTC, ExifTag.IPTC2
                                 indent += 1
                                 Try
-                                    Dim iptcData As New IPTC(CType(sTags(i).Value, Binary), IPTC.DefaultEscapeSequences)
+                                    Dim iptcData As New IPTC(CType(sTags(i).Value, Binary), RenraRia.Metadata.IPTC.DefaultEscapeSequences())
                                     str.AppendLine(iptcData.Structure(indent, indentString, separator))
                                 Catch ex As Exception
                                     str.AppendLine(JPEG.Indent(indent, indentString) & ex.Message)

@@ -84,7 +84,7 @@ RenraRia.Picture.SupportedFeatures.Structure
     End Function
     ''' <summary>When creating EXIF sub tags, use the EXIF 3 (UTF) tag type?<para/>See http://www.cipa.jp/std/documents/e/DC-008-2012_E.pdf Section 4.6.3</summary>
     ''' <remarks>Only affects tags that support UTF and ASCII EXIF tags. When changing this property, the EXIF data MUST be parsed again to apply the changes.</remarks>
-    Public Overrides Property UseEXIF3UTFTagTypes() As Boolean
+    Public Overrides Property UseEXIF3UTFTagTypes() As Boolean Implements UNI_Tiff.UseEXIF3UTFTagTypes
 
     Private Shared ReadOnly Property IsSupported() As Boolean
         Get

@@ -16,6 +16,8 @@ Namespace RenraRia.Picture
         ''' </summary>
         Property ByteOrder As String
         Function GetIFDByDef(p0 As IFDPos) As UNI_IFD
+        Property UseEXIF3UTFTagTypes As Boolean
+        Property Orientation As TiffOrientation
     End Interface
     Public Interface UNI_IFD
         ''' <summary>
