@@ -75,6 +75,15 @@ Partial Public Class BMP
         CMYK = 7
         CMYKRLE8 = 8
         CMYKRLE4 = 9
+        ' Names under which other parts of the program call the same values
+        BI_RGB = RGB
+        BI_RLE8 = RLE8
+        BI_RLE4 = RLE4
+        BI_BITFIELDS = BitFields
+        BI_JPEG = JPEG
+        BI_PNG = PNG
+        BI_ALPHABITFIELDS = AlphaBitFields
+        BI_CMYK = CMYK
     End Enum
 
 #End Region

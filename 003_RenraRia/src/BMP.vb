@@ -88,7 +88,7 @@ Partial Public Class BMP
         If Value.Format = PixelFormats.Indexed4 Then
 
             ImageInfoHeader.Compression = BitmapCompressionMode.RLE4
-            Dim iStride As Int32 = BitmapInfoHeaderCore.CalcStride(Value.PixelWidth, Value.Format.BitsPerPixel)
+            Dim iStride As Int32 = GDI.CalcStride(Value.PixelWidth, Value.Format.BitsPerPixel)
             Dim iBufferSize As Int32 = Math.Abs(iStride * Value.PixelHeight)
 
             Dim ibBuffer((iStride << 1) + 1) As Byte 'using length of 2 lines
@@ -106,7 +106,7 @@ Partial Public Class BMP
                 pRect.Y = rY : rY -= 1
                 Value.CopyPixels(pRect, ibBuffer, iStride, 0)
 
-                DSymCompress_4bit(ibBuffer)
+                RLE4Encode(ibBuffer)
 
                 Dim b0 As Integer = ibBuffer(0)
                 Dim b1 As Integer = ibBuffer(1)
@@ -324,7 +324,7 @@ Partial Public Class BMP
 
             ImageInfoHeader.Compression = BitmapCompressionMode.RLE8
 
-            Thread.BeginCriticalRegion() : Dim iStride As Integer = BitmapInfoHeaderCore.CalcStride(Value.PixelWidth, Value.Format.BitsPerPixel) : Dim iBufferSize As Integer = iStride * Value.PixelHeight : Dim abLine() As Byte = New Byte(iStride - 1) {} : ReDim abBuffer(iBufferSize - 1) : iOffset = 0 : Dim abTmpBuff() As Byte = New Byte(abLine.Length - 1) {} : Dim cY As Integer = Value.PixelHeight - 1 : Dim pRect As New System.Windows.Int32Rect(0, 0, Value.PixelWidth, 1) : Dim uX As Integer = Value.PixelWidth - 1 : For rY As Integer = 0 To (Value.PixelHeight - 1)
+            Thread.BeginCriticalRegion() : Dim iStride As Integer = GDI.CalcStride(Value.PixelWidth, Value.Format.BitsPerPixel) : Dim iBufferSize As Integer = iStride * Value.PixelHeight : Dim abLine() As Byte = New Byte(iStride - 1) {} : ReDim abBuffer(iBufferSize - 1) : iOffset = 0 : Dim abTmpBuff() As Byte = New Byte(abLine.Length - 1) {} : Dim cY As Integer = Value.PixelHeight - 1 : Dim pRect As New System.Windows.Int32Rect(0, 0, Value.PixelWidth, 1) : Dim uX As Integer = Value.PixelWidth - 1 : For rY As Integer = 0 To (Value.PixelHeight - 1)
 
                 pRect.Y = cY : cY -= 1 : Value.CopyPixels(pRect, abLine, iStride, 0) : Dim b0 As Integer = abLine(0) : Dim iLength As Integer = 0 : Dim cbp As Integer = 0 : For n = 0 To uX
 

@@ -145,7 +145,7 @@ Partial Public Class BMP
         Try
             ' The Finally block always closes this region, even if CopyPixels throws.
             Thread.BeginCriticalRegion()
-            f = BMP.BitmapInfoHeaderCore.CalcStride(BitmapSource.PixelWidth, BitmapSource.Format.BitsPerPixel)
+            f = GDI.CalcStride(BitmapSource.PixelWidth, BitmapSource.Format.BitsPerPixel)
             w = f * BitmapSource.PixelHeight
             bih.ImageSize = w
             face += w

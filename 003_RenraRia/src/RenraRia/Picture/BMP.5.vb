@@ -14,7 +14,7 @@ Namespace RenraRia.Picture
             Dim rc, rb As Integer, rp As IntPtr
             Dim dst As WriteableBitmap = Nothing
             Dim DPI As DPI = Me.DPI
-            Dim rect As Int32Rect
+            Dim rect As System.Windows.Int32Rect
             Dim r As Integer = h
             Select Case r
                 Case 1
@@ -122,7 +122,7 @@ Namespace RenraRia.Picture
                 End Try
 
             End If
-            rect = New Int32Rect(0, 0, _InfoHeader.Width, _InfoHeader.Height)
+            rect = New System.Windows.Int32Rect(0, 0, _InfoHeader.Width, _InfoHeader.Height)
             Try
                 Thread.BeginCriticalRegion()
                 dst.Lock()

@@ -128,7 +128,7 @@ Namespace RenraRia.Picture
                         Thread.BeginCriticalRegion()
                         pineHandle = GCHandle.Alloc(Pixels, GCHandleType.Pinned)
 
-                        sourceBmd.Stride = -BitmapInfoHeaderCore.CalcStride(_InfoHeader.Width, bitsPixel)
+                        sourceBmd.Stride = -GDI.CalcStride(_InfoHeader.Width, bitsPixel)
                         sourceBmd.ImageBuffer = Marshal.UnsafeAddrOfPinnedArrayElement(Pixels, 0) + (Math.Abs(sourceBmd.Stride) * (_InfoHeader.Height - 1))
 
                         targetLock = _Bitmap.LockBits(targetRect, ImageLockMode.ReadWrite, _Bitmap.PixelFormat)
@@ -161,7 +161,7 @@ Namespace RenraRia.Picture
                         Thread.BeginCriticalRegion()
                         pineHandle = GCHandle.Alloc(Pixels, GCHandleType.Pinned)
 
-                        sourceBmd.Stride = -BitmapInfoHeaderCore.CalcStride(_InfoHeader.Width, bitsPixel)
+                        sourceBmd.Stride = -GDI.CalcStride(_InfoHeader.Width, bitsPixel)
                         sourceBmd.ImageBuffer = Marshal.UnsafeAddrOfPinnedArrayElement(Pixels, 0) + (Math.Abs(sourceBmd.Stride) * (_InfoHeader.Height - 1))
 
                         targetLock = _Bitmap.LockBits(targetRect, ImageLockMode.ReadWrite, _Bitmap.PixelFormat)
@@ -248,7 +248,7 @@ Namespace RenraRia.Picture
 
         Private Function _HasPixelData(pixels As Byte(), bitsPixel As Integer) As Boolean
             If pixels Is Nothing OrElse _InfoHeader.Width <= 0 OrElse _InfoHeader.Height <= 0 Then Return False
-            Dim required As Long = CLng(BitmapInfoHeaderCore.CalcStride(_InfoHeader.Width, bitsPixel)) * CLng(_InfoHeader.Height)
+            Dim required As Long = CLng(GDI.CalcStride(_InfoHeader.Width, bitsPixel)) * CLng(_InfoHeader.Height)
             Return required > 0 AndAlso pixels.LongLength >= required
         End Function
 

@@ -258,7 +258,7 @@ Namespace RenraRia.Picture
             Set(value As DPI)
                 If value IsNot Nothing Then
                     _DPI = value.Clone
-                    MarkDirty(DirtyFlags.DPI)
+                    MarkDirty(gg.DPI)
                 End If
             End Set
         End Property
@@ -292,7 +292,7 @@ Namespace RenraRia.Picture
                         .ICCProfileSize = 0
                     End With
                 End If
-                MarkDirty(DirtyFlags.ICC)
+                MarkDirty(gg.ICC)
             End Set
         End Property
 

@@ -53,6 +53,11 @@ Partial Public Class BMP
             Windows4 = 5
             Windows5 = 6
             Standard = Windows3
+            ' Names under which other parts of the program call the same values
+            Core = Windows2
+            OS2_PRESENTATIONMANAGER_1X = Windows2
+            V2 = Windows2
+            V1 = Windows3
         End Enum
 
         Public Enum eColorSpaceType As Int32
@@ -71,6 +76,32 @@ Partial Public Class BMP
         Public Height As Integer
         Public Planes As Int16 = 1
         Public BitsPerPixel As Int16
+
+        ''' <summary>Planes, Width and Height under the names of the BITMAPV4HEADER fields.</summary>
+        Public Property BitmapPlanes As Int16
+            Get
+                Return Planes
+            End Get
+            Set(value As Int16)
+                Planes = value
+            End Set
+        End Property
+        Public Property ImageWidth As Integer
+            Get
+                Return Width
+            End Get
+            Set(value As Integer)
+                Width = value
+            End Set
+        End Property
+        Public Property ImageHeight As Integer
+            Get
+                Return Height
+            End Get
+            Set(value As Integer)
+                Height = value
+            End Set
+        End Property
 
         Public Sub New()
             InfoHeaderSize = CUInt(DefaultSize)

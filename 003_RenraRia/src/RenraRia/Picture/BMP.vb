@@ -62,7 +62,7 @@ Partial Public Class BMP
     Public Sub New(Pic As BitmapSource, Optional CompressionMode As BitmapCompressionMode = BitmapCompressionMode.RGB, Optional Quality As Integer = 97, Optional JPEGSubSampling As SubSampling = SubSampling.Sampling_4_4_4)
         JPEGQuality = Quality
         Me.JPEGSubsampling = JPEGSubSampling
-        Me(CompressionMode) = Pic
+        BitmapSource(CompressionMode) = Pic
     End Sub
 #End If
     ''' <summary>
