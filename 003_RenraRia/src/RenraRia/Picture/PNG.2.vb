@@ -79,7 +79,7 @@ Namespace RenraRia.Picture
             Return result
         End Function
 
-        Public Function GetChunks(ByVal Type As Type) As Object
+        Public Function GetChunks(ByVal Type As System.Type) As Object
             Dim names() As String
             Dim index As Integer
 
@@ -97,7 +97,7 @@ Namespace RenraRia.Picture
             Throw New ApplicationException("Type must be either Chunk(), String() or List(Of Chunk).")
         End Function
 
-        Public Function GetChunks(ByVal Type As Type, ByVal ParamArray Name() As String) As Object
+        Public Function GetChunks(ByVal Type As System.Type, ByVal ParamArray Name() As String) As Object
             Dim found As List(Of Chunk)
             Dim nameFilter As gy
             Dim names() As String
@@ -124,7 +124,7 @@ Namespace RenraRia.Picture
             Throw New ApplicationException("Type must be either Chunk(), String() or List(Of Chunk).")
         End Function
 
-        Public Function GetChunks(ByVal Type As Type, ByVal FromIndex As Integer, ByVal ToIndex As Integer) As Object
+        Public Function GetChunks(ByVal Type As System.Type, ByVal FromIndex As Integer, ByVal ToIndex As Integer) As Object
             Dim names() As String
             Dim position As Integer
             Dim index As Integer
@@ -219,7 +219,7 @@ Namespace RenraRia.Picture
                 converter = New XMP.ConvertFromTiff(_Exif, _XMPDoc.DataBase())
                 Call converter.Import(False, True, False)
                 _XMPDoc.ResumeEvents()
-                Me.XMPData = _XMPDoc.BuildXMP(XMP.Optimize.[Default], XMP.NewLine)
+                Me.XMPData = _XMPDoc.BuildXMP(XMP.Optimize.[Default])
                 _Exif.Dirty = False
             ElseIf PNGSettings.PNGPrivateDataCompatibility = PNGSettings.PNGSettingsCompatibility.IxteRio Then
                 _Exif = New Tiff()
@@ -289,7 +289,7 @@ Namespace RenraRia.Picture
                     Dim converter As New XMP.ConvertFromTiff(Nothing, _XMPDoc.DataBase())
                     Call converter.Delete(True)
                     _XMPDoc.ResumeEvents()
-                    Me.XMPData = _XMPDoc.BuildXMP(XMP.Optimize.[Default], XMP.NewLine)
+                    Me.XMPData = _XMPDoc.BuildXMP(XMP.Optimize.[Default])
                     deleted = True
                 End If
             End If
@@ -311,7 +311,7 @@ Namespace RenraRia.Picture
                     Call converter.Delete(True)
                     Call converter.Import(False, True, False)
                     _XMPDoc.ResumeEvents()
-                    Me.XMPData = _XMPDoc.BuildXMP(XMP.Optimize.[Default], XMP.NewLine)
+                    Me.XMPData = _XMPDoc.BuildXMP(XMP.Optimize.[Default])
                     _Exif.Dirty = False
                 Else
                     Select Case PNGSettings.PNGPrivateDataCompatibility

@@ -78,7 +78,7 @@ Namespace RenraRia.Picture
                 If CLng(Length) > CLng(DataObj.Count) - CLng(offset) - 4L Then
                     Throw New InvalidDataException("PNG chunk length exceeds the available data.")
                 End If
-                _ChunkData = DataObj.getSubBinary(offset, CInt(Length), TextCipher.Decode("OŌ"), _ChunkType)
+                _ChunkData = DataObj.getSubBinary(offset, CInt(Length), StringCipher.Decode("OŌ"), _ChunkType)
                 offset += CInt(Length)
                 _CRC = DataObj.getUInteger(offset)
                 offset += 4
@@ -152,7 +152,7 @@ Namespace RenraRia.Picture
                 Try
                     value.Save(ms, pngEncoder, ep)                                                      'Save Bitmap to PNG/MemoryStream
                     ms.Position = 0
-                    bin = Binary.CreateInstance(ms, TextCipher.Decode("OŌ"), TextCipher.Decode("SŌɆ"), BinaryCharSet.Default, -1)   'Load PNG
+                    bin = Binary.CreateInstance(ms, StringCipher.Decode("OŌ"), StringCipher.Decode("SŌɆ"), BinaryCharSet.Default, -1)   'Load PNG
                     ms.Close()
                 Finally
                     If Not ms Is Nothing Then CType(ms, IDisposable).Dispose()
@@ -160,7 +160,7 @@ Namespace RenraRia.Picture
                 Dim p As New PNG(bin)
                 For Each o As Chunk In _Chunks.ToArray
                     Select Case o.Name
-                        Case "IHDR", TextCipher.Decode("Tŏɖ̈́"), TextCipher.Decode("MŇɃ͕"), TextCipher.Decode("gŋɐ͌"), TextCipher.Decode("cłɏ̀"), "iCCP", TextCipher.Decode("wŁɋ͕"), TextCipher.Decode("wőɅ̓"), TextCipher.Decode("fňɅͅ"), TextCipher.Decode("lŊɑ͕"), TextCipher.Decode("pőɌ͒"), TextCipher.Decode("wœɎ͕"), TextCipher.Decode("pŊɏ̈́"), "sTER", TextCipher.Decode("MņɌͅ")
+                        Case "IHDR", StringCipher.Decode("Tŏɖ̈́"), StringCipher.Decode("MŇɃ͕"), StringCipher.Decode("gŋɐ͌"), StringCipher.Decode("cłɏ̀"), "iCCP", StringCipher.Decode("wŁɋ͕"), StringCipher.Decode("wőɅ̓"), StringCipher.Decode("fňɅͅ"), StringCipher.Decode("lŊɑ͕"), StringCipher.Decode("pőɌ͒"), StringCipher.Decode("wœɎ͕"), StringCipher.Decode("pŊɏ̈́"), "sTER", StringCipher.Decode("MņɌͅ")
                             _Chunks.Remove(o)
                     End Select
                 Next
@@ -171,15 +171,15 @@ Namespace RenraRia.Picture
                             _HDR = newChunk.Value                                                       '(Re)set Header Data
                         Case "pHYs"
                             _DPI = newChunk.Value
-                        Case TextCipher.Decode("pśɏ͑")
+                        Case StringCipher.Decode("pśɏ͑")
                             _XMP = newChunk
                         Case "iCCP"
                             _ICC = newChunk
-                        Case TextCipher.Decode("fŮɖ͠")
+                        Case StringCipher.Decode("fŮɖ͠")
                             Select Case CStr(newChunk.ChunkData.getASCIIZ(0, 0))
-                                Case TextCipher.Decode("")
+                                Case StringCipher.Decode("")
                                     _IPTCChunk = newChunk
-                                Case TextCipher.Decode("AŻɫͧ")
+                                Case StringCipher.Decode("AŻɫͧ")
                                     _ExifChunk = newChunk
                                     _ExifCompatibility = ExifCompatibilityMode.IxteRio
                             End Select

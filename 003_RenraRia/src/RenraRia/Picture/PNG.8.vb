@@ -180,8 +180,8 @@ Namespace RenraRia.Picture
             End Function
 
             Public Overrides Function [Structure](Optional Indent As Integer = 0, Optional TabStr As String = vbTab, Optional SplitChar As Char = " "c) As String
-                Select Case _DPI
-                    Case Nothing
+                Select Case _DPI Is Nothing
+                    Case True
                         Return ""
                     Case Else
                         Dim s As New System.Text.StringBuilder
@@ -213,7 +213,7 @@ Namespace RenraRia.Picture
             End Sub
 
             Public Overrides Function Data() As Binary
-                Dim o As New Binary(New Byte(6) {})
+                Dim o As New Binary(New Byte(6) {}, "MM")
                 o.setUShort(0, CUShort(_Time.Year))
                 o.setByte(2, CByte(_Time.Month))
                 o.setByte(3, CByte(_Time.Day))
