@@ -12,6 +12,7 @@ Public Module TextExtension
     ''' </summary>
     ''' <param name="Text"></param>
     ''' <returns></returns>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function IsCharSetASCII7(ByVal Text As String) As Boolean
         If String.IsNullOrEmpty(Text) Then
             Return (True)
@@ -31,6 +32,7 @@ Public Module TextExtension
     ''' </summary>
     ''' <param name="Text">der zu prüfende Text</param>
     ''' <returns>True = der Text ist als UTF8-String anzusehen</returns>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function IsCharSetUTF8(ByVal Text As String) As Boolean
         If String.IsNullOrEmpty(Text) Then
             Return (False)
@@ -88,6 +90,7 @@ Public Module TextExtension
     ''' prüft, ob im Anwendungspfad Zeichen vorkommen, die über den ANSI Zeichensatz 1252 hinaus gehen
     ''' </summary>
     ''' <param name="Text"></param>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function CanConvertFromDefault(ByVal Text As String) As Boolean
         If IsCharSetASCII7(Text) Then
             Return (False)
@@ -107,6 +110,7 @@ Public Module TextExtension
         Return (True)
     End Function
 
+    <System.Runtime.CompilerServices.Extension()>
     Public Function ConvertAnsi2UTF8(ByVal Text As String) As String
         Return System.Text.Encoding.Default.GetString(System.Text.Encoding.UTF8.GetBytes(Text))
     End Function
@@ -122,6 +126,7 @@ Public Module TextExtension
     ''' gibt nur den Teil bis zum NULLByte zurück
     ''' </summary>
     ''' <param name="Text"></param>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function ASCIIZ(ByVal Text As String) As String
         If String.IsNullOrEmpty(Text) Then
             Return ("")

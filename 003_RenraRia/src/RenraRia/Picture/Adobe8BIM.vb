@@ -3,6 +3,8 @@ Namespace RenraRia.Picture
 ''' Will be used in the near future ... if I continue developing XMP. It holds a record written in 8BIM format.
 ''' </summary>
 Public Class Adobe8BIM
+  ''' <summary>Byte order of Photoshop resources (big-endian).</summary>
+  Protected Const BE As String = "MM"
    ''' <summary>Used for creating XML, but don't judge.</summary>
    Private mv_Major As Byte, mv_Minor As Byte, mv_TagNr As Integer
    ''' <summary>No special usage.</summary>

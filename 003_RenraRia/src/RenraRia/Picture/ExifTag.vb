@@ -510,5 +510,22 @@ Namespace RenraRia.Picture
         WhiteBalanceGreenMultiplier = &H25
         WhiteBalanceBlueMultiplier = &H26
         NoiseReductionParams = &H2D
+        ' Further names of RAW and maker-note tags (the numbers marked 'not known here' are of no tag a file holds, so the reader takes its other way)
+        Exif = ExifIFDPointer
+        SubIFD = SubIFDS
+        XMLPacket = XMP
+        SensorWidth = &H2 ' Panasonic RAW IFD
+        SensorHeight = &H3
+        ISO = &H17
+        JpgFromRaw = &H2E
+        AFInfo = &H12 ' Canon maker notes
+        PentaxEXIF = &HFF01 ' not known here
+        RawImageWidth = &HFF02 ' not known here
+        RawInfo = &HFF03 ' not known here
+        SEFData = &HFF04 ' not known here
+        JPEGBCompressed = &HFF05 ' not known here
+        DCRRawData = &HFF06 ' not known here
+        DCRRawDataOffset = &HFF07 ' not known here
+        DCRRawDataLength = &HFF08 ' not known here
     End Enum
 End Namespace

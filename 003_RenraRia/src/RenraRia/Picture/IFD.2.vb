@@ -60,7 +60,7 @@ Namespace RenraRia.Picture
             End If
             Parent = parentObject
             '----------//
-            tiffData.Error.InstallErrhandler(AddressOf auk)
+            tiffData.Error.InstallErrhandler(AddressOf ErrorHandler)
             ReadAddress = startOffset
             'offset
             Dim readOffset As UInteger = startOffset
@@ -214,7 +214,7 @@ Namespace RenraRia.Picture
                                             If String.IsNullOrEmpty(savedByteOrder) = False Then tiffData.ByteOrder = savedByteOrder
                                             Select Case tiffData.ReadSTRING(valueOffset + relativeStart, 4I)
                                                 Case qi.gdo("MŊȨ́"), qi.gdo("IŎȂ̫") 'IFD or TIFF
-                                                    .InternValue = New Tiff(tiffData, valueOffset + relativeStart, qi.gdo("Qŭɥͤл") & CInt(.Tag).ToString, True, New ErrorContainer.ErrHandler(AddressOf aul))
+                                                    .InternValue = New Tiff(tiffData, valueOffset + relativeStart, qi.gdo("Qŭɥͤл") & CInt(.Tag).ToString, True, New ErrorContainer.ErrHandler(AddressOf ErrorHandler))
                                                     If CType(.InternValue, Tiff).Init = False Then .InternValue = Nothing 'delete tiff-data
                                                 Case Else
                                                     .InternValue = New IFD(Root, Me, tiffData, valueOffset + relativeStart, absoluteAddress, qi.gdo("VōɅ͆С") & CType(.Tag, ExifTag).ToString(), Nothing, Nothing, Nothing, relativeStart)

@@ -63,7 +63,7 @@ Namespace RenraRia.Picture
 		Private Shared Function InitializeResources() As String()
 			_LocalizationBase = Localization.LocalizationBase.LanguageResource
 			Dim localizationSection As INI.Section
-			Dim CurrentLanguageID As String = Config.Application.Culture.Name
+			Dim CurrentLanguageID As String = My.Application.Culture.Name
 			If _LocalizationBase IsNot Nothing Then
 				localizationSection = _LocalizationBase.LoadResourceDataSection(CurrentLanguageID, _ResourceClassName)
 				If localizationSection IsNot Nothing Then
@@ -84,7 +84,7 @@ Namespace RenraRia.Picture
 		End Function
 		Private Function GetCurrentCultureName() As String Implements Localization.ILocalizationResource.GetCurrentCultureName
 			If _CurrentCultureName IsNot Nothing Then Return _CurrentCultureName
-			If Config.Application.Culture.Name.StartsWith(BelarusianLanguageCode) Then
+			If My.Application.Culture.Name.StartsWith(BelarusianLanguageCode) Then
 				Return BelarusianLanguageCode
 			Else
 				Return ""

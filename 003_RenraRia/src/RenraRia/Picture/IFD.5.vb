@@ -29,7 +29,7 @@ Namespace RenraRia.Picture
 
         Public Function Flip(h As Flip) As Boolean
             Select Case h
-                Case Picture.Flip.None
+                Case RenraRia.Picture.Flip.None
                     Return False
             End Select
 
@@ -76,7 +76,7 @@ Namespace RenraRia.Picture
                             If Not IsPixelLayoutValid(w, height, bitsperpixel, s.Length) Then Return False
                             Dim rowwidth As Int32 = w * bitsperpixel 'Byte count of a row
                             Select Case h
-                                Case Picture.Flip.Horizontal 'Flips each row
+                                Case RenraRia.Picture.Flip.Horizontal 'Flips each row
                                     Dim d(s.GetUpperBound(0)) As Byte
                                     'This needs to copy the pixels for each row and flip them
                                     Dim sidx As Int32 = _StripCount - rowwidth
@@ -95,7 +95,7 @@ Namespace RenraRia.Picture
                                     Me.SetStrips(d, height)
                                     s = Nothing 'So it gets released
                                     Return True
-                                Case Picture.Flip.Vertical  'Flips the rows
+                                Case RenraRia.Picture.Flip.Vertical  'Flips the rows
                                     Dim d(s.GetUpperBound(0)) As Byte
                                     'This needs to swap all the rows
                                     If _StripCount <> s.Length OrElse _StripCount Mod rowwidth <> 0 Then Return False

@@ -59,7 +59,7 @@ Namespace RenraRia.Picture
                             Dim GSSLStride As Integer = ScaleRatio * SampleBytes
                             Dim StripByteOffset As Integer = ScaleRatio * SourceScanLineWidth
                             For DestScanLine As Integer = 0 To IFDData.GetUpperBound(0) Step DestScanLineWidth
-                                SampleScanLine(lLeft, IFDData, DestScanLine, SampleBytes, GSSLStride, SourceScanLineWidth)
+                                addStripPart(lLeft, IFDData, DestScanLine, SampleBytes, GSSLStride, SourceScanLineWidth)
                                 lLeft += StripByteOffset
                             Next
                         Else

@@ -16,7 +16,7 @@ Namespace RenraRia.Picture
             Try
                 nCount = CInt(Tag(ExifTag.SamplesPerPixel).Value)
             Catch ex As System.NullReferenceException
-                Dim nDataSize As Integer = ImageDataLength()
+                Dim nDataSize As Integer = CountStrips()
                 If nDataSize > 0 Then
                     Try
                         Dim nPixels As Integer = CInt(Tag(ExifTag.ImageWidth).Value) * CInt(Tag(ExifTag.ImageLength).Value)

@@ -176,8 +176,8 @@ Namespace RenraRia.Picture
                     End Select
 
 
-                    Dim ScanWidth As UInteger = CUInt(GetScanSize(ImageSize.Width, BitsPerPixel))
-                    Dim Pitch As UInteger = CUInt(PitchMod32(ImageSize.Width, BitsPerPixel))
+                    Dim ScanWidth As UInteger = CUInt(GetScanLineWidth(ImageSize.Width, BitsPerPixel))
+                    Dim Pitch As UInteger = CUInt(GetPaddedScanLineWidth(ImageSize.Width, BitsPerPixel))
                     Dim Length, SOffset, DOffset As Integer
                     Try
 

@@ -121,7 +121,7 @@ Partial Public Class IFDTag
                         If Not data.ToString().IsCharSetASCII7 AndAlso
                            Not data.ToString().CanConvertFromDefault() Then
 
-                            If data.ToString.Contains(StringTable.Decode(ChrW(1))) Then
+                            If data.ToString.Contains(StringCipher.Decode(ChrW(1))) Then
 
                                 Dim strArr_ As String() = data.ToString.Split(New Char() {Chr(0)})
 
@@ -129,7 +129,7 @@ Partial Public Class IFDTag
                                     If Not strArr_(i).IsCharSetUTF8 Then strArr_(i) = strArr_(i).ConvertAnsi2UTF8()
                                 Next
 
-                                data = String.Join(StringTable.Decode(ChrW(1)), strArr_)
+                                data = String.Join(StringCipher.Decode(ChrW(1)), strArr_)
 
                             Else
 
@@ -147,7 +147,7 @@ Partial Public Class IFDTag
 
                 ElseIf TypeOf data Is String() Then
 
-                    Return String.Join(StringTable.Decode(ChrW(1)), CType(data, String()))
+                    Return String.Join(StringCipher.Decode(ChrW(1)), CType(data, String()))
 
                 ElseIf TypeOf data Is Array Then
 
@@ -164,7 +164,7 @@ Partial Public Class IFDTag
                             End Try
                         Next
 
-                        Dim str As String = String.Join(StringTable.Decode(ChrW(1)), sVal_)
+                        Dim str As String = String.Join(StringCipher.Decode(ChrW(1)), sVal_)
 
                         If IsUTF8Allowed() Then
 
@@ -735,9 +735,9 @@ Partial Public Class IFDTag
 ExitProc_:
                 If Root IsNot Nothing Then
                     With Root.Error
-                        .Raise(&H8004000F, StringTable.Decode("PŢɥ̩") & TiffName() & StringTable.Decode("*ĸȡ") & IFD.ResourceString(IFD.ResourceIndex.IncorrectDataTypePassed),
-                               Me.GetType().Name & StringTable.Decode("ąųȺɡͧЁϰиΐήΆșǙ"),
-                               StringTable.Decode("Lłɇ̸С") & CType(Parent, IFD).Name & StringTable.Decode("ḇⅤⅣ⅕⅑Ⅴ") & Tag.ToString & StringTable.Decode("ḇⅤ⅕Ⅰ⅕ⅱ⅕Ḉ") & CStr(ValueType) & StringTable.Decode(";") & TypeName(data))
+                        .Raise(&H8004000F, StringCipher.Decode("PŢɥ̩") & TiffName() & StringCipher.Decode("*ĸȡ") & IFD.ResourceString(IFD.ResourceIndex.IncorrectDataTypePassed),
+                               Me.GetType().Name & StringCipher.Decode("ąųȺɡͧЁϰиΐήΆșǙ"),
+                               StringCipher.Decode("Lłɇ̸С") & CType(Parent, IFD).Name & StringCipher.Decode("ḇⅤⅣ⅕⅑Ⅴ") & Tag.ToString & StringCipher.Decode("ḇⅤ⅕Ⅰ⅕ⅱ⅕Ḉ") & CStr(ValueType) & StringCipher.Decode(";") & TypeName(data))
                     End With
                 End If
         End Select

@@ -169,7 +169,7 @@ Partial Public Class JPEG
                 rtn = RenraRia.Picture.Picture.FlipXMPInfo(info, RenraRia.Picture.Flip.Vertical)
         End Select
         'If an element was found and changed then update the XMP metadata
-        If rtn Then XMPData = New Binary(xmpDoc.BuildXMP(XMP.Optimize.None, vbTab), Nothing, "", BinaryCharSet.Default, -1)
+        If rtn Then XMPData = New Binary(xmpDoc.BuildXMP(XMP.Optimize.No, vbTab), Nothing, "", BinaryCharSet.Default, -1)
         info = Nothing : xmpDoc = Nothing
 
         'Update the EXIF subject area
@@ -364,7 +364,7 @@ Partial Public Class JPEG
                 rtn = RenraRia.Picture.Picture.RotateXMPInfo(info, TiffOrientation.Rotate270)
         End Select
         'If an element was found and changed then update the XMP metadata
-        If rtn Then XMPData = New Binary(xmpDoc.BuildXMP(XMP.Optimize.None, vbTab), Nothing, "", BinaryCharSet.Default, -1)
+        If rtn Then XMPData = New Binary(xmpDoc.BuildXMP(XMP.Optimize.No, vbTab), Nothing, "", BinaryCharSet.Default, -1)
         info = Nothing : xmpDoc = Nothing
 
         'Update the EXIF subject area

@@ -259,7 +259,7 @@ Namespace RenraRia.Picture
                 If blnDeletedAll Then Exit Property
 
                 If mFoundMarker Is Nothing Then
-                    mFoundMarker = New JPEGMarker(JPEG_Marker.APP1, New Binary(strNamespace_Adobe_xap, Nothing, "XMP_Marker", BinaryCharSet.Ansi))
+                    mFoundMarker = New JPEGMarker(JPEG_Marker.APP1, New Binary(strNamespace_Adobe_xap, Nothing, "XMP_Marker", BinaryCharSet.Default))
                     MarkerAdd(mFoundMarker)
                 End If
                 mFoundMarker.Data.Resize(value.Count + 29)

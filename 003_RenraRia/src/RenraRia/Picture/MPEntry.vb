@@ -4,6 +4,8 @@ Namespace RenraRia.Picture
 ''' </summary>
 <DebuggerDisplay("MPEntry: ByteOrder={_ByteOrder}, ImageOffset={_ImageOffset}, ImageSize={_ImageSize}")>
 Public Class MPEntry
+   ''' <summary>Byte order an entry takes by default (little-endian).</summary>
+   Public Const LE As String = "II"
    ''' <summary>The Attributes of the contained image.</summary>
    Public Property ImageAttribute() As UInteger
    ''' <summary>The size of the contained image in bytes.</summary>

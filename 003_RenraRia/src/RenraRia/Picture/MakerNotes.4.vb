@@ -66,7 +66,7 @@ Namespace RenraRia.Picture
       Return mv_xIFD
     End Function
     Public Function Manufactor() As String
-      Return avb(_Manufactor)
+      Return _Make(_Manufactor)
     End Function
     Public Property ByteOrder() As String
       Get
@@ -228,7 +228,7 @@ Namespace RenraRia.Picture
               If t_Tag IsNot Nothing Then
                 Try
                   Dim t_data As Byte() = t_Tag.Value
-                  Dim t_Position As Point = avp(t_data, 1)
+                  Dim t_Position As Point = S_FindDataOffset(t_data, 1)
                   If t_Position <> Point.Empty Then
                     If t_Position.Y >= 48 Then
                       Select Case t_data(t_Position.X + 48)

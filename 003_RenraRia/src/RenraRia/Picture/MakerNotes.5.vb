@@ -203,7 +203,7 @@ Partial Public Class MakerNotes
       If Length < 0 OrElse Length > Arr.Length Then Length = Arr.Length
 
       Dim x As Integer = 0
-      Dim sb As Text.StringBuilder
+      Dim sb As System.Text.StringBuilder
       Dim Padding As Integer = 3
       Dim IsNumber As Boolean
 
@@ -278,7 +278,7 @@ Partial Public Class MakerNotes
       End If
 
       Dim x As Integer = 0
-      Dim sb As Text.StringBuilder
+      Dim sb As System.Text.StringBuilder
       Dim Padding As Integer = 3
       Dim IsNumber As Boolean
 

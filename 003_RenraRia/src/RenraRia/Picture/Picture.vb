@@ -420,8 +420,12 @@ Namespace RenraRia.Picture
             Try
                 If TypeOf _Source Is JPEG Then
                     Dim t As Tiff = CType(_Source, JPEG).ExifObject
-                    If t Is Nothing Then Return Nothing
-                    Return CType(t.Thumbnail, Bitmap)
+                    If t Is Nothing OrElse t.Pages < 2 OrElse Not t.Page(1).ThumbNailExists Then Return Nothing
+                    Using m As New MemoryStream(t.Page(1).ThumbNail.toArray)
+                        Using i As Image = Image.FromStream(m)
+                            Return New Bitmap(i)
+                        End Using
+                    End Using
                 End If
                 Return CType(_Source.Thumbnail, Bitmap)
             Catch ex As Exception
@@ -454,11 +458,8 @@ Namespace RenraRia.Picture
                 Case Else
                     LeftImage = b
                     If TypeOf _Source Is JPEG AndAlso CType(_Source, JPEG).IsMPO Then
-                        Dim e As List(Of MPEntry) = CType(_Source, JPEG).MPOEntries
-                        If e IsNot Nothing AndAlso e.Count > 1 Then
-                            Dim second As JPEG = e(1).Picture
-                            If second IsNot Nothing Then RightImage = second.Picture
-                        End If
+                        Dim second As JPEG = CType(_Source, JPEG).Page(1)
+                        If second IsNot Nothing Then RightImage = second.Picture
                     End If
             End Select
             If Width > 0 AndAlso Height > 0 Then

@@ -168,7 +168,7 @@ Partial Public Class Tiff
               If mv_IFD.TagExists(ExifTag.JpgFromRaw) Then
                 Dim encexifTiff As JPEG
                 Try
-                  encexifTiff = New JPEG(New RenraRia.Picture.Binary(mv_IFD.Tag(ExifTag.JpgFromRaw).Value, "OŌ", "", BinaryCharSet.Default, -1))
+                  encexifTiff = New JPEG(New Binary(mv_IFD.Tag(ExifTag.JpgFromRaw).Value, "OŌ", "", BinaryCharSet.Default, -1))
                   Return encexifTiff.ExifObject.GetAFData
                 Catch ex As System.Exception
                 Finally

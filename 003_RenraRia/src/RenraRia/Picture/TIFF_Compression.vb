@@ -120,5 +120,7 @@ Namespace RenraRia.Picture
         ' Names under which other parts of the program call the same values
         JPEG_old = OldJpeg
         JPEG_new = Jpeg
+        ' Internal value
+        Tiled = &H7FFF ' internal: data in tiles
     End Enum
 End Namespace

@@ -343,7 +343,7 @@ Reaj:
 
         If Not GPSExists() Then
             With CType(mv_IFD.TagAdd(ExifTag.GPSInfo, New IFD(qi.gdo("")), TIFF_IFDType.Auto).Value, IFD)
-                .TagAdd(IFDTag.GPSTag.GPSVersionID, New Byte(3) {2, 4, &H0, &H0}, TIFF_IFDType.Auto)
+                .TagAdd(GPSTag.GPSVersionID, New Byte(3) {2, 4, &H0, &H0}, TIFF_IFDType.Auto)
             End With
         End If
         Dirty = True

@@ -434,7 +434,7 @@ Namespace RenraRia.Picture
 
         Private Function UNI_Tiff_IPTCObject() As Binary Implements UNI_Tiff.IPTCObject
             Try
-                Return CType(mv_IFD.Tag(33723).Value, Types.Binary)
+                Return CType(mv_IFD.Tag(33723).Value, Binary)
             Catch ex As NullReferenceException
                 Return Nothing
             End Try
