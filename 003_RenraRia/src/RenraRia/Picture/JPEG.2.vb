@@ -83,7 +83,7 @@ Partial Public Class JPEG
                     "Error de metadatos", "No hay miniatura", "Falta marcador JPEG", "Marcador JPEG inválido al final del flujo.",
                     "Los datos de imagen no coinciden entre modos comprimido y no comprimido.",
                     "Número de componentes inválido.", "Error al procesar la imagen comprimida con Huffman.",
-                    "El marcador final está fuera del flujo de imagen.", "Error al sobreescribir metadatos."}
+                    "El marcador final está fuera del flujo de imagen.", "Error al sobreescribir metadatos.", "No thumbnail", "Unknown tag", "Group", "Groups:", "Slice", "Slices:", "APP13 (Photoshop image resources)", "Items:", "Item", "Length:", "Type:", "Array", "Boolean", "True", "False", "Anti-aliasing:", "Colour space (display info):", "RGB", "HSB", "CMYK", "Lab", "Clipping path:", "Display info (obsolete)", "Progressive scans:", "Document ID:", "IPTC-NAA record", "Group count:", "Group ID:", "Image size:", "Number of groups:", "Slice group:", "Slice size:", "Version:", "Path information", "Path name:", "Path number:", "Path selector:", "Rectangle:", "Top, left:", "Bottom, right:", "Stamp", "Thumbnail resource", "Version number:"}
                 lc_auth = "es"
             Case Else
                 res = {"The picture format is incompatible with this method.",
@@ -103,7 +103,7 @@ Partial Public Class JPEG
                     "Number of components are invalid.",
                     "Error processing Huffman compressed image.",
                     "Final Marker outside of the picture stream.",
-                    "Error overwriting metadata."}
+                    "Error overwriting metadata.", "No thumbnail", "Unknown tag", "Group", "Groups:", "Slice", "Slices:", "APP13 (Photoshop image resources)", "Items:", "Item", "Length:", "Type:", "Array", "Boolean", "True", "False", "Anti-aliasing:", "Colour space (display info):", "RGB", "HSB", "CMYK", "Lab", "Clipping path:", "Display info (obsolete)", "Progressive scans:", "Document ID:", "IPTC-NAA record", "Group count:", "Group ID:", "Image size:", "Number of groups:", "Slice group:", "Slice size:", "Version:", "Path information", "Path name:", "Path number:", "Path selector:", "Rectangle:", "Top, left:", "Bottom, right:", "Stamp", "Thumbnail resource", "Version number:"}
                 lc_auth = ""
         End Select
         Return res
@@ -114,7 +114,7 @@ Partial Public Class JPEG
         _LocalizationBase = LocalizationBase.LanguageResource
 
         Dim sec As INI.Section = Nothing
-        Dim lc_auth As String = Cfg.Application.Culture.Name
+        Dim lc_auth As String = My.Application.Culture.Name
 
         If _LocalizationBase IsNot Nothing Then sec = _LocalizationBase.LoadResourceDataSection(lc_auth, _ResourceClassName)
         If sec IsNot Nothing Then
@@ -139,7 +139,7 @@ Partial Public Class JPEG
     End Function
 
     Private Function GetCurrentCultureName() As String Implements ILocalizationResource.GetCurrentCultureName
-        Return If(_CurrentCultureName, If(Cfg.Application.Culture.Name.StartsWith("es"), "es", ""))
+        Return If(_CurrentCultureName, If(My.Application.Culture.Name.StartsWith("es"), "es", ""))
     End Function
 
     Private Function GetCultureData(lc As String, ByRef ResourceNames() As String,
@@ -226,7 +226,7 @@ Partial Public Class JPEG
     Default Public Property Marker(M As JPEG_Marker, Optional BytesFromZero As Integer = 0) As JPEGMarker
         Get
             If BytesFromZero < 0 Then BytesFromZero = 0
-            Dim MarkerSearch As New MarkerMatcher(M)
+            Dim MarkerSearch As New MarkerFilter(M)
             Dim MarkerPos As Integer = -1
             Dim pos As Integer
             Try
@@ -242,7 +242,7 @@ Partial Public Class JPEG
         Set(ByVal Value As JPEGMarker)
             If BytesFromZero < 0 Then BytesFromZero = 0
             Try
-                Dim MarkerSearch As New MarkerMatcher(M)
+                Dim MarkerSearch As New MarkerFilter(M)
                 Dim MarkerPos As Integer = -1
                 Try
                     For pos As Integer = 0 To BytesFromZero
