@@ -191,6 +191,18 @@ Public Class dlgGPSTracksImport
 
 #End Region
 
+    ' Abschnitt und Schlüssel der Einstellungen des Dialogs und der Kamera-Favoriten
+    Private NotInheritable Class Section
+        Public Const key As String = "dlgGPSTracksImport"
+    End Class
+
+    Private NotInheritable Class Key
+        Public Const FullRowToggle As String = "FullRowToggle"
+        Public Const CameraGroupName As String = "CameraGroupName"
+        Public Const CameraGroupNumber As String = "CameraGroupNumber"
+        Public Const MessageBoxName As String = "dlgGPSTracksImport"
+    End Class
+
 #Region "Class BaseData"
 
     Private Class BaseData
@@ -964,7 +976,7 @@ Public Class dlgGPSTracksImport
             Dim [error] As String = Nothing
             Dim success As Integer = 0
 
-            If Not GPSDB.AddTable(_Import(datStartImport.Value, datEndImport.Value).ToArray, GroupBit, [error], success) Then
+            If Not GPSDB.AddTable(_Import.Tracks(datStartImport.Value, datEndImport.Value).ToArray, GroupBit, [error], success) Then
                 If String.IsNullOrEmpty([error]) Then
                     RenraRia.MessageBox.Message.Show(Me, _Resources(ResourceIndex.ImportCanceled), Me.Text, RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, Key.MessageBoxName)
                 Else
@@ -1052,6 +1064,44 @@ Public Class dlgGPSTracksImport
     End Sub
 
 #Region "grdData"
+
+    ' Die Datensätze eines Tages werden erst gelesen, wenn sein Abschnitt aufgeklappt wird.
+    Private Sub grdData_LoadSectionData(ByVal sender As Object, ByVal e As RenraRia.Dialog.Routinen.Controls.Grid.DataGridSectionEventArgs)
+        Dim Day As RenraRia.Dialog.Routinen.Controls.Grid.Section = e.Section
+        If Day Is Nothing OrElse Day.Parent Is Nothing OrElse Not TypeOf Day.HeaderRow.Tag Is GPS.BaseIndex Then Return
+        Dim Index As GPS.BaseIndex = DirectCast(Day.HeaderRow.Tag, GPS.BaseIndex)
+        Using GPSDB As New GPS.GPSBase(_DBBaseDir)
+            If Not GPSDB.LoadTable(CInt(Day.Parent.HeaderRow.Tag)) OrElse Not GPSDB.LoadDay(Index.CameraGroups, Index.DayOfYear) Then Return
+            Day.Rows.Clear()
+            For Each Record As GPS.Record In GPSDB.DayRecords
+                Dim Row As New DataGridViewRow
+                Row.CreateCells(grdData, Record.CameraGroups, Record.Time, Record.Latitude, Record.Longitude, Record.Altitude)
+                Day.Rows.Add(Row)
+            Next
+        End Using
+    End Sub
+
+    ' Löscht die Datensätze des gewählten Jahres oder Tages aus der GPS-Datenbank.
+    Private Sub btnYearDelete_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Dim Row As DataGridViewRow = grdData.CurrentRow
+        If Row Is Nothing Then Return
+        Dim Selected As RenraRia.Dialog.Routinen.Controls.Grid.Section = grdData.GetSectionOfRow(Row)
+        If Selected Is Nothing Then Return
+        Using GPSDB As New GPS.GPSBase(_DBBaseDir)
+            If TypeOf Selected.HeaderRow.Tag Is GPS.BaseIndex AndAlso Selected.Parent IsNot Nothing Then
+                GPSDB.RemoveBaseIndex(CInt(Selected.Parent.HeaderRow.Tag), DirectCast(Selected.HeaderRow.Tag, GPS.BaseIndex))
+            ElseIf TypeOf Selected.HeaderRow.Tag Is Integer Then
+                Dim Year As Integer = CInt(Selected.HeaderRow.Tag)
+                If Not GPSDB.LoadTable(Year) Then Return
+                Dim Days(GPSDB.SetsOfYear - 1) As GPS.BaseIndex
+                For i As Integer = 0 To Days.Length - 1
+                    Days(i) = GPSDB(i)
+                Next
+                GPSDB.RemoveBaseIndex(Year, Days)
+            End If
+        End Using
+        ApplyDB()
+    End Sub
 
     Private Sub grdData_UnloadSectionData(ByVal sender As Object, ByVal e As RenraRia.Dialog.Routinen.Controls.Grid.DataGridSectionEventArgs) Handles grdData.UnloadSectionData
     End Sub

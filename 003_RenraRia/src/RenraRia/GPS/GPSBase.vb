@@ -103,6 +103,13 @@ Namespace RenraRia.GPS
       Return True
     End Function
 
+    ''' <summary>The records of the day loaded by LoadDay.</summary>
+    Public ReadOnly Property DayRecords As Record()
+      Get
+        Return _CurrentIndex.Records
+      End Get
+    End Property
+
     ''' <summary>Load all relevant records, given the day and time span</summary>
     ''' <param name="CameraGroups">The camera groups.</param>
     ''' <param name="DayOfYear">The day of the year.</param>
