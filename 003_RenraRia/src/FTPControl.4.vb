@@ -12,7 +12,6 @@ Partial Public Class FTPControl
     Inherits UserControl
     Implements ILocalizationResource, DragAndDropInterface, Initable
 
-    Private Shared Property _LocalizationBase As LanguageResourceBase
 
     Private Function SetCultureData(CultureName As String, ResourceNames() As String, Values As String()) As Boolean Implements ILocalizationResource.SetCultureData
         Dim mResourceNames() As String = [Enum].GetNames(GetType(ResourceIndex))
@@ -489,6 +488,17 @@ Partial Public Class FTPControl
 
     Private Sub UpLoadFileInfosThread(Files As Object)
         UpLoadFiles(CType(Files, RenraRia.File.FileInfo()))
+    End Sub
+
+    ''' <summary>
+    ''' Die Dateien, die die Dateiansicht dem Menü mitgegeben hat (Tag), in den gewählten FTP-Ordner hochladen
+    ''' </summary>
+    Private Sub tsmFTPUpLoad_Click(sender As Object, e As EventArgs) Handles tsmFTPUpLoad.Click
+        Dim Files As RenraRia.File.FileInfo() = TryCast(tsmFTP.Tag, RenraRia.File.FileInfo())
+        If Files Is Nothing OrElse Files.Length = 0 Then Exit Sub
+        Dim UpLoad As New System.Threading.Thread(AddressOf UpLoadFileInfosThread) With {.IsBackground = True}
+        _ThreadPool.Add(UpLoad)
+        UpLoad.Start(Files)
     End Sub
 
     Private Function GetSelectedNode() As TreeNode

@@ -36,7 +36,7 @@ Namespace RenraRia.GPS
       Dim dd() As String = Directory.GetFiles(_BaseDir, "*.dat")
       Dim Y, Base As Integer
       For Base = 0 To dd.GetUpperBound(0)
-        If Integer.TryParse(IO.Path.GetFileNameWithoutExtension(dd(Base)), Y) AndAlso File.Exists(IO.Path.ChangeExtension(dd(Base), "")) Then
+        If Integer.TryParse(IO.Path.GetFileNameWithoutExtension(dd(Base)), Y) AndAlso System.IO.File.Exists(IO.Path.ChangeExtension(dd(Base), "")) Then
           _Years.Add(Y)
         End If
       Next
@@ -351,7 +351,7 @@ Namespace RenraRia.GPS
       Dim IndexList As New List(Of BaseIndex)
       Dim RemovedIndexes As Integer = 0
       Try
-        If File.Exists(YearFN) AndAlso File.Exists(DestinationIdxFN) Then
+        If System.IO.File.Exists(YearFN) AndAlso System.IO.File.Exists(DestinationIdxFN) Then
           Try
             Using fs As New FileStream(DestinationIdxFN, FileMode.Open, FileAccess.Read)
               Dim bf As New BinaryFormatter()
@@ -472,7 +472,7 @@ Namespace RenraRia.GPS
       Dim IndexList As New List(Of BaseIndex)
       Dim RemovedIndexes As Integer = 0
       Try
-        If File.Exists(YearFN) AndAlso File.Exists(DestinationIdxFN) Then
+        If System.IO.File.Exists(YearFN) AndAlso System.IO.File.Exists(DestinationIdxFN) Then
           Try
             Using fs As New FileStream(DestinationIdxFN, FileMode.Open, FileAccess.Read)
               Dim bf As New BinaryFormatter()
@@ -615,7 +615,7 @@ Namespace RenraRia.GPS
       Dim nRepeat As Integer = 50
       While True
         Try
-          If File.Exists(fileName) Then File.Delete(fileName)
+          If System.IO.File.Exists(fileName) Then System.IO.File.Delete(fileName)
           Exit While
         Catch ex As IOException
           nRepeat -= 1
@@ -634,7 +634,7 @@ Namespace RenraRia.GPS
       Dim nRepeat As Integer = 50
       While True
         Try
-          If File.Exists(srcFile) Then File.Move(srcFile, dstFile)
+          If System.IO.File.Exists(srcFile) Then System.IO.File.Move(srcFile, dstFile)
           Exit While
         Catch ex As IOException
           nRepeat -= 1

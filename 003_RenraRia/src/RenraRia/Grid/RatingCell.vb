@@ -17,7 +17,7 @@ Namespace RenraRia.Grid
             _StarColor = BColor
         End Sub
 
-        Private WithEvents _Rating As Rating
+        Private WithEvents _Rating As Global.c.e.RatingEditingColumn
 
 
 
@@ -85,8 +85,7 @@ Namespace RenraRia.Grid
                dataGridViewCellStyle)
 
             ' Store a reference to the editing control
-            Me._Rating = CType(Me.DataGridView.EditingControl(), Rating)
-            Me._Panel = Me.DataGridView.EditingPanel
+            Me._Rating = CType(Me.DataGridView.EditingControl(), Global.c.e.RatingEditingColumn)
             With _Rating
                 .BorderStyle = BorderStyle.None
                 .StarsCount = _Stars
@@ -171,7 +170,7 @@ Namespace RenraRia.Grid
         Public Overrides ReadOnly Property EditType() As Type
             Get
                 ' Return the type of the editing contol that this cell uses.
-                Return GetType(Rating)
+                Return GetType(Global.c.e.RatingEditingColumn)
 
             End Get
         End Property

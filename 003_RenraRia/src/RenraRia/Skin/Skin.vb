@@ -31,6 +31,9 @@ Public Module Skin
         Auto = -1
         Vista = 0
         Windows8 = 1
+        Windows10 = Windows8
+        Office2003 = 2
+        Office2007 = 3
     End Enum
 End Module
 End Namespace
