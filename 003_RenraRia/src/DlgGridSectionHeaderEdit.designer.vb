@@ -32,8 +32,8 @@ Partial Class DlgGridSectionHeaderEdit
         Me.Cancel_Button = New ColorButton()
         Me.tlpMaster = New System.Windows.Forms.TableLayoutPanel()
         Me.txtSectionName = New System.Windows.Forms.TextBox()
-        Me.ccmbForeColor = New RenraRia.WPColorComboBox()
-        Me.ccmbBackColor = New RenraRia.WPColorComboBox()
+        Me.ccmbForeColor = New WPColorComboBox()
+        Me.ccmbBackColor = New WPColorComboBox()
         Dim lblLabelForeColor As System.Windows.Forms.Label
         lblLabelForeColor = New System.Windows.Forms.Label()
         Dim lblSectionName As System.Windows.Forms.Label

@@ -103,6 +103,8 @@ Partial Public Class GeoField
 
     Protected _ReadOnly As Boolean = False
 
+    Private _Tiff As Tiff
+
     Public Property ExifInfo As Tiff
         Get
             Return _Tiff
