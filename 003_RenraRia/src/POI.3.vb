@@ -33,7 +33,7 @@ Partial Public Class POI
 
 #Region "Resource control"
 
-    Private Shared _Resources As String() = GetEmbeddedResourceInfo()
+    Private Shared _Resources As String() = LoadResources()
 
 #End Region
 
@@ -69,10 +69,10 @@ Partial Public Class POI
             Me.InitializeComponent()
 
             ' Text boxes
-            _txtRadius = GetNumericTextBox(numRadius)
+            _txtRadius = GetTextbox(numRadius)
             ' Must follow InitializeComponent(), because numRadius and numHeight are Nothing until
             ' then.
-            _txtHeight = GetNumericTextBox(numHeight)
+            _txtHeight = GetTextbox(numHeight)
 
             _LoadingData = False
 

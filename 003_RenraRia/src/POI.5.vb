@@ -344,7 +344,7 @@ Partial Public Class POI
         End If
 
         ' Check if this file already exists
-        If Not File.Exists(IniFile) Then
+        If Not System.IO.File.Exists(IniFile) Then
 
             ' Create the necessary ini file on
             Dim iFile As New FileBase()
@@ -522,7 +522,7 @@ Partial Public Class POI
     Protected Overrides Sub OnShown(e As EventArgs)
         Dim MySelf As POI = Me
 
-        MySelf.LoadData()
+        MySelf.StartDelayedLoad()
 
         MyBase.OnShown(e)
     End Sub

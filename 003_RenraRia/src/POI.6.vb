@@ -202,8 +202,8 @@ case_No:
             If grdPOIList.Sections.Count = 0 Then
                 Dim wp As New Types.WayPointEx
                 wp.Name = txtPOI.Text
-                wp.GPS = New Types.GPSCoordinate(CType(geoLatitude.Value, Types.Latitude), CType(geoLongitude.Value, Types.Longitude), Convert.ToDouble(numHeight.Value))
-                wp.Radius = Convert.ToDouble(numRadius.Value)
+                wp.GPS = New Types.GPSCoordinate(CType(geoLatitude.Value, Types.Latitude), CType(geoLongitude.Value, Types.Longitude), System.Convert.ToDouble(numHeight.Value))
+                wp.Radius = System.Convert.ToDouble(numRadius.Value)
                 If cmbPriority.SelectedIndex >= 0 Then
                     wp.Priority = DirectCast(cmbPriority.SelectedItem, ComboboxItem).Value
                 ElseIf IsNumeric(cmbPriority.Text) = True Then
@@ -238,9 +238,9 @@ case_No:
             End If
             Dim Index As Integer = crs.Rows.IndexOf(cr)
             If Index = -1 Then
-                crs.Rows.Add(txtPOI.Text, geoLatitude.Value, geoLongitude.Value, Convert.ToDouble(numHeight.Value), Convert.ToDouble(numRadius.Value), prio)
+                crs.Rows.Add(txtPOI.Text, geoLatitude.Value, geoLongitude.Value, System.Convert.ToDouble(numHeight.Value), System.Convert.ToDouble(numRadius.Value), prio)
             Else
-                crs.Rows.Insert(Index + 1, txtPOI.Text, geoLatitude.Value, geoLongitude.Value, Convert.ToDouble(numHeight.Value), Convert.ToDouble(numRadius.Value), prio)
+                crs.Rows.Insert(Index + 1, txtPOI.Text, geoLatitude.Value, geoLongitude.Value, System.Convert.ToDouble(numHeight.Value), System.Convert.ToDouble(numRadius.Value), prio)
             End If
             MarkDirty()
         Finally
@@ -267,8 +267,8 @@ case_No:
             csr.Cells(0).Value = txtPOI.Text
             csr.Cells(1).Value = geoLatitude.Value
             csr.Cells(2).Value = geoLongitude.Value
-            csr.Cells(3).Value = Convert.ToDouble(numHeight.Value)
-            csr.Cells(4).Value = Convert.ToDouble(numRadius.Value)
+            csr.Cells(3).Value = System.Convert.ToDouble(numHeight.Value)
+            csr.Cells(4).Value = System.Convert.ToDouble(numRadius.Value)
             If cmbPriority.SelectedIndex >= 0 Then
                 csr.Cells(5).Value = DirectCast(cmbPriority.SelectedItem, ComboboxItem).Value
             ElseIf IsNumeric(cmbPriority.Text) = True Then

@@ -11,13 +11,13 @@ Partial Public Class POI
 #Region "File modifier routines"
     Private Sub _RoutineIPTCExif(ByVal sender As Object, ByVal e As System.EventArgs)
         If Me._FileView Is Nothing Then Return
-        Dim WayPoints3 As List(Of WayPointEx) = GetWayPointsFromDB(_Resources(64))
+        Dim WayPoints3 As List(Of WayPointEx) = SelectWayPoints(_Resources(64))
         Dim WayPointsCount3 As Integer = WayPoints3.Count
         If WayPointsCount3 = 0 Then Return
         'Get selected files
         Dim SelFiles As RenraRia.File.FileInfo() = _FileView.SelectedFiles
         Dim AllFilesCount As Integer = SelFiles.Length
-        Dim Steps As Integer = CalculateProgressBarSteps(AllFilesCount)
+        Dim Steps As Integer = ProgressStart(AllFilesCount)
         Dim lngProgressBarTitles As String = ";" & AllFilesCount.ToString & _Resources(10)
         Dim CounterFiles, ModifiedSteps, Counter As Integer
         CounterFiles = 0
@@ -49,7 +49,7 @@ Partial Public Class POI
                         Dim ExifImage As Tiff = ImageP3.ExifObject
                         Dim ExifGPSIFD As IFD = ExifImage.GetIFDByDef(IFDPos.GPSIFD)
                         If ExifGPSIFD Is Nothing Then Continue For
-                        Dim TagValueGPS As GPSCoordinate = GetGPSFromIFD(ExifGPSIFD)
+                        Dim TagValueGPS As GPSCoordinate = AdressZuWGS84(ExifGPSIFD)
                         If TagValueGPS Is Nothing Then Continue For
                         If Not GPSC.Equals(TagValueGPS, GPSCoordinate.Equality.Longitude Or GPSCoordinate.Equality.Latitude) Then
                             ListOfPOINames.Clear()
@@ -103,7 +103,7 @@ Partial Public Class POI
                             End Try
                         Next
                         If Not bMetaDataChanged Then Continue For
-                        IptcMeta.TagDelete(2, 25)
+                        IptcMeta.TagDelete(IPTCRecord.Application, 25)
                         For Each POI_CurrentItem In ListOfWantedItems
                             IptcMeta.TagAdd(2, 25, POI_CurrentItem)
                         Next
@@ -112,7 +112,7 @@ Partial Public Class POI
                         'Return the MetaData
                         ImageP3.IPTCObject = IptcMeta.Data
                         IptcMeta = Nothing
-                        If Not ImageP3.Save Then Continue For
+                        If Not ImageP3.Save("") Then Continue For
                         'Mark the file as changed
                         CounterFiles += 1
                     End Using
@@ -135,15 +135,15 @@ Partial Public Class POI
             'Display Popup Message
             Message.ShowPopup(Me, 2.5F, String.Format(_Resources(62), CounterFiles, SelFiles.Length), _Resources(62), eIcon.Information, eButton.Ok, eButton.Ok)
         Finally
-            DeactivateProgressBar()
+            ProgressStop()
             _FileView.ResumeWatcher()
         End Try
     End Sub
     Private Sub _RoutineLocation(ByVal sender As Object, ByVal e As System.EventArgs)
         If Me._FileView Is Nothing Then Return
-        Dim WayPoints3 As List(Of WayPointEx) = GetWayPointsFromDB(_Resources(61))
+        Dim WayPoints3 As List(Of WayPointEx) = SelectWayPoints(_Resources(61))
         Dim WayPointsCount3 As Integer = WayPoints3.Count
-        Dim WayPoints4 As List(Of WayPointEx) = GetWayPointsFromDB(_Resources(65))
+        Dim WayPoints4 As List(Of WayPointEx) = SelectWayPoints(_Resources(65))
         Dim WayPointsCount4 As Integer = WayPoints4.Count
         If WayPointsCount3 = 0 AndAlso WayPointsCount4 = 0 Then Return
 
@@ -151,7 +151,7 @@ Partial Public Class POI
         Dim AllFilesCount As Integer = SelFiles.Length
         Dim Counter As Integer
         Dim ModifiedSteps As Integer
-        Dim Steps As Integer = CalculateProgressBarSteps(AllFilesCount)
+        Dim Steps As Integer = ProgressStart(AllFilesCount)
         Dim lngProgressBarTitles As String = ";" & AllFilesCount.ToString & _Resources(10)
         Dim CounterFiles As Integer
         Counter = 0
@@ -225,12 +225,12 @@ Partial Public Class POI
                                     If String.IsNullOrEmpty(SearchLocation) Then
                                         PoisFound = New List(Of WayPointEx)
                                     Else
-                                        PoisFound = WayPoints3.FindAll(Function(item) item.POI.Location.Equals(SearchLocation, StringComparison.CurrentCultureIgnoreCase))
+                                        PoisFound = WayPoints3.FindAll(Function(item) item.Name.Equals(SearchLocation, StringComparison.CurrentCultureIgnoreCase))
                                     End If
                                     If String.IsNullOrEmpty(SearchSubLocation) Then
                                         PoisFound2 = New List(Of WayPointEx)
                                     Else
-                                        PoisFound2 = WayPoints3.FindAll(Function(item) item.POI.SubLocation.Equals(SearchSubLocation, StringComparison.CurrentCultureIgnoreCase))
+                                        PoisFound2 = WayPoints3.FindAll(Function(item) item.Name.Equals(SearchSubLocation, StringComparison.CurrentCultureIgnoreCase))
                                     End If
                                 Else
                                     PoisFound = New List(Of WayPointEx)
@@ -328,7 +328,7 @@ Partial Public Class POI
                                         End Select
                                     End With
                                     'Mark the file as changed
-                                    If ImageP3.Save Then CounterFiles += 1
+                                    If ImageP3.Save("") Then CounterFiles += 1
                                 End If
                             Finally
                                 IptcMeta = Nothing
@@ -353,7 +353,7 @@ Partial Public Class POI
             'Display Popup Message
             Message.ShowPopup(Me, 2.5F, String.Format(_Resources(63), CounterFiles, SelFiles.Length), _Resources(62), eIcon.Information, eButton.Ok, eButton.Ok)
         Finally
-            DeactivateProgressBar()
+            ProgressStop()
             _FileView.ResumeWatcher()
         End Try
     End Sub

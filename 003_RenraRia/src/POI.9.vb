@@ -52,7 +52,7 @@ Partial Public Class POI
         Dim SelectedFiles() As File.FileInfo = _FileView.SelectedFiles()
 
         Dim SelectedFilesCount As Integer = SelectedFiles.Length
-        Dim nTot As Integer = ProgressStep(SelectedFilesCount)
+        Dim nTot As Integer = ProgressStart(SelectedFilesCount)
         Dim ProgressText As String = ";" & SelectedFilesCount.ToString & "#įȡ"
 
         Dim nRow As Integer = 0
@@ -173,7 +173,7 @@ Partial Public Class POI
 
             Message.ShowPopup(Me, 2.5F, String.Format(_Resources(63), nExifWrite, SelectedFiles.Length), _Resources(62), eIcon.Information, eButton.Ok, eButton.Ok, "")
         Finally
-            ResumeProgress()
+            ProgressStop()
             _FileView.ResumeWatcher()
         End Try
     End Sub

@@ -37,6 +37,46 @@ Partial Public Class POI
 
     Protected _EscapeSequences As EscapeSequence()
     Protected _ActiveEscapeSequence As EscapeSequence
+
+    ' Schlüssel der Einstellungen: Zeilenklick des Hauptfensters, gewählte Escape-Sequenz, Datei der eigenen POIs
+    Private Const GridKeyToggleFullRowClick As String = "ToggleFullRowClick"
+    Private Const ActiveEscapeKey As String = "POIEscapeSequence"
+    Private Const ResEscapeSeqDescription As String = "UTF-8"
+    Private Const Category_MyPOI_Name As String = "MyPOI"
+    Private Const Key_MyPOI_FileName As String = "FileName"
+    Private Const Key_TrackPoints_DefaultName As String = "MyPOI.txt"
+    Private Const File_PointOfInterest_Folder As String = "POI"
+
+    ' Ein POI, in dessen Umkreis ein Bild liegt, und sein Abstand; der nächste kommt zuerst.
+    Private Class poiMatch
+        Public ReadOnly Location As String
+        Public ReadOnly Distance As Double
+
+        Public Sub New(ByVal Location As String, ByVal Distance As Double)
+            Me.Location = Location
+            Me.Distance = Distance
+        End Sub
+
+        Public Shared Function Compare(ByVal x As poiMatch, ByVal y As poiMatch) As Integer
+            Return x.Distance.CompareTo(y.Distance)
+        End Function
+    End Class
+
+    ' Liest die Escape-Sequenzen (Zeichensätze) für die IPTC-Einträge, die der Dialog schreibt.
+    Private Sub LoadEscapeSequences()
+        _EscapeSequences = PictureInfo.ReadSequences()
+    End Sub
+
+    ' Färbt die Kopfzeilen der Abschnitte (Orte) der POI-Liste abwechselnd ein.
+    Private Sub GenerateSectionColors()
+        Dim Colors() As Color = {Color.SteelBlue, Color.SeaGreen, Color.Peru, Color.SlateGray, Color.IndianRed}
+        For i As Integer = 0 To grdPOIList.Sections.Count - 1
+            With grdPOIList.Sections(i).HeaderRow
+                .BackColor = Colors(i Mod Colors.Length)
+                .ForeColor = Color.White
+            End With
+        Next
+    End Sub
     ''' <summary>
     ''' This is Shared, so every POI window uses the same localization base. Replacing it affects
     ''' all open instances.
