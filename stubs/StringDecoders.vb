@@ -58,10 +58,16 @@ Public Module lgDecoder
     End Function
 End Module
 
+' PHS and gd take the index of a hidden string: they give back an empty string and decode nothing.
 Public Module PHSDecoder
-    ' Takes the index of a hidden string and gives back the index as text; nothing is decoded.
     Public Function PHS(ByVal index As Integer) As String
-        Return CStr(index)
+        Return String.Empty
+    End Function
+End Module
+
+Public Module gdDecoder
+    Public Function gd(ByVal index As Integer) As String
+        Return String.Empty
     End Function
 End Module
 

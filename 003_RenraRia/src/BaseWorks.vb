@@ -54,6 +54,10 @@ Partial Public Class BaseWorks
   Protected WithEvents mv_AutoCompleteExif As AutoComplete = Nothing
 
 
+  ' Die Kulturen der eingebauten Texte
+  Private Const CULTURE_DE As String = "de"
+  Private Const CULTURE_EN As String = "en"
+
   Public Shared Function GetLocalResources(ByVal Culture As String, ByRef CultureName As String) As String()
     Select Case Culture.Substring(0, 2)
       Case CULTURE_DE
@@ -121,7 +125,7 @@ Partial Public Class BaseWorks
   Private Shared Function Load_Resources() As String()
     _LocalizationBase = LocalizationBase.LanguageResource
     Dim Local As INI.Section
-    Dim Culture As String = App.Application.Culture.Name
+    Dim Culture As String = My.Application.Culture.Name
     If _LocalizationBase IsNot Nothing Then
       Local = _LocalizationBase.LoadResourceDataSection(Culture, _ResourceClassName)
       If Local IsNot Nothing Then
@@ -146,7 +150,7 @@ Partial Public Class BaseWorks
   End Function
 
   Private Function GetCurrentCultureName() As String Implements ILocalizationResource.GetCurrentCultureName
-    Return If(_CurrentCultureName, If(App.Application.Culture.Name.StartsWith(CULTURE_DE), CULTURE_DE, CULTURE_EN))
+    Return If(_CurrentCultureName, If(My.Application.Culture.Name.StartsWith(CULTURE_DE), CULTURE_DE, CULTURE_EN))
   End Function
 
   Private Function GetCultureData(ByVal CultureName As String, ByRef ResourceNames As String(), ByRef Values As String()) As Boolean Implements ILocalizationResource.GetCultureData
@@ -704,7 +708,7 @@ Partial Public Class BaseWorks
                 If String.IsNullOrEmpty(CameraName) Then
                   Parts(x) = ""
                 Else
-                  With Globals.Settings.Config.LensData()
+                  With c.g.LensDataSettings.LensData()
                     CropFactor = .KeyExt(CameraName.Trim(), "")
                     If String.IsNullOrEmpty(CropFactor) Then
                       Parts(x) = ""
@@ -862,19 +866,19 @@ Partial Public Class BaseWorks
         Else
           Return ""
         End If
-      Case ListWorks_ExifPages.PageEXIF
+      Case ListWorks_ExifPages.Exif
         If Exif.ExifExists() Then
           Page = CType(Exif.Page(0).Tag(Picture.ExifTag.ExifIFDPointer).Value, Picture.IFD)
         Else
           Return ""
         End If
-      Case ListWorks_ExifPages.PageGPS
+      Case ListWorks_ExifPages.GPS
         If Exif.GPSExists() Then
           Page = CType(Exif.Page(0).Tag(Picture.ExifTag.GPSInfoIFDPointer).Value, Picture.IFD)
         Else
           Return ""
         End If
-      Case ListWorks_ExifPages.PageInterop
+      Case ListWorks_ExifPages.IOP
         Page = CType(Exif.Page(0).Tag(Picture.ExifTag.InteroperabilityIFDPointer).Value, Picture.IFD)
       Case Else
         Return ""

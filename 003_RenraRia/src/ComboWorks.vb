@@ -29,6 +29,21 @@ Public Class ComboWorks
 
     Protected _DragTextBox As WPDragDropComboBox ' Add the Drap & Drop logic
 
+    ' Eintrag der Länderliste: der Name des Landes mit seinem ISO-Kürzel
+    Private Class ISOCountry
+        Public ReadOnly Name As String
+        Public ReadOnly Code As String
+
+        Public Sub New(ByVal Name As String, ByVal Code As String)
+            Me.Name = Name
+            Me.Code = Code
+        End Sub
+
+        Public Overrides Function ToString() As String
+            Return Name
+        End Function
+    End Class
+
 
     Public Sub New( _
         ByVal p_Combo As System.Windows.Forms.ComboBox, _
@@ -471,7 +486,7 @@ Optional ByVal p_DelButton As Button = Nothing)
                     If mv_AutoComplete.Active Then Exit Sub
                     If mv_AutoCompleteExif.Active Then Exit Sub
                     ' Ersetzzeichen
-                    SetDelimiter(mv_Combo, True)
+                    StartAutoComplete(mv_Combo, True)
 
                 Case 37
 
@@ -479,7 +494,7 @@ Optional ByVal p_DelButton As Button = Nothing)
                     If mv_AutoComplete.Active Then Exit Sub
                     If mv_AutoCompleteExif.Active Then Exit Sub
                     ' %-Zeichen behandeln
-                    SetAutoMarker(mv_Combo, True)
+                    StartExifAutoComplete(mv_Combo, True)
 
                 Case 4 ' Alt + 'D'
                     DelItem()
@@ -514,7 +529,7 @@ Optional ByVal p_DelButton As Button = Nothing)
         Dim sToCheck As String
         Dim sResult As String
 
-        Dim CBO As ComboBox = DirectCast(sender, ComboBox)
+        Dim CBO As System.Windows.Forms.ComboBox = DirectCast(sender, System.Windows.Forms.ComboBox)
 
         Try
             BeginUpdate()
@@ -578,7 +593,7 @@ Optional ByVal p_DelButton As Button = Nothing)
             Dirty = True
             If mv_Casing = CharacterCasing.Normal Then Exit Sub
 
-            Dim cbs As ComboBox = CType(sender, ComboBox)
+            Dim cbs As System.Windows.Forms.ComboBox = CType(sender, System.Windows.Forms.ComboBox)
             lngSelStart = cbs.SelectionStart
             lngSelLength = cbs.SelectionLength
 

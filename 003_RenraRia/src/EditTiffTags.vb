@@ -50,7 +50,7 @@ Partial Public Class EditTiffTags
   Private Shared Function LoadResources() As String()
     _LocalizationBase = LocalizationBase.LanguageResource
     Dim Resources As INI.Section
-    Dim FoundCultureName As String = My.Settings.Application.Culture.Name
+    Dim FoundCultureName As String = My.Application.Culture.Name
     If (_LocalizationBase IsNot Nothing) Then
       Resources = _LocalizationBase.LoadResourceDataSection(FoundCultureName, _ResourceClassName)
       If (Resources IsNot Nothing) Then
@@ -122,7 +122,7 @@ Partial Public Class EditTiffTags
     ' Returns the culture name of the local resource, otherwise it returns an empty string.
     If (_CurrentCultureName IsNot Nothing) Then
       Return _CurrentCultureName
-    ElseIf My.Settings.Application.Culture.Name.StartsWith("de") Then
+    ElseIf My.Application.Culture.Name.StartsWith("de") Then
       Return "de"
     Else
       Return ""
@@ -671,9 +671,9 @@ Partial Public Class EditTiffTags
               BinaryValue = New Byte(((Strg(0).Length + 1) * 2 + 7)) {}
               System.Text.Encoding.Default.GetBytes("UNICODE", 0, 7, BinaryValue, 0)
               Select Case _TiffTag.Root.ByteOrder
-                Case WindowsFormsApplication.cByteOrder.Intel ' "II"
+                Case cByteOrder.Intel ' "II"
                   System.Text.Encoding.Unicode.GetBytes(Strg(0), 0, Strg(0).Length, BinaryValue, 8)
-                Case WindowsFormsApplication.cByteOrder.Motorola ' "MM"
+                Case cByteOrder.Motorola ' "MM"
                   System.Text.Encoding.BigEndianUnicode.GetBytes(Strg(0), 0, Strg(0).Length, BinaryValue, 8)
               End Select
               Value = BinaryValue
@@ -832,9 +832,9 @@ Partial Public Class EditTiffTags
             Next i
             Len += Strg.GetUpperBound(0)
             Select Case _TiffTag.Root.ByteOrder
-              Case WindowsFormsApplication.cByteOrder.Intel ' "II"
+              Case cByteOrder.Intel ' "II"
                 Value = System.Text.Encoding.Unicode.GetBytes(String.Join(Chr(1), Strg))
-              Case WindowsFormsApplication.cByteOrder.Motorola ' "MM"
+              Case cByteOrder.Motorola ' "MM"
                 Value = System.Text.Encoding.BigEndianUnicode.GetBytes(String.Join(Chr(1), Strg))
             End Select
             Strg = Nothing
@@ -934,7 +934,7 @@ Partial Public Class EditTiffTags
     Me.cmbUndefValueType.Enabled = False
     Me.txtExifEditValue.Text = ""
 
-    Select Case CType(Convert.ToUInt16(txtExifTag.Value), ExifTag)
+    Select Case CType(System.Convert.ToUInt16(txtExifTag.Value), ExifTag)
       Case ExifTag.MakerNote
         Return False
 
@@ -1302,7 +1302,7 @@ Partial Public Class EditTiffTags
       BinType = CType(Me.cmbUndefValueType.SelectedIndex, BinaryType)
     End If
 
-    Select Case CType(Convert.ToUInt16(txtExifTag.Value), ExifTag)
+    Select Case CType(System.Convert.ToUInt16(txtExifTag.Value), ExifTag)
       Case ExifTag.MakerNote
         Return False
 
@@ -1615,9 +1615,9 @@ Partial Public Class EditTiffTags
               Case "UNICODE"
                 Me.cmbUndefValueType.SelectedIndex = 1
                 Select Case TiffTag.Root.ByteOrder
-                  Case WindowsFormsApplication.cByteOrder.Intel ' "II"
+                  Case cByteOrder.Intel ' "II"
                     Me.SetValues(System.Text.Encoding.Unicode.GetString(CType(TiffTag.Value, Byte()), 8, CInt(TiffTag.Length() - 8UL)).TrimEnd(Chr(0)))
-                  Case WindowsFormsApplication.cByteOrder.Motorola ' "MM"
+                  Case cByteOrder.Motorola ' "MM"
                     Me.SetValues(System.Text.Encoding.BigEndianUnicode.GetString(CType(TiffTag.Value, Byte()), 8, CInt(TiffTag.Length() - 8UL)).TrimEnd(Chr(0)))
                 End Select
                 _BinTypeValue = BinaryType.UNICODE
@@ -1673,14 +1673,14 @@ Partial Public Class EditTiffTags
           If Not (String.IsNullOrEmpty(TagGroup)) Then
             Select Case TagGroup.Substring(0, 3).ToLower()
               Case "ifd", "sub", "pri", "mak"
-                Me.cmbValueType.SelectedItem = IFDTag.TiffValueType(CType(Convert.ToUInt16(txtExifTag.Value), ExifTag)).ToString()
+                Me.cmbValueType.SelectedItem = IFDTag.TiffValueType(CType(System.Convert.ToUInt16(txtExifTag.Value), ExifTag)).ToString()
               Case "gps"
-                Me.cmbValueType.SelectedItem = IFDTag.GPSValueType(CType(Convert.ToUInt16(txtExifTag.Value), GPSTag)).ToString()
+                Me.cmbValueType.SelectedItem = IFDTag.GPSValueType(CType(System.Convert.ToUInt16(txtExifTag.Value), GPSTag)).ToString()
             End Select
           End If
           If (cmbValueType.SelectedIndex > -1) Then
             If (CStr(Me.cmbValueType.SelectedItem) = "") Then
-              Select Case CType(Convert.ToUInt16(txtExifTag.Value), ExifTag)
+              Select Case CType(System.Convert.ToUInt16(txtExifTag.Value), ExifTag)
                 Case ExifTag.UserComment
                   Me.cmbUndefValueType.Enabled = True
                   Me.cmbUndefValueType.SelectedIndex = 0
@@ -1713,7 +1713,7 @@ Partial Public Class EditTiffTags
     With CType(sender, System.Windows.Forms.TextBox)
       If Not (String.IsNullOrEmpty(.Text)) Then
         If Not (IsNumeric(.Text)) Then Exit Sub
-        Dim Tagname As String = ToExifTagName(Convert.ToUInt16(txtExifTag.Value))
+        Dim Tagname As String = ToExifTagName(System.Convert.ToUInt16(txtExifTag.Value))
         Me.cmbExifTagNames.SelectedIndex = Me.cmbExifTagNames.FindStringExact(Tagname)
         OnDataChanged()
         EnableWorkButtons(True)
@@ -1945,7 +1945,7 @@ Partial Public Class EditTiffTags
           ' Neuer Tag
           IsNewTag = True
           With DirectCast(.Parent, IFD)
-            If .TagExists(Convert.ToUInt16(txtExifTag.Value)) Then
+            If .TagExists(System.Convert.ToUInt16(txtExifTag.Value)) Then
               Dim TagExistsInOtherTagGroup As Boolean = False
               Dim TagGroup As String
               Dim TagName As String
@@ -1953,9 +1953,9 @@ Partial Public Class EditTiffTags
                 TagGroup = .Name.Substring(0, 3).ToLower()
                 Select Case TagGroup
                   Case "ifd", "sub"
-                    TagName = CStr(txtExifTag.Value) & ")" & CType(Convert.ToUInt16(txtExifTag.Value), ExifTag).ToString() & "("
+                    TagName = CStr(txtExifTag.Value) & ")" & CType(System.Convert.ToUInt16(txtExifTag.Value), ExifTag).ToString() & "("
                   Case "gps"
-                    TagName = CStr(txtExifTag.Value) & ")" & CType(Convert.ToUInt16(txtExifTag.Value), GPSTag).ToString() & "("
+                    TagName = CStr(txtExifTag.Value) & ")" & CType(System.Convert.ToUInt16(txtExifTag.Value), GPSTag).ToString() & "("
                   Case Else
                     TagName = CStr(txtExifTag.Value) : TagExistsInOtherTagGroup = True
                 End Select
@@ -1983,7 +1983,7 @@ Partial Public Class EditTiffTags
           End With
         End If  ' Neuer Tag
 
-        .Tag = Convert.ToUInt16(txtExifTag.Value)
+        .Tag = System.Convert.ToUInt16(txtExifTag.Value)
         .ValueType = CUShort([Enum].Parse(GetType(TIFF_IFDType), CStr(cmbValueType.SelectedItem)))
         Dim val As Object = Nothing
         GetValues(val)

@@ -17,6 +17,21 @@ Public Class EditWorks
   Private mv_bInsertValue As Boolean = False
   Private _WPDragTextBox As WPDragDropTextBox
 
+  ' Trenner der Favoritenliste in den Einstellungen, Zeichen, die in einem Favoritennamen nicht stehen
+  ' dürfen, und der leere Text
+  Private Const cs_ProtokolDelemiter As String = ";"
+  Private Const cs_dot As String = ".."
+  Private Const cs_Null As String = ""
+  ' Beschriftung des Feldes: "lab" statt "txt" vor dem Feldnamen; Zugriffstaste und Doppelpunkt fallen weg
+  Private Const lb_tb As String = "lab"
+  Private Const cb_e As String = "txt"
+  Private Const cs_InChar2 As String = "&"
+  Private Const cs_EndChar As String = ":"
+  ' Abschnitt und Schlüssel der Einstellung "Favorit einfügen statt ersetzen"
+  Private Const cv As String = "EditWorks"
+  Private Const cs_InsertValue As String = "InsertValue"
+  Private Const cs_yes As String = "1"
+
   Public Sub New(textbox As TextBox, checkbox As CheckBox, editbutton As Button, combo As ComboBox, add As Button, del As Button, ini As FileBase)
 
     mv_TextBox = textbox
@@ -298,9 +313,9 @@ Public Class EditWorks
         mv_TextBox.SelectAll()
         e.Handled = True
       Case Asc(mv_ReplaceDelimiter)
-        If Not mv_AutoComplete Is Nothing AndAlso Not mv_AutoComplete.Active AndAlso Not mv_AutoCompleteExif.Active Then AutoCompleteOff(mv_TextBox, True)
+        If Not mv_AutoComplete Is Nothing AndAlso Not mv_AutoComplete.Active AndAlso Not mv_AutoCompleteExif.Active Then StartAutoComplete(mv_TextBox, True)
       Case 37 ' ASCII %
-        If Not mv_AutoComplete Is Nothing AndAlso Not mv_AutoComplete.Active AndAlso Not mv_AutoCompleteExif.Active Then AutoCompleteOn(mv_TextBox, True)
+        If Not mv_AutoComplete Is Nothing AndAlso Not mv_AutoComplete.Active AndAlso Not mv_AutoCompleteExif.Active Then StartExifAutoComplete(mv_TextBox, True)
       Case Else
     End Select
   End Sub

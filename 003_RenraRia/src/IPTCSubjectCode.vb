@@ -507,9 +507,9 @@ Public Class IPTCSubjectCode
   ''' <param name="values">Werte</param>
   Protected Overrides Sub PostProcessing(ByVal iptcFile As IPTC, ByVal values As String())
     If values Is Nothing OrElse values.Length = 0 Then
-      iptcFile.TagDelete(IPTCRecord.Application2, 135)
+      iptcFile.TagDelete(IPTCRecord.Application, 135)
     Else
-      iptcFile.TagAdd(IPTCRecord.Application2, 135, _Resources(32))
+      iptcFile.TagAdd(IPTCRecord.Application, 135, _Resources(32))
     End If
   End Sub
 

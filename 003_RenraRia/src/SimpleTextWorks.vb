@@ -281,7 +281,7 @@ Public Class SimpleTextWorks
                 If Not mv_AutoComplete Is Nothing Then
                     If Not mv_AutoComplete.Active Then
                         If Not mv_AutoCompleteExif.Active Then
-                            eoc(Me.mv_TextBox, True)
+                            StartAutoComplete(Me.mv_TextBox, True)
                         End If
                     End If
                 End If
@@ -289,7 +289,7 @@ Public Class SimpleTextWorks
                 If Not mv_AutoComplete Is Nothing Then
                     If Not mv_AutoComplete.Active Then
                         If Not mv_AutoCompleteExif.Active Then
-                            eoe(mv_TextBox, True)
+                            StartExifAutoComplete(mv_TextBox, True)
                         End If
                     End If
                 End If
