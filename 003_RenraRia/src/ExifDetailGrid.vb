@@ -905,7 +905,7 @@ Partial Public Class ExifDetailGrid
                                 ptc.Height -= 1
                             End If
                             Select Case RenraRia.Skin.Skin.SkinStyle
-                                Case RenraRia.Skin.Skin.SkinStyleMember.Default 'Aero
+                                Case RenraRia.Skin.Skin.SkinStyleMember.Windows8 'Aero
                                     If (Control.MouseButtons And MouseButtons.Left) <> 0 Then
                                         DrawWin8Bar(ptc, e.Graphics, BarType.Pressed, BarColor)
                                     Else
@@ -969,7 +969,7 @@ Partial Public Class ExifDetailGrid
                     ptc.Width = x - ptc.X - 4
 
                     Select Case RenraRia.Skin.Skin.SkinStyle
-                        Case RenraRia.Skin.Skin.SkinStyleMember.Default 'Aero
+                        Case RenraRia.Skin.Skin.SkinStyleMember.Windows8 'Aero
                             Dim sizest As SizeF = e.Graphics.MeasureString(st, e.CellStyle.Font, ptc.Width << 1)
                             If sizest.Width > ptc.Width Then
                                 ptc.Y += 1
@@ -1027,7 +1027,7 @@ Partial Public Class ExifDetailGrid
                     r.Height -= 1
                     Dim HoverForeColor As Color = Color.Black
                     Select Case RenraRia.Skin.Skin.SkinStyle
-                        Case RenraRia.Skin.Skin.SkinStyleMember.Default 'Aero
+                        Case RenraRia.Skin.Skin.SkinStyleMember.Windows8 'Aero
                             DrawWin8Bar(r, e.Graphics, BarType.Hover, BarColor)
                         Case Else 'Classic
                             DrawVistaBar(r, e.Graphics, BarType.Hover, BarColor)

@@ -14,6 +14,7 @@ Partial Public Class ExifTextBox
 
      Public Property Dirty As Boolean = False
      Protected _Tag As IFDTag = Nothing
+     Protected _Tiff As Tiff = Nothing
      Protected _IFDPos As IFDPos = IFDPos.Unknown
      Protected _ExifTag As ExifTag = ExifTag.VersionID
      Protected _ForeColorExist As Color = Color.Green

@@ -38,6 +38,7 @@ Partial Public Class IPTCByLineGrid
     Protected mv_Name As String = ""
     Protected _IPTCTags As IPTCTag() = New IPTCTag(-1) {}
     Protected _IPTC As IPTC = Nothing
+    Protected _Exif As Tiff = Nothing
     Protected _TagNrByLineTitle As Byte() = {2, 85}
     Protected _TagNrByLine As Byte() = {2, 80}
     Protected _CheckBox As System.Windows.Forms.CheckBox = Nothing
@@ -174,6 +175,11 @@ Partial Public Class IPTCByLineGrid
         Grid.Columns(1).Visible = False
         Grid.Columns(3).Visible = False
         AddHandler Grid.Sorted, AddressOf Grid_Sorted
+    End Sub
+
+    ' Die Reihenfolge der Zeilen ist die der Einträge im IPTC: eine neue Sortierung ist eine Änderung.
+    Private Sub Grid_Sorted(ByVal sender As Object, ByVal e As EventArgs)
+        If Not _bInternWorks Then Dirty = True
     End Sub
 
     Private Sub CollectActiveEditorControl(ByVal sender As Object, e As DataGridViewEditingControlShowingEventArgs) Handles Grid.EditingControlShowing
@@ -900,8 +906,8 @@ Partial Public Class IPTCByLineGrid
                 ByLines.Add(ReplaceTagVars(_DialogByLineValues(i), Nothing, Nothing, False))
             Next
             ' Speichern
-            _IPTC.TagDelete(2, 85)
-            _IPTC.TagDelete(2, 80)
+            _IPTC.TagDelete(IPTCRecord.Application, 85)
+            _IPTC.TagDelete(IPTCRecord.Application, 80)
             For i As Integer = 0 To ByLines.Count - 1 Step 1
                 ' Byline title
                 _IPTC.TagAdd(New IPTCTag(_TagNrByLineTitle, ByLinesTitle(i), _IPTC.CodeSet, _IPTC.CodePageNumber))
@@ -953,8 +959,8 @@ Partial Public Class IPTCByLineGrid
                     ByLines.Add(ReplaceTagVars(_DialogByLineValues(i), exifref, iptcRef, False))
                 Next
                 ' Speichern 
-                iptcRef.TagDelete(2, 85)
-                iptcRef.TagDelete(2, 80)
+                iptcRef.TagDelete(IPTCRecord.Application, 85)
+                iptcRef.TagDelete(IPTCRecord.Application, 80)
                 For i As Integer = 0 To ByLines.Count - 1 Step 1
                     ' Byline title
                     iptcRef.TagAdd(New IPTCTag(_TagNrByLineTitle, ByLinesTitle(i), iptcRef.CodeSet, iptcRef.CodePageNumber))
@@ -967,8 +973,8 @@ Partial Public Class IPTCByLineGrid
                 ' Exif-Wert übernehmen
                 If (iptcRef Is Nothing) Then Exit Sub
                 If (Not _bAppendValue) Then
-                    iptcRef.TagDelete(2, 85)
-                    iptcRef.TagDelete(2, 80)
+                    iptcRef.TagDelete(IPTCRecord.Application, 85)
+                    iptcRef.TagDelete(IPTCRecord.Application, 80)
                 End If
                 Dim ExifValue As String = GetExifValue(exifref)
                 If String.IsNullOrEmpty(ExifValue) Then Exit Sub
@@ -1481,7 +1487,7 @@ Partial Public Class IPTCByLineGrid
                 Else
                     Return ""
                 End If
-            Case ListWorks_ExifPages.Interoperability
+            Case ListWorks_ExifPages.IOP
                 PageIFD = CType(exifref.Page(0).Tag(ExifTag.InteroperabilityIFDPointer).Value, IFD)
             Case Else
                 Return ""

@@ -21,6 +21,7 @@ Public Class dlgCameraProfiles
 	Private WithEvents _FileView As Thumbnail.View
 
 	Private WithEvents _Picture As Picture = Nothing
+	Private _Tiff As Tiff = Nothing
 
 	Private _ExifTranslate As ExifTranslateTags
 
@@ -1362,7 +1363,7 @@ Public Class dlgCameraProfiles
 
                         Else
 
-                           Dim lensData As INI.Section = INI.File.LensData, lensInfo As String = lensData.KeyExt(lens.Trim, "")
+                           Dim lensData As INI.Section = c.g.LensDataSettings.LensData(), lensInfo As String = lensData.KeyExt(lens.Trim, "")
 
                            If String.IsNullOrEmpty(lensInfo) Then
 

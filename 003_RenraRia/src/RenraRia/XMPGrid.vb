@@ -442,7 +442,7 @@ Partial Public Class XMPGrid
                Dim SectionText3D As Text3DDirection
                Dim DisplayName As String
                Dim SectionSearch As New dj
-               For c = 1 To Sections.GetUpperBound(0)
+               For c As Integer = 1 To Sections.GetUpperBound(0)
                   Dim idx As Integer
                   Dim Section As di
                   Select Case Sections(c).ToLower()
@@ -1021,14 +1021,14 @@ Partial Public Class XMPGrid
                         r.Height -= 1
                         w_isSelectedRow = True
                         Select Case Skin.Skin.SkinStyle
-                           Case Skin.Skin.SkinStyleMember.System
-                              If (Control.MouseButtons And MouseButtons.Left) <> 0 Then
+                           Case Skin.Skin.SkinStyleMember.Windows8
+                              If (System.Windows.Forms.Control.MouseButtons And MouseButtons.Left) <> 0 Then
                                  Graphics.DrawWin8Bar(r, e.Graphics, BarType.Pressed, Nothing)
                               Else
                                  Graphics.DrawWin8Bar(r, e.Graphics, BarType.Hover, Nothing)
                               End If
                            Case Else
-                              If (Control.MouseButtons And MouseButtons.Left) <> 0 Then
+                              If (System.Windows.Forms.Control.MouseButtons And MouseButtons.Left) <> 0 Then
                                  Graphics.DrawVistaBar(r, e.Graphics, BarType.Pressed, Nothing)
                               Else
                                  Graphics.DrawVistaBar(r, e.Graphics, BarType.Hover, Nothing)
@@ -1118,7 +1118,7 @@ Partial Public Class XMPGrid
                      w_Rect.Height -= 1
                      w_grpFont = System.Drawing.Color.Black
                      Select Case Skin.Skin.SkinStyle
-                        Case Skin.Skin.SkinStyleMember.System
+                        Case Skin.Skin.SkinStyleMember.Windows8
                            If Not CurrentCell Is Nothing AndAlso _
                               _CurrentRow = e.RowIndex AndAlso _
                               e.ColumnIndex = CurrentCell.ColumnIndex Then
@@ -1385,6 +1385,35 @@ Partial Public Class XMPGrid
 #End Region
 
 #Region "Verstecken/offenlegen"
+
+   ''' <summary>
+   ''' Lädt die Einträge einer Section aus den XMP-Daten und fügt sie unter ihrer Kopfzeile ein.
+   ''' </summary>
+   Private Sub AddItems(ByVal h_Section As di)
+      If _XMP Is Nothing OrElse h_Section.Header Is Nothing Then
+         Return
+      End If
+      Dim w_Section As INI.Section = _XMP.XMPItems.Item(h_Section.RawName, False)
+      If w_Section Is Nothing Then
+         Return
+      End If
+      SuspendLayout()
+      Try
+         Dim w_Position As Integer = h_Section.Header.Index + 1
+         Dim w_Keys() As INI.Key = w_Section.Keys
+         For i As Integer = 0 To w_Keys.GetUpperBound(0)
+            Dim w_Row As DataGridViewRow = AddItem(w_Keys(i).Name, w_Keys(i).Value, i, w_Keys(i).Name, w_Keys(i))
+            If w_Row Is Nothing Then
+               Continue For
+            End If
+            Rows.Insert(w_Position, w_Row)
+            w_Position += 1
+         Next
+         h_Section.IsLoaded = True
+      Finally
+         ResumeLayout()
+      End Try
+   End Sub
 
    Private Sub HideItems(ByVal h_FirstRow As Integer)
 
@@ -1956,7 +1985,7 @@ Partial Public Class XMPGrid
             End If
             _FormChangeCancel = True
          End With
-         For Each Sticker As Control In Controls
+         For Each Sticker As System.Windows.Forms.Control In Controls
             If TypeOf Sticker Is VScrollBar Then
                _VerticalSrollBar = CType(Sticker, VScrollBar)
                Exit For
