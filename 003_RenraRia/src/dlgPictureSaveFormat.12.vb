@@ -22,6 +22,12 @@ Partial Public Class dlgPictureSaveFormat
         MsgBMPTransparencyWarningText = 3
         MsgBMPICCWarningText = 4
         MsgPixelFormatNotSupported = 5
+        MsgPCXNoCompressionWarning = 6
+        MsgTitleNoCompressionWarning = 7
+        MsgPCXTransparencyWarning = 8
+        MsgTitleTransparencyWarning = 9
+        CompressionCCITT2D = 10
+        MsgWebPFormat = 11
 
     End Enum
 
@@ -100,7 +106,7 @@ Partial Public Class dlgPictureSaveFormat
 
         'Compression
         If cmbBMPCompression.SelectedIndex = 1 Then
-            MyBuilder.AppendLine(String.Format(_Resources(ResourceIndex.MsgBMPCompressionWarningText), RenraRia.Applications.Localization.Punktseparatoren.Satzpunkt))
+            MyBuilder.AppendLine(String.Format(_Resources(ResourceIndex.MsgBMPCompressionWarningText), "."))
         End If
 
         'Transparency
@@ -110,7 +116,7 @@ Partial Public Class dlgPictureSaveFormat
                 MyBuilder.AppendLine()
             End If
 
-            MyBuilder.AppendLine(String.Format(_Resources(ResourceIndex.MsgBMPTransparencyWarningText), RenraRia.Applications.Localization.Punktseparatoren.Satzpunkt))
+            MyBuilder.AppendLine(String.Format(_Resources(ResourceIndex.MsgBMPTransparencyWarningText), "."))
 
         End If
 
@@ -120,7 +126,7 @@ Partial Public Class dlgPictureSaveFormat
                 MyBuilder.AppendLine()
             End If
 
-            MyBuilder.AppendLine(String.Format(_Resources(ResourceIndex.MsgBMPICCWarningText), RenraRia.Applications.Localization.Punktseparatoren.Satzpunkt))
+            MyBuilder.AppendLine(String.Format(_Resources(ResourceIndex.MsgBMPICCWarningText), "."))
 
         End If
 

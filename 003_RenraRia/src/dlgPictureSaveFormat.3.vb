@@ -469,8 +469,7 @@ Partial Public Class dlgPictureSaveFormat
       labTIFFQuality.Enabled = False
 
       If _Picture IsNot Nothing AndAlso
-         (_Picture.ImageType = RenraRia.Picture.Type.TD0 OrElse _Picture.ImageType = RenraRia.Picture.Type.G31AF OrElse
-          _Picture.ImageType = RenraRia.Picture.Type.DIB OrElse _Picture.ImageType = RenraRia.Picture.Type.PCD) Then
+         (_Picture.ImageType = RenraRia.Picture.Type.PCD) Then
 
          Dim bm As Bitmap = _Picture.bam(0)
 

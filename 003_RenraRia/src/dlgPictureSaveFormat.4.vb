@@ -152,7 +152,7 @@ Partial Public Class dlgPictureSaveFormat
 
         cmbJXRCompression.SelectedIndex = 0
 
-        If _Picture IsNot Nothing AndAlso (_Picture.ImageType = RenraRia.Picture.Type.PNG OrElse _Picture.ImageType = RenraRia.Picture.Type.GIF OrElse _Picture.ImageType = RenraRia.Picture.Type.WebP OrElse _Picture.ImageType = RenraRia.Picture.Type.JPEGXR OrElse _Picture.ImageType = RenraRia.Picture.Type.ICO) Then
+        If _Picture IsNot Nothing AndAlso (_Picture.ImageType = RenraRia.Picture.Type.PNG OrElse _Picture.ImageType = RenraRia.Picture.Type.GIF OrElse _Picture.ImageType = RenraRia.Picture.Type.WebP OrElse _Picture.ImageType = RenraRia.Picture.Type.JPEGXR) Then
             Dim bmp As System.Drawing.Bitmap = _Picture.GetBitmap(0)
             If bmp.PixelFormat = PixelFormat.Format32bppArgb OrElse bmp.PixelFormat = PixelFormat.Format32bppPArgb OrElse bmp.PixelFormat = PixelFormat.Format64bppArgb OrElse bmp.PixelFormat = PixelFormat.Format64bppPArgb Then
                 chkJXRTransparency.Enabled = True
@@ -202,7 +202,7 @@ Partial Public Class dlgPictureSaveFormat
         tabBMP.Enabled = False
         tabWebP.Enabled = False
 
-        If _Picture IsNot Nothing AndAlso (_Picture.ImageType = RenraRia.Picture.Type.PNG OrElse _Picture.ImageType = RenraRia.Picture.Type.GIF OrElse _Picture.ImageType = RenraRia.Picture.Type.WebP OrElse _Picture.ImageType = RenraRia.Picture.Type.JPEGXR OrElse _Picture.ImageType = RenraRia.Picture.Type.ICO) Then
+        If _Picture IsNot Nothing AndAlso (_Picture.ImageType = RenraRia.Picture.Type.PNG OrElse _Picture.ImageType = RenraRia.Picture.Type.GIF OrElse _Picture.ImageType = RenraRia.Picture.Type.WebP OrElse _Picture.ImageType = RenraRia.Picture.Type.JPEGXR) Then
             Dim bmp As System.Drawing.Bitmap = _Picture.GetBitmap(0)
             If bmp.PixelFormat = PixelFormat.Format32bppArgb OrElse bmp.PixelFormat = PixelFormat.Format32bppPArgb Then
                 chkPCXTransparency.Enabled = True
@@ -236,7 +236,7 @@ Partial Public Class dlgPictureSaveFormat
         tabPCX.Enabled = False
         tabWebP.Enabled = False
 
-        If _Picture IsNot Nothing AndAlso (_Picture.ImageType = RenraRia.Picture.Type.PNG OrElse _Picture.ImageType = RenraRia.Picture.Type.GIF OrElse _Picture.ImageType = RenraRia.Picture.Type.WebP OrElse _Picture.ImageType = RenraRia.Picture.Type.JPEGXR OrElse _Picture.ImageType = RenraRia.Picture.Type.ICO OrElse _Picture.ImageType = RenraRia.Picture.Type.BMP) Then
+        If _Picture IsNot Nothing AndAlso (_Picture.ImageType = RenraRia.Picture.Type.PNG OrElse _Picture.ImageType = RenraRia.Picture.Type.GIF OrElse _Picture.ImageType = RenraRia.Picture.Type.WebP OrElse _Picture.ImageType = RenraRia.Picture.Type.JPEGXR OrElse _Picture.ImageType = RenraRia.Picture.Type.BMP) Then
             Dim bmp As System.Drawing.Bitmap = _Picture.GetBitmap(0)
             If bmp.PixelFormat = PixelFormat.Format32bppArgb OrElse bmp.PixelFormat = PixelFormat.Format32bppPArgb Then
                 chkBMPTransparency.Enabled = True

@@ -344,7 +344,7 @@ Partial Public Class dlgPictureSaveFormat
               mThumb = New Binary(mS.ToArray, Nothing, String.Empty, BinaryCharSet.Default, -1)
             End Using
           Finally
-            If (mSourceBMP <> IntPtr.Zero) Then DeleteObject(mSourceBMP)
+            If (mSourceBMP <> IntPtr.Zero) Then GDI.DeleteObject(mSourceBMP)
             mSource = Nothing
           End Try
 

@@ -13,6 +13,17 @@ Partial Public Class dlgPictureSaveFormat
     Friend WithEvents numBMPQuality As System.Windows.Forms.NumericUpDown
     Friend WithEvents cmbBMPSubSampling As WPComboBox
     Friend WithEvents cmbPixelFormat As WPComboBox
+    Private components As System.ComponentModel.IContainer
+
+    ''' <summary>
+    ''' Grundwerte des Dialogs vor dem Füllen der Karten: die Liste der Ausschnitte, die Rastwerte
+    ''' des Maßstabsreglers (übliche Bildbreiten) und die Pixelformate der ersten Karte.
+    ''' </summary>
+    Private Sub InitializeControls()
+        _CropRectangles = New List(Of Rectangle)
+        _ScaleValues = {160, 320, 480, 640, 800, 1024, 1280, 1600, 1920, 2048, 2560, 3200, 3840, 4096, 5120, 6400, 7680, 8192}
+        SetPixelFormat()
+    End Sub
 
 #Region "ILocalizationResource Support"
     Private Shared ReadOnly _ResourceClassName As String = GetType(dlgPictureSaveFormat).FullName
@@ -31,10 +42,10 @@ Partial Public Class dlgPictureSaveFormat
         Select Case CultureName.Substring(0, 2)
             Case "de" ' German
                 FallbackLanguage = "de"
-                Return {"", "", "", "", "", ""}
+                Return {"", "", "", "", "", "", "", "", "", "", "", ""}
             Case Else
                 FallbackLanguage = ""
-                Return {"", "", "", "", "", ""}
+                Return {"", "", "", "", "", "", "", "", "", "", "", ""}
         End Select
     End Function
 
@@ -50,6 +61,10 @@ Partial Public Class dlgPictureSaveFormat
             End If
         End If
         Return GetLocalResources(CultureName, _CurrentCultureName)
+    End Function
+
+    Private Shared Function Resource(ByVal Index As ResourceIndex) As String
+        Return _Resources(Index)
     End Function
 
     Public Shared Function ResourceNames() As String()

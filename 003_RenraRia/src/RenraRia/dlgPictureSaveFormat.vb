@@ -228,7 +228,7 @@ Partial Public Class dlgPictureSaveFormat
                     newSize = New Drawing.Size(CInt(numWidth.Value), CInt(numHeight.Value))
             End Select
 
-            Dim outPixelFormat As Drawing.Imaging.PixelFormat = PixelFormat
+            Dim outPixelFormat As Drawing.Imaging.PixelFormat = selectedPixelFormat()
             If (newSize = bmp.Size) Then
                 If (outPixelFormat = bmp.PixelFormat) Then
                     Return True
@@ -306,7 +306,7 @@ Partial Public Class dlgPictureSaveFormat
                     newSize = New Drawing.Size(CInt(numWidth.Value), CInt(numHeight.Value))
             End Select
 
-            Dim outPixelFormat As Drawing.Imaging.PixelFormat = PixelFormat
+            Dim outPixelFormat As Drawing.Imaging.PixelFormat = selectedPixelFormat()
             If (newSize = New Drawing.Size(bmp.PixelWidth, bmp.PixelHeight)) Then
                 If (outPixelFormat = translateMediaPixelFormat(bmp.Format)) Then
                     Return True

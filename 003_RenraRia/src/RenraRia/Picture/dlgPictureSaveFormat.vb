@@ -110,7 +110,7 @@ Imports misc = RenraRia.Misc
             If Picture Is Nothing AndAlso Me._BitmapData Is Nothing Then Return False
             If file Is Nothing Then
                 If String.IsNullOrWhiteSpace(Me._FileName) Then Return False
-                file = New File.IOFileInfo(Me._FileName)
+                file = New RenraRia.File.IOFileInfo(Me._FileName)
             End If
 
             Dim myPicture As Picture = Nothing
