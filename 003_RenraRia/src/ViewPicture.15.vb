@@ -136,7 +136,7 @@ Partial Public Class ViewPicture
             Dim Faces As Rectangle() = Detector.Detect(Source)
             If Faces.Length = 0 Then Return
             If _XMP Is Nothing AndAlso _Picture IsNot Nothing Then
-                _XMP = New XMP.Document
+                _XMP = New RenraRia.Picture.XMP.Document
                 _XMP.hasXMPHeader = True
                 _Picture.XMPDocument = _XMP
             End If
@@ -147,8 +147,8 @@ Partial Public Class ViewPicture
                 For Each Face As Rectangle In Faces
                     Dim Center As New Point(Face.X + Face.Width \ 2, Face.Y + Face.Height \ 2)
                     Dim Figure As New WPImage.RectangleFigure(Center, Face.Size, _FacePenMWG, _MWGMarkerPrefix, False)
-                    Dim Region As New XMP.MWGRegion(New RenraRia.Picture.Tiff.AFData With {.PictureSize = Source.Size, .AFCenter = Center, .AFSize = Face.Size, ._Type = RenraRia.Picture.Tiff.AFData.DrawType.Rectangle})
-                    Region.Type = XMP.MWGRegionType.Face
+                    Dim Region As New RenraRia.Picture.XMP.MWGRegion(New RenraRia.Picture.Tiff.AFData With {.PictureSize = Source.Size, .AFCenter = Center, .AFSize = Face.Size, ._Type = RenraRia.Picture.Tiff.AFData.DrawType.Rectangle})
+                    Region.Type = RenraRia.Picture.XMP.MWGRegionType.Face
                     ImageView.AddFigure(Figure)
                     ImageView.AddFigure(New MWGFigureItem(Me, Figure, Region, _MWGMarkerPrefix & "1", _XMLRegionUpdateMethod))
                 Next

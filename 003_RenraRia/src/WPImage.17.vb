@@ -86,7 +86,7 @@ Partial Public Class WPImage
                     End If
                     m.TranslateTransform(r.Width / 2, r.Height / 2)
                     If _Angle <> 0 Then m.RotateTransform(_Angle)
-                    Using fnt2 As New Font(_FontFamilyName, _FontSize / m.DpiX * h._BaseItem.VerticalResolution * zoomF, _FontStyle), b As New SolidBrush(_TextColor)
+                    Using fnt2 As New Font(_FontFamilyName, CSng(_FontSize / m.DpiX * h._BaseItem.VerticalResolution * zoomF), _FontStyle), b As New SolidBrush(_TextColor)
                         m.DrawString(t, fnt2, b, r, strf)
                     End Using
 
@@ -201,7 +201,7 @@ Partial Public Class WPImage
                     End If
                     m.TranslateTransform(r.Width / 2, r.Height / 2)
                     If _Angle <> 0 Then m.RotateTransform(_Angle)
-                    Using fnt2 As New Font(_FontFamilyName, _FontSize / m.DpiX * h._BaseItem.VerticalResolution * zoomF, _FontStyle), b As New SolidBrush(_TextColor)
+                    Using fnt2 As New Font(_FontFamilyName, CSng(_FontSize / m.DpiX * h._BaseItem.VerticalResolution * zoomF), _FontStyle), b As New SolidBrush(_TextColor)
                         m.DrawString(x, fnt2, b, r, strf)
                         Using p As New Pen(q, t)
                             m.DrawRectangle(p, r.X, r.Y, Math.Max(r.Width, 5), r.Height)

@@ -462,6 +462,30 @@ Partial Public Class WPImage
             End If
         End Set
     End Property
+    ''' <summary>
+    ''' Das Bild mit den eingezeichneten sichtbaren Figuren in Originalgröße (Nothing ohne Bild).
+    ''' </summary>
+    Public Function WorkedImage() As Bitmap
+        If _BaseItem Is Nothing Then Return Nothing
+        Dim ImageSize As Size = Drawing.Size.Ceiling(_BaseItem.Dimensions)
+        Dim Result As New Bitmap(Math.Max(1, ImageSize.Width), Math.Max(1, ImageSize.Height), Imaging.PixelFormat.Format32bppArgb)
+        Dim SavedZoom As Double = _ZoomFaktor, SavedPosition As Rectangle = _PositionRectangle
+        Try
+            _ZoomFaktor = 1
+            _PositionRectangle = New Rectangle(Point.Empty, ImageSize)
+            Using g As Graphics = Graphics.FromImage(Result)
+                _BaseItem.DrawBase(g, Me, _PositionRectangle, _PositionRectangle)
+                For Each Figure As FigureItem In _Figures
+                    If Figure.Visible Then Figure.DrawFigure(Me, g)
+                Next
+            End Using
+        Finally
+            _ZoomFaktor = SavedZoom
+            _PositionRectangle = SavedPosition
+        End Try
+        Return Result
+    End Function
+
 
     Public Function AddFigure(ByVal Figure As FigureItem) As FigureItem
         If _Figures Is Nothing Then _Figures = New List(Of FigureItem)
