@@ -28,7 +28,7 @@ Partial Public Class ViewPicture
         Save()
         ' The dialog stays alive for the whole export because its controls are read again for
         ' every region.
-        Using fSaveFormat As New dlgPictureSaveFormat(_Picture.HasIPTC, _Picture.HasExif(False), _Picture.HasXMP, False, True, Nothing, AppFunctions.ExifWriteSupport = AppFunctions.ExifCharSet.UTF8)
+        Using fSaveFormat As New dlgPictureSaveFormat(_Picture.HasIPTC, _Picture.HasExif(), _Picture.HasXMP, False, True, Nothing, AppFunctions.ExifWriteSupport = AppFunctions.ExifCharSet.UTF8)
             Select Case fSaveFormat.ShowDialog(Me)
                 Case Windows.Forms.DialogResult.OK
                     'Start read MWG Collection

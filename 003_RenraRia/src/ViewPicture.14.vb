@@ -89,7 +89,7 @@ Partial Class ViewPicture
         Dim dirr As Boolean
         Dim pic As New RenraRia.Picture.Picture(New RenraRia.Picture.Tiff(image, RenraRia.Picture.Tiff.Compression.UnCompressed, 97), RenraRia.Picture.Type.TIFF)
         pic.ExifImport(Me._Exif)
-        If pic.HasExif(False) Then
+        If pic.HasExif() Then
             With pic.ExifObject
                 If .ExifExists() Then
                     With .GetIFDByDef(IFDPos.ExifIFD)

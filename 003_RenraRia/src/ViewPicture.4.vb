@@ -63,7 +63,7 @@ Partial Public Class ViewPicture
             Dim w As Boolean
 
             If _SupportBitmapSource = False OrElse (h.PreferredImageSupport() And SupportedFeatures.BitmapSource) = 0 Then
-                _Value = h.Thumbnail(0)
+                _Value = h.Bitmap(0)
             End If
 
             w = _Picture.Is3D
@@ -425,7 +425,7 @@ Partial Public Class ViewPicture
                 Case Type.PCD
                     With CType(h.SourceClass, PCD)
                         Try
-                            ImageView.Image = _Picture.Thumbnail(6)
+                            ImageView.Image = _Picture.Bitmap(6)
                             tscImagePage.Control.SuspendLayout()
                             tscImagePage.Items.Clear()
                             If .Pages > 1 Then

@@ -300,7 +300,7 @@ Partial Public Class ViewPicture
                                             _Exif = Nothing
                                         End If
                                         Try
-                                            StartView(MyPicture.GetPicture(CUInt(imgvi.ImageNo)))
+                                            StartView(MyPicture.Bitmap(CUInt(imgvi.ImageNo)))
                                         Catch ex As Exception
                                             MessageBox.Message.Show(String.Concat(_Resources(14), Environment.NewLine, ex.Message))
                                             Return
@@ -317,7 +317,7 @@ Partial Public Class ViewPicture
                                     Try
                                         ' ImageNo was checked to be non-negative above, so CUInt
                                         ' cannot receive a negative value here.
-                                        StartView(_Picture.GetPicture(CUInt(imgvi.ImageNo)))
+                                        StartView(_Picture.Bitmap(CUInt(imgvi.ImageNo)))
                                     Catch ex As Exception
                                         MessageBox.Message.Show(String.Concat(_Resources(14), Environment.NewLine, ex.Message))
                                         Return
@@ -331,7 +331,7 @@ Partial Public Class ViewPicture
                                     ' not used.
                                     Try
                                         _Exif = MyPicture.ExifObject
-                                        StartView(MyPicture.GetPicture(0UI))
+                                        StartView(MyPicture.Bitmap(0UI))
                                     Catch exA As ThreadAbortException
                                         Exit Sub
                                     Catch ex As Exception

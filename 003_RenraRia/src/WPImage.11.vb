@@ -354,7 +354,7 @@ Partial Public Class WPImage
                 _IPTC = Nothing
                 _MetaDataRead = False
                 If _Picture IsNot Nothing Then
-                    _Bitmap = _Picture.GetBitmap(0UI)
+                    _Bitmap = _Picture.Bitmap(0UI)
                     _FileName = _Picture.FileName
                     Dim picDpi As DPI = _Picture.DPI
                     If picDpi IsNot Nothing Then

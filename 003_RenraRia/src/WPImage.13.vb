@@ -93,7 +93,7 @@ waitload:
             End If
 
             If _Bitmap Is Nothing AndAlso Not _Picture Is Nothing Then
-                _Bitmap = _Picture.bam(0)
+                _Bitmap = _Picture.Bitmap(0)
             End If
 
             If _CacheBitmap Is Nothing AndAlso Not _Bitmap Is Nothing Then

@@ -432,7 +432,7 @@ Partial Public Class dlgPictureSaveFormat
          chkJPEGMPOVGAThumbnail.Checked = False
          chkJPEGMPOFullHDThumb.Checked = True
       End If
-      If _Picture IsNot Nothing AndAlso _Picture.HasExif(False) Then
+      If _Picture IsNot Nothing AndAlso _Picture.HasExif() Then
          chkJPEGExif.Checked = True
          chkJPEGEXIFThumbnail.Checked = True
       Else
@@ -471,7 +471,7 @@ Partial Public Class dlgPictureSaveFormat
       If _Picture IsNot Nothing AndAlso
          (_Picture.ImageType = RenraRia.Picture.Type.PCD) Then
 
-         Dim bm As Bitmap = _Picture.bam(0)
+         Dim bm As Bitmap = _Picture.Bitmap(0)
 
          Select Case bm.PixelFormat
             Case Imaging.PixelFormat.Format32bppArgb,
@@ -495,7 +495,7 @@ Partial Public Class dlgPictureSaveFormat
 
       End If
 
-      If _Picture IsNot Nothing AndAlso _Picture.HasExif(False) Then
+      If _Picture IsNot Nothing AndAlso _Picture.HasExif() Then
          chkTIFFExif.Checked = True
          chkTIFFEXIFThumb.Checked = True
       Else

@@ -35,7 +35,7 @@ Partial Public Class dlgPictureSaveFormat
         End Select
 
         If _Picture IsNot Nothing AndAlso (_Picture.ImageType = RenraRia.Picture.Type.PNG OrElse _Picture.ImageType = RenraRia.Picture.Type.GIF OrElse _Picture.ImageType = RenraRia.Picture.Type.WebP OrElse _Picture.ImageType = RenraRia.Picture.Type.JPEGXR) Then
-            Dim bmp As System.Drawing.Bitmap = _Picture.GetBitmap(0)
+            Dim bmp As System.Drawing.Bitmap = _Picture.Bitmap(0)
             If bmp.PixelFormat = PixelFormat.Format32bppArgb OrElse bmp.PixelFormat = PixelFormat.Format32bppPArgb OrElse bmp.PixelFormat = PixelFormat.Format64bppArgb OrElse bmp.PixelFormat = PixelFormat.Format64bppPArgb Then
                 chkPNGTransparency.Enabled = True
                 chkPNGTransparency.Checked = True
@@ -60,7 +60,7 @@ Partial Public Class dlgPictureSaveFormat
             cmbPNGFormatIPTC.SelectedIndex = 0
         End If
 
-        If _Picture IsNot Nothing AndAlso _Picture.HasExif(False) Then
+        If _Picture IsNot Nothing AndAlso _Picture.HasExif() Then
             chkPNGExif.Checked = True
         Else
             chkPNGExif.Enabled = False
@@ -98,7 +98,7 @@ Partial Public Class dlgPictureSaveFormat
         labWebPQuality.Enabled = True
 
         If _Picture IsNot Nothing AndAlso (_Picture.ImageType = RenraRia.Picture.Type.PNG OrElse _Picture.ImageType = RenraRia.Picture.Type.GIF OrElse _Picture.ImageType = RenraRia.Picture.Type.WebP OrElse _Picture.ImageType = RenraRia.Picture.Type.JPEGXR) Then
-            Dim bmp As System.Drawing.Bitmap = _Picture.GetBitmap(0)
+            Dim bmp As System.Drawing.Bitmap = _Picture.Bitmap(0)
             If bmp.PixelFormat = PixelFormat.Format32bppArgb OrElse bmp.PixelFormat = PixelFormat.Format32bppPArgb OrElse bmp.PixelFormat = PixelFormat.Format64bppArgb OrElse bmp.PixelFormat = PixelFormat.Format64bppPArgb Then
                 chkWebPTransparency.Enabled = True
                 chkWebPTransparency.Checked = True
@@ -115,7 +115,7 @@ Partial Public Class dlgPictureSaveFormat
             chkWebPTransparency.Tag = False
         End If
 
-        If _Picture IsNot Nothing AndAlso _Picture.HasExif(False) Then
+        If _Picture IsNot Nothing AndAlso _Picture.HasExif() Then
             chkWebPExif.Checked = True
             chkWebPExifThumbnail.Checked = True
         Else
@@ -153,7 +153,7 @@ Partial Public Class dlgPictureSaveFormat
         cmbJXRCompression.SelectedIndex = 0
 
         If _Picture IsNot Nothing AndAlso (_Picture.ImageType = RenraRia.Picture.Type.PNG OrElse _Picture.ImageType = RenraRia.Picture.Type.GIF OrElse _Picture.ImageType = RenraRia.Picture.Type.WebP OrElse _Picture.ImageType = RenraRia.Picture.Type.JPEGXR) Then
-            Dim bmp As System.Drawing.Bitmap = _Picture.GetBitmap(0)
+            Dim bmp As System.Drawing.Bitmap = _Picture.Bitmap(0)
             If bmp.PixelFormat = PixelFormat.Format32bppArgb OrElse bmp.PixelFormat = PixelFormat.Format32bppPArgb OrElse bmp.PixelFormat = PixelFormat.Format64bppArgb OrElse bmp.PixelFormat = PixelFormat.Format64bppPArgb Then
                 chkJXRTransparency.Enabled = True
                 chkJXRTransparency.Checked = True
@@ -172,7 +172,7 @@ Partial Public Class dlgPictureSaveFormat
 
         chkJXRThumbnail.Checked = True
 
-        If _Picture IsNot Nothing AndAlso _Picture.HasExif(False) Then
+        If _Picture IsNot Nothing AndAlso _Picture.HasExif() Then
             chkJXRExif.Checked = True
         Else
             chkJXRExif.Enabled = False
@@ -203,7 +203,7 @@ Partial Public Class dlgPictureSaveFormat
         tabWebP.Enabled = False
 
         If _Picture IsNot Nothing AndAlso (_Picture.ImageType = RenraRia.Picture.Type.PNG OrElse _Picture.ImageType = RenraRia.Picture.Type.GIF OrElse _Picture.ImageType = RenraRia.Picture.Type.WebP OrElse _Picture.ImageType = RenraRia.Picture.Type.JPEGXR) Then
-            Dim bmp As System.Drawing.Bitmap = _Picture.GetBitmap(0)
+            Dim bmp As System.Drawing.Bitmap = _Picture.Bitmap(0)
             If bmp.PixelFormat = PixelFormat.Format32bppArgb OrElse bmp.PixelFormat = PixelFormat.Format32bppPArgb Then
                 chkPCXTransparency.Enabled = True
                 chkPCXTransparency.Checked = True
@@ -237,7 +237,7 @@ Partial Public Class dlgPictureSaveFormat
         tabWebP.Enabled = False
 
         If _Picture IsNot Nothing AndAlso (_Picture.ImageType = RenraRia.Picture.Type.PNG OrElse _Picture.ImageType = RenraRia.Picture.Type.GIF OrElse _Picture.ImageType = RenraRia.Picture.Type.WebP OrElse _Picture.ImageType = RenraRia.Picture.Type.JPEGXR OrElse _Picture.ImageType = RenraRia.Picture.Type.BMP) Then
-            Dim bmp As System.Drawing.Bitmap = _Picture.GetBitmap(0)
+            Dim bmp As System.Drawing.Bitmap = _Picture.Bitmap(0)
             If bmp.PixelFormat = PixelFormat.Format32bppArgb OrElse bmp.PixelFormat = PixelFormat.Format32bppPArgb Then
                 chkBMPTransparency.Enabled = True
                 chkBMPTransparency.Checked = True

@@ -21,7 +21,7 @@ Partial Public Class dlgPictureSaveFormat
             If pic.Is3D Then
                 pic.Get3DSingleImages(Master, Opacity)
             Else
-                Master = pic.PageAsBitmap(pic.PageMaxRes)
+                Master = pic.Bitmap(pic.PageMaxRes)
             End If
 
             pic.UseICCProfile = oldICCState
@@ -82,7 +82,7 @@ Partial Public Class dlgPictureSaveFormat
                 If pic.CanBitmapSource Then
                     Master = pic.BitmapSource(pic.PageMaxRes)
                 Else
-                    Dim oMaster As Drawing.Bitmap = pic.PageAsBitmap(pic.PageMaxRes)
+                    Dim oMaster As Drawing.Bitmap = pic.Bitmap(pic.PageMaxRes)
                     Master = UsableMaster(oMaster)
                     oMaster.Dispose()
                 End If

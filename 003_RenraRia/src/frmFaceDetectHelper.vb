@@ -59,7 +59,7 @@ Public Class frmFaceDetectHelper
 
         _Picture = New RenraRia.Picture.Picture(PictureInfo.FileInfo, False, False)
         If _Picture.ImageType > RenraRia.Picture.Type.Unknown Then
-            MainImage.Image = _Picture.GetBitmap(0)
+            MainImage.Image = _Picture.Bitmap(0)
             _FaceDetect = New RenraRia.Picture.FaceDetection.FaceDetection(TryCast(MainImage.Image, Bitmap))
             _FaceDetect.Calc()
             _FaceDetect.ScanFullImage()

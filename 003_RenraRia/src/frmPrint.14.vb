@@ -331,7 +331,7 @@ Partial Public Class frmPrint
         Public Sub New(document As PrintDocument, picture As Picture)
             _Picture = picture
             Dim state As UInteger = 0
-            _Bitmap = picture.bam(state)
+            _Bitmap = picture.Bitmap(state)
             _Document = document
             Dim resolution As DPI = picture.DPI
             Select Case resolution?.Unit

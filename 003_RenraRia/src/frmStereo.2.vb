@@ -279,7 +279,7 @@ Partial Public Class frmStereo
         Else
 
             btnSideBySide.Enabled = True
-            imgLeft.Image = _LeftImage.Thumb
+            imgLeft.Image = _LeftImage.Thumbnail()
             numLeftAngle.Value = 0
             numRightAngle.Value = CDec(2.2)
             numDistance.Value = CDec(0.075)
@@ -299,7 +299,7 @@ Partial Public Class frmStereo
 
                 If Files.Length > 1 Then
                     _RightImage = New RenraRia.Picture.Picture(Files(1), False, False)
-                    imgRight.Image = _RightImage.Thumb
+                    imgRight.Image = _RightImage.Thumbnail()
                     _RightImageNr = -1
                 End If
             End If

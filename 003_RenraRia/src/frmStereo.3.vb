@@ -395,7 +395,7 @@ Partial Public Class frmStereo
 
         Else
 
-            imgLeft.Image = lefImage.bam(0)
+            imgLeft.Image = lefImage.Bitmap(0)
             _LeftImageNr = -1
 
         End If
@@ -472,7 +472,7 @@ Partial Public Class frmStereo
 
         Else
 
-            imgRight.Image = nrImage.bam(0)
+            imgRight.Image = nrImage.Bitmap(0)
             _RightImageNr = -1
 
         End If

@@ -184,10 +184,10 @@ Partial Public Class frmStereo
                                         End If
                                         Dim pic As RenraRia.Picture.Picture = RenraRia.Picture.Picture.Create3DPicture(imgLeft.Image, imgRight.Image, RenraRia.Picture.Type.JPS, System.Convert.ToInt32(Me.numQuality.Value), Nothing, Nothing, Nothing, viewType, System.Convert.ToInt32(Me.numSeparation.Value))
 
-                                        If (_LeftImage.HasExif(False)) Then
+                                        If (_LeftImage.HasExif()) Then
                                             Dim thumbnail As Binary = pic.ExifObject.Page(1).ThumbNail
                                             pic.ExifImport(_LeftImage.ExifObject)
-                                            If (pic.HasExif(False)) Then
+                                            If (pic.HasExif()) Then
                                                 Dim exifData As Tiff = pic.ExifObject
                                                 If (exifData.Pages = 1) Then
                                                     exifData.Page(0).PageAdd("")
