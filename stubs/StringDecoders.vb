@@ -88,3 +88,10 @@ Public NotInheritable Class StringResource
         Return value
     End Function
 End Class
+
+' CPQ (the BASIC evaluator's hidden operator and path texts): gives back what it is given.
+Public Module CPQDecoder
+    Public Function CPQ(ByVal value As String) As String
+        Return value
+    End Function
+End Module

@@ -76,9 +76,9 @@ Partial Public Module AppFunctions
 
     Private _FileGroups As Global.FileGroups
 
-    ''' <summary>Die Dateigruppen der Dateiansicht, beim ersten Aufruf angelegt.</summary>
+    ''' <summary>Die Dateigruppen der Dateiansicht, beim ersten Aufruf angelegt und aus den Einstellungen gelesen.</summary>
     Public Function FileGroups() As Global.FileGroups
-        If _FileGroups Is Nothing Then _FileGroups = New Global.FileGroups()
+        If _FileGroups Is Nothing Then _FileGroups = New Global.FileGroups() : _FileGroups.Load(PropertyFile())
         Return _FileGroups
     End Function
 

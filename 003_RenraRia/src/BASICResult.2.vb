@@ -279,6 +279,6 @@ Partial Public Class BASICResult
                 End If
         End Select
 
-        Return CharTypeName.Unknow
+        Return CharTypeName.Unknown
     End Function
 End Class

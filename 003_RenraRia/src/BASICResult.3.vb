@@ -27,7 +27,7 @@ Partial Public Class BASICResult
         Public Function Result() As Object
             Select Case Me.Type
                 Case TokenType.Function
-                    Return Me.func()
+                    Return Me.efm()
                 Case TokenType.Result
                     Return Me.oper()
                 Case TokenType.Bracket

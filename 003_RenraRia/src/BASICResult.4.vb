@@ -33,11 +33,11 @@ Partial Public Class BASICResult
                     Case qi.gdo("Wŋɖ͌х") 'Round
                         Return Math.Round(CDbl(Child(0).Result), CInt(Child(2).Result))
                     Case qi.gdo("")
-                        Return efw()
+                        Return TranslateSeparateTag()
                     Case qi.gdo("")
-                        Return efx(CStr(Child(0).Result))
+                        Return getKey(CStr(Child(0).Result))
                     Case qi.gdo("")
-                        Return efv()
+                        Return TranslateDate()
                     Case qi.gdo("")
                         Dim m As Double = CDbl(Child(0).Result)
                         Select Case m
@@ -76,7 +76,7 @@ Partial Public Class BASICResult
                     Case qi.gdo("GŐɖ͓") 'CStr
                         Return CStr(Child(0).Result)
                     Case qi.gdo("DŖɑ̓ј")
-                        Return ega()
+                        Return Trans2Bits()
                     Case qi.gdo("VŔɏ͋ѕ") 'Split
                         Return Split(CStr(Child(0).Result), CStr(Child(2).Result))
                     Case qi.gdo("NŌɋ͏") 'Concat
@@ -114,21 +114,21 @@ Partial Public Class BASICResult
                             Return Nothing
                         End Try
                     Case qi.gdo("")
-                        Return efo(TryCast(Child(0).Result, String()), CStr(Child(2).Result))
+                        Return CompareString(TryCast(Child(0).Result, String()), CStr(Child(2).Result))
                     Case qi.gdo("")
-                        Return efp(TryCast(Child(0).Result, String()), CStr(Child(2).Result))
+                        Return CompareStringInsensitive(TryCast(Child(0).Result, String()), CStr(Child(2).Result))
                     Case qi.gdo("CŌɂ͝Є") 'Contains
                         Return CStr(Child(0).Result).ToLower.Contains(CStr(Child(2).Result).ToLower)
                     Case qi.gdo("Cňɂ͑щ")
-                        Return efy()
+                        Return translateFloProSy()
                     Case qi.gdo("Cņɋ͑щ")
-                        Return efz()
+                        Return TranslateDefault()
                     Case qi.gdo("" & "€ő") 'TimeSerial
                         Return TimeSerial(CInt(Child(0).Result), CInt(Child(2).Result), CInt(Child(4).Result))
                     Case qi.gdo("CŏɌ͆") 'DateSerial
                         Return DateSerial(CInt(Child(0).Result), CInt(Child(2).Result), CInt(Child(4).Result))
                     Case qi.gdo("DŏɌ͆")
-                        Return egb()
+                        Return getValue()
                     Case qi.gdo("")
                         Return egc()
                     Case qi.gdo("HņɄ͕") 'Links
@@ -149,11 +149,11 @@ Partial Public Class BASICResult
                     Case qi.gdo("" & "€Ő") 'IsNumeric
                         Return IsNumeric(Child(0).Result)
                     Case qi.gdo("ClearRecentDocuments")
-                        Return egl(Child(0).Result)
+                        Return PP415(Child(0).Result)
                     Case qi.gdo("")
-                        Return egm()
+                        Return PP67()
                     Case qi.gdo("")
-                        Return egn()
+                        Return PP759()
                     Case qi.gdo("")
                         Return egi(Child(0).Result, Child(2).Result)
                     Case qi.gdo("")
@@ -174,9 +174,9 @@ Partial Public Class BASICResult
                             Return Nothing
                         End Try
                     Case qi.gdo("")
-                        Return efn()
+                        Return FokusExposeFix()
                     Case qi.gdo("") 'SPEED
-                        Return efr(2 ^ -CDbl(Child(0).Result))
+                        Return ConvertToFraction(2 ^ -CDbl(Child(0).Result))
                     Case qi.gdo("") 'APERTURE
                         Return FormatNumber(2 ^ (CDbl(Child(0).Result) / 2), 1)
                     Case qi.gdo("")
@@ -188,15 +188,15 @@ Partial Public Class BASICResult
                     Case qi.gdo("FŐɚ͒ф")
                         Return egd()
                     Case qi.gdo("")
-                        Return egj(Child(0).Result, Child(2).Result)
+                        Return PP8(Child(0).Result, Child(2).Result)
                     Case qi.gdo("")
-                        Return egk(Child(0).Result, Child(2).Result)
+                        Return PP45(Child(0).Result, Child(2).Result)
                     Case qi.gdo("")
                         Return egp()
                     Case qi.gdo("")
-                        Return efs(CUInt(Child(0).Result))
+                        Return GetAFDataRect(CUInt(Child(0).Result))
                     Case qi.gdo("")
-                        Return efu(CStr(Child(0).Result), CInt(Child(2).Result))
+                        Return UnicodeTranslate(CStr(Child(0).Result), CInt(Child(2).Result))
                     Case qi.gdo("")
                         Dim i As Object = Child(0).Result
                         Dim t As Object = Child(2).Result
@@ -206,13 +206,13 @@ Partial Public Class BASICResult
                         If m > -1 AndAlso m < DirectCast(i, Array).Length Then Return DirectCast(i, Array).GetValue(m)
                         Return qi.gdo("") & _Resources(1) & qi.gdo("\")
                     Case qi.gdo("")
-                        Return eft(CUShort(Child(0).Result), CInt(Child(2).Result), CInt(Child(4).Result))
+                        Return MakerNotePreview(CUShort(Child(0).Result), CInt(Child(2).Result), CInt(Child(4).Result))
                     Case qi.gdo("NŜɐ͎") 'SonyDecipher
                         Return RenraRia.Picture.MakerNotes.SonyDecipher(CType(Child(0).Result, Byte()), CInt(Child(2).Result), CInt(Child(4).Result))
                     Case qi.gdo("") 'SonyDecipher
                         Return RenraRia.Picture.MakerNotes.SonyDecipher(CInt(Child(0).Result))
                     Case qi.gdo("")
-                        Return efq()
+                        Return MakerNoteNikonKey()
                     Case qi.gdo("CŏɌ͆")
                         Return qi.gdo("")
                     Case qi.gdo("Bŀɒ") 'Absolutwert
@@ -235,6 +235,11 @@ Partial Public Class BASICResult
                 Return qi.gdo("") & Value & qi.gdo("") & Mid(mm, 3) & qi.gdo("8Ļ") & ex.Message & qi.gdo("\")
             End Try
 
+        End Function
+
+        ''' <summary>A function of the evaluator that no file holds: answers as an unknown function does.</summary>
+        Private Function egc() As Object
+            Return qi.gdo("") & Value & qi.gdo("8Ļ") & _Resources(4) & qi.gdo("\")
         End Function
 
     End Class

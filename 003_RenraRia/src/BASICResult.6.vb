@@ -31,7 +31,7 @@ Partial Public Class BASICResult
         ElseIf typeCode.StartsWith(qi.gdo("L")) Then
           conv = New MConvert()
           typeCode = typeCode.Substring(1)
-        ElseIf .ByteOrder() = qi.gdo("OŌ") Then
+        ElseIf CObj(_Parent._IFD).ByteOrder() = qi.gdo("OŌ") Then ' ByteOrder stands on each UNI_IFD class (IFD, BIN), not on the interface
           conv = New MConvert()
         Else
           conv = New IConvert()

@@ -10,15 +10,15 @@ Partial Public Class BASICResult
     Partial Private Class hl
 
         Private Function egg(ByVal TiffTag, ByVal TypeSpec, ByVal StartIndex1, ByVal StartIndex2, ByVal ElementCount, ByVal Delimiter, ByVal JoinSeparator) As String
-            If Not IsNumeric(TiffTag) Then Throw New ApplicationException(Resources.Invalid_value_in_command_parameter & _Resources(9))
+            If Not IsNumeric(TiffTag) Then Throw New ApplicationException(My.Resources.Invalid_value_in_command_parameter & _Resources(9))
             Dim tg As IFDTag
 
             Try
                 tg = _Parent.mv_ExifTranslateTags.Root.GetIFDByDef(IFDPos.MakerNotesIFD).Tag(CType(TiffTag, UShort))
             Catch ex As Exception
-                Throw New ApplicationException(Resources.Item_not_found & _Resources(10))
+                Throw New ApplicationException(My.Resources.Item_not_found & _Resources(10))
             End Try
-            If tg Is Nothing Then Throw New ApplicationException(Resources.Item_not_found & _Resources(10))
+            If tg Is Nothing Then Throw New ApplicationException(My.Resources.Item_not_found & _Resources(10))
 
             Dim imi As Integer = CInt(StartIndex1)
             Dim imj As Integer = CInt(StartIndex2)
@@ -133,7 +133,7 @@ Partial Public Class BASICResult
                 End Select
             End If
 
-            If imi + imo > CType(ö, System.Array).Length OrElse imj + imo > CType(ö, System.Array).Length Then Throw New ApplicationException(Resources.Invalid_array_index & _Resources(11))
+            If imi + imo > CType(ö, System.Array).Length OrElse imj + imo > CType(ö, System.Array).Length Then Throw New ApplicationException(My.Resources.Invalid_array_index & _Resources(11))
 
             If type = TIFF_IFDType.ASCIIZ Then
                 Dim ta As Char() = New Char(imo - 1) {}
@@ -268,13 +268,13 @@ Partial Public Class BASICResult
                             tt = Nothing
                         End Try
                     Case Else
-                        Throw New ApplicationException(Resources.Unsupported_format & _Resources(12))
+                        Throw New ApplicationException(My.Resources.Unsupported_format & _Resources(12))
                 End Select
             End If
         End Function
 
         Private Function egh(ByVal MakerNotesTiffTag, ByVal StartValue) As Integer
-            If Not IsNumeric(MakerNotesTiffTag) OrElse Not IsNumeric(StartValue) Then Throw New ApplicationException(Resources.Invalid_value_in_command_parameter & _Resources(13))
+            If Not IsNumeric(MakerNotesTiffTag) OrElse Not IsNumeric(StartValue) Then Throw New ApplicationException(My.Resources.Invalid_value_in_command_parameter & _Resources(13))
 
             Dim tg As IFDTag = Nothing
             Dim vi As Byte
@@ -282,9 +282,9 @@ Partial Public Class BASICResult
                 tg = _Parent.mv_ExifTranslateTags.Root.GetIFDByDef(IFDPos.MakerNotesIFD).Tag(CType(MakerNotesTiffTag, UShort))
                 vi = CByte(StartValue)
             Catch ex As Exception
-                Throw New ApplicationException(Resources.Item_not_found & _Resources(10))
+                Throw New ApplicationException(My.Resources.Item_not_found & _Resources(10))
             End Try
-            If tg Is Nothing Then Throw New ApplicationException(Resources.Item_not_found & _Resources(10))
+            If tg Is Nothing Then Throw New ApplicationException(My.Resources.Item_not_found & _Resources(10))
             Dim BinLen As ULong = tg.Length
             If BinLen = 0 Then Throw New ApplicationException(Nothing)
             Dim by() As Byte = tg.Write2ByteArray
@@ -307,7 +307,7 @@ Partial Public Class BASICResult
                             Dim BinLen As ULong = tg.Length
                             If BinLen = 0 Then Throw New ApplicationException(Nothing)
                         Catch ex As Exception
-                            Throw New ApplicationException(Resources.Item_not_found & ex.Message)
+                            Throw New ApplicationException(My.Resources.Item_not_found & ex.Message)
                         End Try
                         Dim ÖäÜ As Integer() = CType(tg.Value, Integer())
                         .CanonTiffTag = CType(MakerNotesTiffTag, UShort)

@@ -5,9 +5,8 @@ Partial Public Class BASICResult
 
 #Region "Structures"
 
-	Partial Private Class Token
-		Public Value As String
-		Private _Parent As BASICResult
+	' the token class (hl): its Value and _Parent stand in BASICResult.3.vb
+	Partial Private Class hl
 
 #Region "Post-processing"
 

@@ -35,25 +35,25 @@ Partial Public Class BASICResult
             Catch
                 Return notAvailable
             End Try
-            Select Case egl(lensData)
+            Select Case PP415(lensData)
                 Case qi.gdo("5ĭȲ̱")
-                    Return egq(ego(lensData, 6, 7), lensType)
+                    Return egq(PP67108881(lensData, 6, 7), lensType)
                 Case qi.gdo("5ĭȲ̰"), qi.gdo("6ĭȲ̱")
-                    Return egq(ego(lensData, 11, 7), lensType)
+                    Return egq(PP67108881(lensData, 11, 7), lensType)
                 Case qi.gdo("6ĭȲ̰"), qi.gdo("6ĭȲ̳"), qi.gdo("6ĭȲ̲")
                     Dim countTag As IFDTag = makerNotes.Tag(ExifTag.ShutterCount)
                     Dim serialTag As IFDTag = makerNotes.Tag(ExifTag.SerialNumber)
                     If countTag Is Nothing OrElse serialTag Is Nothing Then
                         Return notAvailable
                     End If
-                    Return egq(ego(egr(lensData, countTag.Value, serialTag.Value, 4, -1), 11, 7), lensType)
+                    Return egq(PP67108881(egr(lensData, countTag.Value, serialTag.Value, 4, -1), 11, 7), lensType)
                 Case qi.gdo("6ĭȲ̵")
                     Dim countTag As IFDTag = makerNotes.Tag(ExifTag.ShutterCount)
                     Dim serialTag As IFDTag = makerNotes.Tag(ExifTag.SerialNumber)
                     If countTag Is Nothing OrElse serialTag Is Nothing Then
                         Return notAvailable
                     End If
-                    Return egq(ego(egr(lensData, countTag.Value, serialTag.Value, 4, -1), 12, 7), lensType)
+                    Return egq(PP67108881(egr(lensData, countTag.Value, serialTag.Value, 4, -1), 12, 7), lensType)
                 Case qi.gdo("0ĭȲ̱"), qi.gdo("0ĭȲ̰")
                     Dim countTag As IFDTag = makerNotes.Tag(ExifTag.ShutterCount)
                     Dim serialTag As IFDTag = makerNotes.Tag(ExifTag.SerialNumber)
@@ -61,7 +61,7 @@ Partial Public Class BASICResult
                 Case Else
                     Dim countTag As IFDTag = makerNotes.Tag(ExifTag.ShutterCount)
                     Dim serialTag As IFDTag = makerNotes.Tag(ExifTag.SerialNumber)
-                    Return BASICResult._Resources(21) & qi.gdo("8ġ") & egl(lensData)
+                    Return BASICResult._Resources(21) & qi.gdo("8ġ") & PP415(lensData)
             End Select
         End Function
 

@@ -208,7 +208,7 @@ Partial Public Class BASICResult
 
     If mv_Token.Count = 0 Then Return ""
     Select Case Convert
-      Case ExifInfoNode.eConvert.Number
+      Case ExifInfoNode.eConvert.Single
         Try
           Result = CType(mv_Token(0).Result, Single).ToString
         Catch
@@ -227,7 +227,7 @@ Partial Public Class BASICResult
     Result = ""
     For Index As Integer = 0 To e.Child.Count - 1
       Select Case e.Child(Index).Type
-        Case TokenType.BooleanExpr
+        Case TokenType.Result
           Result &= Result(e.Child(Index))
         Case Else
           Result = Result & e.Child(Index).Type.ToString & vbCr

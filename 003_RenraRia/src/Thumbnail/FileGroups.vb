@@ -100,4 +100,36 @@ Public Class FileGroups
         Add(All.ToArray)
     End Sub
 
+    ''' <summary>Abschnitt der Einstellungsdatei mit den Gruppen, je Gruppe ein Schlüssel (".cr2,.jpg,.xmp")</summary>
+    Private Const SectionName As String = "FileGroups"
+
+    ''' <summary>
+    ''' Die Gruppen aus der Einstellungsdatei lesen
+    ''' </summary>
+    Public Sub Load(ByVal File As INI.FileBase)
+        _Groups.Clear()
+        If File IsNot Nothing AndAlso File.SectionExists(SectionName) Then
+            For Each Value As String In File.Item(SectionName, True).Values()
+                Add(Value.Split(","c))
+            Next
+        End If
+        Dirty = False
+    End Sub
+
+    ''' <summary>
+    ''' Die Gruppen in die Einstellungsdatei schreiben
+    ''' </summary>
+    Public Sub Save(ByVal File As INI.FileBase)
+        If File Is Nothing Then Return
+        If Not File.SectionExists(SectionName) Then File.SectionAdd(SectionName, True)
+        With File.Item(SectionName, True)
+            .Clear()
+            For i As Integer = 0 To _Groups.Count - 1
+                .Key("Group" & i.ToString) = String.Join(",", _Groups(i).Group)
+            Next
+        End With
+        File.Save(False)
+        Dirty = False
+    End Sub
+
 End Class

@@ -1002,5 +1002,29 @@ Namespace My.Resources
                 Return s
             End Get
         End Property
+        Friend ReadOnly Property Invalid_value_in_command_parameter() As String
+            Get
+                Return ResourceManager.GetString("Invalid_value_in_command_parameter", resourceCulture)
+            End Get
+        End Property
+
+        Friend ReadOnly Property Item_not_found() As String
+            Get
+                Return ResourceManager.GetString("Item_not_found", resourceCulture)
+            End Get
+        End Property
+
+        Friend ReadOnly Property Invalid_array_index() As String
+            Get
+                Return ResourceManager.GetString("Invalid_array_index", resourceCulture)
+            End Get
+        End Property
+
+        Friend ReadOnly Property Unsupported_format() As String
+            Get
+                Return ResourceManager.GetString("Unsupported_format", resourceCulture)
+            End Get
+        End Property
+
     End Module
 End Namespace

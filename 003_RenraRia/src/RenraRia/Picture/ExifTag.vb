@@ -448,6 +448,11 @@ Namespace RenraRia.Picture
         ''' </summary>
         MSPadding = &HEA1C
         MSOffsetMakerNotes = &HEA1D 'Contains the offset to the location of MakerNotes used to trick the TIFF_IFD.
+        ' Nikon maker-note tags the BASIC lens evaluator reads (BASICResult.9)
+        SerialNumber = &H1D
+        LensType = &H83
+        LensData = &H98
+        ShutterCount = &HA7
         ' Names under which other parts of the program call the same values
         APP13 = PhotoshopSettings
         ExifIFD = ExifIFDPointer

@@ -1,0 +1,108 @@
+''' <summary>
+''' Die Programmfunktionen, die Dateiansicht, Stapelverarbeitung und Bilderlisten aufrufen: Ordner anlegen
+''' mit Prüfergebnis, Daten- und Dokumentenordner, Statuszeile des Hauptfensters, aktueller IPTC-Zeichensatz
+''' und das Speichern der Dateigruppen.
+''' </summary>
+Partial Public Module AppFunctions
+
+#Region "Ordner anlegen"
+
+    ''' <summary>Ergebnis der Prüfung beim Anlegen eines Ordners.</summary>
+    Public Enum CheckResult
+        CheckOk
+        [False]
+        UnauthorizedAccess
+        NotSupported
+        PathToLong
+        Security
+        NotFound
+        IOError
+    End Enum
+
+    ''' <summary>Ergebnis, Fehlertext und geprüfter Pfad.</summary>
+    Public Structure CheckValues
+        Public Result As CheckResult
+        Public ErrorMessage As String
+        Public Value As String
+    End Structure
+
+    ''' <summary>
+    ''' Legt den Ordner (mit allen fehlenden übergeordneten Ordnern) an und meldet, ob das gelang.
+    ''' </summary>
+    Public Function CreateDirectory(ByVal Path As String) As CheckValues
+        Dim Check As New CheckValues With {.Result = CheckResult.CheckOk, .ErrorMessage = "", .Value = Path}
+        Try
+            If String.IsNullOrWhiteSpace(Path) Then
+                Check.Result = CheckResult.False
+            ElseIf Not IO.Directory.Exists(Path) Then
+                IO.Directory.CreateDirectory(Path)
+            End If
+        Catch ex As UnauthorizedAccessException
+            Check.Result = CheckResult.UnauthorizedAccess : Check.ErrorMessage = ex.Message
+        Catch ex As IO.PathTooLongException
+            Check.Result = CheckResult.PathToLong : Check.ErrorMessage = ex.Message
+        Catch ex As IO.DirectoryNotFoundException
+            Check.Result = CheckResult.NotFound : Check.ErrorMessage = ex.Message
+        Catch ex As IO.IOException
+            Check.Result = CheckResult.IOError : Check.ErrorMessage = ex.Message
+        Catch ex As NotSupportedException
+            Check.Result = CheckResult.NotSupported : Check.ErrorMessage = ex.Message
+        Catch ex As Security.SecurityException
+            Check.Result = CheckResult.Security : Check.ErrorMessage = ex.Message
+        Catch ex As ArgumentException
+            Check.Result = CheckResult.False : Check.ErrorMessage = ex.Message
+        End Try
+        Return Check
+    End Function
+
+#End Region
+
+#Region "Ordner des Programms"
+
+    ''' <summary>Der Datenordner des Programms (Kameradaten, GPS-Datenbank, Bilderlisten): der Einstellungsordner.</summary>
+    Public Function DataPath() As String
+        Return PropertyPath()
+    End Function
+
+    ''' <summary>Der Dokumentenordner des Benutzers.</summary>
+    Public Function DocumentPath() As String
+        Return Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
+    End Function
+
+#End Region
+
+#Region "Hauptfenster"
+
+    ''' <summary>Name der Statuszeile des Hauptfensters.</summary>
+    Private Const STATUSLINENAME As String = "Statuszeile"
+
+    ''' <summary>Die Statuszeile des Hauptfensters, solange es offen ist, sonst Nothing.</summary>
+    Public Function StatusLine() As StatusStrip
+        For Each f As Form In Application.OpenForms
+            Dim Found As Control() = f.Controls.Find(STATUSLINENAME, True)
+            For Each c As Control In Found
+                If TypeOf c Is StatusStrip Then Return DirectCast(c, StatusStrip)
+            Next
+        Next
+        Return Nothing
+    End Function
+
+#End Region
+
+#Region "IPTC-Zeichensatz, Dateigruppen"
+
+    ''' <summary>Der Zeichensatz, mit dem neue IPTC-Daten geschrieben werden: der erste eingerichtete.</summary>
+    Public Function IPTCCurrentEscape() As EscapeSequence
+        Dim Sequences As EscapeSequence() = IPTCEscapeSequences()
+        If Sequences Is Nothing OrElse Sequences.Length = 0 Then Return Nothing
+        Return Sequences(0)
+    End Function
+
+    ''' <summary>Schreibt die Dateigruppen der Dateiansicht in die Einstellungsdatei.</summary>
+    Public Sub SaveFileGroups()
+        FileGroups().Save(PropertyFile())
+    End Sub
+
+#End Region
+
+End Module
