@@ -42,6 +42,9 @@ Namespace Microsoft.WindowsAPICodePack.Taskbar
 
         Public Sub SetOverlayIcon(ByVal windowHandle As IntPtr, ByVal icon As System.Drawing.Icon, ByVal accessibilityText As String)
         End Sub
+
+        Public Sub SetApplicationIdForSpecificWindow(ByVal windowHandle As IntPtr, ByVal appId As String)
+        End Sub
     End Class
 
 End Namespace

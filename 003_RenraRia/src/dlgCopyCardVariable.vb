@@ -51,7 +51,7 @@ Partial Public Class dlgCopyCardVariable
 
                 Return {
                 String.Format("Favorite '{0}' cannot be used!", vbNullChar), ' FavoriteNotAllowed
-                String.Format("{0} Contains one of the following characters:{1}{2}", vbCrLf, vbCrLf, Section.KeyInvalidLiterals), ' CharsNotAllowed
+                String.Format("{0} Contains one of the following characters:{1}{2}", vbCrLf, vbCrLf, FileBase.SectionNameInvalidLiterals), ' CharsNotAllowed
                 String.Format("Section '{0}' exists already!", vbNullChar), ' FavoriteExists
                 String.Format("{0}Overwrite existing Favorite '{1}' with the new one '{2}'{0}.", vbCrLf, vbNullChar, vbNullChar), ' Overwrite
                 "Delete selected Favorites from the list?", ' FavoriteAskToDelete
@@ -783,7 +783,7 @@ Partial Public Class dlgCopyCardVariable
                             _Picture = New Picture(txtExample.Text, False, False)
 
                             Select Case _Picture.ImageType
-                                Case Is <= RenraRia.Picture.Type.None
+                                Case Is <= RenraRia.Picture.Type.Nothing
                                     _Picture = Nothing
                             End Select
 

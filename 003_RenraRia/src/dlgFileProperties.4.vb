@@ -61,13 +61,13 @@ Partial Public Class dlgFileProperties
                     Dim img As Picture = New Picture(CType(_Items(0).Info, FileInfo), True)
                     Do
                         Dim bm As Bitmap = Nothing
-                        If img IsNot Nothing AndAlso img.ImageType >= RenraRia.Picture.Type.ico_16x16x32_BPP Then
+                        If img IsNot Nothing AndAlso img.ImageType >= RenraRia.Picture.Type.JPEG Then
                             Try
                                 bm = img.Thumbnail
                                 If bm Is Nothing Then
                                     bm = img.GetThumbnail(New Size(64, 64))
                                 End If
-                                If bm Is Nothing AndAlso img.ImageType > RenraRia.Picture.Type.Vector Then
+                                If bm Is Nothing AndAlso img.ImageType > RenraRia.Picture.Type.RAW Then
                                     img.Dispose()
                                     img = New Picture(CType(_Items(0).Info, FileInfo), False)
                                     Continue Do
@@ -298,9 +298,9 @@ Partial Public Class dlgFileProperties
                 If LoadingGrid = True Then Exit Sub
                 LoadingGrid = True
                 Me.UseWaitCursor = True
-                Dim o As New Loadit(Me, grdDetails, _Items)
+                Dim o As New em(Me, grdDetails, _Items)
                 Dim thrd As New System.Threading.Thread(AddressOf o.Start)
-                thrd.CurrentCulture = Currency.Application.Culture
+                thrd.CurrentCulture = My.Application.Culture
                 thrd.Priority = System.Threading.ThreadPriority.AboveNormal
                 thrd.Start()
         End Select

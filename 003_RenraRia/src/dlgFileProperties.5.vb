@@ -54,12 +54,12 @@ Partial Public Class dlgFileProperties
                                 ' Titel, Thema, Bewertung, Zusammenfassung
                                 _DetailProperties.Title.Add(brr(Exif_Page_0.TagValue(ExifTag.ImageDescription)))
                                 _DetailProperties.Theme.Add(brr(Exif_Page_0.TagValue(ExifTag.ImageDescription)))
-                                _DetailProperties.Rating.Add(brs(Exif_Page_0.TagValue(ExifTag.WindowsRating)))
+                                _DetailProperties.Rating.Add(brs(Exif_Page_0.TagValue(ExifTag.Rating)))
                             End If
 
                             If I_P = True Then
                                 ' IPTCObjekt vorhanden, Abrufen der Stichworte
-                                Dim Keywords = IPTCObject.Tag(IPTCRecord.ApplicationRecord, 25)
+                                Dim Keywords = IPTCObject.Tag(IPTCRecord.Application, 25)
                                 If Keywords.Length > 0 Then
                                     For b As Integer = 0 To Keywords.GetUpperBound(0)
                                         _DetailProperties.KeyWords.Add(DirectCast(Keywords(b).Value, Binary).getASCIIZ(0, 0))
@@ -126,7 +126,7 @@ Partial Public Class dlgFileProperties
                                     End Try
 
                                     If val Is Nothing Then
-                                        If Exif_Page_0.TagExists(ExifTag.SubIFDOffset) = True Then
+                                        If Exif_Page_0.TagExists(ExifTag.SubIFDS) = True Then
                                             Dim flag As Boolean = True
                                             If flag = TypeOf Exif_Page_0 Is FastIFD Then
                                                 Dim di = DirectCast(Exif_Page_0, FastIFD)
@@ -134,7 +134,7 @@ Partial Public Class dlgFileProperties
                                                 Dim do_ As FastIFD = Nothing
                                                 ' Unterverzeichnis absuchen.
                                                 If st.Length > 0 Then
-                                                    do_ = di.Value(ExifTag.SubIFDOffset, True, -1)(0)
+                                                    do_ = di.Value(ExifTag.SubIFDS, True, -1)(0)
                                                     Try
                                                         val = DirectCast(do_.Value(ExifTag.BitsPerSample), Array)
                                                     Catch
@@ -155,7 +155,7 @@ Partial Public Class dlgFileProperties
                                                 di = Nothing
                                             ElseIf flag = TypeOf Exif_Page_0 Is IFD Then
                                                 Dim di = DirectCast(Exif_Page_0, IFD)
-                                                Dim ifdt = di.Tag(ExifTag.SubIFDOffset)
+                                                Dim ifdt = di.Tag(ExifTag.SubIFDS)
                                                 Dim do_ As IFD = Nothing
                                                 ' Unterverzeichnis absuchen.
                                                 If ifdt IsNot Nothing Then
@@ -428,7 +428,7 @@ Partial Public Class dlgFileProperties
             Next
 
             ' Aufruf der Funktion, welches die Werte in die Liste eintragen wird
-            _Form.Invoke(New en(AddressOf brq))
+            _Form.Invoke(New MethodInvoker(AddressOf brq))
         End Sub
     End Class
 End Class

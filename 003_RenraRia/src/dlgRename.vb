@@ -507,7 +507,7 @@ GetTargetFromINI: LinkFileName = ""
 
             'Die Bildinformation wird unabhängig von der Zentralablage bereitgestellt
             Dim Pic As New RenraRia.Picture.Picture(dr.Cells(0).Value.ToString, True, False)
-            If Pic.Error.Count = 0 AndAlso Not Pic.ImageType = RenraRia.Picture.Type.NONE Then
+            If Pic.Error.Count = 0 AndAlso Not Pic.ImageType = RenraRia.Picture.Type.Nothing Then
                 If Pic.HasExif(False) = True Then staExif.BackgroundImage = _ExifImage
                 If Pic.HasIPTC = True Then staIPTC.BackgroundImage = _IPTCImage
 

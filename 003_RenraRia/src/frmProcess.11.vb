@@ -205,7 +205,7 @@ Partial Public Class frmProcess
                 'GetLensData - Get Lens Correction Data
                 Case VariableNames.exifLensData
                     If x AndAlso Not exifsubTiff Is Nothing Then
-                        y1 = exifsubTiff.Tag(ExifTag.FocalLengthIn35mmFormat)
+                        y1 = exifsubTiff.Tag(ExifTag.FocalLengthIn35mmFilm)
                         If y1 Is Nothing Then
                             y1 = exifsubTiff.Tag(ExifTag.FocalLength)
                             If y1 Is Nothing Then

@@ -991,12 +991,12 @@ DeleteTag:
 				Catch
 					Return False
 				End Try
-			Case Picture.GPSTag.GPSAltitude
+			Case Picture.GPSTag.Altitude
 				Dim GPSIFD As Picture.IFD = h.GetIFDByDef(Picture.IFDPos.GPSIFD)
 				If RemoveTag AndAlso GPSIFD Is Nothing Then Return True
 				If RemoveTag Then
-					If GPSIFD.TagExists(Picture.GPSTag.GPSAltitude) Then GPSIFD.TagDelete(Picture.GPSTag.GPSAltitude)
-					If GPSIFD.TagExists(Picture.GPSTag.GPSAltitudeRef) Then GPSIFD.TagDelete(Picture.GPSTag.GPSAltitudeRef)
+					If GPSIFD.TagExists(Picture.GPSTag.Altitude) Then GPSIFD.TagDelete(Picture.GPSTag.Altitude)
+					If GPSIFD.TagExists(Picture.GPSTag.AltitudeRef) Then GPSIFD.TagDelete(Picture.GPSTag.AltitudeRef)
 					Return True
 				End If
 				If GPSIFD Is Nothing Then
@@ -1017,9 +1017,9 @@ DeleteTag:
 								End If
 								GPSIFD.TagAdd(TagID, New Bruch_UINT(CUInt(Brief(0))), Picture.TIFF_IFDType.Auto)
 								If Not Negativ Then
-									GPSIFD.TagAdd(Picture.GPSTag.GPSAltitudeRef, 0, Picture.TIFF_IFDType.Byte)
+									GPSIFD.TagAdd(Picture.GPSTag.AltitudeRef, 0, Picture.TIFF_IFDType.Byte)
 								Else
-									GPSIFD.TagAdd(Picture.GPSTag.GPSAltitudeRef, 1, Picture.TIFF_IFDType.Byte)
+									GPSIFD.TagAdd(Picture.GPSTag.AltitudeRef, 1, Picture.TIFF_IFDType.Byte)
 								End If
 								Return True
 							Case 2
@@ -1034,9 +1034,9 @@ DeleteTag:
 										End If
 										GPSIFD.TagAdd(TagID, New Bruch_UINT(CUInt(Brief1(0)), CUInt(Brief(1))), Picture.TIFF_IFDType.Auto)
 										If Not Negativ Then
-											GPSIFD.TagAdd(Picture.GPSTag.GPSAltitudeRef, 0, Picture.TIFF_IFDType.Byte)
+											GPSIFD.TagAdd(Picture.GPSTag.AltitudeRef, 0, Picture.TIFF_IFDType.Byte)
 										Else
-											GPSIFD.TagAdd(Picture.GPSTag.GPSAltitudeRef, 1, Picture.TIFF_IFDType.Byte)
+											GPSIFD.TagAdd(Picture.GPSTag.AltitudeRef, 1, Picture.TIFF_IFDType.Byte)
 										End If
 										Return True
 								End Select
@@ -1046,17 +1046,17 @@ DeleteTag:
 								End If
 								GPSIFD.TagAdd(TagID, New Bruch_UINT(CUInt(Brief1(0)), CUInt(Brief1(1)), CUInt(Brief(1))), Picture.TIFF_IFDType.Auto)
 								If Not Negativ Then
-									GPSIFD.TagAdd(Picture.GPSTag.GPSAltitudeRef, 0, Picture.TIFF_IFDType.Byte)
+									GPSIFD.TagAdd(Picture.GPSTag.AltitudeRef, 0, Picture.TIFF_IFDType.Byte)
 								Else
-									GPSIFD.TagAdd(Picture.GPSTag.GPSAltitudeRef, 1, Picture.TIFF_IFDType.Byte)
+									GPSIFD.TagAdd(Picture.GPSTag.AltitudeRef, 1, Picture.TIFF_IFDType.Byte)
 								End If
 								Return True
 						End Select
 					ElseIf IsNumeric(Value) Then
 						If CLng(Value) < 0 Then
-							GPSIFD.TagAdd(Picture.GPSTag.GPSAltitudeRef, 1, Picture.TIFF_IFDType.Byte)
+							GPSIFD.TagAdd(Picture.GPSTag.AltitudeRef, 1, Picture.TIFF_IFDType.Byte)
 						Else
-							GPSIFD.TagAdd(Picture.GPSTag.GPSAltitudeRef, 0, Picture.TIFF_IFDType.Byte)
+							GPSIFD.TagAdd(Picture.GPSTag.AltitudeRef, 0, Picture.TIFF_IFDType.Byte)
 						End If
 						GPSIFD.TagAdd(TagID, New Bruch_UINT(CUInt(Math.Abs(CInt(Value)))), Picture.TIFF_IFDType.Auto)
 						Return True
@@ -1071,11 +1071,11 @@ DeleteTag:
 					Return False
 				End Try
 				Return True
-			Case Picture.GPSTag.GPSAltitudeRef
+			Case Picture.GPSTag.AltitudeRef
 				Dim GPSIFD As Picture.IFD = h.GetIFDByDef(Picture.IFDPos.GPSIFD)
 				If RemoveTag AndAlso GPSIFD Is Nothing Then Return True
 				If RemoveTag Then
-					If GPSIFD.TagExists(Picture.GPSTag.GPSAltitudeRef) Then GPSIFD.TagDelete(Picture.GPSTag.GPSAltitudeRef)
+					If GPSIFD.TagExists(Picture.GPSTag.AltitudeRef) Then GPSIFD.TagDelete(Picture.GPSTag.AltitudeRef)
 					Return True
 				End If
 				If GPSIFD Is Nothing Then
@@ -1086,7 +1086,7 @@ DeleteTag:
 					Dim TagValue As Integer = CInt(Value)
 					Select Case TagValue
 						Case 0, 1
-							GPSIFD.TagAdd(Picture.GPSTag.GPSAltitudeRef, CByte(TagValue), Picture.TIFF_IFDType.Auto)
+							GPSIFD.TagAdd(Picture.GPSTag.AltitudeRef, CByte(TagValue), Picture.TIFF_IFDType.Auto)
 						Case Else
 							Return False
 					End Select

@@ -49,7 +49,7 @@ Partial Public Class frmProcess
         Static source As String = ""
         Dim appTag As IPTCApplicationTag = [Enum].Parse(GetType(IPTCApplicationTag), Tag, True)
 
-        Dim entries() As IPTCTag = IptcData.Tag(IPTCRecord.ApplicationRecord, CByte(appTag))
+        Dim entries() As IPTCTag = IptcData.Tag(IPTCRecord.Application, CByte(appTag))
         If entries.Length = 0 Then Return Nothing
 
         Select Case appTag

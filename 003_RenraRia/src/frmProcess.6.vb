@@ -34,13 +34,13 @@ Partial Public Class frmProcess
             Return False
         End If
         If Value Is Nothing Then
-            Return IptcData.TagDelete(Tiff.IPTCRecord.Application, IptcAppTag)
+            Return IptcData.TagDelete(IPTCRecord.Application, IptcAppTag)
         ElseIf TypeOf Value Is String() Then
             If DirectCast(Value, String()).Length = 0 Then
-                Return IptcData.TagDelete(Tiff.IPTCRecord.Application, IptcAppTag)
+                Return IptcData.TagDelete(IPTCRecord.Application, IptcAppTag)
             End If
         Else
-            If Len(Value) = 0 Then Return IptcData.TagDelete(Tiff.IPTCRecord.Application, IptcAppTag)
+            If Len(Value) = 0 Then Return IptcData.TagDelete(IPTCRecord.Application, IptcAppTag)
         End If
         Select Case IptcAppTag
             Case IPTCApplicationTag.ByLine,
@@ -49,13 +49,13 @@ Partial Public Class frmProcess
                     If TypeOf Value Is String Then
                         Dim Strings() As String = CStr(Value).Split({";"c, ","c})
                         Dim str As String
-                        IptcData.TagDelete(Tiff.IPTCRecord.Application, IptcAppTag)
+                        IptcData.TagDelete(IPTCRecord.Application, IptcAppTag)
                         For i As Integer = 0 To Strings.GetUpperBound(0)
                             str = Trim(Strings(i))
                             If Not String.IsNullOrWhiteSpace(str) Then
-                                IptcData.TagAdd(Tiff.IPTCRecord.Application, IptcAppTag, str)
+                                IptcData.TagAdd(IPTCRecord.Application, IptcAppTag, str)
                             Else
-                                IptcData.TagAdd(Tiff.IPTCRecord.Application, IptcAppTag, str)
+                                IptcData.TagAdd(IPTCRecord.Application, IptcAppTag, str)
                                 If IptcAppTag = IPTCApplicationTag.ByLine Then
                                     [Error].Raise(vbObjectError + 6, _Resources(29), procname, Tag)
                                 ElseIf IptcAppTag = IPTCApplicationTag.ByLineTitle Then
@@ -66,15 +66,15 @@ Partial Public Class frmProcess
                         Return True
                     ElseIf TypeOf Value Is String() Then
                         Dim Strings() As String = DirectCast(Value, String())
-                        IptcData.TagDelete(Tiff.IPTCRecord.Application, IptcAppTag)
+                        IptcData.TagDelete(IPTCRecord.Application, IptcAppTag)
                         Dim str As String
                         Dim iLen As Integer = Strings.GetUpperBound(0)
                         For i As Integer = 0 To iLen
                             str = Strings(i)
                             If Not String.IsNullOrWhiteSpace(str) Then
-                                IptcData.TagAdd(Tiff.IPTCRecord.Application, IptcAppTag, str)
+                                IptcData.TagAdd(IPTCRecord.Application, IptcAppTag, str)
                             Else
-                                IptcData.TagAdd(Tiff.IPTCRecord.Application, IptcAppTag, str)
+                                IptcData.TagAdd(IPTCRecord.Application, IptcAppTag, str)
                                 If IptcAppTag = IPTCApplicationTag.ByLine Then
                                     [Error].Raise(vbObjectError + 6, _Resources(29), procname, Tag)
                                 ElseIf IptcAppTag = IPTCApplicationTag.ByLineTitle Then
@@ -101,7 +101,7 @@ Partial Public Class frmProcess
              IPTCApplicationTag.CopyrightNotice, IPTCApplicationTag.Contact, IPTCApplicationTag.CaptionAbstract,
              IPTCApplicationTag.WriterEditor
                 Try
-                    IptcData.TagAdd(Tiff.IPTCRecord.Application, IptcAppTag, CStr(Value))
+                    IptcData.TagAdd(IPTCRecord.Application, IptcAppTag, CStr(Value))
                     Return True
                 Catch
                     [Error].Raise(vbObjectError + 1, _Resources(10), procname, Tag)
@@ -125,19 +125,19 @@ Partial Public Class frmProcess
                         Else
                             Strings = New String() {CStr(Value)}
                         End If
-                        IptcData.TagDelete(Tiff.IPTCRecord.Application, IptcAppTag)
+                        IptcData.TagDelete(IPTCRecord.Application, IptcAppTag)
                         If Strings IsNot Nothing AndAlso Strings.Length >= 1 Then
                             For i As Integer = 0 To Strings.GetUpperBound(0)
-                                If Not String.IsNullOrWhiteSpace(Strings(i)) Then IptcData.TagAdd(Tiff.IPTCRecord.Application, IptcAppTag, Trim(Strings(i)))
+                                If Not String.IsNullOrWhiteSpace(Strings(i)) Then IptcData.TagAdd(IPTCRecord.Application, IptcAppTag, Trim(Strings(i)))
                             Next
                         End If
                         Return True
                     ElseIf TypeOf Value Is String() Then
                         Strings = DirectCast(Value, String())
-                        IptcData.TagDelete(Tiff.IPTCRecord.Application, IptcAppTag)
+                        IptcData.TagDelete(IPTCRecord.Application, IptcAppTag)
                         Dim iLen As Integer = Strings.GetUpperBound(0)
                         For i As Integer = 0 To iLen
-                            If Not String.IsNullOrWhiteSpace(Strings(i)) Then IptcData.TagAdd(Tiff.IPTCRecord.Application, IptcAppTag, Strings(i))
+                            If Not String.IsNullOrWhiteSpace(Strings(i)) Then IptcData.TagAdd(IPTCRecord.Application, IptcAppTag, Strings(i))
                         Next
                         Return True
                     Else
@@ -152,7 +152,7 @@ Partial Public Class frmProcess
                 IPTCApplicationTag.ReleaseDate, IPTCApplicationTag.ExpirationDate,
                 IPTCApplicationTag.DateCreated, IPTCApplicationTag.ReferenceDate
                 Try
-                    IptcData.TagAdd(Tiff.IPTCRecord.Application, IptcAppTag, Value)
+                    IptcData.TagAdd(IPTCRecord.Application, IptcAppTag, Value)
                     Return True
                 Catch
                     [Error].Raise(vbObjectError + 1, _Resources(10), procname, Tag)
@@ -161,7 +161,7 @@ Partial Public Class frmProcess
             Case IPTCApplicationTag.DigitalCreationTime, IPTCApplicationTag.ReleaseTime,
                 IPTCApplicationTag.TimeCreated, IPTCApplicationTag.ExpirationTime
                 Try
-                    IptcData.TagAdd(Tiff.IPTCRecord.Application, IptcAppTag, Value)
+                    IptcData.TagAdd(IPTCRecord.Application, IptcAppTag, Value)
                     Return True
                 Catch
                     [Error].Raise(vbObjectError + 1, _Resources(10), procname, Tag)
@@ -169,7 +169,7 @@ Partial Public Class frmProcess
                 End Try
             Case IPTCApplicationTag.ReferenceNumber, IPTCApplicationTag.Urgency
                 Try
-                    IptcData.TagAdd(Tiff.IPTCRecord.Application, IptcAppTag, Value)
+                    IptcData.TagAdd(IPTCRecord.Application, IptcAppTag, Value)
                     Return True
                 Catch
                     [Error].Raise(vbObjectError + 1, _Resources(10), procname, Tag)
@@ -178,13 +178,13 @@ Partial Public Class frmProcess
             Case IPTCApplicationTag.SubjectReference
                 Try
                     If TypeOf Value Is String Then
-                        IptcData.TagAdd(Tiff.IPTCRecord.Application, IptcAppTag, ValidateSubRef(CStr(Value)))
+                        IptcData.TagAdd(IPTCRecord.Application, IptcAppTag, ValidateSubRef(CStr(Value)))
                         Return True
                     ElseIf TypeOf Value Is String() Then
                         Dim idx As Integer = 0
                         For Each str As String In DirectCast(Value, String())
                             Try
-                                IptcData.TagAdd(Tiff.IPTCRecord.Application, IptcAppTag, ValidateSubRef(str))
+                                IptcData.TagAdd(IPTCRecord.Application, IptcAppTag, ValidateSubRef(str))
                             Catch
                                 [Error].Raise(vbObjectError + 1, _Resources(10), procname, Tag.ToString & qi.gdo("8ġ") & str)
                             End Try
@@ -196,7 +196,7 @@ Partial Public Class frmProcess
                             Return False
                         End If
                     ElseIf IsNumeric(Value) Then
-                        IptcData.TagAdd(Tiff.IPTCRecord.Application, IptcAppTag, ValidateSubRef(CInt(Value).ToString(qi.gdo(""))))
+                        IptcData.TagAdd(IPTCRecord.Application, IptcAppTag, ValidateSubRef(CInt(Value).ToString(qi.gdo(""))))
                         Return True
                     Else
                         Return False

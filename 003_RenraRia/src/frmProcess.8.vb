@@ -257,7 +257,7 @@ Partial Public Class frmProcess
                             If .XMPList Is Nothing Then Return
                             ReDim Value(.XMPList.GetUpperBound(0))
                             For n As Integer = 0 To Value.GetUpperBound(0)
-                                Dim keyValues As String() = section.KeyValuesArrayOrSingle(.XMPList(n))
+                                Dim keyValues As String() = section.KeyArray(.XMPList(n))
                                 If keyValues Is Nothing Then
                                     Value(n) = ""
                                 Else
@@ -265,7 +265,7 @@ Partial Public Class frmProcess
                                 End If
                             Next
                         Else
-                            Value = section.KeyValuesArrayOrSingle(xmpSplit(1))
+                            Value = section.KeyArray(xmpSplit(1))
                         End If
 
                         If Value Is Nothing Then Return

@@ -149,7 +149,7 @@ Partial Public Class frmProcess
 
 						Case ".jpg"
 
-							Dim Jpg As New JPEG(Regions.Item(x).Image, 97, SubSampling.SS444, False)
+							Dim Jpg As New JPEG(Regions.Item(x).Image, 97, SubSampling.Sampling_4_4_4, False)
 							Pic = New Picture(Jpg, RenraRia.Picture.Type.JPEG)
 
 						Case ".png"
@@ -164,7 +164,7 @@ Partial Public Class frmProcess
 
 						Case ".bmp"
 
-							Dim BmpImg As New BMP(Regions.Item(x).Image, BMP.BitmapCompressionMode.RGB, 97, SubSampling.SS444)
+							Dim BmpImg As New BMP(Regions.Item(x).Image, BMP.BitmapCompressionMode.RGB, 97, SubSampling.Sampling_4_4_4)
 							Pic = New Picture(BmpImg, RenraRia.Picture.Type.BMP)
 
 						Case ".webp"
@@ -175,16 +175,16 @@ Partial Public Class frmProcess
 						Case ".wdp", ".hdp", ".jxr"
 
 							If Regions.Item(x).Region.Data.Type = Tiff.AFData.DrawType.Circle Then
-								Dim Jpx1 As New JPEGXR(Regions.Item(x).Image, 97, SubSampling.SS444, True, True) ' png
+								Dim Jpx1 As New JPEGXR(Regions.Item(x).Image, 97, SubSampling.Sampling_4_4_4, True, True) ' png
 								Pic = New Picture(Jpx1, RenraRia.Picture.Type.JPEGXR)
 							Else
-								Dim Jpx1 As New JPEGXR(Regions.Item(x).Image, 97, SubSampling.SS444, True, False) ' jxr
+								Dim Jpx1 As New JPEGXR(Regions.Item(x).Image, 97, SubSampling.Sampling_4_4_4, True, False) ' jxr
 								Pic = New Picture(Jpx1, RenraRia.Picture.Type.JPEGXR)
 							End If
 
 						Case Else
 
-							Dim Jpg As New JPEG(Regions.Item(x).Image, 97, SubSampling.SS444, False)
+							Dim Jpg As New JPEG(Regions.Item(x).Image, 97, SubSampling.Sampling_4_4_4, False)
 							Pic = New Picture(Jpg, RenraRia.Picture.Type.JPEG)
 
 					End Select
@@ -196,12 +196,12 @@ Partial Public Class frmProcess
 
 						Dim ExifData As Tiff = Pic.ExifObject
 						Dim IFD As RenraRia.Picture.IFD = ExifData.Page(0)
-						IFD.TagDelete(ExifTag.EXIFORIENTATION)
-						IFD.TagAdd(ExifTag.EXIFORIENTATION, 1, TIFF_IFDType.UNKNOWN)
+						IFD.TagDelete(ExifTag.Orientation)
+						IFD.TagAdd(ExifTag.Orientation, 1, TIFF_IFDType.UNKNOWN)
 						IFD = Nothing
 
 						If ExifData.ExifExists = True Then
-							ExifData.GetIFDByDef(IFDPos.ExifIFD).TagDelete(ExifTag.EXIFSUBJECTAREA)
+							ExifData.GetIFDByDef(IFDPos.ExifIFD).TagDelete(ExifTag.SubjectArea)
 						End If
 
 						ExifData = Nothing
@@ -492,7 +492,7 @@ Partial Public Class frmProcess
 
 						AppFunctions.ProtokollAppendText(".JPEG format modul initialization - disabled lossless data compression")
 
-						Dim JpgImg As New JPEG(MarkerBmp, 97, SubSampling.SS444, False)
+						Dim JpgImg As New JPEG(MarkerBmp, 97, SubSampling.Sampling_4_4_4, False)
 						Pic = New Picture(JpgImg, RenraRia.Picture.Type.JPEG)
 
 					Case ".png"
@@ -513,7 +513,7 @@ Partial Public Class frmProcess
 
 						AppFunctions.ProtokollAppendText(".BITMAP format modul initialization - with lossless data compression")
 
-						Dim BmpImg As New BMP(MarkerBmp, BMP.BitmapCompressionMode.RGB, 97, SubSampling.SS444)
+						Dim BmpImg As New BMP(MarkerBmp, BMP.BitmapCompressionMode.RGB, 97, SubSampling.Sampling_4_4_4)
 						Pic = New Picture(BmpImg, RenraRia.Picture.Type.BMP)
 
 					Case ".webp"
@@ -530,12 +530,12 @@ Partial Public Class frmProcess
 						If (MarkerBmp.PixelFormat And Drawing.Imaging.PixelFormat.Alpha) <> 0 OrElse
 					   (MarkerBmp.PixelFormat And Drawing.Imaging.PixelFormat.PAlpha) <> 0 Then
 
-							Dim Jpx1 As New JPEGXR(MarkerBmp, 97, SubSampling.SS444, True, True) ' png
+							Dim Jpx1 As New JPEGXR(MarkerBmp, 97, SubSampling.Sampling_4_4_4, True, True) ' png
 							Pic = New Picture(Jpx1, RenraRia.Picture.Type.JPEGXR)
 
 						Else
 
-							Dim Jpx1 As New JPEGXR(MarkerBmp, 97, SubSampling.SS444, True, False) ' jxr
+							Dim Jpx1 As New JPEGXR(MarkerBmp, 97, SubSampling.Sampling_4_4_4, True, False) ' jxr
 							Pic = New Picture(Jpx1, RenraRia.Picture.Type.JPEGXR)
 
 						End If
@@ -544,7 +544,7 @@ Partial Public Class frmProcess
 
 						AppFunctions.ProtokollAppendText(".JPEG format modul initialization - disabled lossless data compression")
 
-						Dim JpgImg As New JPEG(MarkerBmp, 97, SubSampling.SS444, False)
+						Dim JpgImg As New JPEG(MarkerBmp, 97, SubSampling.Sampling_4_4_4, False)
 						Pic = New Picture(JpgImg, RenraRia.Picture.Type.JPEG)
 
 				End Select
@@ -557,8 +557,8 @@ Partial Public Class frmProcess
 
 					Dim ExifData As Tiff = Pic.ExifObject
 					Dim IFD As RenraRia.Picture.IFD = ExifData.Page(0)
-					IFD.TagDelete(ExifTag.EXIFORIENTATION)
-					IFD.TagAdd(ExifTag.EXIFORIENTATION, 1, TIFF_IFDType.UNKNOWN)
+					IFD.TagDelete(ExifTag.Orientation)
+					IFD.TagAdd(ExifTag.Orientation, 1, TIFF_IFDType.UNKNOWN)
 					IFD = Nothing
 					ExifData = Nothing
 

@@ -49,7 +49,7 @@ Partial Public Class frmProcess
                     Next
 
                     Pic.IPTCObject = IPTCData.Data
-                    If Not Pic.Save(FileName) Then Ausgabe(FileName & ": " & String.Join(" ", Pic.Error.Items.Select(Function(x) x.Description)))
+                    If Not Pic.Save(FileName) Then Ausgabe(FileName & ": " & String.Join(" ", Pic.Error.Errors().Select(Function(x) x.Description)))
                 End Using
             Catch ex As Exception
                 Ausgabe(FileName & ": " & ex.Message)

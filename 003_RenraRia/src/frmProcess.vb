@@ -206,7 +206,7 @@ Partial Public Class frmProcess
 
         ' In Windows 7 Symbol in der Taskleiste durch Fortschrittsanzeigebalken ersetzen
         If Microsoft.WindowsAPICodePack.Taskbar.TaskbarManager.IsPlatformSupported Then
-            If OperatingSystem.WhichOS() >= OS.Win7 Then
+            If OperatingSystem.WhichOS() >= OS.Windows7 Then
                 Me._tbm = Microsoft.WindowsAPICodePack.Taskbar.TaskbarManager.Instance()
                 Me._tbm.SetApplicationIdForSpecificWindow(Me.Handle, Now.ToString)
             End If

@@ -276,7 +276,7 @@ Namespace Batch
                             l_File = New INI.FileBase(l_DLG.FileName)
 
                             Select Case l_File.CodeType
-                                Case INI.CodeType.IxteRio
+                                Case INI.CodeType.Code1
                                 Case Else
                                     RenraRia.MessageBox.Message.Show(mv_Form, _Resources(219), Nothing, eIcon.Information, eButton.Ok, eButton.None, "")
 

@@ -103,21 +103,21 @@ Partial Public Class FTPControl
                 Infos.Add(New Tuple(Of String, String)(Decoder.d(""), String.Concat(pic.Width, Decoder.d("y"), pic.Height)))
                 If pic.HasExif(False) Then
                     With pic.FastExifObject.Page(0)
-                        If .TagExists(ExifTag.ExifOffset) Then
-                            With .Value(ExifTag.ExifOffset, True, -1)(0)
-                                Dim tagValue As Object = .Value(ExifTag.ExifISOSpeedRatings)
+                        If .TagExists(ExifTag.ExifIFDPointer) Then
+                            With .Value(ExifTag.ExifIFDPointer, True, -1)(0)
+                                Dim tagValue As Object = .Value(ExifTag.ISOSpeedRatings)
                                 If tagValue IsNot Nothing Then _
                                     Infos.Add(New Tuple(Of String, String)(Decoder.d("MŐɍ̻"), FormatTagValue(tagValue)))
-                                tagValue = .Value(ExifTag.ExifFNumber)
+                                tagValue = .Value(ExifTag.FNumber)
                                 If tagValue IsNot Nothing Then _
                                     Infos.Add(New Tuple(Of String, String)(Decoder.d(""), String.Concat(Decoder.d("dĮ"), FormatTagValue(Math.Round(DirectCast(tagValue, Bruch).ToDouble, 1)))))
-                                tagValue = .Value(ExifTag.ExifFocalLength)
+                                tagValue = .Value(ExifTag.FocalLength)
                                 If tagValue IsNot Nothing Then _
                                     Infos.Add(New Tuple(Of String, String)(Decoder.d(""), String.Concat(FormatTagValue(Math.Round(DirectCast(tagValue, Bruch).ToDouble, 2)), Decoder.d("#ůɬ"))))
-                                tagValue = .Value(ExifTag.ExifFocalLengthIn35mmFilm)
+                                tagValue = .Value(ExifTag.FocalLengthIn35mmFilm)
                                 If tagValue IsNot Nothing Then _
                                     Infos.Add(New Tuple(Of String, String)(Decoder.d(""), String.Concat(FormatTagValue(tagValue), Decoder.d("#ůɬ"))))
-                                tagValue = .Value(ExifTag.ExifExposureTime)
+                                tagValue = .Value(ExifTag.ExposureTime)
                                 If tagValue IsNot Nothing Then _
                                     Infos.Add(New Tuple(Of String, String)(Decoder.d(""), String.Concat(FormatTagValue(tagValue), Decoder.d("""Ų"))))
                             End With

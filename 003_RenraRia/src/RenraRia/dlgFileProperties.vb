@@ -47,8 +47,8 @@ Partial Public Class dlgFileProperties
         _Attributes = oFile.Attributes
         _Size = oFile.Length
         Select Case oFile.AccessType
-          Case RenraRia.File.AccessType.Hard, RenraRia.File.AccessType.NTFS, RenraRia.File.AccessType.ReparsePoint, RenraRia.File.AccessType.UNC
-            _FullSize = RenraRia.Dialog.Dialog.ClusterSizeInBytes(System.IO.Path.GetPathRoot(oFile.FullName))
+          Case RenraRia.File.AccessType.Local
+            _FullSize = ClusterSizeInBytes(System.IO.Path.GetPathRoot(oFile.FullName))
             _FullSize = ((_Size + _FullSize - 1) \ _FullSize) * _FullSize
           Case Else
             _FullSize = _Size
