@@ -133,6 +133,8 @@ Namespace Thumbnail
     Public Class PictureInfo
         Implements IDisposable
         Public SoundFile As File.FileInfo = Nothing
+        ''' <summary>Der Eintrag der Dateiansicht, der die Bildinformation zeigt</summary>
+        Public ListViewItem As ListViewItem = Nothing
         Public IsDisposed As Boolean = False
         Public DBInfo As DBFileInfo
         Public DBThumb As New DBThumbInfo

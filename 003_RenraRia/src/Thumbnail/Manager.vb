@@ -846,7 +846,7 @@ Partial Public Class Manager
 			End Select
 		End If
 
-		Return DriveMsg.Error
+		Return DriveMsg.IsReady
 	End Function 'SetDrive
 
 	Public Shared Function IsLocalPath(Path As String) As Boolean
@@ -1412,11 +1412,11 @@ Partial Public Class Manager
 
 				Dim _Delete As Boolean = True
 				Select Case _Delete
-					Case (thumb.ThumbDifficulty = ThumbnailDifficulty.Easy OrElse thumb.ThumbDifficulty = ThumbnailDifficulty.None) AndAlso DateDiff(DateInterval.Minute, thumb._ImageGet, _Sync) > _CacheClearEasyDelay
+					Case (thumb.ThumbDifficulty = ThumbnailDifficulty.Easy OrElse thumb.ThumbDifficulty = ThumbnailDifficulty.Empty) AndAlso DateDiff(DateInterval.Minute, thumb._ImageGet, _Sync) > _CacheClearEasyDelay
 						arg.Manager.Remove(values(loop1))
 					Case thumb.ThumbDifficulty = ThumbnailDifficulty.Normal AndAlso DateDiff(DateInterval.Minute, thumb._ImageGet, _Sync) > _CacheClearNormalDelay
 						arg.Manager.Remove(values(loop1))
-					Case thumb.ThumbDifficulty = ThumbnailDifficulty.Hard AndAlso DateDiff(DateInterval.Minute, thumb._ImageGet, _Sync) > _CacheClearHeavyDelay
+					Case thumb.ThumbDifficulty = ThumbnailDifficulty.Extrem AndAlso DateDiff(DateInterval.Minute, thumb._ImageGet, _Sync) > _CacheClearHeavyDelay
 						arg.Manager.Remove(values(loop1))
 					Case Else
 						thumb.CompressImage()

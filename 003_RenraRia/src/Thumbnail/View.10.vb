@@ -334,7 +334,7 @@ Partial Public Class View : Implements IDisposable, RenraRia.Initialization.Init
                                  Optional ByVal reinit As Boolean = False,
                                  Optional ByVal selected As Boolean = False) As Boolean
 
-        Dim comparer As New KeyPairComparer(fi)
+        Dim comparer As New KeyComparer(fi)
         Dim idx = _ListViewItems.FindIndex(AddressOf comparer.CompareKey)
         RefreshFocusState()
 
@@ -363,7 +363,7 @@ Partial Public Class View : Implements IDisposable, RenraRia.Initialization.Init
         End If
 
         If reinit Then SwitchPicInfoMetadataParam(TryCast(mv_FileView.Items(idx).Tag, PictureInfo))
-        OnItemsChanged(True, String.Empty)
+        mv_EventMonitor(True, String.Empty)
         mv_FileView.EnsureVisible(idx)
         Return True
     End Function
@@ -377,7 +377,7 @@ Partial Public Class View : Implements IDisposable, RenraRia.Initialization.Init
             mv_oEventParamPicInfo(1) = mv_oEventParamPicInfo(0)
         End If
         mv_oEventParamPicInfo(0) = Nothing
-        If b Then OnItemsChanged(True, String.Empty)
+        If b Then mv_EventMonitor(True, String.Empty)
     End Sub
 
 #End Region

@@ -80,7 +80,7 @@ Partial Public Class View
         If _NoFocusAction = False Then
             'Item focused.
             If e.Item.Focused = True Then
-                mv_IsFileDeFocused(False)
+                ClearFocus(False)
                 mv_SetFileFocused(CType(e.Item.Tag, PictureInfo))
                 mv_EventMonitor(False)
             End If
@@ -107,7 +107,7 @@ Partial Public Class View
         If _NoFocusAction = False Then
             If mv_bEvents(0) = True Then
                 If mv_FileView.FocusedItem Is Nothing Then
-                    mv_IsFileDeFocused(False)
+                    ClearFocus(False)
                 End If
             ElseIf mv_bEvents(0) = False Then
                 If mv_FileView.FocusedItem Is Nothing = False Then
@@ -228,7 +228,7 @@ Partial Public Class View
         _F5Timer.Stop()
         _F5Timer.Dispose()
         _F5Timer = Nothing
-        AddHandler mv_DirView.ChangeFolder, AddressOf mv_DirView_ChangeFolder
+        AddHandler mv_DirView.ChangeFolder, AddressOf InitializeProc
         If mv_FileView.Focused = False Then mv_FileView.Select()
     End Sub
 
@@ -248,7 +248,7 @@ Partial Public Class View
 
             Case Keys.F5
                 If mv_DirView Is Nothing = False Then
-                    RemoveHandler mv_DirView.ChangeFolder, AddressOf mv_DirView_ChangeFolder
+                    RemoveHandler mv_DirView.ChangeFolder, AddressOf InitializeProc
                     _F5Timer = New Timer With {.Interval = 50}
                 End If
 
@@ -282,7 +282,7 @@ Partial Public Class View
                 e.Handled = True
 
             Case Keys.Delete
-                FilesDelete(Nothing)
+                FilesDelete()
                 e.Handled = True
 
             Case Keys.Alt Or Keys.Home

@@ -101,7 +101,7 @@ Namespace Thumbnail
       End Select
 
       mv_lKeyDown = 0
-      ViewFiles(True)
+      mv_EventMonitor(True)
     End Sub
 
     ''' <summary>
@@ -126,7 +126,7 @@ Namespace Thumbnail
       If (e.Button And MouseButtons.Left) <> 0 Then
         mv_lMouseDown = 0
         mv_dragBoxFromMouseDown = Rectangle.Empty
-        Me.ViewFiles(True)
+        Me.mv_EventMonitor(True)
       End If
     End Sub
 
@@ -136,8 +136,8 @@ Namespace Thumbnail
     ''' <param name="Sender"></param>
     ''' <param name="Args"></param>
     Private Sub mv_FileView_MouseClick(ByVal Sender As Object, ByVal Args As System.Windows.Forms.MouseEventArgs) Handles mv_FileView.MouseClick
-      ResetView()
-      ViewFiles(True)
+      mv_ResetKeyMouseDown()
+      mv_EventMonitor(True)
 
       If mv_VirtualAdd = True Then
         Dim iRemaining As Integer = mv_FileView.VirtualListSize
@@ -154,8 +154,8 @@ Namespace Thumbnail
     ''' <param name="Sender"></param>
     ''' <param name="Args"></param>
     Private Sub mv_FileView_Click(ByVal Sender As Object, ByVal Args As System.EventArgs) Handles mv_FileView.Click
-      ResetView()
-      ViewFiles(True)
+      mv_ResetKeyMouseDown()
+      mv_EventMonitor(True)
     End Sub
 
     ''' <summary>
@@ -164,7 +164,7 @@ Namespace Thumbnail
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     Private Sub mv_FileView_Leave(sender As Object, e As System.EventArgs) Handles mv_FileView.Leave
-      ResetView()
+      mv_ResetKeyMouseDown()
       mv_FileView.Refresh()
     End Sub
 
@@ -216,7 +216,7 @@ Namespace Thumbnail
 
         If aFiles Is Nothing AndAlso aDirs Is Nothing Then
           mv_bOk_DragDrop = False
-          SetDropEffect(Args)
+          SetDragEffect(Args)
           Exit Sub
         End If
 
@@ -236,7 +236,7 @@ Namespace Thumbnail
                     If aFiles Is Nothing OrElse aFiles.Length = 0 Then
                       mv_bOk_DragDrop = True
                       mv_bDragFolder = True
-                      SetDropEffect(Args)
+                      SetDragEffect(Args)
                       Exit Sub
                     End If
                   End If
@@ -261,7 +261,7 @@ Namespace Thumbnail
                   'Test also gültiges Bild
                   If aFile.Exists = True Then
                     mv_bOk_DragDrop = True
-                    SetDropEffect(Args)
+                    SetDragEffect(Args)
                     Exit Sub
                   End If
                 End If
@@ -276,7 +276,7 @@ Namespace Thumbnail
         Dim aFiles() As String = RenraRia.Dialog.Routinen.DragDrop.DragFiles(Args)
         If aFiles Is Nothing Then
           mv_bOk_DragDrop = False
-          SetDropEffect(Args)
+          SetDragEffect(Args)
           Exit Sub
         End If
 
@@ -295,7 +295,7 @@ Namespace Thumbnail
                   'Wenn nur eins, dann dürfen auch Dateien rein
                   mv_bOk_DragDrop = True
                   mv_bDragFolder = True
-                  SetDropEffect(Args)
+                  SetDragEffect(Args)
                 Else
                   mv_bOk_DragDrop = False
                 End If
@@ -318,7 +318,7 @@ Namespace Thumbnail
                   'Test also gültiges Bild
                   If fi.Exists = True Then
                     mv_bOk_DragDrop = True
-                    SetDropEffect(Args)
+                    SetDragEffect(Args)
                     Exit Sub
                   End If
                 End If
@@ -347,7 +347,7 @@ Namespace Thumbnail
         End If
       Next
 
-      SetDropEffect(Args)
+      SetDragEffect(Args)
     End Sub
 
     ''' <summary>

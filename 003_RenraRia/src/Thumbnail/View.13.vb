@@ -108,11 +108,11 @@ Partial Public Class View
                                 aFiles.Add(aFI(i))
                             Next i
                         End If
-                        SetPicturesList(aFiles.ToArray, mv_SearchPattern, _GUID, True)
+                        LoadFiles(aFiles.ToArray, mv_SearchPattern, _GUID, True)
                         If aFiles.Count > 0 Then asDropFilePath = aFiles(0).FullName
                         RaiseEvent ListUserChanged()
                     Else
-                        SetPicturesList(aFI, mv_SearchPattern, _GUID, True)
+                        LoadFiles(aFI, mv_SearchPattern, _GUID, True)
                         If aFI IsNot Nothing AndAlso aFI.Length > 0 Then asDropFilePath = aFI(0).FullName
                         RaiseEvent ListUserChanged()
                     End If
@@ -171,7 +171,7 @@ Partial Public Class View
                     If asDropFiles IsNot Nothing AndAlso asDropFiles.Length > 0 Then asDropFilePath = asDropFiles(0)
                 Case ViewMode.PictureList
                     If mv_bDragFolder = False Then
-                        SetPicturesList(asFiles, mv_SearchPattern, _GUID, True)
+                        StartSearch(asFiles, mv_SearchPattern, _GUID, True)
                         If asFiles IsNot Nothing AndAlso asFiles.Length > 0 Then asDropFilePath = asFiles(0)
                         RaiseEvent ListUserChanged()
                     Else
@@ -186,7 +186,7 @@ Partial Public Class View
                                 asFolders.Add(asFiles(i))
                             End If
                         Next i
-                        SetPicturesList(asFolders.ToArray, mv_SearchPattern, _GUID, True)
+                        StartSearch(asFolders.ToArray, mv_SearchPattern, _GUID, True)
                         If asFolders.Count > 0 Then asDropFilePath = asFolders(0)
                         RaiseEvent ListUserChanged()
                     End If
@@ -291,7 +291,7 @@ Partial Public Class View
             Try
                 ' Make sure the item has no picture
                 Dim pi As PictureInfo = TryCast(_ListViewItems(i).Tag, PictureInfo)
-                If pi.DBThumb.Image Is Nothing AndAlso (pi.DrawInfo = Redraw.NewPicture OrElse pi.DrawInfo = Redraw.DBNewPicture) Then
+                If pi.DBThumb.Image Is Nothing AndAlso (pi.DrawInfo = Redraw.ToDraw OrElse pi.DrawInfo = Redraw.Stored) Then
                     mv_ThumbManager.ApplyPictureInfo(pi.FileInfo, i, _GUID, True) ' Add to cache without drawing
                 End If
             Catch
@@ -315,7 +315,7 @@ Partial Public Class View
                     Dim item As ListViewItem = _ListViewItems.Item(e.ItemIndex)
                     If item.Tag IsNot Nothing Then
                         Dim pi As PictureInfo = DirectCast(item.Tag, PictureInfo)
-                        If pi.DBThumb.Image Is Nothing AndAlso pi.DrawInfo = Redraw.NewPicture Then
+                        If pi.DBThumb.Image Is Nothing AndAlso pi.DrawInfo = Redraw.ToDraw Then
                             Select Case mv_ThumbManager.ApplyPictureInfo(pi.FileInfo, e.ItemIndex, _GUID, False)
                                 Case Manager.ApplyInfo.Abort
                                     Return

@@ -55,7 +55,7 @@ Namespace Thumbnail
 
                     Select Case mv_Mode
 
-                        Case ViewMode.ThumbnailList
+                        Case ViewMode.DirectoryList
 
                             Try
                                 mv_IOWatcher.EnableRaisingEvents = True
@@ -68,7 +68,7 @@ Namespace Thumbnail
                 Else
                     Select Case mv_Mode
 
-                        Case ViewMode.ThumbnailList
+                        Case ViewMode.DirectoryList
 
                             Try
                                 mv_IOWatcher.EnableRaisingEvents = False
@@ -97,7 +97,7 @@ Namespace Thumbnail
                 If Not mv_FileView Is Nothing AndAlso
                   mv_FileView.IsHandleCreated = True Then
 
-                    Return DirectCast(mv_FileView.Invoke(New hs(AddressOf _SelectedFiles)),
+                    Return DirectCast(mv_FileView.Invoke(New FuncWithReturn(AddressOf _SelectedFiles)),
                                       Global.RenraRia.File.FileInfo())
 
                 Else
@@ -150,7 +150,7 @@ Namespace Thumbnail
 
         Public Function SelectedFilesCount() As Integer
 
-            Return CInt(mv_FileView.Invoke(New ht(AddressOf _SelectedFilesCount)))
+            Return CInt(mv_FileView.Invoke(New FuncWithReturnInterlocked(AddressOf _SelectedFilesCount)))
 
         End Function
 
@@ -163,7 +163,7 @@ Namespace Thumbnail
 
         Public Function ItemCount() As Integer
 
-            Return CInt(mv_FileView.Invoke(New ht(AddressOf _ItemCount)))
+            Return CInt(mv_FileView.Invoke(New FuncWithReturnInterlocked(AddressOf _ItemCount)))
 
         End Function
 
@@ -176,7 +176,7 @@ Namespace Thumbnail
 
         Public Function Files() As RenraRia.File.FileInfo()
 
-            Return DirectCast(mv_FileView.Invoke(New hs(AddressOf _Files)),
+            Return DirectCast(mv_FileView.Invoke(New FuncWithReturn(AddressOf _Files)),
                               Global.RenraRia.File.FileInfo())
 
         End Function
@@ -275,7 +275,7 @@ Namespace Thumbnail
 
                 If String.IsNullOrEmpty(Path) Then Return
 
-                LoadFiles(Path, Nothing)
+                InitializeProc(Path, Nothing)
 
             Else
 
@@ -287,17 +287,17 @@ Namespace Thumbnail
                     ' Wir übergeben somit parallel direkt aus Handle_ChangeFolder Sender auf mv_DirView
                     ' als Parameter an LoadFiles(sender)
 
-                    RemoveHandler mv_DirView.ChangeFolder, AddressOf LoadFiles
+                    RemoveHandler mv_DirView.ChangeFolder, AddressOf InitializeProc
 
                     If String.IsNullOrEmpty(Path) Then
                         Path = mv_DirView.Path()
                     End If
                     mv_DirView.SelectPath(Path, False)
-                    LoadFiles(Path, mv_DirView.PathNode())
+                    InitializeProc(Path, mv_DirView.PathNode())
 
                 Finally
 
-                    AddHandler mv_DirView.ChangeFolder, AddressOf LoadFiles
+                    AddHandler mv_DirView.ChangeFolder, AddressOf InitializeProc
 
                 End Try
 
@@ -362,7 +362,7 @@ Namespace Thumbnail
             RemoveAllFileItems(True)
 
             ' Clear all storedfileinfo's
-            ClearStoredFileInfo(True, IxteRio.Constapp.ThumbnailTextNothingFound)
+            ClearStoredFileInfo(True, _Resources(ResourceIndex.StateNoHit))
 
             RaiseEvent NoFocus()
 
@@ -422,7 +422,7 @@ Namespace Thumbnail
 
             mv_VirtualAdd = False
 
-            FileViewAdd4Files(Files, mv_SearchPattern, Me._GUID, True)
+            LoadFiles(Files, mv_SearchPattern, Me._GUID, True)
 
 
             If Not mv_Status Is Nothing AndAlso
@@ -485,7 +485,7 @@ Namespace Thumbnail
             RemoveAllFileItems(True)
 
             ' Clear all storedfileinfo's
-            ClearStoredFileInfo(True, IxteRio.Constapp.ThumbnailTextNothingFound)
+            ClearStoredFileInfo(True, _Resources(ResourceIndex.StateNoHit))
 
             RaiseEvent NoFocus()
 
@@ -545,7 +545,7 @@ Namespace Thumbnail
 
             mv_VirtualAdd = False
 
-            FileViewAdd4Files(PictureInfo.FileInfoJoin(oPictures), mv_SearchPattern, Me._GUID, True)
+            LoadFiles(PictureInfo.FileInfoJoin(oPictures), mv_SearchPattern, Me._GUID, True)
 
 
             If Not mv_Status Is Nothing AndAlso
@@ -611,7 +611,7 @@ Namespace Thumbnail
 
 
             ' Clear all storedfileinfo's
-            ClearStoredFileInfo(True, IxteRio.Constapp.ThumbnailTextNothingFound)
+            ClearStoredFileInfo(True, _Resources(ResourceIndex.StateNoHit))
 
             RaiseEvent NoFocus()
 
@@ -670,7 +670,7 @@ Namespace Thumbnail
 
             mv_VirtualAdd = False
 
-            FileViewAdd4Files(Files, mv_SearchPattern, Me._GUID, True)
+            StartSearch(Files, mv_SearchPattern, Me._GUID, True)
 
 
             If mv_Mode <> ViewMode.PictureList Then
@@ -728,7 +728,7 @@ Namespace Thumbnail
 
                 End If
 
-                Return FileViewAdd4Files(oFiles, mv_SearchPattern, Me._GUID, True)
+                Return StartSearch(oFiles, mv_SearchPattern, Me._GUID, True)
 
             Finally
                 mv_FileView.ResumeLayout()
@@ -766,7 +766,7 @@ Namespace Thumbnail
 
                 End If
 
-                Return FileViewAdd4Files(Files, mv_SearchPattern, Me._GUID, True)
+                Return LoadFiles(Files, mv_SearchPattern, Me._GUID, True)
 
             Finally
                 mv_FileView.ResumeLayout()
@@ -778,7 +778,7 @@ Namespace Thumbnail
 
         Public Function RemoveItems() As RenraRia.File.FileInfo()
 
-            Return DirectCast(mv_FileView.Invoke(New hs(AddressOf _RemoveItems)),
+            Return DirectCast(mv_FileView.Invoke(New FuncWithReturn(AddressOf _RemoveItems)),
                               Global.RenraRia.File.FileInfo())
 
         End Function

@@ -37,7 +37,7 @@ Namespace Thumbnail
 		Public Sub ExportBigImage()
 			Dim x As Integer = 0
 			Dim y As Integer = 0
-			Dim dia As New dlgProgress(PrepareProgress(New ParameterizedThreadStart(AddressOf ExportBigImage), x, y), _Resources(111), x, y, mv_ContextMenu.Renderer)
+			Dim dia As New dlgProgress(GetProgressInfoNextForm(New ParameterizedThreadStart(AddressOf ExportBigImage), x, y), _Resources(111), x, y, mv_ContextMenu.Renderer)
 
 			dia.Show()
 		End Sub
@@ -85,7 +85,7 @@ Namespace Thumbnail
 		Public Sub ExportTHM()
 			Dim x As Integer = 0
 			Dim y As Integer = 0
-			Dim dia As New dlgProgress(PrepareProgress(New ParameterizedThreadStart(AddressOf ExportTHM), x, y), _Resources(113), x, y, mv_ContextMenu.Renderer)
+			Dim dia As New dlgProgress(GetProgressInfoNextForm(New ParameterizedThreadStart(AddressOf ExportTHM), x, y), _Resources(113), x, y, mv_ContextMenu.Renderer)
 
 			dia.Show()
 		End Sub
@@ -133,7 +133,7 @@ Namespace Thumbnail
 		Public Sub FilesThumbnailRefresh()
 			Dim x As Integer = 0
 			Dim y As Integer = 0
-			Dim dia As New dlgProgress(PrepareProgress(New ParameterizedThreadStart(AddressOf FilesThumbnailRefresh), x, y), _Resources(115), x, y, mv_ContextMenu.Renderer)
+			Dim dia As New dlgProgress(GetProgressInfoNextForm(New ParameterizedThreadStart(AddressOf FilesThumbnailRefresh), x, y), _Resources(115), x, y, mv_ContextMenu.Renderer)
 
 			dia.Show()
 		End Sub
@@ -209,7 +209,7 @@ Namespace Thumbnail
 		Public Sub ExportMeta()
 			Dim x As Integer = 0
 			Dim y As Integer = 0
-			Dim dia As New dlgProgress(PrepareProgress(New ParameterizedThreadStart(AddressOf ExportMeta), x, y), _Resources(117), x, y, mv_ContextMenu.Renderer)
+			Dim dia As New dlgProgress(GetProgressInfoNextForm(New ParameterizedThreadStart(AddressOf ExportMeta), x, y), _Resources(117), x, y, mv_ContextMenu.Renderer)
 
 			dia.Show()
 		End Sub
@@ -242,7 +242,7 @@ Namespace Thumbnail
 							.ThreadingSave_SetStatusText(files(idx).DisplayName)
 							Dim p As New Picture.Picture(files(idx), False, False)
 							Try
-								If IsNothing(p) = False AndAlso p.ImageType > Picture.Type.Unknown AndAlso p.ExportMetaToFile = True Then cnt += 1
+								If IsNothing(p) = False AndAlso p.ImageType > Picture.Type.Nothing AndAlso p.ExportMetaToFile = True Then cnt += 1
 							Finally
 								If IsNothing(p) = False Then p.Dispose()
 							End Try
@@ -261,7 +261,7 @@ Namespace Thumbnail
 		Public Sub ImportMeta()
 			Dim x As Integer = 0
 			Dim y As Integer = 0
-			Dim dia As New dlgProgress(PrepareProgress(New ParameterizedThreadStart(AddressOf ImportMeta), x, y), _Resources(119), x, y, mv_ContextMenu.Renderer)
+			Dim dia As New dlgProgress(GetProgressInfoNextForm(New ParameterizedThreadStart(AddressOf ImportMeta), x, y), _Resources(119), x, y, mv_ContextMenu.Renderer)
 
 			dia.Show()
 		End Sub
@@ -269,7 +269,7 @@ Namespace Thumbnail
 		Public Sub ImportMetaAndDeleteExportFiles()
 			Dim x As Integer = 0
 			Dim y As Integer = 0
-			Dim dia As New dlgProgress(PrepareProgress(New ParameterizedThreadStart(AddressOf ImportMetaAndDeleteExportFiles), x, y), _Resources(119), x, y, mv_ContextMenu.Renderer)
+			Dim dia As New dlgProgress(GetProgressInfoNextForm(New ParameterizedThreadStart(AddressOf ImportMetaAndDeleteExportFiles), x, y), _Resources(119), x, y, mv_ContextMenu.Renderer)
 
 			dia.Show()
 		End Sub

@@ -194,7 +194,7 @@ Partial Public Class View
                     End If
             End Select
             .SuspendLayout()
-            ejp(True)
+            ClearFocus(True)
             Try
                 _NoFocusAction = True
                 _NoSelectionAction = True
@@ -208,8 +208,8 @@ Partial Public Class View
                 _NoSelectionAction = False
             End Try
             mv_bEvents(4) = True
-            ejq(TryCast(.Items(newIndex).Tag, PictureInfo))
-            ejv(True, "" & direction.ToString() & "")
+            mv_SetFileFocused(TryCast(.Items(newIndex).Tag, PictureInfo))
+            mv_EventMonitor(True, "" & direction.ToString() & "")
             .Invalidate(_ListViewItems(oldIndex).GetBounds(ItemBoundsPortion.Label))
             .Invalidate(_ListViewItems(newIndex).GetBounds(ItemBoundsPortion.Label))
             .Update()
@@ -256,7 +256,7 @@ Partial Public Class View
         Dim source As RenraRia.Picture.Picture
         Dim backupName, fileName As String
         Dim index As Integer
-        Dim finder As hr
+        Dim finder As KeyComparer
         Select Case e.ClickedItem.Name
             Case ""
                 ExportBigImage()
@@ -289,7 +289,7 @@ Partial Public Class View
                             If RenraRia.Picture.Picture.IsFileTypeMetaWriteable(fileName) Then
                                 Using target As New RenraRia.Picture.Picture(fileName, False, False)
                                     backupName = fileName & ""
-                                    If target.ImageType <= RenraRia.Picture.Type.Unknown Then Return
+                                    If target.ImageType <= RenraRia.Picture.Type.Nothing Then Return
                                     If mv_ClipboardIPTCData IsNot Nothing Then
                                         target.IPTCObject = mv_ClipboardIPTCData
                                     End If
@@ -313,7 +313,7 @@ Partial Public Class View
                                         End Try
                                     End If
                                     RefreshThumbnail(fileName)
-                                    finder = New hr(fileName)
+                                    finder = New KeyComparer(fileName)
                                     index = _ListViewItems.FindIndex(0, mv_VirtualListCount, AddressOf finder.CompareKey)
                                     mv_FileView.Invalidate(mv_FileView.GetItemRect(index))
                                     mv_FileView.Update()

@@ -368,7 +368,7 @@ Partial Public Class View
 
                         End With
 
-                        _ListViewItems(count) = eig(CType(.Items(count).Tag, PictureInfo))
+                        _ListViewItems(count) = CreateListViewItem(CType(.Items(count).Tag, PictureInfo))
 
                         With _ListViewItems(count)
 

@@ -152,7 +152,7 @@ Partial Public Class View
             Dim fInf As FileInfo
             For i As Integer = lFiles.Count - 1 To 0 Step -1
                 fInf = lFiles.Item(i)
-                If lFiles(i).AccessType = AccessType.Files Then
+                If lFiles(i).AccessType = AccessType.Local Then
                     lstFilesErased.Add(fInf.FullName)
                     lFiles.RemoveAt(i)
                 End If
@@ -220,7 +220,7 @@ Partial Public Class View
 
             SuspendWatcher()
 
-            If Mode = ViewMode.Changes Then
+            If Mode = ViewMode.PictureList Then
                 Message.Show(mv_FileView, _Resources(129), "", eIcon.Exclamation)
                 Exit Sub
             End If
@@ -262,8 +262,8 @@ Partial Public Class View
                 Dim srcFile As FileInfo = SrcFiles(n)
                 DestFiles(n) = srcFile.Clone(srcFile.CombinePath(sPath, srcFile.DisplayName))
 
-                If srcFile.AccessType <> AccessType.Files OrElse _
-                    DestFiles(n).AccessType <> AccessType.Files Then bDirectory = False
+                If srcFile.AccessType <> AccessType.Local OrElse _
+                    DestFiles(n).AccessType <> AccessType.Local Then bDirectory = False
                 srcFile = Nothing
             Next
             If bDirectory Then

@@ -56,7 +56,7 @@ Partial Public Class View
 		' formatted messages and resources used on the worker.
 		oThread.CurrentCulture = My.Application.Culture
 		oThread.Priority = ThreadPriority.Highest
-		Dim sParam As New _RotateParameter
+		Dim sParam As New MyPictureProgressBarRotateParam
 		sParam.Parameter = SelectedFiles()
 		sParam.Thread = oThread
 		sParam.Count = mv_FileView.SelectedIndices.Count
@@ -93,13 +93,13 @@ Partial Public Class View
 	Private Sub _DoRotate(ByVal Parameter As Object)
 		Dim ofiFiles As File.FileInfo() = Nothing
 		Dim nRotation As Picture.JPEG.RotateDegrees
-		Dim ProgressDialog As Dialoge.Progress.dlgProgress = Nothing
+		Dim ProgressDialog As dlgProgress = Nothing
 		' counter
 		Dim nCount As Integer = 0
 
 		Try
 			' Any other parameter type does nothing, but the Finally still runs.
-			Dim sParam As _RotateParameter = TryCast(Parameter, _RotateParameter)
+			Dim sParam As MyPictureProgressBarRotateParam = TryCast(Parameter, MyPictureProgressBarRotateParam)
 			If sParam Is Nothing Then
 				'NOP
 			Else
@@ -213,7 +213,7 @@ Partial Public Class View
 
 	Private Sub _DoAutoRotate(ByVal Parameter As Object)
 		Dim ofiFiles As File.FileInfo() = Nothing
-		Dim ProgressDialog As Dialoge.Progress.dlgProgress = Nothing
+		Dim ProgressDialog As dlgProgress = Nothing
 		' counter
 		Dim nCount = 0
 
@@ -304,7 +304,7 @@ Partial Public Class View
 		Dim oThread As New Thread(Threadstart)
 		oThread.CurrentCulture = My.Application.Culture
 		oThread.Priority = ThreadPriority.Highest
-		Dim sParam As New _FlipParameter
+		Dim sParam As New MyPictureProgressBarFlipParam
 		sParam.Parameter = SelectedFiles()
 		sParam.Thread = oThread
 		sParam.Count = mv_FileView.SelectedIndices.Count
@@ -338,12 +338,12 @@ Partial Public Class View
 	Private Sub _DoFlip(ByVal Parameter As Object)
 		Dim ofiFiles As File.FileInfo() = Nothing
 		Dim oFlip As Picture.Flip
-		Dim ProgressDialog As Dialoge.Progress.dlgProgress = Nothing
+		Dim ProgressDialog As dlgProgress = Nothing
 		' counter
 		Dim nCount As Integer = 0
 
 		Try
-			Dim sParam As _FlipParameter = TryCast(Parameter, _FlipParameter)
+			Dim sParam As MyPictureProgressBarFlipParam = TryCast(Parameter, MyPictureProgressBarFlipParam)
 			If sParam Is Nothing Then
 				'NOP
 			Else
@@ -512,7 +512,7 @@ Partial Public Class View
 		Dim virtualIndex As Integer
 		mv_FileView.SuspendLayout()
 		Try
-			Dim l As New _SearchQuery("")
+			Dim l As New KeyComparer("")
 			' The selection is cleared first so that only files found again are selected.
 			mv_FileView.SelectedIndices.Clear()
 			For i As Integer = 0 To Files.GetUpperBound(0)
@@ -565,7 +565,7 @@ Partial Public Class View
 	Public Sub RefreshThumbnail(ByVal File As String)
 		mv_ThumbManager.Update(File, Me._GUID)
 		Dim virtualIndex As Integer
-		Dim l As New _SearchQuery(File)
+		Dim l As New KeyComparer(File)
 		' The cached thumbnail is updated first. A repaint is requested only if the file is among
 		' the listed items.
 		If Me.mv_VirtualListCount >= 1 Then
@@ -584,7 +584,7 @@ Partial Public Class View
 	Public Sub RefreshThumbnail(ByVal File As RenraRia.File.FileInfo)
 		mv_ThumbManager.Update(File, Me._GUID)
 		Dim virtualIndex As Integer
-		Dim l As New _SearchQuery(File.FullName)
+		Dim l As New KeyComparer(File.FullName)
 		If Me.mv_VirtualListCount >= 1 Then
 			virtualIndex = _ListViewItems.FindIndex(0, Me.mv_VirtualListCount, AddressOf l.CompareKey)
 			If virtualIndex <> -1 Then

@@ -20,7 +20,7 @@ Partial Public Class View
         Select Case (mv_Mode)
             Case Is = View.ViewMode.DirectoryList
                 mv_FileView.Items.Clear()
-                If (mv_Shown = True) AndAlso (mv_DirView Is Nothing = False) Then Call RefreshThumbnails(mv_DirView.Path, mv_SearchPattern, _GUID, mv_DirView.CurrentNode)
+                If (mv_Shown = True) AndAlso (mv_DirView Is Nothing = False) Then Call ReadVirtualDir(mv_DirView.Path, mv_SearchPattern, _GUID, mv_DirView.CurrentNode)
             Case Is = View.ViewMode.PictureList
                 Dim p_Files As New List(Of FileInfo)
                 Dim p_Item As ListViewItem
@@ -37,7 +37,7 @@ Partial Public Class View
                 SyncLock (_SyncListViewItems)
                     _ListViewItems.Clear()
                 End SyncLock
-                Call RefreshThumbnails(p_Files.ToArray, mv_SearchPattern, _GUID, True)
+                Call LoadFiles(p_Files.ToArray, mv_SearchPattern, _GUID, True)
                 p_Files.Clear()
         End Select
         If (KeepSelection = True) Then Call RestoreSelect(p_Select, p_FocusedItem, p_FocusedIndex, True)
@@ -75,8 +75,8 @@ Partial Public Class View
                     Case Is = Thumbnail.View.ViewMode.DirectoryList
                         If (mv_DirView Is Nothing = False) Then
                             Select Case (mv_ThumbManager.StartPictureInfoFromVolume(mv_DirView.Path))
-                                Case Is = Manager.DriveMsg.Success
-                                    Dim p_Comparer As View.KeyComparer = New View.KeyComparer("")
+                                Case Is = Manager.DriveMsg.IsReady
+                                    Dim p_Comparer As KeyComparer = New KeyComparer("")
                                     For p_Index As Integer = 0 To Files.GetUpperBound(0)
                                         p_Comparer.Key = Files(p_Index)
                                         Dim p_Item As Integer = _ListViewItems.FindIndex(0, mv_VirtualListCount, AddressOf p_Comparer.CompareKey)
@@ -95,7 +95,7 @@ Partial Public Class View
                             Exit Sub
                         End If
                     Case Is = View.ViewMode.PictureList
-                        Dim p_Comparer As View.KeyComparer = New View.KeyComparer("")
+                        Dim p_Comparer As KeyComparer = New KeyComparer("")
                         For p_Index As Integer = 0 To Files.GetUpperBound(0)
                             If (IO.File.Exists(Files(p_Index)) = True) Then
                                 mv_ThumbManager.Update(Files(p_Index), _GUID)
@@ -126,8 +126,8 @@ Partial Public Class View
                     Case Is = Thumbnail.View.ViewMode.DirectoryList
                         If (mv_DirView Is Nothing = False) Then
                             Select Case (mv_ThumbManager.StartPictureInfoFromVolume(mv_DirView.Path))
-                                Case Is = Manager.DriveMsg.Success
-                                    Dim p_Comparer As View.KeyComparer = New View.KeyComparer("")
+                                Case Is = Manager.DriveMsg.IsReady
+                                    Dim p_Comparer As KeyComparer = New KeyComparer("")
                                     For p_Index As Integer = 0 To Files.GetUpperBound(0)
                                         Dim p_File As FileInfo = Files(p_Index).FileInfo
                                         p_Comparer.Key = p_File.FullName
@@ -148,7 +148,7 @@ Partial Public Class View
                             Exit Sub
                         End If
                     Case Is = View.ViewMode.PictureList
-                        Dim p_Comparer As View.KeyComparer = New View.KeyComparer("")
+                        Dim p_Comparer As KeyComparer = New KeyComparer("")
                         For p_Index As Integer = 0 To Files.GetUpperBound(0)
                             Dim p_File As FileInfo = Files(p_Index).FileInfo
                             If (p_File.Exists = True) Then
@@ -181,8 +181,8 @@ Partial Public Class View
                     Case Is = Thumbnail.View.ViewMode.DirectoryList
                         If (mv_DirView Is Nothing = False) Then
                             Select Case (mv_ThumbManager.StartPictureInfoFromVolume(mv_DirView.Path))
-                                Case Is = Manager.DriveMsg.Success
-                                    Dim p_Comparer As View.KeyComparer = New View.KeyComparer("")
+                                Case Is = Manager.DriveMsg.IsReady
+                                    Dim p_Comparer As KeyComparer = New KeyComparer("")
                                     For p_Index As Integer = 0 To Files.GetUpperBound(0)
                                         Dim p_File As FileInfo = Files(p_Index)
                                         p_Comparer.Key = p_File.FullName
@@ -203,7 +203,7 @@ Partial Public Class View
                             Exit Sub
                         End If
                     Case Is = View.ViewMode.PictureList
-                        Dim p_Comparer As View.KeyComparer = New View.KeyComparer("")
+                        Dim p_Comparer As KeyComparer = New KeyComparer("")
                         For p_Index As Integer = 0 To Files.GetUpperBound(0)
                             Dim p_File As FileInfo = Files(p_Index)
                             If (p_File.Exists = True) Then
@@ -229,7 +229,7 @@ Partial Public Class View
         End If
     End Sub
     Public Sub ThreadSaveViewUpdate()
-        mv_FileView.Invoke(New ViewUpdateDelegate(AddressOf ViewUpdate))
+        mv_FileView.Invoke(New SubWithNoParam(AddressOf ViewUpdate))
     End Sub
     Private Sub ViewUpdate()
         mv_FileView.Invalidate()

@@ -366,6 +366,12 @@ Partial Public Class View
     Public Pattern As String
     Public ForeColor As Color
     Public BackColor As Color
+    ''' <summary>Endung des Musters (".jpg"): das Muster ohne den abschließenden "/"</summary>
+    Public ReadOnly Property Extension As String
+      Get
+        Return If(Pattern, "").TrimEnd("/"c).ToLower
+      End Get
+    End Property
   End Structure
 
   Private Enum FileEventKind

@@ -54,9 +54,9 @@ Namespace Thumbnail
       ProtokollAppendText(NameOf(View) & ": " & NameOf(Init) & " - " & "IOWatcher created")
 
       ' Manager Objekt
-      AddHandler mv_ThumbManager.PictureInfoError, AddressOf PictureInfoError
-      AddHandler mv_ThumbManager.PictureInfoReady, AddressOf PictureInfoReady
-      AddHandler mv_ThumbManager.PictureInfoTemporaryReady, AddressOf PictureInfoTemporaryReady
+      AddHandler mv_ThumbManager.PictureInfoError, AddressOf ThumbnailAppliedError
+      AddHandler mv_ThumbManager.PictureInfoReady, AddressOf ThumbnailAppliedSuccess
+      AddHandler mv_ThumbManager.PictureInfoTemporaryReady, AddressOf ThumbnailAppliedNotExist
 
       ProtokollAppendText(NameOf(View) & ": " & NameOf(Init) & " - " & "manager handler added")
 

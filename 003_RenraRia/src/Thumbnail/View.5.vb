@@ -204,8 +204,8 @@ Partial Public Class View
 
                 ' Das ApplyTemplate-SubMenu handeln
                 Dim aHeader As ToolStripMenuItem = DirectCast(mv_MenuFile.DropDownItems(ID_METADATA_MANAGER_Write), ToolStripMenuItem)
-                AddHandler aHeader.DropDownOpening, AddressOf mv_MenuFileApplyTemplateDropDownOpening
-                AddHandler aHeader.DropDownItemClicked, AddressOf mv_MenuFileApplyTemplateClicked
+                AddHandler aHeader.DropDownOpening, AddressOf MetadataMenu_DropDownOpening
+                AddHandler aHeader.DropDownItemClicked, AddressOf MetadataMenu_DropDownItemClicked
             End With
         End If
 
@@ -257,11 +257,11 @@ Partial Public Class View
 
                             Select Case aMenu.Name
                                 Case ID_DETAIL_ICON
-                                    AddHandler aMenu.DropDownOpening, AddressOf mv_ViewDetailMenuDropDownOpening
-                                    AddHandler aMenu.DropDownItemClicked, AddressOf mv_ViewDetailMenuDropDownItemClicked
+                                    AddHandler aMenu.DropDownOpening, AddressOf mv_DetailAnzeige_DropDownOpening
+                                    AddHandler aMenu.DropDownItemClicked, AddressOf mv_DetailAnzeige_DropDownItemClicked
                                 Case ID_DETAIL_NAME
-                                    AddHandler aMenu.DropDownOpening, AddressOf mv_ViewNameMenuDropDownOpening
-                                    AddHandler aMenu.DropDownItemClicked, AddressOf mv_ViewNameMenuDropDownItemClicked
+                                    AddHandler aMenu.DropDownOpening, AddressOf mv_ViewMenu_DropDownOpening
+                                    AddHandler aMenu.DropDownItemClicked, AddressOf mv_ViewMenu_DropDownItemClicked
                             End Select
 
                             mv_DetailMenusWithHandles.Add(aMenu)
@@ -322,7 +322,7 @@ Partial Public Class View
             End Try
         End With
 
-        If mv_Mode = ViewMode.DirView Then
+        If mv_Mode = ViewMode.DirectoryList Then
             If _bDirStatusLine Then mv_DirView.StatusColor(Color.Blue)
         End If
 

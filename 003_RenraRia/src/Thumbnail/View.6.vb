@@ -122,7 +122,7 @@ Partial Public Class View
         ReDim brush(-1)
     End Sub
 
-    Private Sub InitializeProc(ByVal caller As String, ByVal con As TreeNode)
+    Private Sub InitializeProc(ByVal caller As String, ByVal con As TreeNode) Handles mv_DirView.ChangeFolder
         Static inInitialize As Boolean = False
 
         AppFunctions.ProtokollAppendText("ViewMode: N->" & mv_Mode.ToString & " Mit Start von " & caller)

@@ -369,7 +369,7 @@ Namespace Thumbnail
 
         If Not _Path.Equals(_FilePoint, StringComparison.OrdinalIgnoreCase) Then
           Select Case mv_ThumbManager.StartPictureInfoFromVolume(_Path)
-            Case Manager.DriveMsg.Busy
+            Case Manager.DriveMsg.NotReady
               'busy...
               Dim _bDone As Boolean = False
               Dim _DialogResult As RenraRia.MessageBox.eButton
@@ -390,7 +390,7 @@ Namespace Thumbnail
                     mv_FileView.ResumeLayout()
                     Return False
                   Case RenraRia.MessageBox.eButton.Retry
-                    If mv_ThumbManager.StartPictureInfoFromVolume(_Path) = Manager.DriveMsg.Ready Then
+                    If mv_ThumbManager.StartPictureInfoFromVolume(_Path) = Manager.DriveMsg.IsReady Then
                       _bDone = True
                     End If
                   Case RenraRia.MessageBox.eButton.Ignore

@@ -53,7 +53,7 @@ Partial Public Class View
         Try
             sPattern = GenerateTestPattern(PatternArr)
             For Each sFile As String In sFoundFiles
-                Ext = Path.GetExtension(sFile).ToLower
+                Ext = IO.Path.GetExtension(sFile).ToLower
                 ' A file with no extension is neither listed nor paired with a sound file.
                 If String.IsNullOrEmpty(Ext) Then Continue For
 #Region "Search Pattern"
@@ -67,7 +67,7 @@ Partial Public Class View
                 ' Every file with an extension is checked for a sound file, not only the matching
                 ' ones. The sound path is stored lower-cased, so ApplyInfo compares names ignoring
                 ' case.
-                sMp3 = Path.ChangeExtension(sFile, ".mp3")
+                sMp3 = IO.Path.ChangeExtension(sFile, ".mp3")
                 If IO.File.Exists(sMp3) Then
                     _oAudioFiles.Add(New RenraRia.File.IOFileInfo(sMp3.ToLower))
                 End If
@@ -99,12 +99,12 @@ Partial Public Class View
         For i = yOld To y - 1
             x += 1
 #Region "Test Volume"
-            sPathRoot = Path.GetPathRoot(mv_oFoundFiles(x).FullName)
+            sPathRoot = IO.Path.GetPathRoot(mv_oFoundFiles(x).FullName)
             ' The drive is asked once for each run of files that share a root, compared without
             ' regard to case.
             If StrComp(sLastPathRoot, sPathRoot, CompareMethod.Text) <> 0 Then
                 oShowVolumeMessage = mv_ThumbManager.StartPictureInfoFromVolume(sPathRoot)
-                If oShowVolumeMessage = Manager.DriveMsg.NoReady Then
+                If oShowVolumeMessage = Manager.DriveMsg.NotReady Then
                     DoRetry = False
                     ' Retry leaves the loop only when the drive reports ThumbsM. Any other answer
                     ' shows the message again.
@@ -126,7 +126,7 @@ Partial Public Class View
                                 Return False
                             Case MessageBox.eButton.Retry
                                 oShowVolumeMessage = mv_ThumbManager.StartPictureInfoFromVolume(sPathRoot)
-                                If oShowVolumeMessage = Manager.DriveMsg.ThumbsM Then DoRetry = True
+                                If oShowVolumeMessage = Manager.DriveMsg.IsReady Then DoRetry = True
                             Case MessageBox.eButton.Ignore
                                 ' Ignore skips this file without recording its root, so the next
                                 ' file on the same drive asks again.
@@ -176,10 +176,10 @@ Partial Public Class View
     Private Sub mv_IOWatcher_Changed(sender As Object, e As FileSystemEventArgs) Handles mv_IOWatcher.Changed
         Dim oFocused As ListViewItem
         Dim oItem As ListViewItem
-        Dim sh As ShortHelper
+        Dim sh As KeyComparer
         If _Intern Then Exit Sub
         If mv_FileView IsNot Nothing AndAlso Not mv_FileView.IsDisposed Then
-            sh = New ShortHelper(e.FullPath)
+            sh = New KeyComparer(e.FullPath)
             ' Only files already in the list are refreshed. The focused item also raises
             ' FocusedFileChanged.
             If _ListViewItems.FindIndex(AddressOf sh.CompareKey) > -1 Then
@@ -204,7 +204,7 @@ Partial Public Class View
         If _Intern Then Exit Sub
         If Not mv_IOWatcher.EnableRaisingEvents Then Exit Sub
         Try
-            Dim sExt As String = Path.GetExtension(e.FullPath).ToLower
+            Dim sExt As String = IO.Path.GetExtension(e.FullPath).ToLower
             ' Each pattern is tested on its own against the new file's extension.
             If Array.FindIndex(mv_SearchPattern, Function(p) GenerateTestPattern({p}).Contains(sExt & "/")) > -1 Then
                 _WatchTimer.Stop()
@@ -224,14 +224,14 @@ Partial Public Class View
                     _WatchTimer.Start()
                 End SyncLock
 
-                If mv_ThumbManager.StartPictureInfoFromVolume(e.FullPath) = Manager.DriveMsg.NoReady Then
+                If mv_ThumbManager.StartPictureInfoFromVolume(e.FullPath) = Manager.DriveMsg.NotReady Then
                     DoRetry = False
                     Do
                         Select Case MessageBox.Message.Show(mv_FileView, _Resources(103) & qi.gdo(vbTab & "ĉȏ̋") & _Resources(104), e.FullPath, MessageBox.eIcon.Warning, MessageBox.eButton.Abort Or MessageBox.eButton.Retry Or MessageBox.eButton.Ignore, MessageBox.eButton.Retry, _Resources(105))
                             Case MessageBox.eButton.Abort
                                 Exit Sub
                             Case MessageBox.eButton.Retry
-                                If mv_ThumbManager.StartPictureInfoFromVolume(e.FullPath) = Manager.DriveMsg.ThumbsM Then DoRetry = True
+                                If mv_ThumbManager.StartPictureInfoFromVolume(e.FullPath) = Manager.DriveMsg.IsReady Then DoRetry = True
                             Case MessageBox.eButton.Ignore
                                 Exit Sub
                         End Select
@@ -266,7 +266,7 @@ Again:
                 Loop
 
                 ' Reached only through Exit Do. A timeout leaves without a status update.
-                UpdateStatus()
+                UpdateStatusInfo()
                 RaiseEvent ListUserChanged()
             End If
         Catch ex As Exception
@@ -278,7 +278,7 @@ Again:
         Dim idx As Integer
         Dim oFocused As ListViewItem
         Dim oItem As ListViewItem
-        Dim sh As ShortHelper
+        Dim sh As KeyComparer
         If _Intern Then Exit Sub
         If mv_FileView Is Nothing OrElse mv_FileView.IsDisposed Then Exit Sub
         Removed = False
@@ -290,7 +290,7 @@ Again:
             If oFocused IsNot Nothing AndAlso Not String.IsNullOrEmpty(oFocused.Name) AndAlso oFocused.Name = e.FullPath Then
                 RaiseEvent FocusedFileDeleted(e.FullPath)
             End If
-            sh = New ShortHelper(e.FullPath)
+            sh = New KeyComparer(e.FullPath)
             idx = _ListViewItems.FindIndex(AddressOf sh.CompareKey)
             If idx > -1 Then
                 Try
@@ -311,7 +311,7 @@ Again:
             End If
         Finally
             ' Layout is resumed and the status updated even if the removal failed.
-            UpdateStatus()
+            UpdateStatusInfo()
             If Removed Then RaiseEvent ListUserChanged()
             mv_FileView.ResumeLayout()
         End Try
@@ -322,7 +322,7 @@ Again:
         Dim NewNames() As String
         Dim IsFocused As Boolean
         Dim oFocused As ListViewItem
-        Dim sh As ShortHelper
+        Dim sh As KeyComparer
         Dim sFocusedName As String
         Dim x As Integer
         Dim idx As Integer
@@ -348,7 +348,7 @@ Again:
             oFocused = mv_FileView.FocusedItem
             ' The focused name is read once, before any item is renamed in the loop.
             If oFocused IsNot Nothing Then sFocusedName = oFocused.Name
-            sh = New ShortHelper()
+            sh = New KeyComparer()
             Try
                 mv_FileView.SuspendLayout()
                 For x = 0 To OldNames.GetUpperBound(0)
@@ -362,7 +362,7 @@ Again:
                             oItem = _ListViewItems(idx)
                             If TypeOf oItem.Tag Is PictureInfo Then
                                 If IsFocused Then RaiseEvent FocusedFileRenamed(OldNames(x), NewNames(x))
-                                oItem.Text = Path.GetFileName(NewNames(x))
+                                oItem.Text = IO.Path.GetFileName(NewNames(x))
                                 oItem.Name = NewNames(x)
                                 mv_ThumbManager.Rename(TryCast(oItem.Tag, PictureInfo), NewNames(x), _GUID, -1)
                             End If
@@ -408,7 +408,7 @@ Again:
         If NewDate <> _GUID Then Exit Sub
         Try
             ' Invoke runs ApplyThumbnail on the view's thread.
-            mv_FileView.Invoke(New PreventAsyncDelegate(AddressOf ApplyThumbnail), Info, idx)
+            mv_FileView.Invoke(New FileAction(AddressOf UpdateItem), Info, idx)
         Catch exN As NullReferenceException
         Catch exI As InvalidOperationException
         End Try
@@ -417,14 +417,14 @@ Again:
     Private Sub ThumbnailAppliedError(Info As PictureInfo, idx As Integer, NewDate As Date)
         If NewDate <> _GUID Then Exit Sub
         Try
-            mv_FileView.Invoke(New PreventAsyncDelegate(AddressOf ApplyThumbnail), Info, idx)
+            mv_FileView.Invoke(New FileAction(AddressOf UpdateItem), Info, idx)
         Catch exN As NullReferenceException
         Catch ex As Exception
         End Try
     End Sub
     Private Sub ThumbnailAppliedNotExist(Info As PictureInfo, idx As Integer, NewDate As Date)
         If NewDate <> _GUID Then Exit Sub
-        mv_FileView.Invoke(New PreventAsyncDelegate(AddressOf ApplyInfo), Info, idx)
+        mv_FileView.Invoke(New FileAction(AddressOf ApplyInfo), Info, idx)
     End Sub
 #End Region
 
@@ -435,7 +435,7 @@ Again:
                 Exit Sub
             End If
 
-            Dim sSound As String = Path.ChangeExtension(Info.FileInfo.FullName, ".mp3")
+            Dim sSound As String = IO.Path.ChangeExtension(Info.FileInfo.FullName, ".mp3")
             Dim iSound As Integer = _oAudioFiles.FindIndex(Function(f) String.Compare(f.FullName, sSound, True) = 0)
             If iSound > -1 Then Info.SoundFile = _oAudioFiles(iSound)
 
@@ -443,7 +443,7 @@ Again:
             ' hash code among the first mv_VirtualListCount items.
             Select Case idx
                 Case -1
-                    Dim sh As New ShortHelper(Info.GetHashCode)
+                    Dim sh As New KeyComparer(Info.GetHashCode)
                     idx = _ListViewItems.FindIndex(0, mv_VirtualListCount, AddressOf sh.CompareKey)
                     Dim OldSel() As RenraRia.File.FileInfo = {}
                     Dim OldFirstSel As RenraRia.File.FileInfo = Nothing
@@ -458,7 +458,7 @@ Again:
                                     SaveSelect(OldSel, OldFirstSel, 0)
                                     Restore = True
                                 End If
-                                _ListViewItems.Add(BasicPictureInfo(Info))
+                                _ListViewItems.Add(CreateListViewItem(Info))
                                 Try
                                     mv_FileView.SuspendLayout()
                                     mv_VirtualListCount = _ListViewItems.Count
@@ -474,7 +474,7 @@ Again:
                                     mv_FileView.ResumeLayout()
                                 End Try
                             Case Else
-                                _ListViewItems(idx) = BasicPictureInfo(Info)
+                                _ListViewItems(idx) = CreateListViewItem(Info)
                         End Select
 
                         _SortTimer_Delay()
@@ -484,14 +484,14 @@ Again:
                             OldSel = Nothing
                         End If
                     End SyncLock
-                    UpdateStatus()
+                    UpdateStatusInfo()
                     Try
                         If Restore Then mv_FileView.AutoScrollOffset = OldScrollbarOffset
                     Catch
                     End Try
                 Case Else
                     ' A known index is replaced only when it lies inside the list.
-                    If idx <= _ListViewItems.Count - 1 Then _ListViewItems(idx) = BasicPictureInfo(Info)
+                    If idx <= _ListViewItems.Count - 1 Then _ListViewItems(idx) = CreateListViewItem(Info)
             End Select
         Finally
         End Try

@@ -27,17 +27,17 @@ Partial Public Class View
 #Region "Private-Init"
 
     Private Sub UpdateItem(ByVal pPicInfo As PictureInfo, ByVal pIndex As Integer)
-        Dim tmpThumbKey As hr
+        Dim tmpThumbKey As KeyComparer
 
         Try
-            If (pIndex = -1) Then tmpThumbKey = New hr(pPicInfo.GetHashCode) : pIndex = _ListViewItems.FindIndex(0, mv_VirtualListCount, AddressOf tmpThumbKey.CompareKey)
+            If (pIndex = -1) Then tmpThumbKey = New KeyComparer(pPicInfo.GetHashCode) : pIndex = _ListViewItems.FindIndex(0, mv_VirtualListCount, AddressOf tmpThumbKey.CompareKey)
 
             If (pIndex = -1) Then
                 Select Case (mv_Mode)
-                    Case ViewMode.Details
+                    Case ViewMode.PictureList
                         If (pPicInfo.FileInfo IsNot Nothing) Then
                             If (pPicInfo.FileInfo.Exists = True) Then
-                                eiy(pPicInfo, pIndex)
+                                ApplyInfo(pPicInfo, pIndex)
 
                                 pIndex = _ListViewItems.FindIndex(0, mv_VirtualListCount, AddressOf tmpThumbKey.CompareKey)
 
@@ -60,7 +60,7 @@ jmpContinue:
 
                     tmpLVI.SubItems.Clear()
 
-                    tmpLVI.SubItems.AddRange(eih(pPicInfo))
+                    tmpLVI.SubItems.AddRange(CreateListViewSubItems(pPicInfo))
 
                     tmpLVI.Text = pPicInfo.DBInfo.FileName
                     tmpLVI.Name = pPicInfo.FileInfo.FullName
@@ -208,7 +208,7 @@ jmpContinue:
                         Selected = .Selected
                     End With
 
-                    _ListViewItems(i) = eig(CType(tmpListView.Items(i).Tag, PictureInfo))
+                    _ListViewItems(i) = CreateListViewItem(CType(tmpListView.Items(i).Tag, PictureInfo))
 
                     With _ListViewItems(i)
                         .Focused = Focused
@@ -436,7 +436,7 @@ jmpContinue:
 
                     Select Case tmpListView.View
                         Case System.Windows.Forms.View.Tile
-                            ejo(e.Graphics, tmpRectangle, e.Item)
+                            DrawText(e.Graphics, tmpRectangle, e.Item)
 
                         Case Else
                             Dim itemIsSelected As Boolean = True
@@ -453,14 +453,14 @@ jmpContinue:
 
             tmpRectangle = New Rectangle(e.Bounds.X, e.Bounds.Y, e.Item.ImageList.ImageSize.Width, e.Item.ImageList.ImageSize.Height)
 
-            ejm(e.Graphics, tmpRectangle, CType(e.Item.Tag, PictureInfo), e.ItemIndex)
+            DrawThumb(e.Graphics, tmpRectangle, CType(e.Item.Tag, PictureInfo), e.ItemIndex)
 
             e.DrawFocusRectangle()
 
             If (e.Item.Focused = True) Then
                 If (mv_oEventParamPicInfo(0) Is Nothing) OrElse (e.Item.Name <> mv_oEventParamPicInfo(0).FileInfo.FullName) Then
-                    ejp(False)
-                    ejq(CType(e.Item.Tag, PictureInfo))
+                    ClearFocus(False)
+                    mv_SetFileFocused(CType(e.Item.Tag, PictureInfo))
                 End If
             End If
         Catch

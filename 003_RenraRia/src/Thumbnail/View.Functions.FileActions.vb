@@ -52,7 +52,7 @@ Namespace Thumbnail
                     With Dialog
                         .Description = _Resources(132)
 
-                        If exportFiles(0).AccessType = AccessType.Drive Then .SelectedPath = exportFiles(0).DirectoryName
+                        If exportFiles(0).AccessType = AccessType.Local Then .SelectedPath = exportFiles(0).DirectoryName
                         .ShowNewFolderButton = True
 
                         Select Case .ShowDialog(Me.mv_FileView)
@@ -64,7 +64,7 @@ Namespace Thumbnail
                                 Dim cancel As Boolean = True
                                 For i As Integer = 0 To destinationFiles.GetUpperBound(0)
                                     With exportFiles(i)
-                                        If .AccessType <> AccessType.Drive Then cancel = False
+                                        If .AccessType <> AccessType.Local Then cancel = False
                                     End With
                                     destinationFiles(i) = New IOFileInfo(System.IO.Path.Combine(exportPath, exportFiles(i).DisplayName))
                                 Next
@@ -181,7 +181,7 @@ Namespace Thumbnail
                     With Dialog
                         .Description = _Resources(133)
 
-                        If exportFiles(0).AccessType = AccessType.Drive Then .SelectedPath = exportFiles(0).DirectoryName
+                        If exportFiles(0).AccessType = AccessType.Local Then .SelectedPath = exportFiles(0).DirectoryName
                         .ShowNewFolderButton = True
 
                         Select Case .ShowDialog(Me.mv_FileView)
@@ -193,7 +193,7 @@ Namespace Thumbnail
                                 Dim cancel As Boolean = True
                                 For i As Integer = 0 To destinationFiles.GetUpperBound(0)
                                     With exportFiles(i)
-                                        If .AccessType <> AccessType.Drive Then cancel = False
+                                        If .AccessType <> AccessType.Local Then cancel = False
                                     End With
                                     destinationFiles(i) = New IOFileInfo(System.IO.Path.Combine(exportPath, exportFiles(i).DisplayName))
                                 Next
@@ -297,19 +297,19 @@ Namespace Thumbnail
             Try
                 RaiseEvent StartDialogAction(Me, state)
 
-                If Me.Mode = ViewMode.FileSystem Then Me.mv_IOWatcher.EnableRaisingEvents = False
+                If Me.Mode = ViewMode.DirectoryList Then Me.mv_IOWatcher.EnableRaisingEvents = False
 
                 Dim returnValue As String() = Rename.Dialog(items,
                                                             Me.mv_FileView,
                                                             Me.mv_ThumbManager)
 
-                If Me.Mode = ViewMode.Archive Then
+                If Me.Mode = ViewMode.PictureList Then
                     If returnValue IsNot Nothing Then
                         Me.AddItems(returnValue)
                     End If
                 End If
 
-                If Me.Mode = ViewMode.FileSystem Then Me.mv_IOWatcher.EnableRaisingEvents = True
+                If Me.Mode = ViewMode.DirectoryList Then Me.mv_IOWatcher.EnableRaisingEvents = True
 
                 Me.Refresh()
             Finally
@@ -397,7 +397,7 @@ Namespace Thumbnail
                 Using mail As New MailWrapper(AppFunctions.MailClientBitWidth, True, -1)
                     For i As Integer = 0 To items.GetUpperBound(0)
                         Select Case items(i).AccessType
-                            Case Is <> AccessType.Drive
+                            Case Is <> AccessType.Local
                                 If IO.Directory.Exists(tempPath) = False Then
                                     Dim chkVal As AppFunctions.CheckValues
                                     chkVal = AppFunctions.CreateDirectory(tempPath)

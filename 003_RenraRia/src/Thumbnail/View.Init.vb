@@ -22,7 +22,7 @@ Namespace Thumbnail
       _WatchNewRenamedList = New List(Of String)
       mv_aColumn = New List(Of ColumnHeader)
       mv_DetailMenusWithHandles = New List(Of ToolStripMenuItem)
-      mv_SearchPattern = New PatternInfo() {}
+      mv_SearchPattern = DefaultSearchPattern()
       mv_SortName = ""
       mv_SortDirection = Direction.Asc
       mv_ListViewIndexCompare = New ListViewItemComparer
