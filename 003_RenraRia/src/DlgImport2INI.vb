@@ -397,7 +397,7 @@ Public Class dlgImport2INI
             End If
 
             Select Case _tpINI_INI.CodeType
-                Case INI.CodeType.INI
+                Case INI.CodeType.UnCoded
                 Case Else
                     ' Die Datei wird nicht als INI-Datei erkannt und wird nicht verwendet.
                     RenraRia.MessageBox.Message.Show(Me, _Resources(2) & vbCrLf & _Resources(0), "", RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
@@ -456,7 +456,7 @@ Public Class dlgImport2INI
                 With DirectCast(lstReplace.Items(nItem), INIListItem)
                     Select Case .Action
                         Case INIListItem.eAction.Rename
-                            If lstReplace.FindStringExact(.Destination) = -1 Then
+                            If Not _INI.SectionExists(.Destination) Then
                                 _INI.SectionRename(.Source, .Destination)
                                 lstReplace.Items.RemoveAt(nItem)
                             Else
@@ -605,7 +605,7 @@ Public Class dlgImport2INI
         If lstBereiche.SelectedIndex <> -1 Then
             Dim nx As Integer = lstReplace.SelectedIndex
             If nx = -1 Then
-                lstReplace.FindStringExact(lstBereiche.SelectedItem.ToString)
+                nx = lstReplace.FindStringExact(lstBereiche.SelectedItem.ToString)
             End If
             If nx > -1 Then
                 Select Case RenraRia.MessageBox.Message.Show(Me, String.Format(_Resources(15), lstReplace.Items(nx).ToString), "", RenraRia.MessageBox.eIcon.Question, RenraRia.MessageBox.eButton.YesNoCancel, RenraRia.MessageBox.eButton.None, "")
@@ -652,6 +652,78 @@ Public Class dlgImport2INI
 
     Private Sub btnDeleteINISection_Click(sender As Object, e As EventArgs) Handles btnDeleteINISection.Click
         btnDeleteINISection_Click(-1)
+    End Sub
+
+    ''' <summary>Marks a section of the target list for deletion (done on OK). Index -1 takes the selected entry and asks first.</summary>
+    Private Sub btnDeleteINISection_Click(Index As Integer)
+        If Index = -1 Then
+            Index = lstReplace.SelectedIndex
+            If Index = -1 Then Exit Sub
+            If RenraRia.MessageBox.Message.Show(Me, _Resources(ResourceIndex.NoBackByDeletion), "", RenraRia.MessageBox.eIcon.Question, RenraRia.MessageBox.eButton.YesNo, RenraRia.MessageBox.eButton.No, "") <> RenraRia.MessageBox.eButton.Yes Then Exit Sub
+        End If
+        Dim Entry As Object = lstReplace.Items(Index)
+        If TypeOf Entry Is String Then
+            ' a section of the target file: deleted on OK, shown in brackets till then
+            lstReplace.Items(Index) = New INIListItem With {.Action = INIListItem.eAction.Delete, .Source = CStr(Entry), .Destination = CStr(Entry), .Owner = _INI}
+        Else
+            Dim Item As INIListItem = DirectCast(Entry, INIListItem)
+            Select Case Item.Action
+                Case INIListItem.eAction.Delete
+                Case INIListItem.eAction.Rename
+                    ' the renamed section goes under its old name
+                    lstReplace.Items(Index) = New INIListItem With {.Action = INIListItem.eAction.Delete, .Source = Item.Source, .Destination = Item.Source, .Owner = _INI}
+                Case Else
+                    ' a section taken from the import file: back to its list
+                    lstReplace.Items.RemoveAt(Index)
+                    If lstBereiche.FindStringExact(Item.Source) = -1 Then lstBereiche.Items.Add(Item.Source)
+            End Select
+        End If
+    End Sub
+
+    ''' <summary>Integrates the section selected in the import list into the section selected in the target list (done on OK).</summary>
+    Private Sub btnIntegrate_Click(sender As Object, e As EventArgs)
+        If lstBereiche.SelectedIndex = -1 OrElse lstReplace.SelectedIndex = -1 Then Exit Sub
+        Dim Target As Object = lstReplace.SelectedItem
+        Dim Destination As String
+        If TypeOf Target Is String Then
+            Destination = CStr(Target)
+        Else
+            Dim Item As INIListItem = DirectCast(Target, INIListItem)
+            ' only a section the target file keeps can take the keys
+            If Item.Action = INIListItem.eAction.Delete OrElse Item.Action = INIListItem.eAction.Integrate Then Exit Sub
+            Destination = Item.Destination
+        End If
+        Dim NewItem As New INIListItem With {.Action = INIListItem.eAction.Integrate, .Source = lstBereiche.SelectedItem.ToString, .Destination = Destination, .Owner = _tpINI_INI}
+        lstBereiche.Items.RemoveAt(lstBereiche.SelectedIndex)
+        lstReplace.Items.Add(NewItem)
+    End Sub
+
+    ''' <summary>Renames the section selected in the target list (done on OK); a section taken from the import file is saved under the new name.</summary>
+    Private Sub btnRenINISection_Click(sender As Object, e As EventArgs)
+        Dim Index As Integer = lstReplace.SelectedIndex
+        If Index = -1 Then Exit Sub
+        Dim Entry As Object = lstReplace.Items(Index)
+        Dim Item As INIListItem
+        If TypeOf Entry Is String Then
+            Item = New INIListItem With {.Action = INIListItem.eAction.Rename, .Source = CStr(Entry), .Destination = CStr(Entry), .Owner = _INI}
+        Else
+            Item = DirectCast(Entry, INIListItem)
+            If Item.Action = INIListItem.eAction.Delete OrElse Item.Action = INIListItem.eAction.Integrate Then Exit Sub
+        End If
+        Dim NewName As String = Item.Destination
+        Do
+            NewName = InputBox(_Resources(ResourceIndex.EnterNewSectionName), _Resources(ResourceIndex.RenameSection), NewName, -1, -1)
+            If String.IsNullOrEmpty(NewName) OrElse NewName = Item.Destination Then Exit Sub
+            If Not INI.FileBase.TestSectionName(NewName) Then
+                RenraRia.MessageBox.Message.Show(Me, _Resources(ResourceIndex.InvalidSectionName) & " " & String.Format(_Resources(ResourceIndex.DoesNotContainInvalidLiterals), INI.FileBase.SectionNameInvalidLiterals), "", RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
+            ElseIf lstReplace.FindStringExact(NewName) > -1 Then
+                RenraRia.MessageBox.Message.Show(Me, _Resources(ResourceIndex.SectionAlreadyExists), "", RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
+            Else
+                Exit Do
+            End If
+        Loop
+        Item.Destination = NewName
+        lstReplace.Items(Index) = Item
     End Sub
 
     Private Sub lst_KeyDown(sender As Object, e As KeyEventArgs) Handles lstReplace.KeyDown, lstBereiche.KeyDown

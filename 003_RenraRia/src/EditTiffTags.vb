@@ -321,9 +321,12 @@ Partial Public Class EditTiffTags
           If (.Items.Count = 0) Then
             Try
               .SuspendLayout()
-              .Items.AddRange([Enum].GetNames(GetType(TIFF_IFDType)))
-              .Items.Remove(TIFF_IFDType.IGNORE.ToString())
-              .Items.Remove(TIFF_IFDType.SUBIFD.ToString())
+              ' one entry a type, under the name ToString gives it (the enum knows some types under more names);
+              ' no entry for Unknown (nothing to edit) and SUBIFD
+              For Each TypeValue As TIFF_IFDType In [Enum].GetValues(GetType(TIFF_IFDType))
+                If TypeValue = TIFF_IFDType.Unknown OrElse TypeValue = TIFF_IFDType.SUBIFD Then Continue For
+                If Not .Items.Contains(TypeValue.ToString()) Then .Items.Add(TypeValue.ToString())
+              Next
             Finally
               .ResumeLayout()
             End Try
@@ -913,7 +916,7 @@ Partial Public Class EditTiffTags
         Exit Sub
 
       Case TIFF_IFDType.SUBIFD
-      Case TIFF_IFDType.IGNORE
+      Case TIFF_IFDType.Unknown
     End Select
   End Sub
 
@@ -1271,7 +1274,7 @@ Partial Public Class EditTiffTags
         Me.lstValues.Items.Clear()
         Return False
 
-      Case TIFF_IFDType.IGNORE
+      Case TIFF_IFDType.Unknown
         Me.lstValues.Items.Clear()
         Return False
 
@@ -1564,7 +1567,7 @@ Partial Public Class EditTiffTags
       Case TIFF_IFDType.SUBIFD
         Return False
 
-      Case TIFF_IFDType.IGNORE
+      Case TIFF_IFDType.Unknown
         Return False
 
       Case Else
@@ -1928,6 +1931,17 @@ Partial Public Class EditTiffTags
     RaiseEvent Action(Me, New ActionEventArgs(ActionEventArgs.eAction.OK))
   End Sub
 
+  ''' <summary>
+  ''' Puts a new tag where its number belongs (it gets its number after it was added to the IFD): the tag is
+  ''' taken out by its place and added again; TagAdd keeps the tags sorted and lets it replace a tag under the same number.
+  ''' </summary>
+  Private Shared Sub SortTag(ByVal ParentIFD As IFD, ByVal NewTag As IFDTag)
+    Dim Index As Integer = Array.IndexOf(CType(ParentIFD.Tags(VariantType.Object), IFDTag()), NewTag)
+    If (Index < 0) Then Exit Sub
+    ParentIFD.TagDelete(Index)
+    ParentIFD.TagAdd(NewTag)
+  End Sub
+
   Private Sub cmdExifWorkAccept_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
   Handles cmdExifWorkAccept.Click
     If _TiffTag IsNot Nothing Then
@@ -2014,7 +2028,7 @@ Partial Public Class EditTiffTags
 
         If (IsNewTag) Then
           ' Neuer Tag
-          DirectCast(.Parent, IFD).TagSort()
+          SortTag(DirectCast(.Parent, IFD), _TiffTag)
         End If
       End With
       If (_Dirty) Then OnDataChanged()

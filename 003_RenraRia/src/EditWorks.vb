@@ -187,7 +187,7 @@ Public Class EditWorks
     If Not section.KeyExists(mv_Combo.Name) Then Exit Sub
 
     Try
-      Dim lProtocolItems As String() = DirectCast(section(mv_Combo.Name), Key).Value.Split(New Char() {";"c})
+      Dim lProtocolItems As String() = section.KeyExt(mv_Combo.Name, "").Split(New Char() {";"c})
       mv_Combo.BeginUpdate()
       mv_Combo.Items.Clear()
       For Each it As String In lProtocolItems

@@ -254,7 +254,7 @@ Partial Public Class ExifDetailGrid
                 End With
                 Select Case y
                     Case 0
-                        If PageIFD.TagExists(ExifTag.ExifTag) Then
+                        If PageIFD.TagExists(ExifTag.EXIFIFDPointer) Then
                             'Exif
                             With _Exif(0)
                                 .IsExisting = True
@@ -262,8 +262,8 @@ Partial Public Class ExifDetailGrid
                                 .Definitionlist = ExifInfoBook.DefinitionList.Exif
                                 .Header = _ExifHeaderRow(_Resources(1), Color.Black, Color.Yellow, Text3DDirection.LowerRight, _Exif(0))
                             End With
-                            Dim Exif As IFD = PageIFD.Tag(ExifTag.ExifTag).Value
-                            If Exif.TagExists(ExifTag.IOP_InteroperabilityIFD) Then
+                            Dim Exif As IFD = PageIFD.Tag(ExifTag.EXIFIFDPointer).Value
+                            If Exif.TagExists(ExifTag.InteroperabilityIFDPointer) Then
                                 'Exif extention
                                 With _Exif(1)
                                     .IsExisting = True
@@ -274,7 +274,7 @@ Partial Public Class ExifDetailGrid
                             End If
                         End If
 
-                        If PageIFD.TagExists(ExifTag.GPSTag) Then
+                        If PageIFD.TagExists(ExifTag.GPSIFDPointer) Then
                             'GPS
                             With _GPS
                                 .IsExisting = True

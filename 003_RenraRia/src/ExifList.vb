@@ -303,6 +303,10 @@ End Class
 <DebuggerDisplay("ExifInfoNode({_Name})")> _
 Public Class ExifInfoNode
   ''' <summary>
+  ''' Joins a maker-note page number and a node name in the name lists ("2|Name" is Name of page 2).
+  ''' </summary>
+  Public Const Scr_Union As Char = "|"c
+  ''' <summary>
   ''' Default Byte Order for node value
   ''' </summary>
   ''' <remarks>

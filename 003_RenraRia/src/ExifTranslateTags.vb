@@ -196,6 +196,13 @@ Public Class ExifTranslateTags
         _Resources = GetLocalResources(cultureName, _CurrentCultureName)
     End Sub
 
+    ''' <summary>The byte order ("II" or "MM") an IFD was read in; that of the whole Exif block where the IFD does not keep one.</summary>
+    Private Function ByteOrderOf(Ifd As UNI_IFD) As String
+        Dim Own As RenraRia.Picture.IFD = TryCast(Ifd, RenraRia.Picture.IFD)
+        If Own IsNot Nothing Then Return Own.ByteOrder()
+        Return mv_oExif.ByteOrder
+    End Function
+
     Public Function GetStrValue(ByVal Container As ExifInfoBook.DefinitionList, ByVal Node As String, Optional ByVal Page As Integer = 0, Optional ByVal CharSetConvertion As Boolean = True) As String
         Dim IFile As ExifInfoNode = Nothing
         Dim Ifd As UNI_IFD = Nothing
@@ -227,13 +234,13 @@ Public Class ExifTranslateTags
                     Case Else
                         Select Case mv_oExif.Page(Page).TagExists(ExifTag.EXIFIFDPointer)
                             Case True
-                                Ifd = CType(mv_oExif.Page(Page).Tag(ExifTag.EXIFIFDPointer).Value, Picture.IFD)
+                                Ifd = CType(mv_oExif.Page(Page).Tag(ExifTag.EXIFIFDPointer).Value, RenraRia.Picture.IFD)
                             Case Else
                                 Return Nothing
                         End Select
                 End Select
 
-            Case ExifInfoBook.DefinitionList.Interoperability
+            Case ExifInfoBook.DefinitionList.IOP
 
                 IFile = mv_oSecStandard(1).SearchDefinition(Node)
 
@@ -243,11 +250,11 @@ Public Class ExifTranslateTags
                     Case Else
                         Select Case mv_oExif.Page(Page).TagExists(ExifTag.EXIFIFDPointer)
                             Case True
-                                Dim ExifIFD As Picture.IFD = CType(mv_oExif.Page(Page).Tag(ExifTag.EXIFIFDPointer).Value, Picture.IFD)
+                                Dim ExifIFD As RenraRia.Picture.IFD = CType(mv_oExif.Page(Page).Tag(ExifTag.EXIFIFDPointer).Value, RenraRia.Picture.IFD)
 
                                 Select Case ExifIFD.TagExists(ExifTag.InteroperabilityIFDPointer)
                                     Case True
-                                        Ifd = CType(ExifIFD.Tag(ExifTag.InteroperabilityIFDPointer).Value, Picture.IFD)
+                                        Ifd = CType(ExifIFD.Tag(ExifTag.InteroperabilityIFDPointer).Value, RenraRia.Picture.IFD)
                                 End Select
 
                                 ExifIFD = Nothing
@@ -267,7 +274,7 @@ Public Class ExifTranslateTags
                     Case Else
                         Select Case mv_oExif.Page(Page).TagExists(ExifTag.GPSIFDPointer)
                             Case True
-                                Ifd = CType(mv_oExif.Page(Page).Tag(ExifTag.GPSIFDPointer).Value, Picture.IFD)
+                                Ifd = CType(mv_oExif.Page(Page).Tag(ExifTag.GPSIFDPointer).Value, RenraRia.Picture.IFD)
                             Case Else
                                 Return Nothing
                         End Select
@@ -303,7 +310,7 @@ Public Class ExifTranslateTags
                             End If
 
                         Case Else
-                            Dim BaseIFD As Picture.IFD = MKN.IFD
+                            Dim BaseIFD As RenraRia.Picture.IFD = MKN.IFD
 
                             If BaseIFD Is Nothing Then
                                 Return Nothing
@@ -312,7 +319,7 @@ Public Class ExifTranslateTags
                             Select Case BaseIFD.TagExists(mv_oIFDService(Page - 1).Access)
                                 Case True
                                     Try
-                                        Ifd = CType(BaseIFD.Tag(mv_oIFDService(Page - 1).Access).Value, Picture.IFD)
+                                        Ifd = CType(BaseIFD.Tag(mv_oIFDService(Page - 1).Access).Value, RenraRia.Picture.IFD)
                                     Catch ex As Exception
                                         'Beim binären IFD wird die Adresse überprüft, muss aber nicht stimmen
                                         Return Nothing
@@ -331,13 +338,13 @@ Public Class ExifTranslateTags
 
         Select Case IFile.ByteOrder
             Case ExifInfoNode.NodeByteOrder.Standard
-                strByteOrder = Ifd.ByteOrder
+                strByteOrder = ByteOrderOf(Ifd)
             Case ExifInfoNode.NodeByteOrder.Intel
-                strByteOrder = Tiff.ebyte.Intel
+                strByteOrder = cByteOrder.Intel
             Case ExifInfoNode.NodeByteOrder.Motorola
-                strByteOrder = Tiff.ebyte.Motorola
+                strByteOrder = cByteOrder.Motorola
             Case Else
-                strByteOrder = Ifd.ByteOrder
+                strByteOrder = ByteOrderOf(Ifd)
         End Select
 
         Select Case IFile.Access.ToLower
@@ -397,7 +404,7 @@ Public Class ExifTranslateTags
                                     Dim varTifftype As TIFF_IFDType = UniTag.ValueType
 
                                     Select Case IFile.ValueType
-                                        Case TIFF_IFDType.Standard
+                                        Case TIFF_IFDType.Unknown
                                             Select Case IFile.Length
                                                 Case Is <> 0
                                                     Select Case TypeOf Value Is Array
@@ -865,7 +872,7 @@ Public Class ExifTranslateTags
                                     If arIndexs(i).Equals("Model", StringComparison.OrdinalIgnoreCase) Then
                                         arIndexs(i) = TextExtension.ASCIIZ(mv_sModel).Trim
                                     ElseIf arIndexs(i).Equals("ByteOrder", StringComparison.OrdinalIgnoreCase) Then
-                                        arIndexs(i) = Ifd.ByteOrder
+                                        arIndexs(i) = ByteOrderOf(Ifd)
                                     Else
                                         arIndexs(i) = String.Concat("$", arIndexs(i), "$")
                                     End If
@@ -921,7 +928,7 @@ Public Class ExifTranslateTags
                     Dim varTifftype As TIFF_IFDType = UniTag.ValueType
 
                     Select Case IFile.ValueType
-                        Case TIFF_IFDType.Standard
+                        Case TIFF_IFDType.Unknown
                             Select Case IFile.Length
                                 Case Is <> 0
                                     Select Case TypeOf Value Is Array
@@ -1375,9 +1382,9 @@ Public Class ExifTranslateTags
                                 Return Nothing
                             End If
 
-                            Select Case TypeOf Value Is Picture.IFD
+                            Select Case TypeOf Value Is RenraRia.Picture.IFD
                                 Case True
-                                    strResult = CStr(CType(Value, Picture.IFD).ReadAddress)
+                                    strResult = CStr(CType(Value, RenraRia.Picture.IFD).ReadAddress)
                                 Case Else
                                     Select Case IFile.Convert
                                         Case ExifInfoNode.eConvert.Single
@@ -1520,8 +1527,8 @@ Public Class ExifTranslateTags
         If mv_oINIDefinition Is Nothing Then Return
         If NewObject Is Nothing Then Return
 
-        Dim exitIFD As Picture.IFD
-        Dim ExifIFD As Picture.IFD
+        Dim exitIFD As RenraRia.Picture.IFD
+        Dim ExifIFD As RenraRia.Picture.IFD
 
         CanonBlockSection = Nothing
         CanonTiffTag = 0
@@ -1555,7 +1562,7 @@ Public Class ExifTranslateTags
                 Return
         End Select
 
-        ExifIFD = CType(exitIFD.Tag(ExifTag.EXIFIFDPointer).Value, Picture.IFD)
+        ExifIFD = CType(exitIFD.Tag(ExifTag.EXIFIFDPointer).Value, RenraRia.Picture.IFD)
 
         Select Case exitIFD.TagExists(ExifTag.Model)
             Case True
@@ -1565,7 +1572,7 @@ Public Class ExifTranslateTags
         exitIFD = Nothing
 
         Dim strMakerNote As String = mv_sMake
-        Dim bIFDMakerNote As Picture.IFD = ExifIFD
+        Dim bIFDMakerNote As RenraRia.Picture.IFD = ExifIFD
         Dim MKN As MakerNotes = NewObject.MakerNotes
 
         If MKN Is Nothing Then Return
@@ -1775,7 +1782,7 @@ Public Class ExifTranslateTags
                 End If
 
                 Return New List(Of ExifInfoNode) 'leere Liste zurückgeben
-            Case ExifInfoBook.DefinitionList.Interoperability
+            Case ExifInfoBook.DefinitionList.IOP
                 If mv_oSecStandard.Count = 0 Then Return New List(Of ExifInfoNode)
 
                 If mv_oSecStandard(1) IsNot Nothing Then
@@ -1804,7 +1811,7 @@ Public Class ExifTranslateTags
         End Get
     End Property
 
-    Public ReadOnly Property RootIFD() As Picture.IFD
+    Public ReadOnly Property RootIFD() As RenraRia.Picture.IFD
         Get
             Return mv_oExif.Page(0)
         End Get

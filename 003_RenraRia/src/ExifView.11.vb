@@ -154,17 +154,17 @@ Partial Public Class ExifView
             If String.IsNullOrEmpty(sNewValue) Then silent = True
 
             Do
-                Create = Me._oIFD.TagExists(ExifTag.GPS_SubIFD)
+                Create = Me._oIFD.TagExists(ExifTag.GPSInfoIFDPointer)
                 If Not Create AndAlso silent Then Return True
-                If Not Create Then Me._oIFD.TagAdd(ExifTag.GPS_SubIFD, New IFD(""))
-                Dim GPS_SubIFD As IFD = CType(Me._oIFD.Tag(ExifTag.GPS_SubIFD).Value, IFD)
+                If Not Create Then Me._oIFD.TagAdd(ExifTag.GPSInfoIFDPointer, New IFD(""))
+                Dim GPS_SubIFD As IFD = CType(Me._oIFD.Tag(ExifTag.GPSInfoIFDPointer).Value, IFD)
 
                 If silent Then
                     If Not Me._ReferenceTag Is Nothing Then GPS_SubIFD.TagDelete(Me._ReferenceTag.Tag)
                     If Not Me._ValueTag Is Nothing Then GPS_SubIFD.TagDelete(Me._ValueTag.Tag)
 
                     If GPS_SubIFD.Count = 0 OrElse (GPS_SubIFD.Count = 1 AndAlso GPS_SubIFD.TagExists(GPSTag.VersionID)) Then
-                        Me._oIFD.TagDelete(ExifTag.GPS_SubIFD)
+                        Me._oIFD.TagDelete(ExifTag.GPSInfoIFDPointer)
                     End If
 
                     RaiseEvent Dirty()
@@ -274,17 +274,17 @@ Partial Public Class ExifView
 
             If Value Is Nothing OrElse Value.IsEmpty() Then silent = True
 
-            Create = Me._oIFD.TagExists(ExifTag.GPS_SubIFD)
+            Create = Me._oIFD.TagExists(ExifTag.GPSInfoIFDPointer)
             If Not Create AndAlso silent Then Return True
-            If Not Create Then Me._oIFD.TagAdd(ExifTag.GPS_SubIFD, New IFD(""))
-            Dim GPS_SubIFD As IFD = CType(Me._oIFD.Tag(ExifTag.GPS_SubIFD).Value, IFD)
+            If Not Create Then Me._oIFD.TagAdd(ExifTag.GPSInfoIFDPointer, New IFD(""))
+            Dim GPS_SubIFD As IFD = CType(Me._oIFD.Tag(ExifTag.GPSInfoIFDPointer).Value, IFD)
 
             If silent Then
                 If Not Me._ReferenceTag Is Nothing Then GPS_SubIFD.TagDelete(Me._ReferenceTag.Tag)
                 If Not Me._ValueTag Is Nothing Then GPS_SubIFD.TagDelete(Me._ValueTag.Tag)
 
                 If GPS_SubIFD.Count = 0 OrElse (GPS_SubIFD.Count = 1 AndAlso GPS_SubIFD.TagExists(GPSTag.VersionID)) Then
-                    Me._oIFD.TagDelete(ExifTag.GPS_SubIFD)
+                    Me._oIFD.TagDelete(ExifTag.GPSInfoIFDPointer)
                 End If
 
                 RaiseEvent Dirty()

@@ -37,7 +37,7 @@ Partial Public Class ExifView
         _CurrentTiffObject = Nothing
         While Not (h Is Nothing)
             Select Case h.ImageType
-                Case RenraRia.Picture.Type.JPG
+                Case RenraRia.Picture.Type.JPEG
                     Dim p As JPEG = DirectCast(h.SourceClass, JPEG)
                     If _Page >= p.Pages Then
                         _Page = p.Pages - 1
@@ -82,9 +82,9 @@ Partial Public Class ExifView
         mv_bDrawedDetail = False
         ExifEdit = m
         If _CurrentTiffObject Is Nothing Then
-            If m Then mv_ToolStrip.Items("1").Enabled = True Else mv_ToolStrip.Items("1").Enabled = False
+            If m Then mv_ToolStrip.Items("cmdExifCreate").Enabled = True Else mv_ToolStrip.Items("cmdExifCreate").Enabled = False
         Else
-            If _CurrentTiffObject.ExifExists Then mv_ToolStrip.Items("1").Enabled = False Else mv_ToolStrip.Items("1").Enabled = True
+            If _CurrentTiffObject.ExifExists Then mv_ToolStrip.Items("cmdExifCreate").Enabled = False Else mv_ToolStrip.Items("cmdExifCreate").Enabled = True
         End If
         If mv_cmdExifMainView.Checked Then Me.DrawMainGrid(_CurrentTiffObject)
         If mv_cmdExifTreeView.Checked Then CreateTreeView()
@@ -99,7 +99,7 @@ Partial Public Class ExifView
                 Do While Not (_Picture Is Nothing)
                     Dim t1 As TreeNode = mv_TreeView.Nodes.Add("", Path.GetFileName(_Picture.FileName))
                     Select Case _Picture.ImageType
-                        Case RenraRia.Picture.Type.JPG
+                        Case RenraRia.Picture.Type.JPEG
                             Dim Picture As JPEG = DirectCast(_Picture.SourceClass, JPEG)
                             Dim MPEntries As List(Of MPEntry) = Picture.MPOEntries
                             For i As Integer = 0 To Picture.Pages - 1
@@ -159,20 +159,20 @@ Partial Public Class ExifView
 
     Public Function MPOEntryTypeCodeTranslation(ByVal MPTypeCode As RenraRia.Picture.MPTypeCode) As String
         Select Case MPTypeCode
-            Case RenraRia.Picture.MPTypeCode.MultiViewImage
-                Return _Resources(8)
-            Case RenraRia.Picture.MPTypeCode.LargeThumbnailImageClass1
-                Return _Resources(9)
-            Case RenraRia.Picture.MPTypeCode.LargeThumbnailImageClass2
-                Return _Resources(10)
-            Case RenraRia.Picture.MPTypeCode.PanoramaImage
-                Return _Resources(11)
-            Case RenraRia.Picture.MPTypeCode.Disclosure
-                Return _Resources(12)
-            Case RenraRia.Picture.MPTypeCode.MultiFrameImage
-                Return _Resources(13)
+            Case RenraRia.Picture.MPTypeCode.Baseline_MP_PrimaryImage
+                Return _Resources(ResourceIndex.MPOBasicPrimaryImage)
+            Case RenraRia.Picture.MPTypeCode.LargeThumbnailClass1
+                Return _Resources(ResourceIndex.MPOLargePreviewImageVGA)
+            Case RenraRia.Picture.MPTypeCode.LargeThumbnailClass2
+                Return _Resources(ResourceIndex.MPOLargePreviewImageFullHD)
+            Case RenraRia.Picture.MPTypeCode.MultiFrameImageDisparity
+                Return _Resources(ResourceIndex.MPO3DElement)
+            Case RenraRia.Picture.MPTypeCode.MultiFrameImageMultiAngle
+                Return _Resources(ResourceIndex.MPOMultipleAngleElement)
+            Case RenraRia.Picture.MPTypeCode.MultiFrameImagePanorama
+                Return _Resources(ResourceIndex.MPOPanoramaElement)
             Case RenraRia.Picture.MPTypeCode.Undefined
-                Return _Resources(14)
+                Return _Resources(ResourceIndex.Undefined)
             Case Else
                 Return MPTypeCode.ToString
         End Select

@@ -141,7 +141,7 @@ Partial Public Class ExifView
                 Me.Draw_Row_String(w, _Resources(52), Me.mv_ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.Exif, ExifTag.MeteringMode.ToString(), 0, True))
                 Me.Draw_Row_String(w, _Resources(53), Me.mv_ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.Exif, ExifTag.Flash.ToString(), 0, True))
                 Me.Draw_Row_String(w, _Resources(54), Me.mv_ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.Exif, ExifTag.LightSource.ToString(), 0, True))
-                Me.Draw_Row_String(w, _Resources(55), Me.mv_ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.Exif, ExifTag.CustomImageProcessing.ToString(), 0, True))
+                Me.Draw_Row_String(w, _Resources(55), Me.mv_ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.Exif, "CustomImageProcessing", 0, True))
                 Dim Value As String = Me.mv_ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.Exif, ExifTag.WhiteBalance.ToString(), 0, True)
                 If String.IsNullOrEmpty(Value) Then Value = Me.mv_ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.Exif, ExifTag.WhiteBalance.ToString(), 0, True)
                 Me.Draw_Row_String(w, _Resources(56), Value)
@@ -173,7 +173,7 @@ Partial Public Class ExifView
                                            Me.mv_ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.MakerNotes, workerArr(j), 0, True))
                     End If
                 Next
-                Value = Me.mv_ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.IFD, RenraRia.Picture.ExifTag.LensInfo.ToString(), 0, True)
+                Value = Me.mv_ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.IFD, "LensInfo", 0, True)
                 If Value IsNot Nothing Then
                     Me.Draw_Row_String(w, _Resources(62), Value)
                 End If
@@ -186,11 +186,11 @@ Partial Public Class ExifView
                     Try
                         Dim GPSPage As RenraRia.Picture.IFD = CType(Page.Tag(RenraRia.Picture.ExifTag.GPSIFDPointer).Value,
                                                                       RenraRia.Picture.IFD)
-                        Me.AddGpsCoordinateRow(w, _Resources(64), GPSPage.Tag(RenraRia.Picture.ExifTag.GPSLatitudeRef), GPSPage.Tag(RenraRia.Picture.ExifTag.GPSLatitude), Page, _
+                        Me.AddGpsCoordinateRow(w, _Resources(64), GPSPage.Tag(RenraRia.Picture.GPSTag.GPSLatitudeRef), GPSPage.Tag(RenraRia.Picture.GPSTag.GPSLatitude), Page, _
                                         RenraRia.Picture.GPSTag.LatitudeRef, RenraRia.Picture.GPSTag.Latitude, ExifView.GPSInfo.GPSType.Latitude)
-                        Me.AddGpsCoordinateRow(w, _Resources(65), GPSPage.Tag(RenraRia.Picture.ExifTag.GPSLongitudeRef), GPSPage.Tag(RenraRia.Picture.ExifTag.GPSLongitude), Page, _
+                        Me.AddGpsCoordinateRow(w, _Resources(65), GPSPage.Tag(RenraRia.Picture.GPSTag.GPSLongitudeRef), GPSPage.Tag(RenraRia.Picture.GPSTag.GPSLongitude), Page, _
                                         RenraRia.Picture.GPSTag.LongitudeRef, RenraRia.Picture.GPSTag.Longitude, ExifView.GPSInfo.GPSType.Longitude)
-                        Me.AddGpsMaskedRow(w, _Resources(66), GPSPage.Tag(RenraRia.Picture.ExifTag.GPSAltitudeRef), GPSPage.Tag(RenraRia.Picture.ExifTag.GPSAltitude),
+                        Me.AddGpsMaskedRow(w, _Resources(66), GPSPage.Tag(RenraRia.Picture.GPSTag.AltitudeRef), GPSPage.Tag(RenraRia.Picture.GPSTag.Altitude),
                                                Page,
                                                RenraRia.Picture.GPSTag.AltitudeRef,
                                                RenraRia.Picture.GPSTag.Altitude,

@@ -233,14 +233,14 @@ Partial Public Class ExifView
                                 End Select
                             ElseIf TypeOf ifd.Parent Is Picture.Tiff Then
                                 Select Case _Picture.ImageType
-                                    Case Picture.Type.JPEG, Picture.Type.Exiv_JPG
+                                    Case Picture.Type.JPEG, Picture.Type.JPS
                                         Dim j As Picture.JPEG = CType(_Picture.SourceClass, Picture.JPEG)
                                         j.ExifDelete()
                                         j = Nothing
 
                                         _CurrentTiffObject = Nothing
                                         Dirty = True
-                                        mv_ToolStrip.Items("").Enabled = True
+                                        mv_ToolStrip.Items("cmdExifCreate").Enabled = True
                                         mv_bDrawedTree = False
                                         mv_bDrawedMain = False
                                         mv_bDrawedDetail = False
@@ -255,7 +255,7 @@ Partial Public Class ExifView
                                             Dim rootTiff As Picture.Tiff = CType(pageNode.IFD.Root, Picture.Tiff)
                                             If CType(pageNode.IFD.Parent, Picture.Tiff) Is _CurrentTiffObject Then
                                                 _CurrentTiffObject = Nothing
-                                                mv_ToolStrip.Items("").Enabled = True
+                                                mv_ToolStrip.Items("cmdExifCreate").Enabled = True
                                             End If
 
                                             Dim pageIndex As Integer = pageNode.Page
@@ -296,7 +296,7 @@ Partial Public Class ExifView
 
                                         _CurrentTiffObject = Nothing
                                         Dirty = True
-                                        mv_ToolStrip.Items("").Enabled = True
+                                        mv_ToolStrip.Items("cmdExifCreate").Enabled = True
                                         mv_bDrawedTree = False
                                         mv_bDrawedMain = False
                                         mv_bDrawedDetail = False
@@ -317,7 +317,7 @@ Partial Public Class ExifView
                                     End With
 
                                     If tT = &H8769 Then
-                                        mv_ToolStrip.Items("").Enabled = True
+                                        mv_ToolStrip.Items("cmdExifCreate").Enabled = True
                                     End If
 
                                     Dirty = True

@@ -25,14 +25,14 @@ Partial Public Class GeoField
     Protected _Spheres() As String = {"N", "S"}
     Protected _InitValue As GeoCoordinate = Nothing
     Protected _Dirty As Boolean = False
-    Protected _Type As Type
+    Protected _Type As System.Type
     Protected _Intern As Boolean = False
 
     Public Property Value As GeoCoordinate
         Get
             If String.IsNullOrEmpty(btnSphere.Text) Then Return Nothing
             With numDegrees
-                Return GeoCoordinate.FromValues(Convert.ToInt32(.Value), Convert.ToInt32(numMinutes.Value), Convert.ToDouble(numSeconds.Value), btnSphere.Text)
+                Return GeoCoordinate.FromValues(System.Convert.ToInt32(.Value), System.Convert.ToInt32(numMinutes.Value), System.Convert.ToDouble(numSeconds.Value), btnSphere.Text)
             End With
         End Get
         Set(value As GeoCoordinate)

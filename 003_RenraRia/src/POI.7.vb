@@ -321,7 +321,7 @@ Partial Public Class POI
                     If Not RenraRia.Picture.Picture.IsFileTypeMetaWriteable(File.DisplayName) Then Continue For
                     Using pict As New RenraRia.Picture.Picture(File, False, False)
                         Select Case pict.ImageType
-                            Case RenraRia.Picture.Type.None, RenraRia.Picture.Type.Unknow, RenraRia.Picture.Type.FittedBitmap : Continue For
+                            Case Is < RenraRia.Picture.Type.JPEG : Continue For
                         End Select
                         If pict.IsReadOnly() Then Continue For
                         If Not pict.HasExif(False) Then Continue For
@@ -394,13 +394,13 @@ Partial Public Class POI
 
 
     Private Function AdressZuWGS84(GPS As RenraRia.Picture.IFD) As RenraRia.Types.GPSCoordinate
-        Dim latitude As RenraRia.Picture.IFDTag = GPS.Tag(RenraRia.Picture.ExifTag.GPSLatitude)
-        Dim latitudeRef As RenraRia.Picture.IFDTag = GPS.Tag(RenraRia.Picture.ExifTag.GPSLatitudeRef)
-        Dim longitude As RenraRia.Picture.IFDTag = GPS.Tag(RenraRia.Picture.ExifTag.GPSLongitude)
-        Dim longitudeRef As RenraRia.Picture.IFDTag = GPS.Tag(RenraRia.Picture.ExifTag.GPSLongitudeRef)
+        Dim latitude As RenraRia.Picture.IFDTag = GPS.Tag(RenraRia.Picture.GPSTag.GPSLatitude)
+        Dim latitudeRef As RenraRia.Picture.IFDTag = GPS.Tag(RenraRia.Picture.GPSTag.GPSLatitudeRef)
+        Dim longitude As RenraRia.Picture.IFDTag = GPS.Tag(RenraRia.Picture.GPSTag.GPSLongitude)
+        Dim longitudeRef As RenraRia.Picture.IFDTag = GPS.Tag(RenraRia.Picture.GPSTag.GPSLongitudeRef)
 
-        Dim altitude As RenraRia.Picture.IFDTag = GPS.Tag(RenraRia.Picture.ExifTag.GPSAltitude)
-        Dim altitudeRef As RenraRia.Picture.IFDTag = GPS.Tag(RenraRia.Picture.ExifTag.GPSAltitudeRef)
+        Dim altitude As RenraRia.Picture.IFDTag = GPS.Tag(RenraRia.Picture.GPSTag.Altitude)
+        Dim altitudeRef As RenraRia.Picture.IFDTag = GPS.Tag(RenraRia.Picture.GPSTag.AltitudeRef)
 
         If latitude Is Nothing OrElse longitude Is Nothing Then Return Nothing
         Try

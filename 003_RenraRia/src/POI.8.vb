@@ -185,8 +185,8 @@ Partial Public Class POI
                             If ExifGPSIFD IsNot Nothing Then
                                 'Skip images which already hold coordinates
                                 If ExifGPSIFD.Count > 2 AndAlso
-                                    ExifGPSIFD.TagExists(ExifTag.GPSLatitude) AndAlso
-                                    ExifGPSIFD.TagExists(ExifTag.GPSLongitude) Then Continue For
+                                    ExifGPSIFD.TagExists(GPSTag.GPSLatitude) AndAlso
+                                    ExifGPSIFD.TagExists(GPSTag.GPSLongitude) Then Continue For
                             End If
                         End If
                         If ImageP3.HasIPTC Then
@@ -311,20 +311,20 @@ Partial Public Class POI
                                         ExifGPSIFD = ExifImage.GetIFDByDef(IFDPos.GPSIFD)
                                     End If
                                     With ExifGPSIFD
-                                        .TagAdd(ExifTag.GPSLatitudeRef, newGPSC.Latitude.Sphere)
-                                        .TagAdd(ExifTag.GPSLatitude, newGPSC.Latitude.toRational)
-                                        .TagAdd(ExifTag.GPSLongitudeRef, newGPSC.Longitude.Sphere)
-                                        .TagAdd(ExifTag.GPSLongitude, newGPSC.Longitude.toRational)
+                                        .TagAdd(GPSTag.GPSLatitudeRef, newGPSC.Latitude.Sphere)
+                                        .TagAdd(GPSTag.GPSLatitude, newGPSC.Latitude.toRational)
+                                        .TagAdd(GPSTag.GPSLongitudeRef, newGPSC.Longitude.Sphere)
+                                        .TagAdd(GPSTag.GPSLongitude, newGPSC.Longitude.toRational)
                                         Select Case newGPSC.Altitude
                                             Case 0
-                                                .TagDelete(ExifTag.GPSAltitudeRef)
-                                                .TagDelete(ExifTag.GPSAltitude)
+                                                .TagDelete(GPSTag.AltitudeRef)
+                                                .TagDelete(GPSTag.Altitude)
                                             Case Is > 0
-                                                .TagAdd(ExifTag.GPSAltitudeRef, 0)
-                                                .TagAdd(ExifTag.GPSAltitude, New Bruch_UINT(newGPSC.Altitude))
+                                                .TagAdd(GPSTag.AltitudeRef, 0)
+                                                .TagAdd(GPSTag.Altitude, New Bruch_UINT(newGPSC.Altitude))
                                             Case Is < 0
-                                                .TagAdd(ExifTag.GPSAltitudeRef, 1)
-                                                .TagAdd(ExifTag.GPSAltitude, New Bruch_UINT(Math.Abs(newGPSC.Altitude)))
+                                                .TagAdd(GPSTag.AltitudeRef, 1)
+                                                .TagAdd(GPSTag.Altitude, New Bruch_UINT(Math.Abs(newGPSC.Altitude)))
                                         End Select
                                     End With
                                     'Mark the file as changed

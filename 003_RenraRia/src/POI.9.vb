@@ -95,24 +95,24 @@ Partial Public Class POI
                         With Index
                             Try
                                 If Not bNoShow Then
-                                    Dim latData As Picture.IFDTag = Index.Tag(Picture.ExifTag.GPSLatitude)
-                                    Dim lonData As Picture.IFDTag = Index.Tag(Picture.ExifTag.GPSLongitude)
+                                    Dim latData As Picture.IFDTag = Index.Tag(Picture.GPSTag.GPSLatitude)
+                                    Dim lonData As Picture.IFDTag = Index.Tag(Picture.GPSTag.GPSLongitude)
                                     If Not lonData Is Nothing AndAlso Not latData Is Nothing Then
                                         Dim latRef As String = "O"
                                         Dim lonRef As String = "D"
 
                                         Dim XAlt As Double = 0
 
-                                        Dim latRefTagData As Picture.IFDTag = Index.Tag(Picture.ExifTag.GPSLatitudeRef)
-                                        Dim lonRefTagData As Picture.IFDTag = Index.Tag(Picture.ExifTag.GPSLongitudeRef)
+                                        Dim latRefTagData As Picture.IFDTag = Index.Tag(Picture.GPSTag.GPSLatitudeRef)
+                                        Dim lonRefTagData As Picture.IFDTag = Index.Tag(Picture.GPSTag.GPSLongitudeRef)
                                         If Not latRefTagData Is Nothing Then latRef = CStr(latRefTagData.Value).TrimEnd(New Char() {Char.MinValue})
                                         If Not lonRefTagData Is Nothing Then lonRef = CStr(lonRefTagData.Value).TrimEnd(New Char() {Char.MinValue})
 
                                         Dim Lat As Types.Latitude = CType(Types.GeoCoordinate.FromValues(latData.Value, latRef), Types.Latitude)
                                         Dim Lon As Types.Longitude = CType(Types.GeoCoordinate.FromValues(lonData.Value, lonRef), Types.Longitude)
 
-                                        Dim altData As Picture.IFDTag = Index.Tag(Picture.ExifTag.GPSAltitude)
-                                        Dim altRefTagData As Picture.IFDTag = Index.Tag(Picture.ExifTag.GPSAltitudeRef)
+                                        Dim altData As Picture.IFDTag = Index.Tag(Picture.GPSTag.Altitude)
+                                        Dim altRefTagData As Picture.IFDTag = Index.Tag(Picture.GPSTag.AltitudeRef)
                                         If Not altData Is Nothing Then
                                             XAlt = DirectCast(altData.Value, Types.Bruch).ToDouble
                                         End If
@@ -136,19 +136,19 @@ Partial Public Class POI
 
                             End Try
 
-                            .TagAdd(Picture.ExifTag.GPSLatitudeRef, latSphere)
-                            .TagAdd(Picture.ExifTag.GPSLatitude, latRational)
+                            .TagAdd(Picture.GPSTag.GPSLatitudeRef, latSphere)
+                            .TagAdd(Picture.GPSTag.GPSLatitude, latRational)
 
-                            .TagAdd(Picture.ExifTag.GPSLongitudeRef, lonSphere)
-                            .TagAdd(Picture.ExifTag.GPSLongitude, lonRational)
+                            .TagAdd(Picture.GPSTag.GPSLongitudeRef, lonSphere)
+                            .TagAdd(Picture.GPSTag.GPSLongitude, lonRational)
 
                             Select Case _alt
                                 Case 0
-                                    .TagDelete(Picture.ExifTag.GPSAltitudeRef)
-                                    .TagDelete(Picture.ExifTag.GPSAltitude)
+                                    .TagDelete(Picture.GPSTag.AltitudeRef)
+                                    .TagDelete(Picture.GPSTag.Altitude)
                                 Case Else
-                                    .TagAdd(Picture.ExifTag.GPSAltitudeRef, altRefValue)
-                                    .TagAdd(Picture.ExifTag.GPSAltitude, altRef)
+                                    .TagAdd(Picture.GPSTag.AltitudeRef, altRefValue)
+                                    .TagAdd(Picture.GPSTag.Altitude, altRef)
                             End Select
                         End With
 
@@ -202,10 +202,10 @@ Partial Public Class POI
 
                     Dim latRef As String = "O"
 
-                    Dim latRefTagData As Picture.IFDTag = Index.Tag(Picture.ExifTag.GPSLatitudeRef)
+                    Dim latRefTagData As Picture.IFDTag = Index.Tag(Picture.GPSTag.GPSLatitudeRef)
                     If Not latRefTagData Is Nothing Then latRef = CStr(latRefTagData.Value).TrimEnd(New Char() {Char.MinValue})
 
-                    Dim latData As Picture.IFDTag = Index.Tag(Picture.ExifTag.GPSLatitude)
+                    Dim latData As Picture.IFDTag = Index.Tag(Picture.GPSTag.GPSLatitude)
                     If latData Is Nothing Then Throw New ApplicationException(_Resources(76))
                     Dim Lat As Types.GeoCoordinate = Types.GeoCoordinate.FromValues(latData.Value, latRef)
 
@@ -215,10 +215,10 @@ Partial Public Class POI
 
                     Dim lonRef As String = "D"
 
-                    Dim lonRefTagData As Picture.IFDTag = Index.Tag(Picture.ExifTag.GPSLongitudeRef)
+                    Dim lonRefTagData As Picture.IFDTag = Index.Tag(Picture.GPSTag.GPSLongitudeRef)
                     If Not lonRefTagData Is Nothing Then lonRef = CStr(lonRefTagData.Value).TrimEnd(New Char() {Char.MinValue})
 
-                    Dim lonData As Picture.IFDTag = Index.Tag(Picture.ExifTag.GPSLongitude)
+                    Dim lonData As Picture.IFDTag = Index.Tag(Picture.GPSTag.GPSLongitude)
                     If lonData Is Nothing Then Throw New ApplicationException(_Resources(77))
                     Dim Lon As Types.GeoCoordinate = Types.GeoCoordinate.FromValues(lonData.Value, lonRef)
 
@@ -226,13 +226,13 @@ Partial Public Class POI
 
                     geoLongitude.Value = Lon
 
-                    Dim altData As Picture.IFDTag = Index.Tag(Picture.ExifTag.GPSAltitude)
+                    Dim altData As Picture.IFDTag = Index.Tag(Picture.GPSTag.Altitude)
                     If altData Is Nothing Then
                         numHeight.Value = 0
                     Else
                         Dim xAltitude As Double = DirectCast(altData.Value, Types.Bruch).ToDouble
 
-                        Dim altRefTagData As Picture.IFDTag = Index.Tag(Picture.ExifTag.GPSAltitudeRef)
+                        Dim altRefTagData As Picture.IFDTag = Index.Tag(Picture.GPSTag.AltitudeRef)
                         If Not altRefTagData Is Nothing AndAlso CInt(altRefTagData.Value) = 1 Then xAltitude *= -1
                         numHeight.Value = xAltitude
                     End If
@@ -342,7 +342,7 @@ Partial Public Class POI
                 Misc.FindIt = Search.SearchFind.True
                 Misc.Link = Search.SearchBoolean.OR
                 Misc.Variable = ""
-                Misc(CType(Row.Cells(1).Value, Types.Latitude), CType(Row.Cells(2).Value, Types.Longitude)) = CDbl(Row.Cells(4).Value)
+                Misc.Value(CType(Row.Cells(1).Value, Types.Latitude), CType(Row.Cells(2).Value, Types.Longitude)) = CDbl(Row.Cells(4).Value)
                 _SearchView.SearchAdd(Misc)
                 _SearchView.SearchAdd(New Search.SearchIPTC With {.Compare = CompareMethod.Binary, .FindIt = Search.SearchFind.True, .Link = Search.SearchBoolean.OR, .Variable = "", .Value = CStr(Row.Cells(0).Value)})
             Else
@@ -357,7 +357,7 @@ Partial Public Class POI
                         Misc.FindIt = Search.SearchFind.True
                         Misc.Link = Search.SearchBoolean.OR
                         Misc.Variable = ""
-                        Misc(CType(Row.Cells(1).Value, Types.Latitude), CType(Row.Cells(2).Value, Types.Longitude)) = CDbl(Row.Cells(4).Value)
+                        Misc.Value(CType(Row.Cells(1).Value, Types.Latitude), CType(Row.Cells(2).Value, Types.Longitude)) = CDbl(Row.Cells(4).Value)
                         _SearchView.SearchAdd(Misc)
                 End Select
             End If

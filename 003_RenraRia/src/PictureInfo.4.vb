@@ -169,9 +169,9 @@ Partial Public Class PictureInfo
                             staMake.ExifInfo = _Tiff
                             staMake.ReadOnly = staMake.ReadOnly Or ro
 
-                            d = tiff0IFD.Tag(ExifTag.XPRating)
+                            d = tiff0IFD.Tag(ExifTag.Rating)
                             If d Is Nothing Then
-                                d = tiff0IFD.Tag(ExifTag.MicrosoftPhotoRating)
+                                d = tiff0IFD.Tag(ExifTag.RatingPercent)
                                 If d Is Nothing Then
                                     Rating.Rating = 0
                                 Else

@@ -199,11 +199,11 @@ Partial Public Class PictureInfo
     If currentTiff Is Nothing Then Exit Sub
     IFD0 = _Tiff.Page(0)
 
-    Select Case Me.Rating.Value
+    Select Case Me.Rating.Rating
       Case 0
         IFD0.TagDelete(ExifTag.Rating)
       Case Else
-        IFD0.TagAdd(ExifTag.Rating, Me.Rating.Value)
+        IFD0.TagAdd(ExifTag.Rating, Me.Rating.Rating)
     End Select
 
     IFD0.TagDelete(ExifTag.RatingPercent)
@@ -274,13 +274,13 @@ Partial Public Class PictureInfo
             exifIfd = _Tiff.GetIFDByDef(IFDPos.ExifIFD)
           End If
 
-          exifIfd.TagAdd(ExifTag.DateTimeOriginal, dlg.GetExifDateTime, TIFF_IFDType.TYPE_NULL)
-          exifIfd.TagAdd(ExifTag.DateTimeDigitized, dlg.GetExifDateTime, TIFF_IFDType.TYPE_NULL)
+          exifIfd.TagAdd(ExifTag.DateTimeOriginal, dlg.GetExifDateTime, TIFF_IFDType.Unknown)
+          exifIfd.TagAdd(ExifTag.DateTimeDigitized, dlg.GetExifDateTime, TIFF_IFDType.Unknown)
 
-          value = UTCTime.ConvertedTime(False)
+          value = UTCTime.UTCOffset(False)
           If dlg.HasGuiltyUTCOffset Then
-            exifIfd.TagAdd(ExifTag.OffsetTimeOriginal, value, TIFF_IFDType.TYPE_NULL)
-            exifIfd.TagAdd(ExifTag.OffsetTimeDigitized, value, TIFF_IFDType.TYPE_NULL)
+            exifIfd.TagAdd(ExifTag.OffsetTimeOriginal, value, TIFF_IFDType.Unknown)
+            exifIfd.TagAdd(ExifTag.OffsetTimeDigitized, value, TIFF_IFDType.Unknown)
           Else
             exifIfd.TagDelete(ExifTag.OffsetTimeOriginal)
             exifIfd.TagDelete(ExifTag.OffsetTimeDigitized)

@@ -717,7 +717,7 @@ Partial Class PictureInfo
         Me.Rating.ForeColor = System.Drawing.Color.DarkGoldenrod
         Me.Rating.InnerPointsDivisor = 2.5R
         Me.Rating.Name = "Rating"
-        Me.Rating.RatingIntSaved = 0
+        Me.Rating.Rating = 0
         Me.Rating.RatingPercent = 0R
         Me.HelpProvider.SetShowHelp(Me.Rating, CType(resources.GetObject("Rating.ShowHelp"), Boolean))
         Me.Rating.StarColor = System.Drawing.Color.Gold

@@ -81,13 +81,13 @@ Public Class dlgComboWorks
     Public Shared Function GetLocalResources(Optional cultureName As String = "", Optional ByRef currentCultureName As String = Nothing) As String()
         Dim res As String()
 
-        Select Case cultureName.Substring(0, 2)
+        Select Case Microsoft.VisualBasic.Strings.Left(cultureName, 2)
             Case "de"
                 res = {"Neuen Text-Platzhalter festlegen", "", "", "", ""}
-                currentCultureName = LocalizationBase.cstrLocalCultureNameDE
+                currentCultureName = "de"
             Case Else
                 res = {"Assign new text keyword", "", "", "", ""}
-                currentCultureName = LocalizationBase.cstrLocalCultureNameEN
+                currentCultureName = "en"
         End Select
 
         Return res
@@ -132,9 +132,9 @@ Public Class dlgComboWorks
         If Not _CurrentCultureName Is Nothing Then Return _CurrentCultureName
 
         If My.Application.Culture.Name.StartsWith("de") Then
-            Return LocalizationBase.cstrLocalCultureNameDE
+            Return "de"
         Else
-            Return LocalizationBase.cstrLocalCultureNameEN
+            Return "en"
         End If
     End Function
 

@@ -26,7 +26,7 @@ Public Class dlgFlash
     Private Sub btnOK_click(sender As Object, e As EventArgs) Handles btnOk.Click
         Dim ifdExif = _oTiff.GetIFDByDef(IFDPos.ExifIFD)
         If ifdExif IsNot Nothing Then
-            ifdExif.TagAdd(ExifTag.Flash, ReturnValues(), TIFF_IFDType.TIFF_NOTYPE)
+            ifdExif.TagAdd(ExifTag.Flash, ReturnValues(), TIFF_IFDType.Unknown)
         End If
         DialogResult = DialogResult.OK
         Close()

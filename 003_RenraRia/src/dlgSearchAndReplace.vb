@@ -2,6 +2,9 @@ Public Class dlgSearchAndReplace
     Protected _INI As INI.FileBase
 
 #Region "Variable"
+    ''' <summary>Sections of the property file that keep the last search and replace texts.</summary>
+    Private Const cINI_STRING_SEARCHES As String = "SearchAndReplace Searches"
+    Private Const cINI_STRING_REPLACES As String = "SearchAndReplace Replaces"
     Protected WithEvents _DataGridView As WPSectionGrid = Nothing
     Private _StringPos As Integer = -1
     Private _Intern As Boolean = False

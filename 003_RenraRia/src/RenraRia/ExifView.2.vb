@@ -170,13 +170,13 @@ Namespace Global
                     Select Case _IfdTag.ValueType
                         Case TIFF_IFDType.ASCII, TIFF_IFDType.ASCIIZ
                             Dim _Value As String
-                            If AppFunctions.ExifWriteSupport = AppFunctions.ExifCharSet.eUTF8 AndAlso TypeOf _IfdTag.Parent Is IFD AndAlso
+                            If AppFunctions.ExifWriteSupport = AppFunctions.ExifCharSet.UTF8 AndAlso TypeOf _IfdTag.Parent Is IFD AndAlso
                                (DirectCast(_IfdTag.Parent, IFD).Name = "EXIF" OrElse DirectCast(_IfdTag.Parent, IFD).Name = "GPS") Then
                                 _Value = m.Label
                                 If _Value.IsCharSetUTF8 Then
                                     _Value = _Value.ConvertUTF82Ansi()
                                 End If
-                                If AppFunctions.ExifWriteSupport = AppFunctions.ExifCharSet.eUTF8 Then
+                                If AppFunctions.ExifWriteSupport = AppFunctions.ExifCharSet.UTF8 Then
                                     If m.Label.IsCharSetASCII7 Then
                                         _IfdTag.ValueType = TIFF_IFDType.ASCIIZ
                                     Else

@@ -62,14 +62,14 @@ Partial Public Class ExifView
                             End If
                         Case Else : _Type = UserCommentType.Unknown
                     End Select
-                Case ExifTag.WinXPAuthor, ExifTag.WinXPComment, ExifTag.WinXPSubject, ExifTag.WinXPTitle
+                Case ExifTag.XPAuthor, ExifTag.XPComment, ExifTag.XPSubject, ExifTag.XPTitle
                     Select Case _oTag.ValueType
                         Case TIFF_IFDType.ASCIIZ
                             Return CStr(_oTag.Value).TrimEnd(ChrW(0))
                         Case TIFF_IFDType.UNDEFINED, TIFF_IFDType.BYTE
                             Return System.Text.Encoding.Unicode.GetString(CType(_oTag.Value, Byte()), 0, CInt(_oTag.Length)).TrimEnd(ChrW(0))
                     End Select
-                Case ExifTag.WinXPKeywords
+                Case ExifTag.XPKeywords
                     Dim s As String = ""
                     Select Case _oTag.ValueType
                         Case TIFF_IFDType.ASCIIZ
@@ -175,12 +175,12 @@ Partial Public Class ExifView
                             RaiseEvent Dirty()
                             Return True
                     End Select
-                Case ExifTag.WinXPAuthor, ExifTag.WinXPComment, ExifTag.WinXPSubject, ExifTag.WinXPTitle
+                Case ExifTag.XPAuthor, ExifTag.XPComment, ExifTag.XPSubject, ExifTag.XPTitle
                     If _oTag.ValueType <> TIFF_IFDType.UNDEFINED Then _oTag.ValueType = TIFF_IFDType.UNDEFINED
                     _oTag.Value = System.Text.Encoding.Unicode.GetBytes(sInfo & ChrW(1))
                     RaiseEvent Dirty()
                     Return True
-                Case ExifTag.WinXPKeywords
+                Case ExifTag.XPKeywords
                     If _oTag.ValueType <> TIFF_IFDType.UNDEFINED Then _oTag.ValueType = TIFF_IFDType.UNDEFINED
                     Dim i() As String = Split(sInfo, ";") '' Put in sorted order
                     Array.Sort(i, AddressOf Compare)
@@ -211,7 +211,7 @@ Partial Public Class ExifView
                             a(_Index) = sInfo
                             If String.IsNullOrEmpty(a(0)) Then a(0) = "!"
                     End Select
-                    If AppFunctions.ExifWriteSupport = AppFunctions.ExifCharSet.WinXP Then
+                    If AppFunctions.ExifWriteSupport = AppFunctions.ExifCharSet.UTF8 Then
                         Dim bCanAsAnsi As Boolean = True
                         For i As Integer = 0 To a.GetUpperBound(0)
                             If a(i) IsNot Nothing AndAlso Not TextExtension.IsCharSetASCII7(a(i)) Then
@@ -270,7 +270,7 @@ Partial Public Class ExifView
                     Return True
                 Case Else
                     If _oTag.ValueType = TIFF_IFDType.ASCIIZ OrElse _oTag.ValueType = TIFF_IFDType.UTF8 Then
-                        If AppFunctions.ExifWriteSupport = AppFunctions.ExifCharSet.WinXP Then
+                        If AppFunctions.ExifWriteSupport = AppFunctions.ExifCharSet.UTF8 Then
                             If TextExtension.IsCharSetASCII7(sInfo) Then
                                 _oTag.ValueType = TIFF_IFDType.ASCIIZ
                             Else

@@ -18,21 +18,28 @@ Namespace Global
 #End If
 
 #Region "Methods"
+        ''' <summary>The key of the section under that name (the first where the section keeps it more than once), Nothing where it is missing.</summary>
+        Private Shared Function ItemKey(ByVal Items As Section, ByVal Name As String) As Key
+            Dim Found As Object = Items.Key(Name)
+            If TypeOf Found Is Key() Then Return DirectCast(Found, Key())(0)
+            Return DirectCast(Found, Key)
+        End Function
+
         Private Sub CreateGrid(ByVal Grid As DataGridView, ByVal Items As Section)
             Dim Rows As New List(Of DataGridViewRow)
             Dim Idx As Integer
             While Items.KeyExists("Item" & Idx.ToString & ".Value")
-                Select Case Items("Item" & Idx.ToString & ".Type").Value
+                Select Case Items.KeyExt("Item" & Idx.ToString & ".Type", "")
                     Case "head"
-                        Dim OpenKey As Key = Items("Item" & Idx.ToString & ".Open")
+                        Dim OpenKey As Key = ItemKey(Items, "Item" & Idx.ToString & ".Open")
                         If OpenKey Is Nothing Then
                             Items.Key("Item" & Idx.ToString & ".Open") = "0"
-                            OpenKey = Items("Item" & Idx.ToString & ".Open")
+                            OpenKey = ItemKey(Items, "Item" & Idx.ToString & ".Open")
                         End If
-                        CreateRowHead(Rows, Items("Item" & Idx.ToString & ".Value"), Items("Item" & Idx.ToString & ".ForeColor"), _
-                                      Items("Item" & Idx.ToString & ".BackColor"), OpenKey)
+                        CreateRowHead(Rows, ItemKey(Items, "Item" & Idx.ToString & ".Value"), ItemKey(Items, "Item" & Idx.ToString & ".ForeColor"), _
+                                      ItemKey(Items, "Item" & Idx.ToString & ".BackColor"), OpenKey)
                     Case "value"
-                        CreateRowValue(Rows, Items("Item" & Idx.ToString & ".Value"), Items("Item" & Idx.ToString & ".Variable"))
+                        CreateRowValue(Rows, ItemKey(Items, "Item" & Idx.ToString & ".Value"), ItemKey(Items, "Item" & Idx.ToString & ".Variable"))
                 End Select
                 Idx += 1
             End While

@@ -111,8 +111,8 @@ Public Class CameraDefinition
         Dim pTag As Picture.IFDTag = Nothing
         If bExif Then
             Dim pPage As Picture.IFD = Image.Page(0)
-            If pPage.TagExists(Picture.ExifTag.ExifOffset) Then
-                pEx = CType(pPage.Tag(Picture.ExifTag.ExifOffset).Value, Picture.IFD)
+            If pPage.TagExists(Picture.ExifTag.EXIFIFDPointer) Then
+                pEx = CType(pPage.Tag(Picture.ExifTag.EXIFIFDPointer).Value, Picture.IFD)
             End If
             pPage = Nothing
         End If
@@ -260,7 +260,7 @@ Public Class CameraDefinition
                 Case ""
                     If bExif = False Then Continue For
                     If pEx Is Nothing Then Continue For
-                    pTag = pEx.Tag(Picture.ExifTag.FocalLengthIn35mmFormat)
+                    pTag = pEx.Tag(Picture.ExifTag.FocalLengthIn35mmFilm)
                     If pTag IsNot Nothing Then
                         tmp(I) = CStr(pTag.Value).ASCIIZ.Trim
                     Else

@@ -31,6 +31,15 @@ Namespace RenraRia.GPS
     ''' <summary>Incremental base name.</summary>
     Protected Shared ReadOnly DataBaseDirName As String = "GPSRecords"
 
+    ''' <summary>Opens the database kept in BaseDir (one .dat index and one data file a year) and lists its years.</summary>
+    ''' <param name="BaseDir">The database directory; it must exist.</param>
+    Public Sub New(BaseDir As String)
+      _BaseDir = BaseDir
+      _Years = New List(Of Integer)
+      oFileSystemAction = New Object
+      OpenBase()
+    End Sub
+
     ''' <summary>Init folder, looking for all the available years.</summary>
     Public Sub OpenBase()
       Dim dd() As String = Directory.GetFiles(_BaseDir, "*.dat")

@@ -42,7 +42,7 @@ Partial Friend Class DataGridViewRationalFieldEditingControl
     Public Property EditingControlFormattedValue() As Object Implements IDataGridViewEditingControl.EditingControlFormattedValue
         Get
             Select Case Me.Type
-                Case FractionType.Decimal_Empty
+                Case FractionType.Empty
                     Return ""
             End Select
             Return Me.Value.ToString()
