@@ -917,12 +917,12 @@ Partial Public Class BaseWorks
                   End If
               End Select
               If Offset.Length = 0 OrElse Offset.Contains("!") Then
-                Value = New RenraRia.Types.UTCDateTime(DateValue, TimeZone.CurrentTimeZone.GetUtcOffset(DateValue)).ToString()
+                Value = New RenraRia.Types.UTCDateTime(DateValue).ToString()
               Else
                 Value = New RenraRia.Types.UTCDateTime(DateValue, Offset).ToString()
               End If
             Catch ex As Exception
-              Value = New RenraRia.Types.UTCDateTime(DateValue, TimeZone.CurrentTimeZone.GetUtcOffset(DateValue)).ToString()
+              Value = New RenraRia.Types.UTCDateTime(DateValue).ToString()
             End Try
             Return Value
           Case IPTCValueType.Date

@@ -31,7 +31,7 @@ Partial Class frmStructure
         '
         Me.StrucView.Dock = DockStyle.Fill
         Me.StrucView.IndentText = ChrW(8)
-        Me.StrucView.LineSeparator = ""
+        Me.StrucView.LineSeparator = Environment.NewLine
         Me.StrucView.Location = New System.Drawing.Point(0, 0)
         Me.StrucView.Name = ""
         Me.StrucView.Padding = New Padding(1)

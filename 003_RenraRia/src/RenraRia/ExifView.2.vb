@@ -174,7 +174,7 @@ Namespace Global
                                (DirectCast(_IfdTag.Parent, IFD).Name = "EXIF" OrElse DirectCast(_IfdTag.Parent, IFD).Name = "GPS") Then
                                 _Value = m.Label
                                 If _Value.IsCharSetUTF8 Then
-                                    _Value = _Value.ConvertUTF82Ansi()
+                                    _Value = TextExtension.ConvertUTF82Ansi(_Value)
                                 End If
                                 If AppFunctions.ExifWriteSupport = AppFunctions.ExifCharSet.UTF8 Then
                                     If m.Label.IsCharSetASCII7 Then
