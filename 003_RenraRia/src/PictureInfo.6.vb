@@ -404,6 +404,18 @@ Partial Public Class PictureInfo
 		End With
 	End Sub
 
+	' Leaving a grid ends the highlight of its current row that GridEnter started.
+	Private Sub GridLeave(sender As Object, e As System.EventArgs) Handles grdLeft.Leave, grdRight.Leave
+		If sender Is grdLeft Then
+			_FocusLeftGrid = False
+		Else
+			_FocusRightGrid = False
+		End If
+		With DirectCast(sender, System.Windows.Forms.DataGridView)
+			If .RowCount > 0 AndAlso .CurrentCell IsNot Nothing Then .InvalidateRow(.CurrentCell.RowIndex)
+		End With
+	End Sub
+
 	''' <summary>
 	''' On a focus change of the form, the current row of a focused grid is repainted.
 	''' </summary>
