@@ -243,7 +243,7 @@ Partial Public Class MakerNotes
 
       ' This is only an initial capacity guess, for example 422 characters for 100 elements, and
       ' the builder grows past it as needed.
-      sb = New Text.StringBuilder((Length << 2) + (Length \ 5) + 2)
+      sb = New System.Text.StringBuilder((Length << 2) + (Length \ 5) + 2)
       For i As Integer = 0 To Length - 1
 
          sb.Append(Arr.GetValue(i).ToString.PadLeft(Padding))
@@ -314,7 +314,7 @@ Partial Public Class MakerNotes
       'Sometimes zeros are appended for proper alignment
       If Not IsUnsigned AndAlso IsNumber Then Padding = 0
 
-      sb = New Text.StringBuilder((Length << 2) + (Length \ 5) + 2)
+      sb = New System.Text.StringBuilder((Length << 2) + (Length \ 5) + 2)
       For i As Integer = Offset To Offset + Length - 1
 
          sb.Append(Arr.GetValue(i).ToString.PadLeft(Padding))

@@ -139,6 +139,8 @@ Namespace RenraRia.Picture
                     Return New BMP(Data)
                 Case Type.TIFF, Type.FASTTIFF
                     Return New Tiff(Data)
+                Case Type.WEBP
+                    Return New WebP(Data)
                 Case Type.[Nothing], Type.IOError, Type.GIF
                     Return Nothing
                 Case Else

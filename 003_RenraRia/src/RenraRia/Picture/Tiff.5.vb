@@ -252,7 +252,7 @@ Namespace RenraRia.Picture
         End Function
 
         ''' <summary>Callback for the thumbnail creation, always returns True.</summary>
-        Private Function ThumbnailCallback() As Boolean
+        Private Shared Function ThumbnailCallback() As Boolean
             Return True
         End Function
 #End Region

@@ -28,7 +28,7 @@ Namespace RenraRia.Picture
         Protected mv_ExifFillFromMakerNotes As Boolean = False
         Protected mv_ExifFillFromMakerNotesDone As Boolean = False
         Protected _UseICCProfile As Boolean = True
-        Protected _MimeType As String = "image/tiff"
+        Protected Const _MimeType As String = "image/tiff"
         ''' <summary>
         ''' The Tiff holds the maker notes of a camera, not a picture.
         ''' </summary>

@@ -206,7 +206,7 @@ Namespace RenraRia.Picture.MetaData.JUMBF
           Next
           Return
         End If
-        Select Case Childs.Count
+        Select Case _Childs.Count
           Case 0
             _Childs.Add(value)
           Case 1
@@ -262,7 +262,7 @@ Namespace RenraRia.Picture.MetaData.JUMBF
           Next
           Return
         End If
-        Select Case Childs.Count
+        Select Case _Childs.Count
           Case 0
             _Childs.Add(value)
           Case 1

@@ -202,7 +202,7 @@ Namespace RenraRia.Picture.MetaData.JUMBF
         _Box = oSuperBox
       Else
         Select Case _Box.TypesOfChilds
-          Case JUMBFSuperBox.ContentType.SuperBox
+          Case JUMBFSuperBox.ContentType.JUMBFSuperBox
             _Box.Add(oSuperBox)
           Case Else
             Dim oOld As JUMBFSuperBox = _Box
