@@ -825,6 +825,13 @@ Namespace RenraRia.Picture
         ''' <summary>
         ''' "yyyy:MM:dd HH:mm:ss" to a date (Date.MinValue where it is none).
         ''' </summary>
+        ''' <summary>
+        ''' Appends a line to the program's protocol (conversion reports of the picture classes).
+        ''' </summary>
+        Public Shared Sub ProtokollAppendText(ByVal Text As String)
+            AppFunctions.ProtokollAppendText(Text)
+        End Sub
+
         Public Shared Function ConvertExifDateTimeToDate(ByVal Value As String) As Date
             If String.IsNullOrEmpty(Value) Then Return Date.MinValue
             Dim d As Date
