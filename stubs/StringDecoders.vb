@@ -51,3 +51,40 @@ Public Module nlsDecoder
         Return value
     End Function
 End Module
+
+Public Module lgDecoder
+    Public Function lg(ByVal value As String) As String
+        Return value
+    End Function
+End Module
+
+' PHS and gd take the index of a hidden string: they give back an empty string and decode nothing.
+Public Module PHSDecoder
+    Public Function PHS(ByVal index As Integer) As String
+        Return String.Empty
+    End Function
+End Module
+
+Public Module gdDecoder
+    Public Function gd(ByVal index As Integer) As String
+        Return String.Empty
+    End Function
+End Module
+
+Public NotInheritable Class MaskLite
+    Public Shared Function Decrypt(ByVal value As String) As String
+        Return value
+    End Function
+End Class
+
+Public NotInheritable Class Cleanup
+    Public Shared Function xEnt(ByVal value As String) As String
+        Return value
+    End Function
+End Class
+
+Public NotInheritable Class StringResource
+    Public Shared Function Decode(ByVal value As String) As String
+        Return value
+    End Function
+End Class

@@ -38,6 +38,7 @@ Partial Public Class IPTCByLineGrid
     Protected mv_Name As String = ""
     Protected _IPTCTags As IPTCTag() = New IPTCTag(-1) {}
     Protected _IPTC As IPTC = Nothing
+    Protected _Exif As Tiff = Nothing
     Protected _TagNrByLineTitle As Byte() = {2, 85}
     Protected _TagNrByLine As Byte() = {2, 80}
     Protected _CheckBox As System.Windows.Forms.CheckBox = Nothing
@@ -132,6 +133,19 @@ Partial Public Class IPTCByLineGrid
         _Resources = NewResources
         Return True
     End Function
+
+    Private Sub SetCurrentCultureName(ByVal CultureName As String) Implements RenraRia.Localization.ILocalizationResource.SetCurrentCultureName
+        Dim Section As INI.Section = Nothing
+        If _LocalizationBase IsNot Nothing Then Section = _LocalizationBase.LoadResourceDataSection(CultureName, GetResourceClassName())
+        If Section IsNot Nothing Then
+            _Resources = RenraRia.Localization.LanguageResourceBase.LoadLocalizationFromSection(Section, [Enum].GetNames(GetType(ResourceIndex)), GetLocalResources(CultureName, Nothing))
+            If _Resources IsNot Nothing Then
+                _CurrentCultureName = CultureName
+                Exit Sub
+            End If
+        End If
+        _Resources = GetLocalResources(CultureName, _CurrentCultureName)
+    End Sub
 #End Region
 
     Public Sub New()
@@ -161,6 +175,11 @@ Partial Public Class IPTCByLineGrid
         Grid.Columns(1).Visible = False
         Grid.Columns(3).Visible = False
         AddHandler Grid.Sorted, AddressOf Grid_Sorted
+    End Sub
+
+    ' Die Reihenfolge der Zeilen ist die der Einträge im IPTC: eine neue Sortierung ist eine Änderung.
+    Private Sub Grid_Sorted(ByVal sender As Object, ByVal e As EventArgs)
+        If Not _bInternWorks Then Dirty = True
     End Sub
 
     Private Sub CollectActiveEditorControl(ByVal sender As Object, e As DataGridViewEditingControlShowingEventArgs) Handles Grid.EditingControlShowing
@@ -354,7 +373,7 @@ Partial Public Class IPTCByLineGrid
     End Sub
 
     Private Sub btnEdit_CheckedChanged(sender As Object, e As EventArgs) Handles btnEdit.CheckedChanged
-        If DirectCast(sender, RenraRia.ColorButton).Checked Then
+        If DirectCast(sender, ColorButton).Checked Then
             Grid.Columns(1).Visible = True
             Grid.Columns(3).Visible = True
         Else
@@ -887,8 +906,8 @@ Partial Public Class IPTCByLineGrid
                 ByLines.Add(ReplaceTagVars(_DialogByLineValues(i), Nothing, Nothing, False))
             Next
             ' Speichern
-            _IPTC.TagDelete(2, 85)
-            _IPTC.TagDelete(2, 80)
+            _IPTC.TagDelete(IPTCRecord.Application, 85)
+            _IPTC.TagDelete(IPTCRecord.Application, 80)
             For i As Integer = 0 To ByLines.Count - 1 Step 1
                 ' Byline title
                 _IPTC.TagAdd(New IPTCTag(_TagNrByLineTitle, ByLinesTitle(i), _IPTC.CodeSet, _IPTC.CodePageNumber))
@@ -940,8 +959,8 @@ Partial Public Class IPTCByLineGrid
                     ByLines.Add(ReplaceTagVars(_DialogByLineValues(i), exifref, iptcRef, False))
                 Next
                 ' Speichern 
-                iptcRef.TagDelete(2, 85)
-                iptcRef.TagDelete(2, 80)
+                iptcRef.TagDelete(IPTCRecord.Application, 85)
+                iptcRef.TagDelete(IPTCRecord.Application, 80)
                 For i As Integer = 0 To ByLines.Count - 1 Step 1
                     ' Byline title
                     iptcRef.TagAdd(New IPTCTag(_TagNrByLineTitle, ByLinesTitle(i), iptcRef.CodeSet, iptcRef.CodePageNumber))
@@ -954,8 +973,8 @@ Partial Public Class IPTCByLineGrid
                 ' Exif-Wert übernehmen
                 If (iptcRef Is Nothing) Then Exit Sub
                 If (Not _bAppendValue) Then
-                    iptcRef.TagDelete(2, 85)
-                    iptcRef.TagDelete(2, 80)
+                    iptcRef.TagDelete(IPTCRecord.Application, 85)
+                    iptcRef.TagDelete(IPTCRecord.Application, 80)
                 End If
                 Dim ExifValue As String = GetExifValue(exifref)
                 If String.IsNullOrEmpty(ExifValue) Then Exit Sub
@@ -1283,7 +1302,7 @@ Partial Public Class IPTCByLineGrid
                                 If String.IsNullOrEmpty(Camera) Then
                                     Parts(i) = ""
                                 Else
-                                    Dim LensData As INI.Section = ProgramSettings.LensData()
+                                    Dim LensData As INI.Section = c.g.LensDataSettings.LensData()
                                     CropFactor = LensData.KeyExt(Camera.Trim(), "")
                                     If String.IsNullOrEmpty(CropFactor) Then
                                         Parts(i) = ""
@@ -1468,7 +1487,7 @@ Partial Public Class IPTCByLineGrid
                 Else
                     Return ""
                 End If
-            Case ListWorks_ExifPages.Interoperability
+            Case ListWorks_ExifPages.IOP
                 PageIFD = CType(exifref.Page(0).Tag(ExifTag.InteroperabilityIFDPointer).Value, IFD)
             Case Else
                 Return ""

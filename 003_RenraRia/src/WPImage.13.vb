@@ -11,7 +11,9 @@ Partial Public Class WPImage
 
 #Region "Declaration"
 
+#If False Then ' repeat: declared in another file of this class
         Public MarkSelection As Boolean
+#End If
 
 #End Region
 
@@ -91,7 +93,7 @@ waitload:
             End If
 
             If _Bitmap Is Nothing AndAlso Not _Picture Is Nothing Then
-                _Bitmap = _Picture.bam(0)
+                _Bitmap = _Picture.Bitmap(0)
             End If
 
             If _CacheBitmap Is Nothing AndAlso Not _Bitmap Is Nothing Then
@@ -261,7 +263,7 @@ waitload:
         Public Overrides Function WorkMouseDown(cursor As Cursor, mode As ChangeFigureMode) As ChangeFigureMode
 
             Select Case mode
-                Case ChangeFigureMode.Whole
+                Case ChangeFigureMode.None
                     Select Case cursor
                         Case Cursors.SizeAll
                             Return ChangeFigureMode.Move

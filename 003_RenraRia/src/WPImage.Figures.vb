@@ -127,10 +127,13 @@ Partial Public Class WPImage
         ''' Computed straight from _Origin and _Dimensions, so overrides of Bounds or Origin do not
         ''' move it.
         ''' </summary>
-        Public Overridable ReadOnly Property Center As PointF
+        Public Overridable Property Center As PointF
             Get
                 Return New PointF(_Origin.X + _Dimensions.Width / 2.0F, _Origin.Y + _Dimensions.Height / 2.0F)
             End Get
+            Set(value As PointF) ' GroupFigure overrides it with a setter
+                _Origin = New PointF(value.X - _Dimensions.Width / 2.0F, value.Y - _Dimensions.Height / 2.0F)
+            End Set
         End Property 'Center
 
         Public Overridable Property ClientRectangle As RectangleF
@@ -322,6 +325,15 @@ Partial Public Class WPImage
             ' Both axes get the same factor, so the aspect ratio is kept.
             Return New PointF(CSng(zoom * _ScaleFactor), CSng(zoom * _ScaleFactor))
         End Function 'ScaleCalcFactors
+
+        ''' <summary>
+        ''' Gegenstück zu ScaledToViewRectangle: setzt ScaleOrigin aus einer Position in der Ansicht.
+        ''' </summary>
+        Public Overridable Sub SetScaledOriginByView(ByVal wp As WPImage, ByVal p As Point)
+            Dim f As PointF = ScaleCalcFactors(wp)
+            If f.X = 0 OrElse f.Y = 0 Then Return
+            _ScaleOrigin = New Point(CInt(p.X / f.X), CInt(p.Y / f.Y))
+        End Sub 'SetScaledOriginByView
 
         Public Overridable Function SetSizePoint(ByVal Value As Point, Optional ByVal Type As ChangeFigureMode = ChangeFigureMode.Resize, Optional down As Boolean = False) As Boolean
             Return False

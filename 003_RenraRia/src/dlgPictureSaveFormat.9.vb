@@ -32,7 +32,7 @@ Partial Public Class dlgPictureSaveFormat
 
         If _BitmapData IsNot Nothing Then
             If Not WebP.SupportedPixelFormats().Contains(_BitmapData.BitmapPixelFormat) Then
-                Message.Show(String.Format(_Resources(5), _BitmapData.BitmapPixelFormat), _Resources(Res_WebP_Titles.MsgWebPFormat), eIcon.Information, eButton.Ok, eButton.None, "")
+                Message.Show(String.Format(_Resources(5), _BitmapData.BitmapPixelFormat), _Resources(ResourceIndex.MsgWebPFormat), eIcon.Information, eButton.Ok, eButton.None, "")
                 Return False
             Else
                 myImgSize.Width = _BitmapData.Width
@@ -40,13 +40,13 @@ Partial Public Class dlgPictureSaveFormat
             End If
             If Scale AndAlso _BitmapData.Width <> CInt(numWidth.Value) Then
                 Using tmpData As CMSBitmapData = _BitmapData.ScaledClientData(Drawing.Rectangle.Empty, New Drawing.Size(CInt(numWidth.Value), CInt(numHeight.Value)))
-                    myImage = GetBitmap(tmpData)
+                    myImage = ConvertBitmap(tmpData)
                     If myImage Is Nothing Then
                         myImage = tmpData.toBitmap
                     End If
                 End Using
             Else
-                myImage = GetBitmap(_BitmapData)
+                myImage = ConvertBitmap(_BitmapData)
                 If myImage Is Nothing Then
                     myImage = _BitmapData.toBitmap
                 End If
@@ -65,7 +65,7 @@ Partial Public Class dlgPictureSaveFormat
 
         If myImage Is Nothing Then Return False
         If Not WebP.SupportedPixelFormats().Contains(myImage.PixelFormat) Then
-            Message.Show(String.Format(_Resources(5), myImage.PixelFormat), _Resources(Res_WebP_Titles.MsgWebPFormat), eIcon.Information, eButton.Ok, eButton.None, "")
+            Message.Show(String.Format(_Resources(5), myImage.PixelFormat), _Resources(ResourceIndex.MsgWebPFormat), eIcon.Information, eButton.Ok, eButton.None, "")
             Return False
         End If
 

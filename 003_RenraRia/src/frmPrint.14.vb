@@ -297,6 +297,16 @@ Partial Public Class frmPrint
 
         Public MustOverride Sub Print(EncodeBytes As PrintPageEventArgs)
 
+        ''' <summary>
+        ''' Auflösung des Druckers (Punkte je Zoll).
+        ''' </summary>
+        Protected Function den() As PointF
+            With _Document.DefaultPageSettings.PrinterResolution
+                If .X > 0 AndAlso .Y > 0 Then Return New PointF(.X, .Y)
+            End With
+            Return New PointF(300.0F, 300.0F)
+        End Function
+
         Public Function PrintWindowToPixel() As Rectangle
             If _Document Is Nothing Then Return Rectangle.Truncate(PrintWindow)
             Dim pixels As New Rectangle
@@ -321,7 +331,7 @@ Partial Public Class frmPrint
         Public Sub New(document As PrintDocument, picture As Picture)
             _Picture = picture
             Dim state As UInteger = 0
-            _Bitmap = picture.bam(state)
+            _Bitmap = picture.Bitmap(state)
             _Document = document
             Dim resolution As DPI = picture.DPI
             Select Case resolution?.Unit

@@ -315,7 +315,7 @@ Partial Public Class frmStereo
 
         Call CaptionPicture()
 
-        Call Show3DView(cmb3DView.SelectedIndex)
+        Call SetView3D(CType(cmb3DView.SelectedIndex, View3DFaktor))
 
     End Sub
 
@@ -335,7 +335,7 @@ Partial Public Class frmStereo
 
         If _LeftImage IsNot Nothing Then sFile = _LeftImage.FileName
 
-        sFile = DialogOpen(sFile)
+        sFile = SelectFile(sFile)
 
         If String.IsNullOrEmpty(sFile) Then Exit Sub
 
@@ -395,14 +395,14 @@ Partial Public Class frmStereo
 
         Else
 
-            imgLeft.Image = lefImage.bam(0)
+            imgLeft.Image = lefImage.Bitmap(0)
             _LeftImageNr = -1
 
         End If
 
         CaptionPicture()
 
-        Call Show3DView(cmb3DView.SelectedIndex)
+        Call SetView3D(CType(cmb3DView.SelectedIndex, View3DFaktor))
 
     End Sub
 
@@ -412,7 +412,7 @@ Partial Public Class frmStereo
 
         If _RightImage IsNot Nothing Then sFile = _RightImage.FileName
 
-        sFile = DialogOpen(sFile)
+        sFile = SelectFile(sFile)
 
         If String.IsNullOrEmpty(sFile) Then Exit Sub
 
@@ -472,14 +472,14 @@ Partial Public Class frmStereo
 
         Else
 
-            imgRight.Image = nrImage.bam(0)
+            imgRight.Image = nrImage.Bitmap(0)
             _RightImageNr = -1
 
         End If
 
         CaptionPicture()
 
-        Call Show3DView(cmb3DView.SelectedIndex)
+        Call SetView3D(CType(cmb3DView.SelectedIndex, View3DFaktor))
 
     End Sub
 

@@ -2,20 +2,28 @@ Imports System.Drawing.Imaging
 Imports System.Text
 Imports RenraRia.Picture
 
-Namespace RenraRia
+Namespace Global
     Partial Public Class ExifView
 
+#If False Then ' repeat: declared in another file of this class
         Private WithEvents mv_TreeView As TreeView
         Private WithEvents mv_ContextClipboardMenu As ToolStripMenuItem
         Private WithEvents mv_ContextClpBrdInsertMenu As ToolStripMenuItem
         Private mv_Node As TreeNode
+#End If
 
+#If False Then ' repeat: declared in another file of this class
         Private Property _CurrentTiffObject As Tiff
+#End If
 
+#If False Then ' repeat: declared in another file of this class
         Private mv_bDrawedMain As Boolean, mv_bDrawedDetail As Boolean
         Private mv_Edit As Boolean
+#End If
 
+#If False Then ' repeat: declared in another file of this class
         Public Property Dirty As Boolean
+#End If
 
 
         Private Sub mv_TreeView_KeyDown(h As Object, m As KeyEventArgs) Handles mv_TreeView.KeyDown
@@ -119,9 +127,9 @@ Namespace RenraRia
                             Case TIFF_IFDType.ASCII, TIFF_IFDType.ASCIIZ
                                 Select Case _IfdTag.Tag
                                     Case ExifTag.ImageUniqueID
-                                        MessageBox.Message.Show(_Resources(107), _Resources(105), MessageBox.eIcon.Information, MessageBox.eButton.Ok, MessageBox.eButton.None, "")
+                                        RenraRia.MessageBox.Message.Show(_Resources(107), _Resources(105), RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
                                     Case ExifTag.Software, ExifTag.ImageHistory, ExifTag.ImageDescription, ExifTag.Copyright
-                                        MessageBox.Message.Show(_Resources(106), _Resources(105), MessageBox.eIcon.Information, MessageBox.eButton.Ok, MessageBox.eButton.None, "")
+                                        RenraRia.MessageBox.Message.Show(_Resources(106), _Resources(105), RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
                                     Case ExifTag.DateTime, ExifTag.DateTimeDigitized, ExifTag.DateTimeOriginal
                                         Dim dialog As New dlgDateTime(CType(_IfdTag.Value, String))
                                         Dim _Datetime As String
@@ -135,8 +143,8 @@ Namespace RenraRia
                                                 If _IfdTag.Root Is _CurrentTiffObject Then
                                                     mv_bDrawedDetail = False
                                                     mv_bDrawedMain = False
-                                                    DisplayTagList(_CurrentTiffObject)
-                                                    ShowDetailData(_CurrentTiffObject)
+                                                    DrawMainGrid(_CurrentTiffObject)
+                                                    DrawDetailGrid(_CurrentTiffObject)
                                                 End If
                                         End Select
                                         dialog.Dispose()
@@ -194,8 +202,8 @@ Namespace RenraRia
                     If _IfdTag.Root Is _CurrentTiffObject Then
                         mv_bDrawedDetail = False
                         mv_bDrawedMain = False
-                        DisplayTagList(_CurrentTiffObject)
-                        ShowDetailData(_CurrentTiffObject)
+                        DrawMainGrid(_CurrentTiffObject)
+                        DrawDetailGrid(_CurrentTiffObject)
                     End If
 
                     _IfdTag = Nothing
