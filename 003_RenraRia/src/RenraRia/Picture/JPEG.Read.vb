@@ -6,6 +6,8 @@ Namespace RenraRia.Picture
         Protected Const CLASS_NAME As String = "JPEG"
         ''' <summary>Name of the APP13 resource that holds the MD5 digest of the IPTC data.</summary>
         Protected Const mv_strIPTCHash As String = App13.NameResoursesName
+        ''' <summary>Name of the APP13 resource that holds the IPTC-NAA record.</summary>
+        Protected Const mv_strIPTCTag As String = "0404"
         ''' <summary>Header of an APP2 segment with a piece of an ICC profile (then sequence number and count).</summary>
         Protected Const mv_strICCMarker As String = "ICC_PROFILE" & vbNullChar
         ''' <summary>Header of an APP1 segment with an XMP packet.</summary>
@@ -154,6 +156,19 @@ Namespace RenraRia.Picture
             Img.Dispose()
             Img = thumb
         End Sub
+
+        ''' <summary>
+        ''' Puts a thumbnail of the picture (at most 160 pixels) into the Exif data (ThumbType.Exif) or an APP0 JFXX
+        ''' segment (ThumbType.JPEG); IfNotExist keeps a thumbnail the picture has.
+        ''' </summary>
+        Public Function ThumbnailCreate(ByVal Kind As ThumbType, ByVal Method As ThumbCreate) As Boolean
+            If Method = ThumbCreate.IfNotExist AndAlso ThumbnailExists() <> ThumbType.NoThumb Then Return False
+            Dim full As Bitmap = Picture
+            If full Is Nothing Then Return False
+            Dim thumb As Image = RenraRia.Picture.Picture.FastResize(full, New Size(160, 160))
+            If Kind = ThumbType.Exif AndAlso Not HasExif() Then ExifCreate()
+            Return MakeThumb(thumb, If(Kind = ThumbType.JPEG, ThumbType.JPEG, ThumbType.Exif))
+        End Function
 
         Private Function ThumbnailCallback() As Boolean
             Return False

@@ -787,15 +787,15 @@ Public Class PCD : Implements IDisposable, ILocalizationResource, MetaPicture
 		Dim d As String
 		If Directory.Exists(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(p), "Photo_CD", n, "")) Then
 			d = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(p), "Photo_CD", n, "")
-			If File.Exists(System.IO.Path.Combine(d, "ImageIPE.bin")) Then
+			If System.IO.File.Exists(System.IO.Path.Combine(d, "ImageIPE.bin")) Then
 				Return System.IO.Path.Combine(d, "ImageIPE.bin")
 			End If
 		ElseIf Directory.Exists(System.IO.Path.Combine(p, n)) Then
 			d = System.IO.Path.Combine(p, n)
-			If File.Exists(System.IO.Path.Combine(d, "ImageIPE.bin")) Then
+			If System.IO.File.Exists(System.IO.Path.Combine(d, "ImageIPE.bin")) Then
 				Return System.IO.Path.Combine(d, "ImageIPE.bin")
 			End If
-		ElseIf File.Exists(System.IO.Path.Combine(p, n & "-ipe.bin")) Then
+		ElseIf System.IO.File.Exists(System.IO.Path.Combine(p, n & "-ipe.bin")) Then
 			Return System.IO.Path.Combine(p, n & "-ipe.bin")
 		End If
 		Return Nothing

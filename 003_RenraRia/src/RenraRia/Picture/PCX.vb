@@ -2090,6 +2090,12 @@ Namespace RenraRia.Picture
           End With
         End Function
 
+        ' The value all three channels share (a grey); -1 where they differ.
+        Public Function All() As Integer
+          If Me.Red = Me.Green AndAlso Me.Green = Me.Blue Then Return Me.Red
+          Return -1
+        End Function
+
         Public Overrides Function ToString() As String
           Return "+" & Me.Red.ToString() & ":" & Me.Green.ToString() & ":" & Me.Blue.ToString() & "+"
         End Function

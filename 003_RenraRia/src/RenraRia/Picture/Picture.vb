@@ -141,6 +141,8 @@ Namespace RenraRia.Picture
                     Return New Tiff(Data)
                 Case Type.WEBP
                     Return New WebP(Data)
+                Case Type.PPM
+                    Return New PPM(Data)
                 Case Type.[Nothing], Type.IOError, Type.GIF
                     Return Nothing
                 Case Else
@@ -189,10 +191,13 @@ Namespace RenraRia.Picture
             End Get
         End Property
 
-        Public ReadOnly Property FileName As String
+        Public Property FileName As String
             Get
                 Return _FileName
             End Get
+            Set(ByVal value As String)
+                _FileName = value
+            End Set
         End Property
 
         Public ReadOnly Property FileInfo As Object
@@ -406,12 +411,22 @@ Namespace RenraRia.Picture
         ''' <summary>
         ''' The XMP packet as a document, Nothing where the picture has none.
         ''' </summary>
-        Public ReadOnly Property XMPDocument As XMP.Document
+        Public Property XMPDocument As XMP.Document
             Get
                 Dim x As Binary = XMPDataEx
                 If x Is Nothing OrElse x.Count = 0 Then Return Nothing
                 Return New XMP.Document(x)
             End Get
+            Set(ByVal value As XMP.Document)
+                ' The packet goes into the picture where its format holds XMP.
+                If _Source Is Nothing Then Exit Property
+                Dim packet As String = If(value Is Nothing, String.Empty, value.BuildXMP())
+                If TypeOf _Source Is PNG Then
+                    CType(_Source, PNG).XMPData = packet
+                Else
+                    _Source.XMPData = New Binary(System.Text.Encoding.UTF8.GetBytes(packet), Nothing, "XMP", BinaryCharSet.UTF8, -1)
+                End If
+            End Set
         End Property
 
         ''' <summary>

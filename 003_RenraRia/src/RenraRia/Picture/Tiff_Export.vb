@@ -119,7 +119,7 @@ Namespace RenraRia.Picture
                     End If
                     Dim exif As IFD = GetIFDByDef(IFDPos.ExifIFD)
                     If Not exif Is Nothing Then
-                        exif.TagAdd(ExifTag.OffsetTime, tmpTime(False))
+                        exif.TagAdd(ExifTag.OffsetTime, tmpTime.UTCOffset(False))
                         exif.TagAdd(ExifTag.ExifVersion, New Byte() {48, 51, 48, 48})
                         If Not exif.TagExists(ExifTag.ImageUniqueID) Then
                             exif.TagAdd(ExifTag.ImageUniqueID, Guid.NewGuid.ToString.Replace("-", "").ToUpper, TIFF_IFDType.Baseline_ASCII)

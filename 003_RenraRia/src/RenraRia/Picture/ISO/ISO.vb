@@ -475,7 +475,7 @@ Public MustInherit Class Box
             If Parent.BoxType = BoxID Then Return Parent
 
             For I As Integer = 0 To Parent.Count - 1
-                Dim tBox As Box = Parent.Box(I)
+                Dim tBox As Box = Parent.Item(I)
 
                 If tBox.BoxType = BoxID Then Return tBox
 
