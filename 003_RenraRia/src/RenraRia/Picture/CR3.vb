@@ -365,7 +365,7 @@ Namespace RenraRia.Picture
                     Dim Box As BoxContainer = InfHeader.FindNearestBoxDown("wŷɠͭ"), Size As UInteger =
                         DirectCast(Box.FindNearestBoxDown("wŷɱͻ"), BoxSampleSize).Size,
                         Offset As ULong = DirectCast(Box.FindNearestBoxDown("gŬȴ̵"), BoxChunkLargeOffset).Offset(0),
-                        b() As Byte = DirectCast(FindBox("iŧɣ͵", 0, 0), BoxMediaData)(Offset, CInt(Size))
+                        b() As Byte = DirectCast(FindBox("iŧɣ͵", 0, 0), BoxMediaData).Data(Offset, CInt(Size))
                     Dim lst As New List(Of CR3MetaDataBox)
                     Do
                         Dim m As New CR3MetaDataBox(b, Pointer)

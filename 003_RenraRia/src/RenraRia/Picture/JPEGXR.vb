@@ -699,7 +699,7 @@ Namespace RenraRia.Picture
       _TiffStart = tis.IFDStart
 
       If _TiffStart > 0 Then
-        _Root = New JPEGXRIFD(Me, Me, tis, _TiffStart)
+        _Root = New JPEGXRIFD(Me, Me, tis, _TiffStart, "")
         _Root.PageNr = 0
       End If
 
@@ -735,7 +735,7 @@ Namespace RenraRia.Picture
         Dim Target As JPEGXRIFD = Me.Page(Number)
         If Target Is Nothing Then
           If _Root Is Nothing Then
-            _Root = New JPEGXRIFD(Me, Me, tis, _TiffStart)
+            _Root = New JPEGXRIFD(Me, Me, tis, _TiffStart, "")
             If _Root.TagExists(JPEGXRTAG.ImageType) Then
               _Root.Tag(JPEGXRTAG.ImageType).Value = 2
             End If
@@ -1257,7 +1257,7 @@ Namespace RenraRia.Picture
           If CType(_Root, IFD).TagExists(ExifTag.IPTC_NAA) Then
             CType(_Root, IFD).TagDelete(ExifTag.IPTC_NAA)
             If CType(_Root, IFD).TagExists(ExifTag.PhotoshopSettings) Then
-              Dim App13 As New App13(New Binary(CType(CType(_Root, IFD).Tag(ExifTag.PhotoshopSettings).ValueBySpecialIFDTypeArray(Exif.TIFF_IFDType.BYTE), Byte())), Nothing)
+              Dim App13 As New App13(New Binary(CType(CType(_Root, IFD).Tag(ExifTag.PhotoshopSettings).ValueBySpecialIFDTypeArray(TIFF_IFDType.BYTE), Byte())), Nothing)
               If App13.TagExists(App13.NameResoursesName) Then
                 App13.TagDelete(App13.NameResoursesName)
                 App13.Dirty = True
@@ -1290,7 +1290,7 @@ Namespace RenraRia.Picture
           App13Block = New App13
           App13Block.IsJPEG = False
         Else
-          App13Block = New App13(New Binary(CType(PhotoshopTag.ValueBySpecialIFDTypeArray(Exif.TIFF_IFDType.BYTE), Byte())), Nothing)
+          App13Block = New App13(New Binary(CType(PhotoshopTag.ValueBySpecialIFDTypeArray(TIFF_IFDType.BYTE), Byte())), Nothing)
         End If
         If App13Block.TagExists(App13.NameResoursesName) Then
           App13Block(App13.NameResoursesName).Data = New Binary(value.MD5)
@@ -1313,7 +1313,7 @@ Namespace RenraRia.Picture
       Get
         Dim Photoshop = CType(_Root, IFD).Tag(ExifTag.PhotoshopSettings)
         If Photoshop Is Nothing Then Return New Byte() {}
-        Dim App13 As App13 = New App13(New Binary(CType(Photoshop.ValueBySpecialIFDTypeArray(Exif.TIFF_IFDType.BYTE), Byte())), Nothing)
+        Dim App13 As App13 = New App13(New Binary(CType(Photoshop.ValueBySpecialIFDTypeArray(TIFF_IFDType.BYTE), Byte())), Nothing)
         Try
           If Not App13 Is Nothing AndAlso App13.TagExists(App13.NameResoursesName) Then Return App13(App13.NameResoursesName).Data.toArray
 
@@ -1334,7 +1334,7 @@ Namespace RenraRia.Picture
             App13 = New App13
             App13.IsJPEG = False
           Else
-            App13 = New App13(New Binary(CType(Photoshop.ValueBySpecialIFDTypeArray(Exif.TIFF_IFDType.BYTE), Byte())), Nothing)
+            App13 = New App13(New Binary(CType(Photoshop.ValueBySpecialIFDTypeArray(TIFF_IFDType.BYTE), Byte())), Nothing)
           End If
           If App13.TagExists(App13.NameResoursesName) Then
             If value Is Nothing OrElse value.Length = 0 Then

@@ -662,6 +662,13 @@ Namespace RenraRia.Picture
         ''' <summary>
         ''' Scales a picture to fit into 'Size', keeping its aspect ratio (nearest neighbour, fast).
         ''' </summary>
+        ''' <summary>
+        ''' The picture scaled to fit into a square of MaxSide pixels.
+        ''' </summary>
+        Public Shared Function FastResize(ByVal Source As Image, ByVal MaxSide As Integer) As Bitmap
+            Return FastResize(Source, New Size(MaxSide, MaxSide))
+        End Function
+
         Public Shared Function FastResize(ByVal Source As Image, ByVal Size As Size) As Bitmap
             If Source Is Nothing OrElse Size.Width <= 0 OrElse Size.Height <= 0 Then Return Nothing
             Dim f As Double = Math.Min(Size.Width / Source.Width, Size.Height / Source.Height)

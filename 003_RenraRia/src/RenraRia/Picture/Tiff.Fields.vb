@@ -33,5 +33,18 @@ Namespace RenraRia.Picture
         ''' The Tiff holds the maker notes of a camera, not a picture.
         ''' </summary>
         Public IsMakerNotes As Boolean = False
+
+        ''' <summary>
+        ''' The Exif view of a JPEG XR picture: its first IFD (the JPEG XR tags with the Exif, GPS and IPTC pointers).
+        ''' </summary>
+        Public Sub New(ByVal Source As JPEGXR)
+            mv_IDName = "JPEGXR"
+            mv_IFD = TryCast(CType(Source, UNI_Tiff).Page(0), IFD)
+            If mv_IFD Is Nothing Then
+                mv_IFD = New IFD(Me, Me, "")
+                mv_IFD.PageNr = 0
+            End If
+            mv_Init = True
+        End Sub
     End Class
 End Namespace

@@ -30,6 +30,12 @@ Namespace RenraRia.Picture.Routinen.Drawing
         Type = _Type
       End Get
     End Property
+    ' The text of a message of the 3D view from the program's resources; its name where they hold none.
+    Private Shared Function GetLang(ByVal Name As String) As String
+      Dim t As String = My.Resources.ResourceManager.GetString(Name)
+      Return If(String.IsNullOrEmpty(t), Name, t)
+    End Function
+
     Private Shared Function ErrorTypeToMessage(Type As ErrorType) As String
       Select Case Type
         Case ErrorType.ImageSize
