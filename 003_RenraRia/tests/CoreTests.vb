@@ -169,6 +169,43 @@ Public Class CoreTests
     End Sub
 
     <Fact>
+    Public Sub GpxTrackFileIsRead()
+        Dim file As String = TempFile("track.gpx", String.Join(vbCrLf, {
+            "<?xml version=""1.0"" encoding=""UTF-8""?><gpx version=""1.1"" creator=""test"">",
+            "<trk><trkseg>",
+            "<trkpt lat=""48.5"" lon=""11.25""><ele>520</ele><time>2020-05-01T10:00:00Z</time></trkpt>",
+            "<trkpt lat=""48.25"" lon=""11.5""><ele>510</ele><time>2020-05-01T09:00:00Z</time></trkpt>",
+            "</trkseg></trk></gpx>"}))
+
+        Using track As RenraRia.GPS.Import.Import = RenraRia.GPS.Import.Import.CreateImport(file)
+            Assert.IsType(Of RenraRia.GPS.Import.GPXImport)(track)
+            Assert.Equal(2, track.Count)
+            Assert.Equal(#5/1/2020 9:00:00 AM#, track.StartTime)
+            Dim first As RenraRia.GPS.Record = track.Tracks()(0)
+            Assert.Equal(48.25, first.Latitude)
+            Assert.Equal(11.5, first.Longitude)
+            Assert.Equal(510.0F, first.Altitude)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub NmeaTrackFileIsRead()
+        Dim file As String = TempFile("track.nmea", String.Join(vbCrLf, {
+            "$GPRMC,123519,A,4807.038,N,01131.000,E,022.4,084.4,230394,003.1,W*6A",
+            "$GPGGA,123519,4807.038,N,01131.000,E,1,08,0.9,545.4,M,46.9,M,,*47",
+            "$GPRMC,123520,V,4807.040,N,01131.002,E,022.4,084.4,230394,003.1,W*6A"}))
+
+        Using track As RenraRia.GPS.Import.Import = RenraRia.GPS.Import.Import.CreateImport(file)
+            Assert.Equal(1, track.Count)
+            Dim point As RenraRia.GPS.Record = track.Tracks()(0)
+            Assert.Equal(#3/23/1994 12:35:19 PM#, point.Time)
+            Assert.Equal(48.1173, point.Latitude, 4)
+            Assert.Equal(11.516667, point.Longitude, 5)
+            Assert.Equal(545.4F, point.Altitude)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub AutoLoadReloadsAFileChangedOutside()
         Dim file As String = TempFile("watch.cfg", "[S]" & vbCrLf & "a=1")
         Dim cfg As New INI.FileBase(file)

@@ -8,6 +8,40 @@ Namespace RenraRia.Types
 Partial Public Class UTCDateTime
     Public Sub New()
     End Sub
+
+    ''' <param name="Value">Date and time.</param>
+    ''' <param name="Offset">UTC-Bias as ±hh:mm (any delimiter or none); Nothing or empty: the local bias of the date.</param>
+    Public Sub New(ByVal Value As Date, ByVal Offset As String)
+        mv_DateTime = Value
+        UTC = ParseOffset(Offset, Value)
+    End Sub
+
+    ''' <summary>Date and time with the local UTC-Bias.</summary>
+    Public Sub New(ByVal Value As Date)
+        DateTime = Value
+    End Sub
+
+    ''' <summary>Date and time as text (see <see cref="FromString"/>).</summary>
+    Public Sub New(ByVal Value As String)
+        Dim Parsed As UTCDateTime = FromString(Value, Dialog.Routinen.TimeBasics.DateTimeType.Standard)
+        mv_DateTime = Parsed.mv_DateTime
+        UTC = Parsed.UTC
+    End Sub
+
+    ''' <summary>IPTC time HHMMSS±hhmm.</summary>
+    ''' <param name="OffsetHours">Hours of the UTC-Bias; Int32.MaxValue: no bias given, so the time is UTC.</param>
+    Public Sub New(ByVal Hour As Integer, ByVal Minute As Integer, ByVal Second As Integer, ByVal OffsetHours As Integer, ByVal OffsetMinutes As Integer)
+        mv_DateTime = ZeroDate.Add(New TimeSpan(Hour, Minute, Second))
+        If OffsetHours <> Int32.MaxValue Then UTC = New TimeSpan(OffsetHours, If(OffsetHours < 0, -OffsetMinutes, OffsetMinutes), 0)
+    End Sub
+
+    Private Shared Function ParseOffset(ByVal Offset As String, ByVal Value As Date) As TimeSpan
+        Dim Digits As String = If(Offset Is Nothing, "", New String(Offset.Where(AddressOf Char.IsDigit).ToArray()))
+        If Digits.Length < 2 Then Return TimeZone.CurrentTimeZone.GetUtcOffset(Value)
+        Dim Bias As New TimeSpan(CInt(Digits.Substring(0, 2)), If(Digits.Length >= 4, CInt(Digits.Substring(2, 2)), 0), 0)
+        If Offset.TrimStart().StartsWith("-") Then Bias = Bias.Negate()
+        Return Bias
+    End Function
     Public Overrides Function ToString() As String
         Dim UTCOffset As String = UTC.ToString
         Select Case UTCOffset.Length

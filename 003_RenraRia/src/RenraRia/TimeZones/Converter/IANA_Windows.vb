@@ -107,7 +107,7 @@ Public Class IANA_Windows
 
     Public Shared Function GetUTCDateTime(dt As DateTime, iana As String) As Types.UTCDateTime
         Try
-            Return New Types.UTCDateTime(dt, IANA_Windows.TimeZoneInfo(iana).GetUtcOffset(dt))
+            Return New Types.UTCDateTime(dt, IANA_Windows.TimeZoneInfo(iana).GetUtcOffset(dt).ToString())
         Catch exc As Exception
             Return Nothing
         End Try

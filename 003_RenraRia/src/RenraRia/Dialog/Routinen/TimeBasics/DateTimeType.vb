@@ -12,6 +12,7 @@ Namespace RenraRia.Dialog.Routinen.TimeBasics
     XMPStandard
     RSS
     ExifDateTime0231
+    XMPTime
   End Enum
 #End Region
 
