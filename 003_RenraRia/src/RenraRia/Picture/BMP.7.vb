@@ -189,7 +189,7 @@ Namespace RenraRia.Picture
 				imagedataoffset = _FileHeader.Offset
 
 				Try
-					Threading.Thread.BeginCriticalRegion()
+					System.Threading.Thread.BeginCriticalRegion()
 
 					bmpdata = newbitmap.LockBits(rect, Drawing.Imaging.ImageLockMode.WriteOnly, newbitmap.PixelFormat)
 
@@ -209,7 +209,7 @@ Namespace RenraRia.Picture
 					DecodeUncompressed = newbitmap
 				Finally
 					newbitmap.UnlockBits(bmpdata)
-					Threading.Thread.EndCriticalRegion()
+					System.Threading.Thread.EndCriticalRegion()
 				End Try
 			End If
 
@@ -235,11 +235,11 @@ Namespace RenraRia.Picture
 			End Get
 			Set(value As Boolean)
 				If value = True AndAlso _Dirty = 0 Then
-					_Dirty = (_Dirty Or eDirty.Manual)
+					_Dirty = (_Dirty Or gg.Manual)
 
 					RaiseEvent DataChanged(Me)
 				Else
-					_Dirty = (_Dirty Or eDirty.Manual)
+					_Dirty = (_Dirty Or gg.Manual)
 				End If
 			End Set
 		End Property

@@ -564,6 +564,49 @@ Namespace RenraRia.Picture
             JPEGStreamBroken = 15
             Unknown = 16
             InCorrect8BIMTagName = 17
+            NoThumbnail = 18
+            UnknownTag = 19
+            StructureApp12Group = 20
+            StructureApp12Groups = 21
+            StructureApp12Slice = 22
+            StructureApp12Slices = 23
+            StructureApp13 = 24
+            StructureApp13Items = 25
+            StructureApp13Item = 26
+            StructureApp13ItemLen = 27
+            StructureApp13Type = 28
+            StructureApp13Array = 29
+            StructureApp13Boolean = 30
+            StructureApp13BooleanTrue = 31
+            StructureApp13BooleanFalse = 32
+            StructureApp13AntiAliase = 33
+            StructureApp13CSpaceDI = 34
+            StructureApp13CSpaceDI_0 = 35
+            StructureApp13CSpaceDI_1 = 36
+            StructureApp13CSpaceDI_2 = 37
+            StructureApp13CSpaceDI_3 = 38
+            StructureApp13ClippingPath = 39
+            StructureApp13DisplayInfoOld = 40
+            StructureApp13FullProgressive = 41
+            StructureApp13IDForDocSet = 42
+            StructureApp13IPTC = 43
+            StructureApp13ISGroupCT = 44
+            StructureApp13ISGroupID = 45
+            StructureApp13ISImgSize = 46
+            StructureApp13ISNumGroups = 47
+            StructureApp13ISSliceGroup = 48
+            StructureApp13ISSliceSize = 49
+            StructureApp13ISVersion = 50
+            StructureApp13PathInfo = 51
+            StructureApp13PathName = 52
+            StructureApp13PathNumber = 53
+            StructureApp13PathSelector = 54
+            StructureApp13Rectangle = 55
+            StructureApp13Rectangle_0 = 56
+            StructureApp13Rectangle_2 = 57
+            StructureApp13Stamp = 58
+            StructureApp13ThumResource = 59
+            StructureApp13VersionNr = 60
         End Enum
 
         Public Enum RotateDegrees
@@ -571,16 +614,29 @@ Namespace RenraRia.Picture
             Rotate_90 = 90
             Rotate_180 = 180
             Rotate_270 = 270
+            ' Names under which other parts of the program call the same values
+            None = Rotate_0
+            _0 = Rotate_0
+            Degrees90 = Rotate_90
+            _90 = Rotate_90
+            Degrees180 = Rotate_180
+            Degrees270 = Rotate_270
+            _270 = Rotate_270
         End Enum
 
         Public Enum ThumbCreate
             Allways = 0
             IfNotExist = 1
+            ' Names under which other parts of the program call the same values
+            PostEdit = IfNotExist
+            ThumbAuto = IfNotExist
         End Enum
 
         Public Enum eJPEGCodec
             DotNet = 0
             JPEGTurbo = 1
+            ' Names under which other parts of the program call the same values
+            Internal = DotNet
         End Enum
 
     End Class
