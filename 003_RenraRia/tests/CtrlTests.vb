@@ -105,6 +105,18 @@ Public Class CtrlTests
         End Using
     End Sub
 
+    ' HTML show: a document is shown in the viewer window under its title; disposing the document closes the window.
+    <Fact>
+    Public Sub HtmlDocumentIsShownUnderItsTitleAndClosedWithIt()
+        Dim doc As New HTML.Document("<html><body>Hallo</body></html>", "Hilfe")
+        Dim shown As HTMLShow = Application.OpenForms.OfType(Of HTMLShow)().Single()
+        Assert.True(shown.Visible)
+        Assert.Equal("Hilfe", shown.Text)
+        doc.Dispose()
+        Assert.True(doc.Disposed)
+        Assert.True(shown.IsDisposed)
+    End Sub
+
     ' List choice: the dialog shows the list with the given entry chosen and gives back the entry the user takes.
     <Fact>
     Public Sub ListChoiceGivesBackTheChosenEntry()
@@ -141,11 +153,12 @@ Public Class CtrlTests
     <Fact>
     Public Sub ProgressDialogRunsTheWorkAndIsClosedByIt()
         Dim steps As Integer = 0
+        Dim received As Object = Nothing
         Dim parameter As New RenraRia.Dialoge.Progress.ProgressBar.ProgressBarParameter With {.Count = 3, .Parameter = "job"}
         parameter.Thread = New Threading.Thread(
             Sub(o As Object)
                 Dim p As RenraRia.Dialoge.Progress.ProgressBar.ProgressBarParameter = DirectCast(o, RenraRia.Dialoge.Progress.ProgressBar.ProgressBarParameter)
-                Assert.Equal("job", CStr(p.Parameter))
+                received = p.Parameter
                 For i As Integer = 1 To p.Count
                     p.ProgressDialog.ThreadingSave_PerformProgress()
                     steps += 1
@@ -157,8 +170,9 @@ Public Class CtrlTests
             dialog.ShowDialog()
             Assert.False(dialog.IsStopped)
         End Using
+        Assert.True(parameter.Thread.Join(5000))
+        Assert.Equal("job", CStr(received))
         Assert.Equal(3, steps)
-        Assert.False(parameter.Thread.IsAlive)
     End Sub
 
     ' Info form: lines appended from another thread end up in its text box, in order.
