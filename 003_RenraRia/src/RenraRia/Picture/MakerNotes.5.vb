@@ -203,7 +203,7 @@ Partial Public Class MakerNotes
       If Length < 0 OrElse Length > Arr.Length Then Length = Arr.Length
 
       Dim x As Integer = 0
-      Dim sb As Text.StringBuilder
+      Dim sb As System.Text.StringBuilder
       Dim Padding As Integer = 3
       Dim IsNumber As Boolean
 
@@ -243,7 +243,7 @@ Partial Public Class MakerNotes
 
       ' This is only an initial capacity guess, for example 422 characters for 100 elements, and
       ' the builder grows past it as needed.
-      sb = New Text.StringBuilder((Length << 2) + (Length \ 5) + 2)
+      sb = New System.Text.StringBuilder((Length << 2) + (Length \ 5) + 2)
       For i As Integer = 0 To Length - 1
 
          sb.Append(Arr.GetValue(i).ToString.PadLeft(Padding))
@@ -278,7 +278,7 @@ Partial Public Class MakerNotes
       End If
 
       Dim x As Integer = 0
-      Dim sb As Text.StringBuilder
+      Dim sb As System.Text.StringBuilder
       Dim Padding As Integer = 3
       Dim IsNumber As Boolean
 
@@ -314,7 +314,7 @@ Partial Public Class MakerNotes
       'Sometimes zeros are appended for proper alignment
       If Not IsUnsigned AndAlso IsNumber Then Padding = 0
 
-      sb = New Text.StringBuilder((Length << 2) + (Length \ 5) + 2)
+      sb = New System.Text.StringBuilder((Length << 2) + (Length \ 5) + 2)
       For i As Integer = Offset To Offset + Length - 1
 
          sb.Append(Arr.GetValue(i).ToString.PadLeft(Padding))

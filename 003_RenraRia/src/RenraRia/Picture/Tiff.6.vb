@@ -278,7 +278,7 @@ Namespace RenraRia.Picture
             End If
             Return False
         End Function
-        Public Property Orientation As TiffOrientation
+        Public Property Orientation As TiffOrientation Implements UNI_Tiff.Orientation
             Get
                 ' A missing IFD or Orientation tag is reported as Normal.
                 If mv_IFD IsNot Nothing Then
@@ -434,7 +434,7 @@ Namespace RenraRia.Picture
 
         Private Function UNI_Tiff_IPTCObject() As Binary Implements UNI_Tiff.IPTCObject
             Try
-                Return CType(mv_IFD.Tag(33723).Value, Types.Binary)
+                Return CType(mv_IFD.Tag(33723).Value, Binary)
             Catch ex As NullReferenceException
                 Return Nothing
             End Try

@@ -1,10 +1,11 @@
 Namespace RenraRia.Types
-''' <summary>
-''' Byte orders as the ByteOrder property of a <see cref="Binary"/> takes them: Intel (II, least
-''' significant byte first) and Motorola (MM, most significant byte first).
-''' </summary>
-Public NotInheritable Class ByteOrder
-    Public Const LittleEndian As String = "INTEL"
-    Public Const BigEndian As String = "MOTOROLA"
-End Class
+    ''' <summary>
+    ''' Byte orders as Binary.ByteOrder takes them (the letters of a TIFF header).
+    ''' </summary>
+    Public NotInheritable Class ByteOrder
+        Public Const LittleEndian As String = "II"
+        Public Const BigEndian As String = "MM"
+        Private Sub New()
+        End Sub
+    End Class
 End Namespace
