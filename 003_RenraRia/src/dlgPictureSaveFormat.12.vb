@@ -343,7 +343,7 @@ Partial Public Class dlgPictureSaveFormat
 
                 ElseIf .SelectedTab Is tabWebP = True Then
 
-                    ColorList = RenraRia.Picture.WebP.SupportedPixelFormats
+                    ColorList = RenraRia.Picture.WebP.SupportedPixelFormats.ToArray()
 
                 ElseIf .SelectedTab Is tabJPEGXR = True Then
 
@@ -351,7 +351,7 @@ Partial Public Class dlgPictureSaveFormat
 
                 ElseIf .SelectedTab Is tabBMP = True Then
 
-                    ColorList = BMP.SupportedPixelFormats
+                    ColorList = RenraRia.Picture.BMP.SupportedPixelFormats
 
                 ElseIf .SelectedTab Is tabPPM = True Then
 
