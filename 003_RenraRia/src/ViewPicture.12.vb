@@ -204,7 +204,7 @@ Partial Public Class ViewPicture
 					If FigureMWG IsNot Nothing Then
 						With FigureMWG.Region
 							Select Case .Type
-								Case MWGRegionType.Person
+								Case MWGRegionType.Face
 									Return
 							End Select
 							If String.IsNullOrWhiteSpace(.Name) = False Then

@@ -119,7 +119,7 @@ Partial Public Class ViewPicture
                         Dim cropRect As Rectangle = Rectangle.Intersect(SourceRectangle, Rectangle.Ceiling(mwgfi.ParentFigure.ActionBounds))
                         If cropRect.Size.IsEmpty Then Continue For
                         With mwgfi.Region
-                            If .Type = XMP.MWGRegionType.AppliedToDimensions Then Exit Sub
+                            If .Type = XMP.MWGRegionType.Focus Then Exit Sub
                             ' The file name comes from the region's Name, then its Title, then its
                             ' BarCodeValue. Only when all three are blank is "_crop" appended to
                             ' the base path.

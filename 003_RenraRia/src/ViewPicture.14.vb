@@ -250,7 +250,7 @@ Partial Class ViewPicture
             Try
                 With fig2
                     Select Case .Region.Type
-                        Case MWGRegionType.BarCodeRegion
+                        Case MWGRegionType.BarCode
                             Me._dlgMWGRegion.TabControl.SelectedIndex = 2
                         Case Else
                             Me._dlgMWGRegion.TabControl.SelectedIndex = 0

@@ -100,7 +100,7 @@ Partial Public Class ViewPicture
                     If _JPEG.IsJPS = True Then
                         Dim _JPS As New JPEG.JPSMarker(_JPEG.JPSData)
                         Select Case _JPS.Layout
-                            Case JPEG.JPSMarker.LayoutView.Parallel, JPEG.JPSMarker.LayoutView.Ghost3D, JPEG.JPSMarker.LayoutView.Monoscopic
+                            Case JPEG.JPSMarker.LayoutView.NotUsable, JPEG.JPSMarker.LayoutView.Anaglyph
                                 w = False
                         End Select
                     End If

@@ -29,7 +29,7 @@ Partial Public Class ViewPicture
 
 				For Each pFigure In ImageView.Figures
 					Dim pMWGI = TryCast(pFigure, MWGFigureItem)
-					If pMWGI Is Nothing OrElse Not (pMWGI.Region.Type = MWGRegionType.AFReg) Then Continue For
+					If pMWGI Is Nothing OrElse Not (pMWGI.Region.Type = MWGRegionType.Focus) Then Continue For
 					pMWGI.ParentFigure.ReadOnly = Not (value)
 				Next pFigure
 			End If

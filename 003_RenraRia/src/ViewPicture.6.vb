@@ -55,7 +55,7 @@ Partial Public Class ViewPicture
                 ElseIf (TypeOf f Is ViewPicture.MWGFigureItem) = h Then
 
                     Dim i As ViewPicture.MWGFigureItem = CType(f, ViewPicture.MWGFigureItem)
-                    If (i.Region.Type <> RenraRia.Picture.XMP.MWGRegionType.Keypoint) Then
+                    If (i.Region.Type <> RenraRia.Picture.XMP.MWGRegionType.Focus) Then
 
                         .Key(g & qi.gdo(2744)) = i.Name
                         Dim j As WPImage.FigureItem = i.ParentFigure
@@ -393,7 +393,7 @@ Partial Public Class ViewPicture
                 If (TypeOf f Is ViewPicture.MWGFigureItem) = h Then
 
                     Dim i As ViewPicture.MWGFigureItem = CType(f, ViewPicture.MWGFigureItem)
-                    If (i.Region.Type = RenraRia.Picture.XMP.MWGRegionType.PetOrAnimal) Then
+                    If (i.Region.Type = RenraRia.Picture.XMP.MWGRegionType.Pet) Then
 
                         .Key(g & qi.gdo(2744)) = i.Name
 

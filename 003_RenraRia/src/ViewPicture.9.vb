@@ -335,7 +335,7 @@ LabelNext:
             Try
                 With mwg
                     Select Case .Region.Type
-                        Case MWGRegionType.AreaAppliedToDimension
+                        Case MWGRegionType.BarCode
                             _dlgMWGRegion.TabControl.TabPages(2).Enabled = True
                         Case Else
                             _dlgMWGRegion.TabControl.TabPages(0).Enabled = True

@@ -358,7 +358,7 @@ Partial Public Class WPImage
                     _FileName = _Picture.FileName
                     Dim picDpi As DPI = _Picture.DPI
                     If picDpi IsNot Nothing Then
-                        picDpi.ConvertTo(DPIUnit.Inch)
+                        picDpi.ConvertTo(DPIUnit.DPI)
                         _ImageXDPI = picDpi.XResolution.ToDouble
                         _ImageYDPI = picDpi.YResolution.ToDouble
                         If _ImageXDPI < 72.0! Then _ImageXDPI = 72.0!

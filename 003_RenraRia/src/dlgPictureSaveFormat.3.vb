@@ -386,6 +386,7 @@ Partial Public Class dlgPictureSaveFormat
       tabWebP.Enabled = False
 
       Select Case JPEGCodec
+#If False Then ' no IJL codec in this version (JPEG.eJPEGCodec)
 
          Case eJPEGCodec.IJL
 
@@ -402,6 +403,7 @@ Partial Public Class dlgPictureSaveFormat
                End Try
             End With
 
+#End If
       End Select
 
       Select Case _NewExtension

@@ -34,7 +34,7 @@ Partial Public Class frmWorkImage
                     _SourceBitmapSource = PCD.BitmapRAW
                     PCD = Nothing
                     _SourceBitmap = New RenraRia.Picture.ColorProfile.CMS.CMSBitmapData(_SourceBitmapSource)
-                ElseIf _Picture.FileInfo.AccessType = RenraRia.File.AccessType.Archive AndAlso Not AppFunctions.dcRAWPath() Is Nothing AndAlso RenraRia.Picture.Picture.IsFileRaw(_Picture.FileInfo.FullName) AndAlso _Picture.ImageType <> RenraRia.Picture.Type.RAW Then
+                ElseIf _Picture.FileInfo.AccessType = RenraRia.File.AccessType.ZIPCollection AndAlso Not AppFunctions.dcRAWPath() Is Nothing AndAlso RenraRia.Picture.Picture.IsFileRaw(_Picture.FileInfo.FullName) AndAlso _Picture.ImageType <> RenraRia.Picture.Type.RAW Then
                     _LoadThread = New Threading.Thread(AddressOf LoadProc)
                     _LoadThread.Priority = Threading.ThreadPriority.Highest
                     _LoadThread.Start()

@@ -291,7 +291,7 @@ Partial Public Class frmWorkImage
 
                         Try
                             Select Case f.AccessType
-                                Case RenraRia.File.AccessType.None
+                                Case RenraRia.File.AccessType.Local
                                     If s_Path Is Nothing Then
                                         .InitialDirectory = f.DirectoryName
                                     Else
