@@ -30,6 +30,11 @@ Namespace Accord.Vision.Detection
         Public Property ScalingMode As ObjectDetectorScalingMode = ObjectDetectorScalingMode.SmallerToGreater
         Public Property MinSize As Drawing.Size
         Public Property MaxSize As Drawing.Size
+
+        ' The faces found in the picture: none, as this stand-in runs no detection.
+        Public Function ProcessFrame(ByVal Image As Drawing.Bitmap) As Drawing.Rectangle()
+            Return New Drawing.Rectangle() {}
+        End Function
     End Class
 
 End Namespace

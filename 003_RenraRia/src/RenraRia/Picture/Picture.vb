@@ -139,6 +139,10 @@ Namespace RenraRia.Picture
                     Return New BMP(Data)
                 Case Type.TIFF, Type.FASTTIFF
                     Return New Tiff(Data)
+                Case Type.WEBP
+                    Return New WebP(Data)
+                Case Type.PPM
+                    Return New PPM(Data)
                 Case Type.[Nothing], Type.IOError, Type.GIF
                     Return Nothing
                 Case Else
@@ -187,10 +191,13 @@ Namespace RenraRia.Picture
             End Get
         End Property
 
-        Public ReadOnly Property FileName As String
+        Public Property FileName As String
             Get
                 Return _FileName
             End Get
+            Set(ByVal value As String)
+                _FileName = value
+            End Set
         End Property
 
         Public ReadOnly Property FileInfo As Object
@@ -404,12 +411,22 @@ Namespace RenraRia.Picture
         ''' <summary>
         ''' The XMP packet as a document, Nothing where the picture has none.
         ''' </summary>
-        Public ReadOnly Property XMPDocument As XMP.Document
+        Public Property XMPDocument As XMP.Document
             Get
                 Dim x As Binary = XMPDataEx
                 If x Is Nothing OrElse x.Count = 0 Then Return Nothing
                 Return New XMP.Document(x)
             End Get
+            Set(ByVal value As XMP.Document)
+                ' The packet goes into the picture where its format holds XMP.
+                If _Source Is Nothing Then Exit Property
+                Dim packet As String = If(value Is Nothing, String.Empty, value.BuildXMP())
+                If TypeOf _Source Is PNG Then
+                    CType(_Source, PNG).XMPData = packet
+                Else
+                    _Source.XMPData = New Binary(System.Text.Encoding.UTF8.GetBytes(packet), Nothing, "XMP", BinaryCharSet.UTF8, -1)
+                End If
+            End Set
         End Property
 
         ''' <summary>
@@ -645,6 +662,13 @@ Namespace RenraRia.Picture
         ''' <summary>
         ''' Scales a picture to fit into 'Size', keeping its aspect ratio (nearest neighbour, fast).
         ''' </summary>
+        ''' <summary>
+        ''' The picture scaled to fit into a square of MaxSide pixels.
+        ''' </summary>
+        Public Shared Function FastResize(ByVal Source As Image, ByVal MaxSide As Integer) As Bitmap
+            Return FastResize(Source, New Size(MaxSide, MaxSide))
+        End Function
+
         Public Shared Function FastResize(ByVal Source As Image, ByVal Size As Size) As Bitmap
             If Source Is Nothing OrElse Size.Width <= 0 OrElse Size.Height <= 0 Then Return Nothing
             Dim f As Double = Math.Min(Size.Width / Source.Width, Size.Height / Source.Height)
@@ -823,6 +847,13 @@ Namespace RenraRia.Picture
         ''' <summary>
         ''' "yyyy:MM:dd HH:mm:ss" to a date (Date.MinValue where it is none).
         ''' </summary>
+        ''' <summary>
+        ''' Appends a line to the program's protocol (conversion reports of the picture classes).
+        ''' </summary>
+        Public Shared Sub ProtokollAppendText(ByVal Text As String)
+            AppFunctions.ProtokollAppendText(Text)
+        End Sub
+
         Public Shared Function ConvertExifDateTimeToDate(ByVal Value As String) As Date
             If String.IsNullOrEmpty(Value) Then Return Date.MinValue
             Dim d As Date
