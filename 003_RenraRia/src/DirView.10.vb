@@ -115,9 +115,9 @@ Partial Public Class DirView
                 ErrorCode = DirectCast(e.Exception, NetWorkResourceException).ErrorCode
 
                 Select Case ErrorCode
-                    Case NetWorkResource.ErrorCodes.ERROR_NO_BROWSER_SERVERS_FOUND,
-                         NetWorkResource.ErrorCodes.ERROR_BUSY,
-                         NetWorkResource.ErrorCodes.ERROR_EXTENDED_ERROR
+                    Case NetWorkResource.ErrorCodes.ErrorNoBrowserServersFound,
+                         NetWorkResource.ErrorCodes.ErrorBusy,
+                         NetWorkResource.ErrorCodes.ErrorExtendedError
                         Me._NodeNetWork.ForeColor = Color.Red
                         _NodeNetWork.ToolTipText = e.Exception.Message
                 End Select
@@ -139,7 +139,7 @@ Partial Public Class DirView
 
         '-------------------------------------------------------------
 
-        Nod = TemplateNode(Environment.GetFolderPath(Environment.SpecialFolder.MyPictures), "", "", GetType(SpezialNode), DirFlags.AllowNewFolder Or DirFlags.AllowDrop)
+        Nod = ThreadSaveSharedAddNode(Environment.GetFolderPath(Environment.SpecialFolder.MyPictures), "", "", GetType(SpezialNode), DirFlags.AllowNewFolder Or DirFlags.AllowDrop)
 
         If _DirView_AddDriveInfo(Nod, Nothing, False) Then
             _NodeUser.Nodes.Add(Nod)
@@ -147,7 +147,7 @@ Partial Public Class DirView
 
         '-------------------------------------------------------------
 
-        Nod = TemplateNode(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), "", "", GetType(SpezialNode), DirFlags.AllowNewFolder Or DirFlags.AllowDrop)
+        Nod = ThreadSaveSharedAddNode(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), "", "", GetType(SpezialNode), DirFlags.AllowNewFolder Or DirFlags.AllowDrop)
 
         If _DirView_AddDriveInfo(Nod, Nothing, False) Then
             _NodeUser.Nodes.Add(Nod)
@@ -156,7 +156,7 @@ Partial Public Class DirView
 
         '-------------------------------------------------------------
 
-        Nod = TemplateNode(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "", "", GetType(SpezialNode), DirFlags.AllowNewFolder Or DirFlags.AllowDrop)
+        Nod = ThreadSaveSharedAddNode(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "", "", GetType(SpezialNode), DirFlags.AllowNewFolder Or DirFlags.AllowDrop)
 
         If _DirView_AddDriveInfo(Nod, Nothing, False) Then
             _NodeUser.Nodes.Add(Nod)
@@ -164,7 +164,7 @@ Partial Public Class DirView
 
         '-------------------------------------------------------------
 
-        Nod = TemplateNode(RenraRia.Path.GetSpecialFolderPath(RenraRia.Path.SpecialFolderNames.MyDownloads), "", "", GetType(SpezialNode), DirFlags.AllowNewFolder Or DirFlags.AllowDrop)
+        Nod = ThreadSaveSharedAddNode(RenraRia.Path.GetSpecialFolderPath(RenraRia.Path.SpecialFolderNames.MyDownloads), "", "", GetType(SpezialNode), DirFlags.AllowNewFolder Or DirFlags.AllowDrop)
 
         If _DirView_AddDriveInfo(Nod, Nothing, False) Then
             _NodeUser.Nodes.Add(Nod)
@@ -172,7 +172,7 @@ Partial Public Class DirView
 
         '-------------------------------------------------------------
 
-        Nod = TemplateNode(Environment.GetFolderPath(Environment.SpecialFolder.Favorites), "", "", GetType(SpezialNode), DirFlags.AllowDrop)
+        Nod = ThreadSaveSharedAddNode(Environment.GetFolderPath(Environment.SpecialFolder.Favorites), "", "", GetType(SpezialNode), DirFlags.AllowDrop)
 
         If _DirView_AddDriveInfo(Nod, Nothing, False) Then
             _NodeUser.Nodes.Add(Nod)
@@ -180,7 +180,7 @@ Partial Public Class DirView
 
         '-------------------------------------------------------------
 
-        Nod = TemplateNode(RenraRia.Path.GetSpecialFolderPath(RenraRia.Path.SpecialFolderNames.MyContacts), "", "", GetType(SpezialNode), DirFlags.AllowDrop)
+        Nod = ThreadSaveSharedAddNode(RenraRia.Path.GetSpecialFolderPath(RenraRia.Path.SpecialFolderNames.MyContacts), "", "", GetType(SpezialNode), DirFlags.AllowDrop)
 
         If _DirView_AddDriveInfo(Nod, Nothing, False) Then
             _NodeUser.Nodes.Add(Nod)
@@ -188,7 +188,7 @@ Partial Public Class DirView
 
         '-------------------------------------------------------------
 
-        Nod = TemplateNode(RenraRia.Path.GetSpecialFolderPath(RenraRia.Path.SpecialFolderNames.MyLinks), "", "", GetType(SpezialNode), DirFlags.AllowDrop)
+        Nod = ThreadSaveSharedAddNode(RenraRia.Path.GetSpecialFolderPath(RenraRia.Path.SpecialFolderNames.MyLinks), "", "", GetType(SpezialNode), DirFlags.AllowDrop)
 
         If _DirView_AddDriveInfo(Nod, Nothing, False) Then
             _NodeUser.Nodes.Add(Nod)
@@ -196,7 +196,7 @@ Partial Public Class DirView
 
         '-------------------------------------------------------------
 
-        Nod = TemplateNode(Environment.GetFolderPath(Environment.SpecialFolder.MyMusic), "", "", GetType(SpezialNode), DirFlags.AllowNewFolder Or DirFlags.AllowDrop)
+        Nod = ThreadSaveSharedAddNode(Environment.GetFolderPath(Environment.SpecialFolder.MyMusic), "", "", GetType(SpezialNode), DirFlags.AllowNewFolder Or DirFlags.AllowDrop)
 
         If _DirView_AddDriveInfo(Nod, Nothing, False) Then
             _NodeUser.Nodes.Add(Nod)
@@ -204,7 +204,7 @@ Partial Public Class DirView
 
         '-------------------------------------------------------------
 
-        Nod = TemplateNode(RenraRia.Path.GetSpecialFolderPath(RenraRia.Path.SpecialFolderNames.MyVideo), "", "", GetType(SpezialNode), DirFlags.AllowNewFolder Or DirFlags.AllowDrop)
+        Nod = ThreadSaveSharedAddNode(RenraRia.Path.GetSpecialFolderPath(RenraRia.Path.SpecialFolderNames.MyVideo), "", "", GetType(SpezialNode), DirFlags.AllowNewFolder Or DirFlags.AllowDrop)
 
         If _DirView_AddDriveInfo(Nod, Nothing, False) Then
             _NodeUser.Nodes.Add(Nod)
@@ -212,7 +212,7 @@ Partial Public Class DirView
 
         '-------------------------------------------------------------
 
-        SeekFolderDirs(_NodeUser, False, False)
+        SeekFolderDirsInternal(_NodeUser, False, False)
 
         RenraRia.Dialog.Routinen.TreeView.Basic.SortByText(_NodeUser, False, RenraRia.Enums.SortDirection.Asc)
 
@@ -307,7 +307,7 @@ Partial Public Class DirView
 
                         For I = 0 To El.Count - 1 Step 1
 
-                            SubNode = TemplateNode(El(I), "", "", Nothing, DirFlags.[Nothing])
+                            SubNode = ThreadSaveSharedAddNode(El(I), "", "", Nothing, DirFlags.[Nothing])
 
                             If _DirView_AddDriveInfo(SubNode, Nothing, False) Then
                                 ElL.Add(SubNode)

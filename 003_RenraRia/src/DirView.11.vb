@@ -68,17 +68,17 @@ Partial Public Class DirView
 					Exit Sub
 				Case TypeOf Node Is MTPFileGroup
 					Exit Sub
-				Case TypeOf Node Is TransParentsNode
+				Case TypeOf Node Is ServerNode
 					If Node.Nodes.Count = 1 Then
 						If TypeOf Node.Nodes(0) Is DummyNode Then
 							Try
-								DirectCast(Node, TransParentsNode).Seeking = True
+								DirectCast(Node, ServerNode).Seeking = True
 								Node.Nodes.Clear()
 								Dim _Benutzer As String = [Default], _Passwort As String = [Default]
 								Dim _ErrorCode As NetWorkResource.ErrorCodes = NetWorkResource.ErrorCodes.Success
 								If ConnectDialog.ConnectNetDialog(Node.Name, _Benutzer, _Passwort) = True Then
 									If NetWorkResource.ConnectServer(Node.Name, _Benutzer, _Passwort, _ErrorCode, False) = True Then
-										ExpandServerNode(DirectCast(Node, TransParentsNode), True, Nothing)
+										ExpandServerNode(DirectCast(Node, ServerNode), True, Nothing)
 									Else
 										Node.Nodes.Add(New DummyNode())
 										Node.Collapse()
@@ -89,11 +89,11 @@ Partial Public Class DirView
 									Exit Sub
 								End If
 							Finally
-								DirectCast(Node, TransParentsNode).Seeking = False
+								DirectCast(Node, ServerNode).Seeking = False
 							End Try
 						End If
 					End If
-				Case TypeOf Node Is DirectoryNode
+				Case TypeOf Node Is FolderNode
 					Do
 						Children = New Generic.List(Of String)
 						Node.Nodes.Clear()
@@ -102,7 +102,7 @@ Partial Public Class DirView
 							_DirectoryInfo = New DirectoryInfo(Node.Name)
 						Catch ex As Exception
 							Node.Collapse()
-							Node.Nodes.Add(ex.Message, Localization.GetPhrase(CommonResManager, "ErrorUnknownReason")).BackColor = Color.Red
+							Node.Nodes.Add(ex.Message, _Resources(ResourceIndex.ToolTipUnknownError)).BackColor = Color.Red
 							Exit Sub
 						End Try
 						Try
@@ -115,8 +115,8 @@ Partial Public Class DirView
 								UseWaitCursor = True
 								If (TypeOf Node Is FolderNode) Then DirectCast(Node, FolderNode).Seeking = True
 								For i As Integer = 0 To Children.Count - 1 ' Programm FASTER 
-									Child = CreateFolderNode(Children(i), BackSlash, Fortschritt,, DirFlags.Nothing)
-									If AddHandle(Child, Nothing, False) = True Then ChildNodes.Add(Child)
+									Child = ThreadSaveSharedAddNode(Children(i), "", "", Nothing, DirFlags.Nothing)
+									If _DirView_AddDriveInfo(Child, Nothing, False) = True Then ChildNodes.Add(Child)
 									If (i Mod MaxFavorites = 0) Then
 										TreeView.BeginUpdate()
 										Node.Nodes.AddRange(ChildNodes.ToArray()) ' array alle nodes auf einmal
@@ -145,20 +145,20 @@ Partial Public Class DirView
 									If NetWorkResource.ConnectServer(Node.Name, _Benutzer, _Passwort, NetWorkResource.ErrorCodes.Success, True) = True Then
 										Continue Do
 									Else
-										With Node.Nodes.Add(ex.Message, Localization.GetPhrase(CommonResManager, "ErrorUnknownReason"))
+										With Node.Nodes.Add(ex.Message, _Resources(ResourceIndex.ToolTipUnknownError))
 											.BackColor = Color.DarkRed
 											.ForeColor = Color.White
 										End With
 									End If
 								Else
-									With Node.Nodes.Add(ex.Message, Localization.GetPhrase(CommonResManager, "ErrorUnknownReason"))
+									With Node.Nodes.Add(ex.Message, _Resources(ResourceIndex.ToolTipUnknownError))
 										.BackColor = Color.DarkRed
 										.ForeColor = Color.White
 									End With
 								End If
 							End If
 						Catch ex As Exception
-							With Node.Nodes.Add(ex.Message, Localization.GetPhrase(CommonResManager, "ErrorUnknownReason"))
+							With Node.Nodes.Add(ex.Message, _Resources(ResourceIndex.ToolTipUnknownError))
 								.BackColor = Color.DarkRed
 								.ForeColor = Color.White
 							End With
@@ -167,7 +167,7 @@ Partial Public Class DirView
 					Loop
 				Case TypeOf Node Is SearchNode
 				Case Else
-					ToogleNode(Node, True, False)
+					SeekFolderDirsInternal(Node, True, False)
 			End Select
 			Dim RemoveNodes As New Generic.List(Of TreeNode)
 			For Each myChild As TreeNode In Node.Nodes
@@ -181,7 +181,7 @@ Partial Public Class DirView
 						ExpandNodeUser()
 					Case myChild Is _NodeNetWork
 					Case String.IsNullOrEmpty(myChild.Name)
-					Case TypeOf myChild Is TransParentsNode
+					Case TypeOf myChild Is ServerNode
 					Case TypeOf myChild Is SearchNode
 				End Select
 			Next
@@ -284,7 +284,7 @@ Partial Public Class DirView
 				End If
 				Try
 					_DirChangeHandler.BeginInit()
-					Dim NewPath As String = Path.GetPathRoot(_Path)
+					Dim NewPath As String = IO.Path.GetPathRoot(_Path)
 					If String.IsNullOrEmpty(NewPath) Then
 						CloseAtEnd = True
 						_DirChangeHandler.EnableRaisingEvents = False

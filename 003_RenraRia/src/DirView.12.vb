@@ -110,7 +110,7 @@ Partial Public Class DirView
             Case Else
                 Me._MustTransfer = False
                 If Not _Stop Then
-                    Me.ChThirdDir(_Path, Me._TreeView.SelectedNode)
+                    Me.LoadDirInNode(_Path, Me._TreeView.SelectedNode)
                     RaiseChangeFolder()
                 End If
         End Select

@@ -154,7 +154,7 @@ Partial Public Class DirView
                                  IO.DriveType.Unknown
                         End Select
                     End If
-                    Dim iNewNode As TreeNode = AddContainer(.Name, .Name.ToString.Substring(0, 2) & " (" & iVolName & ")," & " " & FormatBytes(.TotalSize - .TotalFreeSpace), "", GetType(DriveNode), iFlags)
+                    Dim iNewNode As TreeNode = ThreadSaveSharedAddNode(.Name, .Name.ToString.Substring(0, 2) & " (" & iVolName & ")," & " " & FormatBytes(.TotalSize - .TotalFreeSpace), "", GetType(DriveNode), iFlags)
 
                     Dim Flag As Boolean = False
                     For I As Integer = 0 To _NodeComputer.Nodes.Count - 1
@@ -169,7 +169,7 @@ Partial Public Class DirView
                         _NodeComputer.Nodes.Add(iNewNode)
                     End If
                     iNewNode.ContextMenuStrip = _MenuContext
-                    OnExpandItem(iNewNode, Nothing, True)
+                    _DirView_AddDriveInfo(iNewNode, Nothing, True)
 
                 Catch : End Try
 
@@ -245,11 +245,11 @@ Partial Public Class DirView
         If Node IsNot Nothing AndAlso Path = Node.Name Then
             Try
                 Select Case True
-                    Case TypeOf Node Is cg
-                    Case TypeOf Node Is cd
+                    Case TypeOf Node Is LibraryNode
+                    Case TypeOf Node Is NetNode
                         _Favorites.SelectedIndex = _RecentStart - 1
                         Exit Sub
-                    Case TypeOf Node Is ce
+                    Case TypeOf Node Is VirtualNode
                         If Node.Name = "" Then
                             _Favorites.SelectedIndex = _RecentStart - 1
                             Exit Sub
@@ -290,7 +290,7 @@ Partial Public Class DirView
                     End If
                 End If
 
-                Dim kvp As New bu
+                Dim kvp As New ChildInfo
                 kvp.Value = Path
                 kvp.Image = iImage
                 With .Items
@@ -374,7 +374,7 @@ Partial Public Class DirView
                         'Network
                         If _NetIsAvaible Then
                             _NodeNetWork.ForeColor = Color.Orange
-                            CType(_NodeNetWork, cd).Seeking = True
+                            CType(_NodeNetWork, NetNode).Seeking = True
                             _NodeDesktop.Expand()
                             Path = "ŝ" & iText.TrimStart("\"c).Split("\"c)(0)
                             Do
@@ -393,7 +393,7 @@ Partial Public Class DirView
                                 TreeView.UseWaitCursor = False
                             End Try
                             _NodeNetWork.ForeColor = Color.Empty
-                            CType(_NodeNetWork, cd).Seeking = False
+                            CType(_NodeNetWork, NetNode).Seeking = False
                             SelectPath(iText, False)
                             Exit Sub
                         End If

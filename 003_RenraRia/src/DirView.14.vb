@@ -87,10 +87,13 @@ Partial Public Class DirView
         LoadProperties()
     End Sub
 
-    Public Shadows ReadOnly Property Name() As String
+    Public Shadows Property Name() As String
         Get
             Return MyBase.Name
         End Get
+        Set(value As String)
+            MyBase.Name = value
+        End Set
     End Property
 
     Public Sub ResetProperties() Implements Initable.ResetProperties
@@ -575,7 +578,7 @@ Partial Public Class DirView
     ''' <summary>
     ''' Basenode for all nodes that are added to the tree without knowing the content
     ''' </summary>
-    Public Class BaseNode
+    Partial Public Class BaseNode
         Inherits FolderNode
 #Region "NodeConstructors"
         Public Sub New()

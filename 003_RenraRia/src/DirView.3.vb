@@ -77,7 +77,7 @@ Partial Public Class DirView
         _Network = New RenraRia.Network.LocalNetWork
         AddHandler _Network.ReadReady, AddressOf Network_ReadReady
         AddHandler _Network.ResourceFound, AddressOf Network_ResourceFound
-        AddHandler _Network.NetworkError, AddressOf Network_NetworkError
+        AddHandler _Network.NetworkError, AddressOf _DirView_NetWorkError
         _Network.SycronizeWithControl = TreeView
     End Sub
 
@@ -89,9 +89,9 @@ Partial Public Class DirView
         If _NodeDesktop Is Nothing Then
             If RenraRia.Dialog.Routinen.OperatingSystem.WhichOS() >= RenraRia.Dialog.Routinen.OS.Vista Then
                 Me._Vista = True
-                _NodeDesktop = AddRootNode(TreeView, My.Computer.FileSystem.SpecialDirectories.Desktop, "", "", GetType(DirView.SpezialNode), DirView.DirFlags.AllowNewFolder Or DirView.DirFlags.AllowDrop)
+                _NodeDesktop = ThreadSaveSharedAddNode(TreeView, My.Computer.FileSystem.SpecialDirectories.Desktop, "", "", GetType(DirView.SpezialNode), DirView.DirFlags.AllowNewFolder Or DirView.DirFlags.AllowDrop)
             Else
-                _NodeDesktop = AddRootNode(TreeView, My.Computer.FileSystem.SpecialDirectories.Desktop, _Resources(0), "", GetType(DirView.SpezialNode), DirView.DirFlags.AllowNewFolder Or DirView.DirFlags.AllowDrop)
+                _NodeDesktop = ThreadSaveSharedAddNode(TreeView, My.Computer.FileSystem.SpecialDirectories.Desktop, _Resources(0), "", GetType(DirView.SpezialNode), DirView.DirFlags.AllowNewFolder Or DirView.DirFlags.AllowDrop)
             End If
             _NodeDesktop.Nodes.Add(New DirView.DummyNode)
         End If
@@ -127,7 +127,7 @@ Partial Public Class DirView
         _DirChangeHandler.SynchronizingObject = TreeView
         _DirChangeHandler.IncludeSubdirectories = True
 
-        Dim T As New Threading.Thread(AddressOf __Shown)
+        Dim T As New System.Threading.Thread(AddressOf __Shown)
         T.CurrentCulture = My.Application.Culture
         T.Priority = ThreadPriority.Highest
         T.Start(Frist)
@@ -238,15 +238,15 @@ Partial Public Class DirView
             With _INI(NetworkAddressDataSection, True)
                 _UseNetworkServerList = .KeyExt(NetworkAddressDataUseServerList, False)
 
-                Dim Sections() As String = .KeyObjectRootNameArray(NetworkAddressDataSection)
+                Dim Sections() As String = NetworkServerEntries(_INI(NetworkAddressDataSection, True))
 
                 For Index As Integer = 0 To Sections.Length - 1
 
                     Dim Info As New NetWorkResource.NetInfo
                     Dim Name As String = Sections(Index)
                     Info.Domain = .KeyExt(Name & "search.domain", "")
-                    Info.Server = .KeyExt(Name & "search.servername", NetWorkResource.IxteRio)
-                    Info.IP = .KeyExt(Name & "search.serverip", Nothing)
+                    Info.Server = .KeyExt(Name & "search.servername", "")
+                    Info.IP = .KeyExt(Name & "search.serverip", "")
 
                     _NetworkServer.Add(Info)
 
@@ -302,16 +302,16 @@ Partial Public Class DirView
                                     For i As Integer = 0 To MTPInfo.Length - 1
                                         '* Wenn Bezeichnung nicht geändert wurde 
                                         If B.StartsWith(MTPInfo(i).WDPShellRootID) = True Then
-                                            Dim U As New bu
+                                            Dim U As New ChildInfo
                                             U.Value = B
                                             With U
                                                 If B.Contains("\SDCARD") Then
 
                                                     '* MTP-Mediensticks müssen zuerst registriert wereden 
                                                     ' ( Besonderheit bei Samsung Media Medien und Kameras mit MTP-Funktion)
-                                                    .Image = ImageListFolder.Images(Common.WPImageList.Dev)
+                                                    .Image = ImageListFolder.Images("Device")
                                                 Else
-                                                    .Image = ImageListFolder.Images(Common.WPImageList.MTP)
+                                                    .Image = ImageListFolder.Images("Device2")
                                                 End If
                                             End With
                                             Items.Add(U)
@@ -322,7 +322,7 @@ Partial Public Class DirView
 
                                     '* Bezeichnung wurde geändert, Item muss gelöscht werden 
                                     If Found = False Then
-                                        Dim U As New bu
+                                        Dim U As New ChildInfo
                                         U.Value = B
                                         With U
                                             .NotExist = True
@@ -334,20 +334,20 @@ Partial Public Class DirView
                                 End If
 
                             ElseIf IsFolder = B.StartsWith("[Network]") Then
-                                Dim U As New bu
+                                Dim U As New ChildInfo
                                 U.Value = B
 
                                 With U
                                     Select Case B.Split(New String() {"]"}, StringSplitOptions.RemoveEmptyEntries).Length
 
                                         Case 1
-                                            .Image = ImageListFolder.Images(Common.WPImageList.Network)
+                                            .Image = ImageListFolder.Images("FolderNet")
 
                                         Case 2
-                                            .Image = ImageListFolder.Images(Common.WPImageList.Server)
+                                            .Image = ImageListFolder.Images("NetWorkServer")
 
                                         Case Else
-                                            .Image = ImageListFolder.Images(Common.WPImageList.Share)
+                                            .Image = ImageListFolder.Images("FolderNetHD")
 
                                     End Select
                                 End With
@@ -362,7 +362,7 @@ Partial Public Class DirView
                                         Or ShellFileInfo.SHGetFileInfoConstants.SmallIcon,
                                         "", 0, Nothing, "", -1)
 
-                                Dim U As New bu
+                                Dim U As New ChildInfo
                                 U.Value = B
 
                                 With U
@@ -375,7 +375,7 @@ Partial Public Class DirView
                                 Items.Add(U)
                             Else
                                 '* Ordner wurde nicht gefunden 
-                                Dim U As New bu
+                                Dim U As New ChildInfo
                                 U.Value = B
                                 With U
                                     .NotExist = True
@@ -387,7 +387,7 @@ Partial Public Class DirView
                         Loop
 
                         '* Favoriten mit leerem String 
-                        Items.Add(New bu With {.Value = "", .NotExist = True, .SelectedBackColor = Favorites.ListSelectedBackColor,
+                        Items.Add(New ChildInfo With {.Value = "", .NotExist = True, .SelectedBackColor = Favorites.ListSelectedBackColor,
                                                .BackColor = Favorites.ListBackColor})
 
                         '* private Variable Favoritenstarted um eins erhöhen 
@@ -465,16 +465,16 @@ Partial Public Class DirView
                                             For DeviceIndex As Integer = 0 To MTPInfo.Length - 1
                                                 '* Wenn Bezeichnung nicht geändert wurde 
                                                 If Path.StartsWith(MTPInfo(DeviceIndex).WDPShellRootID) = True Then
-                                                    Dim U As New bu
+                                                    Dim U As New ChildInfo
                                                     U.Value = Path
                                                     With U
                                                         If Path.Contains("\SDCARD") Then
 
                                                             '* MTP-Mediensticks müssen zuerst registriert wereden 
                                                             ' ( Besonderheit bei Samsung Media Medien und Kameras mit MTP-Funktion)
-                                                            .Image = ImageListFolder.Images(Common.WPImageList.Dev)
+                                                            .Image = ImageListFolder.Images("Device")
                                                         Else
-                                                            .Image = ImageListFolder.Images(Common.WPImageList.MTP)
+                                                            .Image = ImageListFolder.Images("Device2")
                                                         End If
                                                     End With
                                                     Items.Add(U)
@@ -485,7 +485,7 @@ Partial Public Class DirView
 
                                             '* Bezeichnung wurde geändert, Item muss gelöscht werden 
                                             If Found = False Then
-                                                Dim U As New bu
+                                                Dim U As New ChildInfo
                                                 U.Value = Path
                                                 With U
                                                     .NotExist = True
@@ -496,7 +496,7 @@ Partial Public Class DirView
                                             End If
                                         End If
                                     ElseIf IsFolder = Path.StartsWith("[Network]") Then
-                                        Dim U As New bu
+                                        Dim U As New ChildInfo
                                         U.Value = Path
 
                                         With U
@@ -507,13 +507,13 @@ Partial Public Class DirView
                                             Select Case Path.Split(New String() {"]"}, StringSplitOptions.RemoveEmptyEntries).Length
 
                                                 Case 1
-                                                    .Image = ImageListFolder.Images(Common.WPImageList.Network)
+                                                    .Image = ImageListFolder.Images("FolderNet")
 
                                                 Case 2
-                                                    .Image = ImageListFolder.Images(Common.WPImageList.Server)
+                                                    .Image = ImageListFolder.Images("NetWorkServer")
 
                                                 Case Else
-                                                    .Image = ImageListFolder.Images(Common.WPImageList.Share)
+                                                    .Image = ImageListFolder.Images("FolderNetHD")
 
                                             End Select
                                         End With
@@ -529,7 +529,7 @@ Partial Public Class DirView
                                                 Or ShellFileInfo.SHGetFileInfoConstants.SmallIcon,
                                                 "", 0, Nothing, "", -1)
 
-                                        Dim U As New bu
+                                        Dim U As New ChildInfo
                                         U.Value = Path
 
                                         With U
@@ -540,7 +540,7 @@ Partial Public Class DirView
                                         End With
                                         Items.Add(U)
                                     Else
-                                        Dim U As New bu
+                                        Dim U As New ChildInfo
                                         U.Value = Path
                                         With U
                                             .NotExist = True

@@ -59,7 +59,7 @@ Partial Public Class DirView
 												End If
 												If Net IsNot Nothing Then
 													Select Case Net.ErrorCode
-														Case ShareModule.ErrorCodes.ErrorPassword
+														Case ShareModule.ErrorCodes.AccessDenied
 															Dim User As String = ""
 															Dim Password As String = ""
 															If ConnectDialog.ConnectNetDialog(Resource.Name, User, Password) Then
@@ -320,7 +320,7 @@ Partial Public Class DirView
 									End If
 								Else
 									Select Case Net.ErrorCode
-										Case ShareModule.ErrorCodes.ErrorPassword
+										Case ShareModule.ErrorCodes.AccessDenied
 											Dim User As String = ""
 											Dim Password As String = ""
 											If ConnectDialog.ConnectNetDialog(Server.Name, User, Password) Then
@@ -344,12 +344,12 @@ Partial Public Class DirView
 											If NewServer Then Server.Remove()
 											If NewLocal Then NewNode.Remove()
 											PathNotFound(Path)
-										Case ShareModule.ErrorCodes.ErrorInvalidPassword
+										Case ShareModule.ErrorCodes.NetworkAccessDenied
 											Message.Show(Me, _Resources(2), "", eIcon.Information, eButton.Ok, eButton.None, "")
 											If NewServer Then Server.Remove()
 											If NewLocal Then NewNode.Remove()
 											PathNotFound(Path)
-										Case ShareModule.ErrorCodes.ErrorNetNameNotFound
+										Case ShareModule.ErrorCodes.NetNameNotFound
 											Message.Show(Me, _Resources(3), "", eIcon.Information, eButton.Ok, eButton.None, "")
 											If NewServer Then Server.Remove()
 											If NewLocal Then NewNode.Remove()

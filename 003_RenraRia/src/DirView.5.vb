@@ -106,10 +106,10 @@ Partial Public Class DirView
                                     ' Laufwerke hinzufügen
                                     If Not xy.Nodes.ContainsKey(di.Name) Then
                                         ' fehlende Laufwerke suchen und neue hinzufügen
-                                        tmp = AppendNode(di.Name, di.Name.ToString().Substring(0, 2) & ") " & di.VolumeLabel & " [" & FormatBytes(di.TotalSize - di.TotalFreeSpace), NODEINFO_DRIVE, Nothing, DirFlags.[Nothing])
+                                        tmp = ThreadSaveSharedAddNode(di.Name, di.Name.ToString().Substring(0, 2) & ") " & di.VolumeLabel & " [" & FormatBytes(di.TotalSize - di.TotalFreeSpace), NODEINFO_DRIVE, Nothing, DirFlags.[Nothing])
                                         _NodeComputer.Nodes.Add(tmp)
                                         tmp.ContextMenuStrip = _MenuContext
-                                        RefreshNodes(tmp, True, True)
+                                        SeekFolderDirsInternal(tmp, True, True)
                                     End If
                                 Else
                                     ' falscher Eintrag, "gemountetes" Laufwerk nicht mehr da
@@ -122,10 +122,10 @@ Partial Public Class DirView
                         Case xy Is _NodeLibrary
                             ' Bibliotheksnode, vielleicht ist ein neuer Unterknoten hinzugekommen durch Installation von Zusatztools (MSOffice)
                             If xy.IsExpanded Then
-                                GeneriereLibraryNodes()
+                                FillLibraries()
                                 xy.Expand()
                             End If
-                        Case TypeOf xy Is HostNode
+                        Case TypeOf xy Is ServerNode
                             ' Host wurde schon mal angeklickt, aktualisieren
                             For Each tmpNode In xy.Nodes
                                 Try
@@ -136,7 +136,7 @@ Partial Public Class DirView
                                     ProtokollAppendText(LocDebug() & ex.Message)
                                 End Try
                                 Try
-                                    RefreshNodes(xy, False, True)
+                                    SeekFolderDirsInternal(xy, False, True)
                                 Catch ex
                                     ProtokollAppendText(LocDebug() & ex.Message)
                                 End Try
@@ -158,7 +158,7 @@ Partial Public Class DirView
                             ' eingeklappten Node entfernen
                             xy.Nodes.Clear()
                         End If
-                        RefreshNodes(xy, False, True)
+                        SeekFolderDirsInternal(xy, False, True)
                     End If
                 End If
                 xy = NextNode
@@ -238,15 +238,15 @@ Partial Public Class DirView
 
         _MenuContextServer = New ContextMenuStrip()
         With _MenuContextServer.Items
-            .Add(New ToolStripMenuItem() With {.Text = _Resources(15), .Name = "MenueMounting"})
+            .Add(New ToolStripMenuItem() With {.Text = _Resources(15), .Name = NameOf(ConnectToolStripMenuItem)})
             .Add(New ToolStripSeparator())
-            .Add(New ToolStripMenuItem() With {.Text = _Resources(16), .Name = "MenuServerDisconnect"})
-            .Add(New ToolStripMenuItem() With {.Text = _Resources(17), .Name = "MenuServerAddNew"})
+            .Add(New ToolStripMenuItem() With {.Text = _Resources(16), .Name = NameOf(DisconnectToolStripMenuItem)})
+            .Add(New ToolStripMenuItem() With {.Text = _Resources(17), .Name = NameOf(NewFolderToolStripMenuItem)})
         End With
 
         _MenuContextNetwork = New ContextMenuStrip()
         With _MenuContextNetwork.Items
-            .Add(New ToolStripMenuItem() With {.Text = _Resources(18), .Name = "MenueNetWorking"})
+            .Add(New ToolStripMenuItem() With {.Text = _Resources(18), .Name = NameOf(ReloadServerToolStripMenuItem)})
             .Add(New ToolStripSeparator())
             _NetworkAutoReadMenuItem = New ToolStripMenuItem() With {.Text = _Resources(19), .Name = "MenuNetworkAutoRead", .Checked = _NetworkAllwaysAutoRead, .CheckOnClick = True}
             .Add(_NetworkAutoReadMenuItem)

@@ -47,7 +47,7 @@ Partial Public Class DirView
             Case "Refresh"
                 Dim oldPath As String = Path()
 
-                RefreshTree()
+                RefreshNodes(_TreeView)
 
                 If TreeView.SelectedNode IsNot Nothing AndAlso oldPath.Equals(Path()) Then Exit Sub
 
@@ -65,7 +65,7 @@ Partial Public Class DirView
                             Shell("explorer.exe", AppWinStyle.NormalFocus)
                         Case Else
                             Select Case True
-                                Case TypeOf _Node Is ILibrary
+                                Case TypeOf _Node Is LibraryNode
                                     Shell("explorer.exe" & " " & Chr(34) & _Node.Name & Chr(34), AppWinStyle.NormalFocus)
                                 Case TypeOf _Node Is SpezialNode
                                     Shell("explorer.exe" & " " & Chr(34) & _Node.Name & Chr(34), AppWinStyle.NormalFocus)
@@ -89,7 +89,7 @@ Partial Public Class DirView
                             Shell("cmd.exe", AppWinStyle.NormalFocus)
                         Case Else
                             Select Case True
-                                Case TypeOf _Node Is ILibrary
+                                Case TypeOf _Node Is LibraryNode
                                     Shell("cmd.exe" & " /k cd /d " & Chr(34) & _Node.Name & Chr(34), AppWinStyle.NormalFocus)
                                 Case TypeOf _Node Is SpezialNode
                                     Shell("cmd.exe" & " /k cd /d " & Chr(34) & _Node.Name & Chr(34), AppWinStyle.NormalFocus)
@@ -221,7 +221,7 @@ Partial Public Class DirView
                         Case "Network_Neighbour"
                         Case Else
                             Select Case True
-                                Case _Node.Name.Length = 3, TypeOf _Node Is DriveNode, TypeOf _Node Is ILibrary
+                                Case _Node.Name.Length = 3, TypeOf _Node Is DriveNode, TypeOf _Node Is LibraryNode
                                     RenraRia.File.FilePropertyDialog.PropertyDialog(_Node.Name)
                                 Case TypeOf _Node Is ExtensionNode
                                     If Not CType(_Node, ExtensionNode).PropertyDlg Then RenraRia.MessageBox.Message.Show("", "", RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
@@ -287,7 +287,7 @@ Partial Public Class DirView
                 Try
                     My.Computer.FileSystem.CreateDirectory(newPath)
                     _TreeView.SuspendLayout()
-                    _Node.Nodes.Add(Node(newPath, "", "", Nothing, DirFlags.[Nothing]))
+                    _Node.Nodes.Add(ThreadSaveSharedAddNode(newPath, "", "", Nothing, DirFlags.[Nothing]))
 
                     SelectPath(newPath, False)
 

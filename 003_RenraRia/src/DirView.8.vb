@@ -269,7 +269,7 @@ Partial Public Class DirView
                             End Try
                         Else
                             Select Case UnmountError
-                                Case Network.NetWorkResource.ErrorCodes.ERROR_NOT_CONNECTED
+                                Case Network.NetWorkResource.ErrorCodes.ErrorNotConnected
                                     'nodes have ist own catch handler
                                     'https://docs.microsoft.com/en-us/previous-versions/windows/desktop/automat/automation-error-codes
                                     'https://docs.microsoft.com/en-us/windows/desktop/wnet/wnetgetconnection
@@ -343,9 +343,9 @@ Partial Public Class DirView
             Case t.Equals(GetType(DriveNode))
                 Node = New DriveNode(sDir, sText, Key, Key)
                 CType(Node, DriveNode).WorkFlags = f
-            Case t.Equals(GetType(TreeNode_Image))
-                Node = New TreeNode_Image(sDir, sText, Key, Key)
-                CType(Node, TreeNode_Image).WorkFlags = f
+            Case t.Equals(GetType(FolderNode))
+                Node = New FolderNode(sDir, sText, Key, Key)
+                CType(Node, FolderNode).WorkFlags = f
             Case t.Equals(GetType(ExtensionNode))
                 Node = CType(Activator.CreateInstance(t, sDir, sText, Key, Key), TreeNode)
                 CType(Node, ExtensionNode).WorkFlags = f

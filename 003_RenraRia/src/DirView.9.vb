@@ -11,7 +11,7 @@ Partial Public Class DirView
 
 
     Private Sub TreeClean()
-        If _NodeDesktop Is Nothing Then amm()
+        If _NodeDesktop Is Nothing Then CreateDesktopNode()
 
         If _NodeDesktop.Nodes.Count > 0 Then
             _NodeDesktop.Nodes.Clear()
@@ -25,13 +25,13 @@ Partial Public Class DirView
         End If
 
         If Not _Vista Then
-            _NodeUser = anj(Environ("Public") + Environ(""),
+            _NodeUser = ThreadSaveSharedAddNode(Environ("Public") + Environ(""),
                             Environ(""),
                             "QŰɧͳ",
                             GetType(SpezialNode),
                             DirFlags.AllowNewFolder Or DirFlags.AllowDrop)
         Else
-            _NodeUser = anj(Environ("Public") + Environ("PublicDocuments"),
+            _NodeUser = ThreadSaveSharedAddNode(Environ("Public") + Environ("PublicDocuments"),
                             Environ("PUBLIC"),
                             "QŰɧͳ",
                             GetType(SpezialNode),
@@ -53,14 +53,14 @@ Partial Public Class DirView
             Select Case OsVersion
                 Case Is >= 6.0
                     If Not String.IsNullOrEmpty(PublicDir) Then
-                        PublicDir = Path.GetDirectoryName(PublicDir)
+                        PublicDir = IO.Path.GetDirectoryName(PublicDir)
                     End If
                 Case Else
             End Select
         End If
 
         If Not String.IsNullOrEmpty(PublicDir) Then
-            _NodePublic = anj(PublicDir,
+            _NodePublic = ThreadSaveSharedAddNode(PublicDir,
                               _Resources(54),
                               "",
                               GetType(SpezialNode),
@@ -92,7 +92,7 @@ Partial Public Class DirView
         For A As Integer = 0 To _NodesExtensions.Count - 1
             _NodeDesktop.Nodes.Add(_NodesExtensions(A))
         Next
-        aoa(_NodeDesktop, False, False)
+        SeekFolderDirsInternal(_NodeDesktop, False, False)
 
         _NoExpandNetworkNode = False
     End Sub
@@ -137,7 +137,7 @@ Partial Public Class DirView
                     End If
 
                     Try
-                        Dim ShellNewFolder As TreeNode = anj(TmpFile,
+                        Dim ShellNewFolder As TreeNode = ThreadSaveSharedAddNode(TmpFile,
                                                              "",
                                                              "",
                                                              GetType(SpezialNode),
@@ -201,9 +201,9 @@ Partial Public Class DirView
     Private Sub FillDrives()
         _NodeComputer.Nodes.Clear()
 
-        Dim allDrives As List(Of CompletferDriveInfo) = New List(Of CompletferDriveInfo)
+        Dim allDrives As List(Of ci) = New List(Of ci)
         For Each onedrive As DriveInfo In My.Computer.FileSystem.Drives
-            allDrives.Add(New CompletferDriveInfo(onedrive))
+            allDrives.Add(New ci(onedrive))
         Next
 
         Dim DriveRes As RenraRia.MessageBox.eButton
@@ -252,7 +252,7 @@ Wiederholung:
                 End Select
 
                 Dim Drive As DriveInfo = allDrives(A).DriveInfo
-                ShellNewFolder = anj(Drive.Name,
+                ShellNewFolder = ThreadSaveSharedAddNode(Drive.Name,
                                      Drive.Name.ToString.Substring(0, 2) & ")" & Drive.VolumeLabel & "*ĸȡ" & FormatBytes(Drive.TotalSize - Drive.TotalFreeSpace),
                                      "",
                                      GetType(SpezialNode),
@@ -269,7 +269,7 @@ Wiederholung:
     End Sub
 
     Private Sub FillDrivesThreaded()
-        Dim allDrives As ChangeDriveInfo
+        Dim allDrives As DriveInfoEnumerator
         Dim EndTime As Date
         Dim ShellNewFolder As TreeNode
 
@@ -282,7 +282,7 @@ Wiederholung:
             _NodeComputer.Nodes.Clear()
         End If
 
-        allDrives = New ChangeDriveInfo
+        allDrives = New DriveInfoEnumerator
 
         Dim Anzahl As Integer = 10
 Restart:
@@ -304,11 +304,11 @@ Wiederholung:
                                                          RenraRia.MessageBox.eIcon.Question, RenraRia.MessageBox.eButton.YesNoCancel, RenraRia.MessageBox.eButton.No, "")
                     Case RenraRia.MessageBox.eButton.Yes
                         Anzahl = 30
-                        allDrives = New ChangeDriveInfo(allDrives.Drives, allDrives.DriveInfo, allDrives.WorkCount)
+                        allDrives = New DriveInfoEnumerator(allDrives.Drives, allDrives.DriveInfo, allDrives.WorkCount)
                         GoTo Restart
                     Case RenraRia.MessageBox.eButton.No
                         Anzahl = 10
-                        allDrives = New ChangeDriveInfo(allDrives.Drives, allDrives.DriveInfo, allDrives.WorkCount + 1)
+                        allDrives = New DriveInfoEnumerator(allDrives.Drives, allDrives.DriveInfo, allDrives.WorkCount + 1)
                         GoTo Restart
                     Case RenraRia.MessageBox.eButton.Cancel
                     Case RenraRia.MessageBox.eButton.OK
@@ -362,7 +362,7 @@ Wiederholung:
                         End Select
                     End If
 
-                    ShellNewFolder = anj(Drive.Name,
+                    ShellNewFolder = ThreadSaveSharedAddNode(Drive.Name,
                                          Drive.Name.ToString.Substring(0, 2) & ")" & VolumeLabel & "*ĸȡ" & FormatBytes(Drive.TotalSize - Drive.TotalFreeSpace),
                                          "",
                                          GetType(DriveNode),
@@ -370,7 +370,7 @@ Wiederholung:
                     _NodeComputer.Nodes.Add(ShellNewFolder)
                     ShellNewFolder.ContextMenuStrip = _MenuContext
 
-                    aoc(ShellNewFolder, Nothing, True)
+                    _DirView_AddDriveInfo(ShellNewFolder, Nothing, True)
                 End If
             Catch ex As Exception
 

@@ -25,7 +25,7 @@ Partial Public Class DirView
                 Exit Sub
             End If
 
-            If TypeOf Node_SelectedNode Is DirView.BaseNode AndAlso (CType(Node_SelectedNode, DirView.BaseNode).WorkFlags And DirView.DirFlags.IsFileSystemItem) = 0 Then
+            If TypeOf Node_SelectedNode Is DirView.BaseNode AndAlso (CType(Node_SelectedNode, DirView.BaseNode).WorkFlags And DirView.DirFlags.AllowDrop) = 0 Then
                 e.Effect = DragDropEffects.None
                 Stop_Operation = True
                 Exit Sub
@@ -72,7 +72,7 @@ Partial Public Class DirView
             For Each item As RenraRia.DragAndDrop.DragAndDropInterface In _DropHandler
                 If e.Data.GetDataPresent(item.DropType, True) Then
                     e.Effect = item.DropUseData(TryCast(e.Data.GetData(item.DropType, True), String), Node_SelectedNode.Name)
-                    TreeView_DoubleClick(Node_SelectedNode, True, False)
+                    SeekFolderDirsInternal(Node_SelectedNode, True, False)
                     Exit Sub
                 End If
             Next
@@ -94,8 +94,8 @@ Partial Public Class DirView
                 MovedFiles(i) = IO.Path.Combine(Persisting_Path, IO.Path.GetFileName(Dragged_Files_Dirs(i)))
             Next
 
-            Select Case MessageBox.Message.ShowPopup(Me, 10, _Resources(77), "", MessageBox.eIcon.Question, MessageBox.eButton.YesNoCancel, MessageBox.eButton.No, "")
-                Case MessageBox.eButton.Cancel, MessageBox.eButton.No
+            Select Case RenraRia.MessageBox.Message.ShowPopup(Me, 10, _Resources(77), "", RenraRia.MessageBox.eIcon.Question, RenraRia.MessageBox.eButton.YesNoCancel, RenraRia.MessageBox.eButton.No, "")
+                Case RenraRia.MessageBox.eButton.Cancel, RenraRia.MessageBox.eButton.No
                     '=No: Drag'N'Drop abbrechen | =Cancel: Drag'N'Drop und ContextMenu abbrechen
                     e.Effect = DragDropEffects.None
                     Stop_Operation = True
@@ -110,12 +110,12 @@ Partial Public Class DirView
                         Else
                             e.Effect = DragDropEffects.None
                             'DragDrop Fehler melden
-                            MessageBox.Message.ShowPopup(Me, 10, _Resources(78), "", MessageBox.eIcon.Exclamation, MessageBox.eButton.Ok, MessageBox.eButton.None, "")
+                            RenraRia.MessageBox.Message.ShowPopup(Me, 10, _Resources(78), "", RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
                         End If
                     Catch ex As Exception
                         e.Effect = DragDropEffects.None
                         'DragDrop Fehler melden
-                        MessageBox.Message.ShowPopup(Me, 10, _Resources(78) & vbCrLf & ex.Message, "", MessageBox.eIcon.Exclamation, MessageBox.eButton.Ok, MessageBox.eButton.None, "")
+                        RenraRia.MessageBox.Message.ShowPopup(Me, 10, _Resources(78) & vbCrLf & ex.Message, "", RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
                     End Try
 
                 Case DragDropEffects.Move
@@ -125,12 +125,12 @@ Partial Public Class DirView
                         Else
                             e.Effect = DragDropEffects.None
                             'DragDrop Fehler melden
-                            MessageBox.Message.ShowPopup(Me, 10, _Resources(79), "", MessageBox.eIcon.Exclamation, MessageBox.eButton.Ok, MessageBox.eButton.None, "")
+                            RenraRia.MessageBox.Message.ShowPopup(Me, 10, _Resources(79), "", RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
                         End If
                     Catch ex As Exception
                         e.Effect = DragDropEffects.None
                         'DragDrop Fehler melden
-                        MessageBox.Message.ShowPopup(Me, 10, _Resources(79) & vbCrLf & ex.Message, "", MessageBox.eIcon.Exclamation, MessageBox.eButton.Ok, MessageBox.eButton.None, "")
+                        RenraRia.MessageBox.Message.ShowPopup(Me, 10, _Resources(79) & vbCrLf & ex.Message, "", RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
                     End Try
 
                 Case DragDropEffects.Link
@@ -139,7 +139,7 @@ Partial Public Class DirView
                         Dim MyLink As New ShellLink
                         With MyLink
                             .Target = Dragged_Files_Dirs(i)
-                            .Save(Path.ChangeExtension(MovedFiles(i), ".lnk"))
+                            .Save(IO.Path.ChangeExtension(MovedFiles(i), ".lnk"))
                             .IconPath = sfi.DisplayName
                             .IconIndex = sfi.ShellIcon_Nr
                         End With
@@ -169,7 +169,7 @@ Partial Public Class DirView
             If Stop_Operation OrElse Continue_AtEnd Then
             Else
                 'TreeView neu einlesen
-                TreeView_InitReload(TreeView1)
+                RefreshNodes(TreeView1)
             End If
         End Try
         TreeView1 = Nothing
@@ -233,7 +233,7 @@ Partial Public Class DirView
         If _InternSelect Then Exit Sub
         '
         If e.Node.Name.StartsWith("^([A-Z]:)") Then
-            Dim t As New System.Threading.Thread(AddressOf TreeView_BeforeExpand_ChkEnabledThread)
+            Dim t As New System.Threading.Thread(AddressOf ExpandNodeThread)
             t.Priority = System.Threading.ThreadPriority.Highest
             Try
                 t.Start(e.Node)
@@ -241,7 +241,7 @@ Partial Public Class DirView
             Catch ex As AccessViolationException
             End Try
         Else
-            TreeView_BeforeExpand_ChkEnabled(e.Node)
+            ExpandNodeInternal(e.Node)
         End If
     End Sub
 
@@ -250,12 +250,12 @@ Partial Public Class DirView
             Dim B As TreeNodeCollection = e.Node.Nodes
             If B.Count = 0 Then Exit Sub
 
-            If TypeOf e.Node Is DirView.FixedNode Then Exit Sub
+            If TypeOf e.Node Is DirView.FileSystemNode Then Exit Sub
             If e.Node Is _NodeLibrary Then
                 'Library update
                 B.Clear()
                 B.Add(New DirView.DummyNode)
-            ElseIf TypeOf e.Node Is DirView.StaticNode Then
+            ElseIf TypeOf e.Node Is DirView.VirtualNode Then
                 Exit Sub
             ElseIf TypeOf e.Node Is DirView.ExtensionNode Then
                 CType(e.Node, DirView.ExtensionNode).CollapseAction()
@@ -284,11 +284,11 @@ Partial Public Class DirView
                 End Try
 
                 Dim OldName As String = e.Node.Name
-                e.Node.Name = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(e.Node.Name), e.Label))
+                e.Node.Name = IO.Path.GetFullPath(IO.Path.Combine(IO.Path.GetDirectoryName(e.Node.Name), e.Label))
 
                 'Einträge im TreeView ändern...
                 For Each Node2 As TreeNode In e.Node.Nodes
-                    ChangeText(Node2, OldName, e.Node.Name)
+                    ChangeNodes(Node2, OldName, e.Node.Name)
                 Next
 
                 _Path = e.Node.Name
@@ -322,7 +322,7 @@ Partial Public Class DirView
     Private Sub _DirChangeHandler_Created(sender As Object, e As FileSystemEventArgs) Handles _DirChangeHandler.Created
         Select Case e.ChangeType
             Case WatcherChangeTypes.Created
-                Dim NodeFoundPart() As TreeNode = TreeView.Nodes.Find(Path.GetDirectoryName(e.FullPath), True)
+                Dim NodeFoundPart() As TreeNode = TreeView.Nodes.Find(IO.Path.GetDirectoryName(e.FullPath), True)
                 Dim InsertPos As Integer = 0
 
                 Dim HasChilds As Boolean
@@ -342,8 +342,8 @@ Partial Public Class DirView
                             Dim PosFound As Boolean = False
                             For ii As Integer = 0 To .Nodes.Count - 1
                                 If TypeOf .Nodes(ii) Is DirView.SpezialNode Then Continue For
-                                If TypeOf .Nodes(ii) Is DirView.StaticNode Then Continue For
-                                If TypeOf .Nodes(ii) Is DirView.FixedNode Then Continue For
+                                If TypeOf .Nodes(ii) Is DirView.VirtualNode Then Continue For
+                                If TypeOf .Nodes(ii) Is DirView.FileSystemNode Then Continue For
                                 InsertPos = ii
                                 PosFound = True
                                 Exit For
@@ -355,7 +355,7 @@ Partial Public Class DirView
 
                         'Prüfen, ob eine Node für das Verzeichnis schon besteht
                         If Not .Nodes.ContainsKey(e.FullPath) Then
-                            Dim ne As TreeNode = CreateNode(e.FullPath, "", "", Nothing, DirView.DirFlags.Nothing)
+                            Dim ne As TreeNode = ThreadSaveSharedAddNode(e.FullPath, "", "", Nothing, DirView.DirFlags.Nothing)
                             Dim NodeInsertet As Boolean = False
                             'TreeView aktualisieren, neue Node einfügen
                             For ii As Integer = InsertPos To .Nodes.Count - 1

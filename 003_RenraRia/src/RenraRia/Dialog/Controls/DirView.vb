@@ -79,10 +79,13 @@ Partial Public Class DirView
 
 #Region "Protokollierung"
 
-    Public Shadows ReadOnly Property UseWaitCursor As Boolean
+    Public Shadows Property UseWaitCursor As Boolean
         Get
             Return MyBase.UseWaitCursor
         End Get
+        Set(value As Boolean)
+            MyBase.UseWaitCursor = value
+        End Set
     End Property
 
 
@@ -125,9 +128,9 @@ Partial Public Class DirView
                     Case TypeOf Node Is SpezialNode AndAlso Node.Tag IsNot Nothing
                         Dim ex As Exception = TryCast(Node.Tag, Exception)
                         If ex IsNot Nothing Then
-                            MessageBox.Message.Show(Me, Node.ToolTipText, "", MessageBox.eIcon.Information, MessageBox.eButton.Ok, MessageBox.eButton.None, "")
+                            RenraRia.MessageBox.Message.Show(Me, Node.ToolTipText, "", RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
                         End If
-                    Case TypeOf Node Is cd, Node Is _NodeComputer, Node Is _NodeNetWork, TypeOf Node Is SpezialNode AndAlso Node.Name.StartsWith("^ŝ")
+                    Case TypeOf Node Is NetNode, Node Is _NodeComputer, Node Is _NodeNetWork, TypeOf Node Is SpezialNode AndAlso Node.Name.StartsWith("^ŝ")
                         ProtokollAppendText("" & Node.Name)
                         RaiseEvent NoFolder(Node.Name)
                     Case Else
@@ -224,10 +227,10 @@ Partial Public Class DirView
                 If Me.IsDisposed Then
                     Return False
                 Else
-                    Return CBool(Me.Invoke(New bx(AddressOf ams), New Object() {Path, Refresh}))
+                    Return CBool(Me.Invoke(New bx(AddressOf SelectPathInternal), New Object() {Path, Refresh}))
                 End If
             Else
-                Return ams(Path, False)
+                Return SelectPathInternal(Path, False)
             End If
         Finally
             If Refresh Then
