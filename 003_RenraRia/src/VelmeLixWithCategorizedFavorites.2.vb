@@ -43,9 +43,9 @@ Partial Public Class VelmeLixWithCategorizedFavorites
             If Value.Equals(_AutoCompleteSection) Then Exit Property
 
             For n As Integer = 0 To Favorites.Nodes.Count - 1
-                ' Every root node must be a TopNode; CType throws InvalidCastException on any
+                ' Every root node must be a WPTreeNodeCategory; CType throws InvalidCastException on any
                 ' other root.
-                With CType(Favorites.Nodes(n), TopNode)
+                With CType(Favorites.Nodes(n), WPTreeNodeCategory)
                     If Value.Equals(.Name) Then
                         ' A green ForeColor marks the active category. If it is already green, the
                         ' event is not raised a second time.
@@ -175,7 +175,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                     If Me.Favorites.SelectedNode IsNot Nothing Then
                         ' The selected node must be a WPTreeNodeCheckEx or DirectCast throws. Only
                         ' nodes shown with a checkbox are toggled; Xor True inverts Checked.
-                        If DirectCast(Me.Favorites.SelectedNode, WPCheckTreeView.WPTreeNodeCheckEx).DisplayType = WPCheckTreeView.eDisplayType.Check Then
+                        If DirectCast(Me.Favorites.SelectedNode, WPCheckTreeView.WPTreeNodeCheckEx).DisplayType = WPCheckTreeView.eDisplayType.CheckBox Then
                             With Me.Favorites
                                 DirectCast(.SelectedNode, WPCheckTreeView.WPTreeNodeCheckEx).Checked = DirectCast(Me.Favorites.SelectedNode, WPCheckTreeView.WPTreeNodeCheckEx).Checked Xor Check
                             End With
@@ -254,7 +254,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
         ByVal e As System.Windows.Forms.TreeViewEventArgs _
     ) Handles Favorites.AfterSelect
         Me._ContextNode = Me.Favorites.SelectedNode
-        ' The buttons need a selected node; the category switch below runs only when a TopNode was
+        ' The buttons need a selected node; the category switch below runs only when a WPTreeNodeCategory was
         ' selected.
         If Me._ContextNode Is Nothing Then
             With Me.FavoritesDel
@@ -270,7 +270,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
             End With
         End If
 
-        Dim Top As TopNode = TryCast(e.Node, TopNode)
+        Dim Top As WPTreeNodeCategory = TryCast(e.Node, WPTreeNodeCategory)
         If Top Is Nothing Then Exit Sub
 
         With Me.Favorites
@@ -289,7 +289,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                 Me._AutoCompleteSection = Top.Name
 
                 'Color.Empty ist kein valider Wert, weil "keine Farbe" wird hier durch gar keine Farbe dargestellt
-                DirectCast(e.Node, TopNode).ForeColor = Color.Green
+                DirectCast(e.Node, WPTreeNodeCategory).ForeColor = Color.Green
 
                 With Me.Edit
                     Const iIndex As Integer = 0
@@ -393,8 +393,8 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                 ' Sub still runs the Finally block, which switches LabelEdit off again.
                 If .Label Is Nothing Then Exit Sub
 
-                If TypeOf .Node Is TopNode Then
-                    Dim Node As TopNode = CType(.Node, TopNode)
+                If TypeOf .Node Is WPTreeNodeCategory Then
+                    Dim Node As WPTreeNodeCategory = CType(.Node, WPTreeNodeCategory)
                     Dim Section As INI.Section
 
                     Section = Node.INISection
@@ -417,7 +417,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                     ' Only the section is renamed here; the tree applies the new text to the node
                     ' itself because the edit is not cancelled.
                     Node.INISection.Name = .Label
-                ElseIf TypeOf .Node Is Entry Then
+                ElseIf TypeOf .Node Is WPTreeNodeFavorit Then
                     ' The tooltip follows the text only when it mirrored the old text, so a
                     ' separate tooltip survives a rename.
                     If .Node.Text = .Node.ToolTipText Then .Node.ToolTipText = .Label
@@ -427,7 +427,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                     ' list.
                     .Node.Name = .Label
 
-                    Dim Node As Entry = CType(.Node, Entry)
+                    Dim Node As WPTreeNodeFavorit = CType(.Node, WPTreeNodeFavorit)
 
                     If Node.INIKey Is Nothing Then
                         ' A missing key is created with the node level as its key name, and only
@@ -555,7 +555,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
         End With
 
         With tsmFavoriteEdit
-            Dim Favorit As TopNode = TryCast(Me._ContextNode, TopNode)
+            Dim Favorit As WPTreeNodeCategory = TryCast(Me._ContextNode, WPTreeNodeCategory)
 
             ' A category can only be renamed or deleted when it has an INI section; entries always
             ' can.
@@ -583,7 +583,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
         End If
 
         'Die nächsten zwei Sachen geh(ör)en eigentlich nicht hier her, aber...
-        Dim Favorite As TopNode = TryCast(Me._ContextNode, TopNode)
+        Dim Favorite As WPTreeNodeCategory = TryCast(Me._ContextNode, WPTreeNodeCategory)
 
         If Favorite IsNot Nothing Then
             Dim Section As INI.Section

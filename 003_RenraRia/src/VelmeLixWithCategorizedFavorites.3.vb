@@ -281,13 +281,13 @@ Partial Public Class VelmeLixWithCategorizedFavorites
             Dim found As TreeNode() = Favorites.Nodes.Find(entryText, True)
             Dim marked As Boolean = False
             If found.Length = 0 AndAlso Favorites.Nodes.Count = 0 Then
-                Favorites.Nodes.Add(New FavoriteSectionNode(qi.gdo("")))
+                Favorites.Nodes.Add(New WPTreeNodeCategory(qi.gdo("")))
             End If
             For Each node As TreeNode In found
-                If TypeOf node Is FavoriteSectionNode Then
+                If TypeOf node Is WPTreeNodeCategory Then
                     Continue For
                 End If
-                If TypeOf node Is FavoriteNode Then
+                If TypeOf node Is WPTreeNodeFavorit Then
                     marked = True
                     With DirectCast(node, WPCheckTreeView.WPTreeNodeCheckEx)
                         .Checked = True
@@ -295,7 +295,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                             .EnsureVisible()
                         End If
                     End With
-                ElseIf TypeOf node Is FavoriteEntryNode Then
+                ElseIf TypeOf node Is WPTreeNodeEntry Then
                     marked = True
                     With DirectCast(node, WPCheckTreeView.WPTreeNodeCheckEx)
                         .Checked = True
@@ -306,7 +306,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                 End If
             Next
             If Not marked Then
-                Dim newNode As New FavoriteNode(entryText) With {.Checked = True}
+                Dim newNode As New WPTreeNodeFavorit(entryText) With {.Checked = True}
                 Favorites.Nodes(0).Nodes.Add(newNode)
                 If makeVisible Then
                     newNode.EnsureVisible()
@@ -356,7 +356,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
     ''' <param name="Select">MouseAction</param>
     Public Function AddFavorite(Value As String, Optional [Select] As Boolean = False) As Boolean
         Dim selected As TreeNode = Favorites.SelectedNode
-        Dim section As FavoriteSectionNode = Favorites_GetFavoritesNode(selected)
+        Dim section As WPTreeNodeCategory = FavoritesGetFromParent(selected)
         Dim container As TreeNode = Nothing
         Dim index As Integer = 0
         If selected Is Nothing Then
@@ -369,15 +369,15 @@ Partial Public Class VelmeLixWithCategorizedFavorites
             index = selected.Index + 1
         End If
         For Each node As TreeNode In container.Nodes.Find(Value, False)
-            If TypeOf node Is FavoriteEntryNode Then
+            If TypeOf node Is WPTreeNodeEntry Then
                 Return False
             End If
         Next
         Dim favorite As TreeNode
         If section.INISection Is Nothing Then
-            favorite = New FavoriteNode(Value)
+            favorite = New WPTreeNodeFavorit(Value)
         Else
-            favorite = New FavoriteEntryNode(Value)
+            favorite = New WPTreeNodeEntry(Value)
         End If
         With Favorites
             Try
@@ -390,7 +390,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                 .ResumeLayout()
             End Try
         End With
-        Favorites_SectionUpdate(section)
+        UpdateINIFavorites(section)
         If [Select] Then
             Favorites.SelectedNode = favorite
             favorite.EnsureVisible()
@@ -405,19 +405,19 @@ Partial Public Class VelmeLixWithCategorizedFavorites
     ''' <param name="Value">Favorit</param>
     ''' <param name="Select">MouseAction</param>
     Public Function AddFavorite(Category As String, Value As String, Optional [Select] As Boolean = False) As Boolean
-        Dim section As FavoriteSectionNode = Nothing
+        Dim section As WPTreeNodeCategory = Nothing
         If Not INI.FileBase.TestSectionName(Category) Then
             Return False
         End If
         Dim found As TreeNode() = Favorites.Nodes.Find(Category, False)
         For Each node As TreeNode In found
-            If TypeOf node Is FavoriteSectionNode Then
-                section = DirectCast(node, FavoriteSectionNode)
+            If TypeOf node Is WPTreeNodeCategory Then
+                section = DirectCast(node, WPTreeNodeCategory)
                 Exit For
             End If
         Next
         If section Is Nothing Then
-            section = New FavoriteSectionNode(Category)
+            section = New WPTreeNodeCategory(Category)
             Favorites.Nodes.Add(section)
             'Eintrags-Daten anlegen in die Section (normalerweise in die Section-Datei)
             _INIFavorite.SectionAdd(Category, True)
@@ -425,7 +425,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
             section.INISection = _INIFavorite.Item(Category, True)
         End If
         For Each node As TreeNode In section.Nodes.Find(Value, False)
-            If TypeOf node Is FavoriteEntryNode Then
+            If TypeOf node Is WPTreeNodeEntry Then
                 Return False
             End If
         Next
@@ -434,7 +434,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
         If sectionData IsNot Nothing Then
             section.INISection.KeyAdd(entryKey)
         End If
-        Dim favorite As New FavoriteEntryNode(Value)
+        Dim favorite As New WPTreeNodeEntry(Value)
         section.Nodes.Add(favorite)
         If [Select] Then
             Favorites.SelectedNode = favorite
@@ -449,17 +449,17 @@ Partial Public Class VelmeLixWithCategorizedFavorites
     ''' </summary>
     ''' <param name="Value">Sectionname</param>
     Public Function AddFavoriteSection(Value As String) As Boolean
-        Dim section As FavoriteSectionNode = Nothing
+        Dim section As WPTreeNodeCategory = Nothing
         If Not INI.FileBase.TestSectionName(Value) Then
             Return False
         End If
         Dim found As TreeNode() = Favorites.Nodes.Find(Value, True)
         For Each node As TreeNode In found
-            If TypeOf node Is FavoriteSectionNode Then
+            If TypeOf node Is WPTreeNodeCategory Then
                 Return False
             End If
         Next
-        section = New FavoriteSectionNode(Value)
+        section = New WPTreeNodeCategory(Value)
         Favorites.Nodes.Add(section)
         'Eintrags-Daten anlegen in die Section (normalerweise in die Section-Datei)
         _INIFavorite.SectionAdd(Value, True)

@@ -232,7 +232,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
 
             _Intern = True
             ' Clearing first drops the marks of favorites that no longer match any entry.
-            UnmarkAllFavorites(False)
+            Favorites_NodesMarkModified(False)
 
             If Not (Entries.Items.Count = 0) Then
                 Dim bReturn As Boolean = False

@@ -87,7 +87,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites : Inherits UserControl : I
                             Exit Sub
                         End If
                     End With
-                    If TypeOf (mySelectedNode) Is CategoryTreeNode Then
+                    If TypeOf (mySelectedNode) Is WPTreeNodeCategory Then
                         ' Do not initiate a drag operation with a category!
                         _dragBoxFromMouseDown = Rectangle.Empty
                         _DragNode = Nothing
@@ -136,8 +136,8 @@ Partial Public Class VelmeLixWithCategorizedFavorites : Inherits UserControl : I
                             _SetDragPos(DropPosition.Down)
                             Dim myDataObject As New DataObject()
                             ' Node payloads are stored under the type's FullName, which is what
-                            ' TestDragFeature searches myFormats for. Only TreeViewNode and
-                            ' FavoriteTreeNode payloads count as node drags there.
+                            ' TestDragFeature searches myFormats for. Only WPTreeNodeEntry and
+                            ' WPTreeNodeFavorit payloads count as node drags there.
                             myDataObject.SetText(mySelectedNode.Name)
                             myDataObject.SetData(mySelectedNode.GetType(), mySelectedNode)
                             ' DoDragDrop blocks until the drop or cancel. The Finally then erases
@@ -237,19 +237,19 @@ Partial Public Class VelmeLixWithCategorizedFavorites : Inherits UserControl : I
                 End If
             End If
 
-            ' TreeViewNode is looked up first, then FavoriteTreeNode. This stays Nothing for a
+            ' WPTreeNodeEntry is looked up first, then WPTreeNodeFavorit. This stays Nothing for a
             ' text-only drop.
-            myDragNode = DirectCast(e.Data.GetData(GetType(TreeViewNode)), TreeNode)
+            myDragNode = DirectCast(e.Data.GetData(GetType(WPTreeNodeEntry)), TreeNode)
             If myDragNode Is Nothing = True Then
-                myDragNode = DirectCast(e.Data.GetData(GetType(FavoriteTreeNode)), TreeNode)
+                myDragNode = DirectCast(e.Data.GetData(GetType(WPTreeNodeFavorit)), TreeNode)
             End If
 
             Dim myTreeViewLineRectangle As Rectangle = _DragTreeViewLineRectangle
             If myUnderlyingNode Is Nothing = False Then
                 ' The cursor over a category gives Right, meaning a drop into it. The cursor over
                 ' a favorite's text, or left of any other node's text, gives Down.
-                If myCursorPoint.X >= myUnderlyingNode.Bounds.X OrElse TypeOf (myUnderlyingNode) Is CategoryTreeNode Then
-                    If TypeOf (myUnderlyingNode) Is FavoriteTreeNode Then
+                If myCursorPoint.X >= myUnderlyingNode.Bounds.X OrElse TypeOf (myUnderlyingNode) Is WPTreeNodeCategory Then
+                    If TypeOf (myUnderlyingNode) Is WPTreeNodeFavorit Then
 
                         ' _SetDragPos is only called on a change, so the info panel image is not
                         ' reassigned on every DragOver.
@@ -349,8 +349,8 @@ Partial Public Class VelmeLixWithCategorizedFavorites : Inherits UserControl : I
                 End If
 
                 If _
-                Array.IndexOf(Of String)(myFormats, GetType(TreeViewNode).FullName) > -1 OrElse
-                Array.IndexOf(Of String)(myFormats, GetType(FavoriteTreeNode).FullName) > -1 Then
+                Array.IndexOf(Of String)(myFormats, GetType(WPTreeNodeEntry).FullName) > -1 OrElse
+                Array.IndexOf(Of String)(myFormats, GetType(WPTreeNodeFavorit).FullName) > -1 Then
 
                     ' A node cannot be dropped onto itself.
                     If myUnderlyingNode Is myDragNode Then

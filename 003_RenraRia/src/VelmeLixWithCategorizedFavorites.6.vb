@@ -32,14 +32,14 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                 objDestinationTreeView.Update()
             End If
             Dim objDestinationNode As TreeNode = objDestinationTreeView.GetNodeAt(objDestinationTreeView.PointToClient(New Point(e.X, e.Y)))
-            Dim objDestinationCategoryNode As clsCategory = GetCategoryNodeFromFavoriteNode(objDestinationNode)
+            Dim objDestinationCategoryNode As WPTreeNodeCategory = FavoritesGetFromParent(objDestinationNode)
 
             ' DragNode
             ' Try to get new-style of FavoritesDragDropTreeView
-            objSourceNode = CType(e.Data.GetData(GetType(clsFavorite)), TreeNode)
+            objSourceNode = CType(e.Data.GetData(GetType(WPTreeNodeFavorit)), TreeNode)
             If objSourceNode Is Nothing Then
                 ' Try to get old-style of FavoritesTreeView
-                objSourceNode = CType(e.Data.GetData(GetType(clsRootFavorite)), TreeNode)
+                objSourceNode = CType(e.Data.GetData(GetType(WPTreeNodeEntry)), TreeNode)
             End If
             ' Get the URL (favorite)
             Dim strSourceURL As String = CType(e.Data.GetData(DataFormats.UnicodeText), String)
@@ -59,7 +59,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
 
                         Case DropPosition.Down
                             ' Cannot add sibling as first item under root-node
-                            If TypeOf objDestinationNode Is clsCategory Then
+                            If TypeOf objDestinationNode Is WPTreeNodeCategory Then
                                 e.Effect = DragDropEffects.None
                                 Exit Sub
                             End If
@@ -71,13 +71,13 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                             If intCategoryIndex = 0 Then
                                 If objSourceNode IsNot Nothing AndAlso objSourceNode.Nodes.Count > 0 Then
                                     ' Drop favorite
-                                    Dim objNewNode As New clsRootFavorite(objSourceNode.Text) With {.Checked = objSourceNode.Checked}
+                                    Dim objNewNode As New WPTreeNodeEntry(objSourceNode.Text) With {.Checked = objSourceNode.Checked}
                                     objDestinationCategoryNode.Nodes.Insert(intIndex + 1, objNewNode)
                                     If WPMessageBox.Message.Show(Me, _Resources(17), cStrings.Question, WPMessageBox.eIcon.Question, WPMessageBox.eButton.YesNo, WPMessageBox.eButton.None, "") = WPMessageBox.eButton.Yes Then
-                                        Dim nodColl As List(Of TreeNode) = GetChildNodesRecursive(objSourceNode)
+                                        Dim nodColl As List(Of TreeNode) = RekursivSubNodes(objSourceNode)
                                         Dim i As Integer = 2
                                         For Each objChildNode As TreeNode In nodColl
-                                            objDestinationCategoryNode.Nodes.Insert(intIndex + i, New clsRootFavorite(objChildNode.Text) With {.Checked = objChildNode.Checked})
+                                            objDestinationCategoryNode.Nodes.Insert(intIndex + i, New WPTreeNodeEntry(objChildNode.Text) With {.Checked = objChildNode.Checked})
                                             i += 1
                                         Next
                                     End If
@@ -86,10 +86,10 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                                 ElseIf strSourceURL.Contains(FRAME_SEPARATOR) Then
                                     ' Drop multiple URL's
                                     Dim strURLs() As String = strSourceURL.Split({FRAME_SEPARATOR}, StringSplitOptions.RemoveEmptyEntries)
-                                    Dim objLastNewURLNode As clsRootFavorite = Nothing
+                                    Dim objLastNewURLNode As WPTreeNodeEntry = Nothing
                                     Dim intEndIndex As Integer
                                     For intEndIndex = strURLs.GetUpperBound(0) To 0 Step -1
-                                        objLastNewURLNode = New clsRootFavorite(strURLs(intEndIndex))
+                                        objLastNewURLNode = New WPTreeNodeEntry(strURLs(intEndIndex))
                                         objDestinationCategoryNode.Nodes.Insert(intIndex + 1, objLastNewURLNode)
                                     Next
                                     If objLastNewURLNode IsNot Nothing Then
@@ -98,7 +98,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                                     End If
                                 Else
                                     ' Drop new URL
-                                    Dim objNewNode As New clsRootFavorite(strSourceURL)
+                                    Dim objNewNode As New WPTreeNodeEntry(strSourceURL)
                                     objDestinationCategoryNode.Nodes.Insert(intIndex + 1, objNewNode)
                                     objDestinationTreeView.SelectedNode = objNewNode
                                     objNewNode.EnsureVisible()
@@ -106,14 +106,14 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                             Else
                                 ' Add favorite to a category
                                 If objSourceNode IsNot Nothing Then
-                                    If TypeOf objSourceNode Is clsFavorite Then
-                                        Dim objNewNode = CType(objSourceNode.Clone(), clsFavorite)
+                                    If TypeOf objSourceNode Is WPTreeNodeFavorit Then
+                                        Dim objNewNode = CType(objSourceNode.Clone(), WPTreeNodeFavorit)
                                         objDestinationNode.Parent.Nodes.Insert(intIndex + 1, objNewNode)
                                         objDestinationTreeView.SelectedNode = objNewNode
                                         objNewNode.EnsureVisible()
                                     Else
                                         ' Drop new URL
-                                        Dim objNewNode As New clsFavorite(strSourceURL) With {.Checked = objSourceNode.Checked}
+                                        Dim objNewNode As New WPTreeNodeFavorit(strSourceURL) With {.Checked = objSourceNode.Checked}
                                         objDestinationNode.Parent.Nodes.Insert(intIndex + 1, objNewNode)
                                         objDestinationTreeView.SelectedNode = objNewNode
                                         objNewNode.EnsureVisible()
@@ -121,10 +121,10 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                                 ElseIf strSourceURL.Contains(FRAME_SEPARATOR) Then
                                     ' Drop multiple URL's
                                     Dim strURLs() As String = strSourceURL.Split({FRAME_SEPARATOR}, StringSplitOptions.RemoveEmptyEntries)
-                                    Dim objLastNewURLNode As clsFavorite = Nothing
+                                    Dim objLastNewURLNode As WPTreeNodeFavorit = Nothing
                                     Dim intEndIndex As Integer
                                     For intEndIndex = strURLs.GetUpperBound(0) To 0 Step -1
-                                        objLastNewURLNode = New clsFavorite(strURLs(intEndIndex))
+                                        objLastNewURLNode = New WPTreeNodeFavorit(strURLs(intEndIndex))
                                         objDestinationNode.Parent.Nodes.Insert(intIndex + 1, objLastNewURLNode)
                                     Next
                                     If objLastNewURLNode IsNot Nothing Then
@@ -133,7 +133,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                                     End If
                                 Else
                                     ' Drop new URL
-                                    Dim objNewURLNode As New clsFavorite(strSourceURL)
+                                    Dim objNewURLNode As New WPTreeNodeFavorit(strSourceURL)
                                     objDestinationNode.Parent.Nodes.Insert(intIndex + 1, objNewURLNode)
                                     objDestinationTreeView.SelectedNode = objNewURLNode
                                     objNewURLNode.EnsureVisible()
@@ -148,13 +148,13 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                             If intCategoryIndex = 0 Then
                                 If objSourceNode IsNot Nothing AndAlso objSourceNode.Nodes.Count > 0 Then
                                     ' Drop favorite
-                                    Dim objNewNode As New clsRootFavorite(objSourceNode.Text) With {.Checked = objSourceNode.Checked}
+                                    Dim objNewNode As New WPTreeNodeEntry(objSourceNode.Text) With {.Checked = objSourceNode.Checked}
                                     objDestinationCategoryNode.Nodes.Add(objNewNode)
                                     If WPMessageBox.Message.Show(Me, _Resources(17), cStrings.Question, WPMessageBox.eIcon.Question, WPMessageBox.eButton.YesNo, WPMessageBox.eButton.None, "") = WPMessageBox.eButton.Yes Then
-                                        Dim nodColl As List(Of TreeNode) = GetChildNodesRecursive(objSourceNode)
+                                        Dim nodColl As List(Of TreeNode) = RekursivSubNodes(objSourceNode)
                                         Dim i As Integer = 1
                                         For Each objChildNode As TreeNode In nodColl
-                                            objDestinationCategoryNode.Nodes.Insert(i, New clsRootFavorite(objChildNode.Text) With {.Checked = objChildNode.Checked})
+                                            objDestinationCategoryNode.Nodes.Insert(i, New WPTreeNodeEntry(objChildNode.Text) With {.Checked = objChildNode.Checked})
                                             i += 1
                                         Next
                                     End If
@@ -163,10 +163,10 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                                 ElseIf strSourceURL.Contains(FRAME_SEPARATOR) Then
                                     ' Drop multiple URL's
                                     Dim strURLs() As String = strSourceURL.Split({FRAME_SEPARATOR}, StringSplitOptions.RemoveEmptyEntries)
-                                    Dim objLastNewURLNode As clsRootFavorite = Nothing
+                                    Dim objLastNewURLNode As WPTreeNodeEntry = Nothing
                                     Dim intEndIndex As Integer
                                     For intEndIndex = strURLs.GetUpperBound(0) To 0 Step -1
-                                        objLastNewURLNode = New clsRootFavorite(strURLs(intEndIndex))
+                                        objLastNewURLNode = New WPTreeNodeEntry(strURLs(intEndIndex))
                                         objDestinationCategoryNode.Nodes.Insert(0, objLastNewURLNode)
                                     Next
                                     If objLastNewURLNode IsNot Nothing Then
@@ -175,30 +175,30 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                                     End If
                                 Else
                                     ' Drop new URL
-                                    Dim objNewNode As New clsRootFavorite(strSourceURL)
+                                    Dim objNewNode As New WPTreeNodeEntry(strSourceURL)
                                     objDestinationCategoryNode.Nodes.Insert(0, objNewNode)
                                     objDestinationTreeView.SelectedNode = objNewNode
                                 End If
                             Else
                                 ' Add favorite to a category
                                 If objSourceNode IsNot Nothing Then
-                                    If TypeOf objSourceNode Is clsFavorite Then
-                                        Dim objNewNode = CType(objSourceNode.Clone(), clsFavorite)
+                                    If TypeOf objSourceNode Is WPTreeNodeFavorit Then
+                                        Dim objNewNode = CType(objSourceNode.Clone(), WPTreeNodeFavorit)
                                         objDestinationNode.Nodes.Insert(0, objNewNode)
                                         objDestinationTreeView.SelectedNode = objNewNode
                                     Else
                                         ' Drop new URL
-                                        Dim objNewNode As New clsFavorite(strSourceURL) With {.Checked = objSourceNode.Checked}
+                                        Dim objNewNode As New WPTreeNodeFavorit(strSourceURL) With {.Checked = objSourceNode.Checked}
                                         objDestinationNode.Nodes.Insert(0, objNewNode)
                                         objDestinationTreeView.SelectedNode = objNewNode
                                     End If
                                 ElseIf strSourceURL.Contains(FRAME_SEPARATOR) Then
                                     ' Drop multiple URL's
                                     Dim strURLs() As String = strSourceURL.Split({FRAME_SEPARATOR}, StringSplitOptions.RemoveEmptyEntries)
-                                    Dim objLastNewURLNode As clsFavorite = Nothing
+                                    Dim objLastNewURLNode As WPTreeNodeFavorit = Nothing
                                     Dim intEndIndex As Integer
                                     For intEndIndex = strURLs.GetUpperBound(0) To 0 Step -1
-                                        objLastNewURLNode = New clsFavorite(strURLs(intEndIndex))
+                                        objLastNewURLNode = New WPTreeNodeFavorit(strURLs(intEndIndex))
                                         objDestinationNode.Nodes.Insert(0, objLastNewURLNode)
                                     Next
                                     If objLastNewURLNode IsNot Nothing Then
@@ -207,7 +207,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                                     End If
                                 Else
                                     ' Drop new URL
-                                    Dim objNewURLNode As New clsFavorite(strSourceURL)
+                                    Dim objNewURLNode As New WPTreeNodeFavorit(strSourceURL)
                                     objDestinationNode.Nodes.Insert(0, objNewURLNode)
                                     objDestinationTreeView.SelectedNode = objNewURLNode
                                 End If
@@ -218,7 +218,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
 
                 Case DragDropEffects.Move
                     ' Recursively search nodes looking for this node.
-                    If TestIfParentOfNode(_DragNode, objDestinationNode) Then
+                    If IsDirectSubNodeOf(_DragNode, objDestinationNode) Then
                         e.Effect = DragDropEffects.None
                         Exit Sub
                     End If
@@ -229,7 +229,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
 
                         Case DropPosition.Down
                             ' Cannot add sibling as first item under root-node
-                            If TypeOf objDestinationNode Is clsCategory Then
+                            If TypeOf objDestinationNode Is WPTreeNodeCategory Then
                                 e.Effect = DragDropEffects.None
                                 Exit Sub
                             End If
@@ -243,24 +243,24 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                                     ' Drop favorite
                                     Select Case WPMessageBox.Message.Show(Me, _Resources(18), cStrings.Question, WPMessageBox.eIcon.Question, WPMessageBox.eButton.YesNoCancel, WPMessageBox.eButton.None, "")
                                         Case WPMessageBox.eButton.Yes
-                                            Dim objNewNode As New clsRootFavorite(objSourceNode.Text) With {.Checked = objSourceNode.Checked}
+                                            Dim objNewNode As New WPTreeNodeEntry(objSourceNode.Text) With {.Checked = objSourceNode.Checked}
                                             objDestinationCategoryNode.Nodes.Insert(intIndex + 1, objNewNode)
-                                            Dim nodColl As List(Of TreeNode) = GetChildNodesRecursive(objSourceNode)
+                                            Dim nodColl As List(Of TreeNode) = RekursivSubNodes(objSourceNode)
                                             Dim i As Integer = 2
                                             For Each objChildNode As TreeNode In nodColl
-                                                objDestinationCategoryNode.Nodes.Insert(intIndex + i, New clsRootFavorite(objChildNode.Text) With {.Checked = objChildNode.Checked})
+                                                objDestinationCategoryNode.Nodes.Insert(intIndex + i, New WPTreeNodeEntry(objChildNode.Text) With {.Checked = objChildNode.Checked})
                                                 i += 1
                                             Next
-                                            Dim objNewTree = GetCategoryNodeFromFavoriteNode(objSourceNode)
+                                            Dim objNewTree = FavoritesGetFromParent(objSourceNode)
                                             objSourceNode.Parent.Nodes.Remove(objSourceNode)
                                             ' Mark all URL's outside current frame
                                             MarkURL(objNewTree)
                                             objDestinationTreeView.SelectedNode = objNewNode
                                             objNewNode.EnsureVisible()
                                         Case WPMessageBox.eButton.No
-                                            Dim objNewTree = GetCategoryNodeFromFavoriteNode(objSourceNode)
+                                            Dim objNewTree = FavoritesGetFromParent(objSourceNode)
                                             objSourceNode.Parent.Nodes.Remove(objSourceNode)
-                                            Dim objNewNode As New clsRootFavorite(objSourceNode.Text) With {.Checked = objSourceNode.Checked}
+                                            Dim objNewNode As New WPTreeNodeEntry(objSourceNode.Text) With {.Checked = objSourceNode.Checked}
                                             objDestinationCategoryNode.Nodes.Insert(intIndex + 1, objNewNode)
                                             objDestinationTreeView.SelectedNode = objNewNode
                                             ' Mark all URL's outside current frame
@@ -271,9 +271,9 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                                     End Select
                                 ElseIf objSourceNode IsNot Nothing Then
                                     ' Drop favorite
-                                    Dim objNewTree = GetCategoryNodeFromFavoriteNode(objSourceNode)
+                                    Dim objNewTree = FavoritesGetFromParent(objSourceNode)
                                     objSourceNode.Parent.Nodes.Remove(objSourceNode)
-                                    Dim objNewNode As New clsRootFavorite(objSourceNode.Text) With {.Checked = objSourceNode.Checked}
+                                    Dim objNewNode As New WPTreeNodeEntry(objSourceNode.Text) With {.Checked = objSourceNode.Checked}
                                     objDestinationCategoryNode.Nodes.Insert(intIndex + 1, objNewNode)
                                     objDestinationTreeView.SelectedNode = objNewNode
                                     ' Mark all URL's outside current frame
@@ -281,10 +281,10 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                                 ElseIf strSourceURL.Contains(FRAME_SEPARATOR) Then
                                     ' Drop multiple URL's
                                     Dim strURLs() As String = strSourceURL.Split({FRAME_SEPARATOR}, StringSplitOptions.RemoveEmptyEntries)
-                                    Dim objLastNewURLNode As clsRootFavorite = Nothing
+                                    Dim objLastNewURLNode As WPTreeNodeEntry = Nothing
                                     Dim intEndIndex As Integer
                                     For intEndIndex = strURLs.GetUpperBound(0) To 0 Step -1
-                                        objLastNewURLNode = New clsRootFavorite(strURLs(intEndIndex))
+                                        objLastNewURLNode = New WPTreeNodeEntry(strURLs(intEndIndex))
                                         objDestinationCategoryNode.Nodes.Insert(intIndex + 1, objLastNewURLNode)
                                     Next
                                     If objLastNewURLNode IsNot Nothing Then
@@ -293,15 +293,15 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                                     End If
                                 Else
                                     ' Drop new URL
-                                    Dim objNewURLNode As New clsRootFavorite(strSourceURL)
+                                    Dim objNewURLNode As New WPTreeNodeEntry(strSourceURL)
                                     objDestinationCategoryNode.Nodes.Insert(intIndex + 1, objNewURLNode)
                                     objDestinationTreeView.SelectedNode = objNewURLNode
                                 End If
                             Else
                                 ' Add favorite to a category
                                 If objSourceNode IsNot Nothing Then
-                                    If TypeOf objSourceNode Is clsFavorite Then
-                                        Dim objNewTree = GetCategoryNodeFromFavoriteNode(objSourceNode)
+                                    If TypeOf objSourceNode Is WPTreeNodeFavorit Then
+                                        Dim objNewTree = FavoritesGetFromParent(objSourceNode)
                                         objSourceNode.Parent.Nodes.Remove(objSourceNode)
                                         ' Add favorite to TreeView
                                         objDestinationNode.Parent.Nodes.Insert(intIndex + 1, objSourceNode)
@@ -312,7 +312,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                                         objDestinationTreeView.SelectedNode = objSourceNode
                                     Else
                                         ' Drop new URL
-                                        Dim objNewURLNode As New clsFavorite(strSourceURL) With {.Checked = objSourceNode.Checked}
+                                        Dim objNewURLNode As New WPTreeNodeFavorit(strSourceURL) With {.Checked = objSourceNode.Checked}
                                         objDestinationNode.Parent.Nodes.Insert(intIndex + 1, objNewURLNode)
                                         objSourceNode.Parent.Nodes.Remove(objSourceNode)
                                         objDestinationTreeView.SelectedNode = objNewURLNode
@@ -320,10 +320,10 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                                 ElseIf strSourceURL.Contains(FRAME_SEPARATOR) Then
                                     ' Drop multiple URL's
                                     Dim strURLs() As String = strSourceURL.Split({FRAME_SEPARATOR}, StringSplitOptions.RemoveEmptyEntries)
-                                    Dim objLastNewURLNode As clsFavorite = Nothing
+                                    Dim objLastNewURLNode As WPTreeNodeFavorit = Nothing
                                     Dim intEndIndex As Integer
                                     For intEndIndex = strURLs.GetUpperBound(0) To 0 Step -1
-                                        objLastNewURLNode = New clsFavorite(strURLs(intEndIndex))
+                                        objLastNewURLNode = New WPTreeNodeFavorit(strURLs(intEndIndex))
                                         objDestinationNode.Parent.Nodes.Insert(intIndex + 1, objLastNewURLNode)
                                     Next
                                     If objLastNewURLNode IsNot Nothing Then
@@ -332,7 +332,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                                     End If
                                 Else
                                     ' Drop new URL
-                                    Dim objNewURLNode As New clsFavorite(strSourceURL)
+                                    Dim objNewURLNode As New WPTreeNodeFavorit(strSourceURL)
                                     objDestinationNode.Parent.Nodes.Insert(intIndex + 1, objNewURLNode)
                                     objDestinationTreeView.SelectedNode = objNewURLNode
                                 End If
@@ -346,17 +346,17 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                             If intCategoryIndex = 0 Then
                                 If objSourceNode IsNot Nothing AndAlso objSourceNode.Nodes.Count > 0 Then
                                     ' Drop favorite
-                                    Dim objNewNode As New clsRootFavorite(objSourceNode.Text) With {.Checked = objSourceNode.Checked}
+                                    Dim objNewNode As New WPTreeNodeEntry(objSourceNode.Text) With {.Checked = objSourceNode.Checked}
                                     objDestinationCategoryNode.Nodes.Insert(0, objNewNode)
                                     If WPMessageBox.Message.Show(Me, _Resources(18), cStrings.Question, WPMessageBox.eIcon.Question, WPMessageBox.eButton.YesNo, WPMessageBox.eButton.None, "") = WPMessageBox.eButton.Yes Then
-                                        Dim nodColl As List(Of TreeNode) = GetChildNodesRecursive(objSourceNode)
+                                        Dim nodColl As List(Of TreeNode) = RekursivSubNodes(objSourceNode)
                                         Dim i As Integer = 0
                                         For Each objChildNode As TreeNode In nodColl
-                                            objDestinationCategoryNode.Nodes.Insert(i, New clsRootFavorite(objChildNode.Text) With {.Checked = objChildNode.Checked})
+                                            objDestinationCategoryNode.Nodes.Insert(i, New WPTreeNodeEntry(objChildNode.Text) With {.Checked = objChildNode.Checked})
                                             i += 1
                                         Next
                                     End If
-                                    Dim objNewTree = GetCategoryNodeFromFavoriteNode(objSourceNode)
+                                    Dim objNewTree = FavoritesGetFromParent(objSourceNode)
                                     objSourceNode.Parent.Nodes.Remove(objSourceNode)
                                     ' Mark all URL's outside current frame
                                     MarkURL(objNewTree)
@@ -364,9 +364,9 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                                     objNewNode.EnsureVisible()
                                 ElseIf objSourceNode IsNot Nothing Then
                                     ' Drop favorite
-                                    Dim objNewNode As New clsRootFavorite(objSourceNode.Text) With {.Checked = objSourceNode.Checked}
+                                    Dim objNewNode As New WPTreeNodeEntry(objSourceNode.Text) With {.Checked = objSourceNode.Checked}
                                     objDestinationCategoryNode.Nodes.Insert(0, objNewNode)
-                                    Dim objNewTree = GetCategoryNodeFromFavoriteNode(objSourceNode)
+                                    Dim objNewTree = FavoritesGetFromParent(objSourceNode)
                                     objSourceNode.Parent.Nodes.Remove(objSourceNode)
                                     ' Mark all URL's outside current frame
                                     MarkURL(objNewTree)
@@ -374,10 +374,10 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                                 ElseIf strSourceURL.Contains(FRAME_SEPARATOR) Then
                                     ' Drop multiple URL's
                                     Dim strURLs() As String = strSourceURL.Split({FRAME_SEPARATOR}, StringSplitOptions.RemoveEmptyEntries)
-                                    Dim objLastNewURLNode As clsRootFavorite = Nothing
+                                    Dim objLastNewURLNode As WPTreeNodeEntry = Nothing
                                     Dim intEndIndex As Integer
                                     For intEndIndex = strURLs.GetUpperBound(0) To 0 Step -1
-                                        objLastNewURLNode = New clsRootFavorite(strURLs(intEndIndex))
+                                        objLastNewURLNode = New WPTreeNodeEntry(strURLs(intEndIndex))
                                         objDestinationCategoryNode.Nodes.Insert(0, objLastNewURLNode)
                                     Next
                                     If objLastNewURLNode IsNot Nothing Then
@@ -386,24 +386,24 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                                     End If
                                 Else
                                     ' Drop new URL
-                                    Dim objNewNode As New clsRootFavorite(strSourceURL)
+                                    Dim objNewNode As New WPTreeNodeEntry(strSourceURL)
                                     objDestinationCategoryNode.Nodes.Insert(0, objNewNode)
                                     objDestinationTreeView.SelectedNode = objNewNode
                                 End If
                             Else
                                 ' Add favorite to a category
                                 If objSourceNode IsNot Nothing Then
-                                    If TypeOf objSourceNode Is clsFavorite Then
+                                    If TypeOf objSourceNode Is WPTreeNodeFavorit Then
                                         ' Drop favorite
-                                        Dim objNewTree = GetCategoryNodeFromFavoriteNode(objSourceNode)
+                                        Dim objNewTree = FavoritesGetFromParent(objSourceNode)
                                         objSourceNode.Parent.Nodes.Remove(objSourceNode)
                                         objDestinationNode.Nodes.Insert(0, objSourceNode)
                                         ' Mark all URL's outside current frame
                                         MarkURL(objNewTree)
                                         objDestinationTreeView.SelectedNode = objSourceNode
-                                    ElseIf TypeOf objSourceNode Is clsRootFavorite Then
+                                    ElseIf TypeOf objSourceNode Is WPTreeNodeEntry Then
                                         ' Drop new favorite
-                                        Dim objNewNode As New clsFavorite(strSourceURL) With {.Checked = objSourceNode.Checked}
+                                        Dim objNewNode As New WPTreeNodeFavorit(strSourceURL) With {.Checked = objSourceNode.Checked}
                                         objDestinationNode.Nodes.Insert(0, objNewNode)
                                         objSourceNode.Parent.Nodes.Remove(objSourceNode)
                                         objDestinationTreeView.SelectedNode = objNewNode
@@ -411,10 +411,10 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                                 ElseIf strSourceURL.Contains(FRAME_SEPARATOR) Then
                                     ' Drop multiple URL's
                                     Dim strURLs() As String = strSourceURL.Split({FRAME_SEPARATOR}, StringSplitOptions.RemoveEmptyEntries)
-                                    Dim objLastNewURLNode As clsFavorite = Nothing
+                                    Dim objLastNewURLNode As WPTreeNodeFavorit = Nothing
                                     Dim intEndIndex As Integer
                                     For intEndIndex = strURLs.GetUpperBound(0) To 0 Step -1
-                                        objLastNewURLNode = New clsFavorite(strURLs(intEndIndex))
+                                        objLastNewURLNode = New WPTreeNodeFavorit(strURLs(intEndIndex))
                                         objDestinationNode.Nodes.Insert(0, objLastNewURLNode)
                                     Next
                                     If objLastNewURLNode IsNot Nothing Then
@@ -423,7 +423,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                                     End If
                                 Else
                                     ' Drop new URL
-                                    Dim objNewURLNode = New clsFavorite(strSourceURL)
+                                    Dim objNewURLNode = New WPTreeNodeFavorit(strSourceURL)
                                     objDestinationNode.Nodes.Insert(0, objNewURLNode)
                                     objDestinationTreeView.SelectedNode = objNewURLNode
                                 End If

@@ -21,6 +21,10 @@ End Class
 Public Class WPTreeNodeFavorit
     Inherits WPCheckTreeView.WPTreeNodeCheckEx
 
+    Public Sub New()
+        MyBase.New()
+    End Sub
+
     Public Sub New(ByVal text As String)
         MyBase.New(text)
         Name = text

@@ -303,7 +303,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                 Dim _ActiveNode As TreeNode = Favorites.SelectedNode
                 For findex As Integer = 0 To (_NodesFound.GetUpperBound(0))
                     Select Case True
-                        Case _SelEntry AndAlso (TypeOf _NodesFound(findex) Is FavoriteCheckNode OrElse TypeOf _NodesFound(findex) Is FavoriteNode)
+                        Case _SelEntry AndAlso (TypeOf _NodesFound(findex) Is WPTreeNodeEntry OrElse TypeOf _NodesFound(findex) Is WPTreeNodeFavorit)
                             Favorites.SelectedNode = _NodesFound(findex)
                             _NodesFound(findex).EnsureVisible()
                             _SelNode = True
@@ -316,7 +316,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                 If Not _SelNode Then
                     _SelEntry = False
                     For Each anode As TreeNode In _NodesFound
-                        If TypeOf anode Is FavoriteCheckNode OrElse TypeOf anode Is FavoriteNode Then
+                        If TypeOf anode Is WPTreeNodeEntry OrElse TypeOf anode Is WPTreeNodeFavorit Then
                             Favorites.SelectedNode = anode
                             anode.EnsureVisible()
                             _SelEntry = True
@@ -362,7 +362,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
 
                 Dim _SelEntry As Boolean = False
                 For Each anode As TreeNode In _NodesFound
-                    If TypeOf anode Is FavoriteCheckNode OrElse TypeOf anode Is FavoriteNode Then
+                    If TypeOf anode Is WPTreeNodeEntry OrElse TypeOf anode Is WPTreeNodeFavorit Then
                         Favorites.SelectedNode = anode
                         anode.EnsureVisible()
                         _SelEntry = True

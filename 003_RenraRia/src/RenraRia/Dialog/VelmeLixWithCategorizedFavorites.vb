@@ -307,7 +307,7 @@ Imports WPLanguageID = RenraRia.Localization.LanguageID
                 Try
                     Favorites.BeginUpdate()
                     Favorites.Nodes.Clear()
-                    Favorites.Nodes.Add(New CategoryNode(""))
+                    Favorites.Nodes.Add(New WPTreeNodeCategory(""))
                     If _INIFavorite Is Nothing Then Return
 
                     '*** Favoriten aus der INI-Datei in den Baum übernehmen
@@ -316,19 +316,19 @@ Imports WPLanguageID = RenraRia.Localization.LanguageID
                     Dim IniSection As INI.Section
                     Dim IniKeys As INI.Key()
                     Dim Level As Integer
-                    Dim Node As FavoriteNode
+                    Dim Node As WPTreeNodeFavorit
                     Dim ParentNode As TreeNode
-                    Dim Category As CategoryNode
+                    Dim Category As WPTreeNodeCategory
                     For i As Integer = 1 To IniSections.GetUpperBound(0)
                         IniSection = IniSections(i)
-                        Category = New CategoryNode(IniSection.Name) With {.INISection = IniSection}
+                        Category = New WPTreeNodeCategory(IniSection.Name) With {.INISection = IniSection}
                         IniKeys = IniSection.Keys()
                         ParentNode = Category
                         Level = 1
                         For Each IniKey As INI.Key In IniKeys
                             If IniKey.IsEmpty() OrElse IniKey.IsCommentOnly() Then Continue For
 
-                            Node = New FavoriteNode With {
+                            Node = New WPTreeNodeFavorit With {
                                 .Name = IniKey.Value,
                                 .Text = IniKey.Value,
                                 .ToolTipText = CStr(IIf(IniKey.Comment.Length = 0, IniKey.Value, IniKey.Comment)),
