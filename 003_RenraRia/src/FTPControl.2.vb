@@ -61,7 +61,7 @@ Partial Public Class FTPControl
 
     Public Sub New()
         InitializeComponent()
-        InitControl()
+        InitializeControl()
     End Sub
 
     ''' <summary>
@@ -72,7 +72,7 @@ Partial Public Class FTPControl
         InitializeComponent()
         eMailAddress = eMail
         PropertyFile = iniFile
-        InitControl()
+        InitializeControl()
     End Sub
 
 End Class

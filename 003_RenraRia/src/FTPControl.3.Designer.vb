@@ -45,7 +45,7 @@ Partial Class FTPControl
 
     Protected Shared _TextFormatFlags As System.Windows.Forms.TextFormatFlags = System.Windows.Forms.TextFormatFlags.SingleLine Or System.Windows.Forms.TextFormatFlags.VerticalCenter
     Private Shared ReadOnly _ResourceClassName As String = ""
-    Private Shared _Resources As String() = CreateResources()
+    Private Shared _Resources As String() = LoadResources()
 
     Public Event RefreshFileSystem As RefreshFileSystemEventHandler
 

@@ -23,7 +23,7 @@ Partial Public Class FTPControl
     ''' <returns>True bei einem Gelingen, sonst False</returns>
     Public Function DownLoadFiles(ByVal DownloadLocation As String, ByVal Elements() As FTPItem) As Boolean
         If _FTP Is Nothing Then Return False
-        ShowTransferView(True)
+        ToolStripSetEnabled(True)
 
         Dim FTPEss As List(Of FtpState) = _FTP.FilesDownLoadInit(DownloadLocation, Elements)
 
@@ -38,11 +38,11 @@ Partial Public Class FTPControl
 
             Dim ProgressBar As New ProgressBar
             ProgressBar.Visible = False
-            ProgressBar.Size = Drawing.Size.Empty
+            ProgressBar.Size = System.Drawing.Size.Empty
 
             Dim SpeedLabel As New Label
             SpeedLabel.Visible = False
-            SpeedLabel.Size = Drawing.Size.Empty
+            SpeedLabel.Size = System.Drawing.Size.Empty
 
             lvItem.Tag = FTPEs
             lvItem.SubItems.Add(FTPEs.FileSize.ToString("#,##0"))
@@ -73,7 +73,7 @@ Partial Public Class FTPControl
 
 #Region "FTPControl (class events)"
     Private Sub FTP_DownLoadFileFinished(FTPEs As FtpState) Handles _FTP.DownLoadFileFinished, _FTP.UpLoadFileFinished
-        lvTransAction.Invoke(New AddFilesCtrl(AddressOf FileDirectoryCreation), FTPEs)
+        lvTransAction.Invoke(New jc(AddressOf FileDirectoryCreation), FTPEs)
     End Sub
 
     Private Sub FTP_UpLoadFinished() Handles _FTP.UpLoadFinished
@@ -228,7 +228,7 @@ Partial Public Class FTPControl
                     Status.Text = String.Empty
                     .Text = _Resources(26)
                     .ToolTipText = _Resources(27)
-                    aktuellePositionLöschen()
+                    PreviewInfoErase()
                 Case ChangeTo
                     .Text = _Resources(28)
                     .ToolTipText = _Resources(29)
@@ -322,7 +322,7 @@ Partial Public Class FTPControl
 
                     Me.ToolStrip.ResumeLayout()
 
-                    ShowTransferView(False)
+                    ToolStripSetEnabled(False)
 
                     lvFTP.AllowDrop = False
                     tvFTP.AllowDrop = False
@@ -345,7 +345,7 @@ Partial Public Class FTPControl
                             End Try
 
                             Select Case FTPLvt.Request.Method
-                                Case FTPMethode.UploadFile
+                                Case Net.WebRequestMethods.Ftp.UploadFile
                                     If KillAll = False Then
                                         If TransferIsKilled = False Then
                                             Select Case Message.Show(_Resources(30), _Resources(31), eIcon.Question, eButton.YesNoCancel, eButton.No, "")
@@ -368,10 +368,10 @@ Partial Public Class FTPControl
                                             End If
                                         End If
                                     ElseIf TransferIsKilled = True Then
-                                        SaveAbortedWork(FTPLvt, False)
+                                        AbortWorkUnchanged(FTPLvt, False)
                                         NoFilesAreAborted = True
                                     End If
-                                Case FTPMethode.DownloadFile
+                                Case Net.WebRequestMethods.Ftp.DownloadFile
                             End Select
 
                             FTPLvt.ListItem = Nothing
@@ -407,7 +407,7 @@ Partial Public Class FTPControl
                         For Each thrd In _ThreadPool
                             Try
                                 If thrd.IsAlive = True Then thrd.Abort()
-                            Catch ex As Threading.ThreadAbortException
+                            Catch ex As System.Threading.ThreadAbortException
 
                             End Try
                         Next
@@ -466,8 +466,8 @@ Partial Public Class FTPControl
             End Try
         End If
 
-        aktuellePositionLöschen()
-        verteilePositionAufSchaltflächen()
+        PreviewInfoErase()
+        StatusDataDisplay()
     End Sub
 
     Private Sub tvFTP_BeforeExpand(sender As Object, e As TreeViewCancelEventArgs) Handles tvFTP.BeforeExpand
@@ -479,7 +479,7 @@ Partial Public Class FTPControl
     <System.Diagnostics.DebuggerStepThrough>
     Private Sub tvFTP_DrawNode(sender As Object, e As DrawTreeNodeEventArgs) Handles tvFTP.DrawNode
         If e.Node.Bounds.Size.IsEmpty = True Then Exit Sub
-        Dim CurTreeView As TreeView = CType(sender, TreeView)
+        Dim CurTreeView As System.Windows.Forms.TreeView = CType(sender, System.Windows.Forms.TreeView)
 
         If ((e.State And TreeNodeStates.Selected) <> 0) OrElse _
             ((e.State And TreeNodeStates.Focused) <> 0) OrElse _
@@ -488,13 +488,13 @@ Partial Public Class FTPControl
             e.Graphics.FillRectangle(SystemBrushes.Highlight, e.Bounds)
             TextRenderer.DrawText(e.Graphics, e.Node.Text, CurTreeView.Font, e.Bounds, SystemColors.HighlightText, _TextFormatFlags)
         Else
-            If Not (e.State And TreeNodeStates.Hot) > TreeNodeStates.None Then
+            If Not (e.State And TreeNodeStates.Hot) > 0 Then
                 Using backBrush As New SolidBrush(CurTreeView.BackColor)
                     e.Graphics.FillRectangle(backBrush, e.Bounds)
                     TextRenderer.DrawText(e.Graphics, e.Node.Text, CurTreeView.Font, e.Bounds, SystemColors.WindowText, _TextFormatFlags)
                 End Using
             Else
-                If Not (e.State And TreeNodeStates.Selected) > TreeNodeStates.None Then
+                If Not (e.State And TreeNodeStates.Selected) > 0 Then
                     TextRenderer.DrawText(e.Graphics, e.Node.Text, CurTreeView.Font, e.Bounds, Color.Black, _TextFormatFlags)
                 Else
                     TextRenderer.DrawText(e.Graphics, e.Node.Text, CurTreeView.Font, e.Bounds, SystemColors.HighlightText, _TextFormatFlags)
@@ -517,7 +517,7 @@ Partial Public Class FTPControl
             ' Überprüfe, ob sich der Mauszeiger in dem Knoten befindet.
             If cdtv IsNot Nothing AndAlso cdtv.Bounds.Contains(e.Location) = True Then
                 ' Merke, wo der Knoten gezogen wird.
-                _dragBoxFromMouseDown = Routinen.DragDrop.GetDragBoxFromMouseDown(CType(sender, TreeView), e)
+                _dragBoxFromMouseDown = RenraRia.Dialog.Routinen.DragDrop.GetDragBoxFromMouseDown(CType(sender, System.Windows.Forms.TreeView), e)
 
                 ' Merke den gezogenen Knoten
                 _DragNode_tvFTP = cdtv

@@ -16,7 +16,7 @@ Partial Public Class FTPControl
                 If Not HoverNode Is _DragNode_tvFTP OrElse Not _DragNode_tvFTP.Bounds.Contains(e.Location) Then
                     _dragBoxFromMouseDown = Rectangle.Empty
                     If Not _DragNode_tvFTP Is Nothing Then
-                        ControlArray = CType(sender, TreeView)
+                        ControlArray = CType(sender, System.Windows.Forms.TreeView)
                         Dim FTPData As New FTP.FTPData
                         FTPData.Server = _FTP.Server
                         FTPData.Creator = My.Application.Info.AssemblyName
@@ -27,7 +27,7 @@ Partial Public Class FTPControl
                             Exit Sub
                         End Try
                         Dim data As New DataObject()
-                        data.SetData(DropType, True, FTPData.Serialize)
+                        data.SetData(VParamDropType, True, FTPData.Serialize)
                         FTPData = Nothing
                         Dim dropEffect As DragDropEffects = ControlArray.DoDragDrop(data, DragDropEffects.All)
                         If (dropEffect And DragDropEffects.Move) <> 0 Then
@@ -44,7 +44,7 @@ Partial Public Class FTPControl
     Private Sub tvFTP_DragDrop(sender As Object, e As DragEventArgs) Handles tvFTP.DragDrop
         Dim FTPTreePath_SelectedNode As TreeNode
         Dim DropDirectory As String
-        Dim ControlArray As TreeView = CType(sender, TreeView)
+        Dim ControlArray As TreeView = CType(sender, System.Windows.Forms.TreeView)
         ControlArray.FindForm.Activate()
         ControlArray.Select()
 
@@ -54,8 +54,8 @@ Partial Public Class FTPControl
             If True AndAlso FTPTreePath_SelectedNode Is _DragNode_tvFTP Then
                 e.Effect = DragDropEffects.None
                 Exit Sub
-            ElseIf True AndAlso e.Data.GetDataPresent(DropType) Then
-                Dim _FTPData As New FTP.FTPData(e.Data.GetData(DropType))
+            ElseIf True AndAlso e.Data.GetDataPresent(VParamDropType) Then
+                Dim _FTPData As New FTP.FTPData(e.Data.GetData(VParamDropType))
                 If Not _FTPData.Ready Then
                     e.Effect = DragDropEffects.None
                     Exit Sub
@@ -114,12 +114,12 @@ Partial Public Class FTPControl
                     e.Effect = DragDropEffects.None
                 End If
             ElseIf True AndAlso e.Data.GetDataPresent(DataFormats.FileDrop) Then
-                Dim Dateien As String() = Dialog.Routinen.DragDrop.DragFiles(e)
+                Dim Dateien As String() = RenraRia.Dialog.Routinen.DragDrop.DragFiles(e)
                 If Dateien.Length > 0 Then
-                    Dim UploadThread As New Threading.Thread(AddressOf ExcecuteFTPUploadPerDragAndDrop)
+                    Dim UploadThread As New System.Threading.Thread(AddressOf UpLoadFilesThread)
                     UploadThread.CurrentCulture = My.Application.Culture
                     _ThreadPool.Add(UploadThread)
-                    UploadThread.Priority = Threading.ThreadPriority.Normal
+                    UploadThread.Priority = System.Threading.ThreadPriority.Normal
                     UploadThread.Start(Dateien)
                 End If
                 e.Effect = DragDropEffects.Copy
@@ -158,7 +158,7 @@ Partial Public Class FTPControl
         _bDragDropTreeView = True
         _DragDropTreeViewSelectedBefore = tvFTP.SelectedNode
 
-        Dim ControlArray As TreeView = CType(sender, TreeView)
+        Dim ControlArray As TreeView = CType(sender, System.Windows.Forms.TreeView)
         ControlArray.FindForm.Activate()
         ControlArray.Select()
         CheckDragEvents(e)
@@ -167,7 +167,7 @@ Partial Public Class FTPControl
     End Sub
 
     Private Sub tvFTP_DragOver(sender As Object, e As System.Windows.Forms.DragEventArgs) Handles tvFTP.DragOver
-        Dim ControlArray As TreeView = CType(sender, TreeView)
+        Dim ControlArray As TreeView = CType(sender, System.Windows.Forms.TreeView)
 
         Dim pt As Point = ControlArray.PointToClient(New Point(e.X, e.Y))
         Dim hoverNode As TreeNode = ControlArray.GetNodeAt(pt)
@@ -208,7 +208,7 @@ Partial Public Class FTPControl
     End Sub
 
     Private Sub tvFTP_DragLeave(sender As Object, e As System.EventArgs) Handles tvFTP.DragLeave
-        Dim ControlArray As TreeView = CType(sender, TreeView)
+        Dim ControlArray As TreeView = CType(sender, System.Windows.Forms.TreeView)
         ControlArray.SelectedNode = _DragDropTreeViewSelectedBefore
         _DragDropTreeViewSelectedBefore = Nothing
         _bDragDropTreeView = False
@@ -217,7 +217,7 @@ Partial Public Class FTPControl
 
     Private Sub lvFTP_MouseDown(sender As Object, e As MouseEventArgs) Handles lvFTP.MouseDown
         If tvFTP.AllowDrop Then
-            _dragBoxFromMouseDown = Dialog.Routinen.DragDrop.GetDragBoxFromMouseDown(CType(sender, ListView), e)
+            _dragBoxFromMouseDown = RenraRia.Dialog.Routinen.DragDrop.GetDragBoxFromMouseDown(CType(sender, ListView), e)
         End If
     End Sub
 
@@ -239,7 +239,7 @@ Partial Public Class FTPControl
                     FTPData.Add(Item.Name, FTP.FTPFileSystemType.File)
                 Next
                 Dim data As New DataObject()
-                data.SetData(DropType, True, FTPData.Serialize)
+                data.SetData(VParamDropType, True, FTPData.Serialize)
                 Dim dropEffect As DragDropEffects = ControlArray.DoDragDrop(data, DragDropEffects.All)
                 DirectoryRead()
                 ControlArray = Nothing
@@ -251,8 +251,8 @@ Partial Public Class FTPControl
         Dim ControlArray As ListView = CType(sender, ListView)
         ControlArray.FindForm.Activate()
         ControlArray.Select()
-        If True AndAlso e.Data.GetDataPresent(DropType) Then
-            Dim _FTPData As New FTP.FTPData(e.Data.GetData(DropType))
+        If True AndAlso e.Data.GetDataPresent(VParamDropType) Then
+            Dim _FTPData As New FTP.FTPData(e.Data.GetData(VParamDropType))
             If Not _FTPData.Ready Then
                 e.Effect = DragDropEffects.None
                 Exit Sub
@@ -310,12 +310,12 @@ Partial Public Class FTPControl
                 e.Effect = DragDropEffects.None
             End If
         ElseIf True AndAlso e.Data.GetDataPresent(DataFormats.FileDrop) Then
-            Dim Dateien As String() = Dialog.Routinen.DragDrop.DragFiles(e)
+            Dim Dateien As String() = RenraRia.Dialog.Routinen.DragDrop.DragFiles(e)
             If Dateien.Length > 0 Then
-                Dim UploadThread As New Threading.Thread(AddressOf ExcecuteFTPUploadPerDragAndDrop)
+                Dim UploadThread As New System.Threading.Thread(AddressOf UpLoadFilesThread)
                 UploadThread.CurrentCulture = My.Application.Culture
                 _ThreadPool.Add(UploadThread)
-                UploadThread.Priority = Threading.ThreadPriority.Normal
+                UploadThread.Priority = System.Threading.ThreadPriority.Normal
                 UploadThread.Start(Dateien)
             End If
         End If
@@ -342,7 +342,7 @@ Partial Public Class FTPControl
         Select Case True
             Case e.Data.GetDataPresent(DataFormats.FileDrop)
                 e.Effect = DragDropEffects.Copy
-            Case e.Data.GetDataPresent(DropType)
+            Case e.Data.GetDataPresent(VParamDropType)
                 e.Effect = DragDropEffects.Move
             Case Else
                 e.Effect = DragDropEffects.None
@@ -377,13 +377,13 @@ Partial Public Class FTPControl
         Select Case e.KeyData
             Case _PresslvFTPMoveButton
                 _PresslvFTPMoveButton = Keys.None
-                Files_List_SelChangeDuplicateRemove()
+                StatusDataDisplay()
         End Select
     End Sub
 
     Private Sub lvFTP_SelectedIndexChanged(sender As Object, e As System.EventArgs) Handles lvFTP.SelectedIndexChanged
-        Files_List_SelChangeSub()
-        Files_List_SelChangeDuplicateRemove()
+        FilePreviewControl()
+        StatusDataDisplay()
     End Sub
 
     Private Sub lvFTP_DoubleClick(sender As Object, e As System.EventArgs) Handles lvFTP.DoubleClick

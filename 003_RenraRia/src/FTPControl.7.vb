@@ -37,7 +37,7 @@ Partial Public Class FTPControl
 
         Dim FullFileName As String
 
-        Dim NewText As String = Node.FullPath.TrimEnd("/\".ToCharArray()) & "."
+        Dim NewText As String = Node.FullPath.TrimEnd("/\".ToCharArray()) & "/"
         FullFileName = NewText & IO.Path.GetFileName(lvItem.Name)
 
         ' Prüfen ob schon vorhanden
@@ -151,7 +151,7 @@ Partial Public Class FTPControl
         If Node Is Nothing Then Exit Sub
         Dim FullFileName As String
 
-        Dim NewText As String = Node.FullPath.TrimEnd("/\".ToCharArray()) & "."
+        Dim NewText As String = Node.FullPath.TrimEnd("/\".ToCharArray()) & "/"
 
         FullFileName = NewText & IO.Path.GetFileName(itemName)
 
@@ -339,7 +339,7 @@ Partial Public Class FTPControl
         End While
 
         Try
-            If _FTP.DirectoryCreate(Node.FullPath.Substring(tvFTP.Nodes(0).Name.Length) & "." & NewText) Then
+            If _FTP.DirectoryCreate(Node.FullPath.Substring(tvFTP.Nodes(0).Name.Length) & "/" & NewText) Then
                 With Node.Nodes.Add(NewText)
                     .Name = NewText
                     .Text = NewText

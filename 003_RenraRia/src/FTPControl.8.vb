@@ -11,7 +11,7 @@ Partial Public Class FTPControl
     Implements Initialization.Initable
 
     Private Sub _tsmTransferStop_Click(ByVal sender As Object, ByVal e As EventArgs) Handles tsmTransferStop.Click
-        CheckTransferLVFTP()
+        TransferAll_ActionStop()
 
         If _FTP Is Nothing Then Return
 
@@ -51,7 +51,7 @@ Partial Public Class FTPControl
             lvTransAction.ResumeLayout()
         End Try
         lvTransAction.Items.Clear()
-        ToolStrip_ColorChange(False)
+        ToolStripSetEnabled(False)
         _FTP.AllActionsContinue()
     End Sub
 
@@ -135,7 +135,7 @@ Partial Public Class FTPControl
             End With
         Finally
             lvTransAction.ResumeLayout()
-            If lvTransAction.Items.Count = 0 Then ToolStrip_ColorChange(False)
+            If lvTransAction.Items.Count = 0 Then ToolStripSetEnabled(False)
             tsmTransferContinue.PerformClick()
         End Try
 

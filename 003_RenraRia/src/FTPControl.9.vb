@@ -150,11 +150,11 @@ Partial Public Class FTPControl
                     ftpState.SpeedLabel = Progress
                     ftpState.ListItem = itmFile
 
-                    ezq(True)
+                    ToolStripSetEnabled(True)
 
                     _FTP.FilesDownLoad(ftpState)
 
-                    fcq()
+                    TransferAll_ActionRunning()
                     _FTP.AllActionsContinue()
                     AbortWorksLoadOnClickStop(CStr(.Items(iIndex)))
 
@@ -436,9 +436,9 @@ Partial Public Class FTPControl
         Select Case eA.PanelIndex
             Case 2
                 If eA.Collapsed Then
-                    fbs()
+                    PreviewInfoErase()
                 Else
-                    fbq()
+                    FilePreviewControl()
                 End If
             Case 1
                 If eA.Collapsed Then

@@ -186,7 +186,7 @@ Partial Class FTPControl
         Me.tvFTP.ItemHeight = 18
         Me.tvFTP.LabelEdit = true
         Me.tvFTP.Name = ""
-        Me.tvFTP.PathSeparator = ""
+        Me.tvFTP.PathSeparator = "/"
         '
         'ImageListFolder
         '

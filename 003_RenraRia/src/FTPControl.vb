@@ -45,7 +45,7 @@ Partial Public Class FTPControl
 
             ' Called with both True and False, so DisposeResources gets the flag to tell an
             ' explicit Dispose from finalization.
-            DisposeResources(disposing)
+            FTPControlDispose(disposing)
 
         Finally
 

@@ -1734,10 +1734,13 @@ Public Class WPSplitContainer
         End Try
     End Sub
 
-    Public Shadows ReadOnly Property Name As String
+    Public Shadows Property Name As String
         Get
             Return MyBase.Name
         End Get
+        Set(value As String)
+            MyBase.Name = value
+        End Set
     End Property
 
     Public Sub ResetProperties() Implements RenraRia.Initialization.Initable.ResetProperties

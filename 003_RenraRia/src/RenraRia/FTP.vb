@@ -331,7 +331,7 @@ Namespace RenraRia
                         State.FileSize = fi.Length
                         State.User = _User
                         State.Password = _Password
-                        State.Request = Connect(RemotePath.TrimEnd("/"c) & "." & IO.Path.GetFileName(LocalFile))
+                        State.Request = Connect(RemotePath.TrimEnd("/"c) & "/" & IO.Path.GetFileName(LocalFile))
                         State.Request.Method = WebRequestMethods.Ftp.UploadFile
 
                         Select Case fi.Extension.ToLower
@@ -359,7 +359,7 @@ Namespace RenraRia
 
                         fi = Nothing
                     ElseIf IO.Directory.Exists(LocalFile) Then
-                        Dim RemoteFolder As String = RemotePath.TrimEnd("/"c) & "." & IO.Path.GetFileName(LocalFile)
+                        Dim RemoteFolder As String = RemotePath.TrimEnd("/"c) & "/" & IO.Path.GetFileName(LocalFile)
                         Dim New_Folder As String = GetReallyPath(RemoteFolder)
                         If New_Folder Is Nothing Then
                             New_Folder = RemoteFolder
@@ -462,7 +462,7 @@ Namespace RenraRia
                         State.FileSize = fi.Length
                         State.User = _User
                         State.Password = _Password
-                        State.Request = Connect(RemotePath.TrimEnd("/"c) & "." & LocalFile.DisplayName)
+                        State.Request = Connect(RemotePath.TrimEnd("/"c) & "/" & LocalFile.DisplayName)
                         State.Request.Method = WebRequestMethods.Ftp.UploadFile
 
                         Select Case fi.Extension.ToLower
@@ -491,7 +491,7 @@ Namespace RenraRia
                         fi = Nothing
                     ElseIf TypeOf LocalFile Is File.DirectoryInfo AndAlso CType(LocalFile, File.DirectoryInfo).Exists Then
                         Dim di As File.DirectoryInfo = CType(LocalFile, File.DirectoryInfo)
-                        Dim RemoteFolder As String = RemotePath.TrimEnd("/"c) & "." & di.DisplayName
+                        Dim RemoteFolder As String = RemotePath.TrimEnd("/"c) & "/" & di.DisplayName
                         Dim New_Folder As String = GetReallyPath(RemoteFolder)
                         If New_Folder Is Nothing Then
                             New_Folder = RemoteFolder
@@ -1206,7 +1206,7 @@ Namespace RenraRia
             If Path.StartsWith("ftps://") Then
                 uriPath = New Uri(Path)
             Else
-                uriPath = New Uri((_Server & "." & Path.Trim("/"c, "\"c).Replace("\"c, "/"c)).TrimEnd("/"c))
+                uriPath = New Uri((_Server & "/" & Path.Trim("/"c, "\"c).Replace("\"c, "/"c)).TrimEnd("/"c))
 
             End If
             Dim ftpRequest As FtpWebRequest = CType(WebRequest.Create(uriPath), FtpWebRequest)
@@ -1332,6 +1332,64 @@ Namespace RenraRia
             Catch ex As WebException
                 AddError(ex, Path)
                 Return Date.MinValue
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' Benennt eine Datei oder ein Verzeichnis auf dem Server um (RNFR/RNTO). NewName ist ein Name im selben
+        ''' Verzeichnis oder ein Pfad auf dem Server.
+        ''' </summary>
+        Public Function Rename(ByVal Path As String, ByVal NewName As String) As Boolean
+            Dim Request As FtpWebRequest = Connect(Path)
+            Request.Method = WebRequestMethods.Ftp.Rename
+            Dim Folder As String = Path.Trim("/"c).Replace("\"c, "/"c)
+            Folder = If(Folder.Contains("/"), Folder.Substring(0, Folder.LastIndexOf("/"c)), "")
+            NewName = NewName.Replace("\"c, "/"c)
+            If NewName.Contains("/") AndAlso NewName.Trim("/"c).StartsWith(Folder & "/") Then NewName = NewName.Trim("/"c).Substring(Folder.Length + 1)
+            Request.RenameTo = NewName
+            Try
+                Using Response As FtpWebResponse = CType(Request.GetResponse(), FtpWebResponse)
+                    Return True
+                End Using
+            Catch ex As WebException
+                AddError(ex, Path)
+                Return False
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' Löscht Dateien auf dem Server (DELE); gibt die Zahl der gelöschten zurück, die Fehler stehen in [Error].
+        ''' </summary>
+        Public Function FilesDelete(ByVal Files As String()) As Integer
+            Dim Deleted As Integer = 0
+            If Files Is Nothing Then Return 0
+            For Each File As String In Files
+                Dim Request As FtpWebRequest = Connect(File)
+                Request.Method = WebRequestMethods.Ftp.DeleteFile
+                Try
+                    Using Response As FtpWebResponse = CType(Request.GetResponse(), FtpWebResponse)
+                        Deleted += 1
+                    End Using
+                Catch ex As WebException
+                    AddError(ex, File)
+                End Try
+            Next
+            Return Deleted
+        End Function
+
+        ''' <summary>
+        ''' Löscht ein (leeres) Verzeichnis auf dem Server (RMD).
+        ''' </summary>
+        Public Function DirectoryDelete(ByVal Path As String) As Boolean
+            Dim Request As FtpWebRequest = Connect(Path)
+            Request.Method = WebRequestMethods.Ftp.RemoveDirectory
+            Try
+                Using Response As FtpWebResponse = CType(Request.GetResponse(), FtpWebResponse)
+                    Return True
+                End Using
+            Catch ex As WebException
+                AddError(ex, Path)
+                Return False
             End Try
         End Function
 
