@@ -25,6 +25,12 @@ Public Class Binary
     'Support for other string functions via CLASS
     Protected _TextConvert As System.Text.Encoding
 
+    ''' <summary>
+    ''' Text of the charset Default: the ANSI code page (Windows-1252) the program's texts and VB's Chr/Asc use; Mono's
+    ''' system default would be UTF-8.
+    ''' </summary>
+    Public Shared ReadOnly AnsiEncoding As System.Text.Encoding = System.Text.Encoding.GetEncoding(1252)
+
     'Property
     Private _Backup As Boolean = True
 
@@ -269,7 +275,7 @@ CreateInstance_Default_Case:
 
             Select Case Value
                 Case BinaryCharSet.Default
-                    _TextConvert = System.Text.Encoding.Default
+                    _TextConvert = Binary.AnsiEncoding
                 Case BinaryCharSet.Ascii
                     _TextConvert = System.Text.Encoding.ASCII
                 Case BinaryCharSet.UTF7
@@ -293,17 +299,17 @@ CreateInstance_Default_Case:
                     Catch ex As ArgumentOutOfRangeException
                         [Error].Raise(-2147221499, "", ex.Source, mv_CodePageNumber)
                         Value = BinaryCharSet.Default
-                        _TextConvert = System.Text.Encoding.Default
+                        _TextConvert = Binary.AnsiEncoding
 
                     Catch ex As NotSupportedException
                         [Error].Raise(-2147221499, "", ex.Source, mv_CodePageNumber)
                         Value = BinaryCharSet.Default
-                        _TextConvert = System.Text.Encoding.Default
+                        _TextConvert = Binary.AnsiEncoding
 
                     Catch ex As Exception
                         [Error].Raise(-2147221499, ex.Message, ex.Source, mv_CodePageNumber)
                         Value = BinaryCharSet.Default
-                        _TextConvert = System.Text.Encoding.Default
+                        _TextConvert = Binary.AnsiEncoding
 
                     End Try
                 Case Else
@@ -331,17 +337,17 @@ CreateInstance_Default_Case:
             Catch ex As ArgumentOutOfRangeException
                 [Error].Raise(-2147221499, "", ex.Source, mv_CodePageNumber)
                 mv_Code = BinaryCharSet.Default
-                _TextConvert = System.Text.Encoding.Default
+                _TextConvert = Binary.AnsiEncoding
 
             Catch ex As NotSupportedException
                 [Error].Raise(-2147221499, "", ex.Source, mv_CodePageNumber)
                 mv_Code = BinaryCharSet.Default
-                _TextConvert = System.Text.Encoding.Default
+                _TextConvert = Binary.AnsiEncoding
 
             Catch ex As Exception
                 [Error].Raise(-2147221499, ex.Message, ex.Source, mv_CodePageNumber)
                 mv_Code = BinaryCharSet.Default
-                _TextConvert = System.Text.Encoding.Default
+                _TextConvert = Binary.AnsiEncoding
 
             End Try
 

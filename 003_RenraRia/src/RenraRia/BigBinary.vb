@@ -318,7 +318,7 @@ Public Class BigBinary
         Set(ByVal Value As BinaryCharSet)
             Select Case Value
                 Case BinaryCharSet.Default
-                    Me._TextConvert = System.Text.Encoding.Default
+                    Me._TextConvert = Binary.AnsiEncoding
                 Case BinaryCharSet.Ascii
                     Me._TextConvert = System.Text.Encoding.ASCII
                 Case BinaryCharSet.UTF7
@@ -341,16 +341,16 @@ Public Class BigBinary
                         'CodePage nicht unterstützt
                         [Error].Raise(-2147221499, "", ex_ArgumentOutOfRange.Source, Me.mv_CodePageNumber)
                         Value = BinaryCharSet.Default
-                        Me._TextConvert = System.Text.Encoding.Default
+                        Me._TextConvert = Binary.AnsiEncoding
                     Catch ex_NotSupported As NotSupportedException
                         'Codepage ungültig
                         [Error].Raise(-2147221499, "", ex_NotSupported.Source, Me.mv_CodePageNumber)
                         Value = BinaryCharSet.Default
-                        Me._TextConvert = System.Text.Encoding.Default
+                        Me._TextConvert = Binary.AnsiEncoding
                     Catch ex As Exception
                         [Error].Raise(-2147221499, ex.Message, ex.Source, Me.mv_CodePageNumber)
                         Value = BinaryCharSet.Default
-                        Me._TextConvert = System.Text.Encoding.Default
+                        Me._TextConvert = Binary.AnsiEncoding
                     End Try
                 Case Else
                     Return

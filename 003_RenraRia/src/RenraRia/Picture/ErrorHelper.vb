@@ -41,7 +41,7 @@ Public Class ErrorHelper
     Private Shared _Resources() As String = GetResources()
 
     Public Shared Function GetLocalResources(ByVal CultureName As String, ByRef LocalCultureName As String) As String()
-        Select Case CultureName.Substring(0, 2)
+        Select Case Left(CultureName, 2)
             Case ("nl")
                 Dim ret(9) As String
                 ret(ResourceIndex.NoError) = ("Geen fout: (0)")

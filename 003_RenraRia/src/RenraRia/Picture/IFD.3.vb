@@ -34,7 +34,7 @@ Namespace RenraRia.Picture
 		End Function
 		Public Shared Function GetLocalResources(ByVal LanguageID As String, ByRef CultureName As String) As String()
 			Dim Resources() As String
-			Select Case LanguageID.Substring(0, 2)
+			Select Case Left(LanguageID, 2)
 				Case BelarusianLanguageCode
 					Resources = New String(9) {
 					"Package found in file:",

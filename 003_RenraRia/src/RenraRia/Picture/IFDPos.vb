@@ -20,7 +20,7 @@ Namespace RenraRia.Picture
         Page4 = 4
         Page5 = 5
         ' Names under which other parts of the program call the same values
-        None = Unknown
+        None = Page ' positions above it are page numbers, those below the sub-IFDs
         ExifGPSIFD = GPSIFD
         ExifInterOperabilityIFD = IOPIFD
         InteroperabilityIFD = IOPIFD

@@ -111,7 +111,7 @@ Namespace RenraRia.Picture
 			End Function
 
 			Public Shared Function GetLocalResources(CultureInfo As String, ByRef Version As String) As String()
-				Select Case CultureInfo.Substring(0, 2)
+				Select Case Left(CultureInfo, 2)
 					Case c7.ISO2LetterCodeDe
 						Version = c7.CultureDe
 						Return New String() {

@@ -77,7 +77,8 @@ Namespace RenraRia.Picture
 
                 Select Case mk
                     Case JPEG_Marker.APP1
-                        If _ExifMarker Is Nothing AndAlso seg.Length > 6 AndAlso System.Text.Encoding.ASCII.GetString(seg, 0, 4) = "Exif" Then
+                        ' An Exif segment: 6 bytes of header ("Exif" and two zero bytes), then a TIFF header (II or MM, 42).
+                        If _ExifMarker Is Nothing AndAlso seg.Length > 14 AndAlso IsTiffHeader(seg, 6) Then
                             _ExifMarker = m
                             ReadExifMarker(m)
                         End If
@@ -112,6 +113,12 @@ Namespace RenraRia.Picture
             If Not mv_bInit Then [Error].Raise(&H80040004, _Resources(ResourceIndex.NoMarker), DebugPrefix, 0)
             mv_bDirty = False
         End Sub
+
+        Private Shared Function IsTiffHeader(ByVal b As Byte(), ByVal p As Integer) As Boolean
+            If b(p) = &H49 AndAlso b(p + 1) = &H49 Then Return b(p + 2) = 42 AndAlso b(p + 3) = 0
+            If b(p) = &H4D AndAlso b(p + 1) = &H4D Then Return b(p + 2) = 0 AndAlso b(p + 3) = 42
+            Return False
+        End Function
 
         ''' <summary>
         ''' Writes the MP entries (tag MPEntry) and their number (tag NumberOfImages) into the MPF structure.

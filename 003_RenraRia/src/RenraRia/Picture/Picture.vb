@@ -43,6 +43,7 @@ Namespace RenraRia.Picture
 
         Protected _Source As Object = Nothing
         Protected _Bitmap As Bitmap = Nothing
+        Protected _Data As Byte() = Nothing                 ' the bytes the picture was read from
         Protected _Type As Type = Type.Nothing
         Protected _FileName As String = String.Empty
         Protected _File As Object = Nothing
@@ -88,6 +89,7 @@ Namespace RenraRia.Picture
             ElseIf TypeOf Source Is Stream OrElse TypeOf Source Is Byte() OrElse TypeOf Source Is Binary Then
                 Dim Data As Byte() = ToBytes(Source)
                 If _Type = Type.Nothing Then _Type = GetTypeFromID(Data, False)
+                _Data = Data
                 _Source = CreateSource(Data, _Type)
                 If _Source Is Nothing Then _Bitmap = LoadBitmap(Data)
             Else
@@ -118,6 +120,7 @@ Namespace RenraRia.Picture
                     Case ".jps" : If _Type = Type.JPEG Then _Type = Type.JPS
                     Case ".pns" : If _Type = Type.PNG Then _Type = Type.PNS
                 End Select
+                _Data = Data
                 _Source = CreateSource(Data, _Type)
                 If _Source Is Nothing AndAlso _Type <> Type.Nothing Then _Bitmap = LoadBitmap(Data)
             Catch ex As Exception
@@ -164,7 +167,10 @@ Namespace RenraRia.Picture
             Try
                 Using m As New MemoryStream(Data)
                     Using i As Image = Image.FromStream(m)
-                        Return New Bitmap(i)
+                        Dim b As New Bitmap(i)
+                        ' A picture without a resolution (GIF under Mono) gets the screen's 96 dpi.
+                        If b.HorizontalResolution <= 0 OrElse b.VerticalResolution <= 0 Then b.SetResolution(96, 96)
+                        Return b
                     End Using
                 End Using
             Catch ex As Exception
@@ -214,11 +220,30 @@ Namespace RenraRia.Picture
                 If _Bitmap IsNot Nothing Then Return _Bitmap
                 If _Source Is Nothing Then Return Nothing
                 If TypeOf _Source Is Tiff OrElse TypeOf _Source Is TiffContainer Then
-                    _Bitmap = LoadBitmap(CType(_Source.Data(), Binary).toArray())
+                    Try
+                        _Bitmap = LoadBitmap(CType(_Source.Data(), Binary).toArray())
+                    Catch ex As Exception
+                        Me.Error.Raise(0, ex.Message, "Picture.Bitmap", _FileName)
+                    End Try
+                    If _Bitmap Is Nothing AndAlso _Data IsNot Nothing Then _Bitmap = LoadBitmap(_Data)
                     Return _Bitmap
                 End If
-                If TypeOf _Source Is JPEGXR Then Return CType(_Source.Picture(Page), Bitmap)
-                Return CType(_Source.Picture, Bitmap)
+                Dim b As Bitmap = Nothing
+                Try
+                    If TypeOf _Source Is JPEGXR Then
+                        b = CType(_Source.Picture(Page), Bitmap)
+                    Else
+                        b = CType(_Source.Picture, Bitmap)
+                    End If
+                Catch ex As Exception
+                    Me.Error.Raise(0, ex.Message, "Picture.Bitmap", _FileName)
+                End Try
+                ' Where the format's reader gives no image (e.g. a WPF decoder that Mono lacks), GDI+ decodes the bytes.
+                If b Is Nothing AndAlso _Data IsNot Nothing Then
+                    _Bitmap = LoadBitmap(_Data)
+                    b = _Bitmap
+                End If
+                Return b
             End Get
         End Property
 
@@ -230,7 +255,13 @@ Namespace RenraRia.Picture
 
         Public ReadOnly Property Width As Integer
             Get
-                If _Source IsNot Nothing AndAlso TypeOf _Source Is MetaPicture Then Return CType(_Source, MetaPicture).Width
+                If _Source IsNot Nothing AndAlso TypeOf _Source Is MetaPicture Then
+                    Try
+                        Dim v As Integer = CType(_Source, MetaPicture).Width
+                        If v > 0 Then Return v
+                    Catch ex As Exception
+                    End Try
+                End If
                 Dim b As Bitmap = Bitmap(0)
                 Return If(b Is Nothing, 0, b.Width)
             End Get
@@ -238,7 +269,13 @@ Namespace RenraRia.Picture
 
         Public ReadOnly Property Height As Integer
             Get
-                If _Source IsNot Nothing AndAlso TypeOf _Source Is MetaPicture Then Return CType(_Source, MetaPicture).Height
+                If _Source IsNot Nothing AndAlso TypeOf _Source Is MetaPicture Then
+                    Try
+                        Dim v As Integer = CType(_Source, MetaPicture).Height
+                        If v > 0 Then Return v
+                    Catch ex As Exception
+                    End Try
+                End If
                 Dim b As Bitmap = Bitmap(0)
                 Return If(b Is Nothing, 0, b.Height)
             End Get
@@ -308,6 +345,7 @@ Namespace RenraRia.Picture
             Get
                 If _Source Is Nothing Then Return Nothing
                 If TypeOf _Source Is Tiff Then Return CType(_Source, Tiff)
+                If TypeOf _Source Is MetaPicture AndAlso Not CType(_Source, MetaPicture).HasExif Then Return Nothing
                 Try
                     Return TryCast(_Source.ExifObject, Tiff)
                 Catch ex As MissingMemberException
@@ -506,7 +544,12 @@ Namespace RenraRia.Picture
                 Return False
             End If
             Try
-                If _Source IsNot Nothing Then
+                If TypeOf _Source Is JPEG Then
+                    If Not WriteJPEG(CType(_Source, JPEG), f) Then
+                        Me.Error.Raise(0, "No data", "Picture.Save", f)
+                        Return False
+                    End If
+                ElseIf _Source IsNot Nothing Then
                     Dim d As Binary = CType(_Source.Data(), Binary)
                     If d Is Nothing Then
                         Me.Error.Raise(0, "No data", "Picture.Save", f)
@@ -524,6 +567,34 @@ Namespace RenraRia.Picture
                 Me.Error.Raise(0, ex.Message, "Picture.Save", f)
                 Return False
             End Try
+        End Function
+
+        ''' <summary>
+        ''' Writes a JPEG's segments to a file: the JPEG brings its Exif segment up to date with its Exif data
+        ''' (DataLength), then each segment goes out as marker, length (big-endian) and data; the scan data as it is.
+        ''' </summary>
+        Protected Shared Function WriteJPEG(ByVal Source As JPEG, ByVal File As String) As Boolean
+            Source.DataLength(True)
+            Dim markers As JPEGMarker() = Source.Markers()
+            If markers Is Nothing OrElse markers.Length = 0 Then Return False
+            Using fs As New FileStream(File, FileMode.Create, FileAccess.Write)
+                For Each m As JPEGMarker In markers
+                    Select Case m.Marker
+                        Case JPEG_Marker.SOI, JPEG_Marker.EOI
+                            fs.WriteByte(&HFF) : fs.WriteByte(m.Marker)
+                        Case JPEG_Marker.DATA
+                            Dim d As Byte() = m.Data.getByteArray(0, -1)
+                            fs.Write(d, 0, d.Length)
+                        Case Else
+                            Dim d As Byte() = m.Data.getByteArray(0, -1)
+                            Dim l As Integer = d.Length + 2
+                            fs.WriteByte(&HFF) : fs.WriteByte(m.Marker)
+                            fs.WriteByte(CByte(l >> 8)) : fs.WriteByte(CByte(l And &HFF))
+                            fs.Write(d, 0, d.Length)
+                    End Select
+                Next
+            End Using
+            Return True
         End Function
 
         ''' <summary>

@@ -38,7 +38,7 @@ Public Class PixelFormatTranslation
 
         Dim Resources() As String
 
-        Select Case CultureName.Substring(0, 2)
+        Select Case Left(CultureName, 2)
 
             Case ""
 

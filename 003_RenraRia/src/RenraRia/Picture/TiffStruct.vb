@@ -6,7 +6,7 @@ Namespace RenraRia.Picture
 
 #Region "Local Language Resources"
         Public Shared Function GetLocalResources(ByVal LocalCulture As String, ByRef LocalCultureName As String) As String()
-            Select Case LocalCulture.Substring(0, 2)
+            Select Case Left(LocalCulture, 2)
                 Case "de"
                     LocalCultureName = "de"
                     Return New String() {
