@@ -94,7 +94,7 @@ Partial Public Class BMP
                 InfoHeader.Compression = BitmapCompressionMode.RLE4   ' 4 bpp RLE
                 Try
                     System.Threading.Thread.BeginCriticalRegion()
-                    BMPData = Bitmap.LockBits(Bounds, Imaging.ImageLockMode.WriteOnly, Bitmap.PixelFormat)
+                    BMPData = Bitmap.LockBits(Bounds, Imaging.ImageLockMode.ReadOnly, Bitmap.PixelFormat)
 
                     FullImageSize = Math.Abs(BMPData.Stride * Bitmap.Height)
 
@@ -359,7 +359,7 @@ Partial Public Class BMP
                 InfoHeader.Compression = BitmapCompressionMode.RLE8   ' 8 bpp RLE
                 Try
                     System.Threading.Thread.BeginCriticalRegion()
-                    BMPData = Bitmap.LockBits(Bounds, Imaging.ImageLockMode.WriteOnly, Bitmap.PixelFormat)
+                    BMPData = Bitmap.LockBits(Bounds, Imaging.ImageLockMode.ReadOnly, Bitmap.PixelFormat)
 
                     FullImageSize = BMPData.Stride * Bitmap.Height
 

@@ -130,7 +130,7 @@ Namespace RenraRia.Picture
             nb = New Binary(Nothing)
             Try
                 System.Threading.Thread.BeginCriticalRegion()
-                Data = h.LockBits(R, ImageLockMode.WriteOnly, h.PixelFormat)
+                Data = h.LockBits(R, ImageLockMode.ReadOnly, h.PixelFormat)
                 ST = Data.Stride * Math.Abs(h.Height)
                 IH.ImageSize = ST
                 S += ST
@@ -173,7 +173,7 @@ Namespace RenraRia.Picture
                 IP = Data.Scan0
                 S = Data.Stride
                 LinePos = dPos + ST - S
-                For PIdx = 0 To Height() - 1
+                For PIdx = 0 To h.Height - 1
                     Marshal.Copy(IP, F, LinePos, S)
                     LinePos -= S
                     IP += S
@@ -214,7 +214,8 @@ Namespace RenraRia.Picture
                 Val = 14
             End If
 
-            Ar = h.getByteArray(Val, 14)
+            ' The file header is the first 14 bytes; the info header follows it.
+            Ar = h.getByteArray(0, 14)
 
             Try
                 PinHandle = GCHandle.Alloc(Ar, GCHandleType.Pinned)
@@ -227,8 +228,6 @@ Namespace RenraRia.Picture
                     PinHandle.Free()
                 End If
             End Try
-
-            Val += 14
 
             _InfoHeader = New BitmapInfoHeaderCore
             _InfoHeader.InfoHeaderSize = h.getUInteger(Val)

@@ -347,7 +347,7 @@ Partial Public Class BMP
             ' Marks the locked-bits section so the host knows an abort here could affect more than
             ' this thread.
             Thread.BeginCriticalRegion()
-            bmData = Pic.LockBits(rect, ImageLockMode.WriteOnly, Pic.PixelFormat)
+            bmData = Pic.LockBits(rect, ImageLockMode.ReadOnly, Pic.PixelFormat)
             ' Stride is negative for bottom-up bitmaps, hence Abs. Stride already includes the
             ' padding of each row to 4 bytes, which matches the row layout BMP expects.
             s = Math.Abs(bmData.Stride * Pic.Height)

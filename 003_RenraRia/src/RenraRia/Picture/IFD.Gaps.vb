@@ -94,6 +94,16 @@ Namespace RenraRia.Picture
             End Get
         End Property
 
+        ''' <summary>The IFD is the GPS IFD: the value of a GPSInfo tag (its parent tag or a tag of its parent IFD).</summary>
+        Protected Shared Function IsGPSIFD(ByVal d As IFD) As Boolean
+            If d Is Nothing Then Return False
+            Dim pt As IFDTag = TryCast(d.Parent, IFDTag)
+            If pt IsNot Nothing Then Return pt.Tag = ExifTag.GPSInfoIFDPointer
+            Dim pd As IFD = TryCast(d.Parent, IFD)
+            If pd Is Nothing OrElse Not pd.TagExists(ExifTag.GPSInfoIFDPointer) Then Return False
+            Return pd.Tag(ExifTag.GPSInfoIFDPointer).Value Is d
+        End Function
+
         ''' <summary>UTF-8 text tags (Exif 3) may be written.</summary>
         Protected Function IsUTF8Allowed() As Boolean
             Return Root IsNot Nothing AndAlso Root.UseEXIF3UTFTagTypes

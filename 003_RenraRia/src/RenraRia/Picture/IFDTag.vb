@@ -53,7 +53,8 @@ Namespace RenraRia.Picture
             If w > 0 And w < 14 Then
                 ValueType = w
             ElseIf TypeOf t Is IFD Then
-                Select Case t.Name
+                ' The GPS IFD is the one a GPSInfo tag points to (IFDs have no names that tell them apart).
+                Select Case If(IsGPSIFD(t), "", t.Name & "-")
                     Case "" : ValueType = GPSValueType(h)
                         If ValueType = TIFF_IFDType.Unknown Then
                             If Root IsNot Nothing Then Root.Error.Raise(-2147221484, IFD.ResourceString(IFD.ResourceIndex.TagNoNotKnown), 0, "Tag object: " & Tag.ToString())

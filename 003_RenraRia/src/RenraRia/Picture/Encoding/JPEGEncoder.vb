@@ -749,7 +749,7 @@ Namespace RenraRia.Picture.Encoding
         Private Class Marker
 
             Public Shared Function App0Marker() As JPEGMarker
-                Dim nBinary As New Binary(Nothing, "", "JFIF", BinaryCharSet.Default, -1) : nBinary.Resize(14)
+                Dim nBinary As New Binary(Nothing, "MM", "JFIF", BinaryCharSet.Default, -1) : nBinary.Resize(14)
                 Dim mRetVal As New JPEGMarker(&HE0S, nBinary)
                 With nBinary
                     .setString(0, "JFIF".ToCharArray, -1) : .setByte(5, 1) : .setByte(6, 2) : .setByte(7, 0)
@@ -759,7 +759,7 @@ Namespace RenraRia.Picture.Encoding
             End Function
 
             Public Shared Function SOF0Marker(ByVal Width As Integer, ByVal Height As Integer) As JPEGMarker
-                Dim nBinary As New Binary(Nothing, "", "", BinaryCharSet.Default, -1) : nBinary.Resize(15)
+                Dim nBinary As New Binary(Nothing, "MM", "", BinaryCharSet.Default, -1) : nBinary.Resize(15)
                 Dim mRetVal As New JPEGMarker(&HC0S, nBinary)
                 With nBinary
                     .setByte(0, 8) : .setUShort(1, CUShort(Height)) : .setUShort(3, CUShort(Width))
@@ -773,7 +773,7 @@ Namespace RenraRia.Picture.Encoding
             Public Shared Function DQTMarker(ByVal Image As JPEGCodingData) As JPEGMarker
                 ' The payload excludes the length field: 130 bytes with the same layout as
                 ' DQTinfotype. Byte 0, the Y table id, is left at 0.
-                Dim nBinary As New Binary(Nothing, "", "", BinaryCharSet.Default, -1) : nBinary.Resize(130)
+                Dim nBinary As New Binary(Nothing, "MM", "", BinaryCharSet.Default, -1) : nBinary.Resize(130)
                 Dim mRetVal As New JPEGMarker(&HDBS, nBinary)
                 Dim Pos As Integer
                 With nBinary
@@ -788,7 +788,7 @@ Namespace RenraRia.Picture.Encoding
                 Dim Pos, Len As Integer
                 ' 416 is the DHT payload without the length field. Byte 0 (Y DC class/id) is not
                 ' set and must read as 0.
-                Dim nBinary As New Binary(Nothing, "", "", BinaryCharSet.Default, -1) : nBinary.Resize(416)
+                Dim nBinary As New Binary(Nothing, "MM", "", BinaryCharSet.Default, -1) : nBinary.Resize(416)
                 Dim mRetVal As New JPEGMarker(&HC4S, nBinary)
                 With nBinary
                     Pos = 1
@@ -817,7 +817,7 @@ Namespace RenraRia.Picture.Encoding
             Public Shared Function SOSMarker() As JPEGMarker
                 ' Bytes 2, 7 and 9 are not set and must read as 0: Y uses tables 0, Ss is 0 and
                 ' Ah/Al is 0.
-                Dim nBinary As New Binary(Nothing, "", "", BinaryCharSet.Default, -1) : nBinary.Resize(10)
+                Dim nBinary As New Binary(Nothing, "MM", "", BinaryCharSet.Default, -1) : nBinary.Resize(10)
                 Dim mRetVal As New JPEGMarker(&HDAS, nBinary)
                 With nBinary
                     .setByte(0, 3) : .setByte(1, 1) : .setByte(3, 2) : .setByte(4, &H11) : .setByte(5, 3)
