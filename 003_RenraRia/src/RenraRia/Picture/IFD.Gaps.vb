@@ -109,9 +109,9 @@ Namespace RenraRia.Picture
             Return Root IsNot Nothing AndAlso Root.UseEXIF3UTFTagTypes
         End Function
 
-        ''' <summary>A text value loses its trailing NUL terminators; other values stay as they are.</summary>
+        ''' <summary>A text value loses the terminator the writer puts after it (and NULs); other values stay as they are.</summary>
         Protected Shared Function CheckString(ByVal Value As Object) As Object
-            If TypeOf Value Is String Then Return CStr(Value).TrimEnd(ChrW(0))
+            If TypeOf Value Is String Then Return CStr(Value).TrimEnd(gdo(ChrW(1)).ToCharArray).TrimEnd(ChrW(0))
             Return Value
         End Function
     End Class
