@@ -1,0 +1,155 @@
+Imports System.Drawing
+Imports System.Drawing.Imaging
+Imports RenraRia.Picture
+
+' Area 3-PIC: the picture formats (JPEG, PNG, BMP, GIF, TIFF), their Exif data and the converter behind "save as".
+Public Class PicTests
+
+    Public Sub New()
+        ' The JPEG codec the options offer besides TurboJPEG: under Mono the TurboJPEG wrapper cannot load (its
+        ' methods name WPF types, which Mono lacks), so the tests encode with the .NET codec.
+        JPEG.JPEGCodec = JPEG.eJPEGCodec.DotNet
+    End Sub
+
+    ' A picture the tests make themselves: red left half, blue right half.
+    Private Shared Function MakeBitmap(ByVal w As Integer, ByVal h As Integer) As Bitmap
+        Dim b As New Bitmap(w, h, PixelFormat.Format24bppRgb)
+        Using g As Graphics = Graphics.FromImage(b)
+            g.FillRectangle(Brushes.Red, 0, 0, w \ 2, h)
+            g.FillRectangle(Brushes.Blue, w \ 2, 0, w - w \ 2, h)
+        End Using
+        Return b
+    End Function
+
+    Private Shared Function TempFile(ByVal ext As String) As String
+        Return Path.Combine(Path.GetTempPath(), "pictest_" & Guid.NewGuid().ToString("N") & "." & ext)
+    End Function
+
+    Private Shared Function GdiFormat(ByVal ext As String) As ImageFormat
+        Select Case ext
+            Case "jpg" : Return ImageFormat.Jpeg
+            Case "png" : Return ImageFormat.Png
+            Case "bmp" : Return ImageFormat.Bmp
+            Case "gif" : Return ImageFormat.Gif
+            Case Else : Return ImageFormat.Tiff
+        End Select
+    End Function
+
+    Private Shared Function Convert(ByVal pic as RenraRia.Picture.Picture, ByVal target As String) As RenraRia.Picture.Picture
+        Select Case target
+            Case "jpg" : Return ImageConvert.Convert2JPEG(pic, ImageConvert.ParamJPEG.DefaultParam())
+            Case "png" : Return ImageConvert.Convert2PNG(pic, ImageConvert.ParamPNG.DefaultParam())
+            Case "bmp" : Return ImageConvert.Convert2BMP(pic, ImageConvert.ParamBMP.DefaultParam())
+            Case Else : Return ImageConvert.Convert2TIFF(pic, ImageConvert.ParamTIFF.DefaultParam())
+        End Select
+    End Function
+
+    ' Save as: a picture of each format is read to a bitmap and written in another format; read back, it keeps
+    ' its size and colours.
+    <Theory>
+    <InlineData("jpg", "bmp")>
+    <InlineData("png", "jpg")>
+    <InlineData("bmp", "jpg")>
+    <InlineData("gif", "bmp")>
+    <InlineData("tif", "jpg")>
+    Public Sub SaveAsConvertsBetweenFormats(ByVal source As String, ByVal target As String)
+        Dim src As String = TempFile(source), dst As String = TempFile(target)
+        Try
+            Using b As Bitmap = MakeBitmap(32, 24)
+                b.Save(src, GdiFormat(source))
+            End Using
+            Dim pic As New RenraRia.Picture.Picture(src, False, False)
+            Assert.NotNull(pic.Bitmap(0))
+            Assert.Equal(New Size(32, 24), pic.Bitmap(0).Size)
+
+            Dim converted As RenraRia.Picture.Picture = Convert(pic, target)
+            Assert.NotNull(converted)
+            Assert.True(converted.Save(dst))
+
+            Dim back As New RenraRia.Picture.Picture(dst, False, False)
+            Dim bmp As Bitmap = back.Bitmap(0)
+            Assert.Equal(New Size(32, 24), bmp.Size)
+            Dim left As Color = bmp.GetPixel(4, 12), right As Color = bmp.GetPixel(28, 12)
+            Assert.True(left.R > 180 AndAlso left.B < 80, "left half stays red: " & left.ToString)
+            Assert.True(right.B > 180 AndAlso right.R < 80, "right half stays blue: " & right.ToString)
+        Finally
+            File.Delete(src) : File.Delete(dst)
+        End Try
+    End Sub
+
+    ' Exif of a JPEG: tags of IFD0 are written into a JPEG without Exif (a changed one with its new value) and
+    ' read back from the file.
+    <Fact>
+    Public Sub JpegExifIsWrittenChangedAndReadBack()
+        Dim f As String = TempFile("jpg")
+        Try
+            Using b As Bitmap = MakeBitmap(40, 30)
+                b.Save(f, ImageFormat.Jpeg)
+            End Using
+            Dim pic As New RenraRia.Picture.Picture(f, False, True)
+            Assert.Null(pic.ExifObject)
+            Dim jpg As JPEG = CType(pic.SourceClass, JPEG)
+            jpg.ExifCreate()
+            Dim t As Tiff = jpg.ExifObject()
+            t.Page(0).TagAdd(ExifTag.Make, "RenraRia Test")
+            t.Page(0).TagAdd(ExifTag.Artist, "Tester")
+            t.Page(0).Tag(ExifTag.Make).Value = "Changed"
+            Assert.True(pic.Save(f))
+
+            Dim again As New RenraRia.Picture.Picture(f, False, False)
+            Dim t2 As Tiff = again.ExifObject
+            Assert.NotNull(t2)
+            Assert.Equal("Changed", CStr(t2.Page(0).Tag(ExifTag.Make).Value))
+            Assert.Equal("Tester", CStr(t2.Page(0).Tag(ExifTag.Artist).Value))
+            Assert.Equal(New Size(40, 30), again.Bitmap(0).Size)
+        Finally
+            File.Delete(f)
+        End Try
+    End Sub
+
+    ' Exif of a TIFF: a tag of IFD0 survives writing and reading; a changed tag is read back changed.
+    <Fact>
+    Public Sub TiffExifIsWrittenChangedAndReadBack()
+        Dim f As String = TempFile("tif")
+        Try
+            Dim t As Tiff
+            Using b As Bitmap = MakeBitmap(20, 10)
+                t = New Tiff(b)
+            End Using
+            t.Page(0).TagAdd(ExifTag.Artist, "Tester")
+            File.WriteAllBytes(f, t.Data().toArray())
+
+            Dim pic As New RenraRia.Picture.Picture(f, False, True)
+            Assert.Equal(RenraRia.Picture.Type.TIFF, pic.ImageType)
+            Dim t2 As Tiff = pic.ExifObject
+            Assert.Equal("Tester", CStr(t2.Page(0).Tag(ExifTag.Artist).Value))
+            Assert.Equal(20, CInt(t2.Page(0).Tag(ExifTag.ImageWidth).Value))
+
+            t2.Page(0).Tag(ExifTag.Artist).Value = "Other"
+            Assert.True(pic.Save(f))
+            Dim back As New RenraRia.Picture.Picture(f, False, False)
+            Assert.Equal("Other", CStr(back.ExifObject.Page(0).Tag(ExifTag.Artist).Value))
+        Finally
+            File.Delete(f)
+        End Try
+    End Sub
+
+    ' Thumbnail: the picture is scaled into the thumbnail box, keeping its side ratio.
+    <Fact>
+    Public Sub PictureIsScaledToAThumbnail()
+        Dim f As String = TempFile("png")
+        Try
+            Using b As Bitmap = MakeBitmap(400, 200)
+                b.Save(f, ImageFormat.Png)
+            End Using
+            Dim pic As New RenraRia.Picture.Picture(f, False, False)
+            Dim thumb As Bitmap = pic.GetThumbnail(New Size(160, 160))
+            Assert.Equal(New Size(160, 80), thumb.Size)
+            Assert.True(thumb.GetPixel(10, 40).R > 180)
+            Assert.True(thumb.GetPixel(150, 40).B > 180)
+        Finally
+            File.Delete(f)
+        End Try
+    End Sub
+
+End Class
