@@ -45,3 +45,83 @@ Namespace Microsoft.WindowsAPICodePack.Taskbar
     End Class
 
 End Namespace
+
+' The jump list of the taskbar (Windows 7 and later). The main window builds it only where
+' TaskbarManager.IsPlatformSupported, so here it is never shown.
+Namespace Microsoft.WindowsAPICodePack.Taskbar
+
+    Public Enum JumpListKnownCategoryType
+        Neither = 0
+        Recent = 1
+        Frequent = 2
+    End Enum
+
+    Public Interface IJumpListItem
+        Property Path As String
+    End Interface
+
+    Public Class JumpListLink
+        Implements IJumpListItem
+
+        Public Sub New(ByVal pathValue As String, ByVal titleValue As String)
+            Path = pathValue
+            Title = titleValue
+        End Sub
+
+        Public Property Path As String Implements IJumpListItem.Path
+        Public Property Title As String
+        Public Property Arguments As String
+        Public Property IconReference As Microsoft.WindowsAPICodePack.Shell.IconReference
+    End Class
+
+    Public Class JumpListCustomCategory
+        Private ReadOnly _Items As New List(Of IJumpListItem)
+
+        Public Sub New(ByVal categoryName As String)
+            Name = categoryName
+        End Sub
+
+        Public Property Name As String
+
+        Public Sub AddJumpListItems(ByVal ParamArray items As IJumpListItem())
+            _Items.AddRange(items)
+        End Sub
+    End Class
+
+    Public Class JumpList
+        Private ReadOnly _Categories As New List(Of JumpListCustomCategory)
+
+        Private Sub New()
+        End Sub
+
+        Public Shared Function CreateJumpList() As JumpList
+            Return New JumpList()
+        End Function
+
+        Public Property KnownCategoryToDisplay As JumpListKnownCategoryType
+        Public Property KnownCategoryOrdinalPosition As Integer
+
+        Public Sub AddCustomCategories(ByVal ParamArray customCategories As JumpListCustomCategory())
+            _Categories.AddRange(customCategories)
+        End Sub
+
+        ''' <summary>Hands the list to the Windows taskbar; there is none here.</summary>
+        Public Sub Refresh()
+        End Sub
+    End Class
+
+End Namespace
+
+Namespace Microsoft.WindowsAPICodePack.Shell
+
+    Public Structure IconReference
+        Public Sub New(ByVal moduleName As String, ByVal resourceId As Integer)
+            Me.ModuleName = moduleName
+            Me.ResourceId = resourceId
+        End Sub
+
+        Public Property ModuleName As String
+        Public Property ResourceId As Integer
+    End Structure
+
+End Namespace

@@ -162,6 +162,17 @@ Partial Public Module AppFunctions
         Return Used >= 0 AndAlso Used <= Days
     End Function
 
+    ''' <summary>
+    ''' Zeigt den Dialog zur Eingabe des Lizenzschlüssels und gibt True zurück, wenn der
+    ''' eingegebene Schlüssel angenommen wurde.
+    ''' </summary>
+    Public Function LizenzDialog() As Boolean
+        Using Dialog As New dlgLizenz(InstallDate)
+            If Dialog.ShowDialog() <> DialogResult.OK Then Return False
+            Return WPLicens.Licence.Register(Dialog.txtRegName.Text, Dialog.txtEMail.Text, Dialog.txtKey.Text)
+        End Using
+    End Function
+
 #End Region
 
 #Region "Drucker, Mail, Exif"

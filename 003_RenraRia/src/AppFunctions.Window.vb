@@ -1,23 +1,8 @@
 ''' <summary>
-''' Die Programmfunktionen, die Teile des Hauptfensters halten: Lizenzdialog, FTP- und
+''' Die Programmfunktionen, die Teile des Hauptfensters halten: FTP- und
 ''' Kontakt-Ansicht, Dateigruppen, Autovervollständigen, IPTC-Favoriten und IPTC-Zeichensätze.
 ''' </summary>
 Partial Public Module AppFunctions
-
-#Region "Lizenzdialog"
-
-    ''' <summary>
-    ''' Zeigt den Dialog zur Eingabe des Lizenzschlüssels und gibt True zurück, wenn der
-    ''' eingegebene Schlüssel angenommen wurde.
-    ''' </summary>
-    Public Function LizenzDialog() As Boolean
-        Using Dialog As New dlgLizenz(InstallDate)
-            If Dialog.ShowDialog() <> DialogResult.OK Then Return False
-            Return WPLicens.Licence.Register(Dialog.txtRegName.Text, Dialog.txtEMail.Text, Dialog.txtKey.Text)
-        End Using
-    End Function
-
-#End Region
 
 #Region "FTP- und Kontakt-Ansicht"
 

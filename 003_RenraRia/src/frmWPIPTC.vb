@@ -78,7 +78,7 @@ Partial Public Class frmWPIPTC
     Private mv_Action As Boolean
     Public Abort As Boolean
     Private _bEraseToRecycleBin As Boolean
-    Private _MyRenderer As ToolStripRenderer
+    Private _MyRenderer As RenraRia.ToolStripRenderer.Vista
     Private _tsPrograms As ToolStrip
     Private _FastDialog As Boolean
     Private _FastDirectory As Boolean

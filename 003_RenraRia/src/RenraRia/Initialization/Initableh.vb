@@ -190,7 +190,7 @@ Public Class InitClasses
 
     End Function
 
-    Public Function Add(target As Initable) As ControlItems.ControlItem
+    Public Function Add(Of T As Initable)(target As T) As ControlItems.ControlItem
 
         If target Is Nothing = True Then Return Nothing
         mv_oControls.Add(New ControlItems.ControlItem_Initable(target))
