@@ -44,7 +44,6 @@ Partial Public Module AppFunctions
     Public Sub LoadVCardControl(ByVal Owner As frmWPIPTC)
         If _VCardControl IsNot Nothing Then Return
         _VCardControl = New Global.VCardControl()
-        _VCardControl.Name = "VCardControl"
         _VCardControl.Dock = DockStyle.Fill
         Owner.ContactToolStripContainer.ContentPanel.Controls.Add(_VCardControl)
     End Sub

@@ -343,7 +343,7 @@ Public Class clsDateiVerbinder
                             Exit While
                     End Select
                     Dim Text = ""
-                    For Each ErrorMessage In mv_Picture.Error
+                    For Each ErrorMessage In mv_Picture.Error.Errors()
                         Text &= ErrorMessage.Description & vbNewLine
                     Next
                     Threading.Thread.Sleep(100)
@@ -558,7 +558,7 @@ Public Class clsDateiVerbinder
                 DirectCast(mv_Picture.SourceClass, PictureFormats.PNG).ExifCreate()
             Case PictureFormats.Type.WEBP
                 With DirectCast(mv_Picture.SourceClass, PictureFormats.WebP)
-                    Dim Exif As New PictureFormats.Tiff("Exif", 42, ByteOrderBE)
+                    Dim Exif As New PictureFormats.Tiff(ByteOrder.BigEndian, 42, "Exif")
                     Exif.ExifCreate()
                     .ExifImport(Exif)
                     Dirty = True
@@ -894,7 +894,7 @@ Public Class clsDateiVerbinder
     Private Sub View_DataChanged(ByVal Sender As Object, ByVal change As ViewPicture.ChangeType) Handles Show.DataChanged
         Select Case mv_Tab.SelectedTab.Name
             Case Encoding.UTF8.GetString(New Byte() {&H45, &H78, &H69, &H66})
-                If (change And ViewPicture.ChangeType.ExifChanged) > 0 Then
+                If (change And ViewPicture.ChangeType.Exif) > 0 Then
                     If mv_Picture IsNot Nothing Then
                         If Not mv_ExifView Is Nothing Then
                             mv_ExifView.View(mv_Picture, True, mv_Editable)
@@ -902,7 +902,7 @@ Public Class clsDateiVerbinder
                     End If
                 End If
             Case Encoding.UTF8.GetString(New Byte() {&H53, &H75, &H63, &H68, &H65, &H6E})
-                If (change And ViewPicture.ChangeType.IptcChanged) > 0 Then
+                If (change And ViewPicture.ChangeType.IPTC) > 0 Then
                     If mv_Picture IsNot Nothing Then
                         If Not mv_IPTCView Is Nothing Then
                             If Not mv_IPTCView.Dirty Then
@@ -914,7 +914,7 @@ Public Class clsDateiVerbinder
             Case Encoding.UTF8.GetString(New Byte() {&H49, &H6E, &H66, &H6F, &H72, &H6D, &H61, &H74, &H69, &H6F, &H6E})
                 _PictureInfo.Picture = mv_Picture
             Case Encoding.UTF8.GetString(New Byte() {&H58, &H4D, &H50})
-                If (change And ViewPicture.ChangeType.TagPadIdChanged) > 0 Then
+                If (change And ViewPicture.ChangeType.XMP) > 0 Then
                     If mv_Picture IsNot Nothing Then
                         If Not _XMPView Is Nothing Then
                             _XMPView.Picture = mv_Picture

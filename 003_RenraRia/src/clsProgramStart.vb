@@ -379,7 +379,7 @@ Partial Public Class clsProgramStart
                     Using DataPicture As New RenraRia.Picture.Picture(FocusFordFileInfo, False, False)
                         DataPicture.ExifImport(Exif)
                         DataPicture.IPTCObject = IPTC
-                        DataPicture.Save()
+                        DataPicture.Save(Nothing)
                     End Using
                 End If
 
@@ -404,7 +404,7 @@ Partial Public Class clsProgramStart
                                     DataPicture.IPTCObject = pIptc
                                     pIptc = Nothing
                                 End If
-                                DataPicture.Save()
+                                DataPicture.Save(Nothing)
                             End Using
                         End If
                     Next

@@ -367,12 +367,12 @@ Partial Public Class dlgOptions
     End Sub
 
     Private Sub cmdIPTCReplaceDialog_Click(sender As Object, e As EventArgs) Handles cmdIPTCReplaceDialog.Click
-        Call Me.byy()
+        Call Me.SaveIPTCData()
         With New frmReplaceEdit(Me._oIPTCReplace, Me._oIPTCReplace.Item("", True).KeyExt("IPTCField", ""))
             .ShowDialog()
             .Dispose()
         End With
-        Call Me.byx()
+        Call Me.InitIPTCData()
     End Sub
 
 End Class

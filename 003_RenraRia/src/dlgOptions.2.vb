@@ -27,6 +27,7 @@ Partial Public Class dlgOptions
 
     ' Aufruf für den Windows-Form-Designer erforderlich.
     InitializeComponent()
+    SetControlTagParent()
 
     HelpProvider.HelpNamespace = AppFunctions.HelpProvider()
 

@@ -301,8 +301,8 @@ Partial Public Class dlgOptions
             oINISection = Nothing
         End Try
 
-        ReadINIFilePattern()
-        ReadINISort()
+        InitXMPData()
+        InitAddressData()
 
         Try
             oINISection = _oINI.Item(INI_SECTION_QUERY, True)

@@ -1,4 +1,3 @@
-Imports RenraRia
 Imports RenraRia.Dialog
 Imports RenraRia.MessageBox
 Imports RenraRia.Data.Address
@@ -253,7 +252,7 @@ Partial Public Class dlgOptions
     End Sub
 
     Private Sub VCardSortClick(sender As Object, e As EventArgs) Handles tsbVCardSort.Click
-        Dim sel As String() = Dialog.EditDialog.EditList(Me, _AddressContainer.DocumentDescriptions, "Sort Address book", Nothing, False, -1, True, False)
+        Dim sel As String() = RenraRia.Dialog.EditDialog.EditList(Me, _AddressContainer.DocumentDescriptions, "Sort Address book", Nothing, False, -1, True, False)
         Dim tmp As New List(Of VCard.Document)
         For Each i As String In sel
             Dim doc As VCard.Document = _AddressContainer.FindByDescription(i)

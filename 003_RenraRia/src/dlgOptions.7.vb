@@ -123,7 +123,8 @@ Partial Public Class dlgOptions
         End Try
 
         SaveIPTCData()
-        SaveFileTypes()
+        SaveXMPData()
+        SaveAddressData()
 
         ' Section "Programs" speichern
         Try

@@ -57,12 +57,12 @@ Partial Class dlgOptions
 
                 If row.DataGridView.CurrentCell Is Nothing Then
                     Select Case RenraRia.Skin.Skin.SkinStyle
-                        Case RenraRia.Skin.Skin.SkinStyleMember.Win8 : RenraRia.Dialog.Routinen.Graphics.DrawWin8Bar(rect, e.Graphics, RenraRia.Dialog.Routinen.Graphics.BarType.Hover, Nothing)
+                        Case RenraRia.Skin.Skin.SkinStyleMember.Windows8 : RenraRia.Dialog.Routinen.Graphics.DrawWin8Bar(rect, e.Graphics, RenraRia.Dialog.Routinen.Graphics.BarType.Hover, Nothing)
                         Case Else : RenraRia.Dialog.Routinen.Graphics.DrawVistaBar(rect, e.Graphics, RenraRia.Dialog.Routinen.Graphics.BarType.Hover, Nothing)
                     End Select
                 Else
                     Select Case RenraRia.Skin.Skin.SkinStyle
-                        Case RenraRia.Skin.Skin.SkinStyleMember.Win8 : RenraRia.Dialog.Routinen.Graphics.DrawWin8Bar(rect, e.Graphics, RenraRia.Dialog.Routinen.Graphics.BarType.Hover, Nothing)
+                        Case RenraRia.Skin.Skin.SkinStyleMember.Windows8 : RenraRia.Dialog.Routinen.Graphics.DrawWin8Bar(rect, e.Graphics, RenraRia.Dialog.Routinen.Graphics.BarType.Hover, Nothing)
                         Case Else : RenraRia.Dialog.Routinen.Graphics.DrawVistaBar(rect, e.Graphics, RenraRia.Dialog.Routinen.Graphics.BarType.Hover, Nothing)
                     End Select
                 End If

@@ -1,6 +1,7 @@
 ''' <summary>
 ''' Die Namen der Abschnitte und Schlüssel der Einstellungsdatei, die der Optionen-Dialog liest und
-''' schreibt, die Kulturnamen seiner eigenen Texte und die Beschriftung der Auswahlschaltfläche.
+''' schreibt, die Kulturnamen seiner eigenen Texte, die Beschriftung der Auswahlschaltfläche und
+''' das Laden der Texte beim Öffnen.
 ''' </summary>
 Partial Public Class dlgOptions
 
@@ -102,5 +103,13 @@ Partial Public Class dlgOptions
         Public Const _OpenKlammer As String = "("
         Public Const _CloseKlammer As String = ")"
     End Class
+
+    ''' <summary>
+    ''' Holt die Texte des Dialogs für die Kultur, die beim Öffnen gilt (sie kann sich seit dem
+    ''' ersten Laden der Klasse geändert haben).
+    ''' </summary>
+    Private Sub InitialLanguage()
+        _Resources = GetLocalResources()
+    End Sub
 
 End Class

@@ -355,7 +355,7 @@ Partial Public Class frmTimeSerialEdit
         Worker.Start(Job)
     End Sub
 
-    Private Sub UpdateListItem(lstImage As VelmeLix, tIndex As Integer, Picture As PictureInfo)
+    Private Sub UpdateListItem(lstImage As VelmeLix, tIndex As Integer, Picture As Thumbnail.PictureInfo)
         If tIndex = -1 Then
             Dim Entry As ReferenceListItem
             For index = 0 To lstImage.Items.Count - 1
@@ -416,16 +416,16 @@ Partial Public Class frmTimeSerialEdit
             Files(idx) = DirectCast(lstImageDestination.Items(idx), ReferenceListItem).File
         Next
 
-        Dim TimeTags As Metadata.Exif.Editing.DateTimeEditor.ChangeDateTimeTags
+        Dim TimeTags As c.g.i.TimeEdit.ChangeDateTimeTags
 
         If chkDateTimeOriginalSet.Checked Then
-            TimeTags = Metadata.Exif.Editing.DateTimeEditor.ChangeDateTimeTags.DateTimeOriginal
+            TimeTags = c.g.i.TimeEdit.ChangeDateTimeTags.DateTimeOriginal
         End If
         If chkDateTimeDigitizedSet.Checked Then
-            TimeTags = TimeTags Or Metadata.Exif.Editing.DateTimeEditor.ChangeDateTimeTags.CreateDateDigitized
+            TimeTags = TimeTags Or c.g.i.TimeEdit.ChangeDateTimeTags.DateTimeDigitized
         End If
 
-        Metadata.Exif.Editing.DateTimeEditor.RunTimeEdit(Me.FormParent, Files, TimeTags, _
+        c.g.i.TimeEdit.RunTimeEdit(Me.FormParent, Files, TimeTags, _
                              dtpNewExifDateTimeOriginal.Value, _DiffTime, chkWriteRelativ.Checked, _FileSource)
 
 

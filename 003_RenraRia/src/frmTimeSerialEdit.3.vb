@@ -79,7 +79,7 @@ Partial Public Class frmTimeSerialEdit
 
             Using picRaw As New RenraRia.Picture.Picture(DirectCast(lstImageDestination.SelectedItem, ReferenceListItem).File, useAlternativeFile, False)
 
-                If _ViewDestination IsNot Nothing Then _ViewDestination.SetPicture(picRaw.GDIPicture(0), "", False, Nothing, Nothing)
+                If _ViewDestination IsNot Nothing Then _ViewDestination.SetPicture(picRaw.Bitmap(0), "", False, Nothing, Nothing)
 
                 If picRaw.HasExif(True) Then
                     With picRaw.UNIExifObject()
@@ -167,7 +167,7 @@ Partial Public Class frmTimeSerialEdit
 
             Using picRaw As New RenraRia.Picture.Picture(DirectCast(lstImageReference.SelectedItem, ReferenceListItem).File, useAlternativeFile, False)
 
-                If _ViewReference IsNot Nothing Then _ViewReference.SetPicture(picRaw.GDIPicture(0), "", False, Nothing, Nothing)
+                If _ViewReference IsNot Nothing Then _ViewReference.SetPicture(picRaw.Bitmap(0), "", False, Nothing, Nothing)
 
                 If picRaw.HasExif(True) Then
                     With picRaw.UNIExifObject()
@@ -301,10 +301,10 @@ Partial Public Class frmTimeSerialEdit
 
         Select Case li.Name
             Case Replace(_Resources(4), " ... ", "")
-                _MoveImageToDestination(li, lstFiles.ToArray, True)
+                LoadFileList(li, lstFiles.ToArray, True)
                 staStatusDestination.Text = String.Format(_Resources(0), 0, lstImageDestination.Items.Count)
             Case Replace(_Resources(5), " ... ", "")
-                _MoveImageToDestination(li, lstFiles.ToArray, False)
+                LoadFileList(li, lstFiles.ToArray, False)
                 staStatusReference.Text = String.Format(_Resources(0), 0, lstImageReference.Items.Count)
         End Select
     End Sub
@@ -367,7 +367,7 @@ Partial Public Class frmTimeSerialEdit
 
                         myFile = New RenraRia.Picture.Picture(DirectCast(lstImageDestination.SelectedItem, ReferenceListItem).File, False, False)
                         Try
-                            _ViewDestination.SetPicture(myFile.GDIPicture(0), "", False, Nothing, Nothing)
+                            _ViewDestination.SetPicture(myFile.Bitmap(0), "", False, Nothing, Nothing)
                         Finally
                             If myFile IsNot Nothing Then myFile.Dispose()
                         End Try

@@ -66,7 +66,7 @@ Partial Public Class frmTimeSerialEdit
 
                 Using lPicture As New PictureModule(CType(lstImageReference.SelectedItem, ReferenceListItem).File, False, False)
 
-                    _ViewReference.SetPicture(CType(lPicture.GetImage, Image), "", False, Nothing, Nothing)
+                    _ViewReference.SetPicture(CType(lPicture.Image, Image), "", False, Nothing, Nothing)
 
                 End Using
 

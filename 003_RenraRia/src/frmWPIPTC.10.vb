@@ -264,7 +264,7 @@ Partial Public Class frmWPIPTC
             If mv_Verbinder.Picture.CanBitmapSource = True Then
               frmColorInfo.BitmapSource = mv_Verbinder.Picture.BitmapSource(0)
             Else
-              frmColorInfo.Source = mv_Verbinder.Picture.bam(0)
+              frmColorInfo.Source = mv_Verbinder.Picture.Bitmap(0)
             End If
           End If
         End If

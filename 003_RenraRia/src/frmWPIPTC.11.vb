@@ -72,7 +72,7 @@ Partial Public Class frmWPIPTC
 
                     Suchelement.FindIt = Search.SearchFind.True
                     Suchelement.Variable = qi.gdo("Subject Reference")
-                    Suchelement.Value = DirectCast(Me.lstSubjectReference.Items(Me.lstSubjectReference.SelectedIndices(Count)), IPTCSubjectCode.jk).Code
+                    Suchelement.Value = DirectCast(Me.lstSubjectReference.Items(Me.lstSubjectReference.SelectedIndices(Count)), IPTCSubjectCode.SubjectCodeItem).Code
 
                     mv_SearchView.SearchAdd(Suchelement)
                 Next

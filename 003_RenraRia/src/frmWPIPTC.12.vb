@@ -335,7 +335,7 @@ Partial Public Class frmWPIPTC
         If mv_Verbinder.Picture Is Nothing Then Exit Sub
 
         With mv_Verbinder.Picture
-            If .ImageType <= RenraRia.Picture.Type.GDI Then Exit Sub
+            If .ImageType <= RenraRia.Picture.Type.[Nothing] Then Exit Sub
 
             If frmStructure Is Nothing OrElse frmStructure.IsDisposed Then
                 frmStructure = New frmStructure(AppFunctions.PropertyFile())
@@ -352,7 +352,7 @@ Partial Public Class frmWPIPTC
         If mv_Verbinder.Picture Is Nothing Then Exit Sub
 
         With mv_Verbinder.Picture
-            If .ImageType <= RenraRia.Picture.Type.GDI Then Exit Sub
+            If .ImageType <= RenraRia.Picture.Type.[Nothing] Then Exit Sub
 
             If frmColorInfo Is Nothing OrElse frmColorInfo.IsDisposed Then
                 frmColorInfo = New frmColorUtilities(AppFunctions.PropertyFile())
@@ -363,7 +363,7 @@ Partial Public Class frmWPIPTC
             If .CanBitmapSource Then
                 frmColorInfo.BitmapSource = .BitmapSource(0UI)
             Else
-                frmColorInfo.Source = .bam(0UI)
+                frmColorInfo.Source = .Bitmap(0)
             End If
         End With
     End Sub

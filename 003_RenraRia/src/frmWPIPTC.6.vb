@@ -15,7 +15,7 @@ Imports RenraRia.Initialization.Classes
 Imports RenraRia.Dialog.Routinen.ComboBox
 Imports RenraRia.Classes
 Imports RenraRia.Control.BaseControls
-Imports WinINIHandles = RenraRia.INI
+Imports WinINIHandles = INI
 Imports System.Drawing.Imaging
 Imports System.IO
 

@@ -245,10 +245,10 @@ Partial Public Class frmWPIPTC
       SourceFile = SelectedFiles(iFile)
       If "" = SourceFile.Extension.ToLower Then
         Using TempImage As New Picture(SelectedFiles(iFile), True, False)
-          SaveDestination(iFile) = SourceFile.Clone(SourceFile.FullNameWithOutExtension() & SaveWork(TempImage.Is3D()))
+          SaveDestination(iFile) = SourceFile.Clone(SourceFile.FullNameWithOutExtension() & SaveWork.Extension(TempImage.Is3D()))
         End Using
       ElseIf "".Contains(SourceFile.Extension.ToLower) Then
-        SaveDestination(iFile) = SourceFile.Clone(SourceFile.FullName & SaveWork(True))
+        SaveDestination(iFile) = SourceFile.Clone(SourceFile.FullName & SaveWork.Extension(True))
       Else
         SaveDestination(iFile) = SourceFile.Clone(SourceFile.FullName & SaveWork.Extension)
       End If

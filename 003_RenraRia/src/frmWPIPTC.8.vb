@@ -28,7 +28,7 @@ Partial Public Class frmWPIPTC
         Using FolderDialog As New FolderBrowserDialog
             With FolderDialog
                 If Directory.Exists(tPfad) Then .SelectedPath = tPfad
-                .Description = String.Format(_Resources(72), RenraRia.StringBuilder.MsgTitleMarkChar)
+                .Description = String.Format(_Resources(72), MsgTitleMarkChar)
                 .ShowNewFolderButton = True
                 ResDialog = .ShowDialog(Me)
                 Select Case ResDialog
@@ -83,12 +83,12 @@ Partial Public Class frmWPIPTC
             ' Originalverzeichnisspeichern
             For i As Integer = 0 To selectedFiles.GetUpperBound(0)
                 Select Case selectedFiles(i).Extension.ToLower
-                    Case RenraRia.StringBuilder.ExtBMP
+                    Case ExtBMP
                         Using pict As New Picture(selectedFiles(i), True, False)
                             files(i) = selectedFiles(i).Directory.GenerateFileInfoForThisDirectory(IO.Path.GetFileNameWithoutExtension(selectedFiles(i).FullName) & SaveParameter.Extension(pict.Is3D))
                         End Using
                     Case Else
-                        If RenraRia.StringBuilder.SupportFileSearchStringMeta.Contains(selectedFiles(i).Extension.ToLower) Then
+                        If SupportFileSearchStringMeta.Contains(selectedFiles(i).Extension.ToLower) Then
                             files(i) = selectedFiles(i).Directory.GenerateFileInfoForThisDirectory(IO.Path.GetFileNameWithoutExtension(selectedFiles(i).FullName) & SaveParameter.Extension(True))
                         Else
 
@@ -101,12 +101,12 @@ Partial Public Class frmWPIPTC
             ' Zielverzeichnis
             For i As Integer = 0 To selectedFiles.GetUpperBound(0)
                 Select Case selectedFiles(i).Extension.ToLower
-                    Case RenraRia.StringBuilder.ExtBMP
+                    Case ExtBMP
                         Using pict As New Picture(selectedFiles(i), True, False)
                             files(i) = SelDirectory.GenerateFileInfoForThisDirectory(IO.Path.GetFileNameWithoutExtension(selectedFiles(i).FullName) & SaveParameter.Extension(pict.Is3D))
                         End Using
                     Case Else
-                        If RenraRia.StringBuilder.SupportFileSearchStringMeta.Contains(selectedFiles(i).Extension.ToLower) Then
+                        If SupportFileSearchStringMeta.Contains(selectedFiles(i).Extension.ToLower) Then
                             files(i) = SelDirectory.GenerateFileInfoForThisDirectory(IO.Path.GetFileNameWithoutExtension(selectedFiles(i).FullName) & SaveParameter.Extension(True))
                         Else
                             files(i) = SelDirectory.GenerateFileInfoForThisDirectory(IO.Path.GetFileNameWithoutExtension(selectedFiles(i).FullName) & SaveParameter.Extension)
@@ -150,7 +150,7 @@ Partial Public Class frmWPIPTC
             For j As Integer = 0 To Math.Min(ThisPath.GetUpperBound(0), PathParts.GetUpperBound(0))
                 If ThisPath(j) <> PathParts(j) Then
                     If j = 0 Then
-                        RenraRia.MessageBox.Message.Show(String.Format(_Resources(73), RenraRia.StringBuilder.MsgTitleMarkChar), _Resources(67), RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
+                        RenraRia.MessageBox.Message.Show(String.Format(_Resources(73), MsgTitleMarkChar), _Resources(67), RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
                         Exit Sub
                     End If
 
@@ -176,7 +176,7 @@ Partial Public Class frmWPIPTC
         Using FolderDialog As New FolderBrowserDialog
             With FolderDialog
                 If Directory.Exists(tPfad) Then .SelectedPath = tPfad
-                .Description = String.Format(_Resources(74), RenraRia.StringBuilder.MsgTitleMarkChar)
+                .Description = String.Format(_Resources(74), MsgTitleMarkChar)
                 .ShowNewFolderButton = True
                 ResDialog = .ShowDialog(Me)
                 Select Case ResDialog
@@ -230,13 +230,13 @@ Partial Public Class frmWPIPTC
 
             Dim Extension As String
             Select Case selectedFiles(i).Extension.ToLower
-                Case RenraRia.StringBuilder.ExtBMP
+                Case ExtBMP
                     Using pict As New Picture(selectedFiles(i), True, False)
-                        Extension = SaveParameter(pict.Is3D)
+                        Extension = SaveParameter.Extension(pict.Is3D)
                     End Using
                 Case Else
-                    If RenraRia.StringBuilder.SupportFileSearchStringMeta.Contains(selectedFiles(i).Extension.ToLower) Then
-                        Extension = SaveParameter(True)
+                    If SupportFileSearchStringMeta.Contains(selectedFiles(i).Extension.ToLower) Then
+                        Extension = SaveParameter.Extension(True)
                     Else
                         Extension = SaveParameter.Extension
                     End If
@@ -332,7 +332,7 @@ Partial Public Class frmWPIPTC
                     Try
                         Select Case curFile.AccessType
 
-                            Case RenraRia.File.AccessType.File
+                            Case RenraRia.File.AccessType.Local
 
                                 ' Suchpfad der Datei übernehmen
                                 If ExportDir Is Nothing Then
@@ -353,7 +353,7 @@ Partial Public Class frmWPIPTC
                         ' Ermittlung des Pfades wird ignoriert
                     End Try
 
-                    Dim sFormat As String = RenraRia.StringBuilder.MsgFilterSelectFile & curFile.Extension & RenraRia.StringBuilder.MsgFilterSelectFile
+                    Dim sFormat As String = MsgFilterSelectFile & curFile.Extension & "|" & MsgFilterSelectFile & curFile.Extension
 
                     If mv_Verbinder.Picture.Is3D Then
                         .Filter = sFormat & "|" & My.Resources.ErrNoAVG
@@ -380,48 +380,48 @@ Partial Public Class frmWPIPTC
 
                                 Case 2
                                     ' Pictureparameter kann BMP bedienen
-                                    Extension = RenraRia.StringBuilder.ExtDIB
+                                    Extension = ExtDIB
 
                                 Case 3
                                     ' Pictureparameter kann JPG bedienen
-                                    Extension = RenraRia.StringBuilder.ExtJPG
+                                    Extension = ExtJPG
 
                                 Case 4
                                     ' Pictureparameter kann JpegXR bedienen
-                                    Extension = RenraRia.StringBuilder.ExtJPE
+                                    Extension = ExtJPE
 
                                 Case 5
                                     ' Pictureparameter kann JNG bedienen
-                                    Extension = RenraRia.StringBuilder.ExtMNG
+                                    Extension = ExtMNG
 
                                 Case 6
                                     ' Pictureparameter kann PNG bedienen
-                                    Extension = RenraRia.StringBuilder.ExtPNG
+                                    Extension = ExtPNG
 
                                 Case 7
                                     ' Pictureparameter kann TIFF bedienen
-                                    Extension = RenraRia.StringBuilder.ExtTIF & RenraRia.File.Monikers.FileNameAddendMultiPage
+                                    Extension = ExtTIF & RenraRia.File.Monikers.FileNameAddendMultiPage
 
                                 Case 8
                                     ' Pictureparameter kann WEBP bedienen
-                                    Extension = RenraRia.StringBuilder.ExtWEBP
+                                    Extension = ExtWEBP
 
                                 Case 9
                                     ' Pictureparameter kann Bilddaten mit Metainformation speichern
-                                    Extension = RenraRia.StringBuilder.ExtMeta
+                                    Extension = ExtMeta
 
                                 Case 10
-                                    Extension = RenraRia.StringBuilder.ExtBMP
+                                    Extension = ExtBMP
 
                                 Case 11
-                                    Extension = RenraRia.StringBuilder.ExtDDS
+                                    Extension = ExtDDS
 
                                 Case 12
-                                    Extension = RenraRia.StringBuilder.ExtEXR
+                                    Extension = ExtEXR
 
                                 Case 13
                                     ' Dateisuche für Metadaten
-                                    Extension = RenraRia.StringBuilder.SupportFileSearchStringMeta
+                                    Extension = SupportFileSearchStringMeta
 
                             End Select
 

@@ -27,7 +27,7 @@ Partial Public Class frmWPIPTC
                 End Using
             Case "*šɯͱ"
                 Try
-                    Dim bitmap As New BMP(picture.GetBitmap(0), BMP.BitmapCompressionMode.RGB, 97, RenraRia.Picture.SubSampling.S444)
+                    Dim bitmap As New RenraRia.Picture.BMP(picture.Bitmap(0), RenraRia.Picture.BMP.BitmapCompressionMode.RGB, 97, RenraRia.Picture.SubSampling.Sampling_4_4_4)
                     Using bmpPicture As New RenraRia.Picture.Picture(bitmap, RenraRia.Picture.Type.BMP)
                         bmpPicture.DPI = picture.DPI
                         result = bmpPicture.SaveWithXMP(fileName)
@@ -36,7 +36,7 @@ Partial Public Class frmWPIPTC
                 End Try
             Case "*ųɲͬ"
                 Dim ppm As New RenraRia.Picture.PPM()
-                ppm.Picture = picture.GetBitmap(0)
+                ppm.Picture = picture.Bitmap(0)
                 Try
                     Dim ppmPicture As New RenraRia.Picture.Picture(ppm, RenraRia.Picture.Type.PPM)
                     result = ppmPicture.SaveWithXMP(fileName)

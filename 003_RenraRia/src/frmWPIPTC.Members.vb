@@ -4,6 +4,33 @@ Imports RenraRia.MessageBox
 Partial Public Class frmWPIPTC
     Inherits System.Windows.Forms.Form
 
+    ' Dateiendungen und Texte der Dialoge "Konvertieren" und "Speichern unter"
+    Private Const ExtBMP As String = ".bmp"
+    Private Const ExtDIB As String = ".dib"
+    Private Const ExtJPG As String = ".jpg"
+    Private Const ExtJPE As String = ".jxr"
+    Private Const ExtMNG As String = ".jng"
+    Private Const ExtPNG As String = ".png"
+    Private Const ExtTIF As String = ".tif"
+    Private Const ExtWEBP As String = ".webp"
+    Private Const ExtMeta As String = ".xmp"
+    Private Const ExtDDS As String = ".dds"
+    Private Const ExtEXR As String = ".exr"
+    ''' <summary>Endungen der 3D-Bilder, deren Umwandlung die 3D-Endung des Speicherparameters erhält.</summary>
+    Private Const SupportFileSearchStringMeta As String = ".mpo .jps .pns"
+    ''' <summary>Anführungszeichen um einen Titel in den Texten der Ordnerauswahl.</summary>
+    Private Const MsgTitleMarkChar As String = """"
+    ''' <summary>Muster vor der Endung im Dateifilter (*.endung).</summary>
+    Private Const MsgFilterSelectFile As String = "*"
+
+    ''' <summary>
+    ''' Beendet das Programm sofort (wie die Anweisung End), etwa wenn ein Start mit Schaltern nichts
+    ''' zu tun findet oder der Benutzer ihn abbricht.
+    ''' </summary>
+    Private Sub [End]()
+        End
+    End Sub
+
     ''' <summary>
     ''' Funktion, die eine Zusatzinformation anzeigt; auch aus einem anderen Thread über Invoke.
     ''' </summary>
