@@ -36,7 +36,7 @@ Partial Public Class dlgOptions
         Dim CodeSet As New INI.Section
 
         If CodeSet.Count() = 0 Then
-            Dim cp() As String = [Resource].CodePages.Split(New String() {vbLf}, StringSplitOptions.None)
+            Dim cp() As String = My.Resources.CodePages.Split(New String() {vbLf}, StringSplitOptions.None)
             For i As Integer = 0 To cp.GetUpperBound(0)
                 Dim Split() As String = cp(i).Split("="c)
                 CodeSet.Key(Split(0)) = Split(1)

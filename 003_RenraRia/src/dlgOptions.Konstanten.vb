@@ -68,8 +68,8 @@ Partial Public Class dlgOptions
     Private Const INI_SECTION_FAVORITE_NOTE As String = "Note"
     Private Const INI_SECTION_FAVORITE_STATION As String = "Station"
     Private Const INI_SECTION_FAVORITE_PASSWORD As String = "Password"
-    Private Const INI_SECTION_SERVER_Type As String = ".Type"
-    Private Const INI_SECTION_SERVER_Server_IP As String = ".Server"
+    Private Const INI_SECTION_SERVER_Type As String = "Type"
+    Private Const INI_SECTION_SERVER_Server_IP As String = "Server"
 #End Region
 
 #Region "Zeichensätze, Programme, Abfragen, IPTC-Ersetzungen"

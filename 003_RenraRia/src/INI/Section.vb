@@ -11,7 +11,7 @@ Namespace INI
 ''' Represents a INI Section and his Keys
 ''' </summary>
 <System.Diagnostics.DebuggerDisplay("INI.Section({Name}): Count = {Count}")>
-Public Class Section
+Partial Public Class Section
 	Implements ICloneable, IComparable, IComparable(Of Section), ILocalizationResource
 
 	Public Event AutoLoad(ByVal sender As Object, ByVal e As INIEventArgs)

@@ -201,6 +201,13 @@ Namespace My.Resources
             End Get
         End Property
 
+        '''<summary>Die Zeichensätze der IPTC-Daten, die der Optionen-Dialog als Standard wiederherstellt (Zeilen Schlüssel=Wert).</summary>
+        Friend ReadOnly Property CodePages() As String
+            Get
+                Return ResourceManager.GetString("CodePages", resourceCulture)
+            End Get
+        End Property
+
         Friend ReadOnly Property ErrNoAVG() As String
             Get
                 Return ResourceManager.GetString("ErrNoAVG", resourceCulture)
