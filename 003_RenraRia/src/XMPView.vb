@@ -65,7 +65,7 @@ Partial Public Class XMPView
         _ToolStrip = CType(_TabPage.FindForm, frmWPIPTC).ToolStripXMPView
         _XMPStyle = CType(_ToolStrip.Items("btnXMPStyle"), ToolStripWPComboBox)
         _XMPOptimize = CType(_ToolStrip.Items("btnXMPOptimize"), ToolStripWPComboBox)
-        _XMPExport = CType(_ToolStrip.Items("btnSaveRawXMP"), ToolStripButton)
+        _XMPExport = CType(_ToolStrip.Items("btnSaveXMPSidecar"), ToolStripButton)
         _XMPImport = CType(_ToolStrip.Items("btnReadSideCar"), ToolStripButton)
         _XMPExport.Enabled = False
         _XMPImport.Enabled = False

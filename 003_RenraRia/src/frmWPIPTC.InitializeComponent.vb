@@ -788,7 +788,7 @@ Partial Class frmWPIPTC
         '
         'ZwischenablageToolStripMenuItem
         '
-        Me.ZwischenablageToolStripMenuItem.Name = "ZwischenablageToolStripMenuItem"
+        Me.ZwischenablageToolStripMenuItem.Name = ExifTranslateTags.ClipboardMenuKey
         Me.ZwischenablageToolStripMenuItem.Text = "Zwischenablage"
         '
         'TagKopierenToolStripMenuItem
@@ -798,7 +798,7 @@ Partial Class frmWPIPTC
         '
         'TagEinfügenToolStripMenuItem
         '
-        Me.TagEinfügenToolStripMenuItem.Name = "TagEinfügenToolStripMenuItem"
+        Me.TagEinfügenToolStripMenuItem.Name = ExifTranslateTags.ClpBrdInsertMenuKey
         Me.TagEinfügenToolStripMenuItem.Text = "Tag Einfügen"
         '
         'AblageLeerenToolStripMenuItem
@@ -1211,7 +1211,7 @@ Partial Class frmWPIPTC
         '
         'btnNewExif
         '
-        Me.btnNewExif.Name = "btnNewExif"
+        Me.btnNewExif.Name = "cmdExifCreate"
         Me.btnNewExif.Text = "New Exif"
         '
         'mnuAbout
