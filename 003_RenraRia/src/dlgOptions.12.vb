@@ -61,7 +61,7 @@ Partial Public Class dlgOptions
         DataGridView.MoveDn(dgvPrograms)
     End Sub
 
-    Private Sub dgvPrograms_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs)
+    Private Sub dgvPrograms_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles dgvPrograms.KeyDown
         ' Programm Zeile leicht nach oben oder unten bewegen
 
         Select Case e.KeyData

@@ -132,7 +132,7 @@ Partial Public Class dlgOptions
         End If
     End Sub
 
-    Private Sub VCardSelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub VCardSelectedIndexChanged(sender As Object, e As EventArgs) Handles tscVCard.SelectedIndexChanged
         If _AddressIntern Then Exit Sub
         Try
             Dim tsco As ToolStripWPComboBox = DirectCast(sender, ToolStripWPComboBox)

@@ -195,7 +195,7 @@ Partial Public Class frmWPIPTC
         MyBase.WndProc(m)
     End Sub
 
-    Private Sub StartProgramExit(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub StartProgramExit(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.FormClosed
         'Programm und Thread beenden
         If Not (_tsPrograms Is Nothing) Then _tsPrograms.Dispose()
         Me.mv_Thread.Abort()
