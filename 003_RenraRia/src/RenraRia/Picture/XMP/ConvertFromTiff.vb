@@ -90,6 +90,7 @@ Namespace RenraRia.Picture.XMP
         Shared ReadOnly _Def_Tiff As String = "tiff.xmp"
         Shared ReadOnly _Def_aux As String = "exif.xmp"
 
+        Protected _Tiff As Tiff
         Private _bExif As Boolean = False
         Private _bTiff As Boolean = False
         Private _ExifEXNode As XmlNode = Nothing

@@ -57,6 +57,18 @@ Namespace RenraRia.Picture.XMP
                 Return _IPTCAll
             End Get
         End Property
+        ''' <summary>
+        ''' Every ExifTag value, built on first read like IPTCAll (the tags ConvertFromTiff takes or removes with its "all" switch).
+        ''' </summary>
+        Public ReadOnly Property ExifAll As Convert(Of ExifTag)
+            Get
+                If _ExifAll Is Nothing Then
+                    _ExifAll = New Convert(Of ExifTag)
+                    _ExifAll.Item2ConvertAdd(CType(System.Enum.GetValues(GetType(ExifTag)), ExifTag()))
+                End If
+                Return _ExifAll
+            End Get
+        End Property
 #Enable Warning CA1051 ' Do not declare visible instance fields
     End Module
     ''' <summary>
