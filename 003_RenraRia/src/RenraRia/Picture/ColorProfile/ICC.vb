@@ -23,15 +23,16 @@ Namespace RenraRia.Picture.ColorProfile
 
             BO = h.ByteOrder
 
-            If BO = "MM" Then
-                h.ByteOrder = ""
+            ' An ICC profile is big-endian throughout.
+            If BO <> "MM" Then
+                h.ByteOrder = "MM"
             End If
 
             _Header = New Header(h.getSubBinary(0, 128, "", ""))
 
             ReadTags(h)
 
-            If BO = "MM" Then
+            If BO <> "MM" Then
                 h.ByteOrder = BO
             End If
 
