@@ -205,7 +205,7 @@ Partial Public Class frmProcess
                 'GetLensData - Get Lens Correction Data
                 Case VariableNames.exifLensData
                     If x AndAlso Not exifsubTiff Is Nothing Then
-                        y1 = exifsubTiff.Tag(ExifTag.FocalLengthIn35mmFormat)
+                        y1 = exifsubTiff.Tag(ExifTag.FocalLengthIn35mmFilm)
                         If y1 Is Nothing Then
                             y1 = exifsubTiff.Tag(ExifTag.FocalLength)
                             If y1 Is Nothing Then
@@ -229,7 +229,7 @@ Partial Public Class frmProcess
                                     u(n) = VariableNames.NoTagValue
                                 Else
                                     'Look up camera body data
-                                    Dim lensdata As INI.Section = processOptions.App.LensData
+                                    Dim lensdata As INI.Section = c.g.LensDataSettings.LensData()
                                     Dim factor As String = lensdata.KeyExt(lensmodel.Trim, "")
                                     If String.IsNullOrEmpty(factor) Then
                                         u(n) = VariableNames.defaultBlank
