@@ -94,14 +94,24 @@ Namespace RenraRia.Picture
             End Get
         End Property
 
+        ''' <summary>The IFD is the GPS IFD: the value of a GPSInfo tag (its parent tag or a tag of its parent IFD).</summary>
+        Protected Shared Function IsGPSIFD(ByVal d As IFD) As Boolean
+            If d Is Nothing Then Return False
+            Dim pt As IFDTag = TryCast(d.Parent, IFDTag)
+            If pt IsNot Nothing Then Return pt.Tag = ExifTag.GPSInfoIFDPointer
+            Dim pd As IFD = TryCast(d.Parent, IFD)
+            If pd Is Nothing OrElse Not pd.TagExists(ExifTag.GPSInfoIFDPointer) Then Return False
+            Return pd.Tag(ExifTag.GPSInfoIFDPointer).Value Is d
+        End Function
+
         ''' <summary>UTF-8 text tags (Exif 3) may be written.</summary>
         Protected Function IsUTF8Allowed() As Boolean
             Return Root IsNot Nothing AndAlso Root.UseEXIF3UTFTagTypes
         End Function
 
-        ''' <summary>A text value loses its trailing NUL terminators; other values stay as they are.</summary>
+        ''' <summary>A text value loses the terminator the writer puts after it (and NULs); other values stay as they are.</summary>
         Protected Shared Function CheckString(ByVal Value As Object) As Object
-            If TypeOf Value Is String Then Return CStr(Value).TrimEnd(ChrW(0))
+            If TypeOf Value Is String Then Return CStr(Value).TrimEnd(gdo(ChrW(1)).ToCharArray).TrimEnd(ChrW(0))
             Return Value
         End Function
     End Class
