@@ -57,7 +57,7 @@ Partial Public Class CopyCard
             '@2: Writing thumbnail
             Using m_ImgRAW As New Picture(m_Positions.Destination, False, False)
                 If m_ImgRAW.ExportTHM Then
-                    Dim m_CopiedFile As RenraRia.File.FileInfo = m_Positions.Destination.Clone(m_Positions.Destination.FullNameWithOutExtension & ChrW(42) & ChrW(402) & ChrW(395) & ChrW(908))
+                    Dim m_CopiedFile As RenraRia.File.FileInfo = m_Positions.Destination.Clone(m_Positions.Destination.FullNameWithOutExtension & ".THM")
                     m_CopiedFiles.Add(m_CopiedFile)
                 End If
             End Using
@@ -145,7 +145,7 @@ Partial Public Class CopyCard
             '@2: Writing thumbnail
             Using m_ImgRAW As New Picture(m_Positions.Destination, False, False)
                 If m_ImgRAW.ExportTHM Then
-                    Dim m_CopiedFile As RenraRia.File.FileInfo = m_Positions.Destination.Clone(m_Positions.Destination.FullNameWithOutExtension & ChrW(42) & ChrW(402) & ChrW(395) & ChrW(908))
+                    Dim m_CopiedFile As RenraRia.File.FileInfo = m_Positions.Destination.Clone(m_Positions.Destination.FullNameWithOutExtension & ".THM")
                     m_CopiedFiles.Add(m_CopiedFile)
                 End If
             End Using

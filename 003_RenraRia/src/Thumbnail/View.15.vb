@@ -302,9 +302,9 @@ Namespace Thumbnail
 						.ThreadingSave_PerformProgress()
 						.ThreadingSave_SetStatusText(fl.DisplayName)
 						Dim pth As String = fl.FullNameWithOutExtension
-						Dim src As File.FileInfo = fl.Clone(pth & StringCipher.Decode("˩"))
-						Dim ret As File.FileInfo = fl.Clone(pth & StringCipher.Decode("ɣ"))
-						Dim dlt As File.FileInfo = fl.Clone(pth & StringCipher.Decode("⺪"))
+						Dim src As File.FileInfo = fl.Clone(pth & Picture.Picture.MetaFileXMP)
+						Dim ret As File.FileInfo = fl.Clone(pth & Picture.Picture.MetaFileExif)
+						Dim dlt As File.FileInfo = fl.Clone(pth & Picture.Picture.MetaFileIPTC)
 						Dim iret As Boolean = src.Exists
 						If ret.Exists = True OrElse dlt.Exists = True OrElse iret = True Then
 							If Picture.Picture.IsFileTypeMetaWriteable(fl.DisplayName) = True OrElse iret = True Then
@@ -382,9 +382,9 @@ Namespace Thumbnail
 						.ThreadingSave_PerformProgress()
 						.ThreadingSave_SetStatusText(fl.DisplayName)
 						Dim pth As String = fl.FullNameWithOutExtension
-						Dim src As File.FileInfo = fl.Clone(pth & StringCipher.Decode("˩"))
-						Dim ret As File.FileInfo = fl.Clone(pth & StringCipher.Decode("ɣ"))
-						Dim dlt As File.FileInfo = fl.Clone(pth & StringCipher.Decode("⺪"))
+						Dim src As File.FileInfo = fl.Clone(pth & Picture.Picture.MetaFileXMP)
+						Dim ret As File.FileInfo = fl.Clone(pth & Picture.Picture.MetaFileExif)
+						Dim dlt As File.FileInfo = fl.Clone(pth & Picture.Picture.MetaFileIPTC)
 						Dim iret As Boolean = src.Exists
 						If ret.Exists = True OrElse dlt.Exists = True OrElse iret = True Then
 							If Picture.Picture.IsFileTypeMetaWriteable(fl.DisplayName) = True OrElse iret = True Then

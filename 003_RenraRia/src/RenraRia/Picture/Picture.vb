@@ -892,9 +892,9 @@ Namespace RenraRia.Picture
         ''' </summary>
         Public Shared Function FlipXMPInfo(ByVal Doc As XmlDocument, ByVal Direction As Flip) As Boolean
             Select Case Direction
-                Case Flip.Horizontal
+                Case RenraRia.Picture.Flip.Horizontal
                     Return ChangeXMPRegions(Doc, Function(v) New Double() {1 - v(0), v(1), v(2), v(3)})
-                Case Flip.Vertical
+                Case RenraRia.Picture.Flip.Vertical
                     Return ChangeXMPRegions(Doc, Function(v) New Double() {v(0), 1 - v(1), v(2), v(3)})
             End Select
             Return False

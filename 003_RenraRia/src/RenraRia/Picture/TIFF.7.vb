@@ -61,9 +61,9 @@ Partial Public Class Tiff
     Try
       Select Case Data(0)
         Case 0 To 9
-          Return (Data(0) * 10 + Data(1) + (Data(2) * 10 + Data(3)) / 100).ToString("4ĭȲ̱")
+          Return (Data(0) * 10 + Data(1) + (Data(2) * 10 + Data(3)) / 100).ToString("0.00", Globalization.CultureInfo.InvariantCulture)
         Case 48 To 57
-          Return (CInt(Chr(Data(0)) & Chr(Data(1))) + CInt(Chr(Data(2)) & Chr(Data(3))) / 100).ToString("4ĭȲ̱")
+          Return (CInt(Chr(Data(0)) & Chr(Data(1))) + CInt(Chr(Data(2)) & Chr(Data(3))) / 100).ToString("0.00", Globalization.CultureInfo.InvariantCulture)
         Case Else
           Return ""
       End Select
