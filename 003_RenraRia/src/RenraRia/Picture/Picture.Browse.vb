@@ -106,20 +106,6 @@ Namespace RenraRia.Picture
             Return Tiff.VersionValue(b)
         End Function
 
-        ''' <summary>
-        ''' An Exif date ("yyyy:MM:dd HH:mm:ss") with its sub-seconds (SubSecTime...: the digits after the second), if given.
-        ''' </summary>
-        Public Shared Function ExifDateTimeToDate(ByVal Value As String, ByVal SubSec As Object) As Date
-            Dim d As Date = ConvertExifDateTimeToDate(Value)
-            If d = Date.MinValue OrElse SubSec Is Nothing Then Return d
-            Dim s As String = CStr(SubSec).Trim(ChrW(0), " "c)
-            Dim f As Double
-            If s.Length > 0 AndAlso Double.TryParse("0." & s, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, f) Then
-                d = d.AddTicks(CLng(f * TimeSpan.TicksPerSecond))
-            End If
-            Return d
-        End Function
-
 #End Region
 
 #Region "Thumbnails"
