@@ -154,7 +154,7 @@ Partial Public Class DirView
                                  IO.DriveType.Unknown
                         End Select
                     End If
-                    Dim iNewNode As TreeNode = ThreadSaveSharedAddNode(.Name, .Name.ToString.Substring(0, 2) & " (" & iVolName & ")," & " " & FormatBytes(.TotalSize - .TotalFreeSpace), "", GetType(DriveNode), iFlags)
+                    Dim iNewNode As TreeNode = ThreadSaveSharedAddNode(.Name, Strings.Left(.Name.ToString, 2) & " (" & iVolName & ")," & " " & FormatBytes(.TotalSize - .TotalFreeSpace), "", GetType(DriveNode), iFlags)
 
                     Dim Flag As Boolean = False
                     For I As Integer = 0 To _NodeComputer.Nodes.Count - 1

@@ -27,7 +27,7 @@ Partial Public Class DirView
         Dim LocalResources As String()
 
         'Get the first two letters of the culture name:
-        Dim ThisLanguage As String = CultureName.Substring(0, 2)
+        Dim ThisLanguage As String = Strings.Left(CultureName, 2)
 
         Select Case ThisLanguage
             Case "en"

@@ -178,8 +178,8 @@ Partial Public Class DirView
 							Else
 								RefreshComputerNode()
 								_NodeComputer.Expand()
-								Temp = Path.TrimEnd("\"c).Split("\"c)
-								ADD = Temp(0) & "]"
+								Temp = Path.TrimEnd(IO.Path.DirectorySeparatorChar).Split(IO.Path.DirectorySeparatorChar)
+								ADD = Temp(0) & IO.Path.DirectorySeparatorChar
 							End If
 							Nodes = TreeView.Nodes.Find(ADD, True)
 							If Nodes.Length = 0 AndAlso Network Then
@@ -209,7 +209,7 @@ Partial Public Class DirView
 							End If
 							If Network Then
 								Dim LoaclNode As TreeNode = Nodes(0)
-								ADD &= "]" & Temp(1)
+								ADD &= "\" & Temp(1)
 								Dim SN As SpezialNode
 								If LoaclNode.Nodes.ContainsKey(ADD) Then
 									LoaclNode.Expand()
@@ -222,7 +222,7 @@ Partial Public Class DirView
 									LoaclNode = SN
 								End If
 								For Index As Integer = 2 To Temp.GetUpperBound(0)
-									ADD &= "]" & Temp(Index)
+									ADD &= "\" & Temp(Index)
 									If LoaclNode.Nodes.ContainsKey(ADD) Then
 										LoaclNode = LoaclNode.Nodes(ADD)
 									Else
@@ -247,9 +247,9 @@ Partial Public Class DirView
 								If Nodes.Length > 0 Then
 									LoadNode(Nodes(0))
 									Nodes(0).Expand()
-									ADD = ADD.TrimEnd("\"c)
+									ADD = ADD.TrimEnd(IO.Path.DirectorySeparatorChar)
 									For Index As Integer = 1 To Temp.GetUpperBound(0)
-										ADD &= "]" & Temp(Index)
+										ADD &= IO.Path.DirectorySeparatorChar & Temp(Index)
 										Nodes = Nodes(0).Nodes.Find(ADD, False)
 										If Nodes.Length > 0 Then
 											LoadNode(Nodes(0))
@@ -380,7 +380,9 @@ Partial Public Class DirView
 		Catch ded As ObjectDisposedException
 			Return False
 		Finally
-			If Not Network AndAlso Not NodeFavorites AndAlso Not IsExtensionNode AndAlso Not String.IsNullOrEmpty(_Path) Then
+			If _DirChangeHandler Is Nothing Then
+				' the watcher is made when the first folder is loaded (LoadDirectory)
+			ElseIf Not Network AndAlso Not NodeFavorites AndAlso Not IsExtensionNode AndAlso Not String.IsNullOrEmpty(_Path) Then
 				Try
 					_DirChangeHandler.BeginInit()
 					Dim NewPath As String = IO.Path.GetPathRoot(_Path)

@@ -106,7 +106,7 @@ Partial Public Class DirView
                                     ' Laufwerke hinzufügen
                                     If Not xy.Nodes.ContainsKey(di.Name) Then
                                         ' fehlende Laufwerke suchen und neue hinzufügen
-                                        tmp = ThreadSaveSharedAddNode(di.Name, di.Name.ToString().Substring(0, 2) & ") " & di.VolumeLabel & " [" & FormatBytes(di.TotalSize - di.TotalFreeSpace), NODEINFO_DRIVE, Nothing, DirFlags.[Nothing])
+                                        tmp = ThreadSaveSharedAddNode(di.Name, Strings.Left(di.Name.ToString(), 2) & ") " & di.VolumeLabel & " [" & FormatBytes(di.TotalSize - di.TotalFreeSpace), NODEINFO_DRIVE, Nothing, DirFlags.[Nothing])
                                         _NodeComputer.Nodes.Add(tmp)
                                         tmp.ContextMenuStrip = _MenuContext
                                         SeekFolderDirsInternal(tmp, True, True)

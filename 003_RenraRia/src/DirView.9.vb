@@ -38,10 +38,13 @@ Partial Public Class DirView
                             DirFlags.AllowNewFolder Or DirFlags.AllowDrop)
         End If
 
-        _NodeDesktop.Nodes.Add(_NodeUser)
-        _NodeUser.ContextMenuStrip = _MenuContext
+        ' no user folder where the system names none (the variables PUBLIC, PublicDocuments stand only on Windows)
+        If _NodeUser IsNot Nothing Then
+            _NodeDesktop.Nodes.Add(_NodeUser)
+            _NodeUser.ContextMenuStrip = _MenuContext
 
-        _NodeUser.Nodes.Add(New DummyNode())
+            _NodeUser.Nodes.Add(New DummyNode())
+        End If
 
         Dim PublicDir As String = Environ("PublicDocuments")
         If String.IsNullOrEmpty(PublicDir) Then
@@ -71,7 +74,7 @@ Partial Public Class DirView
             _NodePublic.Nodes.Add(New DummyNode())
         End If
 
-        _NodeComputer = New SpezialNode("", Environ(""), "", "") With {.WorkFlags = DirFlags.AllowDriveRefresh}
+        _NodeComputer = New SpezialNode("", My.Computer.Name, "", "") With {.WorkFlags = DirFlags.AllowDriveRefresh}
         _NodeComputer.ContextMenuStrip = _MenuContext
         _NodeComputer.Nodes.Add(New DummyNode())
 
@@ -253,7 +256,7 @@ Wiederholung:
 
                 Dim Drive As DriveInfo = allDrives(A).DriveInfo
                 ShellNewFolder = ThreadSaveSharedAddNode(Drive.Name,
-                                     Drive.Name.ToString.Substring(0, 2) & ")" & Drive.VolumeLabel & "*ĸȡ" & FormatBytes(Drive.TotalSize - Drive.TotalFreeSpace),
+                                     Strings.Left(Drive.Name.ToString, 2) & ")" & Drive.VolumeLabel & "*ĸȡ" & FormatBytes(Drive.TotalSize - Drive.TotalFreeSpace),
                                      "",
                                      GetType(SpezialNode),
                                      Flags)
@@ -363,7 +366,7 @@ Wiederholung:
                     End If
 
                     ShellNewFolder = ThreadSaveSharedAddNode(Drive.Name,
-                                         Drive.Name.ToString.Substring(0, 2) & ")" & VolumeLabel & "*ĸȡ" & FormatBytes(Drive.TotalSize - Drive.TotalFreeSpace),
+                                         Strings.Left(Drive.Name.ToString, 2) & ")" & VolumeLabel & "*ĸȡ" & FormatBytes(Drive.TotalSize - Drive.TotalFreeSpace),
                                          "",
                                          GetType(DriveNode),
                                          Flags)

@@ -12,7 +12,7 @@ Partial Public Class FTPControl
 
         Dim Resources As String()
 
-        If Culture.Substring(0, 2) = "" Then
+        If Strings.Left(Culture, 2) = "" Then
 
             Resources = New String() {"", "", "", "", "", "", "", "", "", "",
                                       "", "", "", "", "", "", "", "", "", "",

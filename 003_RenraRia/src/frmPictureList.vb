@@ -41,7 +41,7 @@ Partial Public Class frmPictureList
 
 #Region "GetLocalResources"
     Public Shared Function GetLocalResources(ByVal cultureName As String, ByRef realCultureName As String) As String()
-        Dim language As String = cultureName.Substring(0, 2)
+        Dim language As String = Strings.Left(cultureName, 2)
 
         Select Case language
             Case "de"

@@ -551,6 +551,7 @@ Partial Class frmWPIPTC
         Me.ViewList.SmallImageList = Me.ImageListSmallFiles
         Me.ViewList.LargeImageList = Me.ImageListLargeFiles
         Me.ViewList.View = System.Windows.Forms.View.Details
+        Me.ViewList.VirtualMode = True
         '
         'DetailName
         '

@@ -41,7 +41,7 @@ Partial Public Class FTPControl
                 Exit Sub
             End Try
 
-            Dim pic As Picture.Picture = Nothing
+            Dim pic As RenraRia.Picture.Picture = Nothing
             Try
                 Dim extension As String
                 With _Uri
@@ -63,19 +63,19 @@ Partial Public Class FTPControl
                 Select Case extension
                     Case Decoder.d("*ũɲͦ")
                         Dim jpeg As New FastJPEG(_Stream, _FileName)
-                        pic = New Picture.Picture(jpeg, Picture.Type.FASTJPEG)
+                        pic = New RenraRia.Picture.Picture(jpeg, RenraRia.Picture.Type.FASTJPEG)
                     Case Decoder.d("*ũɲͲ")
                         Dim jpeg As New FastJPEG(_Stream, _FileName)
-                        pic = New Picture.Picture(jpeg, Picture.Type.FASTJPS)
+                        pic = New RenraRia.Picture.Picture(jpeg, RenraRia.Picture.Type.FASTJPS)
                     Case Decoder.d("*Ůɲͮ")
                         Dim jpeg As New FastJPEG(_Stream, _FileName)
-                        pic = New Picture.Picture(jpeg, Picture.Type.FASTMPO)
+                        pic = New RenraRia.Picture.Picture(jpeg, RenraRia.Picture.Type.FASTMPO)
                     Case Decoder.d("*Űɱͨ")
                         Dim jpeg As New FastJPEG(_Stream, _FileName)
-                        pic = New Picture.Picture(jpeg, Picture.Type.FASTSSI)
+                        pic = New RenraRia.Picture.Picture(jpeg, RenraRia.Picture.Type.FASTSSI)
                     Case Decoder.d("+Űɪͤѧ")
                         Dim tiff As New FastTIFF(_Stream, _FileName, Decoder.d("PŪɤͧ"))
-                        pic = New Picture.Picture(tiff, Picture.Type.FASTTIFF)
+                        pic = New RenraRia.Picture.Picture(tiff, RenraRia.Picture.Type.FASTTIFF)
 
                     ' Non-metadata, but supported file extentions:
                     Case Decoder.d("*Ťɫͧ"), Decoder.d("*ųɬͦ")

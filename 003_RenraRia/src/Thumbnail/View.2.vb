@@ -10,7 +10,7 @@ Partial Public Class View
 
     Public Shared Function GetLocalResources(nResLang As String, ByRef sReplacements As String) As String()
 
-        Select Case nResLang.Substring(0, 2)
+        Select Case Strings.Left(nResLang, 2)
             Case "en"
                 sReplacements = ""
 

@@ -84,8 +84,8 @@ Partial Public Class View
   Private mv_Mode As ViewMode
   Private mv_lKeyDown As Integer
   Private mv_lMouseDown As Integer
-  Private mv_bEvents As Boolean()
-  Private mv_oEventParamPicInfo As PictureInfo()
+  Private mv_bEvents As Boolean() = New Boolean(6) {}   ' pending events (0 to 6) and the picture each is for
+  Private mv_oEventParamPicInfo As PictureInfo() = New PictureInfo(6) {}
   Private mv_Font As Font
   Private mv_ThumbPadding As Integer
 

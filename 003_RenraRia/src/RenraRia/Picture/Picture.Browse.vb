@@ -207,6 +207,24 @@ Namespace RenraRia.Picture
         End Function
 
         ''' <summary>
+        ''' Turns a shown image as an Exif orientation (1 to 8) says.
+        ''' </summary>
+        Public Shared Function ExifRotate(ByVal Image As Image, ByVal Orientation As Integer) As Boolean
+            If Image Is Nothing Then Return False
+            Select Case Orientation
+                Case 2 : Image.RotateFlip(RotateFlipType.RotateNoneFlipX)
+                Case 3 : Image.RotateFlip(RotateFlipType.Rotate180FlipNone)
+                Case 4 : Image.RotateFlip(RotateFlipType.RotateNoneFlipY)
+                Case 5 : Image.RotateFlip(RotateFlipType.Rotate90FlipX)
+                Case 6 : Image.RotateFlip(RotateFlipType.Rotate90FlipNone)
+                Case 7 : Image.RotateFlip(RotateFlipType.Rotate270FlipX)
+                Case 8 : Image.RotateFlip(RotateFlipType.Rotate270FlipNone)
+                Case Else : Return False
+            End Select
+            Return True
+        End Function
+
+        ''' <summary>
         ''' Mirrors the picture (the format's Flip: lossless for JPEG).
         ''' </summary>
         Public Function Flip(ByVal Direction As RenraRia.Picture.Flip, Optional ByRef Title As String = "") As Boolean
