@@ -7,6 +7,17 @@ Partial Public Class Edit
 
     Public Declare Auto Function GetCaretBlinkTime Lib "user32" () As Integer
 
+    ' The system's caret blink time; where user32 has no GetCaretBlinkTime (Mono), the one Windows.Forms knows.
+    Private Shared Function CaretBlinkTime() As Integer
+        Try
+            Return GetCaretBlinkTime()
+        Catch ex As EntryPointNotFoundException
+            Return SystemInformation.CaretBlinkTime
+        Catch ex As DllNotFoundException
+            Return SystemInformation.CaretBlinkTime
+        End Try
+    End Function
+
     Private Const MeasureText As String = "eņ"
 
     Public Shared ReadOnly WordDelimiter As String = MeasureText
@@ -27,7 +38,7 @@ Partial Public Class Edit
     Private WithEvents _ActionControl As Control = Nothing
     Private _Font As Font = Nothing
 
-    Private _BlinkTime As Integer = GetCaretBlinkTime()
+    Private _BlinkTime As Integer = CaretBlinkTime()
     Private SelectionForeColor As Color = SystemColors.HighlightText
     Private SelectionBackColor As Color = SystemColors.Highlight
 

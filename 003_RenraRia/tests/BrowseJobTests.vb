@@ -61,4 +61,34 @@ Public Class BrowseJobTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Picture lists: pictures dropped into the picture list window are saved in its list and come back when the
+    ''' window is opened on that list again.
+    ''' </summary>
+    <Fact>
+    Public Sub PictureListKeepsThePicturesDroppedIntoIt()
+        Dim dir As String = TempDir()
+        Dim pictures As String() = {Path.Combine(dir, "a.jpg"), Path.Combine(dir, "b.jpg")}
+        For Each p As String In pictures
+            MakeJpeg(p, 40, 30)
+        Next
+        ' an empty picture list "Holiday" (list type 2: pictures)
+        Dim listFile As String = Path.Combine(dir, "lists.ini")
+        System.IO.File.WriteAllText(listFile, "[Holiday]" & vbCrLf & "Type=2" & vbCrLf)
+
+        Using pictureList As New frmPictureList(Nothing, listFile, "Holiday")
+            pictureList.Show()
+            Dim shown As ListView = DirectCast(pictureList.Controls.Find("ListViewPictureList", True)(0), ListView)
+            Dim drop As New DragEventArgs(New DataObject(DataFormats.FileDrop, pictures), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)
+            GetType(Control).GetMethod("OnDragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(shown, {drop})
+            Assert.True(WaitFor(Function() shown.VirtualListSize = 2), "items: " & shown.VirtualListSize)
+        End Using
+
+        Using again As New frmPictureList(Nothing, listFile, "Holiday")
+            again.Show()
+            Dim shown As ListView = DirectCast(again.Controls.Find("ListViewPictureList", True)(0), ListView)
+            Assert.True(WaitFor(Function() shown.VirtualListSize = 2), "items: " & shown.VirtualListSize)
+        End Using
+    End Sub
+
 End Class

@@ -429,7 +429,7 @@ Namespace Thumbnail
               (Files Is Nothing OrElse
               Files.Length = 0) Then
 
-                mv_Status.Text = _Resources(1181)
+                mv_Status.Text = _Resources(ResourceIndex.StateNoHit)
             End If
 
         End Sub
@@ -552,7 +552,7 @@ Namespace Thumbnail
               (oPictures Is Nothing OrElse
               oPictures.Length = 0) Then
 
-                mv_Status.Text = _Resources(1181)
+                mv_Status.Text = _Resources(ResourceIndex.StateNoHit)
             End If
 
 
@@ -691,7 +691,7 @@ Namespace Thumbnail
               (Files Is Nothing OrElse
               Files.Length = 0) Then
 
-                mv_Status.Text = _Resources(1181)
+                mv_Status.Text = _Resources(ResourceIndex.StateNoHit)
 
             End If
 
@@ -724,7 +724,7 @@ Namespace Thumbnail
 
                 If Not mv_Status Is Nothing Then
 
-                    mv_Status.Text = mv_FileView.SelectedIndices.Count & _Resources(1059) & mv_VirtualListCount
+                    mv_Status.Text = mv_FileView.SelectedIndices.Count & ";" & mv_VirtualListCount
 
                 End If
 
@@ -762,7 +762,7 @@ Namespace Thumbnail
 
                 If Not mv_Status Is Nothing Then
 
-                    mv_Status.Text = mv_FileView.SelectedIndices.Count & _Resources(1059) & mv_VirtualListCount
+                    mv_Status.Text = mv_FileView.SelectedIndices.Count & ";" & mv_VirtualListCount
 
                 End If
 

@@ -120,11 +120,11 @@ Namespace IxteRio.Forms
 
                             If Not String.IsNullOrEmpty(FileName) Then
                                 Select Case System.IO.Path.GetExtension(FileName).ToLower
-                                    Case "*.ini"
+                                    Case ".ini"
                                         .FilterIndex = 1
-                                    Case "*.dia"
+                                    Case ".dia"
                                         .FilterIndex = 2
-                                    Case "*.txt"
+                                    Case ".txt"
                                         .FilterIndex = 3
                                     Case Else
                                         .FilterIndex = 4
@@ -255,9 +255,9 @@ Import_TextFile_ReadTextFile:       Files = IO.File.ReadAllLines(m)
                                     m = .FileName
 NoImageList:
                                     Select Case System.IO.Path.GetExtension(m).ToLower
-                                        Case "*.ini"
+                                        Case ".ini"
                                             GoTo Import_IniFile
-                                        Case "*.dia", "*.txt"
+                                        Case ".dia", ".txt"
                                             GoTo Import_TextFile_ReadTextFile
                                         Case Else
                                             Select Case RenraRia.Dialog.Listen.ListenAuswahlToIndex(h.Form, {String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.DlgImageLists), " (*.ini,*.meta)"), String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.DlgDiaFiles), " (*.dia)"), String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.DlgTextLists), " (*.txt,*.list)")}, ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.SelectFormat))
@@ -346,11 +346,11 @@ NoImageList:
 
                             If Not String.IsNullOrEmpty(FileName) Then
                                 Select Case System.IO.Path.GetExtension(FileName).ToLower
-                                    Case "*.ini"
+                                    Case ".ini"
                                         .FilterIndex = 1
-                                    Case "*.dia"
+                                    Case ".dia"
                                         .FilterIndex = 2
-                                    Case "*.txt"
+                                    Case ".txt"
                                         .FilterIndex = 3
                                     Case Else
                                         .FilterIndex = 4
@@ -498,9 +498,9 @@ Export_TextFile:
                                 Case 4
 NoImageList:
                                     Select Case System.IO.Path.GetExtension(m).ToLower
-                                        Case "*.ini"
+                                        Case ".ini"
                                             GoTo Export_IniFile
-                                        Case "*.dia", "*.txt"
+                                        Case ".dia", ".txt"
                                             GoTo Export_TextFile
                                         Case Else
                                             Select Case RenraRia.Dialog.Listen.ListenAuswahlToIndex(h.Form, {String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.DlgImageLists), " (*.ini,*.meta)"), String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.DlgDiaFiles), " (*.dia)"), String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.DlgTextLists), " (*.txt,*.list)")}, ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.SelectFormat))

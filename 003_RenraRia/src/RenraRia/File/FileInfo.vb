@@ -431,6 +431,10 @@ Namespace RenraRia.File
                 If Path(1) = ":"c OrElse Path.StartsWith(qi.gdo("^ŝ")) Then
                     Return New IOFileInfo(Path)
                 End If
+                ' a local path on Unix (it has no drive letter)
+                If IO.Path.DirectorySeparatorChar = "/"c AndAlso Path.StartsWith("/") Then
+                    Return New IOFileInfo(Path)
+                End If
             Catch
             End Try
             For FICHIndex As Integer = 0 To FileSystemInfo._ConnectionTypeHandlers.Count - 1 Step 1
