@@ -168,11 +168,11 @@ Partial Public Class ViewPicture
 		If _Exif IsNot Nothing Then
 			With _Exif.Page(0UI)
 				If Me.Rating.Rating = 0 Then
-					.TagDelete(ExifTag.MicrosoftRating)
-					.TagDelete(ExifTag.MicrosoftRatingPercentage)
+					.TagDelete(ExifTag.Rating)
+					.TagDelete(ExifTag.RatingPercent)
 				Else
-					.TagAdd(ExifTag.MicrosoftRating, Me.Rating.Rating, Nothing)
-					.TagAdd(ExifTag.MicrosoftRatingPercentage, CInt(Me.Rating.RatingPercent), Nothing)
+					.TagAdd(ExifTag.Rating, Me.Rating.Rating, Nothing)
+					.TagAdd(ExifTag.RatingPercent, CInt(Me.Rating.RatingPercent), Nothing)
 				End If
 
 				RaiseEvent DataChanged(Me, ChangeType.Exif)

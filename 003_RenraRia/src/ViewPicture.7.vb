@@ -293,7 +293,7 @@ Partial Public Class ViewPicture
 #Region " CR3 "
                                     Dim jSource As CR3 = CType(MyPicture.SourceClass, CR3)
                                     ' Is in mempor, not on filelocation
-                                    If imgvi.ImageNo < jSource.Pages Then
+                                    If imgvi.ImageNo < tscImagePage.Items.Count Then ' one entry per image of the file (built when it was loaded)
                                         If imgvi.ImageNo = 0 Then
                                             _Exif = MyPicture.ExifObject
                                         Else

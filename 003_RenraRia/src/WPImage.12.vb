@@ -31,8 +31,8 @@ Partial Public Class WPImage
                         Select Case mPicture.ImageType
                             Case RenraRia.Picture.Type.[Nothing]
                                 Dim mError As New System.Text.StringBuilder
-                                For Each mErr As ErrorSingle In mPicture.Error
-                                    mError.AppendLine("Error " & mErr.Number & " => " & Err.Description)
+                                For Each mErr As ErrorSingle In mPicture.Error.Errors()
+                                    mError.AppendLine("Error " & mErr.Number & " => " & mErr.Description)
                                 Next
                                 h.DrawString(mError.ToString, Control.DefaultFont, Brushes.Black, mBoundsRectangle)
                                 mPicture.Dispose()
@@ -41,8 +41,8 @@ Partial Public Class WPImage
                                 mTry += 1
                                 If mTry < 5 Then Continue Do
                                 Dim mError As New System.Text.StringBuilder
-                                For Each mErr As ErrorSingle In mPicture.Error
-                                    mError.AppendLine("Error " & mErr.Number & " => " & Err.Description)
+                                For Each mErr As ErrorSingle In mPicture.Error.Errors()
+                                    mError.AppendLine("Error " & mErr.Number & " => " & mErr.Description)
                                 Next
                                 h.DrawString(mError.ToString, Control.DefaultFont, Brushes.Black, mBoundsRectangle)
                                 mPicture.Dispose()
@@ -54,8 +54,8 @@ Partial Public Class WPImage
                         Dim mError As New System.Text.StringBuilder
                         mError.AppendLine(ex.Message)
                         If Not mPicture Is Nothing Then
-                            For Each mErr As ErrorSingle In mPicture.Error
-                                mError.AppendLine("Error " & mErr.Number & " => " & Err.Description)
+                            For Each mErr As ErrorSingle In mPicture.Error.Errors()
+                                mError.AppendLine("Error " & mErr.Number & " => " & mErr.Description)
                             Next
                         End If
                         h.DrawString(mError.ToString, Control.DefaultFont, Brushes.Black, mBoundsRectangle)
@@ -77,7 +77,7 @@ Partial Public Class WPImage
                 Loop
             End If
 
-            If _Bitmap Is Nothing AndAlso Not _Picture Is Nothing Then _Bitmap = _Picture.Photo
+            If _Bitmap Is Nothing AndAlso Not _Picture Is Nothing Then _Bitmap = _Picture.Bitmap(0)
 
             If _CacheBitmap Is Nothing AndAlso Not _Bitmap Is Nothing Then
                 Try

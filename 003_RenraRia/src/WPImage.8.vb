@@ -439,7 +439,7 @@ Partial Public Class WPImage ' Weitere relevante Ereignisse, Klassen und Funktio
                     _BufferPixelFormat = PixelFormat.Format32bppPArgb
 
                 Case Windows.Media.PixelFormats.Cmyk32
-                    _BufferPixelFormat = PixelFormat.Format32bppCmyk
+                    _BufferPixelFormat = CType(&H200F, PixelFormat) ' GDI+ 32-bit CMYK (PixelFormat32bppCMYK), which the enum does not name
 
                 Case Windows.Media.PixelFormats.Rgb48
                     _BufferPixelFormat = PixelFormat.Format48bppRgb

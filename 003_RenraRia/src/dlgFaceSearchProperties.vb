@@ -26,7 +26,7 @@ Public Class dlgFaceSearchProperties
             cmbFaceParamerters.BeginUpdate()
 
             For i As Int32 = 0 To k.GetUpperBound(0)
-                If k(i).Name = INI.FileBase.DefaultSectionName Then
+                If k(i).Name = String.Empty Then ' nameless entry (as the default section, which has no name)
                     Continue For
                 End If
                 cmbFaceParamerters.Items.Add(k(i))

@@ -289,7 +289,7 @@ Partial Public Class dlgPictureSaveFormat
             End If
 
             If bmp Is Nothing Then
-                ppmImage = New PPM(source)
+                ppmImage = New PPM(BitmapOfSource(source))
             End If
         Else
             Dim alphaBitmap As Bitmap = Nothing
@@ -319,6 +319,19 @@ Partial Public Class dlgPictureSaveFormat
         Using ppmPicture As New Picture(ppmImage, RenraRia.Picture.Type.PPM)
             Return ppmPicture.Save(TargetFile)
         End Using
+    End Function
+
+    ''' <summary>
+    ''' A GDI+ bitmap of a WPF picture (passed through PNG), for the writers that take an Image.
+    ''' </summary>
+    Private Shared Function BitmapOfSource(ByVal Source As BitmapSource) As System.Drawing.Bitmap
+        If Source Is Nothing Then Return Nothing
+        Dim enc As New PngBitmapEncoder
+        enc.Frames.Add(BitmapFrame.Create(Source))
+        Dim m As New IO.MemoryStream
+        enc.Save(m)
+        m.Position = 0
+        Return New System.Drawing.Bitmap(m)
     End Function
 
 End Class

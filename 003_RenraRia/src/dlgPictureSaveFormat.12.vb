@@ -355,7 +355,7 @@ Partial Public Class dlgPictureSaveFormat
 
                 ElseIf .SelectedTab Is tabPPM = True Then
 
-                    ColorList = RenraRia.Picture.PPM.SupportedPixelFormats
+                    ColorList = RenraRia.Picture.PPM.SupportedPixelFormats.ToArray
 
                 ElseIf .SelectedTab Is tabPCX = True Then
 

@@ -220,7 +220,7 @@ Partial Public Class dlgPictureSaveFormat
       Select Case cmbTIFFCompression.SelectedIndex
         Case 0, 1, 4
           Dim mSource As BitmapSource
-          If (mBmp.PixelFormat = System.Drawing.Imaging.PixelFormat.Format32bppCmyk) Then
+          If (mBmp.PixelFormat = CType(&H200F, System.Drawing.Imaging.PixelFormat)) Then ' GDI+ 32-bit CMYK (PixelFormat32bppCMYK)
             mSource = New WriteableBitmap(mBmp.Width, mBmp.Height, mBmp.HorizontalResolution, mBmp.VerticalResolution, PixelFormats.Cmyk32, Nothing)
 
             Dim rect = New System.Drawing.Rectangle(System.Drawing.Point.Empty, mBmp.Size)
@@ -317,7 +317,7 @@ Partial Public Class dlgPictureSaveFormat
               Case (System.Drawing.Imaging.PixelFormat.Format64bppPArgb)
                 mSource = New FormatConvertedBitmap(mSource, PixelFormats.Prgba64, Nothing, 0)
 
-              Case (System.Drawing.Imaging.PixelFormat.Format32bppCmyk)
+              Case (CType(&H200F, System.Drawing.Imaging.PixelFormat)) ' GDI+ 32-bit CMYK (PixelFormat32bppCMYK)
                 mSource = New FormatConvertedBitmap(mSource, PixelFormats.Cmyk32, Nothing, 0)
 
               Case System.Drawing.Imaging.PixelFormat.Format32bppArgb, System.Drawing.Imaging.PixelFormat.Format32bppPArgb

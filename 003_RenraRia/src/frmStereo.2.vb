@@ -250,21 +250,21 @@ Partial Public Class frmStereo
                     Dim page As RenraRia.Picture.JPEG = mpo.Page(_LeftImageNr)
                     imgLeft.Image = page.Picture
                     Dim idf As RenraRia.Picture.IFD = page.MPOPropertyIFD
-                    If idf.TagExists(CType(RenraRia.Picture.MPOTag.ConvergenceAngle, RenraRia.Picture.ExifTag)) Then
-                        numLeftAngle.Value = CDec(CType(idf.Tag(CType(RenraRia.Picture.MPOTag.ConvergenceAngle, RenraRia.Picture.ExifTag)).Value, RenraRia.Types.Bruch).ToDouble)
+                    If idf.TagExists(RenraRia.Picture.ExifTag.MPConvergenceAngle) Then
+                        numLeftAngle.Value = CDec(CType(idf.Tag(RenraRia.Picture.ExifTag.MPConvergenceAngle).Value, RenraRia.Types.Bruch).ToDouble)
                     Else
                         numLeftAngle.Value = 0
                     End If
-                    If idf.TagExists(CType(RenraRia.Picture.MPOTag.BaselineLength, RenraRia.Picture.ExifTag)) Then
-                        numDistance.Value = CDec(CType(idf.Tag(CType(RenraRia.Picture.MPOTag.BaselineLength, RenraRia.Picture.ExifTag)).Value, RenraRia.Types.Bruch).ToDouble)
+                    If idf.TagExists(RenraRia.Picture.ExifTag.MPBaselineLength) Then
+                        numDistance.Value = CDec(CType(idf.Tag(RenraRia.Picture.ExifTag.MPBaselineLength).Value, RenraRia.Types.Bruch).ToDouble)
                     End If
                     idf = Nothing
                     page = Nothing
                     page = mpo.Page(_RightImageNr)
                     imgRight.Image = page.Picture
                     idf = page.MPOPropertyIFD
-                    If idf.TagExists(CType(RenraRia.Picture.MPOTag.ConvergenceAngle, RenraRia.Picture.ExifTag)) Then
-                        numRightAngle.Value = CDec(CType(idf.Tag(CType(RenraRia.Picture.MPOTag.ConvergenceAngle, RenraRia.Picture.ExifTag)).Value, RenraRia.Types.Bruch).ToDouble)
+                    If idf.TagExists(RenraRia.Picture.ExifTag.MPConvergenceAngle) Then
+                        numRightAngle.Value = CDec(CType(idf.Tag(RenraRia.Picture.ExifTag.MPConvergenceAngle).Value, RenraRia.Types.Bruch).ToDouble)
                     Else
                         numRightAngle.Value = 0
                     End If

@@ -366,13 +366,13 @@ Partial Public Class frmStereo
 
                             While code IsNot Nothing
 
-                                tag = code.Tag(ExifTag.ConvergenceAngle)
+                                tag = code.Tag(ExifTag.MPConvergenceAngle)
 
                                 If tag IsNot Nothing Then
                                     numLeftAngle.Value = CType(tag.Value, RenraRia.Types.Bruch).ToDouble
                                 End If
 
-                                tag = code.Tag(ExifTag.BaseViewpointDistance)
+                                tag = code.Tag(ExifTag.MPBaselineLength)
 
                                 If tag IsNot Nothing Then
                                     numDistance.Value = CType(tag.Value, RenraRia.Types.Bruch).ToDouble
@@ -443,13 +443,13 @@ Partial Public Class frmStereo
 
                             While code IsNot Nothing
 
-                                tag = code.Tag(ExifTag.ConvergenceAngle)
+                                tag = code.Tag(ExifTag.MPConvergenceAngle)
 
                                 If tag IsNot Nothing Then
                                     numRightAngle.Value = CType(tag.Value, RenraRia.Types.Bruch).ToDouble
                                 End If
 
-                                tag = code.Tag(ExifTag.BaseViewpointDistance)
+                                tag = code.Tag(ExifTag.MPBaselineLength)
 
                                 If tag IsNot Nothing Then
                                     numDistance.Value = CType(tag.Value, RenraRia.Types.Bruch).ToDouble

@@ -58,7 +58,7 @@ Partial Public Class frmStereo
                                 saveFile.IPTCObject = Pic.IPTCObject
                             End If
                             If saveFile.HasXMP = False Then
-                                saveFile.XMPDataEx = Pic.XMPDataEx
+                                saveFile.XMPDocument = Pic.XMPDocument
                             End If
                             ' Always rebuilt so the thumbnail shows this single view.
                             saveFile.ThumbnailCreate(ThumbType.Exif, JPEG.ThumbCreate.Allways)
@@ -97,7 +97,7 @@ Partial Public Class frmStereo
                             Dim saveFile As New Picture(JPegPic, Type.JPEG)
                             JPegPic.ExifImport(Pic.ExifObject)
                             saveFile.IPTCObject = Pic.IPTCObject
-                            saveFile.XMPDataEx = Pic.XMPDataEx
+                            saveFile.XMPDocument = Pic.XMPDocument
                             saveFile.ThumbnailCreate(ThumbType.Exif, JPEG.ThumbCreate.Allways)
                             saveFile.FileName = FileOut
                             saveFile.Save("")
@@ -110,7 +110,7 @@ Partial Public Class frmStereo
                     Dim saveFile As New Picture(JPegPic, Type.JPEG)
                     JPegPic.ExifImport(Pic.ExifObject)
                     saveFile.IPTCObject = Pic.IPTCObject
-                    saveFile.XMPDataEx = Pic.XMPDataEx
+                    saveFile.XMPDocument = Pic.XMPDocument
                     saveFile.ThumbnailCreate(ThumbType.Exif, JPEG.ThumbCreate.Allways)
                     saveFile.FileName = FileOut
                     saveFile.Save("")
@@ -147,7 +147,7 @@ Partial Public Class frmStereo
                     Dim saveFile As New Picture(TiffPic, Type.TIFF)
                     Call TiffPic.ExifImport(Pic.ExifObject, 42, "MM", True)
                     saveFile.IPTCObject = Pic.IPTCObject
-                    saveFile.XMPDataEx = Pic.XMPDataEx
+                    saveFile.XMPDocument = Pic.XMPDocument
                     saveFile.ThumbnailCreate(ThumbType.Exif, JPEG.ThumbCreate.Allways)
                     saveFile.FileName = FileOut
                     saveFile.Save("")

@@ -122,7 +122,7 @@ Partial Public Class frmStereo
                                                     Dim source As JPEG = _RightImage.SourceClass()
                                                     rightJpeg = New JPEG(source.Data())
                                                     With rightJpeg
-                                                        .MarkerDelete(JPEG_Marker.APP3, JPEG_Marker.None, -1)
+                                                        .MarkerDelete(JPEG_Marker.APP3, JPEG_Marker.Data, -1)
                                                         .ClearAll3DData()
                                                         .ThumbnailCreate(ThumbType.Exif, JPEG.ThumbCreate.Allways)
                                                     End With
@@ -133,7 +133,7 @@ Partial Public Class frmStereo
                                                 Dim page As JPEG = source.Page(_RightImageNr)
                                                 rightJpeg = New JPEG(page.Data())
                                                 With rightJpeg
-                                                    .MarkerDelete(JPEG_Marker.APP3, JPEG_Marker.None, -1)
+                                                    .MarkerDelete(JPEG_Marker.APP3, JPEG_Marker.Data, -1)
                                                     .ClearAll3DData()
                                                     .ThumbnailCreate(ThumbType.Exif, JPEG.ThumbCreate.Allways)
                                                 End With
@@ -197,7 +197,7 @@ Partial Public Class frmStereo
                                         End If
 
                                         pic.IPTCObject = _LeftImage.IPTCObject
-                                        pic.XMPDataEx = _LeftImage.XMPDataEx
+                                        pic.XMPDocument = _LeftImage.XMPDocument
                                         pic.FileName = .FileName
                                         If (Not pic.Save("")) Then
                                             RenraRia.MessageBox.Message.Show(String.Format(_Resources(11), .FileName), .Title, RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
@@ -257,11 +257,11 @@ Partial Public Class frmStereo
                                         If (_LeftImage IsNot Nothing) Then
                                             pic.ExifImport(_LeftImage.ExifObject)
                                             pic.IPTCObject = _LeftImage.IPTCObject
-                                            pic.XMPDataEx = _LeftImage.XMPDataEx
+                                            pic.XMPDocument = _LeftImage.XMPDocument
                                         ElseIf (_RightImage IsNot Nothing) Then
                                             pic.ExifImport(_RightImage.ExifObject)
                                             pic.IPTCObject = _RightImage.IPTCObject
-                                            pic.XMPDataEx = _RightImage.XMPDataEx
+                                            pic.XMPDocument = _RightImage.XMPDocument
                                         End If
                                         pic.FileName = .FileName
                                         If (Not pic.Save("")) Then
@@ -279,7 +279,7 @@ Partial Public Class frmStereo
                                     If (_LeftImage IsNot Nothing) Then
                                         pic.ExifImport(_LeftImage.ExifObject)
                                         pic.IPTCObject = _LeftImage.IPTCObject
-                                        pic.XMPDataEx = _LeftImage.XMPDataEx
+                                        pic.XMPDocument = _LeftImage.XMPDocument
                                     End If
                                     pic.ThumbnailCreate(ThumbType.Exif, JPEG.ThumbCreate.Allways)
                                     pic.FileName = .FileName
@@ -297,7 +297,7 @@ Partial Public Class frmStereo
                                         If (_LeftImage IsNot Nothing) Then
                                             pic.ExifImport(_LeftImage.ExifObject)
                                             pic.IPTCObject = _LeftImage.IPTCObject
-                                            pic.XMPDataEx = _LeftImage.XMPDataEx
+                                            pic.XMPDocument = _LeftImage.XMPDocument
                                         End If
                                         pic.ThumbnailCreate(ThumbType.Exif, JPEG.ThumbCreate.Allways)
                                         pic.FileName = .FileName

@@ -214,7 +214,7 @@ Partial Public Class dlgPictureSaveFormat
             P.UseICCProfile = Not chkICCCopy.Checked
 
             If P.Is3D Then
-                P.Get3DSingleImages(bmp, bmpICC, -1, -1, RenraRia.Picture.Type.[Nothing], -1)
+                P.Get3DSingleImages(bmp, bmpICC)
             Else
                 bmp = P.Bitmap(P.PageMaxRes)
             End If
@@ -292,7 +292,7 @@ Partial Public Class dlgPictureSaveFormat
             P.UseICCProfile = Not chkICCCopy.Checked
 
             If P.Is3D Then
-                P.Get3DSingleImages(bmp, bmpICC, -1, -1, RenraRia.Picture.Type.[Nothing], -1)
+                P.Get3DSingleImages(bmp, bmpICC)
             Else
                 bmp = P.BitmapSource(P.PageMaxRes)
             End If
