@@ -235,7 +235,7 @@ Partial Class frmFaceDetectHelper
         Me.MainImage.Size = New System.Drawing.Size(420, 539)
         Me.MainImage.TabIndex = 0
         Me.MainImage.WorkFigures = True
-        Me.MainImage.Zoom = -1.0R
+        Me.MainImage.ZoomFactor = -1.0R
         '
         'DetectImage
         '
@@ -248,7 +248,7 @@ Partial Class frmFaceDetectHelper
         Me.DetectImage.Size = New System.Drawing.Size(320, 240)
         Me.DetectImage.TabIndex = 1
         Me.DetectImage.WorkFigures = True
-        Me.DetectImage.Zoom = -1.0R
+        Me.DetectImage.ZoomFactor = -1.0R
         '
         'FoundImage
         '
@@ -262,7 +262,7 @@ Partial Class frmFaceDetectHelper
         Me.FoundImage.Size = New System.Drawing.Size(100, 100)
         Me.FoundImage.TabIndex = 2
         Me.FoundImage.WorkFigures = True
-        Me.FoundImage.Zoom = -1.0R
+        Me.FoundImage.ZoomFactor = -1.0R
         '
         'frmFaceDetectHelper
         '

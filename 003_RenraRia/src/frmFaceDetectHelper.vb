@@ -58,7 +58,7 @@ Public Class frmFaceDetectHelper
 
 
         _Picture = New RenraRia.Picture.Picture(PictureInfo.FileInfo, False, False)
-        If _Picture.ImageType > RenraRia.Picture.Type.Unknown Then
+        If _Picture.ImageType > RenraRia.Picture.Type.[Nothing] Then
             MainImage.Image = _Picture.Bitmap(0)
             _FaceDetect = New RenraRia.Picture.FaceDetection.FaceDetection(TryCast(MainImage.Image, Bitmap))
             _FaceDetect.Calc()
