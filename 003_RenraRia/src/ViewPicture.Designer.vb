@@ -782,6 +782,8 @@ Partial Class ViewPicture
         'tlpMaster
         '
         resources.ApplyResources(Me.tlpMaster, "tlpMaster")
+        Me.tlpMaster.ColumnCount = 1 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tlpMaster.RowCount = 3
         Me.tlpMaster.Controls.Add(Me.StatusStrip, 0, 2)
         Me.tlpMaster.Controls.Add(Me.ToolStripPicture, 0, 0)
         Me.tlpMaster.Controls.Add(Me.ImageView, 0, 1)

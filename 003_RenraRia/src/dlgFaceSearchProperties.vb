@@ -116,8 +116,8 @@ Public Class dlgFaceSearchProperties
         Dim r As String = DirectCast(cmbFaceParamerters.SelectedItem, INI.Key).Value + "," + False.ToString + "," + False.ToString
         Dim ra As String() = r.Split(","c)
         cmbImageSize.SelectedItem = ra(0)
-        cmbSearchType.SelectedItem = ra(1)
-        cmbSearchDirection.SelectedItem = ra(2)
+        cmbSearchType.SelectedItem = [Enum].Parse(GetType(ObjectDetectorSearchMode), ra(1)) ' the list holds the enum values, the favourite their names
+        cmbSearchDirection.SelectedItem = [Enum].Parse(GetType(ObjectDetectorScalingMode), ra(2))
         numMinFaceDivisor.Value = ra(3)
         chkMultiProcessor.Checked = ra(4)
         chkFilter.Checked = ra(5)

@@ -118,6 +118,8 @@ Partial Class dlgMWGRegion
         'tlpMWG
         '
         resources.ApplyResources(Me.tlpMWG, "tlpMWG")
+        Me.tlpMWG.ColumnCount = 1 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tlpMWG.RowCount = 7
         Me.tlpMWG.Controls.Add(Me.txtBarCodeValue, 0, 2)
         Me.tlpMWG.Controls.Add(Me.cmbType, 0, 3)
         Me.tlpMWG.Controls.Add(Me.txtDescription, 0, 4)
@@ -194,6 +196,8 @@ Partial Class dlgMWGRegion
         'tlpNavigation
         '
         resources.ApplyResources(Me.tlpNavigation, "tlpNavigation")
+        Me.tlpNavigation.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tlpNavigation.RowCount = 1
         Me.tlpNavigation.Controls.Add(Me.btnPrev, 0, 0)
         Me.tlpNavigation.Controls.Add(Me.btnNext, 1, 0)
         Me.tlpNavigation.Name = "tlpNavigation"
@@ -235,6 +239,8 @@ Partial Class dlgMWGRegion
         'tlpCoord
         '
         resources.ApplyResources(Me.tlpCoord, "tlpCoord")
+        Me.tlpCoord.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tlpCoord.RowCount = 5
         Me.tlpCoord.Controls.Add(Me.labX, 0, 0)
         Me.tlpCoord.Controls.Add(Me.numX, 1, 0)
         Me.tlpCoord.Controls.Add(Me.labY, 0, 1)
@@ -327,6 +333,8 @@ Partial Class dlgMWGRegion
         'tlbOrigin
         '
         resources.ApplyResources(Me.tlbOrigin, "tlbOrigin")
+        Me.tlbOrigin.ColumnCount = 3 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tlbOrigin.RowCount = 3
         Me.tlbOrigin.Controls.Add(Me.radOL, 0, 0)
         Me.tlbOrigin.Controls.Add(Me.radOM, 1, 0)
         Me.tlbOrigin.Controls.Add(Me.radOR, 2, 0)
@@ -470,6 +478,8 @@ Partial Class dlgMWGRegion
         'tlpAF
         '
         resources.ApplyResources(Me.tlpAF, "tlpAF")
+        Me.tlpAF.ColumnCount = 1 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tlpAF.RowCount = 3
         Me.tlpAF.Controls.Add(Me.chkAFActive, 0, 0)
         Me.tlpAF.Controls.Add(Me.chkAFFieldLock, 0, 2)
         Me.tlpAF.Controls.Add(Me.btnAFFieldAdd, 0, 1)
@@ -508,6 +518,8 @@ Partial Class dlgMWGRegion
         'tlpMaster
         '
         resources.ApplyResources(Me.tlpMaster, "tlpMaster")
+        Me.tlpMaster.ColumnCount = 1 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tlpMaster.RowCount = 3
         Me.tlpMaster.Controls.Add(Me.btnCancel, 0, 2)
         Me.tlpMaster.Controls.Add(Me.tlpNavigation, 0, 1)
         Me.tlpMaster.Controls.Add(Me.TabControl, 0, 0)

@@ -68,6 +68,8 @@ Partial Public Class dlgTolerance
         'tlpButton
         '
         resources.ApplyResources(Me.tlpButton, "tlpButton")
+        Me.tlpButton.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tlpButton.RowCount = 1
         TableLayoutPanel1.SetColumnSpan(Me.tlpButton, 2)
         Me.tlpButton.Controls.Add(Me.OK_Button, 0, 0)
         Me.tlpButton.Controls.Add(Me.Cancel_Button, 1, 0)

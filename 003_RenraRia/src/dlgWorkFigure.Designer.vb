@@ -42,6 +42,8 @@ Partial Class dlgWorkFigure
         'tlpButtons
         '
         resources.ApplyResources(Me.tlpButtons, "tlpButtons")
+        Me.tlpButtons.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tlpButtons.RowCount = 1
         Me.tlpMaster.SetColumnSpan(Me.tlpButtons, 2)
         Me.tlpButtons.Controls.Add(Me.OK_Button, 0, 0)
         Me.tlpButtons.Controls.Add(Me.Cancel_Button, 1, 0)
@@ -77,6 +79,8 @@ Partial Class dlgWorkFigure
         'tlpMaster
         '
         resources.ApplyResources(Me.tlpMaster, "tlpMaster")
+        Me.tlpMaster.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tlpMaster.RowCount = 5
         Me.tlpMaster.Controls.Add(Me.tlpButtons, 0, 4)
         Me.tlpMaster.Controls.Add(Me.labFrameThickness, 0, 0)
         Me.tlpMaster.Controls.Add(Me.numFrameThickness, 1, 0)

@@ -270,6 +270,8 @@ Partial Class frmPrint
         Me.tssbCompatibleText.ShowDropDownArrow = False
         'tlpMaster
         resources.ApplyResources(Me.tlpMaster, "tlpMaster")
+        Me.tlpMaster.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tlpMaster.RowCount = 1
         Me.tlpMaster.Controls.Add(Me.splitData, 1, 0)
         Me.tlpMaster.Controls.Add(Me.PrintPreview, 0, 0)
         Me.tlpMaster.Name = ""
@@ -293,6 +295,8 @@ Partial Class frmPrint
         Me.HelpProvider.SetShowHelp(Me.splitData, CType(resources.GetObject("splitData.NativeHelp"), Boolean))
         'tlpElements
         resources.ApplyResources(Me.tlpElements, "tlpElements")
+        Me.tlpElements.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tlpElements.RowCount = 8
         Me.tlpElements.Controls.Add(Me.labElements, 0, 2)
         Me.tlpElements.Controls.Add(Me.btnFigureEdit, 1, 4)
         Me.tlpElements.Controls.Add(Me.btnRemoveElement, 1, 3)
@@ -394,6 +398,8 @@ Partial Class frmPrint
         Me.btnGroup.UseVisualStyleBackColor = False
         'tableBasic
         resources.ApplyResources(Me.tableBasic, "tableBasic")
+        Me.tableBasic.ColumnCount = 3 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tableBasic.RowCount = 2
         Me.tlpElements.SetColumnSpan(Me.tableBasic, 2)
         Me.tableBasic.Controls.Add(Me.cmbUnit, 1, 0)
         Me.tableBasic.Controls.Add(Me.labOrigin, 0, 1)
@@ -424,6 +430,8 @@ Partial Class frmPrint
         Me.HelpProvider.SetShowHelp(Me.labOrigin, CType(resources.GetObject("labOrigin.NativeHelp"), Boolean))
         'tblOrigin
         resources.ApplyResources(Me.tblOrigin, "tblOrigin")
+        Me.tblOrigin.ColumnCount = 3 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tblOrigin.RowCount = 3
         Me.tblOrigin.Controls.Add(Me.radOL, 0, 0)
         Me.tblOrigin.Controls.Add(Me.radOM, 1, 0)
         Me.tblOrigin.Controls.Add(Me.radOR, 2, 0)
@@ -487,6 +495,8 @@ Partial Class frmPrint
         Me.radUR.UseVisualStyleBackColor = True
         'tblBoundRelevation
         resources.ApplyResources(Me.tblBoundRelevation, "tblBoundRelevation")
+        Me.tblBoundRelevation.ColumnCount = 3 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tblBoundRelevation.RowCount = 3
         Me.tblBoundRelevation.Controls.Add(Me.radBounds, 2, 0)
         Me.tblBoundRelevation.Controls.Add(Me.radOrigin, 1, 1)
         Me.tblBoundRelevation.Controls.Add(Me.radClientBounds, 0, 2)
@@ -517,6 +527,8 @@ Partial Class frmPrint
         Me.HelpProvider.SetShowHelp(Me.labUnit, CType(resources.GetObject("labUnit.NativeHelp"), Boolean))
         'tableCoordinates
         resources.ApplyResources(Me.tableCoordinates, "tableCoordinates")
+        Me.tableCoordinates.ColumnCount = 5 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tableCoordinates.RowCount = 6
         Me.tlpElements.SetColumnSpan(Me.tableCoordinates, 2)
         Me.tableCoordinates.Controls.Add(Me.labPosY, 0, 1)
         Me.tableCoordinates.Controls.Add(Me.labWidth, 0, 2)
@@ -765,6 +777,8 @@ Partial Class frmPrint
         Me.btnHeightPaste.UseVisualStyleBackColor = False
         'tlpOptions
         resources.ApplyResources(Me.tlpOptions, "tlpOptions")
+        Me.tlpOptions.ColumnCount = 1 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tlpOptions.RowCount = 4
         Me.tlpOptions.Controls.Add(Me.grpPicture, 0, 2)
         Me.tlpOptions.Controls.Add(Me.grpRectangle, 0, 1)
         Me.tlpOptions.Controls.Add(Me.grpText, 0, 0)
@@ -787,6 +801,8 @@ Partial Class frmPrint
         Me.grpPicture.Text3D = WPGroupControl.Text3DDirection.LowerRight
         'tablePicture
         resources.ApplyResources(Me.tablePicture, "tablePicture")
+        Me.tablePicture.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tablePicture.RowCount = 4
         Me.tablePicture.Controls.Add(Me.labImageViewStyle, 0, 0)
         Me.tablePicture.Controls.Add(Me.labSkaleFactor, 0, 1)
         Me.tablePicture.Controls.Add(Me.numPictureScale, 1, 1)
@@ -883,6 +899,8 @@ Partial Class frmPrint
         Me.grpRectangle.Text3D = WPGroupControl.Text3DDirection.UpperLeft
         'tableRectangle
         resources.ApplyResources(Me.tableRectangle, "tableRectangle")
+        Me.tableRectangle.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tableRectangle.RowCount = 8
         Me.tableRectangle.Controls.Add(Me.labFillColor, 0, 0)
         Me.tableRectangle.Controls.Add(Me.cmbRectangleFrameType, 1, 3)
         Me.tableRectangle.Controls.Add(Me.labRectanlgeThickness, 0, 1)
@@ -1057,6 +1075,8 @@ Partial Class frmPrint
         Me.grpText.Text3D = WPGroupControl.Text3DDirection.UpperLeft
         'tableText
         resources.ApplyResources(Me.tableText, "tableText")
+        Me.tableText.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tableText.RowCount = 9
         Me.tableText.Controls.Add(Me.labText, 0, 0)
         Me.tableText.Controls.Add(Me.labTextForeColor, 0, 3)
         Me.tableText.Controls.Add(Me.numTextFontSize, 1, 7)
@@ -1145,6 +1165,8 @@ Partial Class frmPrint
         Me.HelpProvider.SetShowHelp(Me.labFontSize, CType(resources.GetObject("labFontSize.NativeHelp"), Boolean))
         'tblTextPosition
         resources.ApplyResources(Me.tblTextPosition, "tblTextPosition")
+        Me.tblTextPosition.ColumnCount = 3 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tblTextPosition.RowCount = 3
         Me.tblTextPosition.Controls.Add(Me.radTextOL, 0, 0)
         Me.tblTextPosition.Controls.Add(Me.radTextOM, 1, 0)
         Me.tblTextPosition.Controls.Add(Me.radTextOR, 2, 0)
@@ -1243,6 +1265,8 @@ Partial Class frmPrint
         Me.HelpProvider.SetShowHelp(Me.labTextServer, CType(resources.GetObject("labTextServer.NativeHelp"), Boolean))
         'tlpTextServer
         resources.ApplyResources(Me.tlpTextServer, "tlpTextServer")
+        Me.tlpTextServer.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tlpTextServer.RowCount = 1
         Me.tlpTextServer.Controls.Add(Me.txtTextServerName, 0, 0)
         Me.tlpTextServer.Controls.Add(Me.btnTextServerObject, 1, 0)
         Me.tlpTextServer.Name = ""
@@ -1267,6 +1291,8 @@ Partial Class frmPrint
         Me.btnTextServerObject.UseVisualStyleBackColor = False
         'tlpTextField
         resources.ApplyResources(Me.tlpTextField, "tlpTextField")
+        Me.tlpTextField.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tlpTextField.RowCount = 4
         Me.tableText.SetColumnSpan(Me.tlpTextField, 2)
         Me.tlpTextField.Controls.Add(Me.txtTextText, 0, 0)
         Me.tlpTextField.Controls.Add(Me.btnTextSetVariable, 1, 0)
@@ -1364,6 +1390,8 @@ Partial Class frmPrint
         Me.grpGroup.Text3D = WPGroupControl.Text3DDirection.UpperLeft
         'tableGroup
         resources.ApplyResources(Me.tableGroup, "tableGroup")
+        Me.tableGroup.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tableGroup.RowCount = 2
         Me.tableGroup.Controls.Add(Me.labPerform, 0, 0)
         Me.tableGroup.Controls.Add(Me.cmbPrimaryElement, 1, 0)
         Me.tableGroup.Controls.Add(Me.chkPrintByEmptyElement, 0, 1)

@@ -18,4 +18,35 @@ Public Class ImageTests
         End Using
     End Sub
 
+    Private Shared Function Find(Of T As Control)(ByVal parent As Control, ByVal name As String) As T
+        Return DirectCast(parent.Controls.Find(name, True)(0), T)
+    End Function
+
+    ' The viewer's face search settings (tsmFaceAutomaticProperties): a saved favourite is listed and
+    ' chosen, a new one is written into the section as size,search type,direction,divisor,parallel,filter
+    ' (the form FaceDetection's SerializeString reads).
+    <Fact>
+    Public Sub FaceSearchSettingsListAndSaveFavourites()
+        Dim cfg As INI.FileBase = INI.FileBase.FromString("[FaceSearchAutomatic]" & vbCrLf & "Portrait=512,Single,GreaterToSmaller,8,True,True")
+        Dim section As INI.Section = cfg.Item("FaceSearchAutomatic")
+        Using dlg As New dlgFaceSearchProperties(section)
+            dlg.Show()
+            Application.DoEvents()
+            Dim favourites = Find(Of ComboBox)(dlg, "cmbFaceParamerters")
+            Assert.Equal(1, favourites.Items.Count)
+            favourites.SelectedIndex = 0
+            Assert.Equal("512", Find(Of ComboBox)(dlg, "cmbImageSize").SelectedItem.ToString)
+            Assert.Equal("Single", Find(Of ComboBox)(dlg, "cmbSearchType").SelectedItem.ToString)
+            Assert.Equal(8D, Find(Of NumericUpDown)(dlg, "numMinFaceDivisor").Value)
+            Assert.True(Find(Of CheckBox)(dlg, "chkFilter").Checked)
+
+            favourites.Text = "Group"
+            Find(Of Button)(dlg, "btnFavoriteAdd").PerformClick()
+            Assert.True(section.KeyExists("Group"))
+            Dim detector As New RenraRia.Picture.FaceDetection.FaceDetection(CStr(DirectCast(section.Key("Group"), INI.Key).Value))
+            Assert.StartsWith("512-Single-GreaterToSmaller-8-", detector.SerializeString)
+            dlg.Close()
+        End Using
+    End Sub
+
 End Class
