@@ -21,15 +21,6 @@ Partial Public Class Tiff
         ''' <summary>The area was chosen by the photographer.</summary>
         Public Preference As Boolean
         Friend _Type As DrawType
-        ''' <summary>Shape of the area (kept in _Type).</summary>
-        Public Property Type As DrawType
-            Get
-                Return _Type
-            End Get
-            Set(value As DrawType)
-                _Type = value
-            End Set
-        End Property
         ''' <summary>The region (MWGRegion, MPRegion) this area belongs to.</summary>
         Public Parent As Object
         ''' <summary>The area as a rectangle around AFCenter.</summary>

@@ -407,7 +407,7 @@ Namespace RenraRia.Picture.XMP
                         Try
                             Dim x As Bruch() = CType(.Value, Bruch())
                             RemoveXMPNode(_Prefix_Exif, "GPS" & CType(.Tag, GPSTag).ToString)
-                            Dim gps_coord = New Latitude(x(0).toInteger, x(1).toInteger, x(2).ToDouble, ref)
+                            Dim gps_coord = New Latitude(CInt(x(0).toInteger), CInt(x(1).toInteger), x(2).ToDouble, ref)
                             WriteProperty(ExifNode, _Prefix_Exif, "GPS" & CType(.Tag, GPSTag).ToString, _URI_Exif, gps_coord.ToString(GeoCoordinate.ViewFormat.XMP))
                         Catch ex As Exception
 
@@ -419,7 +419,7 @@ Namespace RenraRia.Picture.XMP
                         Try
                             Dim x As Bruch() = CType(.Value, Bruch())
                             RemoveXMPNode(_Prefix_Exif, "GPS" & CType(.Tag, GPSTag).ToString)
-                            Dim gps_coord = New Longitude(x(0).toInteger, x(1).toInteger, x(2).ToDouble, ref)
+                            Dim gps_coord = New Longitude(CInt(x(0).toInteger), CInt(x(1).toInteger), x(2).ToDouble, ref)
                             WriteProperty(ExifNode, _Prefix_Exif, "GPS" & CType(.Tag, GPSTag).ToString, _URI_Exif, gps_coord.ToString(GeoCoordinate.ViewFormat.XMP))
                         Catch ex As Exception
 
@@ -431,7 +431,7 @@ Namespace RenraRia.Picture.XMP
                         Try
                             Dim x As Bruch() = CType(.Value, Bruch())
                             RemoveXMPNode(_Prefix_Exif, "GPS" & CType(.Tag, GPSTag).ToString)
-                            Dim gps_coord = New Latitude(x(0).toInteger, x(1).toInteger, x(2).ToDouble, ref)
+                            Dim gps_coord = New Latitude(CInt(x(0).toInteger), CInt(x(1).toInteger), x(2).ToDouble, ref)
                             WriteProperty(ExifNode, _Prefix_Exif, "GPS" & CType(.Tag, GPSTag).ToString, _URI_Exif, gps_coord.ToString(GeoCoordinate.ViewFormat.XMP))
                         Catch ex As Exception
 
@@ -443,7 +443,7 @@ Namespace RenraRia.Picture.XMP
                         Try
                             Dim x As Bruch() = CType(.Value, Bruch())
                             RemoveXMPNode(_Prefix_Exif, "GPS" & CType(.Tag, GPSTag).ToString)
-                            Dim gps_coord = New Longitude(x(0).toInteger, x(1).toInteger, x(2).ToDouble, ref)
+                            Dim gps_coord = New Longitude(CInt(x(0).toInteger), CInt(x(1).toInteger), x(2).ToDouble, ref)
                             WriteProperty(ExifNode, _Prefix_Exif, "GPS" & CType(.Tag, GPSTag).ToString, _URI_Exif, gps_coord.ToString(GeoCoordinate.ViewFormat.XMP))
                         Catch ex As Exception
 
