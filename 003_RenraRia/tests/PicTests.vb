@@ -152,4 +152,30 @@ Public Class PicTests
         End Try
     End Sub
 
+    ' Rename pattern: metadata variables, the running number (as many digits as N), part of the old name and the
+    ' casing command.
+    <Fact>
+    Public Sub RenamePatternBuildsTheNewName()
+        Dim f As String = TempFile("jpg")
+        Try
+            Using b As Bitmap = MakeBitmap(16, 16)
+                b.Save(f, ImageFormat.Jpeg)
+            End Using
+            Dim pic As New RenraRia.Picture.Picture(f, False, True)
+            Dim jpg As JPEG = CType(pic.SourceClass, JPEG)
+            jpg.ExifCreate()
+            jpg.ExifObject().Page(0).TagAdd(ExifTag.Artist, "Tester")
+            Assert.True(pic.Save(f))
+
+            Dim caps As Casing = Casing.None, capsExt As Casing = Casing.None
+            Using again As New RenraRia.Picture.Picture(f, True, False)
+                Assert.Equal("TESTER_007", again.GetRenamedFileName("%Artist%_%NNN%_CASE=UPPER_", 7, True, caps, capsExt))
+            End Using
+            Assert.Equal(Casing.Upper, caps)
+            Assert.Equal("Copy1234", RenraRia.Picture.Picture.GetRenamedFileName4All("IMG_1234.jpg", "Copy_SUB=4,4,_", 1, True, Casing.None, capsExt, True))
+        Finally
+            File.Delete(f)
+        End Try
+    End Sub
+
 End Class
