@@ -178,4 +178,34 @@ Public Class PicTests
         End Try
     End Sub
 
+    ' Exif changed in place (time shift of raw files): a value is read straight from the file and overwritten
+    ' where it stands; the file read anew has the new value.
+    <Fact>
+    Public Sub FastExifChangesAValueInPlace()
+        Dim f As String = TempFile("tif")
+        Try
+            Dim t As Tiff
+            Using b As Bitmap = MakeBitmap(20, 10)
+                t = New Tiff(b)
+            End Using
+            t.Page(0).TagAdd(ExifTag.Artist, "Tester")
+            File.WriteAllBytes(f, t.Data().toArray())
+            Dim length As Long = New FileInfo(f).Length
+
+            Using pic As New RenraRia.Picture.Picture(f, True, True)
+                Dim ifd0 As FastIFD = pic.FastExifObject.Page(0)
+                Assert.Equal("Tester", CStr(ifd0.Value(ExifTag.Artist)))
+                Assert.Equal(20, CInt(ifd0.Value(ExifTag.ImageWidth)))
+                ifd0(ExifTag.Artist, 0, False) = "Other"
+            End Using
+
+            Assert.Equal(length, New FileInfo(f).Length)
+            Dim back As New RenraRia.Picture.Picture(f, False, False)
+            ' the room of the old text stays: the new one ends at its first NUL
+            Assert.Equal("Other", CStr(back.ExifObject.Page(0).Tag(ExifTag.Artist).Value).Split(ChrW(0))(0))
+        Finally
+            File.Delete(f)
+        End Try
+    End Sub
+
 End Class

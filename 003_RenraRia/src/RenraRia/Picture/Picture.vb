@@ -75,6 +75,7 @@ Namespace RenraRia.Picture
         ''' <param name="Exclusive">The file is opened for a change of itself (rotate, flip, save).</param>
         Public Sub New(ByVal File As Object, Optional ByVal Fast As Boolean = False, Optional ByVal Exclusive As Boolean = False)
             _File = File
+            _Exclusive = Exclusive
             If TypeOf File Is String Then _FileName = CStr(File) Else If File IsNot Nothing Then _FileName = CStr(File.FullName)
             Load(Fast)
         End Sub
@@ -1076,6 +1077,8 @@ Namespace RenraRia.Picture
             If Not _Disposed Then
                 If disposing Then
                     If TypeOf _Source Is IDisposable Then CType(_Source, IDisposable).Dispose()
+                    If _FastExif IsNot Nothing AndAlso _FastExif IsNot _Source Then _FastExif.Dispose()
+                    _FastExif = Nothing
                     _Source = Nothing
                     _Bitmap = Nothing
                 End If
