@@ -168,10 +168,11 @@ Namespace RenraRia.Picture
 #Region "Text with the picture's data"
 
         ''' <summary>
-        ''' Replaces the variables %Name% ... %EXIF-...% and the date parts %A% ... %P% (of the Exif
-        ''' date taken, else of the file's date) in 'Text'. Other %...% pairs are left for the caller.
+        ''' Replaces the variables that the print dialog offers for texts (frmPrint's list: %Name% ...
+        ''' %EXIF-...%, %BitsPerSample% ..., and the date parts %A% ... %P% of the Exif date taken, else
+        ''' of the file's date). Other %...% pairs are left for FormattedTextByMetaData and the caller.
         ''' </summary>
-        Public Shared Function FormattedTextByMetaData(ByVal Text As String, ByVal Exif As Tiff, ByVal IPTCData As IPTC, ByVal FileName As String) As String
+        Public Shared Function FormattedTextByPrintVariables(ByVal Text As String, ByVal Exif As Tiff, ByVal FileName As String) As String
             If String.IsNullOrEmpty(Text) OrElse Text.IndexOf("%"c) < 0 Then Return Text
             Dim p As String() = Text.Split("%"c)
             Dim page0 As IFD = Nothing, exifIFD As IFD = Nothing, gps As IFD = Nothing
@@ -262,21 +263,6 @@ Namespace RenraRia.Picture
                                 Case "R" : v = taken.ToString("t", c)
                                 Case "N" : v = taken.ToString("T", c)
                             End Select
-                        End If
-                    Case Else
-                        If n.StartsWith("IPTC-", StringComparison.OrdinalIgnoreCase) AndAlso IPTCData IsNot Nothing Then
-                            Dim tags As IPTCTag() = Nothing
-                            Try
-                                tags = IPTCData.Tag(n.Substring(5))
-                            Catch ex As Exception
-                            End Try
-                            Dim l As New List(Of String)
-                            If tags IsNot Nothing Then
-                                For Each t As IPTCTag In tags
-                                    If t IsNot Nothing AndAlso t.Value IsNot Nothing Then l.Add(t.Value.ToString)
-                                Next
-                            End If
-                            v = String.Join("; ", l)
                         End If
                 End Select
                 ' A value takes the place of its variable; "%" in it would start a variable for the caller's pass.
