@@ -105,6 +105,24 @@ Public Class CtrlTests
         End Using
     End Sub
 
+    ' Compare and edit an INI key: old and new value stand side by side; on apply the target key takes the edited value.
+    <Fact>
+    Public Sub IniKeyCompareAppliesTheEditedValue()
+        Dim target As New INI.Key("Farbe", "rot", "alt")
+        WhenShown(Of dlgCompareEditINIKey)(
+            Sub(dialog)
+                Assert.Equal("rot", Find(Of TextBox)(dialog, "txtOldValue").Text)
+                Dim newValue As TextBox = Find(Of TextBox)(dialog, "txtNewValue")
+                Assert.Equal("blau", newValue.Text)
+                newValue.Text = "grün"
+                Find(Of Button)(dialog, "btnApply").PerformClick()
+            End Sub)
+        Dim result As DialogResult = RenraRia.Dialog.INIForms.KeyCompare(target, New INI.Key("Farbe", "blau", "neu"), "Übernehmen")
+        Assert.Equal(DialogResult.OK, result)
+        Assert.Equal("grün", target.Value)
+        Assert.Equal("neu", target.Comment)
+    End Sub
+
     ' HTML show: a document is shown in the viewer window under its title; disposing the document closes the window.
     <Fact>
     Public Sub HtmlDocumentIsShownUnderItsTitleAndClosedWithIt()
