@@ -45,7 +45,7 @@ Partial Public Class IPTCTag
 	End Sub
 
 	Public Shared Function GetLocalResources(CultureName As String, ByRef ClassName As String) As String()
-		Select Case CultureName.Substring(0, 2)
+		Select Case Left(CultureName, 2)
 			Case ""
 				GetLocalResources = New String() {
 					"", "", "", "", "", "", "", "", "", "",

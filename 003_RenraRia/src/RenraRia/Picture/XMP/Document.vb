@@ -130,7 +130,7 @@ Namespace RenraRia.Picture.XMP
         ''' <param name="Name">Returns the name of culture code, if <paramref name="CultureName"/> are beginning with this code.</param>
         ''' <returns>Returns an array with the names of the cultures.</returns>
         Public Shared Function GetLocalResources(ByVal CultureName As String, ByRef Name As String) As String()
-            Select Case CultureName.Substring(0, 2)
+            Select Case Left(CultureName, 2)
                 Case "de"
                     Name = "de"
                     Return New String() {"Löschen", "Das Löschen des Abschnitts '{0}' ist fehlgeschlagen. Ein nicht löschbares Attribut konnte nicht gerettet werden."}
