@@ -16,7 +16,7 @@ Partial Public Class IPTCTag
 	Private Shared _Resources As String() = LoadResourceList()
 
 	Public Sub New()
-		mv_Value = New Binary(Nothing, "", "")
+		mv_Value = New Binary(Nothing, ByteOrder.BigEndian, "")
 	End Sub
 
 	Public Sub New(sTag As String, Value As Binary, Optional CharSet As BinaryCharSet = BinaryCharSet.UnKnown)
@@ -25,7 +25,7 @@ Partial Public Class IPTCTag
 			' Read two bytes into an IPTC record/tag couple.
 			Section = CType(arr(0), IPTCRecord)
 			Tag = arr(1)
-			Value.ByteOrder = ""
+			Value.ByteOrder = ByteOrder.BigEndian
 			Select Case CharSet
 				Case Is <> 0
 					Value.CharSet = CharSet
@@ -39,7 +39,7 @@ Partial Public Class IPTCTag
 		If TagNumber.Length > 1 Then
 			Section = CType(TagNumber(0), IPTCRecord)
 			Tag = TagNumber(1)
-			mv_Value = New Binary(Nothing, "", "", CharSet, bLength)
+			mv_Value = New Binary(Nothing, ByteOrder.BigEndian, "", CharSet, bLength)
 			Me.Value = Value
 		End If
 	End Sub

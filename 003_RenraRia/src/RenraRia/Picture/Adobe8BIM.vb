@@ -17,12 +17,12 @@ Public Class Adobe8BIM
    End Sub
    ''' <summary>Constructor with basic parameters.</summary>
    Sub New(ByVal Major As Byte, ByVal Minor As Byte, ByVal Name As String, ByVal Data As Binary)
-      mv_Major = Major : mv_Minor = Minor : mv_TagNr = (mv_Major << 8) + mv_Minor
+      mv_Major = Major : mv_Minor = Minor : mv_TagNr = (CInt(mv_Major) << 8) + mv_Minor
       Me.Name = Name : Me.Data = Data : Me.Data.ByteOrder = BE
    End Sub
    ''' <summary>Constructor with tag.</summary>
    Sub New(ByVal Major As Byte, ByVal Minor As Byte)
-      mv_Major = Major : mv_Minor = Minor : mv_TagNr = (mv_Major << 8) + mv_Minor
+      mv_Major = Major : mv_Minor = Minor : mv_TagNr = (CInt(mv_Major) << 8) + mv_Minor
       Data = New Binary(, BE)
    End Sub
    ''' <summary>The major and minor byte as a string for use in XML.</summary>
@@ -34,7 +34,7 @@ Public Class Adobe8BIM
          If Len(Value) = 4 AndAlso IsNumeric("&H" & Value) Then
             mv_Major = CByte("&H" & Value.Substring(0, 2))
             mv_Minor = CByte("&H" & Value.Substring(2, 2))
-            mv_TagNr = (mv_Major << 8) + mv_Minor
+            mv_TagNr = (CInt(mv_Major) << 8) + mv_Minor
          End If
       End Set
    End Property
@@ -53,7 +53,7 @@ Public Class Adobe8BIM
          Return mv_Major
       End Get
       Set(ByVal Value As Byte)
-         mv_Major = Value : mv_TagNr = (mv_Major << 8) + mv_Minor
+         mv_Major = Value : mv_TagNr = (CInt(mv_Major) << 8) + mv_Minor
       End Set
    End Property
    ''' <summary>The minor byte. Just another way to access the data.</summary>
@@ -62,7 +62,7 @@ Public Class Adobe8BIM
          Return mv_Minor
       End Get
       Set(ByVal Value As Byte)
-         mv_Minor = Value : mv_TagNr = (mv_Major << 8) + mv_Minor
+         mv_Minor = Value : mv_TagNr = (CInt(mv_Major) << 8) + mv_Minor
       End Set
    End Property
    ''' <summary>The length of the complete record.</summary>
@@ -93,7 +93,7 @@ Public Class Adobe8BIM
    Public WriteOnly Property Set8BIM() As Binary
       Set(ByVal value As Binary)
          If "8BIM".Equals(value.getString(0, 4)) Then
-            mv_Major = value.getByte(4) : mv_Minor = value.getByte(5) : mv_TagNr = (mv_Major << 8) + mv_Minor
+            mv_Major = value.getByte(4) : mv_Minor = value.getByte(5) : mv_TagNr = (CInt(mv_Major) << 8) + mv_Minor
             Dim lLen As Integer = value.getByte(6), I As Integer
             Name = value.getString(7, lLen)
             If (lLen And 1) = 1 Then
