@@ -1523,7 +1523,8 @@ Namespace RenraRia.Picture
         ''' unchanged.
         ''' </summary>
         Public Bitmap As Bitmap
-        Public BitmapSource As BitmapSource
+        ' Object, not BitmapSource: a field of a WPF type keeps the class from loading where WPF is missing (Mono).
+        Public BitmapSource As Object
         Public BitmapData As CMSBitmapData
         ''' <summary>
         ''' This is replaced by every CreateBitmap call and is also returned to the caller, so both
