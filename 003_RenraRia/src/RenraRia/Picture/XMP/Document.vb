@@ -13,7 +13,7 @@ Namespace RenraRia.Picture.XMP
         Public Event NodeInserted(ByVal p0 As Object, ByVal p1 As XmlNodeChangedEventArgs)
         Public Event NodeRemoved(ByVal p0 As Object, ByVal p1 As XmlNodeChangedEventArgs)
         Public Event DataRefresh(ByVal p0 As Object, ByVal p1 As XMPRefreshEventArgs)
-        Private Shared ReadOnly _XMPPrefix As String = ChrW(&HFEFF) & _
+        Private Shared ReadOnly _XMPPrefix As String = _
             ChrW(60) & ChrW(63) & ChrW(120) & ChrW(112) & ChrW(97) & ChrW(99) & ChrW(107) & _
             ChrW(101) & ChrW(116) & ChrW(32) & ChrW(98) & ChrW(101) & ChrW(103) & ChrW(105) & _
             ChrW(110) & ChrW(61) & ChrW(34) & ChrW(239) & ChrW(187) & ChrW(191) & ChrW(34) & _
