@@ -208,4 +208,17 @@ Public Class PicTests
         End Try
     End Sub
 
+    ' Save with fewer colours: a picture dithered to 4-bit indexed keeps its colours where they are.
+    <Fact>
+    Public Sub PictureIsReducedToIndexedColours()
+        Using b As Bitmap = MakeBitmap(16, 8)
+            Using r As Bitmap = BitmapConverterAccord.ConvertBitmapToSpecified(b, PixelFormat.Format4bppIndexed, BitmapConverterAccord.Dithering.Stucki)
+                Assert.Equal(PixelFormat.Format4bppIndexed, r.PixelFormat)
+                Assert.Equal(New Size(16, 8), r.Size)
+                Assert.True(r.GetPixel(2, 4).R > 200 AndAlso r.GetPixel(2, 4).B < 50)
+                Assert.True(r.GetPixel(13, 4).B > 200 AndAlso r.GetPixel(13, 4).R < 50)
+            End Using
+        End Using
+    End Sub
+
 End Class

@@ -53,7 +53,7 @@ Namespace RenraRia.Picture
                 Case Windows.Media.PixelFormats.Indexed8
                     Return Imaging.PixelFormat.Format8bppIndexed
                 Case Windows.Media.PixelFormats.Cmyk32
-                    Return Imaging.PixelFormat.Format32bppCmyk
+                    Return CType(&H200F, Imaging.PixelFormat) ' GDI+ PixelFormat32bppCMYK (System.Drawing's enum has no name for it)
                 Case Else
                     Return Imaging.PixelFormat.DontCare
             End Select
@@ -89,7 +89,7 @@ Namespace RenraRia.Picture
                     Return Windows.Media.PixelFormats.Indexed4
                 Case Imaging.PixelFormat.Format8bppIndexed
                     Return Windows.Media.PixelFormats.Indexed8
-                Case Imaging.PixelFormat.Format32bppCmyk
+                Case CType(&H200F, Imaging.PixelFormat) ' GDI+ PixelFormat32bppCMYK
                     Return Windows.Media.PixelFormats.Cmyk32
                 Case Else
                     Return Nothing
