@@ -1,8 +1,9 @@
 Imports INI
 Imports qs = My.Resources.qSquare
 
-Public Module Import2INI
-	Public Function Dialog(ByVal INI_ As INI.FileBase, ByVal notImportKeys As String(), ByVal parent As Form) As Boolean
+' A class, not a module: a module would lend its Dialog to every file and hide the namespace RenraRia.Dialog there.
+Public NotInheritable Class Import2INI
+	Public Shared Function Dialog(ByVal INI_ As INI.FileBase, ByVal notImportKeys As String(), ByVal parent As Form) As Boolean
 		Static Dir_ As String = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
 		Dim dlgImporting As Form = Nothing
 		Dim d As New OpenFileDialog
@@ -63,4 +64,4 @@ Public Module Import2INI
 		End Try
 		Return False
 	End Function
-End Module
+End Class
