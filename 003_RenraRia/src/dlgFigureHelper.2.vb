@@ -12,7 +12,7 @@ Partial Class dlgFigureHelper
     End Function
 
     Public Shared Function GetLocalResources(ByVal Name As String, ByRef Tag As String) As String()
-        Select Case Name.Substring(0, 2)
+        Select Case Microsoft.VisualBasic.Left(Name, 2)
             Case ""
                 Tag = ""
                 Return New String() {"", "", "", "", ""}

@@ -39,7 +39,7 @@ Partial Public Class dlgPictureSaveFormat
         New Single() {1.0F, 1.0F, 1.0F, 0.0F, 1.0F}})
 
     Public Shared Function GetLocalResources(ByVal CultureName As String, ByRef FallbackLanguage As String) As String()
-        Select Case CultureName.Substring(0, 2)
+        Select Case Microsoft.VisualBasic.Left(CultureName, 2)
             Case "de" ' German
                 FallbackLanguage = "de"
                 Return {"", "", "", "", "", "", "", "", "", "", "", ""}

@@ -10,7 +10,7 @@ Partial Public Class frmPrint
 
 
     Public Shared Function GetLocalResources(name As String, ByRef key As String) As String()
-        Select Case name.Substring(0, 2)
+        Select Case Microsoft.VisualBasic.Left(name, 2)
             Case ""
                 key = ""
                 Return New String(86) {"", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", ""}

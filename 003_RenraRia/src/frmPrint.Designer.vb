@@ -1624,7 +1624,7 @@ Partial Class frmPrint
         Me.Controls.Add(Me.tscMaster)
         Me.HelpProvider.SetHelpKeyword(Me, resources.GetString("$this.HelpKeyword"))
         Me.HelpProvider.SetHelpNavigator(Me, CType(resources.GetObject("$this.HelpNavigator"), System.Windows.Forms.HelpNavigator))
-        Me.Name = ""
+        Me.Name = "frmPrint" ' the settings section of the window (InitClasses) is named after it
         Me.HelpProvider.SetShowHelp(Me, CType(resources.GetObject("$this.NativeHelp"), Boolean))
         Me.tscMaster.BottomToolStripPanel.ResumeLayout(False)
         Me.tscMaster.BottomToolStripPanel.PerformLayout()

@@ -38,7 +38,7 @@ Partial Class frmStereo
 
     Public Shared Function GetLocalResources(ByVal CultureName As String, ByRef CurrentCultureName As String) As String()
         Dim Values As String()
-        If CultureName.Substring(0, 2) = "" Then
+        If Microsoft.VisualBasic.Left(CultureName, 2) = "" Then
             Values = New String() {"", "", "", "", "", "", "", "", "", "", "", ""}
             _3DFilter = New String() {"", "", "", "", "", "", "", "", "", ""}
         Else

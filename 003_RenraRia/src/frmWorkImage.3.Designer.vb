@@ -33,7 +33,7 @@ Partial Class frmWorkImage
 
     Public Shared Function GetLocalResources(cultureName As String, ByRef resourceCulture As String) As String()
         Dim result As String()
-        If cultureName.Substring(0, 2) = "fŤ" Then
+        If Microsoft.VisualBasic.Left(cultureName, 2) = "fŤ" Then
             result = New String() {"", "", "", "", "", "", ""}
             resourceCulture = "fŤ"
         Else
