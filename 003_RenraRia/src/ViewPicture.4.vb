@@ -17,6 +17,26 @@ Partial Public Class ViewPicture
     Inherits System.Windows.Forms.Form
     Implements ILocalizationResource
 
+    ''' <summary>
+    ''' Shows the picture as WPF BitmapSource (SetPicture with SupportBitmapSource). Set apart from SetPicture: a method
+    ''' that names WPF types does not run at all where WPF is missing (Mono).
+    ''' </summary>
+    Private Function SetBitmapSource(ByVal h As RenraRia.Picture.Picture, ByRef _Changed As Boolean, ByRef _ActualSize As Size) As Boolean
+        Try
+            ImageView.BeginUpdate()
+            _Changed = True
+            Dim _BitmapSource As BitmapSource = _Picture.BitmapSource(0)
+            _ActualSize = New Size(_BitmapSource.PixelWidth, _BitmapSource.PixelHeight)
+            ResizeView(_ActualSize, ResizeType.DiagonaleDefault)
+            ImageView.BitmapSource = _BitmapSource
+            Return True
+        Catch ex As Exception
+            Message.Show(String.Format(_Resources(0), Environment.NewLine, ex.Message), h.FileName, eIcon.Exclamation, eButton.Ok, eButton.None, "")
+            Me.Hide()
+            Return False
+        End Try
+    End Function
+
     Public Sub SetPicture(ByVal h As RenraRia.Picture.Picture, Optional ByVal m As Boolean = False)
         SaveTimer.Stop()
         _RotateAngle = 0
@@ -58,7 +78,6 @@ Partial Public Class ViewPicture
             If h.HasXMP = True OrElse h.HasXMPSideCar = True Then _XMP = h.XMPDocument Else _XMP = Nothing
 
             Dim _Value As Image = Nothing
-            Dim _BitmapSource As BitmapSource
             Me.SuspendLayout()
             Dim w As Boolean
 
@@ -69,18 +88,7 @@ Partial Public Class ViewPicture
             w = _Picture.Is3D
 
             If _SupportBitmapSource = True AndAlso (h.PreferredImageSupport() And SupportedFeatures.BitmapSource) <> 0 Then
-                Try
-                    ImageView.BeginUpdate()
-                    _Changed = True
-                    _BitmapSource = _Picture.BitmapSource(0)
-                    _ActualSize = New Size(_BitmapSource.PixelWidth, _BitmapSource.PixelHeight)
-                    ResizeView(_ActualSize, ResizeType.DiagonaleDefault)
-                    ImageView.BitmapSource = _BitmapSource
-                Catch ex As Exception
-                    Message.Show(String.Format(_Resources(0), Environment.NewLine, ex.Message), h.FileName, eIcon.Exclamation, eButton.Ok, eButton.None, "")
-                    Me.Hide()
-                    Exit Sub
-                End Try
+                If Not SetBitmapSource(h, _Changed, _ActualSize) Then Exit Sub
             ElseIf _Value Is Nothing AndAlso String.IsNullOrEmpty(h.FileName) = False Then
                 Try
                     _Value = Image.FromFile(h.FileName, True)

@@ -83,7 +83,7 @@ Partial Public Class ViewPicture
     ''' This Windows Forms timer raises Tick on the UI thread, so its handler may touch controls
     ''' directly. Reassigning the field rewires its Handles methods.
     ''' </summary>
-    Private WithEvents SaveTimer As System.Windows.Forms.Timer
+    Private WithEvents SaveTimer As New System.Windows.Forms.Timer
     ''' <summary>
     ''' Exif-Daten des angezeigten Bildes (Nothing ohne Exif).
     ''' </summary>
