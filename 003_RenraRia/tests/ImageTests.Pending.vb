@@ -1,7 +1,7 @@
 Imports System.Drawing
 Imports System.Windows.Forms
 
-' Tests of the print, convert and editing jobs (area 5-IMG). They need frmPrint, WPImage and dlgPictureSaveFormat in the build, which
+' Tests of the viewer, print, convert and editing jobs (area 5-IMG). They need ViewPicture, frmPrint, WPImage and dlgPictureSaveFormat in the build, which
 ' wait for RenraRia.File.FileInfo (2-CTRL) and AppFunctions.Browse/Window (7-APP): Tests.vbproj leaves this file out
 ' until then (its Compile Remove line goes with them). Both ran green in a build with those classes put in.
 Public Class ImageJobTests
@@ -119,6 +119,29 @@ Public Class ImageJobTests
                 Using worked As Bitmap = view.WorkedImage()
                     Assert.Equal(New Size(200, 320), worked.Size)
                 End Using
+            End Using
+        End Using
+    End Sub
+
+    ' The viewer (the IPTC window's Show button: New ViewPicture(settings), SetPicture): the picture is shown fitted
+    ' into the window, and zoomed on request.
+    <Fact>
+    Public Sub ViewerShowsAndZoomsThePicture()
+        Dim cfg As New INI.FileBase(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".ini"))
+        Using viewer As New ViewPicture(cfg)
+            Using pic As New RenraRia.Picture.Picture(TestPicture())
+                viewer.SetPicture(pic, False)
+                viewer.Show()
+                For i As Integer = 0 To 10
+                    Application.DoEvents()
+                    Threading.Thread.Sleep(20)
+                Next
+                Dim view As WPImage = DirectCast(GetType(ViewPicture).GetProperty("ImageView", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).GetValue(viewer), WPImage)
+                Assert.Equal(New Size(320, 200), view.Image.Size)
+                Assert.Equal(-1.0, view.ZoomFactor)
+                view.ZoomFactor = 2
+                Assert.Equal(2.0, view.ZoomFactor)
+                viewer.Close()
             End Using
         End Using
     End Sub
