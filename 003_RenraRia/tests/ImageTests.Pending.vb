@@ -1,9 +1,11 @@
 Imports System.Drawing
 Imports System.Windows.Forms
 
-' Tests of the viewer, print, convert and editing jobs (area 5-IMG). They need ViewPicture, frmPrint, WPImage and dlgPictureSaveFormat in the build, which
-' wait for RenraRia.File.FileInfo (2-CTRL) and AppFunctions.Browse/Window (7-APP): Tests.vbproj leaves this file out
-' until then (its Compile Remove line goes with them). Both ran green in a build with those classes put in.
+' Tests of the viewer, print, convert and editing jobs (area 5-IMG). They need ViewPicture, frmPrint, WPImage and
+' dlgPictureSaveFormat in the build, which wait for RenraRia.File.FileInfo (2-CTRL), Thumbnail.View (6-BRW) and
+' AppFunctions.Browse/Window (7-APP): Tests.vbproj leaves this file out until then (its Compile Remove line goes with
+' them). They ran green in a build with those classes put in, once 2-CTRL's WPComboBox took a host height of 0 and
+' Edit's caret blink time ran without user32.
 Public Class ImageJobTests
 
     Shared Sub New()
