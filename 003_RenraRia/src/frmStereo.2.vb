@@ -199,7 +199,7 @@ Partial Public Class frmStereo
 
         Dim IsFile As Boolean = False
         If File IsNot Nothing Then
-            IsFile = False
+            IsFile = True ' the file handed in is loaded (the source view is asked only without one)
         ElseIf _Source Is Nothing Then
             Exit Sub
         End If
@@ -279,7 +279,7 @@ Partial Public Class frmStereo
         Else
 
             btnSideBySide.Enabled = True
-            imgLeft.Image = _LeftImage.Thumbnail()
+            imgLeft.Image = _LeftImage.Bitmap(0) ' the picture itself: the stereo picture is made from what the two views hold
             numLeftAngle.Value = 0
             numRightAngle.Value = CDec(2.2)
             numDistance.Value = CDec(0.075)
@@ -299,7 +299,7 @@ Partial Public Class frmStereo
 
                 If Files.Length > 1 Then
                     _RightImage = New RenraRia.Picture.Picture(Files(1), False, False)
-                    imgRight.Image = _RightImage.Thumbnail()
+                    imgRight.Image = _RightImage.Bitmap(0)
                     _RightImageNr = -1
                 End If
             End If
@@ -688,6 +688,7 @@ Partial Public Class frmStereo
         End Select
         If LeftBitmap Is Nothing OrElse RightBitmap Is Nothing Then Exit Sub
         Dim View As Image = Nothing
+        Try
             Select Case Mode
                 Case View3DFaktor.Spezial3D : View = RenraRia.Picture.Routinen.Drawing.Work3D.Convert2MyOptimizeColorView(LeftBitmap, RightBitmap)
                 Case View3DFaktor.Optimize3D : View = RenraRia.Picture.Routinen.Drawing.Work3D.Convert2OptimizeColorView(LeftBitmap, RightBitmap)
@@ -702,6 +703,12 @@ Partial Public Class frmStereo
                     Image3DView(LeftBitmap, RightBitmap)
                     Exit Sub
             End Select
+        Catch ex As Exception
+            ' As the viewer's anaglyphs: a view that cannot be made is told, the window stays.
+            Dim e As Exception = If(TypeOf ex Is AggregateException AndAlso ex.InnerException IsNot Nothing, ex.InnerException, ex)
+            RenraRia.MessageBox.Message.Show(String.Format(_Resources(8), e.Message), "", RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
+            Exit Sub
+        End Try
         If View IsNot Nothing Then Image3DView(View)
     End Sub
 

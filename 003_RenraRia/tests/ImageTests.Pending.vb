@@ -1,11 +1,11 @@
 Imports System.Drawing
 Imports System.Windows.Forms
 
-' Tests of the viewer, print, convert and editing jobs (area 5-IMG). They need ViewPicture, frmPrint, WPImage and
-' dlgPictureSaveFormat in the build, which wait for RenraRia.File.FileInfo (2-CTRL), Thumbnail.View (6-BRW) and
+' Tests of the viewer, print, convert, editing and stereo jobs (area 5-IMG). They need ViewPicture, frmPrint, WPImage,
+' frmStereo and dlgPictureSaveFormat in the build, which wait for RenraRia.File.FileInfo (2-CTRL), Thumbnail.View (6-BRW) and
 ' AppFunctions.Browse/Window (7-APP): Tests.vbproj leaves this file out until then (its Compile Remove line goes with
-' them). They ran green in a build with those classes put in, once 2-CTRL's WPComboBox took a host height of 0 and
-' Edit's caret blink time ran without user32.
+' them). They ran green in a build with those classes put in, once 2-CTRL's WPComboBox took a host height of 0,
+' Edit's caret blink time ran without user32 and WPGroupControl's collapse lists were created.
 Public Class ImageJobTests
 
     Shared Sub New()
@@ -147,5 +147,47 @@ Public Class ImageJobTests
             End Using
         End Using
     End Sub
+
+    ' Stereo (frmStereo): a stereo picture (JPS: the two views side by side) is split into its left and right view and
+    ' shown as cross view. The anaglyph views run in the program's native filter library (ValteVel), which is not
+    ' here: the window tells so and stays.
+    <Fact>
+    Public Sub StereoWindowSplitsAStereoPictureIntoItsViews()
+        Dim f As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".jps")
+        Using b As New Bitmap(640, 200)
+            Using g As Graphics = Graphics.FromImage(b)
+                g.Clear(Color.White)
+                g.FillEllipse(Brushes.Black, 120, 50, 100, 100)
+                g.FillEllipse(Brushes.Black, 420, 50, 100, 100)
+            End Using
+            b.Save(f, Imaging.ImageFormat.Jpeg)
+        End Using
+        Dim closer As New Timer With {.Interval = 50}
+        AddHandler closer.Tick, Sub()
+                                    For Each open As Form In Application.OpenForms
+                                        If TypeOf open Is dlgMessage AndAlso open.Visible Then open.Close() : Exit For
+                                    Next
+                                End Sub
+        closer.Start()
+        Try
+            Using frm As New frmStereo()
+                frm.Show()
+                Application.DoEvents()
+                Member(Of ComboBox)(frm, "cmb3DView").SelectedIndex = 6 ' Cross3D
+                frm.LoadFromSource(New RenraRia.File.IOFileInfo(f))
+                Application.DoEvents()
+                Assert.Equal(New Size(320, 200), Member(Of WPImage)(frm, "imgLeft").Image.Size)
+                Assert.Equal(New Size(320, 200), Member(Of WPImage)(frm, "imgRight").Image.Size)
+                Assert.Equal(New Size(640, 200), Member(Of WPImage)(frm, "img3DView").Image.Size)
+                frm.Close()
+            End Using
+        Finally
+            closer.Stop()
+        End Try
+    End Sub
+
+    Private Shared Function Member(Of T)(ByVal owner As Object, ByVal name As String) As T
+        Return DirectCast(owner.GetType().GetProperty(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).GetValue(owner), T)
+    End Function
 
 End Class
