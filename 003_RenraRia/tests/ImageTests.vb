@@ -18,4 +18,70 @@ Public Class ImageTests
         End Using
     End Sub
 
+    Private Shared Function Find(Of T As Control)(ByVal parent As Control, ByVal name As String) As T
+        Return DirectCast(parent.Controls.Find(name, True)(0), T)
+    End Function
+
+    ' The viewer's face search settings (tsmFaceAutomaticProperties): a saved favourite is listed and
+    ' chosen, a new one is written into the section as size,search type,direction,divisor,parallel,filter
+    ' (the form FaceDetection's SerializeString reads).
+    <Fact>
+    Public Sub FaceSearchSettingsListAndSaveFavourites()
+        Dim cfg As INI.FileBase = INI.FileBase.FromString("[FaceSearchAutomatic]" & vbCrLf & "Portrait=512,Single,GreaterToSmaller,8,True,True")
+        Dim section As INI.Section = cfg.Item("FaceSearchAutomatic")
+        Using dlg As New dlgFaceSearchProperties(section)
+            dlg.Show()
+            Application.DoEvents()
+            Dim favourites = Find(Of ComboBox)(dlg, "cmbFaceParamerters")
+            Assert.Equal(1, favourites.Items.Count)
+            favourites.SelectedIndex = 0
+            Assert.Equal("512", Find(Of ComboBox)(dlg, "cmbImageSize").SelectedItem.ToString)
+            Assert.Equal("Single", Find(Of ComboBox)(dlg, "cmbSearchType").SelectedItem.ToString)
+            Assert.Equal(8D, Find(Of NumericUpDown)(dlg, "numMinFaceDivisor").Value)
+            Assert.True(Find(Of CheckBox)(dlg, "chkFilter").Checked)
+
+            favourites.Text = "Group"
+            Find(Of Button)(dlg, "btnFavoriteAdd").PerformClick()
+            Assert.True(section.KeyExists("Group"))
+            Dim detector As New RenraRia.Picture.FaceDetection.FaceDetection(CStr(DirectCast(section.Key("Group"), INI.Key).Value))
+            Assert.StartsWith("512-Single-GreaterToSmaller-8-", detector.SerializeString)
+            dlg.Close()
+        End Using
+    End Sub
+
+    ' The face detection helper's detector (frmFaceDetectHelper shows its scan image, histogram and faces):
+    ' Calc builds the grey image the detector scans (the picture scaled to ImageMaxSideLength) and reports
+    ' its brightness histogram; ScanFullImage scans it (the Accord stand-in finds no faces here).
+    ' The histogram window frmColorUtilities and RenraRia.Picture.Histogram hold WPF fields, which Mono
+    ' cannot load, so they are followed through the code only.
+    <Fact>
+    Public Sub FaceDetectionHelperScanImageAndHistogram()
+        Using picture As New Bitmap(512, 256, Imaging.PixelFormat.Format24bppRgb)
+            Using g As Graphics = Graphics.FromImage(picture)
+                g.Clear(Color.White)
+                g.FillRectangle(Brushes.Black, 0, 0, 256, 256)
+            End Using
+            Using detector As New RenraRia.Picture.FaceDetection.FaceDetection(picture)
+                Dim histogram As RenraRia.Picture.FaceDetection.FaceDetection.oHistogram = Nothing
+                Dim changed As Integer = 0
+                AddHandler detector.NewHistogram, Sub(sender, h) histogram = h
+                AddHandler detector.ScanImageChanged, Sub(sender) changed += 1
+                detector.Calc()
+                Assert.NotNull(histogram)
+                Assert.Equal(New Size(256, 128), detector.ScanDisplayImage.Size)
+                Dim values As Integer() = histogram.Values
+                Assert.Equal(128 * 128, values(0))
+                Assert.Equal(128 * 128, values(255))
+                Using view As Bitmap = histogram.CreateHistogramImage(50, Color.Yellow, Color.Green)
+                    Assert.Equal(New Size(256, 50), view.Size)
+                    Assert.Equal(Color.Yellow.ToArgb, view.GetPixel(0, 49).ToArgb)
+                    Assert.Equal(Color.Green.ToArgb, view.GetPixel(128, 49).ToArgb)
+                End Using
+                detector.ScanFullImage()
+                Assert.Equal(2, changed)
+                Assert.Empty(detector.Faces)
+            End Using
+        End Using
+    End Sub
+
 End Class
