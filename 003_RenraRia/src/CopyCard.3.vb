@@ -4,7 +4,7 @@ Partial Class CopyCard
     Public Shared Function GetLocalResources(ByVal sResourceFile As String, ByRef sLanguage As String) As String()
         Dim sResult As String()
 
-        If sResourceFile.Substring(0, 2) = qi.gdo("") Then
+        If Strings.Left(sResourceFile, 2) = qi.gdo("") Then
             sResult = New String() {
                 qi.gdo(""), qi.gdo(""), qi.gdo(""), qi.gdo(""), qi.gdo(""),
                 qi.gdo(""), qi.gdo(""), qi.gdo(""), qi.gdo(""), qi.gdo(""),

@@ -206,12 +206,12 @@ Partial Public Class CopyCard
                 AppFunctions.ProtokollAppendText(String.Concat(vbTab, numIndex.Value.ToString))
             Case 1
                 If Me.cmbYear.SelectedIndex > -1 Then
-                    _Section.Key(String.Concat("Year.", Me.cmbYear.Items.Item(Me.cmbYear.SelectedIndex).ToString)) = Me.numIndex.Value.ToString
+                    _Section.Key(String.Concat(KEY_DESTYEARKEYPRE, Me.cmbYear.Items.Item(Me.cmbYear.SelectedIndex).ToString)) = Me.numIndex.Value.ToString
                     AppFunctions.ProtokollAppendText(String.Concat(vbTab, cmbYear.Items.Item(cmbYear.SelectedIndex).ToString, " : ", numIndex.Value.ToString))
                 Else
                     Do Until String.IsNullOrEmpty(Me.cmbYear.Text)
                         If IsNumeric(Me.cmbYear.Text) = False Then Exit Do
-                        _Section.Key(String.Concat("Year.", Me.cmbYear.Text.Trim)) = Me.numIndex.Value.ToString
+                        _Section.Key(String.Concat(KEY_DESTYEARKEYPRE, Me.cmbYear.Text.Trim)) = Me.numIndex.Value.ToString
                         AppFunctions.ProtokollAppendText(String.Concat(vbTab, cmbYear.Text.Trim, " : ", numIndex.Value.ToString))
                         Exit Do
                     Loop

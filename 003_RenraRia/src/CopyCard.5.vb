@@ -42,8 +42,9 @@ Partial Public Class CopyCard
             & _Section.KeyExt(My.Resources.IniKeyExcludePaths, String.Empty).Trim(ControlChars.Tab, " "c).ToUpper().Replace("]", "").Replace(";", "") & My.Resources.PathSeparator
 
         Dim LinkPath As String = AppFunctions.PropertyPath()
-        Dim FileName As String = String.Empty
-        Dim LinkName As String = String.Empty
+        ' die Arbeitslisten der Stapelverarbeitung (dieselbe Datei wie Batch.View)
+        Dim FileName As String = "Batch.ini"
+        Dim LinkName As String = "Batch.ini.lnk"
         Dim Result As String
         Do
             If System.IO.File.Exists(LinkPath & LinkName) = True Then
@@ -116,8 +117,9 @@ Partial Public Class CopyCard
             _Section.KeyExt(My.Resources.IniKeyIPTCEncode, String.Empty)
 
         LinkPath = AppFunctions.PropertyPath()
-        FileName = String.Empty
-        LinkName = String.Empty
+        ' die Umbenennungsvorschriften (dieselbe Datei wie dlgCopyCardVariable)
+        FileName = "Default.ren"
+        LinkName = "Default.ren.lnk"
         Do
             If System.IO.File.Exists(LinkPath & LinkName) = True Then
                 Using NewLink As ShellLink = New ShellLink(LinkPath & LinkName)

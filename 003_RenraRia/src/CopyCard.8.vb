@@ -42,7 +42,7 @@ Partial Public Class CopyCard
     Private Function CopyVerifyFile(ByVal m_Positions As FilePositions, ByVal m_CopiedFiles As List(Of RenraRia.File.FileInfo), ByVal m_bBackup As Boolean, ByRef m_bAllBackup As Boolean, ByVal m_bCreateEXIF As Boolean, ByVal m_bCreateThumbnail As Boolean, ByVal m_ArwJpegExtractor As Boolean) As Boolean
         ShowStatus(_Resources(32), m_Positions.Destination.FullName)
 
-        m_Positions.Source.MoveTo(m_Positions.Destination)
+        m_Positions.Source.CopyTo(m_Positions.Destination)
 
         'Search the backup folder for existency of the file
         If m_bBackup Then

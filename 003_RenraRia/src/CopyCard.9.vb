@@ -233,7 +233,7 @@ Partial Public Class CopyCard
         Try
           .BeginUpdate()
           .Items.Clear()
-          .Items.AddRange(_RenameINI.Item("", True).Keys())
+          .Items.AddRange(_RenameINI.Item(My.Resources.IniSecRename, True).Keys())
         Finally
           .EndUpdate()
         End Try

@@ -134,8 +134,8 @@ Partial Public Class CopyCard
     Private Const KEY_EXTREMENARROWBRACING As String = "_"
     Private Const KEY_EXTREMERARROWBRACING As String = "_"
     ' Schlüssel in der Einstellungssektion des Dialogs
-    Private Const KEY_DEST_INDEX As String = "DestIndex"
-    Private Const KEY_DEST_YEAR As String = "DestYear"
+    Private Const KEY_DEST_INDEX As String = "IndexNumber"
+    Private Const KEY_DEST_YEAR As String = "Year"
     Private Const KEY_DESTYEARKEYPRE As String = KEY_DEST_YEAR & "/"
     Private Const KEY_DEST_DEFAULTDIRPATTERN As String = "DefaultDirPattern"
     Private Const KEY_DEST_DEFAULTDIR As String = "{0:yyyy-MM-dd}"
@@ -206,11 +206,15 @@ Partial Public Class CopyCard
     End Sub
 
     ''' <summary>
-    ''' Name der ersten Datei eines Bildes ohne Endung (Grundlage der Umbenennung)
+    ''' Die Datei eines Bildes auf der Karte, aus der die Umbenennung liest (voller Pfad): die erste Bilddatei
+    ''' der Gruppe (JPG, RAW, ...), sonst die erste Datei
     ''' </summary>
     Private Function GetFileNameRoot(ByVal Card As FileInfoCard) As String
         If Card Is Nothing OrElse Card.FileNames.Count = 0 Then Return ""
-        Return IO.Path.GetFileNameWithoutExtension(Card.FileNames(0).Source.FullName)
+        For Each fp As FilePositions In Card.FileNames
+            If RenraRia.Picture.Picture.TestFileType(fp.Source.FullName) Then Return fp.Source.FullName
+        Next
+        Return Card.FileNames(0).Source.FullName
     End Function
 
     ''' <summary>

@@ -37,7 +37,7 @@ Partial Public Class dlgCopyCardVariable
 
     Public Shared Function GetLocalResources(ByVal cultureName As String, ByRef loadedCultureName As String) As String()
 
-        Dim p2 As String = cultureName.Substring(0, 2)
+        Dim p2 As String = Strings.Left(cultureName, 2)
 
         Select Case p2
 

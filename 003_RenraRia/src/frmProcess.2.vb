@@ -12,7 +12,7 @@ Partial Public Class frmProcess
 #Region "ILocalizationResource"
 
     Public Shared Function GetLocalResources(ByVal Culture As String, ByRef CultureSet As String) As String()
-        Dim mCultureName As String = Culture.Substring(0, 2)
+        Dim mCultureName As String = Strings.Left(Culture, 2)
         Dim Res() As String
         Select Case mCultureName
             Case ""

@@ -428,7 +428,7 @@ Namespace RenraRia.File
 
         Public Shared Function Create(ByVal Path As String) As FileInfo
             Try
-                If Path(1) = ":"c OrElse Path.StartsWith(qi.gdo("^ŝ")) Then
+                If Path(1) = ":"c OrElse Path.StartsWith(qi.gdo("^ŝ")) OrElse Path.StartsWith(IO.Path.DirectorySeparatorChar) Then ' auch ein Pfad ab der Wurzel dieses Systems ('/')
                     Return New IOFileInfo(Path)
                 End If
             Catch

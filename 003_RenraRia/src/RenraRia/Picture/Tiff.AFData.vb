@@ -16,6 +16,8 @@ Partial Public Class Tiff
         Public AFSize As Size
         ''' <summary>Size of the picture the area refers to.</summary>
         Public PictureSize As Size
+        ''' <summary>PictureSize is the saved picture's own size (not that of the sensor or a preview).</summary>
+        Public OriginalPictureSize As Boolean
         ''' <summary>The area was used for focusing.</summary>
         Public Active As Boolean
         ''' <summary>The area was chosen by the photographer.</summary>

@@ -1,0 +1,68 @@
+Imports System.Drawing
+Imports System.Drawing.Imaging
+Imports System.Windows.Forms
+
+' Tests of the memory-card import and the batch worker (area 6-BRW): CopyCard, dlgCopyCardVariable, frmProcess.
+' A folder stands for the card: <card>/DCIM/100TEST holds the pictures the test makes.
+Public Class CardTests
+
+    Private Shared Function TempDir() As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "card-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Return dir
+    End Function
+
+    Private Shared Function MakeCard(ParamArray names() As String) As String
+        Dim card As String = TempDir()
+        Dim folder As String = Path.Combine(card, "DCIM", "100TEST")
+        Directory.CreateDirectory(folder)
+        For Each name As String In names
+            Using b As New Bitmap(16, 12)
+                Using g As Graphics = Graphics.FromImage(b)
+                    g.Clear(Color.SteelBlue)
+                End Using
+                b.Save(Path.Combine(folder, name), ImageFormat.Jpeg)
+            End Using
+            ' the camera's owner in Exif, for names made from the metadata
+            Dim pic As New RenraRia.Picture.Picture(Path.Combine(folder, name), False, True)
+            Dim jpg = CType(pic.SourceClass, RenraRia.Picture.JPEG)
+            jpg.ExifCreate()
+            jpg.ExifObject().Page(0).TagAdd(RenraRia.Picture.ExifTag.Artist, "Jane")
+            pic.Save(Path.Combine(folder, name))
+        Next
+        Return card
+    End Function
+
+    Private Shared Function Find(Of T As Control)(parent As Control, name As String) As T
+        Return DirectCast(parent.Controls.Find(name, True)(0), T)
+    End Function
+
+    ' Card import: the pictures of the card are copied into the target folder under the names the rename pattern
+    ' gives (Exif value and running number from the number set in the dialog), and stay on the card when the dialog is
+    ' told to keep them.
+    <Fact>
+    Public Sub CardImportCopiesAndRenamesThePictures()
+        Dim card As String = MakeCard("IMG_0001.JPG", "IMG_0002.JPG")
+        Dim target As String = Path.Combine(TempDir(), "Import")
+        Using dlg As New CopyCard()
+            dlg.Show()
+            Find(Of TextBox)(dlg, "txtSourcePathDCF").Text = "DCIM"
+            Find(Of TextBox)(dlg, "txtDestPath").Text = Path.Combine(target, "%Artist%_%NN%")
+            Find(Of CheckBox)(dlg, "chkBackup").Checked = False
+            Find(Of CheckBox)(dlg, "chkBatch").Checked = False
+            Find(Of ComboBox)(dlg, "cmbQuestion").SelectedIndex = 3
+            Find(Of ComboBox)(dlg, "cmbIndex").SelectedIndex = 0
+            Find(Of NumericUpDown)(dlg, "numIndex").Value = 7
+            With Find(Of ListBox)(dlg, "lstDrives")
+                .Items.Clear()
+                .Items.Add(New DictionaryEntry("card", card))
+                .SetSelected(0, True)
+            End With
+            Find(Of Button)(dlg, "OK_Button").PerformClick()
+        End Using
+        Dim copied As String() = Directory.GetFiles(target).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray()
+        Assert.Equal({"Jane_07.JPG", "Jane_08.JPG"}, copied)
+        Assert.Equal(2, Directory.GetFiles(Path.Combine(card, "DCIM", "100TEST")).Length)
+    End Sub
+
+End Class
