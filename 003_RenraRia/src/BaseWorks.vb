@@ -59,7 +59,7 @@ Partial Public Class BaseWorks
   Private Const CULTURE_EN As String = "en"
 
   Public Shared Function GetLocalResources(ByVal Culture As String, ByRef CultureName As String) As String()
-    Select Case Culture.Substring(0, 2)
+    Select Case Microsoft.VisualBasic.Strings.Left(Culture, 2)
       Case CULTURE_DE
         CultureName = CULTURE_DE
         Return {

@@ -216,7 +216,7 @@ Public Class dlgImport2INI
     End Function
 
     Public Shared Function GetLocalResources(ByVal CultureName As String, ByRef CurrentCultureName As String) As String()
-        Select Case CultureName.Substring(0, 2)
+        Select Case Microsoft.VisualBasic.Strings.Left(CultureName, 2)
             Case "de"
                 CurrentCultureName = "de-DE"
                 Return New String() _

@@ -27,7 +27,7 @@ Partial Public Class Edit
     Private WithEvents _ActionControl As Control = Nothing
     Private _Font As Font = Nothing
 
-    Private _BlinkTime As Integer = GetCaretBlinkTime()
+    Private _BlinkTime As Integer = SystemInformation.CaretBlinkTime ' what user32's GetCaretBlinkTime gives; Mono has no user32
     Private SelectionForeColor As Color = SystemColors.HighlightText
     Private SelectionBackColor As Color = SystemColors.Highlight
 

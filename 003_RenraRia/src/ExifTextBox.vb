@@ -45,7 +45,7 @@ Partial Public Class ExifTextBox
 
      ' The following method returns a string array with the used localized resources.
      Public Shared Function GetLocalResources(ByVal CultureName As String, ByRef CurrentCulture As String) As String()
-          If CultureName.Substring(0, 2) = "ßŤ" Then
+          If Microsoft.VisualBasic.Strings.Left(CultureName, 2) = "ßŤ" Then
                ' German
                CurrentCulture = "ßŤ"
 

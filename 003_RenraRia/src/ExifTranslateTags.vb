@@ -77,7 +77,7 @@ Public Class ExifTranslateTags
     End Sub
 
     Public Shared Function GetLocalResources(ByVal CultureName As String, ByRef LocalCultureName As String) As String()
-        Select Case CultureName.Substring(0, 2)
+        Select Case Microsoft.VisualBasic.Strings.Left(CultureName, 2)
             Case String.Empty
                 Dim arResources(3) As String
 

@@ -306,7 +306,7 @@ Partial Public Class GeoField
     Private Shared WithEvents _LocalizationBase As LanguageResourceBase
 
     Public Shared Function GetLocalResources(CultureName As String, ByRef Culture As String) As String()
-        Dim p As String = CultureName.Substring(0, 2)
+        Dim p As String = Microsoft.VisualBasic.Strings.Left(CultureName, 2)
         Select Case p
             Case "de"
                 Culture = "de"

@@ -3,7 +3,7 @@ Partial Public Class POI
     Implements RenraRia.Localization.ILocalizationResource
 
     Public Shared Function GetLocalResources(culture As String, ByRef version As String) As String()
-        Select Case culture.Substring(0, 2)
+        Select Case Microsoft.VisualBasic.Strings.Left(culture, 2)
             Case ""
                 version = ""
                 Return {

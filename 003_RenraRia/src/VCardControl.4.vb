@@ -12,7 +12,7 @@ Partial Public Class VCardControl
 #Region "Localization Support"
     Public Shared Function GetLocalResources(ByVal CultureName As String, ByRef MatchingCultureName As String) As String()
         'Beachte die Reihenfolge der Resourcen in der Aufzählung ResourceIndex!
-        Select Case CultureName.Substring(0, 2)
+        Select Case Microsoft.VisualBasic.Strings.Left(CultureName, 2)
             Case "de"
                 MatchingCultureName = "de-DE"
                 Return {

@@ -116,7 +116,7 @@ Partial Public Class XMPView
     Private Shared WithEvents _LocalizationBase As LanguageResourceBase
     Public Shared Function GetLocalResources(ByVal CultureName As String, ByRef CurrentCultureName As String) As String()
         Dim Resources() As String = Nothing
-        Select Case CultureName.Substring(0, 2)
+        Select Case Microsoft.VisualBasic.Strings.Left(CultureName, 2)
             Case "de"
                 Select Case CurrentCultureName
                     Case Else

@@ -65,7 +65,7 @@ Public Class dlgCameraProfiles
 
 	Public Shared Function GetLocalResources(ByVal cultureName As String, ByRef tagCultureName As String) As String()
 
-		Select Case cultureName.Substring(0, 2)
+		Select Case Microsoft.VisualBasic.Strings.Left(cultureName, 2)
 
 			Case "de"
 

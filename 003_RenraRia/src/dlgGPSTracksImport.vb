@@ -14,7 +14,7 @@ Public Class dlgGPSTracksImport
 #Region "Resource functions"
 
     Public Shared Function GetLocalResources(ByVal cultureName As String, ByRef DefaultCultureName As String) As String()
-        Select Case cultureName.Substring(0, 2)
+        Select Case Microsoft.VisualBasic.Strings.Left(cultureName, 2)
 #Region "Culture DE"
             Case "de" : DefaultCultureName = "de"
                 Return New String() {"Alle Dateien (*.*)|*.*", _

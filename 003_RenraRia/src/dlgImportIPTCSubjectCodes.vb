@@ -81,7 +81,7 @@ Partial Public Class dlgImportIPTCSubjectCodes
 
     Public Shared Function GetLocalResources(ByVal CultureName As String, ByRef LocalCultureName As String) As String()
         Dim vntResources As String()
-        If CultureName.Substring(0, 2) = "" Then
+        If Microsoft.VisualBasic.Strings.Left(CultureName, 2) = "" Then
             vntResources = New String() {"", "", "", "", "", "", "", "", "", "",
                                          "", "", "", "", "", "", "", "", "", "",
                                          "", "", "", "", "", "", "", "", "", "",

@@ -33,7 +33,7 @@ Partial Public Class frmReplaceEdit
 
     Public Shared Function GetLocalResources(ByVal cultureName As String, ByRef CurrentCulturename As String) As String()
         Dim resources As String()
-        Dim current As String = cultureName.Substring(0, 2)
+        Dim current As String = Microsoft.VisualBasic.Strings.Left(cultureName, 2)
         Select Case current
             Case "de"
                 ReDim resources(17)
