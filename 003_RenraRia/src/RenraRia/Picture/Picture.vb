@@ -75,6 +75,7 @@ Namespace RenraRia.Picture
         ''' <param name="Exclusive">The file is opened for a change of itself (rotate, flip, save).</param>
         Public Sub New(ByVal File As Object, Optional ByVal Fast As Boolean = False, Optional ByVal Exclusive As Boolean = False)
             _File = File
+            _Exclusive = Exclusive
             If TypeOf File Is String Then _FileName = CStr(File) Else If File IsNot Nothing Then _FileName = CStr(File.FullName)
             Load(Fast)
         End Sub
@@ -892,9 +893,9 @@ Namespace RenraRia.Picture
         ''' </summary>
         Public Shared Function FlipXMPInfo(ByVal Doc As XmlDocument, ByVal Direction As Flip) As Boolean
             Select Case Direction
-                Case Flip.Horizontal
+                Case RenraRia.Picture.Flip.Horizontal
                     Return ChangeXMPRegions(Doc, Function(v) New Double() {1 - v(0), v(1), v(2), v(3)})
-                Case Flip.Vertical
+                Case RenraRia.Picture.Flip.Vertical
                     Return ChangeXMPRegions(Doc, Function(v) New Double() {v(0), 1 - v(1), v(2), v(3)})
             End Select
             Return False
@@ -1076,6 +1077,8 @@ Namespace RenraRia.Picture
             If Not _Disposed Then
                 If disposing Then
                     If TypeOf _Source Is IDisposable Then CType(_Source, IDisposable).Dispose()
+                    If _FastExif IsNot Nothing AndAlso _FastExif IsNot _Source Then _FastExif.Dispose()
+                    _FastExif = Nothing
                     _Source = Nothing
                     _Bitmap = Nothing
                 End If
