@@ -67,6 +67,34 @@ Public Class CtrlTests
         End Using
     End Sub
 
+    ' The file system model behind the folder tree and the thumbnails: a folder's files and sub-folders with their
+    ' sizes, dates and types.
+    <Fact>
+    Public Sub FolderModelListsFilesAndSubFolders()
+        Dim dir As String = TempDir()
+        IO.File.WriteAllBytes(Path.Combine(dir, "Bild.jpg"), New Byte(4) {})
+        IO.File.WriteAllText(Path.Combine(dir, "Notiz.txt"), "abc")
+        Dim stamp As New Date(2020, 5, 6, 7, 8, 9)
+        IO.File.SetLastWriteTime(Path.Combine(dir, "Bild.jpg"), stamp)
+        Directory.CreateDirectory(Path.Combine(dir, "Unter"))
+
+        Dim folder As New RenraRia.File.DirectoryInfo(dir)
+        Dim files As RenraRia.File.FileInfo() = folder.GetFiles().OrderBy(Function(f) f.Name).ToArray()
+        Assert.Equal({"Bild.jpg", "Notiz.txt"}, files.Select(Function(f) f.Name).ToArray())
+        Assert.Equal({5L, 3L}, files.Select(Function(f) f.Length).ToArray())
+        Assert.Equal(stamp, files(0).LastWriteTime)
+        Assert.Equal(".jpg", files(0).Extension)
+        Assert.Equal(RenraRia.File.AccessType.Local, files(0).AccessType)
+        Assert.Equal(dir, files(0).DirectoryName)
+
+        Dim pictures As RenraRia.File.FileInfo() = folder.GetFiles(".jpg", ".png")
+        Assert.Equal("Bild.jpg", pictures.Single().Name)
+
+        Dim subFolder As RenraRia.File.DirectoryInfo = folder.GetDirectories().Single()
+        Assert.Equal("Unter", subFolder.Name)
+        Assert.Empty(subFolder.GetFiles())
+    End Sub
+
     ' A rating column of a grid: the cell hands its stars to the rating editor and takes the edited stars back.
     <Fact>
     Public Sub RatingCellEditsTheStarsAndGivesThemBack()
