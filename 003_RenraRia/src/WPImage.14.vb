@@ -57,7 +57,7 @@ Partial Public Class WPImage
                             _IPTC = New IPTC(_Picture.IPTCObject)
                         End If
                     End If
-                    Text = RenraRia.Picture.Picture.FormattedTextByMetaData(Text, _Exif, _IPTC, _Picture.FileName)
+                    Text = RenraRia.Picture.Picture.FormattedTextByMetaData(RenraRia.Picture.Picture.FormattedTextByPrintVariables(Text, _Exif, _Picture.FileName), _Exif, _IPTC, _Picture.FileName) ' the print dialog's variables, then the metadata variables
                 End If
 
                 ' Process picture caption variables

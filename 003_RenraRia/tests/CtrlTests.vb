@@ -67,6 +67,34 @@ Public Class CtrlTests
         End Using
     End Sub
 
+    ' The file system model behind the folder tree and the thumbnails: a folder's files and sub-folders with their
+    ' sizes, dates and types.
+    <Fact>
+    Public Sub FolderModelListsFilesAndSubFolders()
+        Dim dir As String = TempDir()
+        IO.File.WriteAllBytes(Path.Combine(dir, "Bild.jpg"), New Byte(4) {})
+        IO.File.WriteAllText(Path.Combine(dir, "Notiz.txt"), "abc")
+        Dim stamp As New Date(2020, 5, 6, 7, 8, 9)
+        IO.File.SetLastWriteTime(Path.Combine(dir, "Bild.jpg"), stamp)
+        Directory.CreateDirectory(Path.Combine(dir, "Unter"))
+
+        Dim folder As New RenraRia.File.DirectoryInfo(dir)
+        Dim files As RenraRia.File.FileInfo() = folder.GetFiles().OrderBy(Function(f) f.Name).ToArray()
+        Assert.Equal({"Bild.jpg", "Notiz.txt"}, files.Select(Function(f) f.Name).ToArray())
+        Assert.Equal({5L, 3L}, files.Select(Function(f) f.Length).ToArray())
+        Assert.Equal(stamp, files(0).LastWriteTime)
+        Assert.Equal(".jpg", files(0).Extension)
+        Assert.Equal(RenraRia.File.AccessType.Local, files(0).AccessType)
+        Assert.Equal(dir, files(0).DirectoryName)
+
+        Dim pictures As RenraRia.File.FileInfo() = folder.GetFiles(".jpg", ".png")
+        Assert.Equal("Bild.jpg", pictures.Single().Name)
+
+        Dim subFolder As RenraRia.File.DirectoryInfo = folder.GetDirectories().Single()
+        Assert.Equal("Unter", subFolder.Name)
+        Assert.Empty(subFolder.GetFiles())
+    End Sub
+
     ' A rating column of a grid: the cell hands its stars to the rating editor and takes the edited stars back.
     <Fact>
     Public Sub RatingCellEditsTheStarsAndGivesThemBack()
@@ -103,6 +131,24 @@ Public Class CtrlTests
             Assert.True(grid.EndEdit())
             Assert.Equal("Blau", DirectCast(grid(0, 0).Value, RenraRia.Grid.ColorButtonValue).Text)
         End Using
+    End Sub
+
+    ' Compare and edit an INI key: old and new value stand side by side; on apply the target key takes the edited value.
+    <Fact>
+    Public Sub IniKeyCompareAppliesTheEditedValue()
+        Dim target As New INI.Key("Farbe", "rot", "alt")
+        WhenShown(Of dlgCompareEditINIKey)(
+            Sub(dialog)
+                Assert.Equal("rot", Find(Of TextBox)(dialog, "txtOldValue").Text)
+                Dim newValue As TextBox = Find(Of TextBox)(dialog, "txtNewValue")
+                Assert.Equal("blau", newValue.Text)
+                newValue.Text = "grün"
+                Find(Of Button)(dialog, "btnApply").PerformClick()
+            End Sub)
+        Dim result As DialogResult = RenraRia.Dialog.INIForms.KeyCompare(target, New INI.Key("Farbe", "blau", "neu"), "Übernehmen")
+        Assert.Equal(DialogResult.OK, result)
+        Assert.Equal("grün", target.Value)
+        Assert.Equal("neu", target.Comment)
     End Sub
 
     ' HTML show: a document is shown in the viewer window under its title; disposing the document closes the window.

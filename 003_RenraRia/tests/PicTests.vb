@@ -152,4 +152,73 @@ Public Class PicTests
         End Try
     End Sub
 
+    ' Rename pattern: metadata variables, the running number (as many digits as N), part of the old name and the
+    ' casing command.
+    <Fact>
+    Public Sub RenamePatternBuildsTheNewName()
+        Dim f As String = TempFile("jpg")
+        Try
+            Using b As Bitmap = MakeBitmap(16, 16)
+                b.Save(f, ImageFormat.Jpeg)
+            End Using
+            Dim pic As New RenraRia.Picture.Picture(f, False, True)
+            Dim jpg As JPEG = CType(pic.SourceClass, JPEG)
+            jpg.ExifCreate()
+            jpg.ExifObject().Page(0).TagAdd(ExifTag.Artist, "Tester")
+            Assert.True(pic.Save(f))
+
+            Dim caps As Casing = Casing.None, capsExt As Casing = Casing.None
+            Using again As New RenraRia.Picture.Picture(f, True, False)
+                Assert.Equal("TESTER_007", again.GetRenamedFileName("%Artist%_%NNN%_CASE=UPPER_", 7, True, caps, capsExt))
+            End Using
+            Assert.Equal(Casing.Upper, caps)
+            Assert.Equal("Copy1234", RenraRia.Picture.Picture.GetRenamedFileName4All("IMG_1234.jpg", "Copy_SUB=4,4,_", 1, True, Casing.None, capsExt, True))
+        Finally
+            File.Delete(f)
+        End Try
+    End Sub
+
+    ' Exif changed in place (time shift of raw files): a value is read straight from the file and overwritten
+    ' where it stands; the file read anew has the new value.
+    <Fact>
+    Public Sub FastExifChangesAValueInPlace()
+        Dim f As String = TempFile("tif")
+        Try
+            Dim t As Tiff
+            Using b As Bitmap = MakeBitmap(20, 10)
+                t = New Tiff(b)
+            End Using
+            t.Page(0).TagAdd(ExifTag.Artist, "Tester")
+            File.WriteAllBytes(f, t.Data().toArray())
+            Dim length As Long = New FileInfo(f).Length
+
+            Using pic As New RenraRia.Picture.Picture(f, True, True)
+                Dim ifd0 As FastIFD = pic.FastExifObject.Page(0)
+                Assert.Equal("Tester", CStr(ifd0.Value(ExifTag.Artist)))
+                Assert.Equal(20, CInt(ifd0.Value(ExifTag.ImageWidth)))
+                ifd0(ExifTag.Artist, 0, False) = "Other"
+            End Using
+
+            Assert.Equal(length, New FileInfo(f).Length)
+            Dim back As New RenraRia.Picture.Picture(f, False, False)
+            ' the room of the old text stays: the new one ends at its first NUL
+            Assert.Equal("Other", CStr(back.ExifObject.Page(0).Tag(ExifTag.Artist).Value).Split(ChrW(0))(0))
+        Finally
+            File.Delete(f)
+        End Try
+    End Sub
+
+    ' Save with fewer colours: a picture dithered to 4-bit indexed keeps its colours where they are.
+    <Fact>
+    Public Sub PictureIsReducedToIndexedColours()
+        Using b As Bitmap = MakeBitmap(16, 8)
+            Using r As Bitmap = BitmapConverterAccord.ConvertBitmapToSpecified(b, PixelFormat.Format4bppIndexed, BitmapConverterAccord.Dithering.Stucki)
+                Assert.Equal(PixelFormat.Format4bppIndexed, r.PixelFormat)
+                Assert.Equal(New Size(16, 8), r.Size)
+                Assert.True(r.GetPixel(2, 4).R > 200 AndAlso r.GetPixel(2, 4).B < 50)
+                Assert.True(r.GetPixel(13, 4).B > 200 AndAlso r.GetPixel(13, 4).R < 50)
+            End Using
+        End Using
+    End Sub
+
 End Class

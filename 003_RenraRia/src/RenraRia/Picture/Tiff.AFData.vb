@@ -16,20 +16,13 @@ Partial Public Class Tiff
         Public AFSize As Size
         ''' <summary>Size of the picture the area refers to.</summary>
         Public PictureSize As Size
+        ''' <summary>PictureSize is the saved picture's own size (not that of the sensor or a preview).</summary>
+        Public OriginalPictureSize As Boolean
         ''' <summary>The area was used for focusing.</summary>
         Public Active As Boolean
         ''' <summary>The area was chosen by the photographer.</summary>
         Public Preference As Boolean
         Friend _Type As DrawType
-        ''' <summary>Shape of the area (kept in _Type).</summary>
-        Public Property Type As DrawType
-            Get
-                Return _Type
-            End Get
-            Set(value As DrawType)
-                _Type = value
-            End Set
-        End Property
         ''' <summary>The region (MWGRegion, MPRegion) this area belongs to.</summary>
         Public Parent As Object
         ''' <summary>The area as a rectangle around AFCenter.</summary>

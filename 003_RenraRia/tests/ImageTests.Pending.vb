@@ -1,0 +1,193 @@
+Imports System.Drawing
+Imports System.Windows.Forms
+
+' Tests of the viewer, print, convert, editing and stereo jobs (area 5-IMG). They need ViewPicture, frmPrint, WPImage,
+' frmStereo and dlgPictureSaveFormat in the build, which wait for RenraRia.File.FileInfo (2-CTRL), Thumbnail.View (6-BRW) and
+' AppFunctions.Browse/Window (7-APP): Tests.vbproj leaves this file out until then (its Compile Remove line goes with
+' them). They ran green in a build with those classes put in, once 2-CTRL's WPComboBox took a host height of 0,
+' Edit's caret blink time ran without user32 and WPGroupControl's collapse lists were created.
+Public Class ImageJobTests
+
+    Shared Sub New()
+        ' The program runs in the user's culture; some controls take the first two letters of its name.
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Threading.Thread.CurrentThread.CurrentUICulture = New Globalization.CultureInfo("en-US")
+    End Sub
+
+    Private Shared Function TestPicture() As String
+        Dim f As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".jpg")
+        Using b As New Bitmap(320, 200)
+            Using g As Graphics = Graphics.FromImage(b)
+                g.Clear(Color.CornflowerBlue)
+                g.FillEllipse(Brushes.Yellow, 100, 50, 120, 100)
+            End Using
+            b.Save(f, Imaging.ImageFormat.Jpeg)
+        End Using
+        Return f
+    End Function
+
+    Private Shared Function Run(ByVal file As String, ByVal args As String) As String
+        Using p As Diagnostics.Process = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo(file, args) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+            Dim output As String = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return output
+        End Using
+    End Function
+
+    ' The print queue: Debian's CUPS with its PDF printer as the default destination (started here when it is not running).
+    Private Shared Function PdfFolder() As String
+        If Not Run("lpstat", "-d").Contains("PDF") Then
+            If String.IsNullOrEmpty(Run("pgrep", "-x cupsd").Trim()) Then Run("cupsd", "")
+            Threading.Thread.Sleep(1000)
+            Run("lpadmin", "-p PDF -v cups-pdf:/ -m lsb/usr/cups-pdf/CUPS-PDF_opt.ppd -E")
+            Run("lpadmin", "-d PDF")
+        End If
+        Dim folder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
+        Directory.CreateDirectory(folder)
+        Return folder
+    End Function
+
+    ' Print (the main window's tsmPrint): the picture is added to the print window, which prints it on the default queue.
+    <Fact>
+    Public Sub PrintWindowPrintsThePictureOnTheQueue()
+        Dim folder As String = PdfFolder()
+        Dim before As Integer = Directory.GetFiles(folder, "*.pdf").Length
+        Using frm As New frmPrint
+            Using pic As New RenraRia.Picture.Picture(TestPicture())
+                frm.AddPicture(pic)
+                frm.Show()
+                Application.DoEvents()
+                Dim print As ToolStripItem = DirectCast(GetType(frmPrint).GetProperty("tsbPrint", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).GetValue(frm), ToolStripItem)
+                print.PerformClick()
+                Dim until As Date = Date.Now.AddSeconds(30)
+                While Directory.GetFiles(folder, "*.pdf").Length = before AndAlso Date.Now < until
+                    Application.DoEvents()
+                    Threading.Thread.Sleep(200)
+                End While
+                frm.Close()
+            End Using
+        End Using
+        Assert.Equal(before + 1, Directory.GetFiles(folder, "*.pdf").Length)
+    End Sub
+
+    ' Convert (the main window's tsbConvert): the format chosen in dlgPictureSaveFormat gives the parameters the
+    ' picture is converted with and saved under the format's extension.
+    <Fact>
+    Public Sub SaveFormatDialogConvertsToTheChosenFormat()
+        Dim src As String = TestPicture()
+        Dim param As RenraRia.Picture.ImageConvert.ParamStandard
+        Using dlg As New dlgPictureSaveFormat(True, True, True, True, True, AppFunctions.PropertyFile, True)
+            dlg.Show()
+            Application.DoEvents()
+            Dim tabs = DirectCast(dlg.Controls.Find("tbcParameter", True)(0), TabControl)
+            tabs.SelectedTab = DirectCast(dlg.Controls.Find("tabBMP", True)(0), TabPage)
+            Application.DoEvents()
+            param = dlg.SaveParameters
+            dlg.Close()
+        End Using
+        Dim dst As String = Path.ChangeExtension(src, "." & param.Extension.TrimStart("*"c, "."c))
+        Using pic As New RenraRia.Picture.Picture(src, True, False)
+            Using result As RenraRia.Picture.Picture = param.Convert(pic)
+                Assert.True(result.SaveWithXMP(dst))
+            End Using
+        End Using
+        Assert.Equal(New Byte() {&H42, &H4D}, IO.File.ReadAllBytes(dst).Take(2).ToArray())
+        Using check As New Bitmap(dst)
+            Assert.Equal(New Size(320, 200), check.Size)
+        End Using
+    End Sub
+
+    ' Editing (frmWorkImage's WPF path is followed through the code; its picture control WPImage runs): a frame figure
+    ' drawn on the picture is burnt into the worked picture (the viewer's "save with areas"), the picture turned by 90
+    ' degrees swaps its sides. The figure's origin is its centre: the frame runs from (-30, 0) to (70, 60).
+    <Fact>
+    Public Sub PictureControlBurnsFiguresInAndTurnsThePicture()
+        Using view As New WPImage
+            view.Size = New Size(400, 300)
+            Using b As New Bitmap(320, 200)
+                Using g As Graphics = Graphics.FromImage(b)
+                    g.Clear(Color.White)
+                End Using
+                view.Image = b
+                view.AddFigure(New WPImage.RectangleFigure(New Point(20, 30), New Size(100, 60), New Pen(Color.Red, 4), "frame"))
+                Using worked As Bitmap = view.WorkedImage()
+                    Assert.Equal(New Size(320, 200), worked.Size)
+                    Assert.Equal(Color.Red.ToArgb, worked.GetPixel(20, 60).ToArgb)
+                    Assert.Equal(Color.Red.ToArgb, worked.GetPixel(70, 60).ToArgb)
+                    Assert.Equal(Color.White.ToArgb, worked.GetPixel(21, 31).ToArgb)
+                    Assert.Equal(Color.White.ToArgb, worked.GetPixel(120, 60).ToArgb)
+                End Using
+                view.RotateBase(RotateFlipType.Rotate90FlipNone)
+                Using worked As Bitmap = view.WorkedImage()
+                    Assert.Equal(New Size(200, 320), worked.Size)
+                End Using
+            End Using
+        End Using
+    End Sub
+
+    ' The viewer (the IPTC window's Show button: New ViewPicture(settings), SetPicture): the picture is shown fitted
+    ' into the window, and zoomed on request.
+    <Fact>
+    Public Sub ViewerShowsAndZoomsThePicture()
+        Dim cfg As New INI.FileBase(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".ini"))
+        Using viewer As New ViewPicture(cfg)
+            Using pic As New RenraRia.Picture.Picture(TestPicture())
+                viewer.SetPicture(pic, False)
+                viewer.Show()
+                For i As Integer = 0 To 10
+                    Application.DoEvents()
+                    Threading.Thread.Sleep(20)
+                Next
+                Dim view As WPImage = DirectCast(GetType(ViewPicture).GetProperty("ImageView", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).GetValue(viewer), WPImage)
+                Assert.Equal(New Size(320, 200), view.Image.Size)
+                Assert.Equal(-1.0, view.ZoomFactor)
+                view.ZoomFactor = 2
+                Assert.Equal(2.0, view.ZoomFactor)
+                viewer.Close()
+            End Using
+        End Using
+    End Sub
+
+    ' Stereo (frmStereo): a stereo picture (JPS: the two views side by side) is split into its left and right view and
+    ' shown as cross view. The anaglyph views run in the program's native filter library (ValteVel), which is not
+    ' here: the window tells so and stays.
+    <Fact>
+    Public Sub StereoWindowSplitsAStereoPictureIntoItsViews()
+        Dim f As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".jps")
+        Using b As New Bitmap(640, 200)
+            Using g As Graphics = Graphics.FromImage(b)
+                g.Clear(Color.White)
+                g.FillEllipse(Brushes.Black, 120, 50, 100, 100)
+                g.FillEllipse(Brushes.Black, 420, 50, 100, 100)
+            End Using
+            b.Save(f, Imaging.ImageFormat.Jpeg)
+        End Using
+        Dim closer As New Timer With {.Interval = 50}
+        AddHandler closer.Tick, Sub()
+                                    For Each open As Form In Application.OpenForms
+                                        If TypeOf open Is dlgMessage AndAlso open.Visible Then open.Close() : Exit For
+                                    Next
+                                End Sub
+        closer.Start()
+        Try
+            Using frm As New frmStereo()
+                frm.Show()
+                Application.DoEvents()
+                Member(Of ComboBox)(frm, "cmb3DView").SelectedIndex = 6 ' Cross3D
+                frm.LoadFromSource(New RenraRia.File.IOFileInfo(f))
+                Application.DoEvents()
+                Assert.Equal(New Size(320, 200), Member(Of WPImage)(frm, "imgLeft").Image.Size)
+                Assert.Equal(New Size(320, 200), Member(Of WPImage)(frm, "imgRight").Image.Size)
+                Assert.Equal(New Size(640, 200), Member(Of WPImage)(frm, "img3DView").Image.Size)
+                frm.Close()
+            End Using
+        Finally
+            closer.Stop()
+        End Try
+    End Sub
+
+    Private Shared Function Member(Of T)(ByVal owner As Object, ByVal name As String) As T
+        Return DirectCast(owner.GetType().GetProperty(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).GetValue(owner), T)
+    End Function
+
+End Class
