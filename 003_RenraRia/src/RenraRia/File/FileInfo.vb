@@ -431,10 +431,6 @@ Namespace RenraRia.File
                 If Path(1) = ":"c OrElse Path.StartsWith(qi.gdo("^ŝ")) OrElse Path.StartsWith(IO.Path.DirectorySeparatorChar) Then ' auch ein Pfad ab der Wurzel dieses Systems ('/')
                     Return New IOFileInfo(Path)
                 End If
-                ' a local path on Unix (it has no drive letter)
-                If IO.Path.DirectorySeparatorChar = "/"c AndAlso Path.StartsWith("/") Then
-                    Return New IOFileInfo(Path)
-                End If
             Catch
             End Try
             For FICHIndex As Integer = 0 To FileSystemInfo._ConnectionTypeHandlers.Count - 1 Step 1

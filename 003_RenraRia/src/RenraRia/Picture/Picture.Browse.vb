@@ -111,19 +111,6 @@ Namespace RenraRia.Picture
 #Region "Thumbnails"
 
         ''' <summary>
-        ''' Creates the thumbnail of the picture's format (Exif thumbnail, preview); see the format's ThumbnailCreate.
-        ''' </summary>
-        Public Function ThumbnailCreate(ByVal Kind As ThumbType, ByVal Method As JPEG.ThumbCreate) As Boolean
-            If _Source Is Nothing Then Return False
-            Try
-                Return CBool(_Source.ThumbnailCreate(Kind, Method))
-            Catch ex As Exception
-                Me.Error.Raise(0, ex.Message, "Picture.ThumbnailCreate", _FileName)
-                Return False
-            End Try
-        End Function
-
-        ''' <summary>
         ''' A thumbnail made from the picture itself (not the stored one): the longer side 'Size' pixels (0: 160).
         ''' </summary>
         Public Function NewThumbnail(ByVal Size As Integer) As Bitmap
@@ -204,24 +191,6 @@ Namespace RenraRia.Picture
                 Me.Error.Raise(0, ex.Message, "Picture.ExifRotate", _FileName)
                 Return False
             End Try
-        End Function
-
-        ''' <summary>
-        ''' Turns a shown image as an Exif orientation (1 to 8) says.
-        ''' </summary>
-        Public Shared Function ExifRotate(ByVal Image As Image, ByVal Orientation As Integer) As Boolean
-            If Image Is Nothing Then Return False
-            Select Case Orientation
-                Case 2 : Image.RotateFlip(RotateFlipType.RotateNoneFlipX)
-                Case 3 : Image.RotateFlip(RotateFlipType.Rotate180FlipNone)
-                Case 4 : Image.RotateFlip(RotateFlipType.RotateNoneFlipY)
-                Case 5 : Image.RotateFlip(RotateFlipType.Rotate90FlipX)
-                Case 6 : Image.RotateFlip(RotateFlipType.Rotate90FlipNone)
-                Case 7 : Image.RotateFlip(RotateFlipType.Rotate270FlipX)
-                Case 8 : Image.RotateFlip(RotateFlipType.Rotate270FlipNone)
-                Case Else : Return False
-            End Select
-            Return True
         End Function
 
         ''' <summary>
