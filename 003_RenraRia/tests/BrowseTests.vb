@@ -89,4 +89,58 @@ Public Class BrowseTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Starts a vsftpd on 127.0.0.1:2121 for anonymous upload into /upload of a new folder (root/upload); the caller kills it.
+    ''' </summary>
+    Friend Shared Function StartFtpServer(ByVal dir As String) As Process
+        Dim root As String = Path.Combine(dir, "root")
+        Directory.CreateDirectory(Path.Combine(root, "upload"))
+        Directory.CreateDirectory(Path.Combine(dir, "empty"))
+        ' vsftpd refuses a writable root for anonymous users: the root stays 755, the upload folder is 777
+        Process.Start("chmod", "755 " & root).WaitForExit()
+        Process.Start("chmod", "777 " & Path.Combine(root, "upload")).WaitForExit()
+        Dim conf As String = Path.Combine(dir, "vsftpd.conf")
+        System.IO.File.WriteAllLines(conf, {"listen=YES", "listen_address=127.0.0.1", "listen_port=2121", "background=NO",
+            "anonymous_enable=YES", "local_enable=NO", "write_enable=YES", "anon_upload_enable=YES", "anon_mkdir_write_enable=YES",
+            "anon_other_write_enable=YES", "anon_root=" & root, "anon_umask=022", "no_anon_password=YES", "pasv_enable=YES",
+            "pasv_address=127.0.0.1", "pasv_min_port=30000", "pasv_max_port=30100", "seccomp_sandbox=NO",
+            "secure_chroot_dir=" & Path.Combine(dir, "empty")})
+        Dim server As Process = Process.Start(New ProcessStartInfo("/usr/sbin/vsftpd", conf) With {.UseShellExecute = False})
+        Threading.Thread.Sleep(500)
+        Return server
+    End Function
+
+    ''' <summary>
+    ''' FTP upload: the FTP client the FTP tab works with lists the server's folders and uploads a picture into one of them
+    ''' (vsftpd on 127.0.0.1, started by the test). The FTP tab itself stops at INI.File's licence check (its work list).
+    ''' </summary>
+    <Fact>
+    Public Sub FtpUploadsAPictureIntoAServerFolder()
+        Dim dir As String = TempDir()
+        Dim picture As String = Path.Combine(dir, "a.jpg")
+        Using b As New System.Drawing.Bitmap(64, 48)
+            b.Save(picture, System.Drawing.Imaging.ImageFormat.Jpeg)
+        End Using
+        Dim server As Process = StartFtpServer(dir)
+        Try
+            Dim client As New RenraRia.FTP("ftp://127.0.0.1:2121", "anonymous", "guest", False)
+            Dim items As List(Of RenraRia.FTP.FTPListItem) = client.DirectoryRead("/", False)
+            Assert.NotNull(items)
+            Assert.Contains(items, Function(i) i.IsFolder AndAlso i.Name = "upload")
+
+            Dim states As List(Of RenraRia.FTP.FtpState) = client.FilesUpLoadInit({picture}, "/upload")
+            Assert.Equal(1, states.Count)
+            client.StartUpload()
+            Dim uploaded As String = Path.Combine(dir, "root", "upload", "a.jpg")
+            Dim sw As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
+            While sw.ElapsedMilliseconds < 20000 AndAlso Not (System.IO.File.Exists(uploaded) AndAlso New System.IO.FileInfo(uploaded).Length = New System.IO.FileInfo(picture).Length)
+                Threading.Thread.Sleep(50)
+            End While
+            Assert.True(System.IO.File.Exists(uploaded), "not uploaded")
+            Assert.Equal(System.IO.File.ReadAllBytes(picture), System.IO.File.ReadAllBytes(uploaded))
+        Finally
+            If Not server.HasExited Then server.Kill()
+        End Try
+    End Sub
+
 End Class
