@@ -91,4 +91,68 @@ Public Class BrowseJobTests
         End Using
     End Sub
 
+    ' A control of a form or user control by its field name (the search mask's controls are Friend).
+    Private Shared Function Field(Of T)(ByVal owner As Object, ByVal name As String) As T
+        Const flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance
+        Dim p As Reflection.PropertyInfo = owner.GetType().GetProperty(name, flags)
+        If p IsNot Nothing Then Return DirectCast(p.GetValue(owner), T)
+        Return DirectCast(owner.GetType().GetField(name, flags).GetValue(owner), T)
+    End Function
+
+    ' A JPEG with the given photographer in its Exif data.
+    Private Shared Sub MakeJpegWithArtist(ByVal file As String, ByVal artist As String)
+        MakeJpeg(file, 40, 30)
+        Dim pic As New RenraRia.Picture.Picture(file, False, True)
+        Dim jpg As RenraRia.Picture.JPEG = CType(pic.SourceClass, RenraRia.Picture.JPEG)
+        jpg.ExifCreate()
+        jpg.ExifObject().Page(0).TagAdd(RenraRia.Picture.ExifTag.Artist, artist)
+        pic.Save(file)
+    End Sub
+
+    ''' <summary>
+    ''' Search: the search tab finds the pictures of a folder whose Exif value matches the criterion entered in the search
+    ''' mask, and shows them in the file view (the tab laid out under the names the main window's designer gives).
+    ''' </summary>
+    <Fact>
+    Public Sub SearchTabFindsPicturesByTheirExifValue()
+        Dim dir As String = TempDir()
+        MakeJpegWithArtist(Path.Combine(dir, "jane.jpg"), "Jane")
+        MakeJpegWithArtist(Path.Combine(dir, "joe.jpg"), "Joe")
+        Using frm As New Form, list As New ListView With {.VirtualMode = True}, page As New TabPage With {.Name = "tabSearch"}
+            Dim tabs As New TabControl With {.Dock = DockStyle.Fill}
+            tabs.TabPages.Add(page)
+            frm.Controls.Add(tabs)
+            frm.Controls.Add(list)
+            page.Controls.Add(New WPSplitContainer With {.Name = "SeekMaster"})
+            page.Controls.Add(New RenraRia.Dialog.Routinen.VelmeLix With {.Name = "lstSearch"})
+            page.Controls.Add(New Button With {.Name = "cmdSearchUp"})
+            page.Controls.Add(New Button With {.Name = "cmdSearchDown"})
+            page.Controls.Add(New Button With {.Name = "cmdSearchDelete"})
+            Dim tools As New ToolStrip
+            Dim run As New ToolStripButton With {.Name = "tsbSearchWorkRun"}
+            tools.Items.AddRange(New ToolStripItem() {run, New ToolStripWPComboBox With {.Name = "tscmbSearchSection"},
+                                                      New ToolStripButton With {.Name = "tsbSearchSectionAdd"}, New ToolStripButton With {.Name = "tsbSearchSectionDel"}})
+            frm.Controls.Add(tools)
+            frm.Show()
+            Dim view As New Thumbnail.View(list, Nothing, New ToolStripLabel, Nothing)
+            view.Shown()
+            Dim search As New Search.Formular(view, page, tools, New ToolStripProgressBar, New ToolStripStatusLabel)
+
+            Dim mask As SearchMask = DirectCast(DirectCast(page.Controls("SeekMaster"), SplitContainer).Panel1.Controls(0), SearchMask)
+            Field(Of TextBox)(mask, "txtSearchLocation").Text = dir
+            Field(Of Button)(mask, "cmdSearchLocationAdd").PerformClick()
+            Dim metaType As ListBox = Field(Of ListBox)(mask, "lstSearchMetaType")
+            metaType.SelectedIndex = 1                                  ' Exif
+            Dim variable As ListBox = Field(Of ListBox)(mask, "lstSearchVariable")
+            variable.SelectedItem = "Artist"
+            Field(Of TextBox)(mask, "txtSearchValue").Text = "Jane"
+            Field(Of Button)(mask, "cmdSearchAdd").PerformClick()
+            Assert.Single(search.SearchItems())
+
+            run.PerformClick()
+            Assert.True(WaitFor(Function() view.Files().Length = 1), "found: " & view.Files().Length)
+            Assert.Equal("jane.jpg", view.Files()(0).Name)
+        End Using
+    End Sub
+
 End Class
