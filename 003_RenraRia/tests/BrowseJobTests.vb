@@ -155,4 +155,37 @@ Public Class BrowseJobTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' File actions: the metadata of a picture chosen in the file view is exported to a file beside it, and imported
+    ''' back into the picture after its Exif data was lost.
+    ''' </summary>
+    <Fact(Skip:="3-PIC: an Exif read from a file keeps its Exif-IFD pointer as a number (IFD.2.vb takes the first page for maker notes: the names it compares with are hidden or empty strings), so JPEG.DataLength fails on the import's save")>
+    Public Sub MetadataExportedFromTheViewIsImportedBack()
+        Dim dir As String = TempDir()
+        Dim file As String = Path.Combine(dir, "a.jpg")
+        MakeJpegWithArtist(file, "Jane")
+        Using frm As New Form, list As New ListView With {.VirtualMode = True}, tree As New DirView
+            frm.Controls.Add(list)
+            frm.Controls.Add(tree)
+            frm.Show()
+            tree.PropertyFile = AppFunctions.PropertyFile()
+            Dim view As New Thumbnail.View(list, tree, New ToolStripLabel, New ToolStripProgressBar)
+            tree.SelectPath(dir, True)
+            Assert.True(WaitFor(Function() list.VirtualListSize = 1))
+            list.SelectedIndices.Add(0)
+
+            view.ExportMeta()
+            Dim exported As String = Path.Combine(dir, "a" & RenraRia.Picture.Picture.MetaFileExif)
+            Assert.True(WaitFor(Function() System.IO.File.Exists(exported)), "not exported")
+
+            MakeJpeg(file, 40, 30)                                   ' the picture without its Exif data
+            view.ImportMeta()
+            Assert.True(WaitFor(Function()
+                                    Using p As New RenraRia.Picture.Picture(file, False, False)
+                                        Return p.ExifObject IsNot Nothing AndAlso "Jane".Equals(CStr(p.ExifObject.Page(0).Tag(RenraRia.Picture.ExifTag.Artist)?.Value))
+                                    End Using
+                                End Function), "not imported")
+        End Using
+    End Sub
+
 End Class
