@@ -5,7 +5,7 @@ Imports System.Text
 Partial Public Class Edit
     Implements IDisposable
 
-    Public Declare Auto Function GetCaretBlinkTime Lib "user32" () As Integer
+    ' GetCaretBlinkTime (user32): stubs/User32.vb
 
     Private Const MeasureText As String = "eņ"
 

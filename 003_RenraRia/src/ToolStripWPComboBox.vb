@@ -321,7 +321,8 @@ Partial Public Class ToolStripWPComboBox
         Set(value As System.Drawing.Size)
             ' The height is always forced to DefaultHeight. Setting 150 x 30 with DefaultHeight 24
             ' gives 150 x 24. The width is applied to both the host and the inner combo box.
-            value.Height = DefaultHeight
+            ' Mono's ToolStripControlHost sets Size in its constructor, before DefaultHeight is set.
+            If DefaultHeight > 0 Then value.Height = DefaultHeight
             If Control Is Nothing Then
                 MyBase.Size = value
             Else

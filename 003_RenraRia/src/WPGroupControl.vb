@@ -13,7 +13,7 @@ Public Class WPGroupControl
     Private _Intern As Boolean
 
     '-- Expand und Collapse
-    Private Shared ReadOnly _ListMinus, _ListPlus As Image
+    Private Shared ReadOnly _ListMinus As Image = MinusImage(), _ListPlus As Image = PlusImage()
     Private _Collapsed As Boolean
     Private _NormalHeight As Integer
     Private _CollapseEnableState As List(Of Boolean)

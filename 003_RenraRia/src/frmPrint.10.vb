@@ -82,7 +82,7 @@ Partial Public Class frmPrint
                 End Using
             End If
 
-            bf = New Runtime.Serialization.Formatters.Binary.BinaryFormatter
+            bf = NewFormatter()
             Try
                 pd = bf.Deserialize(stm)
             Catch e As Exception

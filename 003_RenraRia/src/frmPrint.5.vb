@@ -211,7 +211,7 @@ Partial Public Class frmPrint
                 DocumentPropertyFile = PreviewPath & "\" & "PrintDocument.prop"
                 Try
                     Using PrinterStream As FileStream = File.Open(PreviewPropertyFile, FileMode.Create)
-                        Dim BinaryFormatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
+                        Dim BinaryFormatter As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter = NewFormatter()
                         BinaryFormatter.Serialize(PrinterStream, _Document.PrinterSettings)
                         PrinterStream.Flush()
                         PrinterStream.Close()
@@ -220,7 +220,7 @@ Partial Public Class frmPrint
                 End Try
                 Try
                     Using PagesStream As FileStream = File.Open(DocumentPropertyFile, FileMode.Create)
-                        Dim BinaryFormatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
+                        Dim BinaryFormatter As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter = NewFormatter()
                         BinaryFormatter.Serialize(PagesStream, _Document.DefaultPageSettings)
                         PagesStream.Flush()
                         PagesStream.Close()

@@ -64,7 +64,7 @@ Partial Public Class frmPrint
                 'Recupera l'ultima stampante utilizzata.
                 If File.Exists(sPrinterFile) Then
                     Using fs As FileStream = File.Open(sPrinterFile, FileMode.Open)
-                        Dim bf As New BinaryFormatter
+                        Dim bf As BinaryFormatter = NewFormatter()
                         docPrinterSettings = DirectCast(bf.Deserialize(fs), PrinterSettings)
                         fs.Close()
                     End Using
@@ -75,7 +75,7 @@ Partial Public Class frmPrint
                 'Recupera le impostazioni della pagina.
                 If File.Exists(sPageFile) Then
                     Using fs As FileStream = File.Open(sPageFile, FileMode.Open)
-                        Dim bf As New BinaryFormatter
+                        Dim bf As BinaryFormatter = NewFormatter()
                         docPageSettings = DirectCast(bf.Deserialize(fs), PageSettings)
                         fs.Close()
                     End Using
@@ -556,7 +556,7 @@ Partial Public Class frmPrint
                         Next
 
                         Using stream As Stream = .OpenFile()
-                            Dim formatter As New BinaryFormatter()
+                            Dim formatter As BinaryFormatter = NewFormatter()
                             formatter.Serialize(stream, template)
                             stream.Flush()
                             stream.Close()

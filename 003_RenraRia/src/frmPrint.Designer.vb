@@ -218,7 +218,7 @@ Partial Class frmPrint
         'tscMaster.LeftToolStripPanel
         Me.tscMaster.LeftToolStripPanel.Controls.Add(Me.tsTools)
         Me.HelpProvider.SetShowHelp(Me.tscMaster.LeftToolStripPanel, CType(resources.GetObject("tscMaster.LeftToolStripPanel.NativeHelp"), Boolean))
-        Me.tscMaster.Name = ""
+        Me.tscMaster.Name = "tscMaster"
         Me.HelpProvider.SetShowHelp(Me.tscMaster.RightToolStripPanel, CType(resources.GetObject("tscMaster.RightToolStripPanel.NativeHelp"), Boolean))
         Me.HelpProvider.SetShowHelp(Me.tscMaster, CType(resources.GetObject("tscMaster.NativeHelp"), Boolean))
         'tscMaster.TopToolStripPanel
@@ -227,7 +227,7 @@ Partial Class frmPrint
         'staStrip
         resources.ApplyResources(Me.staStrip, "staStrip")
         Me.staStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.staMousePos, Me.staZoom, Me.staFigureSize, Me.staFigureName, Me.staPrinter, Me.staProgress, Me.tssbCompatibleText})
-        Me.staStrip.Name = ""
+        Me.staStrip.Name = "staStrip"
         Me.HelpProvider.SetShowHelp(Me.staStrip, CType(resources.GetObject("staStrip.NativeHelp"), Boolean))
         Me.staStrip.Tag = ""
         'staMousePos
@@ -419,7 +419,7 @@ Partial Class frmPrint
         Me.cmbUnit.HotColor = System.Drawing.Color.FromArgb(CType(CType(190, Byte), Integer), CType(CType(230, Byte), Integer), CType(CType(253, Byte), Integer))
         Me.cmbUnit.ImageSize = New System.Drawing.Size(0, 0)
         Me.cmbUnit.Items.AddRange(New Object() {resources.GetString("cmbUnit.Items"), resources.GetString("cmbUnit.Items1"), resources.GetString("cmbUnit.Items2"), resources.GetString("cmbUnit.Items3")})
-        Me.cmbUnit.Name = ""
+        Me.cmbUnit.Name = "cmbUnit"
         Me.cmbUnit.PressedColor = System.Drawing.Color.FromArgb(CType(CType(152, Byte), Integer), CType(CType(209, Byte), Integer), CType(CType(239, Byte), Integer))
         Me.HelpProvider.SetShowHelp(Me.cmbUnit, CType(resources.GetObject("cmbUnit.NativeHelp"), Boolean))
         Me.cmbUnit.Text3D = RenraRia.Dialog.Routinen.Graphics.Text3DDirection.LowerRight
@@ -1447,7 +1447,7 @@ Partial Class frmPrint
         Me.HelpProvider.SetHelpNavigator(Me.tsTools, CType(resources.GetObject("tsTools.HelpNavigator"), System.Windows.Forms.HelpNavigator))
         Me.tsTools.ImageScalingSize = New System.Drawing.Size(24, 24)
         Me.tsTools.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.tsbPrintGrid, Me.tsbAssistance, Me.tssPrint4, Me.tsbDrawRectangle, Me.tsbDrawText, Me.tsbDrawPicture, Me.tssPrint5, Me.tsbEqualOrigin, Me.tsbClone, Me.tsbRotateLeft, Me.tsbRotateRight})
-        Me.tsTools.Name = ""
+        Me.tsTools.Name = "tsTools"
         Me.HelpProvider.SetShowHelp(Me.tsTools, CType(resources.GetObject("tsTools.NativeHelp"), Boolean))
         Me.tsTools.Tag = ""
         'tsbPrintGrid
@@ -1513,7 +1513,7 @@ Partial Class frmPrint
         Me.HelpProvider.SetHelpNavigator(Me.tsPrint, CType(resources.GetObject("tsPrint.HelpNavigator"), System.Windows.Forms.HelpNavigator))
         Me.tsPrint.ImageScalingSize = New System.Drawing.Size(24, 24)
         Me.tsPrint.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.tsbPrint, Me.tssPrint1, Me.tsbPrintLoad, Me.tsbTemplateSave, Me.tsbPageSetup, Me.tsbPrintProperties, Me.tsbPreview, Me.tssPrint2, Me.tsbPrevPage, Me.tscPage, Me.tsbNextPage, Me.tsbPageAdd, Me.tsbPageDelete, Me.tssPrint3})
-        Me.tsPrint.Name = ""
+        Me.tsPrint.Name = "tsPrint"
         Me.HelpProvider.SetShowHelp(Me.tsPrint, CType(resources.GetObject("tsPrint.NativeHelp"), Boolean))
         Me.tsPrint.Tag = ""
         'tsbPrint

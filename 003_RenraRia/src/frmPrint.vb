@@ -103,8 +103,8 @@ Partial Public Class frmPrint
         Public Shared Function RStr(ByVal Name As String, Optional ByVal Index As Integer = 0) As String
             Select Case Name
                 Case "CaptionDocument" : Return If(Index = 1, "", " - ")
-                Case "prVal_1" : Return "PrinterSettings.bin"
-                Case "prVal_2" : Return "PageSettings.bin"
+                Case "prVal_1" : Return "Preview\PrintPreview.prop"
+                Case "prVal_2" : Return "Preview\PrintDocument.prop"
                 Case "prVal_3" : Return "Print"
                 Case "prVal_12" : Return ".tmpl"
                 Case "prVal_13" : Return "*.tmpl"
@@ -222,7 +222,7 @@ Partial Public Class frmPrint
     Protected _CompatiblePrint As Boolean = True
 
     '##########################################################################
-    Private Declare Ansi Function SendMessage Lib "user32.dll" Alias "SendMessageA" (ByVal hWnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
+    ' SendMessage (user32) with an Integer lParam: stubs/User32.frmPrint.vb
     Private Declare Ansi Function SendMessage Lib "user32.dll" Alias "SendMessageA" (ByVal hWnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As StringBuilder) As Integer
 
     Public Sub New()

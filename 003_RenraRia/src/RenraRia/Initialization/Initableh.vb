@@ -278,20 +278,23 @@ Public Class MyToolStripManager
 
     Protected mv_ToolStripContainer As New System.Collections.Generic.List(Of ToolStripContainer)
 
+    ''' <summary>
+    ''' Names the container's panels "container/panel": the path by which FindToolStripPanel finds them again.
+    ''' </summary>
     Public Sub RegisterContainer(container As ToolStripContainer)
 
         With container
             With .TopToolStripPanel
-                .Name = container.Name & "_TopPanel"
+                .Name = container.Name & "/TopPanel"
             End With
             With .BottomToolStripPanel
-                .Name = container.Name & "_BottomPanel"
+                .Name = container.Name & "/BottomPanel"
             End With
             With .LeftToolStripPanel
-                .Name = container.Name & "_LeftPanel"
+                .Name = container.Name & "/LeftPanel"
             End With
             With .RightToolStripPanel
-                .Name = container.Name & "_RightPanel"
+                .Name = container.Name & "/RightPanel"
             End With
             If .ContentPanel.Name = container.Name & "_ContentPanel" = True Then
             End If

@@ -15,6 +15,10 @@ Namespace RenraRia.Initialization.ControlItems
         Public Function GetToolStripLocationSuffix() As String
             Return "_Location"
         End Function
+        ''' <summary>The panel that the strip stands in ("container/panel", see MyToolStripManager).</summary>
+        Public Function GetToolStripPanelSuffix() As String
+            Return "_Panel"
+        End Function
         Public Function GetToolStripSizeSuffix() As String
             Return "_Size"
         End Function

@@ -73,7 +73,7 @@ Namespace RenraRia.Initialization.ControlItems
                             Next
                         Catch
                         End Try
-                        mv_oContainer.InsertToolStrip(loc, DirectCast(mv_oControl, ToolStrip), pt)
+                        mv_oContainer.InsertToolStrip(h.KeyExt(.Name & GetToolStripPanelSuffix, mv_SrcParent.Name), DirectCast(mv_oControl, ToolStrip), pt)
                     Else
                         Dim attributes As String() = TryCast(DirectCast(mv_oControl, ToolStrip).Tag, String)?.Split(";"c)
                         If attributes IsNot Nothing AndAlso IsNumeric(attributes(0)) AndAlso IsNumeric(attributes(1)) Then
@@ -98,9 +98,9 @@ Namespace RenraRia.Initialization.ControlItems
                 h.Key(.Name & GetToolStripLocationSuffix) = tmp & ControlAttributes.AttributeSeparator & .Location.Y
                 h.Key(.Name & GetToolStripSizeSuffix) = .Size.Width & ControlAttributes.AttributeSeparator & .Size.Height
                 Try
-                    h.Key(.Name & GetToolStripLocationSuffix) = .Parent.Name
+                    h.Key(.Name & GetToolStripPanelSuffix) = .Parent.Name
                 Catch
-                    h.Key(.Name & GetToolStripLocationSuffix) = mv_SrcParent.Name
+                    h.Key(.Name & GetToolStripPanelSuffix) = mv_SrcParent.Name
                 End Try
                 h.Key(.Name & GetToolStripVisibleSuffix) = CStr(CInt(.Visible))
                 Dim TexteItems As New List(Of String)
