@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Die Programmfunktionen, die Dateiansicht, Stapelverarbeitung und Bilderlisten aufrufen: Ordner anlegen
-''' mit Prüfergebnis, Daten- und Dokumentenordner, Statuszeile des Hauptfensters, aktueller IPTC-Zeichensatz
+''' mit Prüfergebnis, Datenordner (Dokumentenordner, Statuszeile: AppFunctions.Image.vb), aktueller IPTC-Zeichensatz
 ''' und das Speichern der Dateigruppen.
 ''' </summary>
 Partial Public Module AppFunctions
@@ -62,29 +62,6 @@ Partial Public Module AppFunctions
     ''' <summary>Der Datenordner des Programms (Kameradaten, GPS-Datenbank, Bilderlisten): der Einstellungsordner.</summary>
     Public Function DataPath() As String
         Return PropertyPath()
-    End Function
-
-    ''' <summary>Der Dokumentenordner des Benutzers.</summary>
-    Public Function DocumentPath() As String
-        Return Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
-    End Function
-
-#End Region
-
-#Region "Hauptfenster"
-
-    ''' <summary>Name der Statuszeile des Hauptfensters.</summary>
-    Private Const STATUSLINENAME As String = "Statuszeile"
-
-    ''' <summary>Die Statuszeile des Hauptfensters, solange es offen ist, sonst Nothing.</summary>
-    Public Function StatusLine() As StatusStrip
-        For Each f As Form In Application.OpenForms
-            Dim Found As Control() = f.Controls.Find(STATUSLINENAME, True)
-            For Each c As Control In Found
-                If TypeOf c Is StatusStrip Then Return DirectCast(c, StatusStrip)
-            Next
-        Next
-        Return Nothing
     End Function
 
 #End Region

@@ -37,4 +37,37 @@ Partial Public Module AppFunctions
         Return FindProgram("dcraw_emu", "simple_dcraw")
     End Function
 
+    ' The main window's members that the picture windows of 5-IMG call (moved here from AppFunctions.Browse.vb and
+    ' AppFunctions.Window.vb, which wait for the main window): the print and save dialogs' document folder, the main
+    ' window's status line, the word list and favourites of the IPTC input that the region dialog offers.
+
+    ''' <summary>Der Dokumentenordner des Benutzers.</summary>
+    Public Function DocumentPath() As String
+        Return Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
+    End Function
+
+#Region "Hauptfenster"
+
+    ''' <summary>Name der Statuszeile des Hauptfensters.</summary>
+    Private Const STATUSLINENAME As String = "Statuszeile"
+
+    ''' <summary>Die Statuszeile des Hauptfensters, solange es offen ist, sonst Nothing.</summary>
+    Public Function StatusLine() As StatusStrip
+        For Each f As Form In Application.OpenForms
+            Dim Found As Control() = f.Controls.Find(STATUSLINENAME, True)
+            For Each c As Control In Found
+                If TypeOf c Is StatusStrip Then Return DirectCast(c, StatusStrip)
+            Next
+        Next
+        Return Nothing
+    End Function
+
+#End Region
+
+    ''' <summary>Die Wortliste zum Autovervollständigen der IPTC-Eingaben des Hauptfensters.</summary>
+    Public Property AutoComplete As Global.AutoComplete
+
+    ''' <summary>Die Favoriten der IPTC-Eingaben des Hauptfensters.</summary>
+    Public Property IPTCFavorites As INI.Section
+
 End Module

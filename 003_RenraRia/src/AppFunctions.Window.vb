@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Die Programmfunktionen, die Teile des Hauptfensters halten: FTP- und
-''' Kontakt-Ansicht, Dateigruppen, Autovervollständigen, IPTC-Favoriten und IPTC-Zeichensätze.
+''' Kontakt-Ansicht, Dateigruppen und IPTC-Zeichensätze (Autovervollständigen und IPTC-Favoriten: AppFunctions.Image.vb).
 ''' </summary>
 Partial Public Module AppFunctions
 
@@ -56,7 +56,7 @@ Partial Public Module AppFunctions
 
 #End Region
 
-#Region "Dateigruppen, Autovervollständigen, Favoriten"
+#Region "Dateigruppen"
 
     Private _FileGroups As Global.FileGroups
 
@@ -65,12 +65,6 @@ Partial Public Module AppFunctions
         If _FileGroups Is Nothing Then _FileGroups = New Global.FileGroups() : _FileGroups.Load(PropertyFile())
         Return _FileGroups
     End Function
-
-    ''' <summary>Die Wortliste zum Autovervollständigen der IPTC-Eingaben des Hauptfensters.</summary>
-    Public Property AutoComplete As Global.AutoComplete
-
-    ''' <summary>Die Favoriten der IPTC-Eingaben des Hauptfensters.</summary>
-    Public Property IPTCFavorites As INI.Section
 
 #End Region
 

@@ -33,16 +33,16 @@ Partial Public Class dlgPictureSaveFormat
                Select Case cmbJPEGSubFormat.SelectedIndex
                   Case -1, 0
                      store.ImageType = RenraRia.Picture.Type.JPEG
-                     store.Extension = "*.jpg"
+                     store.Extension = ".jpg"
                   Case 1
                      store.ImageType = RenraRia.Picture.Type.MPO
-                     store.Extension = "*.mpo"
+                     store.Extension = ".mpo"
                   Case 2
                      store.ImageType = RenraRia.Picture.Type.JPS
-                     store.Extension = "*.jps"
+                     store.Extension = ".jps"
                   Case 3
                      store.ImageType = RenraRia.Picture.Type.SSI
-                     store.Extension = "*.ssi"
+                     store.Extension = ".ssi"
                End Select
 
             Else
@@ -51,13 +51,13 @@ Partial Public Class dlgPictureSaveFormat
                store.Extension = _NewExtension
                Select Case _NewExtension
 
-                  Case "*.jpg"
+                  Case ".jpg"
                      store.ImageType = RenraRia.Picture.Type.JPEG
-                  Case "*.mpo"
+                  Case ".mpo"
                      store.ImageType = RenraRia.Picture.Type.MPO
-                  Case "*.jps"
+                  Case ".jps"
                      store.ImageType = RenraRia.Picture.Type.JPS
-                  Case "*.ssi"
+                  Case ".ssi"
                      store.ImageType = RenraRia.Picture.Type.SSI
 
                End Select
@@ -94,7 +94,7 @@ Partial Public Class dlgPictureSaveFormat
             storeTiff = New ImageConvert.ParamTIFF
 
             storeTiff.ImageType = RenraRia.Picture.Type.TIFF
-            storeTiff.Extension = "*.tif"
+            storeTiff.Extension = ".tif"
             storeTiff.Quality = numTIFFQuality.Value
             Select Case cmbTIFFCompression.SelectedIndex
 
@@ -133,10 +133,10 @@ Partial Public Class dlgPictureSaveFormat
                Select Case cmbPNGSubFormat.SelectedIndex
                   Case 1
                      storePNG.ImageType = RenraRia.Picture.Type.PNS
-                     storePNG.Extension = "*.pns"
+                     storePNG.Extension = ".pns"
                   Case Else
                      storePNG.ImageType = RenraRia.Picture.Type.PNG
-                     storePNG.Extension = "*.png"
+                     storePNG.Extension = ".png"
                End Select
 
             Else
@@ -145,7 +145,7 @@ Partial Public Class dlgPictureSaveFormat
                storePNG.Extension = _NewExtension
                Select Case _NewExtension
 
-                  Case "*.pns"
+                  Case ".pns"
                      storePNG.ImageType = RenraRia.Picture.Type.PNS
                   Case Else
                      storePNG.ImageType = RenraRia.Picture.Type.PNG
@@ -179,7 +179,7 @@ Partial Public Class dlgPictureSaveFormat
             storeWebP = New ImageConvert.ParamWebP
 
             storeWebP.ImageType = RenraRia.Picture.Type.WEBP
-            storeWebP.Extension = "*.webp"
+            storeWebP.Extension = ".webp"
             storeWebP.Quality = numWebPQuality.Value
             Select Case cmbWebPCompression.SelectedIndex
                Case -1, 0
@@ -208,11 +208,11 @@ Partial Public Class dlgPictureSaveFormat
 
                   Select Case cmbJXRSubFormat.SelectedIndex
                      Case -1, 0
-                        .Extension = "*.jxr"
+                        .Extension = ".jxr"
                      Case 1
-                        .Extension = "*.hdp"
+                        .Extension = ".hdp"
                      Case 2
-                        .Extension = "*.wdp"
+                        .Extension = ".wdp"
                   End Select
 
                Else
@@ -253,7 +253,7 @@ Partial Public Class dlgPictureSaveFormat
 
             storeBMP = New ImageConvert.ParamBMP
             With storeBMP
-               .Extension = "*.bmp"
+               .Extension = ".bmp"
                .ImageType = RenraRia.Picture.Type.BMP
                .Quality = numBMPQuality.Value
                Select Case cmbBMPSubSampling.SelectedIndex
@@ -278,7 +278,7 @@ Partial Public Class dlgPictureSaveFormat
 
             storePPM = New ImageConvert.ParamPPM
             With storePPM
-               .Extension = "*.ppm"
+               .Extension = ".ppm"
                .ImageType = RenraRia.Picture.Type.PPM
                ApplyCommonParameters(storePPM)
             End With

@@ -1,11 +1,11 @@
 Imports System.Drawing
 Imports System.Windows.Forms
 
-' Tests of the viewer, print, convert, editing and stereo jobs (area 5-IMG). They need ViewPicture, frmPrint, WPImage,
-' frmStereo and dlgPictureSaveFormat in the build, which wait for RenraRia.File.FileInfo (2-CTRL), Thumbnail.View (6-BRW) and
-' AppFunctions.Browse/Window (7-APP): Tests.vbproj leaves this file out until then (its Compile Remove line goes with
-' them). They ran green in a build with those classes put in, once 2-CTRL's WPComboBox took a host height of 0,
-' Edit's caret blink time ran without user32 and WPGroupControl's collapse lists were created.
+' Tests of the viewer, editing and stereo jobs (area 5-IMG; the print jobs are frmPrint's PrintTests). They need ViewPicture,
+' WPImage and frmStereo in the build: WPImage comes in with frmPrint (print's), ViewPicture and frmStereo wait for
+' Thumbnail.View (6-BRW). Tests.vbproj leaves this file out until then (its Compile Remove line goes with them).
+' They ran green in a build with those classes put in, once 2-CTRL's WPComboBox took a host height of 0, Edit's caret
+' blink time ran without user32 and WPGroupControl's collapse lists were created.
 Public Class ImageJobTests
 
     Shared Sub New()
@@ -25,77 +25,6 @@ Public Class ImageJobTests
         End Using
         Return f
     End Function
-
-    Private Shared Function Run(ByVal file As String, ByVal args As String) As String
-        Using p As Diagnostics.Process = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo(file, args) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
-            Dim output As String = p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            Return output
-        End Using
-    End Function
-
-    ' The print queue: Debian's CUPS with its PDF printer as the default destination (started here when it is not running).
-    Private Shared Function PdfFolder() As String
-        If Not Run("lpstat", "-d").Contains("PDF") Then
-            If String.IsNullOrEmpty(Run("pgrep", "-x cupsd").Trim()) Then Run("cupsd", "")
-            Threading.Thread.Sleep(1000)
-            Run("lpadmin", "-p PDF -v cups-pdf:/ -m lsb/usr/cups-pdf/CUPS-PDF_opt.ppd -E")
-            Run("lpadmin", "-d PDF")
-        End If
-        Dim folder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
-        Directory.CreateDirectory(folder)
-        Return folder
-    End Function
-
-    ' Print (the main window's tsmPrint): the picture is added to the print window, which prints it on the default queue.
-    <Fact>
-    Public Sub PrintWindowPrintsThePictureOnTheQueue()
-        Dim folder As String = PdfFolder()
-        Dim before As Integer = Directory.GetFiles(folder, "*.pdf").Length
-        Using frm As New frmPrint
-            Using pic As New RenraRia.Picture.Picture(TestPicture())
-                frm.AddPicture(pic)
-                frm.Show()
-                Application.DoEvents()
-                Dim print As ToolStripItem = DirectCast(GetType(frmPrint).GetProperty("tsbPrint", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).GetValue(frm), ToolStripItem)
-                print.PerformClick()
-                Dim until As Date = Date.Now.AddSeconds(30)
-                While Directory.GetFiles(folder, "*.pdf").Length = before AndAlso Date.Now < until
-                    Application.DoEvents()
-                    Threading.Thread.Sleep(200)
-                End While
-                frm.Close()
-            End Using
-        End Using
-        Assert.Equal(before + 1, Directory.GetFiles(folder, "*.pdf").Length)
-    End Sub
-
-    ' Convert (the main window's tsbConvert): the format chosen in dlgPictureSaveFormat gives the parameters the
-    ' picture is converted with and saved under the format's extension.
-    <Fact>
-    Public Sub SaveFormatDialogConvertsToTheChosenFormat()
-        Dim src As String = TestPicture()
-        Dim param As RenraRia.Picture.ImageConvert.ParamStandard
-        Using dlg As New dlgPictureSaveFormat(True, True, True, True, True, AppFunctions.PropertyFile, True)
-            dlg.Show()
-            Application.DoEvents()
-            Dim tabs = DirectCast(dlg.Controls.Find("tbcParameter", True)(0), TabControl)
-            tabs.SelectedTab = DirectCast(dlg.Controls.Find("tabBMP", True)(0), TabPage)
-            Application.DoEvents()
-            param = dlg.SaveParameters
-            dlg.Close()
-        End Using
-        Dim dst As String = Path.ChangeExtension(src, "." & param.Extension.TrimStart("*"c, "."c))
-        Using pic As New RenraRia.Picture.Picture(src, True, False)
-            Using result As RenraRia.Picture.Picture = param.Convert(pic)
-                Assert.True(result.SaveWithXMP(dst))
-            End Using
-        End Using
-        Assert.Equal(New Byte() {&H42, &H4D}, IO.File.ReadAllBytes(dst).Take(2).ToArray())
-        Using check As New Bitmap(dst)
-            Assert.Equal(New Size(320, 200), check.Size)
-        End Using
-    End Sub
 
     ' Editing (frmWorkImage's WPF path is followed through the code; its picture control WPImage runs): a frame figure
     ' drawn on the picture is burnt into the worked picture (the viewer's "save with areas"), the picture turned by 90

@@ -84,4 +84,37 @@ Public Class ImageTests
         End Using
     End Sub
 
+    ' Convert (the main window's tsbConvert, as frmWPIPTC runs it): the tab chosen in dlgPictureSaveFormat gives the
+    ' parameters; the target is the picture's name with the parameters' extension, written by their converter.
+    <Fact>
+    Public Sub SaveFormatDialogConvertsToTheChosenFormat()
+        Dim src As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".jpg")
+        Using b As New Bitmap(320, 200)
+            Using g As Graphics = Graphics.FromImage(b)
+                g.Clear(Color.CornflowerBlue)
+            End Using
+            b.Save(src, Imaging.ImageFormat.Jpeg)
+        End Using
+        Dim param As RenraRia.Picture.ImageConvert.ParamStandard
+        Using dlg As New dlgPictureSaveFormat(True, True, True, True, True, AppFunctions.PropertyFile, True)
+            dlg.Show()
+            Application.DoEvents()
+            dlg.tbcParameter.SelectedTab = Find(Of TabPage)(dlg, "tabBMP")
+            Application.DoEvents()
+            Find(Of ComboBox)(dlg, "cmbBMPCompression").SelectedIndex = 0 ' uncompressed (the choice is kept in the settings)
+            param = dlg.SaveParameters
+            dlg.Close()
+        End Using
+        Dim source As New RenraRia.File.IOFileInfo(src)
+        Dim target As RenraRia.File.FileInfo = source.Directory.GenerateFileInfoForThisDirectory(Path.GetFileNameWithoutExtension(src) & param.Extension)
+        Assert.Equal(Path.ChangeExtension(src, ".bmp"), target.FullName)
+        Using result As RenraRia.Picture.Picture = param.Convert(New RenraRia.Picture.Picture(source, True, False))
+            Assert.True(result.SaveWithXMP(target.FullName))
+        End Using
+        Dim written As Byte() = IO.File.ReadAllBytes(target.FullName)
+        Assert.Equal("BM", System.Text.Encoding.ASCII.GetString(written, 0, 2))
+        Assert.Equal(320, BitConverter.ToInt32(written, 18))
+        Assert.Equal(200, BitConverter.ToInt32(written, 22))
+    End Sub
+
 End Class
