@@ -16,8 +16,8 @@ Public Class WPGroupControl
     Private Shared ReadOnly _ListMinus, _ListPlus As Image
     Private _Collapsed As Boolean
     Private _NormalHeight As Integer
-    Private _CollapseEnableState As List(Of Boolean)
-    Private _CollapseVisibleState As List(Of Boolean)
+    Private _CollapseEnableState As New List(Of Boolean)
+    Private _CollapseVisibleState As New List(Of Boolean)
 
     Private _ActionSize As Integer
 
