@@ -324,7 +324,7 @@ Partial Public Class POI
                             Case Is < RenraRia.Picture.Type.JPEG : Continue For
                         End Select
                         If pict.IsReadOnly() Then Continue For
-                        If Not pict.HasExif(False) Then Continue For
+                        If Not pict.HasExif() Then Continue For
 
                         Dim tif As RenraRia.Picture.Tiff = pict.ExifObject
                         Dim exifGpsIfd As RenraRia.Picture.IFD = tif.GetIFDByDef(RenraRia.Picture.IFDPos.GPSIFD)

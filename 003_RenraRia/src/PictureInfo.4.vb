@@ -275,7 +275,7 @@ Partial Public Class PictureInfo
 
                         'Das Thumbnail laden
                         Dim tb As Bitmap = Nothing
-                        If .HasThumbnail Then
+                        If tb Is Nothing Then
                             tb = .Thumbnail
                         End If
                         If tb Is Nothing Then

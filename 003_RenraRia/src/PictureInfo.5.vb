@@ -131,7 +131,7 @@ DO_XMP:
     End Function
     Private Function DrawAFInfoOnExif(ByVal bmp As Bitmap) As Bitmap
         If DrawAFInfoOnXMP(bmp) Then Return bmp
-        If _Picture.HasExif(False) Then
+        If _Picture.HasExif() Then
             Dim AspectRatio As Double
             Dim p As Boolean
             Dim hFlip As AFData.eFlip

@@ -153,8 +153,8 @@ Partial Public Class PictureInfo
                     Case False
                         'Reset Thumbnail
                         Dim ThumbImage As Bitmap = Nothing
-                        If _Picture.HasThumbnail Then ThumbImage = _Picture.Thumbnail
-                        If ThumbImage Is Nothing Then ThumbImage = _Picture.CreateThumbnail(0)
+                        ThumbImage = _Picture.Thumbnail
+                        If ThumbImage Is Nothing Then ThumbImage = _Picture.GetThumbnail(pbThumbnail.Size)
                         If ThumbImage Is Nothing Then
                             Try
                                 ThumbImage = New Bitmap(_Picture.FileName)

@@ -479,7 +479,7 @@ NoXMP:
                  RenraRia.Picture.Type.JPS, RenraRia.Picture.Type.MPO, RenraRia.Picture.Type.SSI, RenraRia.Picture.Type.WEBP, _
                  RenraRia.Picture.Type.JPEGXR
                 If _XMP Is Nothing Then
-                    _Picture.XMPDelete()
+                    _Picture.XMPDocument = Nothing
                 Else
                     _Picture.XMPDocument = _XMP
                 End If
@@ -613,7 +613,7 @@ NoXMP:
                                                 _Resources(ResourceIndex.MessageLoadSideCarTitle), RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok)
                     End Try
                 End If
-            Case "XMPShowInfo"
+            Case "tsbXMPImportFragment"
                 Dim tmpFileName As String
                 Static tmpLastFileDir As String = My.Computer.FileSystem.SpecialDirectories.MyDocuments, _
                        tmpLastFilterIndex As Integer = 2
@@ -690,19 +690,19 @@ NoXMP:
                         _Resources(ResourceIndex.OFDXMPFragmentTitle), RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok)
                 End Try
                 _XMP.Refresh()
-            Case "XMPCollapseAll"
+            Case "btnXMPCollapseAll"
                 _XMPGrid.CollapseAll()
                 _XMPTreeView.SuspendLayout()
                 _XMPTreeView.CollapseAll()
                 _XMPTreeView.ResumeLayout()
-            Case "XMPExpandAll"
+            Case "btnXMPExpandAll"
                 _XMPGrid.ExpandAll()
                 _XMPTreeView.SuspendLayout()
                 _XMPTreeView.ExpandAll()
                 _XMPTreeView.ResumeLayout()
-            Case "XMPDelete" 'Reset XMP Document
+            Case "btnXMPDelete" 'Reset XMP Document
                 _XMP = Nothing
-                _Picture.XMPDelete()
+                _Picture.XMPDocument = Nothing
                 With _XMPTreeView
                     Try
                         .SuspendLayout()
