@@ -1,3 +1,5 @@
+Imports System.Drawing
+Imports System.Drawing.Imaging
 Imports System.Windows.Forms
 
 ' Tests of the metadata screens of the main program (area 4-META), each through the screen's own classes.
@@ -96,6 +98,51 @@ Public Class MetaScreenTests
             dlg.Search("Berlin", "Bonn", True, True)
             Assert.Equal("Bonn Mitte", editable.Cells(1).Value)
             Assert.Equal("Berlin", fixed.Cells(1).Value)
+        End Using
+    End Sub
+
+    ' A tool strip whose item clicks are raised as a mouse click raises them (Mono's PerformClick leaves out ItemClicked).
+    Private Class ClickStrip
+        Inherits ToolStrip
+        Public Sub New()
+            MyBase.New(New ToolStripItem() {})
+        End Sub
+        Public Sub ClickItem(ByVal name As String)
+            OnItemClicked(New ToolStripItemClickedEventArgs(Items(name)))
+        End Sub
+    End Class
+
+    ' A JPEG file of a small picture.
+    Private Shared Function MakeJpeg() As String
+        Dim file As String = Path.Combine(TempDir(), "bild.jpg")
+        Using b As New Bitmap(16, 12, PixelFormat.Format24bppRgb)
+            b.Save(file, ImageFormat.Jpeg)
+        End Using
+        Return file
+    End Function
+
+    ' ICC tab (ICCView): the profile of the picture is listed in the tab's grid; the tab's delete button takes it
+    ' out of the picture and marks the picture changed.
+    <Fact>
+    Public Sub IccTabShowsAndDeletesTheProfile()
+        Using page As New TabPage, pic As New RenraRia.Picture.Picture(MakeJpeg())
+            Dim grid As New RenraRia.Dialog.Routinen.Controls.WPSectionGrid
+            grid.Columns.Add("Name", "Name")
+            grid.Columns.Add("Wert", "Wert")
+            Dim strip As New ClickStrip
+            strip.Items.Add(New ToolStripButton("ICCDelete") With {.Name = ICCView.ToolStripItemDelete})
+            page.Controls.Add(grid)
+            page.Controls.Add(strip)
+            pic.ICCObject = New Binary(RenraRia.Picture.ICCProfile.AdobeRGB)
+
+            Dim view As New ICCView(page, Nothing)
+            view.Picture = pic
+            Assert.True(grid.Sections("ICC").Rows.Count > 0)
+
+            strip.ClickItem(ICCView.ToolStripItemDelete)
+            Assert.False(pic.HasICC)
+            Assert.True(view.Dirty)
+            Assert.Equal(0, grid.Sections("ICC").Rows.Count)
         End Using
     End Sub
 
