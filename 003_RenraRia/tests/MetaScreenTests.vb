@@ -146,4 +146,22 @@ Public Class MetaScreenTests
         End Using
     End Sub
 
+    ' Info tab, flash (dlgFlash): the flash settings chosen are written into the Exif Flash tag as its bits on OK
+    ' (fired: bit 0, mode: bits 3-4, red-eye reduction: bit 6).
+    <Fact>
+    Public Sub FlashDialogWritesTheFlashTag()
+        Dim tiff As New RenraRia.Picture.Tiff()
+        tiff.ExifCreate()
+        Using dlg As New dlgFlash(tiff)
+            dlg.Show()
+            Named(Of ComboBox)(dlg, "cmbFlash").SelectedIndex = 1
+            Named(Of ComboBox)(dlg, "cmbMode").SelectedIndex = 2
+            Named(Of ComboBox)(dlg, "cmbReady").SelectedIndex = 1
+            Named(Of ComboBox)(dlg, "cmbRedEye").SelectedIndex = 1
+            Named(Of Button)(dlg, "btnOk").PerformClick()
+        End Using
+        Dim flash As RenraRia.Picture.IFDTag = tiff.GetIFDByDef(RenraRia.Picture.IFDPos.ExifIFD).Tag(RenraRia.Picture.ExifTag.Flash)
+        Assert.Equal(&H1 Or (2 << 3) Or &H40, CInt(flash.Value))
+    End Sub
+
 End Class
