@@ -1590,7 +1590,7 @@ Partial Public Class EditTiffTags
     SetExifTags()
     _ProgWork = True
     Me.txtExifEditValue.Text = ""
-    Me.txtExifTag.Text = CStr(TiffTag.Tag)
+    Me.txtExifTag.Value = TiffTag.Tag
     TagName = ToExifTagName(TiffTag.Tag)
     If (Me.cmbExifTagNames.Items.Count > 0) Then
       Me.cmbExifTagNames.SelectedIndex = Me.cmbExifTagNames.FindStringExact(TagName)

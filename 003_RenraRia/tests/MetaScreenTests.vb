@@ -164,4 +164,23 @@ Public Class MetaScreenTests
         Assert.Equal(&H1 Or (2 << 3) Or &H40, CInt(flash.Value))
     End Sub
 
+    ' Exif tab, tag editor (EditTiffTags): the value edited in the tag's value list is written into the tag on "accept".
+    <Fact>
+    Public Sub TagEditorWritesTheEditedValue()
+        Dim tiff As New RenraRia.Picture.Tiff()
+        tiff.ExifCreate()
+        Dim ifd0 As RenraRia.Picture.IFD = tiff.Page(0)
+        Dim tag As RenraRia.Picture.IFDTag = ifd0.TagAdd(RenraRia.Picture.ExifTag.ImageDescription, "alt", RenraRia.Picture.TIFF_IFDType.ASCIIZ)
+        Using form As New Form
+            Dim editor As New EditTiffTags With {.Dock = DockStyle.Fill}
+            form.Controls.Add(editor)
+            form.Show()
+            editor.SetTiffTag(tag)
+            Named(Of ListBox)(editor, "lstValues").SelectedIndex = 0
+            Named(Of TextBox)(editor, "txtExifEditValue").Text = "neu"
+            Named(Of Button)(editor, "cmdExifWorkAccept").PerformClick()
+        End Using
+        Assert.Equal("neu", CStr(ifd0.Tag(RenraRia.Picture.ExifTag.ImageDescription).Value).TrimEnd(ChrW(0)))
+    End Sub
+
 End Class
