@@ -357,17 +357,17 @@ Partial Public Class VCardControl
         Try
             _Intern = True
             Select Case TabName
-                Case ""
+                Case tpSummery.Name
                     ShowSummaries()
-                Case ""
+                Case tpPerson.Name
                     ShowPerson()
-                Case ""
+                Case tpPrivate.Name
                     ShowAddress()
-                Case ""
+                Case tpWorkBase.Name
                     CopyCompanyForV0XControls()
-                Case ""
+                Case tpWorkContact.Name
                     CopyCompanyForV2XControls()
-                Case ""
+                Case tpNote.Name
                     CopyNoteForV0XControls()
             End Select
         Finally
@@ -377,15 +377,15 @@ Partial Public Class VCardControl
 
     Public Sub GetTabulator(ByVal TabName As String)
         Select Case TabName
-            Case ""
+            Case tpPerson.Name
                 CopyPersonForV0XControls()
-            Case ""
+            Case tpPrivate.Name
                 SyncTabPrivateAddress()
-            Case ""
+            Case tpWorkBase.Name
                 SyncTabBusinessAddress()
-            Case ""
+            Case tpWorkContact.Name
                 SyncTabBusinessContact()
-            Case ""
+            Case tpNote.Name
                 SyncTabNote()
         End Select
     End Sub

@@ -110,7 +110,7 @@ Partial Public Class VCardControl
 
         strText = strText.Trim.Replace("""ġ", "!").Replace(vbTab & "ĉȏ̋", "").Trim({Chr(10), Chr(13), " "c})
 
-        aL = _VCard("Bņɓ", RenraRia.Data.Address.VCard.Definition.Destination.work)
+        aL = _VCard("adr", RenraRia.Data.Address.VCard.Definition.Destination.work)
         For i As Int32 = 0 To aL.Length - 1  'Int32
             p = CType(aL(i), RenraRia.Data.Address.VCard.VCardLineType.Address)
 
@@ -179,7 +179,7 @@ Partial Public Class VCardControl
 
         strText = strText.Trim.Replace("""ġ", "!").Replace(vbTab & "ĉȏ̋", "").Trim({Chr(10), Chr(13), " "c})
 
-        aL = _VCard("Bņɓ", RenraRia.Data.Address.VCard.Definition.Destination.work)
+        aL = _VCard("adr", RenraRia.Data.Address.VCard.Definition.Destination.work)
         For i As Int32 = 0 To aL.Length - 1  'Int32
             p = CType(aL(i), RenraRia.Data.Address.VCard.VCardLineType.Address)
 

@@ -183,4 +183,26 @@ Public Class MetaScreenTests
         Assert.Equal("neu", CStr(ifd0.Tag(RenraRia.Picture.ExifTag.ImageDescription).Value).TrimEnd(ChrW(0)))
     End Sub
 
+    ' Contact tab (VCardControl): the name of a vCard is shown in the person page; the last name edited there is in
+    ' the vCard the control gives back and in the text written from it.
+    <Fact>
+    Public Sub ContactTabEditsTheVCard()
+        Dim doc As New RenraRia.Data.Address.VCard.Document
+        doc.Add(New RenraRia.Data.Address.VCard.VCardLineType.Name With {.LastName = "Muster", .FirstName = "Max"})
+        Using form As New Form
+            Dim card As New VCardControl With {.Dock = DockStyle.Fill}
+            form.Controls.Add(card)
+            form.Show()
+            card.TabPage = VCardControl.Pages.Person
+            card.VCard = doc
+            Dim lastName As RenraRia.WPTextBox = Named(Of RenraRia.WPTextBox)(card, "txtPersonLastName")
+            Assert.Equal("Muster", lastName.Text)
+            lastName.Text = "Meier"
+            lastName.LeaveAction()
+            Dim edited As RenraRia.Data.Address.VCard.Document = card.VCard
+            Assert.Equal("Meier", DirectCast(edited(GetType(RenraRia.Data.Address.VCard.VCardLineType.Name)), RenraRia.Data.Address.VCard.VCardLineType.Name).LastName)
+            Assert.Contains("Meier;Max", edited.Raw())
+        End Using
+    End Sub
+
 End Class

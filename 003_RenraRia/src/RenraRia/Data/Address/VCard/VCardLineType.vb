@@ -1,12 +1,12 @@
 Imports RenraRia.Data.Address.VCard.Definition
 
-' Die Zeilenarten einer Visitenkarte. Ihre Kennungen sind die, unter denen Document sie liest (Parse)
-' und sucht; wo dort keine Kennung steht, bleibt sie leer.
+' Die Zeilenarten einer Visitenkarte. Ihre Kennungen sind die vCard-Namen in Kleinschrift, unter denen die
+' Aufrufer sie suchen und entfernen (Types("adr"), RemoveAtType("n"), ...).
 Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class ViewName
         Inherits LineStructure
 
-        Public Const BaseTypeName As String = "Dŏ"
+        Public Const BaseTypeName As String = "fn"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -36,7 +36,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class Name
         Inherits LineStructure
 
-        Public Const BaseTypeName As String = "O"
+        Public Const BaseTypeName As String = "n"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -91,7 +91,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class NickName
         Inherits LineStructure
 
-        Public Const BaseTypeName As String = ""
+        Public Const BaseTypeName As String = "nickname"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -131,7 +131,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class Photo
         Inherits ImageStructure
 
-        Public Const BaseTypeName As String = "UŌɌ͖ю"
+        Public Const BaseTypeName As String = "photo"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -152,7 +152,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class Logo
         Inherits ImageStructure
 
-        Public Const BaseTypeName As String = "HŌɅ͎"
+        Public Const BaseTypeName As String = "logo"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -173,7 +173,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class Birthday
         Inherits DateTimeStructure
 
-        Public Const BaseTypeName As String = "FŇɃ͘"
+        Public Const BaseTypeName As String = "bday"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -194,7 +194,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class Anniversary
         Inherits DateTimeStructure
 
-        Public Const BaseTypeName As String = ""
+        Public Const BaseTypeName As String = "anniversary"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -215,7 +215,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class UpdateTime
         Inherits DateTimeStructure
 
-        Public Const BaseTypeName As String = "QŇɗ"
+        Public Const BaseTypeName As String = "rev"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -236,7 +236,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class Address
         Inherits LocationLineStructure
 
-        Public Const BaseTypeName As String = "Bņɓ"
+        Public Const BaseTypeName As String = "adr"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -322,7 +322,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class Label
         Inherits LocationLineStructure
 
-        Public Const BaseTypeName As String = "IŅɁ͇э"
+        Public Const BaseTypeName As String = "label"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -391,7 +391,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class Telephone
         Inherits LocationLineStructure
 
-        Public Const BaseTypeName As String = "WŇɍ"
+        Public Const BaseTypeName As String = "tel"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -463,7 +463,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class EMail
         Inherits LocationLineStructure
 
-        Public Const BaseTypeName As String = "@ŉɂ͋э"
+        Public Const BaseTypeName As String = "email"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -493,7 +493,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class Url
         Inherits LocationLineStructure
 
-        Public Const BaseTypeName As String = "VŐɍ"
+        Public Const BaseTypeName As String = "url"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -523,7 +523,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class Organization
         Inherits LineStructure
 
-        Public Const BaseTypeName As String = "LŐɆ"
+        Public Const BaseTypeName As String = "org"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -571,7 +571,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class JobTitle
         Inherits LineStructure
 
-        Public Const BaseTypeName As String = "Qōɗ͎ф"
+        Public Const BaseTypeName As String = "title"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -611,7 +611,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class JobRole
         Inherits LineStructure
 
-        Public Const BaseTypeName As String = "VŌɎ̈́"
+        Public Const BaseTypeName As String = "role"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -651,7 +651,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class Categories
         Inherits LineStructure
 
-        Public Const BaseTypeName As String = ""
+        Public Const BaseTypeName As String = "categories"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -691,7 +691,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class Note
         Inherits LineStructure
 
-        Public Const BaseTypeName As String = "JŌɖ̈́"
+        Public Const BaseTypeName As String = "note"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -731,7 +731,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class Version
         Inherits LineStructure
 
-        Public Const BaseTypeName As String = ""
+        Public Const BaseTypeName As String = "version"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -765,7 +765,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class Gender
         Inherits LineStructure
 
-        Public Const BaseTypeName As String = ""
+        Public Const BaseTypeName As String = "gender"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -809,7 +809,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class MailClient
         Inherits LineStructure
 
-        Public Const BaseTypeName As String = ""
+        Public Const BaseTypeName As String = "mailer"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -830,7 +830,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class TimeZone
         Inherits LineStructure
 
-        Public Const BaseTypeName As String = "Vś"
+        Public Const BaseTypeName As String = "tz"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -851,7 +851,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class GEO
         Inherits LineStructure
 
-        Public Const BaseTypeName As String = "DŇɎ"
+        Public Const BaseTypeName As String = "geo"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -872,7 +872,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class Agent
         Inherits LineStructure
 
-        Public Const BaseTypeName As String = "DŃɆ͌ѕ"
+        Public Const BaseTypeName As String = "agent"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -893,7 +893,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class ProgID
         Inherits LineStructure
 
-        Public Const BaseTypeName As String = ""
+        Public Const BaseTypeName As String = "prodid"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -914,7 +914,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class Sort
         Inherits LineStructure
 
-        Public Const BaseTypeName As String = ""
+        Public Const BaseTypeName As String = "sort-string"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -935,7 +935,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class Sound
         Inherits LineStructure
 
-        Public Const BaseTypeName As String = "Vŋɖ͌х"
+        Public Const BaseTypeName As String = "sound"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -956,7 +956,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class UID
         Inherits LineStructure
 
-        Public Const BaseTypeName As String = "VŋɅ"
+        Public Const BaseTypeName As String = "uid"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -977,7 +977,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class SecurityClass
         Inherits LineStructure
 
-        Public Const BaseTypeName As String = "Fňɂ͑ђ"
+        Public Const BaseTypeName As String = "class"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
@@ -998,7 +998,7 @@ Namespace RenraRia.Data.Address.VCard.VCardLineType
     Public Class Key
         Inherits LineStructure
 
-        Public Const BaseTypeName As String = "HŇɘ"
+        Public Const BaseTypeName As String = "key"
         Public Const VCardName As String = BaseTypeName
 
         Public Overrides Function ID() As String
