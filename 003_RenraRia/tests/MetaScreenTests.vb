@@ -1,3 +1,5 @@
+Imports System.Drawing
+Imports System.Drawing.Imaging
 Imports System.Windows.Forms
 
 ' Tests of the metadata screens of the main program (area 4-META), each through the screen's own classes.
@@ -96,6 +98,110 @@ Public Class MetaScreenTests
             dlg.Search("Berlin", "Bonn", True, True)
             Assert.Equal("Bonn Mitte", editable.Cells(1).Value)
             Assert.Equal("Berlin", fixed.Cells(1).Value)
+        End Using
+    End Sub
+
+    ' A tool strip whose item clicks are raised as a mouse click raises them (Mono's PerformClick leaves out ItemClicked).
+    Private Class ClickStrip
+        Inherits ToolStrip
+        Public Sub New()
+            MyBase.New(New ToolStripItem() {})
+        End Sub
+        Public Sub ClickItem(ByVal name As String)
+            OnItemClicked(New ToolStripItemClickedEventArgs(Items(name)))
+        End Sub
+    End Class
+
+    ' A JPEG file of a small picture.
+    Private Shared Function MakeJpeg() As String
+        Dim file As String = Path.Combine(TempDir(), "bild.jpg")
+        Using b As New Bitmap(16, 12, PixelFormat.Format24bppRgb)
+            b.Save(file, ImageFormat.Jpeg)
+        End Using
+        Return file
+    End Function
+
+    ' ICC tab (ICCView): the profile of the picture is listed in the tab's grid; the tab's delete button takes it
+    ' out of the picture and marks the picture changed.
+    <Fact>
+    Public Sub IccTabShowsAndDeletesTheProfile()
+        Using page As New TabPage, pic As New RenraRia.Picture.Picture(MakeJpeg())
+            Dim grid As New RenraRia.Dialog.Routinen.Controls.WPSectionGrid
+            grid.Columns.Add("Name", "Name")
+            grid.Columns.Add("Wert", "Wert")
+            Dim strip As New ClickStrip
+            strip.Items.Add(New ToolStripButton("ICCDelete") With {.Name = ICCView.ToolStripItemDelete})
+            page.Controls.Add(grid)
+            page.Controls.Add(strip)
+            pic.ICCObject = New Binary(RenraRia.Picture.ICCProfile.AdobeRGB)
+
+            Dim view As New ICCView(page, Nothing)
+            view.Picture = pic
+            Assert.True(grid.Sections("ICC").Rows.Count > 0)
+
+            strip.ClickItem(ICCView.ToolStripItemDelete)
+            Assert.False(pic.HasICC)
+            Assert.True(view.Dirty)
+            Assert.Equal(0, grid.Sections("ICC").Rows.Count)
+        End Using
+    End Sub
+
+    ' Info tab, flash (dlgFlash): the flash settings chosen are written into the Exif Flash tag as its bits on OK
+    ' (fired: bit 0, mode: bits 3-4, red-eye reduction: bit 6).
+    <Fact>
+    Public Sub FlashDialogWritesTheFlashTag()
+        Dim tiff As New RenraRia.Picture.Tiff()
+        tiff.ExifCreate()
+        Using dlg As New dlgFlash(tiff)
+            dlg.Show()
+            Named(Of ComboBox)(dlg, "cmbFlash").SelectedIndex = 1
+            Named(Of ComboBox)(dlg, "cmbMode").SelectedIndex = 2
+            Named(Of ComboBox)(dlg, "cmbReady").SelectedIndex = 1
+            Named(Of ComboBox)(dlg, "cmbRedEye").SelectedIndex = 1
+            Named(Of Button)(dlg, "btnOk").PerformClick()
+        End Using
+        Dim flash As RenraRia.Picture.IFDTag = tiff.GetIFDByDef(RenraRia.Picture.IFDPos.ExifIFD).Tag(RenraRia.Picture.ExifTag.Flash)
+        Assert.Equal(&H1 Or (2 << 3) Or &H40, CInt(flash.Value))
+    End Sub
+
+    ' Exif tab, tag editor (EditTiffTags): the value edited in the tag's value list is written into the tag on "accept".
+    <Fact>
+    Public Sub TagEditorWritesTheEditedValue()
+        Dim tiff As New RenraRia.Picture.Tiff()
+        tiff.ExifCreate()
+        Dim ifd0 As RenraRia.Picture.IFD = tiff.Page(0)
+        Dim tag As RenraRia.Picture.IFDTag = ifd0.TagAdd(RenraRia.Picture.ExifTag.ImageDescription, "alt", RenraRia.Picture.TIFF_IFDType.ASCIIZ)
+        Using form As New Form
+            Dim editor As New EditTiffTags With {.Dock = DockStyle.Fill}
+            form.Controls.Add(editor)
+            form.Show()
+            editor.SetTiffTag(tag)
+            Named(Of ListBox)(editor, "lstValues").SelectedIndex = 0
+            Named(Of TextBox)(editor, "txtExifEditValue").Text = "neu"
+            Named(Of Button)(editor, "cmdExifWorkAccept").PerformClick()
+        End Using
+        Assert.Equal("neu", CStr(ifd0.Tag(RenraRia.Picture.ExifTag.ImageDescription).Value).TrimEnd(ChrW(0)))
+    End Sub
+
+    ' Contact tab (VCardControl): the name of a vCard is shown in the person page; the last name edited there is in
+    ' the vCard the control gives back and in the text written from it.
+    <Fact>
+    Public Sub ContactTabEditsTheVCard()
+        Dim doc As New RenraRia.Data.Address.VCard.Document
+        doc.Add(New RenraRia.Data.Address.VCard.VCardLineType.Name With {.LastName = "Muster", .FirstName = "Max"})
+        Using form As New Form
+            Dim card As New VCardControl With {.Dock = DockStyle.Fill}
+            form.Controls.Add(card)
+            form.Show()
+            card.TabPage = VCardControl.Pages.Person
+            card.VCard = doc
+            Dim lastName As RenraRia.WPTextBox = Named(Of RenraRia.WPTextBox)(card, "txtPersonLastName")
+            Assert.Equal("Muster", lastName.Text)
+            lastName.Text = "Meier"
+            lastName.LeaveAction()
+            Dim edited As RenraRia.Data.Address.VCard.Document = card.VCard
+            Assert.Equal("Meier", DirectCast(edited(GetType(RenraRia.Data.Address.VCard.VCardLineType.Name)), RenraRia.Data.Address.VCard.VCardLineType.Name).LastName)
+            Assert.Contains("Meier;Max", edited.Raw())
         End Using
     End Sub
 
