@@ -212,11 +212,11 @@ Partial Public Class dlgCopyCardVariable
         Get
             Select Case txtRenameString.TextLength
                 Case 0 : Return ""
-                Case Else : Return txtRenameString.Text.Trim(New Char() {ChrW(10), ChrW(13), ChrW(32), ChrW(9)}).Replace(Environment.NewLine, "")
+                Case Else : Return txtRenameString.Text.Trim(New Char() {ChrW(10), ChrW(13), ChrW(32), ChrW(9)}).Replace(Environment.NewLine, ";")
             End Select
         End Get
         Set(value As String)
-            txtRenameString.Text = value.Replace("", Environment.NewLine)
+            txtRenameString.Text = value.Replace(";", Environment.NewLine)
             txtRenameString.SelectionStart = txtRenameString.TextLength
         End Set
     End Property
@@ -257,9 +257,9 @@ Partial Public Class dlgCopyCardVariable
 
         Do
 
-            If System.IO.File.Exists(p & cString) Then
+            If System.IO.File.Exists(p & cString & ".lnk") Then ' die Verknüpfung auf die Datei in einem anderen Ordner (wie Batch.View)
 
-                Using l As ShellLink = New ShellLink(p & cString)
+                Using l As ShellLink = New ShellLink(p & cString & ".lnk")
 
                     If System.IO.Directory.Exists(System.IO.Path.GetDirectoryName(l.Target)) Then
 
@@ -425,7 +425,7 @@ Partial Public Class dlgCopyCardVariable
 
         End If
 
-        Sect.Key(k) = txtRenameString.Text.Replace(Environment.NewLine, "")
+        Sect.Key(k) = txtRenameString.Text.Replace(Environment.NewLine, ";")
 
         Initialize_lstFavorites()
 
@@ -462,7 +462,7 @@ Partial Public Class dlgCopyCardVariable
 
         Try
 
-            txtRenameString.Text = DirectCast(lst.SelectedItem, Key).Value.Replace("", Environment.NewLine)
+            txtRenameString.Text = DirectCast(lst.SelectedItem, Key).Value.Replace(";", Environment.NewLine)
 
         Catch ex As NullReferenceException
 
@@ -520,7 +520,7 @@ Partial Public Class dlgCopyCardVariable
                 End Select
 
                 Try
-                    txtRenameString.Text = DirectCast(list.SelectedItem, Key).Value.Replace("", Environment.NewLine)
+                    txtRenameString.Text = DirectCast(list.SelectedItem, Key).Value.Replace(";", Environment.NewLine)
 
                 Catch ex As NullReferenceException
 
@@ -1119,7 +1119,7 @@ Partial Public Class dlgCopyCardVariable
 
             Case Else
 
-                text = DirectCast(cmb.SelectedItem, dz).Value & txtFileExt.Text & ""
+                text = DirectCast(cmb.SelectedItem, dz).Value & txtFileExt.Text & ">"
 
                 Select Case txtRenameString.TextLength
 

@@ -37,20 +37,53 @@ Public Class CardTests
         Return DirectCast(parent.Controls.Find(name, True)(0), T)
     End Function
 
-    ' Card import: the pictures of the card are copied into the target folder under the names the rename pattern
-    ' gives (Exif value and running number from the number set in the dialog), and stay on the card when the dialog is
-    ' told to keep them.
+    ' Works the next form of type T once it is shown (a timer ticks inside its modal loop); closed afterwards in any case.
+    Private Shared Sub WhenShown(Of T As Form)(act As Action(Of T))
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick,
+            Sub()
+                For Each f As Form In Application.OpenForms
+                    Dim dialog As T = TryCast(f, T)
+                    If dialog Is Nothing OrElse Not dialog.Visible Then Continue For
+                    timer.Stop()
+                    timer.Dispose()
+                    Try
+                        act(dialog)
+                    Finally
+                        If Not dialog.IsDisposed AndAlso dialog.Visible Then dialog.Close()
+                    End Try
+                    Exit For
+                Next
+            End Sub
+        timer.Start()
+    End Sub
+
+    ' Card import: the target paths are put together in dlgCopyCardVariable (one line for the JPEGs, one for the rest);
+    ' the files of the card are copied there under the names the rename pattern gives (Exif value, running number from
+    ' the number set in the dialog) and stay on the card when the dialog is told to keep them.
     <Fact>
-    Public Sub CardImportCopiesAndRenamesThePictures()
+    Public Sub CardImportCopiesAndRenamesIntoTheTargetFolders()
         Dim card As String = MakeCard("IMG_0001.JPG", "IMG_0002.JPG")
-        Dim target As String = Path.Combine(TempDir(), "Import")
+        File.WriteAllText(Path.Combine(card, "DCIM", "100TEST", "IMG_0001.WAV"), "voice memo")
+        Dim target As String = TempDir()
         Using dlg As New CopyCard()
             dlg.Show()
             Find(Of TextBox)(dlg, "txtSourcePathDCF").Text = "DCIM"
-            Find(Of TextBox)(dlg, "txtDestPath").Text = Path.Combine(target, "%Artist%_%NN%")
+            Find(Of TextBox)(dlg, "txtDestPath").Text = ""
+            WhenShown(Of dlgCopyCardVariable)(
+                Sub(variables)
+                    Find(Of TextBox)(variables, "txtFileExt").Text = "*.jpg"
+                    Find(Of ComboBox)(variables, "cmbParam").SelectedIndex = 0  ' only these extensions
+                    With Find(Of TextBox)(variables, "txtRenameString")
+                        .AppendText(Path.Combine(target, "Pictures", "%Artist%_%NN%"))
+                        .AppendText(Environment.NewLine & Path.Combine(target, "Other") & Path.DirectorySeparatorChar)
+                    End With
+                    Find(Of Button)(variables, "OK_Button").PerformClick()
+                End Sub)
+            Find(Of Button)(dlg, "cmdDirectoryBrowse").PerformClick()
             Find(Of CheckBox)(dlg, "chkBackup").Checked = False
             Find(Of CheckBox)(dlg, "chkBatch").Checked = False
-            Find(Of ComboBox)(dlg, "cmbQuestion").SelectedIndex = 3
+            Find(Of ComboBox)(dlg, "cmbQuestion").SelectedIndex = 3     ' keep the pictures on the card
             Find(Of ComboBox)(dlg, "cmbIndex").SelectedIndex = 0
             Find(Of NumericUpDown)(dlg, "numIndex").Value = 7
             With Find(Of ListBox)(dlg, "lstDrives")
@@ -60,9 +93,9 @@ Public Class CardTests
             End With
             Find(Of Button)(dlg, "OK_Button").PerformClick()
         End Using
-        Dim copied As String() = Directory.GetFiles(target).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray()
-        Assert.Equal({"Jane_07.JPG", "Jane_08.JPG"}, copied)
-        Assert.Equal(2, Directory.GetFiles(Path.Combine(card, "DCIM", "100TEST")).Length)
+        Assert.Equal({"Jane_07.JPG", "Jane_08.JPG"}, Directory.GetFiles(Path.Combine(target, "Pictures")).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f))
+        Assert.Equal({"IMG_0001.WAV"}, Directory.GetFiles(Path.Combine(target, "Other")).Select(Function(f) Path.GetFileName(f)))
+        Assert.Equal(3, Directory.GetFiles(Path.Combine(card, "DCIM", "100TEST")).Length)
     End Sub
 
 End Class
