@@ -43,13 +43,13 @@ Partial Public Class frmProcess
     End Sub
 
     Private Sub LoadSequences()
-        If mv_INIProperty IsNot Nothing AndAlso mv_INIProperty.SectionExists("") Then
-            Dim section As INI.Section = mv_INIProperty.Item("", True)
-            Dim keys As INI.Key() = section.KeyFind("", False)
+        If mv_INIProperty IsNot Nothing AndAlso mv_INIProperty.SectionExists(My.Resources.IniSecIPTC) Then
+            Dim section As INI.Section = mv_INIProperty.Item(My.Resources.IniSecIPTC, True)
+            Dim keys As INI.Key() = section.KeyFind(My.Resources.IniKeyEscSeq, False)
             Dim upper As Integer = keys.GetUpperBound(0)
             mv_Sequences = New EscapeSequence(upper) {}
             For index As Integer = 0 To upper
-                Dim values As INI.Key() = section.KeyFind(Replace(keys(index).Name, "", ""), False)
+                Dim values As INI.Key() = section.KeyFind(Replace(keys(index).Name, My.Resources.IniKeyEscSeq, ""), False)
                 mv_Sequences(index) = New EscapeSequence(values(2).Value, values(1).Value, CInt(values(0).Value), GetSequenceCode(keys(index).Value))
             Next
         End If
@@ -64,7 +64,7 @@ Partial Public Class frmProcess
         Dim result As New System.Text.StringBuilder()
         result.Append(Chr(27))
         For index As Integer = 0 To codes.GetUpperBound(0)
-            Dim parts As String() = Split(codes(index), "")
+            Dim parts As String() = Split(codes(index), "/")
             result.Append(Chr(CInt(Val(parts(0)) * 16 + Val(parts(1)))))
         Next
         Return result.ToString()

@@ -12,7 +12,7 @@ Public Class CardTests
         Return dir
     End Function
 
-    Private Shared Function MakeCard(ParamArray names() As String) As String
+    Private Shared Function MakeCard(ByVal artist As String, ParamArray names() As String) As String
         Dim card As String = TempDir()
         Dim folder As String = Path.Combine(card, "DCIM", "100TEST")
         Directory.CreateDirectory(folder)
@@ -23,11 +23,12 @@ Public Class CardTests
                 End Using
                 b.Save(Path.Combine(folder, name), ImageFormat.Jpeg)
             End Using
-            ' the camera's owner in Exif, for names made from the metadata
+            If artist Is Nothing Then Continue For
+            ' the photographer in Exif, for names made from the metadata
             Dim pic As New RenraRia.Picture.Picture(Path.Combine(folder, name), False, True)
             Dim jpg = CType(pic.SourceClass, RenraRia.Picture.JPEG)
             jpg.ExifCreate()
-            jpg.ExifObject().Page(0).TagAdd(RenraRia.Picture.ExifTag.Artist, "Jane")
+            jpg.ExifObject().Page(0).TagAdd(RenraRia.Picture.ExifTag.Artist, artist)
             pic.Save(Path.Combine(folder, name))
         Next
         Return card
@@ -63,7 +64,7 @@ Public Class CardTests
     ' the number set in the dialog) and stay on the card when the dialog is told to keep them.
     <Fact>
     Public Sub CardImportCopiesAndRenamesIntoTheTargetFolders()
-        Dim card As String = MakeCard("IMG_0001.JPG", "IMG_0002.JPG")
+        Dim card As String = MakeCard("Jane", "IMG_0001.JPG", "IMG_0002.JPG")
         File.WriteAllText(Path.Combine(card, "DCIM", "100TEST", "IMG_0001.WAV"), "voice memo")
         Dim target As String = TempDir()
         Using dlg As New CopyCard()
@@ -96,6 +97,33 @@ Public Class CardTests
         Assert.Equal({"Jane_07.JPG", "Jane_08.JPG"}, Directory.GetFiles(Path.Combine(target, "Pictures")).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f))
         Assert.Equal({"IMG_0001.WAV"}, Directory.GetFiles(Path.Combine(target, "Other")).Select(Function(f) Path.GetFileName(f)))
         Assert.Equal(3, Directory.GetFiles(Path.Combine(card, "DCIM", "100TEST")).Length)
+    End Sub
+
+    ' Lets the forms work (invokes of the worker threads) until the condition holds or the time is up.
+    Private Shared Function WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal ms As Integer = 20000) As Boolean
+        Dim sw As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
+        While sw.ElapsedMilliseconds < ms AndAlso Not condition()
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+        Return condition()
+    End Function
+
+    ' Batch work: frmProcess works its list on every picture of a set (here a value set into IPTC City), saves the
+    ' pictures and closes itself when no error came up.
+    <Fact>
+    Public Sub BatchWorkerSetsTheValueInEveryPicture()
+        Dim folder As String = Path.Combine(MakeCard(Nothing, "a.jpg", "b.jpg"), "DCIM", "100TEST")
+        Dim files = Directory.GetFiles(folder).Select(Function(f) RenraRia.File.FileInfo.Create(f)).ToArray()
+        Dim task As New Batch.ValueSet With {.MetaType = Batch.MetaType.IPTC, .Variable = "City", .Value = "Berlin"}
+        Dim worker As New frmProcess(files, {task}, Nothing)
+        Assert.True(WaitFor(Function() worker.IsDisposed OrElse Not worker.Visible), "the worker stays open with errors in its output box")
+        For Each f As String In Directory.GetFiles(folder)
+            Using pic As New RenraRia.Picture.Picture(f, True, False)
+                Assert.True(pic.HasIPTC, f)
+                Assert.Equal("Berlin", CType(New RenraRia.Metadata.IPTC(pic.IPTCObject).Tag(IPTCApplicationTag.City)(0).Value, Binary).getASCIIZ(0, 0))
+            End Using
+        Next
     End Sub
 
 End Class

@@ -69,7 +69,7 @@ Namespace RenraRia.Picture
 
         Public Function HasIPTC() As Boolean Implements MetaPicture.HasIPTC
             Dim a As App13 = App13Read()
-            If TryCast(a, App13) IsNot Nothing Then Return a.TagExists("IPTC")
+            If TryCast(a, App13) IsNot Nothing Then Return a.TagExists(mv_strIPTCTag)
             Return False
         End Function
 
