@@ -117,7 +117,7 @@ Public Class AutoComplete
     ''' <param name="lang">The language to get the resources for.</param>
     ''' <returns>All Resources of a spezifiy CultureInfo as string()</returns>
     Public Shared Function GetLocalResources(lang As String, ByRef CultureName As String) As String()
-        Select Case lang.Substring(0, 2)
+        Select Case Strings.Left(lang, 2)
             Case gdo("fŤ")
                 ' Namen in der gleichen Reihenfolge wie in ResourceIndex, nicht alphabetisch!
                 GetLocalResources = {

@@ -60,7 +60,7 @@ Public Class FastDialog
 	''' <summary>Create local resources using default language.</summary>
 	Public Shared Function GetLocalResources(ByVal sCulture As String, ByRef sFoundCulture As String) As String()
 		Dim asResources() As String
-		Select Case sCulture.Substring(0, 2)
+		Select Case Strings.Left(sCulture, 2)
 			Case "de"
 				ReDim asResources(6)
 				asResources(ResourceIndex.ExceptionNoImages) = "Die in der Kommandozeile aufgeführten Fotodateien sind ungültig"

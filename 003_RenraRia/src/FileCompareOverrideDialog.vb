@@ -102,7 +102,7 @@ Public Class FileCompareOverrideDialog
                            ByVal RequestedCultureName As String,
                            ByRef ResolvedCultureName As String) As String()
         ' Init resource codes.
-        Select Case RequestedCultureName.Substring(0, 2)
+        Select Case Strings.Left(RequestedCultureName, 2)
             Case CultureInfo.CurrentCulture.TwoLetterISOLanguageName
                 Dim resValue As String() = New String() {
                     My.Resources.strDATE_AND_SIZE_ARE_IDENTICAL}

@@ -32,7 +32,7 @@ Public Class WPSplitContainer
     End Function
 
     Public Shared Function GetLocalResources(ByVal Culture As String, ByRef CultureName As String) As String()
-        Select Case Culture.Substring(0, 2)
+        Select Case Strings.Left(Culture, 2)
             Case "de"
                 Dim Resources As String() = New String(16) {}
 

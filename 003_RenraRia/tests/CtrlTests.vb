@@ -6,7 +6,7 @@ Public Class CtrlTests
 
     ' Works the next dialog of type T once it is shown (a timer ticks inside its modal loop); the dialog is
     ' closed afterwards in any case, so a failing step cannot leave the test waiting.
-    Private Shared Sub WhenShown(Of T As Form)(act As Action(Of T))
+    Private Shared Sub WhenShown(Of T As Form)(act As Action(Of T), Optional closeAfter As Boolean = True)
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick,
             Sub()
@@ -18,7 +18,7 @@ Public Class CtrlTests
                     Try
                         act(dialog)
                     Finally
-                        If Not dialog.IsDisposed AndAlso dialog.Visible Then dialog.Close()
+                        If closeAfter AndAlso Not dialog.IsDisposed AndAlso dialog.Visible Then dialog.Close()
                     End Try
                     Exit For
                 Next
@@ -29,6 +29,16 @@ Public Class CtrlTests
     Private Shared Function Find(Of T As Control)(parent As Control, name As String) As T
         Return DirectCast(parent.Controls.Find(name, True)(0), T)
     End Function
+
+    ' A control of a form whose designer gives it no name: through the form's member of that name.
+    Private Shared Function Member(Of T)(form As Object, name As String) As T
+        Return DirectCast(form.GetType().GetProperty(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic).GetValue(form), T)
+    End Function
+
+    ' A click as the user gives it (a check box toggles itself before it reports the click).
+    Private Shared Sub Click(control As Control)
+        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(control, {EventArgs.Empty})
+    End Sub
 
     Private Shared Function TempDir() As String
         Dim dir As String = Path.Combine(Path.GetTempPath(), "ctrl-" & Guid.NewGuid().ToString("N"))
@@ -93,6 +103,26 @@ Public Class CtrlTests
         Dim subFolder As RenraRia.File.DirectoryInfo = folder.GetDirectories().Single()
         Assert.Equal("Unter", subFolder.Name)
         Assert.Empty(subFolder.GetFiles())
+    End Sub
+
+    ' Overwrite: copying onto a file that exists asks first; "replace" overwrites it with the copied file.
+    <Fact>
+    Public Sub CopyOntoAnExistingFileAsksAndReplacesIt()
+        Dim source As String = TempDir(), target As String = TempDir()
+        IO.File.WriteAllText(Path.Combine(source, "a.txt"), "neu")
+        IO.File.WriteAllText(Path.Combine(target, "a.txt"), "alt")
+        Dim asked As Boolean = False
+        WhenShown(Of RenraRia.Dialog.FileActionDialog)(
+            Sub(dialog)
+                asked = (dialog.Page = RenraRia.Dialog.FileActionDialog.ePage.ReplaceOrIgnore)
+                Member(Of Button)(dialog, "btnReplace").PerformClick()
+            End Sub, closeAfter:=False)
+        Dim copied As Boolean = RenraRia.File.FileSystemInfo.Copy({New RenraRia.File.IOFileInfo(Path.Combine(source, "a.txt"))},
+                                                                   {New RenraRia.File.DirectoryInfo(target)}, Nothing)
+        Assert.True(asked)
+        Assert.True(copied)
+        Assert.Equal("neu", IO.File.ReadAllText(Path.Combine(target, "a.txt")))
+        Assert.Equal("neu", IO.File.ReadAllText(Path.Combine(source, "a.txt")))
     End Sub
 
     ' A rating column of a grid: the cell hands its stars to the rating editor and takes the edited stars back.

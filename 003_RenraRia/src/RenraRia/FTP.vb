@@ -9,7 +9,7 @@ Namespace RenraRia
         Private Shared WithEvents _LocalizationBase As Localization.LanguageResourceBase
 
         Public Shared Function GetLocalResources(ByVal CultureName As String, ByRef LocalName As String) As String()
-            Dim ln As String = CultureName.Substring(0, 2)
+            Dim ln As String = Strings.Left(CultureName, 2)
             Select Case ln
                 Case "de"
                     LocalName = "de"

@@ -84,7 +84,7 @@ Public Class EditContextMenu
 
     ' Get localized resource data
     Public Shared Function GetLocalResources(cul As String, ByRef culname As String) As String()
-        Select Case cul.Substring(0, 2)
+        Select Case Strings.Left(cul, 2)
             Case "de"
                 Dim deData(12) As String
                 deData(0) = "Rückgängig"

@@ -118,7 +118,7 @@ Public Class FileActionDialog
         _FormatRemainTime = txtRestDauer.Text
         _FormatRemainSize = txtRestElemente.Text
         _FormatStatementOverride = staStatement.Text
-        _DetailsText = labDetails.Text.Split("|"c)
+        _DetailsText = (labDetails.Text & "|").Split("|"c)
         labDetails.Text = _DetailsText(1)
         btnWindowSize_Click(btnWindowSize, New EventArgs())
 
