@@ -111,19 +111,6 @@ Namespace RenraRia.Picture
 #Region "Thumbnails"
 
         ''' <summary>
-        ''' Creates the thumbnail of the picture's format (Exif thumbnail, preview); see the format's ThumbnailCreate.
-        ''' </summary>
-        Public Function ThumbnailCreate(ByVal Kind As ThumbType, ByVal Method As JPEG.ThumbCreate) As Boolean
-            If _Source Is Nothing Then Return False
-            Try
-                Return CBool(_Source.ThumbnailCreate(Kind, Method))
-            Catch ex As Exception
-                Me.Error.Raise(0, ex.Message, "Picture.ThumbnailCreate", _FileName)
-                Return False
-            End Try
-        End Function
-
-        ''' <summary>
         ''' A thumbnail made from the picture itself (not the stored one): the longer side 'Size' pixels (0: 160).
         ''' </summary>
         Public Function NewThumbnail(ByVal Size As Integer) As Bitmap
