@@ -116,7 +116,7 @@ Partial Public Class XMPView
     Private Shared WithEvents _LocalizationBase As LanguageResourceBase
     Public Shared Function GetLocalResources(ByVal CultureName As String, ByRef CurrentCultureName As String) As String()
         Dim Resources() As String = Nothing
-        Select Case CultureName.Substring(0, 2)
+        Select Case Microsoft.VisualBasic.Strings.Left(CultureName, 2)
             Case "de"
                 Select Case CurrentCultureName
                     Case Else
@@ -479,7 +479,7 @@ NoXMP:
                  RenraRia.Picture.Type.JPS, RenraRia.Picture.Type.MPO, RenraRia.Picture.Type.SSI, RenraRia.Picture.Type.WEBP, _
                  RenraRia.Picture.Type.JPEGXR
                 If _XMP Is Nothing Then
-                    _Picture.XMPDelete()
+                    _Picture.XMPDocument = Nothing
                 Else
                     _Picture.XMPDocument = _XMP
                 End If
@@ -613,7 +613,7 @@ NoXMP:
                                                 _Resources(ResourceIndex.MessageLoadSideCarTitle), RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok)
                     End Try
                 End If
-            Case "XMPShowInfo"
+            Case "tsbXMPImportFragment"
                 Dim tmpFileName As String
                 Static tmpLastFileDir As String = My.Computer.FileSystem.SpecialDirectories.MyDocuments, _
                        tmpLastFilterIndex As Integer = 2
@@ -690,19 +690,19 @@ NoXMP:
                         _Resources(ResourceIndex.OFDXMPFragmentTitle), RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok)
                 End Try
                 _XMP.Refresh()
-            Case "XMPCollapseAll"
+            Case "btnXMPCollapseAll"
                 _XMPGrid.CollapseAll()
                 _XMPTreeView.SuspendLayout()
                 _XMPTreeView.CollapseAll()
                 _XMPTreeView.ResumeLayout()
-            Case "XMPExpandAll"
+            Case "btnXMPExpandAll"
                 _XMPGrid.ExpandAll()
                 _XMPTreeView.SuspendLayout()
                 _XMPTreeView.ExpandAll()
                 _XMPTreeView.ResumeLayout()
-            Case "XMPDelete" 'Reset XMP Document
+            Case "btnXMPDelete" 'Reset XMP Document
                 _XMP = Nothing
-                _Picture.XMPDelete()
+                _Picture.XMPDocument = Nothing
                 With _XMPTreeView
                     Try
                         .SuspendLayout()
