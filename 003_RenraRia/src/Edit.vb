@@ -5,7 +5,7 @@ Imports System.Text
 Partial Public Class Edit
     Implements IDisposable
 
-    ' GetCaretBlinkTime (user32): stubs/User32.vb
+    Public Declare Auto Function GetCaretBlinkTime Lib "user32" () As Integer
 
     Private Const MeasureText As String = "eņ"
 
