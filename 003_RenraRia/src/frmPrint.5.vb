@@ -305,11 +305,18 @@ Partial Public Class frmPrint
 #Region "Print Toolsbar Buttons"
 
     ''' <summary>
-    ''' Gleicher Ursprung: alle Figuren der Seite bekommen den Ursprung, der unter Ursprung gewählt ist.
+    ''' Gleicher Ursprung: die im Baum markierten Figuren bekommen den Ursprung der ersten markierten Figur,
+    ''' an dem Bezugspunkt, der unter Ursprung gewählt ist (oben links, Mitte, ...), so stehen sie dort bündig.
     ''' </summary>
     Private Sub tsbEqualOrigin_Click(sender As Object, e As EventArgs) Handles tsbEqualOrigin.Click
         If _Document Is Nothing Then Return
-        PrintPreview.UpdateOriginPosition()
+        Dim treeElementsSelectedNodes As TreeNode() = Me.treeElements.SelectedNodes
+        If treeElementsSelectedNodes Is Nothing OrElse treeElementsSelectedNodes.Length < 2 Then Return
+        Array.Sort(Of TreeNode)(treeElementsSelectedNodes, AddressOf Me.SortNodes)
+        Dim figures As List(Of WPImage.FigureItem) = treeElementsSelectedNodes.OfType(Of FigureTreeNode)().Select(Function(n) n.Figure).ToList()
+        For i As Integer = 1 To figures.Count - 1
+            figures(i).Origin = figures(0).Origin
+        Next
         _ShowFigureBounds(PrintPreview.SelectedFigure())
         PrintPreview.Invalidate()
         PrintPreview.Update()

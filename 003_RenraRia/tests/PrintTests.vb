@@ -117,6 +117,23 @@ Public Class PrintTests
     End Sub
 
 
+    ' Equal origin (tsbEqualOrigin): the figures marked in the elements tree take the origin of the first one.
+    <Fact>
+    Public Sub EqualOriginGivesTheMarkedFiguresTheFirstOnesOrigin()
+        Using dlg As New frmPrint
+            dlg.Show()
+            Application.DoEvents()
+            dlg.AddPicture(New RenraRia.Picture.Picture(MakePicture(Color.Red), False, False))
+            dlg.AddPicture(New RenraRia.Picture.Picture(MakePicture(Color.Blue), False, False))
+            Dim figures = Member(Of WPImage)(dlg, "PrintPreview").Figures
+            figures(1).Origin = New PointF(100, 200)
+            Member(Of WPCheckTreeView)(dlg, "treeElements").AddSelectedNodes = figures.Select(Function(f) dlg.FindTreeNodeOfFigure(f)).ToArray()
+            Member(Of ToolStripButton)(dlg, "tsbEqualOrigin").PerformClick()
+            Assert.Equal(figures(0).Origin, figures(1).Origin)
+            dlg.Close()
+        End Using
+    End Sub
+
     ' Favourite template (the main window's "print with favourite template": LoadTemplate of the default template,
     ' then AddPictureToTemplate of the chosen files): a picture made a placeholder and emptied is saved as the
     ' default template; a new print screen loads it and fills the placeholder with the first file, a cloned page
