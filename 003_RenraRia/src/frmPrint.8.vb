@@ -73,7 +73,7 @@ TryAgain:
         End If
     End Sub
 
-    Private Sub tsbDrawPicture_Click(sender As Object, e As EventArgs)
+    Private Sub tsbDrawPicture_Click(sender As Object, e As EventArgs) Handles tsbDrawRectangle.Click
         ' A document is created on first use so new figures always have one to belong to.
         If _Document Is Nothing Then CreateDocument(Nothing)
         PrintPreview.DrawFigure(New WPImage.RectangleFigure(Point.Empty, Size.Empty, PrintPreview.GetNewDrawPen, _Resources(20), False))
@@ -401,7 +401,7 @@ TryAgain:
             Exit While
         End While
     End Sub
-    Private Sub trkRotate_Scroll(sender As Object, e As EventArgs)
+    Private Sub trkRotate_Scroll(sender As Object, e As EventArgs) Handles trkRotate.Scroll
         If _ElementsIntern = True Then Exit Sub
 
         Try
