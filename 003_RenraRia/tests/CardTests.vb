@@ -12,26 +12,34 @@ Public Class CardTests
         Return dir
     End Function
 
-    Private Shared Function MakeCard(ByVal artist As String, ParamArray names() As String) As String
+    ' The card with small JPEGs; a title given goes into each picture's IPTC object name.
+    Private Shared Function MakeCard(ByVal title As String, ParamArray names() As String) As String
         Dim card As String = TempDir()
         Dim folder As String = Path.Combine(card, "DCIM", "100TEST")
         Directory.CreateDirectory(folder)
         For Each name As String In names
+            Dim file As String = Path.Combine(folder, name)
             Using b As New Bitmap(16, 12)
-                Using g As Graphics = Graphics.FromImage(b)
-                    g.Clear(Color.SteelBlue)
-                End Using
-                b.Save(Path.Combine(folder, name), ImageFormat.Jpeg)
+                b.Save(file, ImageFormat.Jpeg)
             End Using
-            If artist Is Nothing Then Continue For
-            ' the photographer in Exif, for names made from the metadata
-            Dim pic As New RenraRia.Picture.Picture(Path.Combine(folder, name), False, True)
-            Dim jpg = CType(pic.SourceClass, RenraRia.Picture.JPEG)
-            jpg.ExifCreate()
-            jpg.ExifObject().Page(0).TagAdd(RenraRia.Picture.ExifTag.Artist, artist)
-            pic.Save(Path.Combine(folder, name))
+            If title Is Nothing Then Continue For
+            Using pic As New RenraRia.Picture.Picture(file, False, True)
+                Dim iptc As New RenraRia.Metadata.IPTC(New EscapeSequence() {})
+                iptc.TagAdd(IPTCRecord.Application, IPTCApplicationTag.ObjectName, title)
+                pic.IPTCObject = iptc.Data
+                pic.Save(file)
+            End Using
         Next
         Return card
+    End Function
+
+    ' The IPTC city of a picture, "" where it has none.
+    Private Shared Function City(ByVal file As String) As String
+        Using pic As New RenraRia.Picture.Picture(file, True, False)
+            If Not pic.HasIPTC Then Return ""
+            Dim tags = New RenraRia.Metadata.IPTC(pic.IPTCObject).Tag(IPTCApplicationTag.City)
+            Return If(tags.Length = 0, "", CType(tags(0).Value, Binary).getASCIIZ(0, 0))
+        End Using
     End Function
 
     Private Shared Function Find(Of T As Control)(parent As Control, name As String) As T
@@ -60,13 +68,18 @@ Public Class CardTests
     End Sub
 
     ' Card import: the target paths are put together in dlgCopyCardVariable (one line for the JPEGs, one for the rest);
-    ' the files of the card are copied there under the names the rename pattern gives (Exif value, running number from
-    ' the number set in the dialog) and stay on the card when the dialog is told to keep them.
+    ' the files of the card are copied there under the names the rename pattern gives (IPTC title, running number from
+    ' the number set in the dialog), stay on the card when the dialog is told to keep them, and the copies go through
+    ' the batch list chosen in the dialog (frmProcess).
     <Fact>
-    Public Sub CardImportCopiesAndRenamesIntoTheTargetFolders()
+    Public Sub CardImportCopiesRenamesAndHandsTheCopiesToTheBatch()
         Dim card As String = MakeCard("Jane", "IMG_0001.JPG", "IMG_0002.JPG")
         File.WriteAllText(Path.Combine(card, "DCIM", "100TEST", "IMG_0001.WAV"), "voice memo")
         Dim target As String = TempDir()
+        Dim batchLists As New INI.FileBase(AppFunctions.PropertyPath() & "Batch.ini")
+        batchLists.SectionAddIfNotExist("CardImport", True)
+        batchLists.Item("CardImport", True).Key("0") = New Batch.ValueSet With {.MetaType = Batch.MetaType.IPTC, .Variable = "City", .Value = "Berlin"}.Save()
+        batchLists.Save(False)
         Using dlg As New CopyCard()
             dlg.Show()
             Find(Of TextBox)(dlg, "txtSourcePathDCF").Text = "DCIM"
@@ -76,14 +89,15 @@ Public Class CardTests
                     Find(Of TextBox)(variables, "txtFileExt").Text = "*.jpg"
                     Find(Of ComboBox)(variables, "cmbParam").SelectedIndex = 0  ' only these extensions
                     With Find(Of TextBox)(variables, "txtRenameString")
-                        .AppendText(Path.Combine(target, "Pictures", "%Artist%_%NN%"))
+                        .AppendText(Path.Combine(target, "Pictures", "%IPTC_ObjectName%_%NN%"))
                         .AppendText(Environment.NewLine & Path.Combine(target, "Other") & Path.DirectorySeparatorChar)
                     End With
                     Find(Of Button)(variables, "OK_Button").PerformClick()
                 End Sub)
             Find(Of Button)(dlg, "cmdDirectoryBrowse").PerformClick()
             Find(Of CheckBox)(dlg, "chkBackup").Checked = False
-            Find(Of CheckBox)(dlg, "chkBatch").Checked = False
+            Find(Of CheckBox)(dlg, "chkBatch").Checked = True
+            Find(Of ComboBox)(dlg, "cmbBatch").Text = "CardImport"
             Find(Of ComboBox)(dlg, "cmbQuestion").SelectedIndex = 3     ' keep the pictures on the card
             Find(Of ComboBox)(dlg, "cmbIndex").SelectedIndex = 0
             Find(Of NumericUpDown)(dlg, "numIndex").Value = 7
@@ -94,7 +108,9 @@ Public Class CardTests
             End With
             Find(Of Button)(dlg, "OK_Button").PerformClick()
         End Using
-        Assert.Equal({"Jane_07.JPG", "Jane_08.JPG"}, Directory.GetFiles(Path.Combine(target, "Pictures")).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f))
+        Dim pictures As String() = Directory.GetFiles(Path.Combine(target, "Pictures")).OrderBy(Function(f) f).ToArray()
+        Assert.Equal({"Jane_07.JPG", "Jane_08.JPG"}, pictures.Select(Function(f) Path.GetFileName(f)))
+        Assert.Equal({"Berlin", "Berlin"}, pictures.Select(Function(f) City(f)))
         Assert.Equal({"IMG_0001.WAV"}, Directory.GetFiles(Path.Combine(target, "Other")).Select(Function(f) Path.GetFileName(f)))
         Assert.Equal(3, Directory.GetFiles(Path.Combine(card, "DCIM", "100TEST")).Length)
     End Sub
@@ -118,12 +134,7 @@ Public Class CardTests
         Dim task As New Batch.ValueSet With {.MetaType = Batch.MetaType.IPTC, .Variable = "City", .Value = "Berlin"}
         Dim worker As New frmProcess(files, {task}, Nothing)
         Assert.True(WaitFor(Function() worker.IsDisposed OrElse Not worker.Visible), "the worker stays open with errors in its output box")
-        For Each f As String In Directory.GetFiles(folder)
-            Using pic As New RenraRia.Picture.Picture(f, True, False)
-                Assert.True(pic.HasIPTC, f)
-                Assert.Equal("Berlin", CType(New RenraRia.Metadata.IPTC(pic.IPTCObject).Tag(IPTCApplicationTag.City)(0).Value, Binary).getASCIIZ(0, 0))
-            End Using
-        Next
+        Assert.Equal({"Berlin", "Berlin"}, Directory.GetFiles(folder).Select(Function(f) City(f)))
     End Sub
 
 End Class

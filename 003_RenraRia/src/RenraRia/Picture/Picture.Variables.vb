@@ -137,6 +137,8 @@ Namespace RenraRia.Picture
                 Return String.Join(" ", (From v As Object In CType(Value, Array) Select ValueText(v)).ToArray)
             End If
             If TypeOf Value Is Byte() Then Return System.Text.Encoding.UTF8.GetString(CType(Value, Byte())).Split(ChrW(0))(0).Trim
+            ' IPTC-Texte (IPTCTag.Value) im Zeichensatz ihres Binary
+            If TypeOf Value Is Binary Then Return ValueText(CType(Value, Binary).getString())
             Return Value.ToString
         End Function
 
