@@ -314,7 +314,7 @@ Partial Public Class PictureInfo
           End If
         Case qi.gdo("")
           'Bestandstype
-          p(x) = _Picture.Item(CommentType.ImageFormat)
+          p(x) = _Picture.ImageType.ToString()
           If p(x) Is Nothing Then
             p(x) = ""
           Else
