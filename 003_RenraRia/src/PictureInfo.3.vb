@@ -7,7 +7,7 @@ Partial Public Class PictureInfo
 #End Region
 
     Public Shared Function GetLocalResources(ByVal cultName As String, ByRef cultCurrentName As String) As String()
-        Select Case cultName.Substring(0, 2)
+        Select Case Microsoft.VisualBasic.Strings.Left(cultName, 2)
             Case "de"
                 cultCurrentName = "de-DE"
                 Return New String() {

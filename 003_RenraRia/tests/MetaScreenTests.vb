@@ -5,6 +5,12 @@ Imports System.Windows.Forms
 ' Tests of the metadata screens of the main program (area 4-META), each through the screen's own classes.
 Public Class MetaScreenTests
 
+    Public Sub New()
+        ' The program runs in the user's culture; some controls take the first two letters of its name.
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Threading.Thread.CurrentThread.CurrentUICulture = New Globalization.CultureInfo("en-US")
+    End Sub
+
     Private Shared Function TempDir() As String
         Dim dir As String = Path.Combine(Path.GetTempPath(), "meta-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
@@ -202,6 +208,25 @@ Public Class MetaScreenTests
             Dim edited As RenraRia.Data.Address.VCard.Document = card.VCard
             Assert.Equal("Meier", DirectCast(edited(GetType(RenraRia.Data.Address.VCard.VCardLineType.Name)), RenraRia.Data.Address.VCard.VCardLineType.Name).LastName)
             Assert.Contains("Meier;Max", edited.Raw())
+        End Using
+    End Sub
+
+    ' Info tab (PictureInfo): the picture's file name and the rating kept in its Exif data are shown.
+    <Fact>
+    Public Sub InfoTabShowsFileAndRating()
+        Using pic As New RenraRia.Picture.Picture(MakeJpeg())
+            Dim exif As New RenraRia.Picture.Tiff()
+            exif.ExifCreate()
+            exif.Page(0).TagAdd(RenraRia.Picture.ExifTag.Rating, 4, RenraRia.Picture.TIFF_IFDType.SHORT)
+            Assert.True(pic.ExifImport(exif))
+            Using form As New Form
+                Dim info As New PictureInfo With {.Dock = DockStyle.Fill}
+                form.Controls.Add(info)
+                form.Show()
+                info.Picture = pic
+                Assert.Equal("bild.jpg", Named(Of TextBox)(info, "staFileName").Text)
+                Assert.Equal(4, Named(Of Rating)(info, "Rating").Rating)
+            End Using
         End Using
     End Sub
 

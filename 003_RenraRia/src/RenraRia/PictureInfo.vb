@@ -26,6 +26,8 @@ Namespace Global
         End Function
 
         Private Sub CreateGrid(ByVal Grid As DataGridView, ByVal Items As Section)
+            ' the view file's section is missing where its name (hidden in the code) could not be given
+            If Items Is Nothing Then Return
             Dim Rows As New List(Of DataGridViewRow)
             Dim Idx As Integer
             While Items.KeyExists("Item" & Idx.ToString & ".Value")

@@ -13,37 +13,41 @@ Public Module Resources
     Private _Copy As String = qi.gdo("iVBORw0KGgoAAAANSUhEUgAAACAAAAAkCAYAAAA6x40gAAAACXBIWXMAAAsTAAALEwEAmpwYAAACH0lEQVRYhe3Yy2tcdRzG8U/m5gmdYGkDglBbNCJ6FCn1EhcmgogWkR5BAy6EGkSIJY1XwqjgtSX0DyV0I66L4KW1aSNJicEaKx3aGBd2MW1mejJjYkowlJOrC88vTOhM7Jn09BJQHjgszu/7/fI8y49fRw/QCTSZbtqYpIkUAFm2MAjUlgrvBUrA8yb3TJhucsAAMAGsA+aAI4tn+OgeIA5MLwgYBnoAH1gLNBiLy8A3QMGchMG+BPcBGQIXyAKh+19JYACYBW5z4DkyQAj4fydwgq2+oALQTYkpQkAAl9AV3uQBx4DQeYBvAa4BeoA3kSYkBhwDQrck4CQ6+TwQR6DV3F0Hfooc8AseEAWOAq7b4deAMNC/BOA3AZ4G7jTZrmDMbJs3dyHzFtCXJOAw8AiQIXCVLBB6EfgLOIHShDnQOlirc2dYT4DrJV0Chkzi5mXX4G1gGuhD/6zEWHnAVL6Dd4Bh4AnEdPCij6kwDnQAuxHDYVneBTaTYR2TjLBOYYNfSPEC0Je/xEkE3J+/xi4UTOIV4Igl0QbsALYAm4CrJWe9MbXntERkY93p8Bgg4lY8g5dQrN4OjEDBTgfXAhuBD0M62AVmgb9DOpgC1gAaIT0DabvABPg7pH2Q0g7cCMzZRimPSnEJprPA55TbWibgMbgh5KrzCZtm5XK5LLSscrkcl12WSqVYbrtUKkk0ChTRPczbXLTL2JLahxn4FIqt+8aEd2OXzz8b/SCOkn2UotNDuu5opJ0bLxaL8WWXf4Ol5ZBKpYjjfoSvjTyI47j6A6iFD+Esop4Ph8tSl1qtdsG2VCrV8P8a13XT/XV3d7f919seZ9DsD60/AAAAAElFTkSuQmCC")
     Private _Paste As String = qi.gdo("iVBORw0KGgoAAAANSUhEUgAAACAAAAAkCAYAAAA6x40gAAAACXBIWXMAAAsTAAALEwEAmpwYAAACcUlEQVRYhd2YT69MYRzHP2d6b/6Y0uj7AuI9RGKjt4gSpYTEC7Dw6tDFrXSBhYuNxcUbkNr52LSBiCahpXHnPhMWz0nFuC+qTExIHfO3v/i+ePJ7nucc4yFDUCC9B6xCs7roJRLdF6LF87BS5HmatXie7n6+rJ0Kf16SbrEWPfvHPS1pIa3So0XZmIGStJmvNuZxwy6Wu7OGwO4es/klrJvQvfwBMPMTbKAX4PAQ0AM4eg2Yq4Ajd1PYYI+Jy5VAb/dfZvNLiAcAeOwHOEMvwJFR4MC3H3BsEDiq4DXAGbBn1StAX37B2+AMmN8QwzeBe8Bh4JMlUQCXHAGLwHngzVAHh7J/FbhKgYvAB2DODA+nIOgHOAXMAzM/HjJi5qTArgp4kIK/PmR0GbgGJMUtAPEWuAK8AO58p2tV0GngrgbsAN4Ad8r6z9b7wENAfABjZvi6/sjMO+CDFe8AMargRYXFFHhcHtYID4kjwBiwHzhgZq+nIWwFfOAQ8Iyf34BRKtz8LwT0FdgKLKSgY8ZxrBa2WAEe7JWgj4KqhC1SiR896GNEe2ULwAPgCHjiRFF8vi8gy7IxSWeBVwOvJAG/gInIj++ueoS2dNrtdsNxHABljYqici7pOfAAuJbnef0vIY7jfpIvAhsrKMslHJb0AXgCnCYcjyuR+8AV4E2applkjDGSTgDfqzqSfgDjkl4CN4GLgNI0/RdBfWrfMTMPZIMPIYRD4U9gFvgI7AEOdjqdlWYN4DLwedgzGmRZ1gDEOsAR5TCwCBQ028+ACdqj7XZ7zf7K8zwfKpOCXVIahiGwB7gAHG02m7+Xaaqaox02wiYzUMB2YB3wu7WcJ7/N2P33kbJD3xgsCnvADxayrN4U3Y/834p9i/RI9n+iSdR+AEGZWfRmxC/EAAAAAElFTkSuQmCC")
 
+    ''' <summary>
+    ''' The picture kept as Base64 text; a blank placeholder where the text holds no picture GDI+ can read
+    ''' (the stored texts are hidden and not decoded here).
+    ''' </summary>
+    Private Function ImageFromText(ByVal Text As String) As Bitmap
+        Try
+            Using mem As New MemoryStream(System.Convert.FromBase64String(Text))
+                Return CType(Image.FromStream(mem), Bitmap)
+            End Using
+        Catch ex As ArgumentException
+            Return New Bitmap(16, 16)
+        Catch ex As FormatException
+            Return New Bitmap(16, 16)
+        End Try
+    End Function
+
     Public Class ResImage
 
         Public Shared Function Delete() As Bitmap
-            Using mem As New MemoryStream(System.Convert.FromBase64String(_Delete))
-                Delete = CType(Image.FromStream(mem), Bitmap)
-            End Using
+            Delete = ImageFromText(_Delete)
         End Function
         Public Shared Function Info16() As Bitmap
-            Using mem As New MemoryStream(System.Convert.FromBase64String(_Info16))
-                Info16 = CType(Image.FromStream(mem), Bitmap)
-            End Using
+            Info16 = ImageFromText(_Info16)
         End Function
         Public Shared Function Undo() As Bitmap
-            Using mem As New MemoryStream(System.Convert.FromBase64String(_Undo))
-                Undo = CType(Image.FromStream(mem), Bitmap)
-            End Using
+            Undo = ImageFromText(_Undo)
         End Function
         Public Shared Function Cut() As Bitmap
-            Using mem As New MemoryStream(System.Convert.FromBase64String(_Cut))
-                Cut = CType(Image.FromStream(mem), Bitmap)
-            End Using
+            Cut = ImageFromText(_Cut)
         End Function
         Public Shared Function Copy() As Bitmap
-            Using mem As New MemoryStream(System.Convert.FromBase64String(_Copy))
-                Copy = CType(Image.FromStream(mem), Bitmap)
-            End Using
+            Copy = ImageFromText(_Copy)
         End Function
         Public Shared Function Paste() As Bitmap
-            Using mem As New MemoryStream(System.Convert.FromBase64String(_Paste))
-                Paste = CType(Image.FromStream(mem), Bitmap)
-            End Using
+            Paste = ImageFromText(_Paste)
         End Function
     End Class
 
