@@ -465,7 +465,7 @@ Public Class dlgCameraProfiles
 
          If String.IsNullOrEmpty(txtProfile.Text) Then
 
-            Message.Show(_Resources(ResourceIndex.MsgBoxProfileNameMustAssigned), AppFunctions.AppTitle, eIcon.Information, eButton.Ok, eButton.None, "")
+            Message.Show(_Resources(ResourceIndex.MsgBoxProfileNameMustAssigned), Application.ProductName, eIcon.Information, eButton.Ok, eButton.None, "")
 
             Exit Sub
 
@@ -477,7 +477,7 @@ Public Class dlgCameraProfiles
 
             If CStr(row.Cells(0).Value) = profile Then
 
-               Message.Show(_Resources(ResourceIndex.MsgBoxProfileNameAlreadyExists), AppFunctions.AppTitle, eIcon.Exclamation, eButton.Ok, eButton.None, "")
+               Message.Show(_Resources(ResourceIndex.MsgBoxProfileNameAlreadyExists), Application.ProductName, eIcon.Exclamation, eButton.Ok, eButton.None, "")
 
                Exit Sub
 
