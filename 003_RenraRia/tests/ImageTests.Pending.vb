@@ -1,11 +1,9 @@
 Imports System.Drawing
 Imports System.Windows.Forms
 
-' Tests of the viewer, editing and stereo jobs (area 5-IMG; the print jobs are frmPrint's PrintTests). They need ViewPicture,
-' WPImage and frmStereo in the build: WPImage comes in with frmPrint (print's), ViewPicture and frmStereo wait for
+' Tests of the viewer and stereo jobs (area 5-IMG). They need ViewPicture and frmStereo in the build, which wait for
 ' Thumbnail.View (6-BRW). Tests.vbproj leaves this file out until then (its Compile Remove line goes with them).
-' They ran green in a build with those classes put in, once 2-CTRL's WPComboBox took a host height of 0, Edit's caret
-' blink time ran without user32 and WPGroupControl's collapse lists were created.
+' They ran green in a build with every file in.
 Public Class ImageJobTests
 
     Shared Sub New()
@@ -25,34 +23,6 @@ Public Class ImageJobTests
         End Using
         Return f
     End Function
-
-    ' Editing (frmWorkImage's WPF path is followed through the code; its picture control WPImage runs): a frame figure
-    ' drawn on the picture is burnt into the worked picture (the viewer's "save with areas"), the picture turned by 90
-    ' degrees swaps its sides. The figure's origin is its centre: the frame runs from (-30, 0) to (70, 60).
-    <Fact>
-    Public Sub PictureControlBurnsFiguresInAndTurnsThePicture()
-        Using view As New WPImage
-            view.Size = New Size(400, 300)
-            Using b As New Bitmap(320, 200)
-                Using g As Graphics = Graphics.FromImage(b)
-                    g.Clear(Color.White)
-                End Using
-                view.Image = b
-                view.AddFigure(New WPImage.RectangleFigure(New Point(20, 30), New Size(100, 60), New Pen(Color.Red, 4), "frame"))
-                Using worked As Bitmap = view.WorkedImage()
-                    Assert.Equal(New Size(320, 200), worked.Size)
-                    Assert.Equal(Color.Red.ToArgb, worked.GetPixel(20, 60).ToArgb)
-                    Assert.Equal(Color.Red.ToArgb, worked.GetPixel(70, 60).ToArgb)
-                    Assert.Equal(Color.White.ToArgb, worked.GetPixel(21, 31).ToArgb)
-                    Assert.Equal(Color.White.ToArgb, worked.GetPixel(120, 60).ToArgb)
-                End Using
-                view.RotateBase(RotateFlipType.Rotate90FlipNone)
-                Using worked As Bitmap = view.WorkedImage()
-                    Assert.Equal(New Size(200, 320), worked.Size)
-                End Using
-            End Using
-        End Using
-    End Sub
 
     ' The viewer (the IPTC window's Show button: New ViewPicture(settings), SetPicture): the picture is shown fitted
     ' into the window, and zoomed on request.

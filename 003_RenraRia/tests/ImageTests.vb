@@ -117,4 +117,32 @@ Public Class ImageTests
         Assert.Equal(200, BitConverter.ToInt32(written, 22))
     End Sub
 
+    ' Editing (frmWorkImage's WPF path is followed through the code; its picture control WPImage runs): a frame figure
+    ' drawn on the picture is burnt into the worked picture (the viewer's "save with areas"), the picture turned by 90
+    ' degrees swaps its sides. The figure's origin is its centre: the frame runs from (-30, 0) to (70, 60).
+    <Fact>
+    Public Sub PictureControlBurnsFiguresInAndTurnsThePicture()
+        Using view As New WPImage
+            view.Size = New Size(400, 300)
+            Using b As New Bitmap(320, 200)
+                Using g As Graphics = Graphics.FromImage(b)
+                    g.Clear(Color.White)
+                End Using
+                view.Image = b
+                view.AddFigure(New WPImage.RectangleFigure(New Point(20, 30), New Size(100, 60), New Pen(Color.Red, 4), "frame"))
+                Using worked As Bitmap = view.WorkedImage()
+                    Assert.Equal(New Size(320, 200), worked.Size)
+                    Assert.Equal(Color.Red.ToArgb, worked.GetPixel(20, 60).ToArgb)
+                    Assert.Equal(Color.Red.ToArgb, worked.GetPixel(70, 60).ToArgb)
+                    Assert.Equal(Color.White.ToArgb, worked.GetPixel(21, 31).ToArgb)
+                    Assert.Equal(Color.White.ToArgb, worked.GetPixel(120, 60).ToArgb)
+                End Using
+                view.RotateBase(RotateFlipType.Rotate90FlipNone)
+                Using worked As Bitmap = view.WorkedImage()
+                    Assert.Equal(New Size(200, 320), worked.Size)
+                End Using
+            End Using
+        End Using
+    End Sub
+
 End Class
