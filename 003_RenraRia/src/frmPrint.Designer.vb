@@ -215,6 +215,7 @@ Partial Class frmPrint
         Me.HelpProvider.SetShowHelp(Me.tscMaster.ContentPanel, CType(resources.GetObject("tscMaster.ContentPanel.NativeHelp"), Boolean))
         resources.ApplyResources(Me.tscMaster.ContentPanel, "tscMaster.ContentPanel")
         resources.ApplyResources(Me.tscMaster, "tscMaster")
+        Me.tscMaster.Dock = System.Windows.Forms.DockStyle.Fill ' the layout of the window's main parts stands in no resource
         'tscMaster.LeftToolStripPanel
         Me.tscMaster.LeftToolStripPanel.Controls.Add(Me.tsTools)
         Me.HelpProvider.SetShowHelp(Me.tscMaster.LeftToolStripPanel, CType(resources.GetObject("tscMaster.LeftToolStripPanel.NativeHelp"), Boolean))
@@ -272,6 +273,12 @@ Partial Class frmPrint
         resources.ApplyResources(Me.tlpMaster, "tlpMaster")
         Me.tlpMaster.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
         Me.tlpMaster.RowCount = 1
+        Me.tlpMaster.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.tlpMaster.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 100.0!))
+        Me.tlpMaster.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Absolute, 300.0!))
+        Me.tlpMaster.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.Percent, 100.0!))
+        Me.PrintPreview.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.splitData.Dock = System.Windows.Forms.DockStyle.Fill
         Me.tlpMaster.Controls.Add(Me.splitData, 1, 0)
         Me.tlpMaster.Controls.Add(Me.PrintPreview, 0, 0)
         Me.tlpMaster.Name = ""
@@ -307,6 +314,7 @@ Partial Class frmPrint
         Me.tlpElements.Controls.Add(Me.tableBasic, 0, 0)
         Me.tlpElements.Controls.Add(Me.tableCoordinates, 0, 1)
         Me.tlpElements.Name = ""
+        Me.tlpElements.Dock = System.Windows.Forms.DockStyle.Fill
         Me.HelpProvider.SetShowHelp(Me.tlpElements, CType(resources.GetObject("tlpElements.NativeHelp"), Boolean))
         'labElements
         resources.ApplyResources(Me.labElements, "labElements")
@@ -784,6 +792,7 @@ Partial Class frmPrint
         Me.tlpOptions.Controls.Add(Me.grpText, 0, 0)
         Me.tlpOptions.Controls.Add(Me.grpGroup, 0, 3)
         Me.tlpOptions.Name = ""
+        Me.tlpOptions.Dock = System.Windows.Forms.DockStyle.Fill
         Me.HelpProvider.SetShowHelp(Me.tlpOptions, CType(resources.GetObject("tlpOptions.NativeHelp"), Boolean))
         'grpPicture
         resources.ApplyResources(Me.grpPicture, "grpPicture")
