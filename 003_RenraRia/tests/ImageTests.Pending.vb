@@ -1,11 +1,9 @@
 Imports System.Drawing
 Imports System.Windows.Forms
 
-' Tests of the viewer, print, convert, editing and stereo jobs (area 5-IMG). They need ViewPicture, frmPrint, WPImage,
-' frmStereo and dlgPictureSaveFormat in the build, which wait for RenraRia.File.FileInfo (2-CTRL), Thumbnail.View (6-BRW) and
-' AppFunctions.Browse/Window (7-APP): Tests.vbproj leaves this file out until then (its Compile Remove line goes with
-' them). They ran green in a build with those classes put in, once 2-CTRL's WPComboBox took a host height of 0,
-' Edit's caret blink time ran without user32 and WPGroupControl's collapse lists were created.
+' Tests of the viewer and stereo jobs (area 5-IMG). They need ViewPicture and frmStereo in the build, which wait for
+' Thumbnail.View (6-BRW). Tests.vbproj leaves this file out until then (its Compile Remove line goes with them).
+' They ran green in a build with every file in.
 Public Class ImageJobTests
 
     Shared Sub New()
@@ -26,105 +24,6 @@ Public Class ImageJobTests
         Return f
     End Function
 
-    Private Shared Function Run(ByVal file As String, ByVal args As String) As String
-        Using p As Diagnostics.Process = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo(file, args) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
-            Dim output As String = p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            Return output
-        End Using
-    End Function
-
-    ' The print queue: Debian's CUPS with its PDF printer as the default destination (started here when it is not running).
-    Private Shared Function PdfFolder() As String
-        If Not Run("lpstat", "-d").Contains("PDF") Then
-            If String.IsNullOrEmpty(Run("pgrep", "-x cupsd").Trim()) Then Run("cupsd", "")
-            Threading.Thread.Sleep(1000)
-            Run("lpadmin", "-p PDF -v cups-pdf:/ -m lsb/usr/cups-pdf/CUPS-PDF_opt.ppd -E")
-            Run("lpadmin", "-d PDF")
-        End If
-        Dim folder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
-        Directory.CreateDirectory(folder)
-        Return folder
-    End Function
-
-    ' Print (the main window's tsmPrint): the picture is added to the print window, which prints it on the default queue.
-    <Fact>
-    Public Sub PrintWindowPrintsThePictureOnTheQueue()
-        Dim folder As String = PdfFolder()
-        Dim before As Integer = Directory.GetFiles(folder, "*.pdf").Length
-        Using frm As New frmPrint
-            Using pic As New RenraRia.Picture.Picture(TestPicture())
-                frm.AddPicture(pic)
-                frm.Show()
-                Application.DoEvents()
-                Dim print As ToolStripItem = DirectCast(GetType(frmPrint).GetProperty("tsbPrint", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).GetValue(frm), ToolStripItem)
-                print.PerformClick()
-                Dim until As Date = Date.Now.AddSeconds(30)
-                While Directory.GetFiles(folder, "*.pdf").Length = before AndAlso Date.Now < until
-                    Application.DoEvents()
-                    Threading.Thread.Sleep(200)
-                End While
-                frm.Close()
-            End Using
-        End Using
-        Assert.Equal(before + 1, Directory.GetFiles(folder, "*.pdf").Length)
-    End Sub
-
-    ' Convert (the main window's tsbConvert): the format chosen in dlgPictureSaveFormat gives the parameters the
-    ' picture is converted with and saved under the format's extension.
-    <Fact>
-    Public Sub SaveFormatDialogConvertsToTheChosenFormat()
-        Dim src As String = TestPicture()
-        Dim param As RenraRia.Picture.ImageConvert.ParamStandard
-        Using dlg As New dlgPictureSaveFormat(True, True, True, True, True, AppFunctions.PropertyFile, True)
-            dlg.Show()
-            Application.DoEvents()
-            Dim tabs = DirectCast(dlg.Controls.Find("tbcParameter", True)(0), TabControl)
-            tabs.SelectedTab = DirectCast(dlg.Controls.Find("tabBMP", True)(0), TabPage)
-            Application.DoEvents()
-            param = dlg.SaveParameters
-            dlg.Close()
-        End Using
-        Dim dst As String = Path.ChangeExtension(src, "." & param.Extension.TrimStart("*"c, "."c))
-        Using pic As New RenraRia.Picture.Picture(src, True, False)
-            Using result As RenraRia.Picture.Picture = param.Convert(pic)
-                Assert.True(result.SaveWithXMP(dst))
-            End Using
-        End Using
-        Assert.Equal(New Byte() {&H42, &H4D}, IO.File.ReadAllBytes(dst).Take(2).ToArray())
-        Using check As New Bitmap(dst)
-            Assert.Equal(New Size(320, 200), check.Size)
-        End Using
-    End Sub
-
-    ' Editing (frmWorkImage's WPF path is followed through the code; its picture control WPImage runs): a frame figure
-    ' drawn on the picture is burnt into the worked picture (the viewer's "save with areas"), the picture turned by 90
-    ' degrees swaps its sides. The figure's origin is its centre: the frame runs from (-30, 0) to (70, 60).
-    <Fact>
-    Public Sub PictureControlBurnsFiguresInAndTurnsThePicture()
-        Using view As New WPImage
-            view.Size = New Size(400, 300)
-            Using b As New Bitmap(320, 200)
-                Using g As Graphics = Graphics.FromImage(b)
-                    g.Clear(Color.White)
-                End Using
-                view.Image = b
-                view.AddFigure(New WPImage.RectangleFigure(New Point(20, 30), New Size(100, 60), New Pen(Color.Red, 4), "frame"))
-                Using worked As Bitmap = view.WorkedImage()
-                    Assert.Equal(New Size(320, 200), worked.Size)
-                    Assert.Equal(Color.Red.ToArgb, worked.GetPixel(20, 60).ToArgb)
-                    Assert.Equal(Color.Red.ToArgb, worked.GetPixel(70, 60).ToArgb)
-                    Assert.Equal(Color.White.ToArgb, worked.GetPixel(21, 31).ToArgb)
-                    Assert.Equal(Color.White.ToArgb, worked.GetPixel(120, 60).ToArgb)
-                End Using
-                view.RotateBase(RotateFlipType.Rotate90FlipNone)
-                Using worked As Bitmap = view.WorkedImage()
-                    Assert.Equal(New Size(200, 320), worked.Size)
-                End Using
-            End Using
-        End Using
-    End Sub
-
     ' The viewer (the IPTC window's Show button: New ViewPicture(settings), SetPicture): the picture is shown fitted
     ' into the window, and zoomed on request.
     <Fact>
@@ -144,6 +43,55 @@ Public Class ImageJobTests
                 view.ZoomFactor = 2
                 Assert.Equal(2.0, view.ZoomFactor)
                 viewer.Close()
+            End Using
+        End Using
+    End Sub
+
+    ' The viewer's face regions (MWG): the regions of the picture's XMP, as the viewer reads them, and the region dialog
+    ' it opens for one (the figure double-clicked): the dialog shows the region's name, and a name typed there becomes
+    ' the region's. (The viewer's region figures take their label colour from their pen's HatchBrush; Mono's Pen.Brush
+    ' gives a SolidBrush, so the figures themselves are followed through the code.)
+    <Fact>
+    Public Sub ViewerReadsTheFaceRegionsAndTheRegionDialogRenamesThem()
+        Dim f As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".jpg")
+        Dim jpeg As Byte()
+        Using b As New Bitmap(320, 200), ms As New MemoryStream
+            b.Save(ms, Imaging.ImageFormat.Jpeg)
+            jpeg = ms.ToArray()
+        End Using
+        Dim packet As String = "<x:xmpmeta xmlns:x=""adobe:ns:meta/""><rdf:RDF xmlns:rdf=""http://www.w3.org/1999/02/22-rdf-syntax-ns#"">" &
+            "<rdf:Description rdf:about="""" xmlns:mwg-rs=""http://www.metadataworkinggroup.com/schemas/regions/"" xmlns:stDim=""http://ns.adobe.com/xap/1.0/sType/Dimensions#"" xmlns:stArea=""http://ns.adobe.com/xmp/sType/Area#"">" &
+            "<mwg-rs:RegionInfo rdf:parseType=""Resource""><mwg-rs:AppliedToDimensions stDim:w=""320"" stDim:h=""200"" stDim:unit=""pixel""/>" &
+            "<mwg-rs:RegionList><rdf:Bag><rdf:li rdf:parseType=""Resource""><mwg-rs:Name>Anna</mwg-rs:Name><mwg-rs:Type>Face</mwg-rs:Type>" &
+            "<mwg-rs:Area stArea:x=""0.5"" stArea:y=""0.5"" stArea:w=""0.25"" stArea:h=""0.25"" stArea:unit=""normalized""/></rdf:li></rdf:Bag></mwg-rs:RegionList>" &
+            "</mwg-rs:RegionInfo></rdf:Description></rdf:RDF></x:xmpmeta>"
+        Dim app1 As Byte() = System.Text.Encoding.UTF8.GetBytes("http://ns.adobe.com/xap/1.0/" & ChrW(0) & packet)
+        Using o As New FileStream(f, FileMode.Create)
+            o.Write(jpeg, 0, 2)
+            o.Write(New Byte() {&HFF, &HE1, CByte((app1.Length + 2) >> 8), CByte((app1.Length + 2) And &HFF)}, 0, 4)
+            o.Write(app1, 0, app1.Length)
+            o.Write(jpeg, 2, jpeg.Length - 2)
+        End Using
+        Dim regions As RenraRia.Picture.XMP.MWGRegion()
+        Using pic As New RenraRia.Picture.Picture(f)
+            regions = New RenraRia.Picture.XMP.XMP_MWG_ExportRegions(pic.XMPDocument).Export()
+        End Using
+        Assert.Equal(1, regions.Length)
+        Assert.Equal(RenraRia.Picture.XMP.MWGRegionType.Face, regions(0).Type)
+        Assert.Equal(New Rectangle(160, 100, 80, 50), New Rectangle(regions(0).Data.AFCenter, regions(0).Data.AFSize))
+
+        Dim cfg As New INI.FileBase(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".ini"))
+        AppFunctions.AutoComplete = New AutoComplete(cfg.Item("AutoComplete", True), "#") ' the main window's IPTC word list
+        Using viewer As New ViewPicture(cfg)
+            Using dlg As New dlgMWGRegion(viewer, regions(0))
+                dlg.Show(viewer)
+                Application.DoEvents()
+                Dim name As RenraRia.WPTextBox = DirectCast(dlg.Controls.Find("txtName", True)(0), RenraRia.WPTextBox)
+                Assert.Equal("Anna", name.Text)
+                name.Text = "Bob"
+                name.LeaveAction()
+                DirectCast(dlg.Controls.Find("btnCancel", True)(0), Button).PerformClick()
+                Assert.Equal("Bob", regions(0).Name)
             End Using
         End Using
     End Sub

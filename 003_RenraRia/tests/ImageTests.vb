@@ -84,4 +84,65 @@ Public Class ImageTests
         End Using
     End Sub
 
+    ' Convert (the main window's tsbConvert, as frmWPIPTC runs it): the tab chosen in dlgPictureSaveFormat gives the
+    ' parameters; the target is the picture's name with the parameters' extension, written by their converter.
+    <Fact>
+    Public Sub SaveFormatDialogConvertsToTheChosenFormat()
+        Dim src As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".jpg")
+        Using b As New Bitmap(320, 200)
+            Using g As Graphics = Graphics.FromImage(b)
+                g.Clear(Color.CornflowerBlue)
+            End Using
+            b.Save(src, Imaging.ImageFormat.Jpeg)
+        End Using
+        Dim param As RenraRia.Picture.ImageConvert.ParamStandard
+        Using dlg As New dlgPictureSaveFormat(True, True, True, True, True, AppFunctions.PropertyFile, True)
+            dlg.Show()
+            Application.DoEvents()
+            dlg.tbcParameter.SelectedTab = Find(Of TabPage)(dlg, "tabBMP")
+            Application.DoEvents()
+            Find(Of ComboBox)(dlg, "cmbBMPCompression").SelectedIndex = 0 ' uncompressed (the choice is kept in the settings)
+            param = dlg.SaveParameters
+            dlg.Close()
+        End Using
+        Dim source As New RenraRia.File.IOFileInfo(src)
+        Dim target As RenraRia.File.FileInfo = source.Directory.GenerateFileInfoForThisDirectory(Path.GetFileNameWithoutExtension(src) & param.Extension)
+        Assert.Equal(Path.ChangeExtension(src, ".bmp"), target.FullName)
+        Using result As RenraRia.Picture.Picture = param.Convert(New RenraRia.Picture.Picture(source, True, False))
+            Assert.True(result.SaveWithXMP(target.FullName))
+        End Using
+        Dim written As Byte() = IO.File.ReadAllBytes(target.FullName)
+        Assert.Equal("BM", System.Text.Encoding.ASCII.GetString(written, 0, 2))
+        Assert.Equal(320, BitConverter.ToInt32(written, 18))
+        Assert.Equal(200, BitConverter.ToInt32(written, 22))
+    End Sub
+
+    ' Editing (frmWorkImage's WPF path is followed through the code; its picture control WPImage runs): a frame figure
+    ' drawn on the picture is burnt into the worked picture (the viewer's "save with areas"), the picture turned by 90
+    ' degrees swaps its sides. The figure's origin is its centre: the frame runs from (-30, 0) to (70, 60).
+    <Fact>
+    Public Sub PictureControlBurnsFiguresInAndTurnsThePicture()
+        Using view As New WPImage
+            view.Size = New Size(400, 300)
+            Using b As New Bitmap(320, 200)
+                Using g As Graphics = Graphics.FromImage(b)
+                    g.Clear(Color.White)
+                End Using
+                view.Image = b
+                view.AddFigure(New WPImage.RectangleFigure(New Point(20, 30), New Size(100, 60), New Pen(Color.Red, 4), "frame"))
+                Using worked As Bitmap = view.WorkedImage()
+                    Assert.Equal(New Size(320, 200), worked.Size)
+                    Assert.Equal(Color.Red.ToArgb, worked.GetPixel(20, 60).ToArgb)
+                    Assert.Equal(Color.Red.ToArgb, worked.GetPixel(70, 60).ToArgb)
+                    Assert.Equal(Color.White.ToArgb, worked.GetPixel(21, 31).ToArgb)
+                    Assert.Equal(Color.White.ToArgb, worked.GetPixel(120, 60).ToArgb)
+                End Using
+                view.RotateBase(RotateFlipType.Rotate90FlipNone)
+                Using worked As Bitmap = view.WorkedImage()
+                    Assert.Equal(New Size(200, 320), worked.Size)
+                End Using
+            End Using
+        End Using
+    End Sub
+
 End Class
