@@ -6,7 +6,7 @@ Partial Public Class dlgFileProperties
 
     Public Shared Function GetLocalResources(cultureName As String, ByRef usedCultureName As String) As String()
         Dim result() As String
-        If cultureName.Substring(0, 2) = "" Then
+        If Strings.Left(cultureName, 2) = "" Then
             result = New String() {
                 "", "", "", "", "", "", "", "", "", "", "", "", "", "", "",
                 "", "", "", "", "", "", "", "", "", "", "", "", "", "", "",

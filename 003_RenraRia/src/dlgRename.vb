@@ -160,7 +160,7 @@ GetTargetFromINI: LinkFileName = ""
 
 #Region "Localization"
     Public Shared Function GetLocalResources(ByVal CultureName As String, ByRef FoundCultureName As String) As String()
-        Select Case CultureName.Substring(0, 2)
+        Select Case Strings.Left(CultureName, 2)
             Case "de"
                 'Deutsch
                 FoundCultureName = "de"
@@ -506,7 +506,7 @@ GetTargetFromINI: LinkFileName = ""
         If _Manager Is Nothing Then
 
             'Die Bildinformation wird unabhängig von der Zentralablage bereitgestellt
-            Dim Pic As New RenraRia.Picture.Picture(dr.Cells(0).Value.ToString, True, False)
+            Dim Pic As New RenraRia.Picture.Picture(FI.FullName, True, False)
             If Pic.Error.Count = 0 AndAlso Not Pic.ImageType = RenraRia.Picture.Type.Nothing Then
                 If Pic.HasExif(False) = True Then staExif.BackgroundImage = _ExifImage
                 If Pic.HasIPTC = True Then staIPTC.BackgroundImage = _IPTCImage
@@ -533,7 +533,7 @@ GetTargetFromINI: LinkFileName = ""
             Pic = Nothing
 
             'Datei-Information Laden. Hier wird extra die datei geladen, auch wenn dieselbe Datei bereits oben schon einmal verwendet wurde. Die Datei wurde ggf. schon umbenannt oder verschoben.
-            Dim FIN As New IO.FileInfo(dr.Cells(0).Value.ToString)
+            Dim FIN As New IO.FileInfo(FI.FullName)
 
             txtChangeTime.Text = FormatDateTime(FIN.LastWriteTime, DateFormat.GeneralDate)
             txtFileSize.Text = RenraRia.File.FileSystemInfo.FormatBytes(FIN.Length) & "  /  " & FIN.Length.ToString & " bytes"

@@ -143,4 +143,44 @@ Public Class BrowseTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Rename dialog: the pictures handed to the dialog are renamed by the pattern typed into it (Exif variable and
+    ''' running number from the number set in the dialog).
+    ''' </summary>
+    <Fact>
+    Public Sub RenameDialogRenamesThePicturesByThePattern()
+        RenraRia.Picture.JPEG.JPEGCodec = RenraRia.Picture.JPEG.eJPEGCodec.DotNet
+        Dim dir As String = TempDir()
+        Dim files As New List(Of String)
+        For Each name As String In {"IMG_1.jpg", "IMG_2.jpg"}
+            Dim f As String = Path.Combine(dir, name)
+            Using b As New System.Drawing.Bitmap(16, 12)
+                b.Save(f, System.Drawing.Imaging.ImageFormat.Jpeg)
+            End Using
+            Dim pic As New RenraRia.Picture.Picture(f, False, True)
+            Dim jpg As RenraRia.Picture.JPEG = CType(pic.SourceClass, RenraRia.Picture.JPEG)
+            jpg.ExifCreate()
+            jpg.ExifObject().Page(0).TagAdd(RenraRia.Picture.ExifTag.Artist, "Jane")
+            pic.Save(f)
+            files.Add(f)
+        Next
+        Const flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance
+        Using dlg As New dlgRename(Nothing)
+            Dim renamed As String() = Nothing
+            AddHandler dlg.RenamedFiles, Sub(names As String()) renamed = names
+            dlg.FillFiles(RenraRia.File.FileInfo.Create(files))
+            dlg.Show()
+            DirectCast(GetType(dlgRename).GetProperty("numLfdNr", flags).GetValue(dlg), System.Windows.Forms.NumericUpDown).Value = 7
+            DirectCast(GetType(dlgRename).GetProperty("txtRenameString", flags).GetValue(dlg), System.Windows.Forms.TextBox).Text = "%Artist%_%NNN%"
+            Dim sw As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
+            While sw.ElapsedMilliseconds < 3000
+                System.Windows.Forms.Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            End While
+            DirectCast(GetType(dlgRename).GetProperty("OK_Button", flags).GetValue(dlg), System.Windows.Forms.Button).PerformClick()
+            Assert.Equal({"Jane_007.jpg", "Jane_008.jpg"}, Directory.GetFiles(dir).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(n) n).ToArray())
+            Assert.Equal(2, renamed.Length)
+        End Using
+    End Sub
+
 End Class

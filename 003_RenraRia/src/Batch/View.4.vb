@@ -7,7 +7,7 @@ Partial Public Class View
     Public Shared Function GetLocalResources(lngcode As String, ByRef fontname As String) As String()
 
         'switch based on language code
-        Select Case lngcode.Substring(0, 2)
+        Select Case Strings.Left(lngcode, 2)
             Case qi.gdo("") 'german
                 Dim s As String() = {
                     qi.gdo(""), qi.gdo(""), qi.gdo(""), qi.gdo(""), qi.gdo(""), qi.gdo(""), qi.gdo(""), qi.gdo(""), qi.gdo(""), qi.gdo(""),

@@ -532,7 +532,7 @@ NoImageList:
             End Function
             Public Shared Function GetLocalResources(enuCultureName As String,
                                                      ByRef enuRealCultureName As String) As String()
-                Select Case enuCultureName.Substring(0, 2)
+                Select Case Strings.Left(enuCultureName, 2)
                     Case "de"
                         Dim arrstrReturn(23) As String
                         arrstrReturn(0) = "Metadateien importieren"
