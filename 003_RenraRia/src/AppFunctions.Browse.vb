@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Die Programmfunktionen, die Dateiansicht, Stapelverarbeitung und Bilderlisten aufrufen: Ordner anlegen
-''' mit Prüfergebnis, Datenordner (Dokumentenordner, Statuszeile: AppFunctions.Image.vb), aktueller IPTC-Zeichensatz
-''' und das Speichern der Dateigruppen.
+''' mit Prüfergebnis, Datenordner (Dokumentenordner, Statuszeile: AppFunctions.Image.vb); aktueller IPTC-Zeichensatz
+''' und das Speichern der Dateigruppen in AppFunctions.Browse.Window.vb.
 ''' </summary>
 Partial Public Module AppFunctions
 
@@ -66,20 +66,5 @@ Partial Public Module AppFunctions
 
 #End Region
 
-#Region "IPTC-Zeichensatz, Dateigruppen"
-
-    ''' <summary>Der Zeichensatz, mit dem neue IPTC-Daten geschrieben werden: der erste eingerichtete.</summary>
-    Public Function IPTCCurrentEscape() As EscapeSequence
-        Dim Sequences As EscapeSequence() = IPTCEscapeSequences()
-        If Sequences Is Nothing OrElse Sequences.Length = 0 Then Return Nothing
-        Return Sequences(0)
-    End Function
-
-    ''' <summary>Schreibt die Dateigruppen der Dateiansicht in die Einstellungsdatei.</summary>
-    Public Sub SaveFileGroups()
-        FileGroups().Save(PropertyFile())
-    End Sub
-
-#End Region
 
 End Module
