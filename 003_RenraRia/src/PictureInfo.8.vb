@@ -80,10 +80,13 @@ Partial Public Class PictureInfo
     scInfo.LoadProperties(iniSection)
 
   End Sub
-  Public Shadows ReadOnly Property Name As String
+  Public Shadows Property Name As String
     Get
       Return MyBase.Name
     End Get
+    Set(value As String)
+      MyBase.Name = value
+    End Set
   End Property
 
   Public Sub InitDefaults() Implements Initable.InitDefaults

@@ -181,6 +181,28 @@ Public Class CtrlTests
         Assert.Equal("neu", target.Comment)
     End Sub
 
+    ' Fast dialog: the pictures of a folder one by one (other files left out), the arrows step through them.
+    <Fact>
+    Public Sub FastDialogStepsThroughThePicturesOfAFolder()
+        Dim dir As String = TempDir()
+        For Each name As String In {"a.jpg", "b.jpg"}
+            Using bmp As New Bitmap(16, 16)
+                bmp.Save(Path.Combine(dir, name), Imaging.ImageFormat.Jpeg)
+            End Using
+        Next
+        IO.File.WriteAllText(Path.Combine(dir, "notiz.txt"), "x")
+        Dim format As String = FastDialog.GetLocalResources(Globalization.CultureInfo.CurrentCulture.Name, Nothing)(5)
+        Using dialog As New FastDialog({New RenraRia.File.DirectoryInfo(dir)})
+            dialog.Show()
+            Dim status As TextBox = Member(Of TextBox)(dialog, "Status")
+            Assert.Equal(String.Format(format, 1, 2), status.Text)
+            Member(Of Button)(dialog, "btnRight").PerformClick()
+            Assert.Equal(String.Format(format, 2, 2), status.Text)
+            Assert.False(Member(Of Button)(dialog, "btnRight").Enabled)
+            Assert.True(Member(Of Button)(dialog, "btnLeft").Enabled)
+        End Using
+    End Sub
+
     ' HTML show: a document is shown in the viewer window under its title; disposing the document closes the window.
     <Fact>
     Public Sub HtmlDocumentIsShownUnderItsTitleAndClosedWithIt()
