@@ -38,6 +38,8 @@ Public Class IPTCView
     Private ReadOnly _TabPage As TabPage
     Private ReadOnly _INI As INI.FileBase
     Private ReadOnly _Works As New List(Of IPTCControlWorks)
+    ' der IPTC-Eintrag jedes Feldes, dessen Werte es beim Anzeigen bekommt
+    Private ReadOnly _Tags As New Dictionary(Of IPTCControlWorks, IPTCApplicationTag)
     Private _SubjectCode As IPTCSubjectCode
     Private _Keywords As ListWithContainerWorks
     Private _AutoComplete As AutoComplete
@@ -124,6 +126,7 @@ Public Class IPTCView
 
         If Works Is Nothing OrElse Not HasTag Then Return Works
         Works.SetIPTCTagNr(IPTCRecord.Application, CByte(Tag))
+        _Tags(Works) = Tag
         Return Works
     End Function
 
@@ -143,6 +146,12 @@ Public Class IPTCView
             Try
                 Works.Clear()
                 SetReference(Works)
+                Dim Tag As IPTCApplicationTag
+                If _Tags.TryGetValue(Works, Tag) Then
+                    For Each Found As IPTCTag In _IPTC.Tag(IPTCRecord.Application, CByte(Tag))
+                        Works.AddIPTCTag(Found)
+                    Next
+                End If
                 Works.LoadFromIPTC(True)
             Finally
                 Works.EndUpdate()
