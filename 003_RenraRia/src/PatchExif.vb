@@ -122,6 +122,20 @@ Partial Public Class PatchExif
         Return True
     End Function
 
+    ' Lädt die Texte der Kultur aus der Sprachdatei, sonst die eingebauten.
+    Private Sub SetCurrentCultureName(ByVal CultureName As String) Implements ILocalizationResource.SetCurrentCultureName
+        Dim Section As INI.Section = Nothing
+        If _LocalizationBase IsNot Nothing Then Section = _LocalizationBase.LoadResourceDataSection(CultureName, _ResourceClassName)
+        If Section IsNot Nothing Then
+            _Resources = RenraRia.Localization.LanguageResourceBase.LoadLocalizationFromSection(Section, [Enum].GetNames(GetType(ResourceIndex)), GetLocalResources(CultureName, Nothing))
+            If _Resources IsNot Nothing Then
+                _CurrentCultureName = CultureName
+                Exit Sub
+            End If
+        End If
+        _Resources = GetLocalResources(CultureName, _CurrentCultureName)
+    End Sub
+
 #End Region
 
     Protected WithEvents _Source As Thumbnail.View
