@@ -32,19 +32,22 @@ Public Class MetaScreenTests
     End Function
 
     ' Structure dump (frmStructure): the main window hands the picture's structure text to StrucView; each line is a
-    ' node under the line of the next lower indent, the value after the separator is the node's tool tip.
+    ' node under the line of the next lower indent (the Exif directories under the JPEG markers), the value after the
+    ' separator is the node's tool tip.
     <Fact>
     Public Sub StructureDumpIsShownAsTree()
-        Dim b As String = ChrW(8)
-        Using frm As New frmStructure()
+        Dim b As Char = ChrW(8)
+        Using pic As New RenraRia.Picture.Picture(MakeJpeg()), frm As New frmStructure()
+            Dim exif As New RenraRia.Picture.Tiff()
+            exif.ExifCreate()
+            Assert.True(pic.ExifImport(exif))
             Dim view As WPStructure = Find(Of WPStructure)(frm)
-            view.Text = String.Join(Environment.NewLine, {"JPEG", b & "APP1" & b & "Exif", b & b & "IFD0" & b & "12", b & "DQT" & b & "2"})
+            view.Text = pic.Structure(0, b, b)
             Dim roots As TreeNodeCollection = Find(Of TreeView)(view).Nodes
-            Assert.Equal(1, roots.Count)
-            Assert.Equal(2, roots(0).Nodes.Count)
-            Assert.Equal("Exif", roots(0).Nodes(0).ToolTipText)
-            Assert.Equal({"IFD0", "12"}, DirectCast(roots(0).Nodes(0).Nodes(0).Tag, String()))
-            Assert.Equal("2", roots(0).Nodes(1).ToolTipText)
+            Assert.Equal({"SOI", "0"}, DirectCast(roots(0).Tag, String()))
+            Dim last As TreeNode = roots.Cast(Of TreeNode)().First(Function(n) n.Text.StartsWith("EOI"))
+            Assert.StartsWith("IFD:", last.Nodes(0).Text)
+            Assert.True(last.Nodes(0).Nodes.Count > 0)
         End Using
     End Sub
 
@@ -251,5 +254,6 @@ Public Class MetaScreenTests
         End Using
         Assert.Equal("Berlin", DirectCast(iptc.Tag(IPTCRecord.Application, tagNr)(0).Value, Binary).getASCIIZ(0, 0))
     End Sub
+
 
 End Class

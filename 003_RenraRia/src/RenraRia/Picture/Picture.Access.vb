@@ -1,5 +1,5 @@
 Namespace RenraRia.Picture
-    ' Members the metadata screens (Info, XMP, ICC, Places) call on a picture.
+    ' Members the metadata screens (Info, XMP, ICC, Places, structure dump) call on a picture.
     Partial Public Class Picture
 
         ''' <summary>
@@ -38,6 +38,20 @@ Namespace RenraRia.Picture
         Public Function ReadSideCar() As Binary
             If Not HasXMPSideCar() Then Return Nothing
             Return New Binary(IO.File.ReadAllBytes(XMPSideCarFileName), Nothing, String.Empty, BinaryCharSet.UTF8, -1)
+        End Function
+
+        ''' <summary>
+        ''' The structure of the file as text (markers or directories, one line each, indented by level); Nothing where
+        ''' the format's reader gives none.
+        ''' </summary>
+        Public Function [Structure](Optional ByVal Level As Integer = 0, Optional ByVal IndentText As String = vbTab, Optional ByVal Separator As Char = " "c) As String
+            If TypeOf _Source Is MetaPicture Then Return CType(_Source, MetaPicture).Structure(Level, IndentText, Separator)
+            If _Source Is Nothing Then Return Nothing
+            Try
+                Return CStr(_Source.Structure(Level, IndentText, Separator))
+            Catch ex As MissingMemberException
+                Return Nothing
+            End Try
         End Function
 
     End Class

@@ -37,7 +37,7 @@ Partial Public Class Tiff
             If (.Root IsNot Nothing) AndAlso (TypeOf .Root Is Tiff) AndAlso (CType(.Root, Tiff).IDName = TIFF_ID) Then
                 sName = TIFF_ID
             Else
-                sName = .Name.ToLower.Substring(0, 3)
+                sName = Microsoft.VisualBasic.Strings.Left(.Name.ToLower, 3)
             End If
             Select Case True
                 Case (sName = "exi" OrElse sName = "sub" OrElse sName = "int" OrElse sName = "mak") AndAlso (.Name.Length <= 7)
