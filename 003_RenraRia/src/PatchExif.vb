@@ -174,7 +174,7 @@ Partial Public Class PatchExif
                                                              "IxteRio", Nothing)
         _WinINIT.Load()
 
-        Dim poolFile = IO.Path.Combine(AppFunctions.DocumentPath(), FileBase.CNFFolderName, FileName)
+        Dim poolFile = IO.Path.Combine(AppFunctions.DocumentPath(), INI.FileBase.CNFFolderName, FileName)
         With IO.Path.GetDirectoryName(poolFile)
             Try
                 If (Not IO.Directory.Exists(.ToString)) Then IO.Directory.CreateDirectory(.ToString)
@@ -726,18 +726,18 @@ Partial Public Class PatchExif
 
         If fi Is Nothing Then Return False
 
-        If fi.AccessType <> RenraRia.File.AccessType.FullAccess Then Return False
+        If fi.AccessType <> RenraRia.File.AccessType.Local Then Return False
 
 ReEnter:
         Using pic As New RenraRia.Picture.Picture(fi.FullName, True, True)
             Select Case pic.ImageType
-                Case RenraRia.Picture.Type.Unknown
+                Case RenraRia.Picture.Type.Nothing
                     WarteZaehler += 1
                     Threading.Thread.Sleep(100)
                     If WarteZaehler < 100 Then GoTo ReEnter
             End Select
 
-            If pic.ExifType <> ExifType.ExifAvailable Then Return False
+            If Not pic.HasExif() Then Return False
 
             Dim exif As FastTIFF = pic.FastExifObject
             If exif Is Nothing Then Return False
@@ -829,6 +829,8 @@ ReEnter:
         End Function
     End Class
 
+    ''' <summary>The file of the patch pools, in the settings folder of the documents path.</summary>
+    Protected Const FileName As String = "PatchExif.ini"
     Protected _PoolINI As INI.FileBase
     Protected _WinINIT As RenraRia.Initialization.InitClasses
     Private Sub ReloadPool()

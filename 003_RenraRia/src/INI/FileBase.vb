@@ -15,6 +15,11 @@ Partial Public Class FileBase
     Public Event Modified As ModifiedEventHandler
 
     ''' <summary>
+    ''' The folder under the documents path that holds the settings files of the tools.
+    ''' </summary>
+    Public Const CNFFolderName As String = "Config"
+
+    ''' <summary>
     ''' Is fired, when a section was not found.
     ''' </summary>
     Public Event SectionNotFound As SectionNotFoundEventHandler

@@ -47,7 +47,7 @@ Partial Friend Module TimeEdit
                     Exit Sub
                 End If
 
-                Dim oThd As Threading.Thread = .Thread
+                Dim oThd As System.Threading.Thread = .Thread
             End With
 
             If (bIsSuspended = True) Then oFileview.SuspendWatcher()
@@ -258,7 +258,7 @@ Partial Friend Module TimeEdit
                                                     sError.Add(String.Format(_TimeResources(TimeStrings.ResourceIndex.ErrorItemException), oFI.FullName, vbNullString, String.Concat(_TimeResources(TimeStrings.ResourceIndex.SentenceImageNotCorrectlySaveable), vbNullString & "!", _TimeResources(TimeStrings.ResourceIndex.SentenceBackupRestores))))
 
                                                     Try
-                                                        If (oFI.AccessType = File.AccessType.ReadWrite) Then
+                                                        If (oFI.AccessType = File.AccessType.Local) Then
                                                             oBk.Rename(oFI.FullName)
                                                         End If
                                                     Catch ex As Exception
@@ -332,7 +332,7 @@ Partial Friend Module TimeEdit
                             End Try
 
                         ElseIf (Picture.Picture.IsFileRestrictedWritable(oFI.DisplayName) = True) Then
-                            If (oFI.AccessType = File.AccessType.ReadWrite) Then
+                            If (oFI.AccessType = File.AccessType.Local) Then
                                 ' Im Embedded-Modus arbeiten
                                 Try
                                     Using oImg As New RenraRia.Picture.Picture(oFI.FullName, True, True)
