@@ -1,0 +1,92 @@
+Imports System.Drawing
+Imports System.Drawing.Imaging
+Imports System.Windows.Forms
+
+' Tests of the main window's jobs (area 7-APP): each goes through the classes the main window creates, as it joins them.
+Public Class AppJobTests
+
+    Public Sub New()
+        RenraRia.Picture.JPEG.JPEGCodec = RenraRia.Picture.JPEG.eJPEGCodec.DotNet
+    End Sub
+
+    Private Shared Function TempDir() As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "app-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Return dir
+    End Function
+
+    Private Shared Sub MakeJpeg(ByVal file As String)
+        Using b As New Bitmap(40, 30, PixelFormat.Format24bppRgb)
+            Using g As Graphics = Graphics.FromImage(b)
+                g.Clear(Color.Red)
+            End Using
+            b.Save(file, ImageFormat.Jpeg)
+        End Using
+    End Sub
+
+    ' Lets the forms work (invokes of the background threads) until the condition holds or the time is up.
+    Private Shared Function WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal ms As Integer = 20000) As Boolean
+        Dim sw As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
+        While sw.ElapsedMilliseconds < ms
+            Application.DoEvents()
+            If condition() Then Return True
+            Threading.Thread.Sleep(20)
+        End While
+        Return condition()
+    End Function
+
+    ' A file view on a folder with the given pictures, all of them selected (as the main window's file list).
+    Private Shared Function FileView(ByVal host As Form, ByVal dir As String, ByVal ParamArray names As String()) As Thumbnail.View
+        For Each name As String In names
+            MakeJpeg(Path.Combine(dir, name))
+        Next
+        Dim list As New ListView With {.VirtualMode = True}
+        Dim tree As New DirView
+        host.Controls.Add(list)
+        host.Controls.Add(tree)
+        host.Show()
+        tree.PropertyFile = AppFunctions.PropertyFile()
+        Dim view As New Thumbnail.View(list, tree, New ToolStripLabel, New ToolStripProgressBar)
+        tree.SelectPath(dir, True)
+        Assert.True(WaitFor(Function() list.Items.Count >= names.Length), "items: " & list.Items.Count)
+        view.SelectAll()
+        Return view
+    End Function
+
+    ''' <summary>
+    ''' External programs tool bar: a program set up in the settings gets its button, and the button starts it with the
+    ''' selected files.
+    ''' </summary>
+    <Fact>
+    Public Sub ProgramButtonStartsTheProgramWithTheSelectedFiles()
+        Dim dir As String = TempDir()
+        Dim output As String = Path.Combine(dir, "args.txt")
+        Dim program As String = Path.Combine(dir, "prog.sh")
+        System.IO.File.WriteAllText(program, "#!/bin/sh" & vbLf & "echo ""$@"" > '" & output & "'" & vbLf)
+        Diagnostics.Process.Start("chmod", "+x " & program).WaitForExit()
+
+        Dim settings As INI.FileBase = AppFunctions.PropertyFile()
+        settings.SectionAdd("ReadProgInfo", True)
+        Dim section As INI.Section = settings.Item("ReadProgInfo", True)
+        section.Clear()
+        section.Key("ProgramName") = program
+        section.Key("Name") = "Echo"
+        section.Key("Parameter") = "%SelectImagesPaths%"
+        section.Key("FileDelimiter") = "FileParameter"
+        Try
+            Using host As New Form, bar As New ToolStrip
+                Dim view As Thumbnail.View = FileView(host, dir, "a.jpg", "b.jpg")
+                Dim programs As New clsProgramStart(settings, bar, view)
+                Assert.Equal(1, bar.Items.Count)
+                bar.Items(0).PerformClick()
+                Assert.True(WaitFor(Function() System.IO.File.Exists(output) AndAlso New IO.FileInfo(output).Length > 0), "program not started")
+                Dim args As String = System.IO.File.ReadAllText(output)
+                Assert.Contains(Path.Combine(dir, "a.jpg"), args)
+                Assert.Contains(Path.Combine(dir, "b.jpg"), args)
+            End Using
+        Finally
+            section.Clear()
+        End Try
+    End Sub
+
+End Class
