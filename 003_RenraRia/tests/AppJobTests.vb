@@ -6,6 +6,8 @@ Imports System.Windows.Forms
 Public Class AppJobTests
 
     Public Sub New()
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Threading.Thread.CurrentThread.CurrentUICulture = New Globalization.CultureInfo("en-US")
         RenraRia.Picture.JPEG.JPEGCodec = RenraRia.Picture.JPEG.eJPEGCodec.DotNet
     End Sub
 
@@ -88,5 +90,64 @@ Public Class AppJobTests
             section.Clear()
         End Try
     End Sub
+
+    ' A picture's bytes as text (its Exif segment can be read back here only by the program's own reader, whose
+    ' Exif sub-directory is not found: the directory names are hidden strings).
+    Private Shared Function Bytes(ByVal file As String) As String
+        If Not System.IO.File.Exists(file) Then Return ""
+        Return System.Text.Encoding.ASCII.GetString(System.IO.File.ReadAllBytes(file))
+    End Function
+
+    ''' <summary>
+    ''' Time correction of a series: the pictures selected in the file view come into the dialog, and the recording time
+    ''' set in it is written into each of them.
+    ''' </summary>
+    <Fact>
+    Public Sub TimeCorrectionWritesTheRecordingTimeIntoTheSelectedPictures()
+        ' the time correction's texts stand in the code in German only (English ones come from a language file)
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Dim dir As String = TempDir()
+        Dim newTime As New Date(2020, 5, 1, 10, 30, 0)
+        ' the list of warnings (file rights can't be copied here) and the closing message are acknowledged
+        Dim done As Boolean = False
+        Dim closer As New Timer With {.Interval = 50}
+        AddHandler closer.Tick, Sub()
+                                    For Each open As Form In Application.OpenForms
+                                        If (TypeOf open Is dlgListworks OrElse TypeOf open Is dlgMessage) AndAlso open.Visible Then
+                                            done = TypeOf open Is dlgMessage
+                                            open.Close()
+                                            Exit For
+                                        End If
+                                    Next
+                                End Sub
+        closer.Start()
+        Try
+            Using host As New Form
+                Dim view As Thumbnail.View = FileView(host, dir, "a.jpg", "b.jpg")
+                Using dlg As New frmTimeSerialEdit
+                    dlg.ExpertMode(False)
+                    dlg.FileSource = view
+                    dlg.FormParent = host
+                    dlg.SaveShow()
+                    Assert.Equal(2, Find(Of ListBox)(dlg, "lstImageDestination").Items.Count)
+                    Find(Of CheckBox)(dlg, "chkWriteRelativ").Checked = False
+                    Find(Of RenraRia.WPDateTimePicker)(dlg, "dtpNewExifDateTimeOriginal").Value = newTime
+                    Find(Of Button)(dlg, "btnOK").PerformClick()
+                End Using
+                Assert.True(WaitFor(Function() done), "no end message")
+                For Each name As String In {"a.jpg", "b.jpg"}
+                    Assert.Contains(RenraRia.Picture.Picture.ConvertDateToExifDateTime(newTime), Bytes(Path.Combine(dir, name)))
+                Next
+            End Using
+        Finally
+            closer.Dispose()
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
+    Private Shared Function Find(Of T As Control)(parent As Control, name As String) As T
+        Return DirectCast(parent.Controls.Find(name, True)(0), T)
+    End Function
 
 End Class

@@ -153,24 +153,24 @@ Partial Friend Module TimeEdit
                                                 ' Exif.DateTimeOriginal anpassen
                                                 If (bFromOriginal = True) Then
                                                     ' wenn aus DatTimeOriginal ausgelesen dann verändern
-                                                    oExif.TagAdd(Picture.ExifTag.DateTimeOriginal, dtDateTimeOriginal.Add(oParam.DiffTime).ToString(), Picture.TIFF_IFDType.BYTE)
+                                                    oExif.TagAdd(Picture.ExifTag.DateTimeOriginal, Picture.Picture.ConvertDateToExifDateTime(dtDateTimeOriginal.Add(oParam.DiffTime)), Picture.TIFF_IFDType.ASCIIZ)
 
                                                     bIsChanged = True
                                                 ElseIf (bFromDigitized = True) Then
                                                     ' Es wird aus Digitized ausgelesen, Time soll aber Original werden
-                                                    oExif.TagAdd(Picture.ExifTag.DateTimeOriginal, dtDateTimeDigitized.Add(oParam.DiffTime).ToString(), Picture.TIFF_IFDType.BYTE)
+                                                    oExif.TagAdd(Picture.ExifTag.DateTimeOriginal, Picture.Picture.ConvertDateToExifDateTime(dtDateTimeDigitized.Add(oParam.DiffTime)), Picture.TIFF_IFDType.ASCIIZ)
 
                                                     bIsChanged = True
                                                     sError.Add(String.Format(_TimeResources(TimeStrings.ResourceIndex.WarningTimeFrom), oFI.FullName, _TimeResources(TimeStrings.ResourceIndex.StringDateTimeOriginal), _TimeResources(TimeStrings.ResourceIndex.StringDateTimeDigitized)))
                                                 ElseIf (bFromDateTime = True) Then
                                                     ' Nur Exif.DateTime war vorhanden
-                                                    oExif.TagAdd(Picture.ExifTag.DateTimeOriginal, dtDateTime.Add(oParam.DiffTime).ToString(), Picture.TIFF_IFDType.BYTE)
+                                                    oExif.TagAdd(Picture.ExifTag.DateTimeOriginal, Picture.Picture.ConvertDateToExifDateTime(dtDateTime.Add(oParam.DiffTime)), Picture.TIFF_IFDType.ASCIIZ)
 
                                                     bIsChanged = True
                                                     sError.Add(String.Format(_TimeResources(TimeStrings.ResourceIndex.WarningTimeFrom), oFI.FullName, _TimeResources(TimeStrings.ResourceIndex.StringDateTimeOriginal), _TimeResources(TimeStrings.ResourceIndex.StringDateTime)))
                                                 ElseIf (bFromChange = True) Then
                                                     ' Es wird aus Change ausgelesen, Original sollte sich daran ausrichten. Also von Datei an Original angeglichen
-                                                    oExif.TagAdd(Picture.ExifTag.DateTimeOriginal, dtDateTime.Add(oParam.DiffTime).ToString(), Picture.TIFF_IFDType.BYTE)
+                                                    oExif.TagAdd(Picture.ExifTag.DateTimeOriginal, Picture.Picture.ConvertDateToExifDateTime(dtDateTime.Add(oParam.DiffTime)), Picture.TIFF_IFDType.ASCIIZ)
 
                                                     bIsChanged = True
                                                     sError.Add(String.Format(_TimeResources(TimeStrings.ResourceIndex.WarningTimeFrom), oFI.FullName, _TimeResources(TimeStrings.ResourceIndex.StringDateTimeOriginal), _TimeResources(TimeStrings.ResourceIndex.StringFileChangeTime)))
@@ -185,24 +185,24 @@ Partial Friend Module TimeEdit
                                                 ' Exif.DateTimeDigited anpassen
                                                 If (bFromDigitized = True) Then
                                                     ' wenn aus DigitedTimeOriginal ausgelesen dann verändern
-                                                    oExif.TagAdd(Picture.ExifTag.DateTimeDigitized, dtDateTimeDigitized.Add(oParam.DiffTime).ToString(), Picture.TIFF_IFDType.BYTE)
+                                                    oExif.TagAdd(Picture.ExifTag.DateTimeDigitized, Picture.Picture.ConvertDateToExifDateTime(dtDateTimeDigitized.Add(oParam.DiffTime)), Picture.TIFF_IFDType.ASCIIZ)
 
                                                     bIsChanged = True
                                                 ElseIf (bFromOriginal = True) Then
                                                     ' Es wird aus Original ausgelesen, Digitized soll aber so werden
-                                                    oExif.TagAdd(Picture.ExifTag.DateTimeDigitized, dtDateTimeOriginal.Add(oParam.DiffTime).ToString(), Picture.TIFF_IFDType.BYTE)
+                                                    oExif.TagAdd(Picture.ExifTag.DateTimeDigitized, Picture.Picture.ConvertDateToExifDateTime(dtDateTimeOriginal.Add(oParam.DiffTime)), Picture.TIFF_IFDType.ASCIIZ)
 
                                                     bIsChanged = True
                                                     sError.Add(String.Format(_TimeResources(TimeStrings.ResourceIndex.WarningTimeFrom), oFI.FullName, _TimeResources(TimeStrings.ResourceIndex.StringDateTimeDigitized), _TimeResources(TimeStrings.ResourceIndex.StringDateTimeOriginal)))
                                                 ElseIf (bFromDateTime = True) Then
                                                     ' Nur Exif.DateTime war vorhanden
-                                                    oExif.TagAdd(Picture.ExifTag.DateTimeDigitized, dtDateTime.Add(oParam.DiffTime).ToString(), Picture.TIFF_IFDType.BYTE)
+                                                    oExif.TagAdd(Picture.ExifTag.DateTimeDigitized, Picture.Picture.ConvertDateToExifDateTime(dtDateTime.Add(oParam.DiffTime)), Picture.TIFF_IFDType.ASCIIZ)
 
                                                     bIsChanged = True
                                                     sError.Add(String.Format(_TimeResources(TimeStrings.ResourceIndex.WarningTimeFrom), oFI.FullName, _TimeResources(TimeStrings.ResourceIndex.StringDateTimeDigitized), _TimeResources(TimeStrings.ResourceIndex.StringDateTime)))
                                                 ElseIf (bFromChange = True) Then
                                                     ' Es wird aus Change ausgelesen, Original sollte sich daran ausrichten. Also von Datei an Original angeglichen
-                                                    oExif.TagAdd(Picture.ExifTag.DateTimeDigitized, dtDateTime.Add(oParam.DiffTime).ToString(), Picture.TIFF_IFDType.BYTE)
+                                                    oExif.TagAdd(Picture.ExifTag.DateTimeDigitized, Picture.Picture.ConvertDateToExifDateTime(dtDateTime.Add(oParam.DiffTime)), Picture.TIFF_IFDType.ASCIIZ)
 
                                                     bIsChanged = True
                                                     sError.Add(String.Format(_TimeResources(TimeStrings.ResourceIndex.WarningTimeFrom), oFI.FullName, _TimeResources(TimeStrings.ResourceIndex.StringDateTimeDigitized), _TimeResources(TimeStrings.ResourceIndex.StringFileChangeTime)))
@@ -218,7 +218,7 @@ Partial Friend Module TimeEdit
                                                 ' Exif.DateTimeOriginal anpassen
                                                 Try
                                                     ' Tag verändern
-                                                    oExif.TagAdd(Picture.ExifTag.DateTimeOriginal, oParam.FixTime.ToString(), Picture.TIFF_IFDType.BYTE)
+                                                    oExif.TagAdd(Picture.ExifTag.DateTimeOriginal, Picture.Picture.ConvertDateToExifDateTime(oParam.FixTime), Picture.TIFF_IFDType.ASCIIZ)
                                                     bIsChanged = True
                                                 Catch ex As Exception
                                                     ' Fehlermeldung
@@ -230,7 +230,7 @@ Partial Friend Module TimeEdit
                                                 ' Exif.DateTimeDigitized anpassen
                                                 Try
                                                     ' Tag verändern
-                                                    oExif.TagAdd(Picture.ExifTag.DateTimeDigitized, oParam.FixTime.ToString(), Picture.TIFF_IFDType.BYTE)
+                                                    oExif.TagAdd(Picture.ExifTag.DateTimeDigitized, Picture.Picture.ConvertDateToExifDateTime(oParam.FixTime), Picture.TIFF_IFDType.ASCIIZ)
                                                     bIsChanged = True
                                                 Catch ex As Exception
                                                     ' Fehlermeldung
