@@ -2,7 +2,7 @@
 # Builds the three parts and runs every part's tests under Mono (inside Xvfb, since some tests touch forms).
 set -euo pipefail
 cd "$(dirname "$0")"
-export MONO_IOMAP=all LANG=${LANG:-C.UTF-8}
+export MONO_IOMAP=all LANG=en_US.UTF-8  # a named culture, as the start commands give it (the main window reads its language from it)
 runner="$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 parts=()
 for part in 001_INI 002_RenraRia 003_RenraRia; do

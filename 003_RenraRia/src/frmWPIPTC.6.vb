@@ -129,7 +129,7 @@ Partial Public Class frmWPIPTC
                     End If
                 Else
                     Select Case IO.Path.GetExtension(InputArguments(i)).ToLower
-                        Case "", "+ŪɮͧѠ", "*ůɭͦ", "*ŷɺ͵", "*Ũɯͭ"
+                        Case "+ŪɮͧѠ", "*ůɭͦ", "*ŷɺ͵", "*Ũɯͭ"
                             Using GPSTracksImport As New dlgGPSTracksImport
                                 GPSTracksImport.Import(InputArguments(i))
                                 GPSTracksImport.ShowDialog(Me)

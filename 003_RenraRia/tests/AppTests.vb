@@ -78,4 +78,45 @@ Public Class AppTests
         Assert.True(keyDialogShown)
     End Sub
 
+    ' Start: the main window as the program's start makes it (My.Forms.frmWPIPTC), with a folder on the command line:
+    ' its tabs stand, and the file list shows the folder's picture. The message boxes of the start (the FTP tab's
+    ' settings file refuses to open without the licence key) are answered as they come.
+    <Fact>
+    Public Sub MainWindowStartsWithItsTabsAndShowsTheFolderOfTheCommandLine()
+        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(folder)
+        Using bmp As New Drawing.Bitmap(40, 30)
+            bmp.Save(IO.Path.Combine(folder, "start.jpg"), Drawing.Imaging.ImageFormat.Jpeg)
+        End Using
+        Dim answer As New Timer With {.Interval = 100}
+        AddHandler answer.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                                        If TypeOf f Is dlgMessage AndAlso f.Visible Then f.Close()
+                                    Next
+                                End Sub
+        answer.Start()
+        My.CommandLine.AlternativeCommandLine.Clear()
+        My.CommandLine.AlternativeCommandLine.Add(folder)
+        Try
+            Using main As New frmWPIPTC()
+                main.Show()
+                Dim tabs As TabControl = Find(Of TabControl)(main, "TabControl")
+                Assert.Equal({"Suchen", "Exif", "XMP", "Kontakt", "ICCProfil", "Information", "tabBatch", "tabSearch"},
+                             tabs.TabPages.Cast(Of TabPage).Select(Function(t) t.Name).Take(8).ToArray())
+                Dim list As ListView = Find(Of ListView)(main, "ViewList")
+                ' the file list is virtual: its items are asked for by index
+                Dim names = Function() Enumerable.Range(0, list.VirtualListSize).Select(Function(i) list.Items(i).Text).ToArray()
+                Dim until As Date = Date.Now.AddSeconds(20)
+                Do While Not names().Contains("start.jpg") AndAlso Date.Now < until
+                    Application.DoEvents()
+                    Threading.Thread.Sleep(20)
+                Loop
+                Assert.Contains("start.jpg", names())
+            End Using
+        Finally
+            answer.Dispose()
+            My.CommandLine.AlternativeCommandLine.Clear()
+        End Try
+    End Sub
+
 End Class

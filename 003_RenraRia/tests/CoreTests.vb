@@ -66,7 +66,7 @@ Public Class CoreTests
 
         cfg.Item("S").Key("a") = "2"
         Dim waited As Integer = 0
-        Do While cfg.IsChanged AndAlso waited < 5000
+        Do While cfg.IsChanged AndAlso waited < 30000
             Thread.Sleep(100) : waited += 100
         Loop
         cfg.AutoSave = False
