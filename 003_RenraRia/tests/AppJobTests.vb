@@ -150,4 +150,66 @@ Public Class AppJobTests
         Return DirectCast(parent.Controls.Find(name, True)(0), T)
     End Function
 
+    ' A part of the main window by its field name (its controls are Friend, the parts it makes Private).
+    Private Shared Function Field(Of T)(ByVal owner As Object, ByVal name As String) As T
+        Const flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim p As Reflection.PropertyInfo = owner.GetType().GetProperty(name, flags)
+        If p IsNot Nothing Then Return DirectCast(p.GetValue(owner), T)
+        Return DirectCast(owner.GetType().GetField(name, flags).GetValue(owner), T)
+    End Function
+
+    ' The main window as the program's start makes it, on a folder given on the command line; the message boxes of
+    ' the start are answered as they come.
+    Private Shared Sub WithMainWindow(ByVal folder As String, ByVal act As Action(Of frmWPIPTC))
+        Dim answer As New Timer With {.Interval = 100}
+        AddHandler answer.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                                        If TypeOf f Is dlgMessage AndAlso f.Visible Then f.Close()
+                                    Next
+                                End Sub
+        answer.Start()
+        My.CommandLine.AlternativeCommandLine.Clear()
+        My.CommandLine.AlternativeCommandLine.Add(folder)
+        Try
+            Using main As New frmWPIPTC()
+                main.Show()
+                Dim list As ListView = Find(Of ListView)(main, "ViewList")
+                Assert.True(WaitFor(Function() list.VirtualListSize > 0), "no files")
+                act(main)
+            End Using
+        Finally
+            answer.Dispose()
+            My.CommandLine.AlternativeCommandLine.Clear()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' File binding: a picture focused in the file list is opened into the tabs and the recent files; the headline typed
+    ''' into the IPTC tab is saved into the picture by the File menu's Save.
+    ''' </summary>
+    <Fact>
+    Public Sub OpenedPictureIsEditedAndSaved()
+        Dim dir As String = TempDir()
+        Dim file As String = Path.Combine(dir, "a.jpg")
+        MakeJpeg(file)
+        WithMainWindow(dir,
+            Sub(main)
+                Field(Of Thumbnail.View)(main, "mv_FileView").SetFileFocus(file, True, True)
+                Dim status As ToolStripStatusLabel = Field(Of ToolStripStatusLabel)(main, "staFile")
+                Assert.True(WaitFor(Function() status.Text.StartsWith("a.jpg")), "not opened: " & status.Text)
+                ' the field's box ticked: its text goes into the picture
+                Find(Of CheckBox)(main, "chkHeadline").Checked = True
+                Find(Of TextBox)(main, "txtHeadline").Text = "Harbour at dawn"
+                Field(Of ToolStripMenuItem)(main, "SpeichernToolStripMenuItem").PerformClick()
+                Assert.Contains("Harbour at dawn", Bytes(file))
+                Dim recent As ToolStripMenuItem = Field(Of ToolStripMenuItem)(main, "tsmRecentList")
+                Dim menu As ToolStripMenuItem = Field(Of ToolStripMenuItem)(main, "DateiToolStripMenuItem")
+                menu.ShowDropDown()
+                recent.ShowDropDown()
+                Dim files As String() = recent.DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text).ToArray()
+                menu.HideDropDown()
+                Assert.Contains(file, files)
+            End Sub)
+    End Sub
+
 End Class
