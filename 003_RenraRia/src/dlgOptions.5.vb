@@ -52,6 +52,7 @@ Partial Public Class dlgOptions
         oRows.Add(CreateBoolEntry(_Resources(11), _oSection, INI_COLORCODING_ColorFullRow, True))
         oRows.Add(CreateBoolEntry(_Resources(12), _oSection, INI_COLORCODING_ColorFullRowOneColor, True))
 
+        _oINI.SectionAddIfNotExist(INI_SECTION_SETTINGS, True) ' a fresh settings file lacks it
         Dim oSettingsSection As INI.Section = _oINI.Item(INI_SECTION_SETTINGS, True)
 
         Try
@@ -152,6 +153,7 @@ Partial Public Class dlgOptions
         End With
 
         oRows = oSection.Rows
+        _oINI.SectionAddIfNotExist(INI_SECTION_ENCODE, True) ' a fresh settings file lacks it
         oRows.Add(CreateComboEntry(_Resources(86), _oINI.Item(INI_SECTION_ENCODE, True), INI_ENCODE_JPEGCODEC, eJPEGCodec.JPEGTurbo.ToString, [Enum].GetNames(GetType(eJPEGCodec))))
         oRows.Add(CreateBoolEntry(_Resources(87), _oINI.Item(INI_SECTION_ENCODE, True), INI_ENCODE_OVERWRITE, False))
         oRows.Add(CreateBoolEntry(_Resources(88), _oINI.Item(INI_SECTION_ENCODE, True), INI_ENCODE_RENAME, False))
@@ -177,6 +179,7 @@ Partial Public Class dlgOptions
             Next
             lstHistory.EndUpdate()
 
+            _oINI.SectionAddIfNotExist(INI_SECTION_SERVER, True) ' a fresh settings file lacks it
             oINISection = _oINI.Item(INI_SECTION_SERVER, True)
 
             Dim oNames As String() = oINISection.KeyObjectRootNameArray(INI_SECTION_SERVER)

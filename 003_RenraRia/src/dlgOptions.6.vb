@@ -395,6 +395,7 @@ Partial Public Class dlgOptions
     Private Sub InitIPTCData()
         Dim s As INI.Section
         Try
+            _oIPTCReplace.SectionAddIfNotExist("IPTCReplaceStrings", True) ' a fresh replacement file lacks it
             s = _oIPTCReplace("IPTCReplaceStrings", True)
             dgvIPTCReplace.Rows.Clear()
             dgvIPTCReplace.Rows.Add(CreateBoolEntry(_Resources(35), s, "Enabled", True))

@@ -212,4 +212,56 @@ Public Class AppJobTests
             End Sub)
     End Sub
 
+    ' Works the next form of type T once it is shown (a timer ticks inside its modal loop); it is closed afterwards
+    ' in any case, so a failing step cannot leave the test waiting.
+    Private Shared Sub WhenShown(Of T As Form)(act As Action(Of T))
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick,
+            Sub()
+                For Each f As Form In Application.OpenForms
+                    Dim dialog As T = TryCast(f, T)
+                    If dialog Is Nothing OrElse Not dialog.Visible Then Continue For
+                    timer.Stop()
+                    timer.Dispose()
+                    Try
+                        act(dialog)
+                    Finally
+                        If Not dialog.IsDisposed AndAlso dialog.Visible Then dialog.Close()
+                    End Try
+                    Exit For
+                Next
+            End Sub
+        timer.Start()
+    End Sub
+
+    ''' <summary>
+    ''' Settings: the options dialog, made on the main window's settings as its handler makes it, shows the favourite
+    ''' folders stored in the settings. (Its OK and the main window's handler around it write into sections whose
+    ''' names are hidden strings: they can't run here.)
+    ''' </summary>
+    <Fact>
+    Public Sub OptionsShowTheStoredFavouriteFolders()
+        Dim dir As String = TempDir()
+        MakeJpeg(Path.Combine(dir, "a.jpg"))
+        Dim settings As INI.FileBase = AppFunctions.PropertyFile()
+        settings.SectionAdd("Favorites", True)
+        settings.Item("Favorites", True).Key("Favorite0") = dir
+        ' the value the dialog gives the favourites' Note switch in a fresh settings file is a hidden string (empty
+        ' here, which the switch can't read): the settings hold it as an earlier start would have left it
+        settings.Item("Favorites", True).Key("Note") = "1"
+        Try
+            WithMainWindow(dir,
+                Sub(main)
+                    Using dialog As New dlgOptions(Field(Of RenraRia.Initialization.InitClasses)(main, "mv_WindowsINIT"))
+                        dialog.Show(main)
+                        Assert.Contains(dir, Find(Of ListBox)(dialog, "lstFavorite").Items.Cast(Of Object).Select(Function(i) i.ToString()))
+                        Find(Of Button)(dialog, "Cancel_Button").PerformClick()
+                    End Using
+                End Sub)
+        Finally
+            settings.Item("Favorites", True).KeyDelete("Favorite0")
+            settings.Save(False)
+        End Try
+    End Sub
+
 End Class
