@@ -113,7 +113,7 @@ Partial Public Class frmWPIPTC
         If mv_Verbinder.Show Is Nothing Then
             mv_Verbinder.Show = New ViewPicture(AppFunctions.PropertyFile())
         End If
-        If AppFunctions.PropertyFile().SectionExists("") Then
+        If AppFunctions.PropertyFile().Item("", False) IsNot Nothing Then
             AppFunctions.PropertyFile().Item("", True).Clear()
             AppFunctions.PropertyFile().IsChanged = True
             AppFunctions.PropertyFile().Save(False)

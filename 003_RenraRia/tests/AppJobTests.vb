@@ -264,4 +264,31 @@ Public Class AppJobTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Window layout: the reset clears the stored layout of the main window, and the restore puts a moved splitter
+    ''' back where the layout starts.
+    ''' </summary>
+    <Fact>
+    Public Sub LayoutResetAndRestoreBringBackTheStartLayout()
+        Dim dir As String = TempDir()
+        MakeJpeg(Path.Combine(dir, "a.jpg"))
+        WithMainWindow(dir,
+            Sub(main)
+                Dim reset As ToolStripMenuItem = Field(Of ToolStripMenuItem)(main, "ResetDialogdarstellungToolStripMenuItem")
+                Dim restore As ToolStripMenuItem = Field(Of ToolStripMenuItem)(main, "DialogdarstellungWiederherstellenToolStripMenuItem")
+                Dim splitter As SplitContainer = Find(Of SplitContainer)(main, "SplitMaster")
+                Dim layout As RenraRia.Initialization.InitClasses = Field(Of RenraRia.Initialization.InitClasses)(main, "mv_WindowsINIT")
+                splitter.SplitterDistance += 37
+                layout.Save()
+                Assert.NotEmpty(layout.PropertySection.Keys())
+                reset.PerformClick()
+                Assert.Empty(layout.PropertySection.Keys())
+                restore.PerformClick()
+                Dim start As Integer = splitter.SplitterDistance
+                splitter.SplitterDistance = start + 37
+                restore.PerformClick()
+                Assert.Equal(start, splitter.SplitterDistance)
+            End Sub)
+    End Sub
+
 End Class
