@@ -88,7 +88,7 @@ Partial Public Class dlgLanguage
         Try
             grdLanguage.SuspendLayout()
             _InternCellChanging = True
-            For Each iniSecDE As INI.Section In oINI_DE.Sections
+            For Each iniSecDE As INI.Section In oINI_DE.Sections(VariantType.Array Or VariantType.Object)
                 Dim iniKeysDE() As INI.Key
                 Dim iniKeysEN() As INI.Key
 

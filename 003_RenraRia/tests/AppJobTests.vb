@@ -291,4 +291,27 @@ Public Class AppJobTests
             End Sub)
     End Sub
 
+    ''' <summary>
+    ''' Licence order: the Help menu's order item shows the order form; the company use asks for the tax number, and the
+    ''' order sent leaves the program unlicensed (no key comes of it).
+    ''' </summary>
+    <Fact>
+    Public Sub LicenceOrderFormLeavesTheProgramUnlicensed()
+        Dim dir As String = TempDir()
+        MakeJpeg(Path.Combine(dir, "a.jpg"))
+        WithMainWindow(dir,
+            Sub(main)
+                Dim taxNumberAsked As Boolean = False
+                WhenShown(Of LizenzBestellFormular)(
+                    Sub(order)
+                        Find(Of ComboBox)(order, "cmbUsing").SelectedIndex = 1
+                        taxNumberAsked = Find(Of TextBox)(order, "txtUSIDCode").Enabled
+                        Find(Of Button)(order, "OK_Button").PerformClick()
+                    End Sub)
+                Field(Of ToolStripMenuItem)(main, "tsmOrderLicense").PerformClick()
+                Assert.True(taxNumberAsked)
+                Assert.Equal(0, AppFunctions.LicVersion)
+            End Sub)
+    End Sub
+
 End Class
