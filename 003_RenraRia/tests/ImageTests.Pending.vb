@@ -1,9 +1,7 @@
 Imports System.Drawing
 Imports System.Windows.Forms
 
-' Tests of the viewer and stereo jobs (area 5-IMG). They need ViewPicture and frmStereo in the build, which wait for
-' Thumbnail.View (6-BRW). Tests.vbproj leaves this file out until then (its Compile Remove line goes with them).
-' They ran green in a build with every file in.
+' Tests of the viewer and stereo jobs (area 5-IMG).
 Public Class ImageJobTests
 
     Shared Sub New()
