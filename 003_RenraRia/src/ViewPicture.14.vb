@@ -122,7 +122,7 @@ Partial Class ViewPicture
 
         Select Case filter
             Case "*.jpg;*.jpeg;*.jpe;*.jfif", "*.tif;*.tiff", "*.png", "*.gif", "*.bmp;*.rle;*.dib", "+.wdp", "*.*", "*.jpg", "*.tif"
-                Using dlg As New dlgPictureSaveFormat(fileName, pic, filter, AppFunctions.ExifWriteSupport = AppFunctions.ExifCharSet.UTF8)
+                Using dlg As New dlgPictureSaveFormat(fileName, pic, Path.GetExtension(fileName), AppFunctions.ExifWriteSupport = AppFunctions.ExifCharSet.UTF8)
                     Select Case dlg.ShowDialog(Me)
                         Case Windows.Forms.DialogResult.None
                             RenraRia.MessageBox.Message.Show(_Resources(17), "", RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")

@@ -108,13 +108,7 @@ Public Class ImageJobTests
             End Using
             b.Save(f, Imaging.ImageFormat.Jpeg)
         End Using
-        Dim closer As New Timer With {.Interval = 50}
-        AddHandler closer.Tick, Sub()
-                                    For Each open As Form In Application.OpenForms
-                                        If TypeOf open Is dlgMessage AndAlso open.Visible Then open.Close() : Exit For
-                                    Next
-                                End Sub
-        closer.Start()
+        Dim closer As Timer = MessageCloser()
         Try
             Using frm As New frmStereo()
                 frm.Show()
@@ -130,6 +124,140 @@ Public Class ImageJobTests
         Finally
             closer.Stop()
         End Try
+    End Sub
+
+    ' Closes each message the windows show (the anaglyph views' message of frmStereo: ValteVel is not here).
+    Private Shared Function MessageCloser() As Timer
+        Dim closer As New Timer With {.Interval = 50}
+        AddHandler closer.Tick, Sub()
+                                    For Each open As Form In Application.OpenForms
+                                        If TypeOf open Is dlgMessage AndAlso open.Visible Then open.Close() : Exit For
+                                    Next
+                                End Sub
+        closer.Start()
+        Return closer
+    End Function
+
+    ' The main window's file view (Thumbnail.View on a virtual list) holding the given pictures.
+    Private Shared Function FileView(ByVal host As Form, ByVal ParamArray files As String()) As Thumbnail.View
+        Dim list As New ListView With {.VirtualMode = True}
+        host.Controls.Add(list)
+        host.Show()
+        Dim view As New Thumbnail.View(list, Nothing, New ToolStripLabel, Nothing)
+        view.Shown()
+        view.CreateItems(files)
+        Dim until As Date = Now.AddSeconds(10)
+        While list.VirtualListSize < files.Length AndAlso Now < until
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+        Return view
+    End Function
+
+    ' Stereo from two pictures (the main window's tsm3DImageCreate: New frmStereo(file view), Show): the two pictures
+    ' selected in the file view become the left and right view, shown side by side as cross view.
+    <Fact>
+    Public Sub StereoWindowMakesAStereoPictureFromTheTwoSelectedPictures()
+        Dim closer As Timer = MessageCloser()
+        Try
+            Using host As New Form
+                Dim view As Thumbnail.View = FileView(host, TestPicture(), TestPicture())
+                Dim list As ListView = DirectCast(host.Controls(0), ListView)
+                list.SelectedIndices.Add(0)
+                list.SelectedIndices.Add(1)
+                Using frm As New frmStereo(view)
+                    frm.Show(host)
+                    Application.DoEvents()
+                    Member(Of ComboBox)(frm, "cmb3DView").SelectedIndex = 6 ' Cross3D
+                    Assert.Equal(New Size(320, 200), Member(Of WPImage)(frm, "imgLeft").Image.Size)
+                    Assert.Equal(New Size(320, 200), Member(Of WPImage)(frm, "imgRight").Image.Size)
+                    Assert.Equal(New Size(640, 200), Member(Of WPImage)(frm, "img3DView").Image.Size)
+                    frm.Close()
+                End Using
+            End Using
+        Finally
+            closer.Stop()
+        End Try
+    End Sub
+
+    ' The viewer's "save with areas" (mnuSaveViewPictureWithAreas): dlgWorkFigure, then the file dialog, then the
+    ' format dialog for the chosen file's format, handed the worked picture (its figures burnt in). The format dialog's
+    ' own save picks the writer by hidden extension names, so the test ends at the dialog.
+    <Fact>
+    Public Sub ViewerHandsThePictureWithItsFiguresToTheFormatDialog()
+        Const Flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance
+        Dim target As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".png")
+        Dim page As TabPage = Nothing
+        Dim worker As New Timer With {.Interval = 50}
+        AddHandler worker.Tick,
+            Sub()
+                For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                    If Not f.Visible Then Continue For
+                    If TypeOf f Is dlgWorkFigure Then
+                        DirectCast(f.Controls.Find("OK_Button", True)(0), Button).PerformClick()
+                    ElseIf f.GetType().Name = "DialogForm" Then ' Mono's file dialog
+                        Dim dialog As Object = f.GetType().GetField("owner", Flags).GetValue(f)
+                        DirectCast(GetType(FileDialog).GetField("fileNameComboBox", Flags).GetValue(dialog), ComboBox).Text = target
+                        DirectCast(GetType(FileDialog).GetField("openSaveButton", Flags).GetValue(dialog), Button).PerformClick()
+                    ElseIf TypeOf f Is dlgPictureSaveFormat Then
+                        page = DirectCast(f, dlgPictureSaveFormat).tbcParameter.SelectedTab
+                        DirectCast(f.Controls.Find("Cancel_Button", True)(0), Button).PerformClick()
+                    ElseIf TypeOf f Is dlgMessage Then
+                        f.Close()
+                    Else
+                        Continue For
+                    End If
+                    Exit For
+                Next
+            End Sub
+        worker.Start()
+        Try
+            Dim cfg As New INI.FileBase(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".ini"))
+            Using viewer As New ViewPicture(cfg), pic As New RenraRia.Picture.Picture(TestPicture())
+                viewer.SetPicture(pic, False)
+                viewer.Show()
+                Application.DoEvents()
+                Member(Of WPImage)(viewer, "ImageView").AddFigure(New WPImage.RectangleFigure(New Point(20, 30), New Size(100, 60), New Pen(Color.Red, 4), "frame"))
+                Member(Of ToolStripMenuItem)(viewer, "mnuSaveViewPictureWithAreas").PerformClick()
+                Assert.NotNull(page)
+                Assert.Equal("tabPNG", page.Name)
+                viewer.Close()
+            End Using
+        Finally
+            worker.Stop()
+        End Try
+    End Sub
+
+    ' The face detection helper (frmFaceDetectHelper, made with the file view; nothing in the main window opens it):
+    ' for the picture focused in the file view it shows the grey image the detector scans (the picture scaled to
+    ' ImageMaxSideLength) and its brightness histogram (the Accord stand-in finds no faces here).
+    ' The histogram window frmColorUtilities holds WPF fields, which Mono cannot load: followed through the code only.
+    <Fact>
+    Public Sub FaceDetectionHelperShowsTheScanImageAndItsHistogram()
+        Dim f As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".png")
+        Using b As New Bitmap(512, 256, Imaging.PixelFormat.Format24bppRgb)
+            Using g As Graphics = Graphics.FromImage(b)
+                g.Clear(Color.White)
+                g.FillRectangle(Brushes.Black, 0, 0, 256, 256)
+            End Using
+            b.Save(f, Imaging.ImageFormat.Png)
+        End Using
+        Using host As New Form
+            Dim view As Thumbnail.View = FileView(host, f)
+            Dim list As ListView = DirectCast(host.Controls(0), ListView)
+            list.Items(0).Focused = True
+            list.SelectedIndices.Add(0)
+            Using frm As New frmFaceDetectHelper(view)
+                frm.Show()
+                Application.DoEvents()
+                Assert.Equal(New Size(256, 128), Member(Of WPImage)(frm, "DetectImage").Image.Size)
+                Dim histogram As Bitmap = DirectCast(Member(Of PictureBox)(frm, "imgHistogram").Image, Bitmap)
+                Assert.Equal(Color.Yellow.ToArgb, histogram.GetPixel(0, histogram.Height - 1).ToArgb)
+                Assert.Equal(Color.Green.ToArgb, histogram.GetPixel(128, histogram.Height - 1).ToArgb)
+                Assert.Equal(Color.Yellow.ToArgb, histogram.GetPixel(255, histogram.Height - 1).ToArgb)
+                frm.Close()
+            End Using
+        End Using
     End Sub
 
     Private Shared Function Member(Of T)(ByVal owner As Object, ByVal name As String) As T

@@ -49,41 +49,6 @@ Public Class ImageTests
         End Using
     End Sub
 
-    ' The face detection helper's detector (frmFaceDetectHelper shows its scan image, histogram and faces):
-    ' Calc builds the grey image the detector scans (the picture scaled to ImageMaxSideLength) and reports
-    ' its brightness histogram; ScanFullImage scans it (the Accord stand-in finds no faces here).
-    ' The histogram window frmColorUtilities and RenraRia.Picture.Histogram hold WPF fields, which Mono
-    ' cannot load, so they are followed through the code only.
-    <Fact>
-    Public Sub FaceDetectionHelperScanImageAndHistogram()
-        Using picture As New Bitmap(512, 256, Imaging.PixelFormat.Format24bppRgb)
-            Using g As Graphics = Graphics.FromImage(picture)
-                g.Clear(Color.White)
-                g.FillRectangle(Brushes.Black, 0, 0, 256, 256)
-            End Using
-            Using detector As New RenraRia.Picture.FaceDetection.FaceDetection(picture)
-                Dim histogram As RenraRia.Picture.FaceDetection.FaceDetection.oHistogram = Nothing
-                Dim changed As Integer = 0
-                AddHandler detector.NewHistogram, Sub(sender, h) histogram = h
-                AddHandler detector.ScanImageChanged, Sub(sender) changed += 1
-                detector.Calc()
-                Assert.NotNull(histogram)
-                Assert.Equal(New Size(256, 128), detector.ScanDisplayImage.Size)
-                Dim values As Integer() = histogram.Values
-                Assert.Equal(128 * 128, values(0))
-                Assert.Equal(128 * 128, values(255))
-                Using view As Bitmap = histogram.CreateHistogramImage(50, Color.Yellow, Color.Green)
-                    Assert.Equal(New Size(256, 50), view.Size)
-                    Assert.Equal(Color.Yellow.ToArgb, view.GetPixel(0, 49).ToArgb)
-                    Assert.Equal(Color.Green.ToArgb, view.GetPixel(128, 49).ToArgb)
-                End Using
-                detector.ScanFullImage()
-                Assert.Equal(2, changed)
-                Assert.Empty(detector.Faces)
-            End Using
-        End Using
-    End Sub
-
     ' Convert (the main window's tsbConvert, as frmWPIPTC runs it): the tab chosen in dlgPictureSaveFormat gives the
     ' parameters; the target is the picture's name with the parameters' extension, written by their converter.
     <Fact>
