@@ -101,9 +101,8 @@ Public Class PrintTests
     Public Sub SimplePrintSendsThePictureToTheQueue()
         Dim file As String = MakePicture(Color.Red)
         Using dlg As New frmPrint
-            dlg.Show()
-            Application.DoEvents()
             dlg.AddPicture(New RenraRia.Picture.Picture(file, False, False))
+            dlg.Show()
             Application.DoEvents()
             Dim before As String() = PdfFiles()
             Member(Of ToolStripButton)(dlg, "tsbPrint").PerformClick()
