@@ -182,6 +182,7 @@ Partial Class dlgFigureHelper
         'labFontColor
         '
         resources.ApplyResources(Me.labFontColor, "labFontColor")
+        Me.labFontColor.ColumnCount = 4 ' the .resx lacks the table's layout; its cells and spans take four columns
         Me.labFontColor.Controls.Add(Me.labCount, 0, 0)
         Me.labFontColor.Controls.Add(Me.radOrienationPortrait, 2, 4)
         Me.labFontColor.Controls.Add(Me.numCount, 1, 0)

@@ -173,4 +173,37 @@ Public Class PrintTests
         End Using
     End Sub
 
+    ' Print assistant (tsbAssistance, a template made with dlgFigureHelper): three picture places on a page, filled with
+    ' the files handed in as the main window hands its selection (AddPictureToTemplate). (Printed here, the page comes
+    ' out magnified: libgdiplus's PostScript page takes a pixel for a point, 300/72 of the printer's dots.)
+    <Fact>
+    Public Sub AssistantTemplateTakesThePictures()
+        Dim helper As New Timer With {.Interval = 50}
+        AddHandler helper.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms
+                                        If TypeOf f Is dlgFigureHelper AndAlso f.Visible Then
+                                            DirectCast(f.Controls.Find("numCount", True)(0), NumericUpDown).Value = 3
+                                            DirectCast(f.Controls.Find("OK_Button", True)(0), Button).PerformClick()
+                                            Exit For
+                                        End If
+                                    Next
+                                End Sub
+        helper.Start()
+        Try
+            Using dlg As New frmPrint
+                dlg.Show()
+                Application.DoEvents()
+                Member(Of ToolStripButton)(dlg, "tsbAssistance").PerformClick()
+                Dim places = Member(Of WPImage)(dlg, "PrintPreview").Figures.Cast(Of WPImage.GroupFigure).ToArray()
+                Assert.Equal(3, places.Length)
+                Dim files = {Color.Red, Color.Blue, Color.Lime}.Select(Function(c) New RenraRia.File.FileInfo(MakePicture(c))).ToArray()
+                Assert.True(dlg.AddPictureToTemplate(files, Nothing))
+                Assert.Equal(files.Select(Function(f) f.FullName), places.Select(Function(g) g.Figures.OfType(Of WPImage.PictureFigure).Single().ImageFile))
+                dlg.Close()
+            End Using
+        Finally
+            helper.Stop()
+        End Try
+    End Sub
+
 End Class
