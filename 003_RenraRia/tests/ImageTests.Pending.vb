@@ -23,7 +23,7 @@ Public Class ImageJobTests
     End Function
 
     ' The viewer (the IPTC window's Show button: New ViewPicture(settings), SetPicture): the picture is shown fitted
-    ' into the window, and zoomed on request.
+    ' into the window, zoomed by the zoom menu and fitted again.
     <Fact>
     Public Sub ViewerShowsAndZoomsThePicture()
         Dim cfg As New INI.FileBase(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".ini"))
@@ -38,8 +38,10 @@ Public Class ImageJobTests
                 Dim view As WPImage = DirectCast(GetType(ViewPicture).GetProperty("ImageView", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).GetValue(viewer), WPImage)
                 Assert.Equal(New Size(320, 200), view.Image.Size)
                 Assert.Equal(-1.0, view.ZoomFactor)
-                view.ZoomFactor = 2
+                Member(Of ToolStripMenuItem)(viewer, "Zoom2").PerformClick()
                 Assert.Equal(2.0, view.ZoomFactor)
+                Member(Of ToolStripMenuItem)(viewer, "InFensterEinpassenToolStripMenuItem").PerformClick()
+                Assert.Equal(-1.0, view.ZoomFactor)
                 viewer.Close()
             End Using
         End Using
