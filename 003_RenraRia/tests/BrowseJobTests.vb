@@ -188,4 +188,39 @@ Public Class BrowseJobTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Mail: the pictures chosen in the file view go into a mail file, and 001's mail tool is started with it. The tool
+    ''' ends at INI.File's licence check (an unhandled INISecurityException: exit code 1, which the view reports); a mail
+    ''' file not written would end it with 101, a tool not started with 200 or 201.
+    ''' </summary>
+    <Fact>
+    Public Sub MailToolIsStartedWithTheChosenPictures()
+        Dim dir As String = TempDir()
+        MakeJpeg(Path.Combine(dir, "a.jpg"), 40, 30)
+        Using frm As New Form, list As New ListView With {.VirtualMode = True}, tree As New DirView
+            frm.Controls.Add(list)
+            frm.Controls.Add(tree)
+            frm.Show()
+            tree.PropertyFile = AppFunctions.PropertyFile()
+            Dim view As New Thumbnail.View(list, tree, New ToolStripLabel, New ToolStripProgressBar)
+            tree.SelectPath(dir, True)
+            Assert.True(WaitFor(Function() list.VirtualListSize = 1))
+            list.SelectedIndices.Add(0)
+            Dim shown As String = Nothing
+            Dim answer As New Timer With {.Interval = 100}
+            AddHandler answer.Tick, Sub()
+                                        For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                                            If TypeOf f Is dlgMessage AndAlso f.Visible Then
+                                                shown = Field(Of String)(f, "_Message")
+                                                f.Close()
+                                            End If
+                                        Next
+                                    End Sub
+            answer.Start()
+            view.SendeMail()
+            answer.Dispose()
+            Assert.Contains(CType(1, RenraRia.Mail.MailWrapper.ErrorNr).ToString() & " (1)", shown)
+        End Using
+    End Sub
+
 End Class
