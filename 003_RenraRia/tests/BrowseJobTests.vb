@@ -188,6 +188,21 @@ Public Class BrowseJobTests
         End Using
     End Sub
 
+    ' Closes each message box of the program as it comes up and keeps its text (the timer ticks inside its modal loop).
+    Private Shared Function AnswerMessages(ByVal shown As List(Of String)) As Timer
+        Dim answer As New Timer With {.Interval = 100}
+        AddHandler answer.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                                        If TypeOf f Is dlgMessage AndAlso f.Visible Then
+                                            shown.Add(Field(Of String)(f, "_Message"))
+                                            f.Close()
+                                        End If
+                                    Next
+                                End Sub
+        answer.Start()
+        Return answer
+    End Function
+
     ''' <summary>
     ''' Mail: the pictures chosen in the file view go into a mail file, and 001's mail tool is started with it. The tool
     ''' ends at INI.File's licence check (an unhandled INISecurityException: exit code 1, which the view reports); a mail
@@ -206,20 +221,68 @@ Public Class BrowseJobTests
             tree.SelectPath(dir, True)
             Assert.True(WaitFor(Function() list.VirtualListSize = 1))
             list.SelectedIndices.Add(0)
-            Dim shown As String = Nothing
-            Dim answer As New Timer With {.Interval = 100}
-            AddHandler answer.Tick, Sub()
-                                        For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
-                                            If TypeOf f Is dlgMessage AndAlso f.Visible Then
-                                                shown = Field(Of String)(f, "_Message")
-                                                f.Close()
-                                            End If
-                                        Next
-                                    End Sub
-            answer.Start()
-            view.SendeMail()
-            answer.Dispose()
-            Assert.Contains(CType(1, RenraRia.Mail.MailWrapper.ErrorNr).ToString() & " (1)", shown)
+            Dim shown As New List(Of String)
+            Using AnswerMessages(shown)
+                view.SendeMail()
+            End Using
+            Assert.Contains(CType(1, RenraRia.Mail.MailWrapper.ErrorNr).ToString() & " (1)", shown.Single())
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' File actions: a picture chosen in the file view is deleted through the view's context menu (Selection, Delete)
+    ''' and leaves the view; the other picture stays.
+    ''' </summary>
+    <Fact>
+    Public Sub ContextMenuDeletesTheChosenPicture()
+        Dim dir As String = TempDir()
+        MakeJpeg(Path.Combine(dir, "a.jpg"), 40, 30)
+        MakeJpeg(Path.Combine(dir, "b.jpg"), 40, 30)
+        Using frm As New Form, list As New ListView With {.VirtualMode = True}, tree As New DirView
+            frm.Controls.Add(list)
+            frm.Controls.Add(tree)
+            frm.Show()
+            tree.PropertyFile = AppFunctions.PropertyFile()
+            Dim view As New Thumbnail.View(list, tree, New ToolStripLabel, New ToolStripProgressBar)
+            view.FileGroups = AppFunctions.FileGroups()                ' as the main window sets it
+            tree.SelectPath(dir, True)
+            Assert.True(WaitFor(Function() list.VirtualListSize = 2))
+            Dim first As String = view.Files()(0).Name
+            list.SelectedIndices.Add(0)
+            Dim delete As ToolStripItem = list.ContextMenuStrip.Items.OfType(Of ToolStripMenuItem)().
+                Select(Function(m) m.DropDownItems("mv_Delete")).First(Function(i) i IsNot Nothing)
+            Dim shown As New List(Of String)
+            Using AnswerMessages(shown)
+                delete.PerformClick()
+            End Using
+            Assert.Empty(shown)
+            Assert.False(System.IO.File.Exists(Path.Combine(dir, first)))
+            Assert.True(WaitFor(Function() list.VirtualListSize = 1), "items: " & list.VirtualListSize)
+            Assert.NotEqual(first, view.Files()(0).Name)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Browse: the view menu of the file view's context menu shows the folder's pictures as a list, with details and as icons.
+    ''' </summary>
+    <Fact>
+    Public Sub ViewMenuShowsListDetailsAndIcons()
+        Dim dir As String = TempDir()
+        MakeJpeg(Path.Combine(dir, "a.jpg"), 40, 30)
+        Using frm As New Form, list As New ListView With {.VirtualMode = True}, tree As New DirView
+            frm.Controls.Add(list)
+            frm.Controls.Add(tree)
+            frm.Show()
+            tree.PropertyFile = AppFunctions.PropertyFile()
+            Dim view As New Thumbnail.View(list, tree, New ToolStripLabel, New ToolStripProgressBar)
+            tree.SelectPath(dir, True)
+            Assert.True(WaitFor(Function() list.VirtualListSize = 1))
+            Dim viewMenu As ToolStripMenuItem = list.ContextMenuStrip.Items.OfType(Of ToolStripMenuItem)().First(Function(m) m.DropDownItems.ContainsKey("mv_List"))
+            For Each shown In {Tuple.Create("mv_List", System.Windows.Forms.View.List), Tuple.Create("mv_Tiles", System.Windows.Forms.View.Details), Tuple.Create("mv_TypeView", System.Windows.Forms.View.LargeIcon)}
+                viewMenu.DropDownItems(shown.Item1).PerformClick()
+                Assert.Equal(shown.Item2, list.View)
+                Assert.Equal("a.jpg", list.Items(0).Text)
+            Next
         End Using
     End Sub
 

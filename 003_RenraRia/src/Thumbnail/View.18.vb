@@ -164,12 +164,7 @@ Partial Public Class View
             If lstFilesErased.Count > 0 Then
                 Select Case API.ShellErase(lstFilesErased.ToArray, _bEraseToRecycleBin, True, mv_FileView.Handle)
                     Case API.SysReturn.Ok
-                        mv_FileView.Invoke(New DelegateSubWithNoParam(
-                                           Sub()
-                                               For Each Item As ListViewItem In mv_FileView.SelectedItems
-                                                   Item.Remove()
-                                               Next
-                                           End Sub))
+                        RemoveItems()
                     Case API.SysReturn.Cancel
                         bRet = False
                     Case Else
