@@ -125,15 +125,20 @@ Public Class CardTests
         Return condition()
     End Function
 
-    ' Batch work: frmProcess works its list on every picture of a set (here a value set into IPTC City), saves the
-    ' pictures and closes itself when no error came up.
+    ' Batch work, unattended (the main window's command-line switch -6 and its list of pictures): the saved work list
+    ' (here a value set into IPTC City) is read from Batch.ini and frmProcess works it on every picture, saves them and
+    ' is ready when no error came up.
     <Fact>
-    Public Sub BatchWorkerSetsTheValueInEveryPicture()
+    Public Sub UnattendedBatchSetsTheValueInEveryPicture()
         Dim folder As String = Path.Combine(MakeCard(Nothing, "a.jpg", "b.jpg"), "DCIM", "100TEST")
         Dim files = Directory.GetFiles(folder).Select(Function(f) RenraRia.File.FileInfo.Create(f)).ToArray()
-        Dim task As New Batch.ValueSet With {.MetaType = Batch.MetaType.IPTC, .Variable = "City", .Value = "Berlin"}
-        Dim worker As New frmProcess(files, {task}, Nothing)
-        Assert.True(WaitFor(Function() worker.IsDisposed OrElse Not worker.Visible), "the worker stays open with errors in its output box")
+        Dim batchLists As New INI.FileBase(AppFunctions.PropertyPath() & "Batch.ini")
+        batchLists.SectionAddIfNotExist("Unattended", True)
+        batchLists.Item("Unattended", True).Key("0") = New Batch.ValueSet With {.MetaType = Batch.MetaType.IPTC, .Variable = "City", .Value = "Berlin"}.Save()
+        batchLists.Save(False)
+        Using worker As frmProcess = Batch.View.CreateProcessInstance("Unattended", files)
+            Assert.True(WaitFor(Function() worker.IsReady), "the worker is not ready")
+        End Using
         Assert.Equal({"Berlin", "Berlin"}, Directory.GetFiles(folder).Select(Function(f) City(f)))
     End Sub
 
