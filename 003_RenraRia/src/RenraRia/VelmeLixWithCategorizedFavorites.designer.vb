@@ -292,7 +292,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
         '
         Me.ImageList.ImageStream = CType(resources.GetObject("ImageList.ImageStream"), ImageListStreamer)
         Me.ImageList.TransparentColor = Color.Transparent
-        Me.ImageList.Images.SetKeyName(0, NameOf(VelmeLixWithCategorizedFavorites))
+        Me.ImageList.Images.SetKeyName(0, "")
         Me.ImageList.Images.SetKeyName(1, "")
         '
         'ilDragSymbols
