@@ -47,6 +47,7 @@ Public Class EditWorks
     mv_INI.SectionAdd(mv_Combo.Name, True)
     mv_Section = mv_INI(mv_Combo.Name, True)
 
+    mv_INI.SectionAddIfNotExist(cv, False)
     mv_bInsertValue = CBool(mv_INI(cv, True).KeyExt(cs_InsertValue, cs_yes))
 
     With mv_TextBox

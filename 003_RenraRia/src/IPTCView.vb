@@ -295,6 +295,7 @@ Public Class IPTCView
     ''' <summary>Liest die Einstellungen der Felder (Favoriten, Listen) neu ein.</summary>
     Public Sub InitFormular()
         If _INI Is Nothing Then Return
+        _INI.SectionAddIfNotExist(SettingsSection, False)
         Dim Section As INI.Section = _INI.Item(SettingsSection, True)
         For Each Works As IPTCControlWorks In _Works
             Works.Load(Section)

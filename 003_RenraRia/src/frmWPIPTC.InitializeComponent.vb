@@ -865,6 +865,8 @@ Partial Class frmWPIPTC
         'cmbBatchDirection
         '
         Me.cmbBatchDirection.Name = "cmbBatchDirection"
+        Me.cmbBatchDirection.DropDownStyle = ComboBoxStyle.DropDownList
+        Me.cmbBatchDirection.Items.AddRange(New Object() {"IPTC -> Exif", "Exif -> IPTC"}) 'Batch.Direction: ToExif, ToIPTC
         '
         'cmdBatchDelete
         '

@@ -294,6 +294,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
         Me.ImageList.TransparentColor = Color.Transparent
         Me.ImageList.Images.SetKeyName(0, "")
         Me.ImageList.Images.SetKeyName(1, "")
+        Me.ImageList.Images.Add("VelmeLixWithCategorizedFavorites", New Bitmap(16, 16)) 'the favourites' symbol that New takes by the class name: a blank placeholder
         '
         'ilDragSymbols
         '
