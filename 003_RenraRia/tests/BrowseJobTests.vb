@@ -286,4 +286,77 @@ Public Class BrowseJobTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Batch work: in the main window's batch tab a saved work list (a value set into IPTC City) is chosen in the tool strip's
+    ''' list and started on the pictures chosen in the file view; frmProcess writes the value into each of them. (The tab's
+    ''' own variable lists carry hidden names: a value set put together there names no variable here.)
+    ''' </summary>
+    <Fact>
+    Public Sub BatchTabRunsASavedListOnTheChosenPictures()
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Threading.Thread.CurrentThread.CurrentUICulture = New Globalization.CultureInfo("en-US")
+        Dim dir As String = TempDir()
+        MakeJpeg(Path.Combine(dir, "a.jpg"), 40, 30)
+        MakeJpeg(Path.Combine(dir, "b.jpg"), 40, 30)
+        Dim batchLists As New INI.FileBase(AppFunctions.PropertyPath() & "Batch.ini")
+        batchLists.SectionAddIfNotExist("TabList", True)
+        batchLists.Item("TabList", True).Key("0") = New Global.Batch.ValueSet With {.MetaType = Global.Batch.MetaType.IPTC, .Variable = "City", .Value = "Berlin"}.Save()
+        batchLists.Save(False)
+        Dim shown As New List(Of String)
+        Using answer As Timer = AnswerMessages(shown), main As New frmWPIPTC()
+            main.Show()
+            Dim list As ListView = Field(Of ListView)(main, "ViewList")
+            Field(Of DirView)(main, "ViewFolder").SelectPath(dir, True)
+            Assert.True(WaitFor(Function() list.VirtualListSize = 2), "items: " & list.VirtualListSize)
+            list.SelectedIndices.Add(0)
+            list.SelectedIndices.Add(1)
+
+            Dim tabs As TabControl = Field(Of TabControl)(main, "TabControl")
+            tabs.SelectedTab = tabs.TabPages("tabBatch")
+            Dim batch As Object = Field(Of Object)(main, "mv_BatchView")
+            Dim sections As ToolStripWPComboBox = Field(Of ToolStripWPComboBox)(batch, "mv_lstBatchSectionList")
+            sections.SelectedIndex = sections.Items.IndexOf("TabList")
+            GetType(ComboBox).GetMethod("OnSelectionChangeCommitted", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(sections.Control, {EventArgs.Empty})
+            Field(Of ToolStripButton)(batch, "mv_cmdAction").PerformClick()
+            Dim cities = Function() Directory.GetFiles(dir).Select(Function(f) CardTestsCity(f)).ToArray()
+            Assert.True(WaitFor(Function() cities().All(Function(c) c = "Berlin")), String.Join(",", cities()) & " " & String.Join(" | ", shown))
+        End Using
+    End Sub
+
+    ' The IPTC city of a picture, "" where it has none.
+    Private Shared Function CardTestsCity(ByVal file As String) As String
+        Using pic As New RenraRia.Picture.Picture(file, True, False)
+            If Not pic.HasIPTC Then Return ""
+            Dim tags = New RenraRia.Metadata.IPTC(pic.IPTCObject).Tag(IPTCApplicationTag.City)
+            Return If(tags.Length = 0, "", CType(tags(0).Value, Binary).getASCIIZ(0, 0))
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' File search dialog: Ctrl+F in the file view opens it; the text typed into it moves the focus to the first picture
+    ''' whose name holds it.
+    ''' </summary>
+    <Fact>
+    Public Sub FileSearchDialogFocusesTheFileTyped()
+        Dim dir As String = TempDir()
+        MakeJpeg(Path.Combine(dir, "a.jpg"), 40, 30)
+        MakeJpeg(Path.Combine(dir, "b.jpg"), 40, 30)
+        Using frm As New Form, list As New ListView With {.VirtualMode = True}, tree As New DirView
+            frm.Controls.Add(list)
+            frm.Controls.Add(tree)
+            frm.Show()
+            tree.PropertyFile = AppFunctions.PropertyFile()
+            Dim view As New Thumbnail.View(list, tree, New ToolStripLabel, New ToolStripProgressBar)
+            tree.SelectPath(dir, True)
+            Assert.True(WaitFor(Function() list.VirtualListSize = 2))
+            list.FocusedItem = list.Items(0)
+            GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(list, {New KeyEventArgs(Keys.Control Or Keys.F)})
+            Dim dlg As dlgFileSearch = Application.OpenForms.OfType(Of dlgFileSearch)().Single()
+            Dim strip = DirectCast(dlg.Controls.Find("StatusStrip", False)(0), StatusStrip)
+            strip.Items("txtSearchText").Text = "b."
+            Assert.EndsWith("b.jpg", list.FocusedItem.Name)
+            dlg.Close()
+        End Using
+    End Sub
+
 End Class

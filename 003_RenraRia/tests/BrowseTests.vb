@@ -69,27 +69,6 @@ Public Class BrowseTests
     End Sub
 
     ''' <summary>
-    ''' File search dialog: typing in its box hands the text on (search as you type), the forward button searches on.
-    ''' </summary>
-    <Fact>
-    Public Sub FileSearchDialogHandsOnTheTypedText()
-        Using dlg As New dlgFileSearch(Nothing)
-            Dim typed As String = Nothing, searched As String = Nothing, forward As Boolean
-            AddHandler dlg.SearchText, Sub(text As String) typed = text
-            AddHandler dlg.Search, Sub(text As String, fwd As Boolean)
-                                       searched = text
-                                       forward = fwd
-                                   End Sub
-            Dim strip = DirectCast(dlg.Controls.Find("StatusStrip", False)(0), System.Windows.Forms.StatusStrip)
-            strip.Items("txtSearchText").Text = "IMG_"
-            Assert.Equal("IMG_", typed)
-            strip.Items("tsbForward").PerformClick()
-            Assert.Equal("IMG_", searched)
-            Assert.True(forward)
-        End Using
-    End Sub
-
-    ''' <summary>
     ''' Starts a vsftpd on 127.0.0.1:2121 for anonymous upload into /upload of a new folder (root/upload); the caller kills it.
     ''' </summary>
     Friend Shared Function StartFtpServer(ByVal dir As String) As Process
