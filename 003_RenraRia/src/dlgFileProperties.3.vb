@@ -90,12 +90,12 @@ Partial Public Class dlgFileProperties
         _Resources = GetLocalResources(cultureName, _CurrentCultureName)
     End Sub
 
-    Private Sub btnApplyAndClose_Click(sender As Object, e As EventArgs)
+    Private Sub btnApplyAndClose_Click(sender As Object, e As EventArgs) Handles OK_Button.Click
         btnApply.PerformClick()
         Me.DialogResult = DialogResult.OK : Me.Close()
     End Sub
 
-    Private Sub btnClose_Click(sender As Object, e As EventArgs)
+    Private Sub btnClose_Click(sender As Object, e As EventArgs) Handles Cancel_Button.Click
         Me.DialogResult = Windows.Forms.DialogResult.Cancel : Me.Close()
     End Sub
 End Class

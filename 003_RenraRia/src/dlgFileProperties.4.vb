@@ -219,7 +219,7 @@ Partial Public Class dlgFileProperties
         Next fi
     End Sub
 
-    Private Sub chkArchive_CheckStateChanged(sender As Object, e As EventArgs)
+    Private Sub chkArchive_CheckStateChanged(sender As Object, e As EventArgs) Handles chkArchive.CheckStateChanged, chkReadOnly.CheckStateChanged, chkHidden.CheckStateChanged, chkIndexed.CheckStateChanged
         CheckDirty()
     End Sub
 
@@ -259,7 +259,7 @@ Partial Public Class dlgFileProperties
         End If
     End Sub
 
-    Private Sub chkArchive_Click(sender As Object, e As EventArgs)
+    Private Sub chkArchive_Click(sender As Object, e As EventArgs) Handles btnApply.Click
         Dim newAttributes As FileAttributes = 0
         If chkArchive.CheckState.Equals(chkArchive.Tag) = False AndAlso chkArchive.CheckState = CheckState.Checked Then newAttributes = FileAttributes.Archive
         If chkReadOnly.CheckState.Equals(chkReadOnly.Tag) = False AndAlso chkReadOnly.CheckState = CheckState.Checked Then newAttributes = newAttributes Or FileAttributes.ReadOnly
@@ -291,7 +291,7 @@ Partial Public Class dlgFileProperties
         CheckDirty()
     End Sub
 
-    Private Sub tabMain_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub tabMain_SelectedIndexChanged(sender As Object, e As EventArgs) Handles TabControl.SelectedIndexChanged
         Static LoadingGrid As Boolean = False
         Select Case DirectCast(sender, AlleTro).SelectedIndex
             Case 1

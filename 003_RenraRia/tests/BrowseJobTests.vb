@@ -110,35 +110,26 @@ Public Class BrowseJobTests
     End Sub
 
     ''' <summary>
-    ''' Search: the search tab finds the pictures of a folder whose Exif value matches the criterion entered in the search
-    ''' mask, and shows them in the file view (the tab laid out under the names the main window's designer gives).
+    ''' Search: the main window's search tab finds the pictures of a folder whose Exif value matches the criterion entered in
+    ''' the search mask, and shows them in the file view.
     ''' </summary>
     <Fact>
     Public Sub SearchTabFindsPicturesByTheirExifValue()
         Dim dir As String = TempDir()
         MakeJpegWithArtist(Path.Combine(dir, "jane.jpg"), "Jane")
         MakeJpegWithArtist(Path.Combine(dir, "joe.jpg"), "Joe")
-        Using frm As New Form, list As New ListView With {.VirtualMode = True}, page As New TabPage With {.Name = "tabSearch"}
-            Dim tabs As New TabControl With {.Dock = DockStyle.Fill}
-            tabs.TabPages.Add(page)
-            frm.Controls.Add(tabs)
-            frm.Controls.Add(list)
-            page.Controls.Add(New WPSplitContainer With {.Name = "SeekMaster"})
-            page.Controls.Add(New RenraRia.Dialog.Routinen.VelmeLix With {.Name = "lstSearch"})
-            page.Controls.Add(New Button With {.Name = "cmdSearchUp"})
-            page.Controls.Add(New Button With {.Name = "cmdSearchDown"})
-            page.Controls.Add(New Button With {.Name = "cmdSearchDelete"})
-            Dim tools As New ToolStrip
-            Dim run As New ToolStripButton With {.Name = "tsbSearchWorkRun"}
-            tools.Items.AddRange(New ToolStripItem() {run, New ToolStripWPComboBox With {.Name = "tscmbSearchSection"},
-                                                      New ToolStripButton With {.Name = "tsbSearchSectionAdd"}, New ToolStripButton With {.Name = "tsbSearchSectionDel"}})
-            frm.Controls.Add(tools)
-            frm.Show()
-            Dim view As New Thumbnail.View(list, Nothing, New ToolStripLabel, Nothing)
-            view.Shown()
-            Dim search As New Search.Formular(view, page, tools, New ToolStripProgressBar, New ToolStripStatusLabel)
-
-            Dim mask As SearchMask = DirectCast(DirectCast(page.Controls("SeekMaster"), SplitContainer).Panel1.Controls(0), SearchMask)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Threading.Thread.CurrentThread.CurrentUICulture = New Globalization.CultureInfo("en-US")
+        Using answer As Timer = AnswerMessages(New List(Of String)), main As New frmWPIPTC()
+            main.Show()
+            Dim tabs As TabControl = Field(Of TabControl)(main, "TabControl")
+            Dim page As TabPage = tabs.TabPages("tabSearch")
+            If Not page.Enabled Then Field(Of ToolStripMenuItem)(main, "mnuExpertMode").PerformClick() ' the expert mode opens the tabs after the second
+            tabs.SelectedTab = page
+            Dim search As Search.Formular = Field(Of Search.Formular)(main, "mv_SearchView")
+            Dim view As Thumbnail.View = Field(Of Thumbnail.View)(main, "mv_FileView")
+            Dim run As ToolStripButton = Field(Of ToolStripButton)(main, "tsbSearchWorkRun")
+            Dim mask As SearchMask = DirectCast(page.Controls.Find("SeekMaster", True)(0), SplitContainer).Panel1.Controls.OfType(Of SearchMask)().Single()
             Field(Of TextBox)(mask, "txtSearchLocation").Text = dir
             Field(Of Button)(mask, "cmdSearchLocationAdd").PerformClick()
             Dim metaType As ListBox = Field(Of ListBox)(mask, "lstSearchMetaType")
