@@ -350,4 +350,44 @@ Public Class BrowseJobTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Rename dialog: F2 in the file view opens it for the chosen pictures, which are renamed by the pattern typed into it
+    ''' (Exif variable and running number from the number set in the dialog).
+    ''' </summary>
+    <Fact>
+    Public Sub RenameDialogRenamesTheChosenPicturesByThePattern()
+        Dim dir As String = TempDir()
+        MakeJpegWithArtist(Path.Combine(dir, "IMG_1.jpg"), "Jane")
+        MakeJpegWithArtist(Path.Combine(dir, "IMG_2.jpg"), "Jane")
+        Using frm As New Form, list As New ListView With {.VirtualMode = True}, tree As New DirView
+            frm.Controls.Add(list)
+            frm.Controls.Add(tree)
+            frm.Show()
+            tree.PropertyFile = AppFunctions.PropertyFile()
+            Dim view As New Thumbnail.View(list, tree, New ToolStripLabel, New ToolStripProgressBar)
+            tree.SelectPath(dir, True)
+            Assert.True(WaitFor(Function() list.VirtualListSize = 2))
+            list.SelectedIndices.Add(0)
+            list.SelectedIndices.Add(1)
+            Dim typed As Diagnostics.Stopwatch = Nothing
+            Dim timer As New Timer With {.Interval = 100}
+            AddHandler timer.Tick, Sub()
+                                       Dim dlg As dlgRename = Application.OpenForms.OfType(Of dlgRename)().FirstOrDefault(Function(f) f.Visible)
+                                       If dlg Is Nothing Then Return
+                                       If typed Is Nothing Then
+                                           Field(Of NumericUpDown)(dlg, "numLfdNr").Value = 7
+                                           Field(Of TextBox)(dlg, "txtRenameString").Text = "%Artist%_%NNN%"
+                                           typed = Diagnostics.Stopwatch.StartNew()
+                                       ElseIf typed.ElapsedMilliseconds > 3000 Then ' the dialog reads the pictures' values meanwhile
+                                           timer.Stop()
+                                           Field(Of Button)(dlg, "OK_Button").PerformClick()
+                                       End If
+                                   End Sub
+            timer.Start()
+            GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(list, {New KeyEventArgs(Keys.F2)})
+            timer.Dispose()
+            Assert.Equal({"Jane_007.jpg", "Jane_008.jpg"}, Directory.GetFiles(dir).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(n) n).ToArray())
+        End Using
+    End Sub
+
 End Class

@@ -69,20 +69,25 @@ Public Class BrowseTests
     End Sub
 
     ''' <summary>
-    ''' Starts a vsftpd on 127.0.0.1:2121 for anonymous upload into /upload of a new folder (root/upload); the caller kills it.
+    ''' Starts a vsftpd on 127.0.0.1 (on a free port, given back) for anonymous upload into /upload of a new folder
+    ''' (root/upload); the caller kills it.
     ''' </summary>
-    Friend Shared Function StartFtpServer(ByVal dir As String) As Process
+    Friend Shared Function StartFtpServer(ByVal dir As String, ByRef port As Integer) As Process
         Dim root As String = Path.Combine(dir, "root")
         Directory.CreateDirectory(Path.Combine(root, "upload"))
         Directory.CreateDirectory(Path.Combine(dir, "empty"))
         ' vsftpd refuses a writable root for anonymous users: the root stays 755, the upload folder is 777
         Process.Start("chmod", "755 " & root).WaitForExit()
         Process.Start("chmod", "777 " & Path.Combine(root, "upload")).WaitForExit()
+        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        probe.Start()
+        port = CType(probe.LocalEndpoint, Net.IPEndPoint).Port
+        probe.Stop()
         Dim conf As String = Path.Combine(dir, "vsftpd.conf")
-        System.IO.File.WriteAllLines(conf, {"listen=YES", "listen_address=127.0.0.1", "listen_port=2121", "background=NO",
+        System.IO.File.WriteAllLines(conf, {"listen=YES", "listen_address=127.0.0.1", "listen_port=" & port, "background=NO",
             "anonymous_enable=YES", "local_enable=NO", "write_enable=YES", "anon_upload_enable=YES", "anon_mkdir_write_enable=YES",
             "anon_other_write_enable=YES", "anon_root=" & root, "anon_umask=022", "no_anon_password=YES", "pasv_enable=YES",
-            "pasv_address=127.0.0.1", "pasv_min_port=30000", "pasv_max_port=30100", "seccomp_sandbox=NO",
+            "pasv_address=127.0.0.1", "pasv_min_port=" & (port + 1), "pasv_max_port=" & (port + 40), "seccomp_sandbox=NO",
             "secure_chroot_dir=" & Path.Combine(dir, "empty")})
         Dim server As Process = Process.Start(New ProcessStartInfo("/usr/sbin/vsftpd", conf) With {.UseShellExecute = False})
         Threading.Thread.Sleep(500)
@@ -100,9 +105,10 @@ Public Class BrowseTests
         Using b As New System.Drawing.Bitmap(64, 48)
             b.Save(picture, System.Drawing.Imaging.ImageFormat.Jpeg)
         End Using
-        Dim server As Process = StartFtpServer(dir)
+        Dim port As Integer
+        Dim server As Process = StartFtpServer(dir, port)
         Try
-            Dim client As New RenraRia.FTP("ftp://127.0.0.1:2121", "anonymous", "guest", False)
+            Dim client As New RenraRia.FTP("ftp://127.0.0.1:" & port, "anonymous", "guest", False)
             Dim items As List(Of RenraRia.FTP.FTPListItem) = client.DirectoryRead("/", False)
             Assert.NotNull(items)
             Assert.Contains(items, Function(i) i.IsFolder AndAlso i.Name = "upload")
@@ -115,51 +121,11 @@ Public Class BrowseTests
             While sw.ElapsedMilliseconds < 20000 AndAlso Not (System.IO.File.Exists(uploaded) AndAlso New System.IO.FileInfo(uploaded).Length = New System.IO.FileInfo(picture).Length)
                 Threading.Thread.Sleep(50)
             End While
-            Assert.True(System.IO.File.Exists(uploaded), "not uploaded")
+            Assert.True(System.IO.File.Exists(uploaded), "not uploaded: " & states(0).OperationException?.ToString())
             Assert.Equal(System.IO.File.ReadAllBytes(picture), System.IO.File.ReadAllBytes(uploaded))
         Finally
             If Not server.HasExited Then server.Kill()
         End Try
-    End Sub
-
-    ''' <summary>
-    ''' Rename dialog: the pictures handed to the dialog are renamed by the pattern typed into it (Exif variable and
-    ''' running number from the number set in the dialog).
-    ''' </summary>
-    <Fact>
-    Public Sub RenameDialogRenamesThePicturesByThePattern()
-        RenraRia.Picture.JPEG.JPEGCodec = RenraRia.Picture.JPEG.eJPEGCodec.DotNet
-        Dim dir As String = TempDir()
-        Dim files As New List(Of String)
-        For Each name As String In {"IMG_1.jpg", "IMG_2.jpg"}
-            Dim f As String = Path.Combine(dir, name)
-            Using b As New System.Drawing.Bitmap(16, 12)
-                b.Save(f, System.Drawing.Imaging.ImageFormat.Jpeg)
-            End Using
-            Dim pic As New RenraRia.Picture.Picture(f, False, True)
-            Dim jpg As RenraRia.Picture.JPEG = CType(pic.SourceClass, RenraRia.Picture.JPEG)
-            jpg.ExifCreate()
-            jpg.ExifObject().Page(0).TagAdd(RenraRia.Picture.ExifTag.Artist, "Jane")
-            pic.Save(f)
-            files.Add(f)
-        Next
-        Const flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance
-        Using dlg As New dlgRename(Nothing)
-            Dim renamed As String() = Nothing
-            AddHandler dlg.RenamedFiles, Sub(names As String()) renamed = names
-            dlg.FillFiles(RenraRia.File.FileInfo.Create(files))
-            dlg.Show()
-            DirectCast(GetType(dlgRename).GetProperty("numLfdNr", flags).GetValue(dlg), System.Windows.Forms.NumericUpDown).Value = 7
-            DirectCast(GetType(dlgRename).GetProperty("txtRenameString", flags).GetValue(dlg), System.Windows.Forms.TextBox).Text = "%Artist%_%NNN%"
-            Dim sw As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
-            While sw.ElapsedMilliseconds < 3000
-                System.Windows.Forms.Application.DoEvents()
-                Threading.Thread.Sleep(20)
-            End While
-            DirectCast(GetType(dlgRename).GetProperty("OK_Button", flags).GetValue(dlg), System.Windows.Forms.Button).PerformClick()
-            Assert.Equal({"Jane_007.jpg", "Jane_008.jpg"}, Directory.GetFiles(dir).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(n) n).ToArray())
-            Assert.Equal(2, renamed.Length)
-        End Using
     End Sub
 
 End Class

@@ -19,7 +19,7 @@ Partial Public Class View
         End If
         Select Case (mv_Mode)
             Case Is = View.ViewMode.DirectoryList
-                mv_FileView.Items.Clear()
+                RemoveAllFileItems(False)
                 If (mv_Shown = True) AndAlso (mv_DirView Is Nothing = False) Then Call ReadVirtualDir(mv_DirView.Path, mv_SearchPattern, _GUID, mv_DirView.CurrentNode)
             Case Is = View.ViewMode.PictureList
                 Dim p_Files As New List(Of FileInfo)
