@@ -390,4 +390,43 @@ Public Class BrowseJobTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' File actions: the picture chosen in the file view is copied into the folder picked in the folder chooser that the
+    ''' view's context menu (Selection, copy to) opens.
+    ''' </summary>
+    <Fact>
+    Public Sub ContextMenuCopiesThePictureToThePickedFolder()
+        Dim dir As String = TempDir()
+        Dim target As String = TempDir()
+        MakeJpeg(Path.Combine(dir, "a.jpg"), 40, 30)
+        Using frm As New Form, list As New ListView With {.VirtualMode = True}, tree As New DirView
+            frm.Controls.Add(list)
+            frm.Controls.Add(tree)
+            frm.Show()
+            tree.PropertyFile = AppFunctions.PropertyFile()
+            Dim view As New Thumbnail.View(list, tree, New ToolStripLabel, New ToolStripProgressBar)
+            view.FileGroups = AppFunctions.FileGroups()
+            tree.SelectPath(dir, True)
+            Assert.True(WaitFor(Function() list.VirtualListSize = 1))
+            list.SelectedIndices.Add(0)
+            ' the user picks the target folder in the folder chooser (Mono's) and confirms it
+            Dim timer As New Timer With {.Interval = 100}
+            AddHandler timer.Tick, Sub()
+                                       Dim chooser As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso f.GetType().Name = "DialogForm")
+                                       If chooser Is Nothing Then Return
+                                       timer.Stop()
+                                       Dim owner As Object = Field(Of Object)(chooser, "owner")
+                                       owner.GetType().GetField("selectedPath", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(owner, target)
+                                       chooser.DialogResult = DialogResult.OK
+                                   End Sub
+            timer.Start()
+            Dim copyTo As ToolStripItem = list.ContextMenuStrip.Items.OfType(Of ToolStripMenuItem)().
+                Select(Function(m) m.DropDownItems("mv_Paste")).First(Function(i) i IsNot Nothing)
+            copyTo.PerformClick()
+            timer.Dispose()
+            Assert.True(System.IO.File.Exists(Path.Combine(target, "a.jpg")))
+            Assert.True(System.IO.File.Exists(Path.Combine(dir, "a.jpg")))
+        End Using
+    End Sub
+
 End Class
