@@ -110,35 +110,26 @@ Public Class BrowseJobTests
     End Sub
 
     ''' <summary>
-    ''' Search: the search tab finds the pictures of a folder whose Exif value matches the criterion entered in the search
-    ''' mask, and shows them in the file view (the tab laid out under the names the main window's designer gives).
+    ''' Search: the main window's search tab finds the pictures of a folder whose Exif value matches the criterion entered in
+    ''' the search mask, and shows them in the file view.
     ''' </summary>
     <Fact>
     Public Sub SearchTabFindsPicturesByTheirExifValue()
         Dim dir As String = TempDir()
         MakeJpegWithArtist(Path.Combine(dir, "jane.jpg"), "Jane")
         MakeJpegWithArtist(Path.Combine(dir, "joe.jpg"), "Joe")
-        Using frm As New Form, list As New ListView With {.VirtualMode = True}, page As New TabPage With {.Name = "tabSearch"}
-            Dim tabs As New TabControl With {.Dock = DockStyle.Fill}
-            tabs.TabPages.Add(page)
-            frm.Controls.Add(tabs)
-            frm.Controls.Add(list)
-            page.Controls.Add(New WPSplitContainer With {.Name = "SeekMaster"})
-            page.Controls.Add(New RenraRia.Dialog.Routinen.VelmeLix With {.Name = "lstSearch"})
-            page.Controls.Add(New Button With {.Name = "cmdSearchUp"})
-            page.Controls.Add(New Button With {.Name = "cmdSearchDown"})
-            page.Controls.Add(New Button With {.Name = "cmdSearchDelete"})
-            Dim tools As New ToolStrip
-            Dim run As New ToolStripButton With {.Name = "tsbSearchWorkRun"}
-            tools.Items.AddRange(New ToolStripItem() {run, New ToolStripWPComboBox With {.Name = "tscmbSearchSection"},
-                                                      New ToolStripButton With {.Name = "tsbSearchSectionAdd"}, New ToolStripButton With {.Name = "tsbSearchSectionDel"}})
-            frm.Controls.Add(tools)
-            frm.Show()
-            Dim view As New Thumbnail.View(list, Nothing, New ToolStripLabel, Nothing)
-            view.Shown()
-            Dim search As New Search.Formular(view, page, tools, New ToolStripProgressBar, New ToolStripStatusLabel)
-
-            Dim mask As SearchMask = DirectCast(DirectCast(page.Controls("SeekMaster"), SplitContainer).Panel1.Controls(0), SearchMask)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Threading.Thread.CurrentThread.CurrentUICulture = New Globalization.CultureInfo("en-US")
+        Using answer As Timer = AnswerMessages(New List(Of String)), main As New frmWPIPTC()
+            main.Show()
+            Dim tabs As TabControl = Field(Of TabControl)(main, "TabControl")
+            Dim page As TabPage = tabs.TabPages("tabSearch")
+            If Not page.Enabled Then Field(Of ToolStripMenuItem)(main, "mnuExpertMode").PerformClick() ' the expert mode opens the tabs after the second
+            tabs.SelectedTab = page
+            Dim search As Search.Formular = Field(Of Search.Formular)(main, "mv_SearchView")
+            Dim view As Thumbnail.View = Field(Of Thumbnail.View)(main, "mv_FileView")
+            Dim run As ToolStripButton = Field(Of ToolStripButton)(main, "tsbSearchWorkRun")
+            Dim mask As SearchMask = DirectCast(page.Controls.Find("SeekMaster", True)(0), SplitContainer).Panel1.Controls.OfType(Of SearchMask)().Single()
             Field(Of TextBox)(mask, "txtSearchLocation").Text = dir
             Field(Of Button)(mask, "cmdSearchLocationAdd").PerformClick()
             Dim metaType As ListBox = Field(Of ListBox)(mask, "lstSearchMetaType")
@@ -185,6 +176,256 @@ Public Class BrowseJobTests
                                         Return p.ExifObject IsNot Nothing AndAlso "Jane".Equals(CStr(p.ExifObject.Page(0).Tag(RenraRia.Picture.ExifTag.Artist)?.Value))
                                     End Using
                                 End Function), "not imported")
+        End Using
+    End Sub
+
+    ' Closes each message box of the program as it comes up and keeps its text (the timer ticks inside its modal loop).
+    Private Shared Function AnswerMessages(ByVal shown As List(Of String)) As Timer
+        Dim answer As New Timer With {.Interval = 100}
+        AddHandler answer.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                                        If TypeOf f Is dlgMessage AndAlso f.Visible Then
+                                            shown.Add(Field(Of String)(f, "_Message"))
+                                            f.Close()
+                                        End If
+                                    Next
+                                End Sub
+        answer.Start()
+        Return answer
+    End Function
+
+    ''' <summary>
+    ''' Mail: the pictures chosen in the file view go into a mail file, and 001's mail tool is started with it. The tool
+    ''' ends at INI.File's licence check (an unhandled INISecurityException: exit code 1, which the view reports); a mail
+    ''' file not written would end it with 101, a tool not started with 200 or 201.
+    ''' </summary>
+    <Fact>
+    Public Sub MailToolIsStartedWithTheChosenPictures()
+        Dim dir As String = TempDir()
+        MakeJpeg(Path.Combine(dir, "a.jpg"), 40, 30)
+        Using frm As New Form, list As New ListView With {.VirtualMode = True}, tree As New DirView
+            frm.Controls.Add(list)
+            frm.Controls.Add(tree)
+            frm.Show()
+            tree.PropertyFile = AppFunctions.PropertyFile()
+            Dim view As New Thumbnail.View(list, tree, New ToolStripLabel, New ToolStripProgressBar)
+            tree.SelectPath(dir, True)
+            Assert.True(WaitFor(Function() list.VirtualListSize = 1))
+            list.SelectedIndices.Add(0)
+            Dim shown As New List(Of String)
+            Using AnswerMessages(shown)
+                view.SendeMail()
+            End Using
+            Assert.Contains(CType(1, RenraRia.Mail.MailWrapper.ErrorNr).ToString() & " (1)", shown.Single())
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' File actions: a picture chosen in the file view is deleted through the view's context menu (Selection, Delete)
+    ''' and leaves the view; the other picture stays.
+    ''' </summary>
+    <Fact>
+    Public Sub ContextMenuDeletesTheChosenPicture()
+        Dim dir As String = TempDir()
+        MakeJpeg(Path.Combine(dir, "a.jpg"), 40, 30)
+        MakeJpeg(Path.Combine(dir, "b.jpg"), 40, 30)
+        Using frm As New Form, list As New ListView With {.VirtualMode = True}, tree As New DirView
+            frm.Controls.Add(list)
+            frm.Controls.Add(tree)
+            frm.Show()
+            tree.PropertyFile = AppFunctions.PropertyFile()
+            Dim view As New Thumbnail.View(list, tree, New ToolStripLabel, New ToolStripProgressBar)
+            view.FileGroups = AppFunctions.FileGroups()                ' as the main window sets it
+            tree.SelectPath(dir, True)
+            Assert.True(WaitFor(Function() list.VirtualListSize = 2))
+            Dim first As String = view.Files()(0).Name
+            list.SelectedIndices.Add(0)
+            Dim delete As ToolStripItem = list.ContextMenuStrip.Items.OfType(Of ToolStripMenuItem)().
+                Select(Function(m) m.DropDownItems("mv_Delete")).First(Function(i) i IsNot Nothing)
+            Dim shown As New List(Of String)
+            Using AnswerMessages(shown)
+                delete.PerformClick()
+            End Using
+            Assert.Empty(shown)
+            Assert.False(System.IO.File.Exists(Path.Combine(dir, first)))
+            Assert.True(WaitFor(Function() list.VirtualListSize = 1), "items: " & list.VirtualListSize)
+            Assert.NotEqual(first, view.Files()(0).Name)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Browse: the view menu of the file view's context menu shows the folder's pictures as a list, with details and as icons.
+    ''' </summary>
+    <Fact>
+    Public Sub ViewMenuShowsListDetailsAndIcons()
+        Dim dir As String = TempDir()
+        MakeJpeg(Path.Combine(dir, "a.jpg"), 40, 30)
+        Using frm As New Form, list As New ListView With {.VirtualMode = True}, tree As New DirView
+            frm.Controls.Add(list)
+            frm.Controls.Add(tree)
+            frm.Show()
+            tree.PropertyFile = AppFunctions.PropertyFile()
+            Dim view As New Thumbnail.View(list, tree, New ToolStripLabel, New ToolStripProgressBar)
+            tree.SelectPath(dir, True)
+            Assert.True(WaitFor(Function() list.VirtualListSize = 1))
+            Dim viewMenu As ToolStripMenuItem = list.ContextMenuStrip.Items.OfType(Of ToolStripMenuItem)().First(Function(m) m.DropDownItems.ContainsKey("mv_List"))
+            For Each shown In {Tuple.Create("mv_List", System.Windows.Forms.View.List), Tuple.Create("mv_Tiles", System.Windows.Forms.View.Details), Tuple.Create("mv_TypeView", System.Windows.Forms.View.LargeIcon)}
+                viewMenu.DropDownItems(shown.Item1).PerformClick()
+                Assert.Equal(shown.Item2, list.View)
+                Assert.Equal("a.jpg", list.Items(0).Text)
+            Next
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Batch work: in the main window's batch tab a saved work list (a value set into IPTC City) is chosen in the tool strip's
+    ''' list and started on the pictures chosen in the file view; frmProcess writes the value into each of them. (The tab's
+    ''' own variable lists carry hidden names: a value set put together there names no variable here.)
+    ''' </summary>
+    <Fact>
+    Public Sub BatchTabRunsASavedListOnTheChosenPictures()
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Threading.Thread.CurrentThread.CurrentUICulture = New Globalization.CultureInfo("en-US")
+        Dim dir As String = TempDir()
+        MakeJpeg(Path.Combine(dir, "a.jpg"), 40, 30)
+        MakeJpeg(Path.Combine(dir, "b.jpg"), 40, 30)
+        Dim batchLists As New INI.FileBase(AppFunctions.PropertyPath() & "Batch.ini")
+        batchLists.SectionAddIfNotExist("TabList", True)
+        batchLists.Item("TabList", True).Key("0") = New Global.Batch.ValueSet With {.MetaType = Global.Batch.MetaType.IPTC, .Variable = "City", .Value = "Berlin"}.Save()
+        batchLists.Save(False)
+        Dim shown As New List(Of String)
+        Using answer As Timer = AnswerMessages(shown), main As New frmWPIPTC()
+            main.Show()
+            Dim list As ListView = Field(Of ListView)(main, "ViewList")
+            Field(Of DirView)(main, "ViewFolder").SelectPath(dir, True)
+            Assert.True(WaitFor(Function() list.VirtualListSize = 2), "items: " & list.VirtualListSize)
+            list.SelectedIndices.Add(0)
+            list.SelectedIndices.Add(1)
+
+            Dim tabs As TabControl = Field(Of TabControl)(main, "TabControl")
+            tabs.SelectedTab = tabs.TabPages("tabBatch")
+            Dim batch As Object = Field(Of Object)(main, "mv_BatchView")
+            Dim sections As ToolStripWPComboBox = Field(Of ToolStripWPComboBox)(batch, "mv_lstBatchSectionList")
+            sections.SelectedIndex = sections.Items.IndexOf("TabList")
+            GetType(ComboBox).GetMethod("OnSelectionChangeCommitted", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(sections.Control, {EventArgs.Empty})
+            Field(Of ToolStripButton)(batch, "mv_cmdAction").PerformClick()
+            Dim cities = Function() Directory.GetFiles(dir).Select(Function(f) CardTestsCity(f)).ToArray()
+            Assert.True(WaitFor(Function() cities().All(Function(c) c = "Berlin")), String.Join(",", cities()) & " " & String.Join(" | ", shown))
+        End Using
+    End Sub
+
+    ' The IPTC city of a picture, "" where it has none.
+    Private Shared Function CardTestsCity(ByVal file As String) As String
+        Using pic As New RenraRia.Picture.Picture(file, True, False)
+            If Not pic.HasIPTC Then Return ""
+            Dim tags = New RenraRia.Metadata.IPTC(pic.IPTCObject).Tag(IPTCApplicationTag.City)
+            Return If(tags.Length = 0, "", CType(tags(0).Value, Binary).getASCIIZ(0, 0))
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' File search dialog: Ctrl+F in the file view opens it; the text typed into it moves the focus to the first picture
+    ''' whose name holds it.
+    ''' </summary>
+    <Fact>
+    Public Sub FileSearchDialogFocusesTheFileTyped()
+        Dim dir As String = TempDir()
+        MakeJpeg(Path.Combine(dir, "a.jpg"), 40, 30)
+        MakeJpeg(Path.Combine(dir, "b.jpg"), 40, 30)
+        Using frm As New Form, list As New ListView With {.VirtualMode = True}, tree As New DirView
+            frm.Controls.Add(list)
+            frm.Controls.Add(tree)
+            frm.Show()
+            tree.PropertyFile = AppFunctions.PropertyFile()
+            Dim view As New Thumbnail.View(list, tree, New ToolStripLabel, New ToolStripProgressBar)
+            tree.SelectPath(dir, True)
+            Assert.True(WaitFor(Function() list.VirtualListSize = 2))
+            list.FocusedItem = list.Items(0)
+            GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(list, {New KeyEventArgs(Keys.Control Or Keys.F)})
+            Dim dlg As dlgFileSearch = Application.OpenForms.OfType(Of dlgFileSearch)().Single()
+            Dim strip = DirectCast(dlg.Controls.Find("StatusStrip", False)(0), StatusStrip)
+            strip.Items("txtSearchText").Text = "b."
+            Assert.EndsWith("b.jpg", list.FocusedItem.Name)
+            dlg.Close()
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Rename dialog: F2 in the file view opens it for the chosen pictures, which are renamed by the pattern typed into it
+    ''' (Exif variable and running number from the number set in the dialog).
+    ''' </summary>
+    <Fact>
+    Public Sub RenameDialogRenamesTheChosenPicturesByThePattern()
+        Dim dir As String = TempDir()
+        MakeJpegWithArtist(Path.Combine(dir, "IMG_1.jpg"), "Jane")
+        MakeJpegWithArtist(Path.Combine(dir, "IMG_2.jpg"), "Jane")
+        Using frm As New Form, list As New ListView With {.VirtualMode = True}, tree As New DirView
+            frm.Controls.Add(list)
+            frm.Controls.Add(tree)
+            frm.Show()
+            tree.PropertyFile = AppFunctions.PropertyFile()
+            Dim view As New Thumbnail.View(list, tree, New ToolStripLabel, New ToolStripProgressBar)
+            tree.SelectPath(dir, True)
+            Assert.True(WaitFor(Function() list.VirtualListSize = 2))
+            list.SelectedIndices.Add(0)
+            list.SelectedIndices.Add(1)
+            Dim typed As Diagnostics.Stopwatch = Nothing
+            Dim timer As New Timer With {.Interval = 100}
+            AddHandler timer.Tick, Sub()
+                                       Dim dlg As dlgRename = Application.OpenForms.OfType(Of dlgRename)().FirstOrDefault(Function(f) f.Visible)
+                                       If dlg Is Nothing Then Return
+                                       If typed Is Nothing Then
+                                           Field(Of NumericUpDown)(dlg, "numLfdNr").Value = 7
+                                           Field(Of TextBox)(dlg, "txtRenameString").Text = "%Artist%_%NNN%"
+                                           typed = Diagnostics.Stopwatch.StartNew()
+                                       ElseIf typed.ElapsedMilliseconds > 3000 Then ' the dialog reads the pictures' values meanwhile
+                                           timer.Stop()
+                                           Field(Of Button)(dlg, "OK_Button").PerformClick()
+                                       End If
+                                   End Sub
+            timer.Start()
+            GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(list, {New KeyEventArgs(Keys.F2)})
+            timer.Dispose()
+            Assert.Equal({"Jane_007.jpg", "Jane_008.jpg"}, Directory.GetFiles(dir).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(n) n).ToArray())
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' File actions: the picture chosen in the file view is copied into the folder picked in the folder chooser that the
+    ''' view's context menu (Selection, copy to) opens.
+    ''' </summary>
+    <Fact>
+    Public Sub ContextMenuCopiesThePictureToThePickedFolder()
+        Dim dir As String = TempDir()
+        Dim target As String = TempDir()
+        MakeJpeg(Path.Combine(dir, "a.jpg"), 40, 30)
+        Using frm As New Form, list As New ListView With {.VirtualMode = True}, tree As New DirView
+            frm.Controls.Add(list)
+            frm.Controls.Add(tree)
+            frm.Show()
+            tree.PropertyFile = AppFunctions.PropertyFile()
+            Dim view As New Thumbnail.View(list, tree, New ToolStripLabel, New ToolStripProgressBar)
+            view.FileGroups = AppFunctions.FileGroups()
+            tree.SelectPath(dir, True)
+            Assert.True(WaitFor(Function() list.VirtualListSize = 1))
+            list.SelectedIndices.Add(0)
+            ' the user picks the target folder in the folder chooser (Mono's) and confirms it
+            Dim timer As New Timer With {.Interval = 100}
+            AddHandler timer.Tick, Sub()
+                                       Dim chooser As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso f.GetType().Name = "DialogForm")
+                                       If chooser Is Nothing Then Return
+                                       timer.Stop()
+                                       Dim owner As Object = Field(Of Object)(chooser, "owner")
+                                       owner.GetType().GetField("selectedPath", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(owner, target)
+                                       chooser.DialogResult = DialogResult.OK
+                                   End Sub
+            timer.Start()
+            Dim copyTo As ToolStripItem = list.ContextMenuStrip.Items.OfType(Of ToolStripMenuItem)().
+                Select(Function(m) m.DropDownItems("mv_Paste")).First(Function(i) i IsNot Nothing)
+            copyTo.PerformClick()
+            timer.Dispose()
+            Assert.True(System.IO.File.Exists(Path.Combine(target, "a.jpg")))
+            Assert.True(System.IO.File.Exists(Path.Combine(dir, "a.jpg")))
         End Using
     End Sub
 
