@@ -37,9 +37,8 @@ Partial Public Class ExifView
                 ' here on the parent node stands for the IFD and receives its tags.
                 tnExifNode.Nodes.RemoveByKey(m_IFD.Name)
                 With tnExifNode
-                    ' Substring(0, 3) throws when the IFD name is shorter than three characters.
                     ' Only the lowercased prefix picks the colours.
-                    Select Case m_IFD.Name.Substring(0, 3).ToLower
+                    Select Case Left(m_IFD.Name, 3).ToLower
                         Case _Resources(48)
                             ' Maker-note IFDs show their tags without names. Clearing
                             ' WithTagValues here also sends them through the numeric-label branch
@@ -77,11 +76,11 @@ Partial Public Class ExifView
             ' Tags go under tnExifNode. After a fold this is the parent node, not the node first
             ' created.
             Dim tnTagNode As TreeNode = tnExifNode
-            Dim m_Tags() As RenraRia.Picture.IFDTag = m_IFD.Tags
+            Dim m_Tags() As RenraRia.Picture.IFDTag = m_IFD.Tags(VariantType.Object)
 
             ' This second Select must use the same prefixes as the colour Select above, because
             ' both decide how one IFD is shown.
-            Select Case m_IFD.Name.Substring(0, 3).ToLower
+            Select Case Left(m_IFD.Name, 3).ToLower
                 Case _Resources(48), _Resources(51), _Resources(65)
                     If WithTagValues Then
                         Dim Index As Integer

@@ -774,17 +774,17 @@ Partial Class frmWPIPTC
         '
         'ExifTagWorkToolStripMenuItem
         '
-        Me.ExifTagWorkToolStripMenuItem.Name = "ExifTagWorkToolStripMenuItem"
+        Me.ExifTagWorkToolStripMenuItem.Name = "cmiEditTag"
         Me.ExifTagWorkToolStripMenuItem.Text = "Exif Tag Work"
         '
         'ExifTagAddToolStripMenuItem
         '
-        Me.ExifTagAddToolStripMenuItem.Name = "ExifTagAddToolStripMenuItem"
+        Me.ExifTagAddToolStripMenuItem.Name = "cmiNewTag"
         Me.ExifTagAddToolStripMenuItem.Text = "Exif Tag Add"
         '
         'ExifTagDeleteToolStripMenuItem
         '
-        Me.ExifTagDeleteToolStripMenuItem.Name = "ExifTagDeleteToolStripMenuItem"
+        Me.ExifTagDeleteToolStripMenuItem.Name = "cmiDeleteTags"
         Me.ExifTagDeleteToolStripMenuItem.Text = "Exif Tag Delete"
         '
         'ZwischenablageToolStripMenuItem

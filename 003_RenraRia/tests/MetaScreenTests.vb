@@ -233,27 +233,4 @@ Public Class MetaScreenTests
         End Using
     End Sub
 
-    ' IPTC tab, a text field (SimpleTextWorks, as IPTCView joins it to the picture's IPTC data): the entry is shown in
-    ' the field's box; the text edited there is written back into the IPTC data on save.
-    <Fact>
-    Public Sub IptcFieldShowsAndSavesItsEntry()
-        Dim iptc As New RenraRia.Metadata.IPTC()
-        Dim tagNr As Byte = CByte(IPTCApplicationTag.City)
-        iptc.TagAdd(IPTCRecord.Application, tagNr, "Bonn")
-        Using box As New TextBox, check As New CheckBox With {.Checked = True}
-            Dim field As New SimpleTextWorks(box, check)
-            field.SetIPTCTagNr(IPTCRecord.Application, tagNr)
-            field.SetIPTCReferenz(iptc, Nothing)
-            For Each entry As IPTCTag In iptc.Tag(IPTCRecord.Application, tagNr)
-                field.AddIPTCTag(entry)
-            Next
-            field.LoadFromIPTC(True)
-            Assert.Equal("Bonn", box.Text)
-            box.Text = "Berlin"
-            field.SaveToIPTC()
-        End Using
-        Assert.Equal("Berlin", DirectCast(iptc.Tag(IPTCRecord.Application, tagNr)(0).Value, Binary).getASCIIZ(0, 0))
-    End Sub
-
-
 End Class

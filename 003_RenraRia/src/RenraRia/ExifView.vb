@@ -206,7 +206,7 @@ Namespace Global
                     Return
                 Case False
             End Select
-            Select Case CType(tg.Parent, IFD).Name.Substring(0, 4).ToLower
+            Select Case Left(CType(tg.Parent, IFD).Name, 4).ToLower
                 Case "gps", "exif"
                     Select Case CUShort(tg.Tag)
                         Case 37510

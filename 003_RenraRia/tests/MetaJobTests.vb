@@ -1,0 +1,126 @@
+Imports System.Drawing
+Imports System.Drawing.Imaging
+Imports System.Windows.Forms
+
+' Jobs of the metadata screens (area 4-META), each through the screen's own class, created with the tab page and
+' controls (names and nesting) that the main window's designer gives it.
+Public Class MetaJobTests
+
+    Public Sub New()
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Threading.Thread.CurrentThread.CurrentUICulture = New Globalization.CultureInfo("en-US")
+    End Sub
+
+    Private Shared Function MakeJpeg() As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "metajob-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Dim file As String = Path.Combine(dir, "bild.jpg")
+        Using b As New Bitmap(16, 12, PixelFormat.Format24bppRgb)
+            b.Save(file, ImageFormat.Jpeg)
+        End Using
+        Return file
+    End Function
+
+    Private Shared Function Named(Of T As Control)(ByVal parent As Control, ByVal name As String) As T
+        Return DirectCast(parent.Controls.Find(name, True)(0), T)
+    End Function
+
+    ' IPTC tab (IPTCView over the tab "Suchen"): the headline of the picture is shown in its field; the text edited
+    ' there goes into the IPTC data the main window saves into the picture.
+    <Fact>
+    Public Sub IptcTabShowsEditsAndSavesTheHeadline()
+        Dim file As String = MakeJpeg(), saved As String = file & ".iptc.jpg"
+        Using pic As New RenraRia.Picture.Picture(file)
+            Dim iptc As New RenraRia.Metadata.IPTC()
+            iptc.TagAdd(IPTCApplicationTag.Headline, "Alt")
+            pic.IPTCObject = iptc.Data
+            Using form As New Form, page As New TabPage With {.Name = "Suchen"}
+                page.Controls.Add(New CheckBox With {.Name = "chkHeadline", .Checked = True}) ' the user ticks the fields to write
+                page.Controls.Add(New TextBox With {.Name = "txtHeadline"})
+                form.Controls.Add(page)
+                form.Show()
+                Dim view As New IPTCView(page, Nothing, Nothing)
+                view.View(pic)
+                Dim box As TextBox = Named(Of TextBox)(page, "txtHeadline")
+                Assert.Equal("Alt", box.Text)
+                box.Text = "Neu"
+                pic.IPTCObject = view.IPTCObject()
+            End Using
+            Assert.True(pic.Save(saved))
+        End Using
+        Using pic As New RenraRia.Picture.Picture(saved)
+            Dim iptc As New RenraRia.Metadata.IPTC(pic.IPTCObject)
+            Assert.Equal("Neu", DirectCast(iptc.Tag(IPTCApplicationTag.Headline)(0).Value, Binary).getString(0, -1))
+        End Using
+    End Sub
+
+    ' The Exif tab as the main window's designer lays it out: tool strip container, main split (detail split with the
+    ' main and detail grid; tree split with the tree and its context menu), and the tab's tool strip.
+    Private Shared Function ExifTab(ByVal form As Form) As TabPage
+        Dim page As New TabPage With {.Name = "Exif"}
+        Dim container As New ToolStripContainer With {.Dock = DockStyle.Fill}
+        Dim strip As New ToolStrip With {.Name = AppFunctions.TOOLSTRIPNAME}
+        For Each name As String In {"cmdExifMainView", "cmdExifTreeView", "cmdExifDetailView", "cmdExifCreate"}
+            strip.Items.Add(New ToolStripButton(name) With {.Name = name})
+        Next
+        container.TopToolStripPanel.Controls.Add(strip)
+        Dim main As New WPSplitContainer With {.Dock = DockStyle.Fill}, detail As New WPSplitContainer With {.Dock = DockStyle.Fill}, treeSplit As New WPSplitContainer With {.Dock = DockStyle.Fill}
+        detail.Panel1.Controls.Add(New RenraRia.Dialog.Routinen.Controls.WPSectionGrid)
+        detail.Panel2.Controls.Add(New DataGridView)
+        Dim menu As New ContextMenuStrip
+        For Each name As String In {"cmiEditTag", "cmiNewTag", "cmiDeleteTags"}
+            menu.Items.Add(New ToolStripMenuItem(name) With {.Name = name})
+        Next
+        Dim clip As New ToolStripMenuItem With {.Name = ExifTranslateTags.ClipboardMenuKey}
+        clip.DropDownItems.Add(New ToolStripMenuItem With {.Name = ExifTranslateTags.ClpBrdInsertMenuKey})
+        menu.Items.Add(clip)
+        treeSplit.Panel2.Controls.Add(New TreeView With {.Name = "TreeExif", .ContextMenuStrip = menu})
+        main.Panel1.Controls.Add(detail)
+        main.Panel2.Controls.Add(treeSplit)
+        container.ContentPanel.Controls.Add(main)
+        page.Controls.Add(container)
+        form.Controls.Add(page)
+        Return page
+    End Function
+
+    ' Exif tab (ExifView): the tag tree of a picture lists its IFD with the tags it holds.
+    <Fact>
+    Public Sub ExifTabShowsTheTagTree()
+        Using pic As New RenraRia.Picture.Picture(MakeJpeg()), form As New Form
+            Dim exif As New RenraRia.Picture.Tiff()
+            exif.ExifCreate()
+            exif.Page(0).TagAdd(RenraRia.Picture.ExifTag.Artist, "Meier", RenraRia.Picture.TIFF_IFDType.ASCIIZ)
+            Assert.True(pic.ExifImport(exif))
+            Dim page As TabPage = ExifTab(form)
+            form.Show()
+            Dim view As New ExifView(page, Nothing)
+            view.View(pic, True, True)
+            Dim texts As New List(Of String)
+            Dim walk As Action(Of TreeNodeCollection) = Sub(nodes)
+                                                            For Each n As TreeNode In nodes
+                                                                texts.Add(n.Text) : walk(n.Nodes)
+                                                            Next
+                                                        End Sub
+            walk(Named(Of TreeView)(page, "TreeExif").Nodes)
+            Assert.Contains(texts, Function(t) t.Contains("Meier"))
+        End Using
+    End Sub
+
+    ' Info tab, variables (dlgExifVariable, opened from PictureInfo's grid tool strip): the IPTC variable double-clicked
+    ' is handed on under its internal name.
+    <Fact>
+    Public Sub ExifVariableDialogHandsOnTheChosenVariable()
+        Dim tiff As New RenraRia.Picture.Tiff()
+        tiff.ExifCreate()
+        Dim got As String = Nothing
+        Using dlg As New dlgExifVariable(tiff)
+            AddHandler dlg.TransferVariable, Sub(v, d) got = v
+            dlg.Show()
+            Dim list As ListBox = Named(Of ListBox)(dlg, "lstIPTCVariable")
+            list.SelectedIndex = list.Items.Cast(Of Batch.ListTranslateItem)().ToList().FindIndex(Function(i) i.Name = "%IPTC_City%")
+            GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(list, {EventArgs.Empty})
+        End Using
+        Assert.Equal("%IPTC_City%", got)
+    End Sub
+
+End Class
