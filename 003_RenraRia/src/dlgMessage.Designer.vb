@@ -65,7 +65,7 @@ Partial Class dlgMessage
         Me.cmdHelp.HotColor = System.Drawing.Color.FromArgb(CType(CType(190, Byte), Integer), CType(CType(230, Byte), Integer), CType(CType(253, Byte), Integer))
         Me.cmdHelp.Name = "cmdHelp"
         Me.cmdHelp.PressedColor = System.Drawing.Color.FromArgb(CType(CType(152, Byte), Integer), CType(CType(209, Byte), Integer), CType(CType(239, Byte), Integer))
-        Me.cmdHelp.Tag = "128"
+        Me.cmdHelp.Tag = "256"
         Me.cmdHelp.UserOffset = New System.Drawing.Size(0, 0)
         Me.cmdHelp.UserResize = New System.Drawing.Size(0, 0)
         Me.cmdHelp.UseVisualStyleBackColor = False
@@ -79,7 +79,7 @@ Partial Class dlgMessage
         Me.cmdAbort.HotColor = System.Drawing.Color.FromArgb(CType(CType(190, Byte), Integer), CType(CType(230, Byte), Integer), CType(CType(253, Byte), Integer))
         Me.cmdAbort.Name = "cmdAbort"
         Me.cmdAbort.PressedColor = System.Drawing.Color.FromArgb(CType(CType(152, Byte), Integer), CType(CType(209, Byte), Integer), CType(CType(239, Byte), Integer))
-        Me.cmdAbort.Tag = "16"
+        Me.cmdAbort.Tag = "32"
         Me.cmdAbort.Text3D = ColorButton.Text3DDirection.UpperLeft
         Me.cmdAbort.UserOffset = New System.Drawing.Size(0, 0)
         Me.cmdAbort.UserResize = New System.Drawing.Size(0, 0)
@@ -92,7 +92,7 @@ Partial Class dlgMessage
         Me.cmdIgnore.HotColor = System.Drawing.Color.FromArgb(CType(CType(190, Byte), Integer), CType(CType(230, Byte), Integer), CType(CType(253, Byte), Integer))
         Me.cmdIgnore.Name = "cmdIgnore"
         Me.cmdIgnore.PressedColor = System.Drawing.Color.FromArgb(CType(CType(152, Byte), Integer), CType(CType(209, Byte), Integer), CType(CType(239, Byte), Integer))
-        Me.cmdIgnore.Tag = "32"
+        Me.cmdIgnore.Tag = "128"
         Me.cmdIgnore.UserOffset = New System.Drawing.Size(0, 0)
         Me.cmdIgnore.UserResize = New System.Drawing.Size(0, 0)
         Me.cmdIgnore.UseVisualStyleBackColor = False
@@ -105,7 +105,7 @@ Partial Class dlgMessage
         Me.cmdYes.HotColor = System.Drawing.Color.FromArgb(CType(CType(190, Byte), Integer), CType(CType(230, Byte), Integer), CType(CType(253, Byte), Integer))
         Me.cmdYes.Name = "cmdYes"
         Me.cmdYes.PressedColor = System.Drawing.Color.FromArgb(CType(CType(152, Byte), Integer), CType(CType(209, Byte), Integer), CType(CType(239, Byte), Integer))
-        Me.cmdYes.Tag = "2"
+        Me.cmdYes.Tag = "4"
         Me.cmdYes.Text3D = ColorButton.Text3DDirection.UpperLeft
         Me.cmdYes.UserOffset = New System.Drawing.Size(0, 0)
         Me.cmdYes.UserResize = New System.Drawing.Size(0, 0)
@@ -119,7 +119,7 @@ Partial Class dlgMessage
         Me.cmdNo.HotColor = System.Drawing.Color.FromArgb(CType(CType(190, Byte), Integer), CType(CType(230, Byte), Integer), CType(CType(253, Byte), Integer))
         Me.cmdNo.Name = "cmdNo"
         Me.cmdNo.PressedColor = System.Drawing.Color.FromArgb(CType(CType(152, Byte), Integer), CType(CType(209, Byte), Integer), CType(CType(239, Byte), Integer))
-        Me.cmdNo.Tag = "4"
+        Me.cmdNo.Tag = "8"
         Me.cmdNo.Text3D = ColorButton.Text3DDirection.UpperLeft
         Me.cmdNo.UserOffset = New System.Drawing.Size(0, 0)
         Me.cmdNo.UserResize = New System.Drawing.Size(0, 0)
@@ -133,7 +133,7 @@ Partial Class dlgMessage
         Me.cmdAll.HotColor = System.Drawing.Color.FromArgb(CType(CType(190, Byte), Integer), CType(CType(230, Byte), Integer), CType(CType(253, Byte), Integer))
         Me.cmdAll.Name = "cmdAll"
         Me.cmdAll.PressedColor = System.Drawing.Color.FromArgb(CType(CType(152, Byte), Integer), CType(CType(209, Byte), Integer), CType(CType(239, Byte), Integer))
-        Me.cmdAll.Tag = "8"
+        Me.cmdAll.Tag = "16"
         Me.cmdAll.UserOffset = New System.Drawing.Size(0, 0)
         Me.cmdAll.UserResize = New System.Drawing.Size(0, 0)
         Me.cmdAll.UseVisualStyleBackColor = False
@@ -146,7 +146,7 @@ Partial Class dlgMessage
         Me.cmdCancel.HotColor = System.Drawing.Color.FromArgb(CType(CType(190, Byte), Integer), CType(CType(230, Byte), Integer), CType(CType(253, Byte), Integer))
         Me.cmdCancel.Name = "cmdCancel"
         Me.cmdCancel.PressedColor = System.Drawing.Color.FromArgb(CType(CType(152, Byte), Integer), CType(CType(209, Byte), Integer), CType(CType(239, Byte), Integer))
-        Me.cmdCancel.Tag = "3"
+        Me.cmdCancel.Tag = "2"
         Me.cmdCancel.Text3D = ColorButton.Text3DDirection.UpperLeft
         Me.cmdCancel.UserOffset = New System.Drawing.Size(0, 0)
         Me.cmdCancel.UserResize = New System.Drawing.Size(0, 0)

@@ -123,4 +123,101 @@ Public Class MetaJobTests
         Assert.Equal("%IPTC_City%", got)
     End Sub
 
+    ' Answers the next file dialog (Mono's open/save dialog form) with the file given, as a user types its name and
+    ' presses Open or Save.
+    Private Shared Sub AnswerFileDialog(ByVal file As String)
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick,
+            Sub()
+                For Each f As Form In Application.OpenForms
+                    If Not f.GetType().Name = "DialogForm" OrElse Not f.Visible Then Continue For
+                    timer.Stop()
+                    timer.Dispose()
+                    f.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
+                    f.Controls.OfType(Of Button)().First(Function(b) b.Text = "Open" OrElse b.Text = "Save").PerformClick()
+                    Exit For
+                Next
+            End Sub
+        timer.Start()
+    End Sub
+
+    ' A tool strip whose item clicks are raised as a mouse click raises them (Mono's PerformClick leaves out ItemClicked).
+    Private Class ClickStrip
+        Inherits ToolStrip
+        Public Sub New()
+            MyBase.New(New ToolStripItem() {})
+        End Sub
+        Public Sub ClickItem(ByVal name As String)
+            OnItemClicked(New ToolStripItemClickedEventArgs(Items(name)))
+        End Sub
+    End Class
+
+    ' ICC tab (ICCView): a profile file imported through the tab's import button goes into the picture; the export
+    ' button writes the picture's profile into a file again.
+    <Fact>
+    Public Sub IccTabImportsAndExportsAProfile()
+        Dim file As String = MakeJpeg()
+        Dim profile As String = Path.Combine(Path.GetDirectoryName(file), "in.icc"), exported As String = Path.Combine(Path.GetDirectoryName(file), "out.icc")
+        IO.File.WriteAllBytes(profile, RenraRia.Picture.ICCProfile.AdobeRGB)
+        Using form As New Form, page As New TabPage With {.Name = "ICCProfil"}, pic As New RenraRia.Picture.Picture(file)
+            Dim grid As New RenraRia.Dialog.Routinen.Controls.WPSectionGrid
+            grid.Columns.Add("Name", "Name")
+            grid.Columns.Add("Wert", "Wert")
+            Dim strip As New ClickStrip
+            strip.Items.Add(New ToolStripButton("Import") With {.Name = ICCView.ToolStripItemImport})
+            strip.Items.Add(New ToolStripButton("Export") With {.Name = ICCView.ToolStripItemExport})
+            page.Controls.Add(grid)
+            page.Controls.Add(strip)
+            form.Controls.Add(page)
+            form.Show()
+            Dim view As New ICCView(page, Nothing)
+            view.Picture = pic
+            AnswerFileDialog(profile)
+            strip.ClickItem(ICCView.ToolStripItemImport)
+            Assert.True(pic.HasICC)
+            Assert.True(view.Dirty)
+            AnswerFileDialog(exported)
+            strip.ClickItem(ICCView.ToolStripItemExport)
+        End Using
+        Assert.Equal(IO.File.ReadAllBytes(profile), IO.File.ReadAllBytes(exported))
+    End Sub
+
+    ' Answers the next message of the program (dlgMessage) with the button named, as a user clicks it.
+    Private Shared Sub AnswerMessages(ParamArray buttons As String())
+        Dim queue As New Queue(Of String)(buttons)
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick,
+            Sub()
+                For Each f As Form In Application.OpenForms
+                    If Not TypeOf f Is dlgMessage OrElse Not f.Visible OrElse f.Tag Is "answered" Then Continue For
+                    f.Tag = "answered"
+                    Named(Of Button)(f, queue.Dequeue()).PerformClick()
+                    If queue.Count = 0 Then timer.Stop() : timer.Dispose()
+                    Exit For
+                Next
+            End Sub
+        timer.Start()
+    End Sub
+
+    ' IPTC tab, import of IPTC subject codes (dlgImportIPTCSubjectCodes): the codes of an IPTC subject reference XML
+    ' file go into the chosen section of the subject code file, each with its name and description.
+    <Fact>
+    Public Sub SubjectCodesAreImportedFromXml()
+        Dim dir As String = Path.GetDirectoryName(MakeJpeg())
+        Dim xml As String = Path.Combine(dir, "subjects.xml"), codes As String = Path.Combine(dir, "IPTCSubjectCodes.txt")
+        IO.File.WriteAllText(xml, "<SubjectReferenceSystem id=""IPTC"" version=""1""><ItemSet><Set type=""subj"" /></ItemSet>" &
+            "<Item><Item id=""subj:01000000"" /><Set>arts, culture and entertainment</Set><Description xml:lang=""en"">Matters of art</Description></Item></SubjectReferenceSystem>")
+        IO.File.WriteAllText(codes, String.Join(vbCrLf, {"[Einstellungen]", "[IPTC]", "Section=Subject"}))
+        Dim subjectINI As New INI.FileBase(codes)
+        Using dlg As New dlgImportIPTCSubjectCodes(subjectINI)
+            dlg.Show()
+            AnswerFileDialog(xml)
+            AnswerMessages("cmdYes", "cmdOk")
+            Named(Of Button)(dlg, "btnOpenImportFile").PerformClick()
+        End Using
+        Dim key As INI.Key = subjectINI.Item("IPTC", True).Key("01000000")
+        Assert.Equal("arts, culture and entertainment", key.Value)
+        Assert.Equal("Matters of art", key.Comment)
+    End Sub
+
 End Class
