@@ -220,4 +220,19 @@ Public Class MetaJobTests
         Assert.Equal("Matters of art", key.Comment)
     End Sub
 
+    ' Places, GPS tracks (dlgGPSTracksImport, from the Exif tab's GPS/GPX buttons or a track dropped on the window): a GPX
+    ' track opened in the dialog gives its number of points and its time span.
+    <Fact>
+    Public Sub GpxTrackIsOpenedInTheImportDialog()
+        Dim gpx As String = Path.Combine(Path.GetDirectoryName(MakeJpeg()), "track.gpx")
+        IO.File.WriteAllText(gpx, "<?xml version=""1.0""?><gpx version=""1.1"" creator=""test"" xmlns=""http://www.topografix.com/GPX/1/1""><trk><trkseg>" &
+            "<trkpt lat=""50.7374"" lon=""7.0982""><ele>60</ele><time>2003-05-06T10:00:00Z</time></trkpt>" &
+            "<trkpt lat=""50.7380"" lon=""7.0990""><ele>61</ele><time>2003-05-06T10:01:00Z</time></trkpt></trkseg></trk></gpx>")
+        Using dlg As New dlgGPSTracksImport
+            dlg.Show()
+            dlg.Import(gpx)
+            Assert.StartsWith("Records: 2 ", Named(Of Control)(dlg, "staImportFile").Text)
+        End Using
+    End Sub
+
 End Class
