@@ -162,7 +162,7 @@ Partial Public Class GeoField
 		Me.numDegrees.Size = New System.Drawing.Size(39, 16)
 		Me.numDegrees.TabIndex = 0
 		Me.numDegrees.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
-		Me.numDegrees.Value = New Decimal(New Integer() {180, 0, 0, 0})
+		Me.numDegrees.Value = New Decimal(New Integer() {0, 0, 0, 0})
 		'
 		'numMinutes
 		'
@@ -179,7 +179,7 @@ Partial Public Class GeoField
 		Me.numMinutes.Size = New System.Drawing.Size(29, 16)
 		Me.numMinutes.TabIndex = 1
 		Me.numMinutes.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
-		Me.numMinutes.Value = New Decimal(New Integer() {60, 0, 0, 0})
+		Me.numMinutes.Value = New Decimal(New Integer() {0, 0, 0, 0})
 		'
 		'numSeconds
 		'
@@ -197,7 +197,7 @@ Partial Public Class GeoField
 		Me.numSeconds.Size = New System.Drawing.Size(49, 16)
 		Me.numSeconds.TabIndex = 2
 		Me.numSeconds.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
-		Me.numSeconds.Value = New Decimal(New Integer() {60, 0, 0, 0})
+		Me.numSeconds.Value = New Decimal(New Integer() {0, 0, 0, 0})
 		'
 		'labDegrees
 		'

@@ -182,7 +182,7 @@ Partial Public Class POI
         Me.btnPOIEdit.Enabled = True
         r = Nothing
     End Sub
-    Private Sub GridContextMenu_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub GridContextMenu_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles grdContextMenu.Opening
         Dim pointInGrid As Point = grdPOIList.PointToClient(DirectCast(sender, ContextMenuStrip).Location)
         ' Get row or section under cursor
         Dim r As DataGridViewRow = grdPOIList.GetRowAtPoint(pointInGrid)

@@ -203,7 +203,7 @@ Partial Public Class POI
         'tsmPriority
         '
         Me.tsmPriority.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.KeineToolStripMenuItem, Me.Sep1})
-        Me.tsmPriority.Name = "tsmPriority"
+        Me.tsmPriority.Name = "FileIDNum"
         resources.ApplyResources(Me.tsmPriority, "tsmPriority")
         '
         'KeineToolStripMenuItem

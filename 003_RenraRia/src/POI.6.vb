@@ -189,14 +189,14 @@ case_No:
         btnReadGPS.Enabled = False
     End Sub
 
-    Private Sub UpdateAddButton(ByVal Sender As Object, ByVal e As EventArgs)
+    Private Sub UpdateAddButton(ByVal Sender As Object, ByVal e As EventArgs) Handles txtPOI.TextChanged
 
         btnPOIAdd.Enabled = (txtPOI.TextLength > 0) AndAlso _
             (geoLatitude.Value IsNot Nothing) AndAlso (geoLatitude.Value.IsEmpty = False) AndAlso _
             (geoLongitude.Value IsNot Nothing) AndAlso (geoLongitude.Value.IsEmpty = False)
     End Sub
 
-    Private Sub btnPOIAdd_Click(ByVal Sender As Object, ByVal e As EventArgs)
+    Private Sub btnPOIAdd_Click(ByVal Sender As Object, ByVal e As EventArgs) Handles btnPOIAdd.Click
         Dim AllRows As Boolean = True
         Try
             If grdPOIList.Sections.Count = 0 Then
@@ -256,7 +256,7 @@ case_No:
         End Try
     End Sub
 
-    Private Sub btnApply_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub btnApply_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnApply.Click
         Dim Cell As Point = grdPOIList.CurrentCellAddress
         If Cell.Y = -1 Then Exit Sub
         Dim csr As DataGridViewRow = grdPOIList.Rows.Item(Cell.Y)
@@ -289,7 +289,7 @@ case_No:
         End Try
     End Sub
 
-    Private Sub btnSectionAdd_Click(ByVal Sender As Object, ByVal e As EventArgs)
+    Private Sub btnSectionAdd_Click(ByVal Sender As Object, ByVal e As EventArgs) Handles btnSectionAdd.Click
         Using Dlg As New DlgGridSectionHeaderEdit(grdPOIList, Nothing, String.Empty, Color.Black, Color.White)
             Try
                 AddHandler Dlg.Result, AddressOf SectionHeaderEdit_Result
@@ -323,7 +323,7 @@ case_No:
         End Try
     End Sub
 
-    Private Sub btnDeletePOI_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub btnDeletePOI_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnPoiDelete.Click
         Dim MaxCount As Integer = grdPOIList.SelectedRows.Count - 1
         If MaxCount = -1 Then Exit Sub
         Dim sRows(MaxCount) As DataGridViewRow
@@ -357,7 +357,7 @@ case_No:
         MarkDirty()
     End Sub
 
-    Private Sub btnSave_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub btnSave_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnOK.Click
         If _Dirty = False Then GoTo L_OK
         Dim m As INI.FileBase = AppFunctions.PropertyFile()
         m.SectionAddIfNotExist(Category_MyPOI_Name, True)
@@ -384,7 +384,7 @@ L_OK:
         Me.Close()
     End Sub
 
-    Private Sub btnClose_Click(ByVal Sender As Object, ByVal e As EventArgs)
+    Private Sub btnClose_Click(ByVal Sender As Object, ByVal e As EventArgs) Handles btnCancel.Click
         Me.DialogResult = Windows.Forms.DialogResult.Cancel
         Me.Close()
     End Sub

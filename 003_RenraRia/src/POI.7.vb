@@ -30,7 +30,7 @@ Partial Public Class POI
         End If
     End Sub
 
-    Private Sub btnImport_Click(sender As Object, e As EventArgs)
+    Private Sub btnImport_Click(sender As Object, e As EventArgs) Handles btnImport.Click
         Static ADImportFilter As Integer = 2             'Letzten gewahlte Filter beim Dialog zum Import von POI-Dateien
         Dim sPoiFileName As String = Nothing
 
@@ -155,7 +155,7 @@ Partial Public Class POI
     End Sub
 
 
-    Private Sub btnExport_Click(sender As Object, e As EventArgs)
+    Private Sub btnExport_Click(sender As Object, e As EventArgs) Handles btnExport.Click
         Static ADExportFilter As Integer = 2
         Dim sPoiFileName As String = Nothing
 
@@ -223,7 +223,7 @@ Partial Public Class POI
         btnImport.Enabled = True
     End Sub
 
-    Private Sub tsbProgressAbort_Click(sender As Object, e As EventArgs)
+    Private Sub tsbProgressAbort_Click(sender As Object, e As EventArgs) Handles tsbProgressAbort.Click
         _ActionAbort = True
     End Sub
 

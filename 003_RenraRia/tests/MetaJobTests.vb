@@ -235,4 +235,13 @@ Public Class MetaJobTests
         End Using
     End Sub
 
+    ' A file view over an empty folder list, as the main window hands it to its tool windows.
+    Private Shared Function FileView(ByVal form As Form) As Thumbnail.View
+        Dim list As New ListView With {.VirtualMode = True}, tree As New DirView
+        form.Controls.Add(list)
+        form.Controls.Add(tree)
+        tree.PropertyFile = AppFunctions.PropertyFile()
+        Return New Thumbnail.View(list, tree, New ToolStripLabel, New ToolStripProgressBar)
+    End Function
+
 End Class
