@@ -244,4 +244,63 @@ Public Class MetaJobTests
         Return New Thumbnail.View(list, tree, New ToolStripLabel, New ToolStripProgressBar)
     End Function
 
+    ' Lets the forms work (the invokes of background threads) until the condition holds or the time is up.
+    Private Shared Function WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal ms As Integer = 20000) As Boolean
+        Dim sw As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
+        While sw.ElapsedMilliseconds < ms
+            Application.DoEvents()
+            If condition() Then Return True
+            Threading.Thread.Sleep(20)
+        End While
+        Return condition()
+    End Function
+
+    ' Exif patch (PatchExif, from the Exif tab's tool strip): a search-and-replace entry for a tag, run on the picture
+    ' chosen in the file view, rewrites that tag in the file.
+    <Fact>
+    Public Sub ExifPatchRewritesATagOfTheChosenPicture()
+        Dim file As String = MakeJpeg()
+        Using pic As New RenraRia.Picture.Picture(file)
+            Dim exif As New RenraRia.Picture.Tiff()
+            exif.ExifCreate()
+            exif.Page(0).TagAdd(RenraRia.Picture.ExifTag.Artist, "Meier", RenraRia.Picture.TIFF_IFDType.ASCIIZ)
+            Assert.True(pic.ExifImport(exif))
+            Assert.True(pic.Save(file & ".exif.jpg"))
+        End Using
+        IO.File.Delete(file)
+        IO.File.Move(file & ".exif.jpg", file)
+        ' the APP1 segment named as a camera names it (the program's own writer takes its name from a hidden string)
+        Dim bytes As Byte() = IO.File.ReadAllBytes(file)
+        Dim app1 As Integer = 4 + bytes(4) * 256 + bytes(5)
+        System.Text.Encoding.ASCII.GetBytes("Exif").CopyTo(bytes, app1 + 4)
+        IO.File.WriteAllBytes(file, bytes)
+        Using form As New Form With {.Name = "frmWPIPTC"}
+            form.Show()
+            Dim view As Thumbnail.View = FileView(form)
+            view.DirView.SelectPath(Path.GetDirectoryName(file), True)
+            Assert.True(WaitFor(Function() view.Files().Length = 1))
+            view.SetFileFocus(file, True, True)
+            Assert.True(WaitFor(Function() view.SelectedFiles().Length = 1))
+            Using patch As New PatchExif(view)
+                patch.Show(form)
+                Named(Of ComboBox)(patch, "cmbTag").SelectedItem = "Artist"
+                Named(Of TextBox)(patch, "txtSearch").Text = "Meier"
+                Named(Of TextBox)(patch, "txtReplace").Text = "Bauer"
+                Named(Of Button)(patch, "btnAdd").PerformClick()
+                Named(Of Button)(patch, "btnOK").PerformClick()
+            End Using
+            ' the worker ends with a message of its own thread: it is answered there
+            Dim done As dlgMessage = Nothing
+            Assert.True(WaitFor(Function()
+                                    done = Application.OpenForms.OfType(Of dlgMessage)().FirstOrDefault()
+                                    Return done IsNot Nothing
+                                End Function))
+            done.Invoke(Sub() Named(Of Button)(done, "cmdOk").PerformClick())
+            Assert.True(WaitFor(Function() Not Application.OpenForms.OfType(Of dlgMessage)().Any()))
+        End Using
+        Using pic As New RenraRia.Picture.Picture(file)
+            Assert.Equal("Bauer", CStr(pic.ExifObject.Page(0).Tag(RenraRia.Picture.ExifTag.Artist).Value).TrimEnd(ChrW(0)))
+        End Using
+    End Sub
+
 End Class
