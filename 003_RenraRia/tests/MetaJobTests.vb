@@ -255,25 +255,32 @@ Public Class MetaJobTests
         Return condition()
     End Function
 
-    ' Exif patch (PatchExif, from the Exif tab's tool strip): a search-and-replace entry for a tag, run on the picture
-    ' chosen in the file view, rewrites that tag in the file.
-    <Fact>
-    Public Sub ExifPatchRewritesATagOfTheChosenPicture()
+    ' A JPEG with the Exif tags given (text), its APP1 segment named as a camera names it (the program's own writer takes
+    ' that name from a hidden string).
+    Private Shared Function CameraJpeg(ParamArray tags As Object()) As String
         Dim file As String = MakeJpeg()
         Using pic As New RenraRia.Picture.Picture(file)
             Dim exif As New RenraRia.Picture.Tiff()
             exif.ExifCreate()
-            exif.Page(0).TagAdd(RenraRia.Picture.ExifTag.Artist, "Meier", RenraRia.Picture.TIFF_IFDType.ASCIIZ)
+            For i As Integer = 0 To tags.Length - 1 Step 2
+                exif.Page(0).TagAdd(CType(tags(i), RenraRia.Picture.ExifTag), tags(i + 1), RenraRia.Picture.TIFF_IFDType.ASCIIZ)
+            Next
             Assert.True(pic.ExifImport(exif))
             Assert.True(pic.Save(file & ".exif.jpg"))
         End Using
-        IO.File.Delete(file)
-        IO.File.Move(file & ".exif.jpg", file)
-        ' the APP1 segment named as a camera names it (the program's own writer takes its name from a hidden string)
-        Dim bytes As Byte() = IO.File.ReadAllBytes(file)
+        Dim bytes As Byte() = IO.File.ReadAllBytes(file & ".exif.jpg")
         Dim app1 As Integer = 4 + bytes(4) * 256 + bytes(5)
         System.Text.Encoding.ASCII.GetBytes("Exif").CopyTo(bytes, app1 + 4)
+        IO.File.Delete(file & ".exif.jpg")
         IO.File.WriteAllBytes(file, bytes)
+        Return file
+    End Function
+
+    ' Exif patch (PatchExif, from the Exif tab's tool strip): a search-and-replace entry for a tag, run on the picture
+    ' chosen in the file view, rewrites that tag in the file.
+    <Fact>
+    Public Sub ExifPatchRewritesATagOfTheChosenPicture()
+        Dim file As String = CameraJpeg(RenraRia.Picture.ExifTag.Artist, "Meier")
         Using form As New Form With {.Name = "frmWPIPTC"}
             form.Show()
             Dim view As Thumbnail.View = FileView(form)
