@@ -310,4 +310,48 @@ Public Class MetaJobTests
         End Using
     End Sub
 
+    ' XMP tab (XMPView, as the main window's file binder joins it): the XMP packet of the picture chosen in the main
+    ' window's file list is shown in the tab's text view when the tab is chosen.
+    <Fact>
+    Public Sub XmpTabShowsThePacketOfTheChosenPicture()
+        Dim file As String = MakeJpeg(), withXmp As String = Path.Combine(Path.GetDirectoryName(file), "xmp.jpg")
+        Dim doc As New RenraRia.Picture.XMP.Document("<x:xmpmeta xmlns:x=""adobe:ns:meta/""><rdf:RDF xmlns:rdf=""http://www.w3.org/1999/02/22-rdf-syntax-ns#"">" &
+            "<rdf:Description rdf:about="""" xmlns:xmp=""http://ns.adobe.com/xap/1.0/"" xmp:Rating=""3"" /></rdf:RDF></x:xmpmeta>")
+        doc.hasXMPHeader = True
+        Using pic As New RenraRia.Picture.Picture(file)
+            CType(pic.SourceClass, RenraRia.Picture.JPEG).XMPData = New Binary(doc.BuildXMP(RenraRia.Picture.XMP.Optimize.Default), Nothing, "", BinaryCharSet.Default, -1)
+            Assert.True(pic.Save(withXmp))
+        End Using
+        IO.File.Delete(file)
+        ' the messages of the start (the FTP tab's settings file refuses to open without the licence key) are closed
+        Dim answer As New Timer With {.Interval = 100}
+        AddHandler answer.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                                        If TypeOf f Is dlgMessage AndAlso f.Visible Then f.Close()
+                                    Next
+                                End Sub
+        answer.Start()
+        My.CommandLine.AlternativeCommandLine.Clear()
+        My.CommandLine.AlternativeCommandLine.Add(Path.GetDirectoryName(withXmp))
+        Try
+            Using main As New frmWPIPTC()
+                main.Show()
+                Dim list As ListView = Named(Of ListView)(main, "ViewList")
+                Assert.True(WaitFor(Function() list.VirtualListSize = 1))
+                list.FocusedItem = list.Items(0)
+                list.SelectedIndices.Add(0)
+                Dim tabs As TabControl = Named(Of TabControl)(main, "TabControl")
+                Dim expert As ToolStripMenuItem = CType(Named(Of MenuStrip)(main, "Menuzeile").Items("mnuExpertMode"), ToolStripMenuItem)
+                If Not expert.Checked Then expert.PerformClick() ' the pages from the XMP tab on are those of the expert mode
+                tabs.SelectedTab = tabs.TabPages("XMP")
+                Dim split As SplitContainer = CType(CType(tabs.TabPages("XMP").Controls(0), ToolStripContainer).ContentPanel.Controls(0), SplitContainer)
+                Dim text As TextBox = CType(split.Panel1.Controls(0), TextBox) ' the text view, where XMPView takes it
+                Assert.Contains("xmp:Rating", text.Text)
+            End Using
+        Finally
+            answer.Dispose()
+            My.CommandLine.AlternativeCommandLine.Clear()
+        End Try
+    End Sub
+
 End Class

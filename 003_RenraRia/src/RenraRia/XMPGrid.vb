@@ -107,6 +107,24 @@ Partial Public Class XMPGrid
 
 #End Region
 
+#Region "Konstruktor"
+
+   ''' <summary>
+   ''' Legt die beiden Spalten (Beschreibung, Wert), die Liste der Sections, die Symbole zum Auf- und Zuklappen
+   ''' (leere Platzhalter: sie sind keine Ressource dieses Builds) und das Kontextmenü zum Löschen an.
+   ''' </summary>
+   Public Sub New()
+      _Sections = New List(Of di)
+      _ColDescription = New DataGridViewTextBoxColumn With {.Name = "Description", .ReadOnly = True}
+      _ColValues = New DataGridViewTextBoxColumn With {.Name = "Values"}
+      _ListMinus = New System.Drawing.Bitmap(9, 9)
+      _ListPlus = New System.Drawing.Bitmap(9, 9)
+      _ContextMenu = New ContextMenuStrip
+      _ContextMenu.Items.Add(New ToolStripMenuItem(_Resources(ResourceIndex.mnuDelete)) With {.Name = "mnuDelete", .ToolTipText = _Resources(ResourceIndex.mnuDeleteToolTip)})
+   End Sub
+
+#End Region
+
 #Region "Member Variablen"
 
    ''' <summary>
