@@ -1,0 +1,357 @@
+Imports System.Drawing
+Imports System.Drawing.Imaging
+Imports System.Windows.Forms
+
+' Jobs of the metadata screens (area 4-META), each through the screen's own class, created with the tab page and
+' controls (names and nesting) that the main window's designer gives it.
+Public Class MetaJobTests
+
+    Public Sub New()
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Threading.Thread.CurrentThread.CurrentUICulture = New Globalization.CultureInfo("en-US")
+    End Sub
+
+    Private Shared Function MakeJpeg() As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "metajob-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Dim file As String = Path.Combine(dir, "bild.jpg")
+        Using b As New Bitmap(16, 12, PixelFormat.Format24bppRgb)
+            b.Save(file, ImageFormat.Jpeg)
+        End Using
+        Return file
+    End Function
+
+    Private Shared Function Named(Of T As Control)(ByVal parent As Control, ByVal name As String) As T
+        Return DirectCast(parent.Controls.Find(name, True)(0), T)
+    End Function
+
+    ' IPTC tab (IPTCView over the tab "Suchen"): the headline of the picture is shown in its field; the text edited
+    ' there goes into the IPTC data the main window saves into the picture.
+    <Fact>
+    Public Sub IptcTabShowsEditsAndSavesTheHeadline()
+        Dim file As String = MakeJpeg(), saved As String = file & ".iptc.jpg"
+        Using pic As New RenraRia.Picture.Picture(file)
+            Dim iptc As New RenraRia.Metadata.IPTC()
+            iptc.TagAdd(IPTCApplicationTag.Headline, "Alt")
+            pic.IPTCObject = iptc.Data
+            Using form As New Form, page As New TabPage With {.Name = "Suchen"}
+                page.Controls.Add(New CheckBox With {.Name = "chkHeadline", .Checked = True}) ' the user ticks the fields to write
+                page.Controls.Add(New TextBox With {.Name = "txtHeadline"})
+                form.Controls.Add(page)
+                form.Show()
+                Dim view As New IPTCView(page, Nothing, Nothing)
+                view.View(pic)
+                Dim box As TextBox = Named(Of TextBox)(page, "txtHeadline")
+                Assert.Equal("Alt", box.Text)
+                box.Text = "Neu"
+                pic.IPTCObject = view.IPTCObject()
+            End Using
+            Assert.True(pic.Save(saved))
+        End Using
+        Using pic As New RenraRia.Picture.Picture(saved)
+            Dim iptc As New RenraRia.Metadata.IPTC(pic.IPTCObject)
+            Assert.Equal("Neu", DirectCast(iptc.Tag(IPTCApplicationTag.Headline)(0).Value, Binary).getString(0, -1))
+        End Using
+    End Sub
+
+    ' The Exif tab as the main window's designer lays it out: tool strip container, main split (detail split with the
+    ' main and detail grid; tree split with the tree and its context menu), and the tab's tool strip.
+    Private Shared Function ExifTab(ByVal form As Form) As TabPage
+        Dim page As New TabPage With {.Name = "Exif"}
+        Dim container As New ToolStripContainer With {.Dock = DockStyle.Fill}
+        Dim strip As New ToolStrip With {.Name = AppFunctions.TOOLSTRIPNAME}
+        For Each name As String In {"cmdExifMainView", "cmdExifTreeView", "cmdExifDetailView", "cmdExifCreate"}
+            strip.Items.Add(New ToolStripButton(name) With {.Name = name})
+        Next
+        container.TopToolStripPanel.Controls.Add(strip)
+        Dim main As New WPSplitContainer With {.Dock = DockStyle.Fill}, detail As New WPSplitContainer With {.Dock = DockStyle.Fill}, treeSplit As New WPSplitContainer With {.Dock = DockStyle.Fill}
+        detail.Panel1.Controls.Add(New RenraRia.Dialog.Routinen.Controls.WPSectionGrid)
+        detail.Panel2.Controls.Add(New DataGridView)
+        Dim menu As New ContextMenuStrip
+        For Each name As String In {"cmiEditTag", "cmiNewTag", "cmiDeleteTags"}
+            menu.Items.Add(New ToolStripMenuItem(name) With {.Name = name})
+        Next
+        Dim clip As New ToolStripMenuItem With {.Name = ExifTranslateTags.ClipboardMenuKey}
+        clip.DropDownItems.Add(New ToolStripMenuItem With {.Name = ExifTranslateTags.ClpBrdInsertMenuKey})
+        menu.Items.Add(clip)
+        treeSplit.Panel2.Controls.Add(New TreeView With {.Name = "TreeExif", .ContextMenuStrip = menu})
+        main.Panel1.Controls.Add(detail)
+        main.Panel2.Controls.Add(treeSplit)
+        container.ContentPanel.Controls.Add(main)
+        page.Controls.Add(container)
+        form.Controls.Add(page)
+        Return page
+    End Function
+
+    ' Exif tab (ExifView): the tag tree of a picture lists its IFD with the tags it holds.
+    <Fact>
+    Public Sub ExifTabShowsTheTagTree()
+        Using pic As New RenraRia.Picture.Picture(MakeJpeg()), form As New Form
+            Dim exif As New RenraRia.Picture.Tiff()
+            exif.ExifCreate()
+            exif.Page(0).TagAdd(RenraRia.Picture.ExifTag.Artist, "Meier", RenraRia.Picture.TIFF_IFDType.ASCIIZ)
+            Assert.True(pic.ExifImport(exif))
+            Dim page As TabPage = ExifTab(form)
+            form.Show()
+            Dim view As New ExifView(page, Nothing)
+            view.View(pic, True, True)
+            Dim texts As New List(Of String)
+            Dim walk As Action(Of TreeNodeCollection) = Sub(nodes)
+                                                            For Each n As TreeNode In nodes
+                                                                texts.Add(n.Text) : walk(n.Nodes)
+                                                            Next
+                                                        End Sub
+            walk(Named(Of TreeView)(page, "TreeExif").Nodes)
+            Assert.Contains(texts, Function(t) t.Contains("Meier"))
+        End Using
+    End Sub
+
+    ' Info tab, variables (dlgExifVariable, opened from PictureInfo's grid tool strip): the IPTC variable double-clicked
+    ' is handed on under its internal name.
+    <Fact>
+    Public Sub ExifVariableDialogHandsOnTheChosenVariable()
+        Dim tiff As New RenraRia.Picture.Tiff()
+        tiff.ExifCreate()
+        Dim got As String = Nothing
+        Using dlg As New dlgExifVariable(tiff)
+            AddHandler dlg.TransferVariable, Sub(v, d) got = v
+            dlg.Show()
+            Dim list As ListBox = Named(Of ListBox)(dlg, "lstIPTCVariable")
+            list.SelectedIndex = list.Items.Cast(Of Batch.ListTranslateItem)().ToList().FindIndex(Function(i) i.Name = "%IPTC_City%")
+            GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(list, {EventArgs.Empty})
+        End Using
+        Assert.Equal("%IPTC_City%", got)
+    End Sub
+
+    ' Answers the next file dialog (Mono's open/save dialog form) with the file given, as a user types its name and
+    ' presses Open or Save.
+    Private Shared Sub AnswerFileDialog(ByVal file As String)
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick,
+            Sub()
+                For Each f As Form In Application.OpenForms
+                    If Not f.GetType().Name = "DialogForm" OrElse Not f.Visible Then Continue For
+                    timer.Stop()
+                    timer.Dispose()
+                    f.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
+                    f.Controls.OfType(Of Button)().First(Function(b) b.Text = "Open" OrElse b.Text = "Save").PerformClick()
+                    Exit For
+                Next
+            End Sub
+        timer.Start()
+    End Sub
+
+    ' A tool strip whose item clicks are raised as a mouse click raises them (Mono's PerformClick leaves out ItemClicked).
+    Private Class ClickStrip
+        Inherits ToolStrip
+        Public Sub New()
+            MyBase.New(New ToolStripItem() {})
+        End Sub
+        Public Sub ClickItem(ByVal name As String)
+            OnItemClicked(New ToolStripItemClickedEventArgs(Items(name)))
+        End Sub
+    End Class
+
+    ' ICC tab (ICCView): a profile file imported through the tab's import button goes into the picture; the export
+    ' button writes the picture's profile into a file again.
+    <Fact>
+    Public Sub IccTabImportsAndExportsAProfile()
+        Dim file As String = MakeJpeg()
+        Dim profile As String = Path.Combine(Path.GetDirectoryName(file), "in.icc"), exported As String = Path.Combine(Path.GetDirectoryName(file), "out.icc")
+        IO.File.WriteAllBytes(profile, RenraRia.Picture.ICCProfile.AdobeRGB)
+        Using form As New Form, page As New TabPage With {.Name = "ICCProfil"}, pic As New RenraRia.Picture.Picture(file)
+            Dim grid As New RenraRia.Dialog.Routinen.Controls.WPSectionGrid
+            grid.Columns.Add("Name", "Name")
+            grid.Columns.Add("Wert", "Wert")
+            Dim strip As New ClickStrip
+            strip.Items.Add(New ToolStripButton("Import") With {.Name = ICCView.ToolStripItemImport})
+            strip.Items.Add(New ToolStripButton("Export") With {.Name = ICCView.ToolStripItemExport})
+            page.Controls.Add(grid)
+            page.Controls.Add(strip)
+            form.Controls.Add(page)
+            form.Show()
+            Dim view As New ICCView(page, Nothing)
+            view.Picture = pic
+            AnswerFileDialog(profile)
+            strip.ClickItem(ICCView.ToolStripItemImport)
+            Assert.True(pic.HasICC)
+            Assert.True(view.Dirty)
+            AnswerFileDialog(exported)
+            strip.ClickItem(ICCView.ToolStripItemExport)
+        End Using
+        Assert.Equal(IO.File.ReadAllBytes(profile), IO.File.ReadAllBytes(exported))
+    End Sub
+
+    ' Answers the next message of the program (dlgMessage) with the button named, as a user clicks it.
+    Private Shared Sub AnswerMessages(ParamArray buttons As String())
+        Dim queue As New Queue(Of String)(buttons)
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick,
+            Sub()
+                For Each f As Form In Application.OpenForms
+                    If Not TypeOf f Is dlgMessage OrElse Not f.Visible OrElse f.Tag Is "answered" Then Continue For
+                    f.Tag = "answered"
+                    Named(Of Button)(f, queue.Dequeue()).PerformClick()
+                    If queue.Count = 0 Then timer.Stop() : timer.Dispose()
+                    Exit For
+                Next
+            End Sub
+        timer.Start()
+    End Sub
+
+    ' IPTC tab, import of IPTC subject codes (dlgImportIPTCSubjectCodes): the codes of an IPTC subject reference XML
+    ' file go into the chosen section of the subject code file, each with its name and description.
+    <Fact>
+    Public Sub SubjectCodesAreImportedFromXml()
+        Dim dir As String = Path.GetDirectoryName(MakeJpeg())
+        Dim xml As String = Path.Combine(dir, "subjects.xml"), codes As String = Path.Combine(dir, "IPTCSubjectCodes.txt")
+        IO.File.WriteAllText(xml, "<SubjectReferenceSystem id=""IPTC"" version=""1""><ItemSet><Set type=""subj"" /></ItemSet>" &
+            "<Item><Item id=""subj:01000000"" /><Set>arts, culture and entertainment</Set><Description xml:lang=""en"">Matters of art</Description></Item></SubjectReferenceSystem>")
+        IO.File.WriteAllText(codes, String.Join(vbCrLf, {"[Einstellungen]", "[IPTC]", "Section=Subject"}))
+        Dim subjectINI As New INI.FileBase(codes)
+        Using dlg As New dlgImportIPTCSubjectCodes(subjectINI)
+            dlg.Show()
+            AnswerFileDialog(xml)
+            AnswerMessages("cmdYes", "cmdOk")
+            Named(Of Button)(dlg, "btnOpenImportFile").PerformClick()
+        End Using
+        Dim key As INI.Key = subjectINI.Item("IPTC", True).Key("01000000")
+        Assert.Equal("arts, culture and entertainment", key.Value)
+        Assert.Equal("Matters of art", key.Comment)
+    End Sub
+
+    ' Places, GPS tracks (dlgGPSTracksImport, from the Exif tab's GPS/GPX buttons or a track dropped on the window): a GPX
+    ' track opened in the dialog gives its number of points and its time span.
+    <Fact>
+    Public Sub GpxTrackIsOpenedInTheImportDialog()
+        Dim gpx As String = Path.Combine(Path.GetDirectoryName(MakeJpeg()), "track.gpx")
+        IO.File.WriteAllText(gpx, "<?xml version=""1.0""?><gpx version=""1.1"" creator=""test"" xmlns=""http://www.topografix.com/GPX/1/1""><trk><trkseg>" &
+            "<trkpt lat=""50.7374"" lon=""7.0982""><ele>60</ele><time>2003-05-06T10:00:00Z</time></trkpt>" &
+            "<trkpt lat=""50.7380"" lon=""7.0990""><ele>61</ele><time>2003-05-06T10:01:00Z</time></trkpt></trkseg></trk></gpx>")
+        Using dlg As New dlgGPSTracksImport
+            dlg.Show()
+            dlg.Import(gpx)
+            Assert.StartsWith("Records: 2 ", Named(Of Control)(dlg, "staImportFile").Text)
+        End Using
+    End Sub
+
+    ' A file view over an empty folder list, as the main window hands it to its tool windows.
+    Private Shared Function FileView(ByVal form As Form) As Thumbnail.View
+        Dim list As New ListView With {.VirtualMode = True}, tree As New DirView
+        form.Controls.Add(list)
+        form.Controls.Add(tree)
+        tree.PropertyFile = AppFunctions.PropertyFile()
+        Return New Thumbnail.View(list, tree, New ToolStripLabel, New ToolStripProgressBar)
+    End Function
+
+    ' Lets the forms work (the invokes of background threads) until the condition holds or the time is up.
+    Private Shared Function WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal ms As Integer = 20000) As Boolean
+        Dim sw As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
+        While sw.ElapsedMilliseconds < ms
+            Application.DoEvents()
+            If condition() Then Return True
+            Threading.Thread.Sleep(20)
+        End While
+        Return condition()
+    End Function
+
+    ' A JPEG with the Exif tags given (text), its APP1 segment named as a camera names it (the program's own writer takes
+    ' that name from a hidden string).
+    Private Shared Function CameraJpeg(ParamArray tags As Object()) As String
+        Dim file As String = MakeJpeg()
+        Using pic As New RenraRia.Picture.Picture(file)
+            Dim exif As New RenraRia.Picture.Tiff()
+            exif.ExifCreate()
+            For i As Integer = 0 To tags.Length - 1 Step 2
+                exif.Page(0).TagAdd(CType(tags(i), RenraRia.Picture.ExifTag), tags(i + 1), RenraRia.Picture.TIFF_IFDType.ASCIIZ)
+            Next
+            Assert.True(pic.ExifImport(exif))
+            Assert.True(pic.Save(file & ".exif.jpg"))
+        End Using
+        Dim bytes As Byte() = IO.File.ReadAllBytes(file & ".exif.jpg")
+        Dim app1 As Integer = 4 + bytes(4) * 256 + bytes(5)
+        System.Text.Encoding.ASCII.GetBytes("Exif").CopyTo(bytes, app1 + 4)
+        IO.File.Delete(file & ".exif.jpg")
+        IO.File.WriteAllBytes(file, bytes)
+        Return file
+    End Function
+
+    ' Exif patch (PatchExif, from the Exif tab's tool strip): a search-and-replace entry for a tag, run on the picture
+    ' chosen in the file view, rewrites that tag in the file.
+    <Fact>
+    Public Sub ExifPatchRewritesATagOfTheChosenPicture()
+        Dim file As String = CameraJpeg(RenraRia.Picture.ExifTag.Artist, "Meier")
+        Using form As New Form With {.Name = "frmWPIPTC"}
+            form.Show()
+            Dim view As Thumbnail.View = FileView(form)
+            view.DirView.SelectPath(Path.GetDirectoryName(file), True)
+            Assert.True(WaitFor(Function() view.Files().Length = 1))
+            view.SetFileFocus(file, True, True)
+            Assert.True(WaitFor(Function() view.SelectedFiles().Length = 1))
+            Using patch As New PatchExif(view)
+                patch.Show(form)
+                Named(Of ComboBox)(patch, "cmbTag").SelectedItem = "Artist"
+                Named(Of TextBox)(patch, "txtSearch").Text = "Meier"
+                Named(Of TextBox)(patch, "txtReplace").Text = "Bauer"
+                Named(Of Button)(patch, "btnAdd").PerformClick()
+                Named(Of Button)(patch, "btnOK").PerformClick()
+            End Using
+            ' the worker ends with a message of its own thread: it is answered there
+            Dim done As dlgMessage = Nothing
+            Assert.True(WaitFor(Function()
+                                    done = Application.OpenForms.OfType(Of dlgMessage)().FirstOrDefault()
+                                    Return done IsNot Nothing
+                                End Function))
+            done.Invoke(Sub() Named(Of Button)(done, "cmdOk").PerformClick())
+            Assert.True(WaitFor(Function() Not Application.OpenForms.OfType(Of dlgMessage)().Any()))
+        End Using
+        Using pic As New RenraRia.Picture.Picture(file)
+            Assert.Equal("Bauer", CStr(pic.ExifObject.Page(0).Tag(RenraRia.Picture.ExifTag.Artist).Value).TrimEnd(ChrW(0)))
+        End Using
+    End Sub
+
+    ' XMP tab (XMPView, as the main window's file binder joins it): the XMP packet of the picture chosen in the main
+    ' window's file list is shown in the tab's text view when the tab is chosen.
+    <Fact>
+    Public Sub XmpTabShowsThePacketOfTheChosenPicture()
+        Dim file As String = MakeJpeg(), withXmp As String = Path.Combine(Path.GetDirectoryName(file), "xmp.jpg")
+        Dim doc As New RenraRia.Picture.XMP.Document("<x:xmpmeta xmlns:x=""adobe:ns:meta/""><rdf:RDF xmlns:rdf=""http://www.w3.org/1999/02/22-rdf-syntax-ns#"">" &
+            "<rdf:Description rdf:about="""" xmlns:xmp=""http://ns.adobe.com/xap/1.0/"" xmp:Rating=""3"" /></rdf:RDF></x:xmpmeta>")
+        doc.hasXMPHeader = True
+        Using pic As New RenraRia.Picture.Picture(file)
+            CType(pic.SourceClass, RenraRia.Picture.JPEG).XMPData = New Binary(doc.BuildXMP(RenraRia.Picture.XMP.Optimize.Default), Nothing, "", BinaryCharSet.Default, -1)
+            Assert.True(pic.Save(withXmp))
+        End Using
+        IO.File.Delete(file)
+        ' the messages of the start (the FTP tab's settings file refuses to open without the licence key) are closed
+        Dim answer As New Timer With {.Interval = 100}
+        AddHandler answer.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                                        If TypeOf f Is dlgMessage AndAlso f.Visible Then f.Close()
+                                    Next
+                                End Sub
+        answer.Start()
+        My.CommandLine.AlternativeCommandLine.Clear()
+        My.CommandLine.AlternativeCommandLine.Add(Path.GetDirectoryName(withXmp))
+        Try
+            Using main As New frmWPIPTC()
+                main.Show()
+                Dim list As ListView = Named(Of ListView)(main, "ViewList")
+                Assert.True(WaitFor(Function() list.VirtualListSize = 1))
+                list.FocusedItem = list.Items(0)
+                list.SelectedIndices.Add(0)
+                Dim tabs As TabControl = Named(Of TabControl)(main, "TabControl")
+                Dim expert As ToolStripMenuItem = CType(Named(Of MenuStrip)(main, "Menuzeile").Items("mnuExpertMode"), ToolStripMenuItem)
+                If Not expert.Checked Then expert.PerformClick() ' the pages from the XMP tab on are those of the expert mode
+                tabs.SelectedTab = tabs.TabPages("XMP")
+                Dim split As SplitContainer = CType(CType(tabs.TabPages("XMP").Controls(0), ToolStripContainer).ContentPanel.Controls(0), SplitContainer)
+                Dim text As TextBox = CType(split.Panel1.Controls(0), TextBox) ' the text view, where XMPView takes it
+                Assert.Contains("xmp:Rating", text.Text)
+            End Using
+        Finally
+            answer.Dispose()
+            My.CommandLine.AlternativeCommandLine.Clear()
+        End Try
+    End Sub
+
+End Class
