@@ -93,32 +93,32 @@ Partial Public Class ExifView
 
       Select Case True
         Case TypeOf n.Tag Is IFDTag
-          CType(mv_ContextMenu.Items.Find("#EditIFD", False)(0), ToolStripMenuItem).Enabled = True
-          CType(mv_ContextMenu.Items.Find("#CreateIFD", False)(0), ToolStripMenuItem).Enabled = True
+          CType(mv_ContextMenu.Items.Find("cmiEditTag", False)(0), ToolStripMenuItem).Enabled = True
+          CType(mv_ContextMenu.Items.Find("cmiNewTag", False)(0), ToolStripMenuItem).Enabled = True
           Dim SubIFD As IFD = TryCast(CType(n.Tag, IFDTag).Value, IFD)
           If SubIFD IsNot Nothing Then
-            CType(mv_ContextMenu.Items.Find("#CreateIFD", False)(0), ToolStripMenuItem).Enabled = True
+            CType(mv_ContextMenu.Items.Find("cmiNewTag", False)(0), ToolStripMenuItem).Enabled = True
           ElseIf TypeOf (CType(n.Tag, IFDTag).Value) Is MakerNotes Then
             Dim Note As MakerNotes = CType(CType(n.Tag, IFDTag).Value, MakerNotes)
             If Note.Accessable = True Then
-              CType(Me.mv_ContextMenu.Items.Find("#EditIFD", False)(0), ToolStripMenuItem).Enabled = True
+              CType(Me.mv_ContextMenu.Items.Find("cmiEditTag", False)(0), ToolStripMenuItem).Enabled = True
             Else
-              CType(mv_ContextMenu.Items.Find("#EditIFD", False)(0), ToolStripMenuItem).Enabled = False
+              CType(mv_ContextMenu.Items.Find("cmiEditTag", False)(0), ToolStripMenuItem).Enabled = False
             End If
             Note = Nothing
           Else
-            CType(mv_ContextMenu.Items.Find("#EditIFD", False)(0), ToolStripMenuItem).Enabled = False
+            CType(mv_ContextMenu.Items.Find("cmiEditTag", False)(0), ToolStripMenuItem).Enabled = False
           End If
 
         Case TypeOf n.Tag Is IFD
-          CType(mv_ContextMenu.Items.Find("#DeleteIFDEntry", False)(0), ToolStripMenuItem).Enabled = False
-          CType(mv_ContextMenu.Items.Find("#EditIFDEntry", False)(0), ToolStripMenuItem).Enabled = True
-          CType(mv_ContextMenu.Items.Find("#CreateIFDEntry", False)(0), ToolStripMenuItem).Enabled = True
+          CType(mv_ContextMenu.Items.Find("cmiDeleteTags", False)(0), ToolStripMenuItem).Enabled = False
+          CType(mv_ContextMenu.Items.Find("cmiEditTag", False)(0), ToolStripMenuItem).Enabled = True
+          CType(mv_ContextMenu.Items.Find("cmiNewTag", False)(0), ToolStripMenuItem).Enabled = True
 
         Case Else
-          CType(mv_ContextMenu.Items.Find("#DeleteIFD", False)(0), ToolStripMenuItem).Enabled = False
-          CType(mv_ContextMenu.Items.Find("#CreateIFD", False)(0), ToolStripMenuItem).Enabled = False
-          CType(mv_ContextMenu.Items.Find("#EditIFD", False)(0), ToolStripMenuItem).Enabled = False
+          CType(mv_ContextMenu.Items.Find("cmiDeleteTags", False)(0), ToolStripMenuItem).Enabled = False
+          CType(mv_ContextMenu.Items.Find("cmiNewTag", False)(0), ToolStripMenuItem).Enabled = False
+          CType(mv_ContextMenu.Items.Find("cmiEditTag", False)(0), ToolStripMenuItem).Enabled = False
       End Select
 
       n = Nothing

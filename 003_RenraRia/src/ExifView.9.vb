@@ -5,7 +5,7 @@ Partial Public Class ExifView
 
 #Region "ContextMenu / Events"
 
-    Private Sub OnMenuItemClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs)
+    Private Sub OnMenuItemClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles mv_ContextMenu.ItemClicked
         Dim nd As Object = mv_Node.Tag
         If nd Is Nothing Then
             Exit Sub
@@ -13,7 +13,7 @@ Partial Public Class ExifView
         mv_ContextMenu.Close()
 
         Select Case e.ClickedItem.Name
-            Case "Info"
+            Case "InfoToolStripMenuItem"
                 If TypeOf mv_Node.Tag Is Picture.IFDTag Then
                     Dim t As Picture.IFDTag = CType(mv_Node.Tag, Picture.IFDTag)
                     Dim sInfo As String = _Resources(75) & ": "
@@ -96,7 +96,7 @@ Partial Public Class ExifView
                     ifd = Nothing
                 End If
 
-            Case "Add"
+            Case "cmiNewTag"
                 If TypeOf mv_Node.Tag Is Picture.IFD Then
                     Dim ifd As Picture.IFD = CType(mv_Node.Tag, Picture.IFD)
                     CreateEditTiffTags()
@@ -115,14 +115,14 @@ Partial Public Class ExifView
                         End If
                     End With
                 End If
-            Case "Edit"
+            Case "cmiEditTag"
                 If TypeOf mv_Node.Tag Is Picture.IFDTag Then
                     mv_TreeView.SelectedNode = mv_Node
                     CreateEditTiffTags()
                     Dim t As Picture.IFDTag = CType(mv_Node.Tag, Picture.IFDTag)
                     _ExifTagEdit.SetTiffTag(t, mv_Node, False)
                 End If
-            Case "Delete"
+            Case "cmiDeleteTags"
                 If TypeOf mv_Node.Tag Is Picture.IFDTag Then
                     Dim t As Picture.IFDTag = CType(mv_Node.Tag, Picture.IFDTag)
                     Select Case MessageBox.Message.Show(mv_TreeView, String.Format(_Resources(80), mv_Node.Text), Application.ProductName, MessageBox.eIcon.Question, MessageBox.eButton.YesNo, MessageBox.eButton.None, "")

@@ -106,6 +106,51 @@ Public Class MetaJobTests
         End Using
     End Sub
 
+    ' Clicks an enabled menu item as Mono's mouse-up does: the strip's ItemClicked, then the item's click.
+    Private Shared Sub ClickMenuItem(ByVal menu As ToolStrip, ByVal name As String)
+        Dim item As ToolStripItem = menu.Items(name), flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+        Assert.True(item.Enabled)
+        GetType(ToolStrip).GetMethod("OnItemClicked", flags).Invoke(menu, {New ToolStripItemClickedEventArgs(item)})
+        item.GetType().GetMethod("HandleClick", flags).Invoke(item, {1, EventArgs.Empty})
+    End Sub
+
+    ' Exif tab, the tag tree's context menu: a tag copied goes into the clipboard's insert menu; a tag deleted (the
+    ' question answered Yes) leaves the IFD and marks the view changed.
+    <Fact>
+    Public Sub ExifTabCopiesAndDeletesATagThroughTheTreeMenu()
+        Using pic As New RenraRia.Picture.Picture(MakeJpeg()), form As New Form
+            Dim exif As New RenraRia.Picture.Tiff()
+            exif.ExifCreate()
+            exif.Page(0).TagAdd(RenraRia.Picture.ExifTag.Artist, "Meier", RenraRia.Picture.TIFF_IFDType.ASCIIZ)
+            Assert.True(pic.ExifImport(exif))
+            Dim page As TabPage = ExifTab(form)
+            form.Show()
+            Dim view As New ExifView(page, Nothing)
+            view.View(pic, True, True)
+            Dim tree As TreeView = Named(Of TreeView)(page, "TreeExif")
+            Dim artist As TreeNode = Nothing
+            Dim walk As Action(Of TreeNodeCollection) = Sub(nodes)
+                                                            For Each n As TreeNode In nodes
+                                                                If n.ContextMenuStrip IsNot Nothing AndAlso TypeOf n.Tag Is RenraRia.Picture.IFDTag AndAlso CType(n.Tag, RenraRia.Picture.IFDTag).Tag = RenraRia.Picture.ExifTag.Artist Then artist = n
+                                                                walk(n.Nodes)
+                                                            Next
+                                                        End Sub
+            walk(tree.Nodes)
+            tree.SelectedNode = artist
+            Dim menu As ContextMenuStrip = artist.ContextMenuStrip
+            menu.Show(tree, Point.Empty)
+            Dim clip As ToolStripMenuItem = CType(menu.Items(ExifTranslateTags.ClipboardMenuKey), ToolStripMenuItem)
+            ClickMenuItem(clip.DropDown, ExifTranslateTags.ClpBrdInsertMenuKey)
+            Dim insert As ToolStripMenuItem = CType(clip.DropDownItems(ExifTranslateTags.ClpBrdInsertMenuKey), ToolStripMenuItem)
+            Assert.Same(artist.Tag, insert.DropDownItems(0).Tag)
+            menu.Show(tree, Point.Empty)
+            AnswerMessages("cmdYes")
+            ClickMenuItem(menu, "cmiDeleteTags")
+            Assert.False(pic.ExifObject.Page(0).TagExists(RenraRia.Picture.ExifTag.Artist))
+            Assert.True(view.Dirty)
+        End Using
+    End Sub
+
     ' Info tab, variables (dlgExifVariable, opened from PictureInfo's grid tool strip): the IPTC variable double-clicked
     ' is handed on under its internal name.
     <Fact>

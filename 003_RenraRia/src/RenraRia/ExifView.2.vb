@@ -215,9 +215,9 @@ Namespace Global
 
         End Sub
 
-        Private Sub mv_ContextMenu_ItemClicked(h As Object, m As ToolStripItemClickedEventArgs)
+        Private Sub mv_ContextMenu_ItemClicked(h As Object, m As ToolStripItemClickedEventArgs) Handles mv_ContextClipboardMenu.DropDownItemClicked
             Select Case m.ClickedItem.Name
-                Case "mv_ContextClpBrdInsertMenu"
+                Case ExifTranslateTags.ClpBrdInsertMenuKey
                     If TypeOf mv_Node.Tag Is IFDTag Then
                         Dim _Item As ToolStripMenuItem = New ToolStripMenuItem
                         _Item.Name = Now
