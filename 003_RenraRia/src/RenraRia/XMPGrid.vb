@@ -1420,11 +1420,11 @@ Partial Public Class XMPGrid
          Dim w_Position As Integer = h_Section.Header.Index + 1
          Dim w_Keys() As INI.Key = w_Section.Keys
          For i As Integer = 0 To w_Keys.GetUpperBound(0)
-            Dim w_Row As DataGridViewRow = AddItem(w_Keys(i).Name, w_Keys(i).Value, i, w_Keys(i).Name, w_Keys(i))
+            ' AddItem fügt die Zeile selbst an der übergebenen Position ein
+            Dim w_Row As DataGridViewRow = AddItem(w_Keys(i).Name, w_Keys(i).Value, w_Position, w_Keys(i).Name, w_Keys(i))
             If w_Row Is Nothing Then
                Continue For
             End If
-            Rows.Insert(w_Position, w_Row)
             w_Position += 1
          Next
          h_Section.IsLoaded = True
