@@ -251,8 +251,8 @@ Namespace RenraRia.Types
             If Sp Is Nothing Then Return Nothing
             If String.IsNullOrEmpty(Sp.Trim.ToUpper) Then Return Nothing
             Select Case Sp
-                Case "O", "R" : Return New Latitude(D, M, S, Sp)
-                Case "V", "D", "N", "×" : Return New Longitude(D, M, S, Sp)
+                Case "O", "R", ChrW(1057), ChrW(1070) : Return New Latitude(D, M, S, Sp)
+                Case "V", "D", "N", "×", ChrW(1042), ChrW(1047) : Return New Longitude(D, M, S, Sp)
                 Case Else : Return Nothing
             End Select
         End Function
@@ -267,8 +267,8 @@ Namespace RenraRia.Types
             If Sp Is Nothing Then Return Nothing
             If String.IsNullOrEmpty(Sp.Trim.ToUpper) Then Return Nothing
             Select Case Sp
-                Case "O", "R" : Return New Latitude(D, Sp)
-                Case "V", "D", "N", "×" : Return New Longitude(D, Sp)
+                Case "O", "R", ChrW(1057), ChrW(1070) : Return New Latitude(D, Sp)
+                Case "V", "D", "N", "×", ChrW(1042), ChrW(1047) : Return New Longitude(D, Sp)
                 Case Else : Return Nothing
             End Select
         End Function
@@ -287,8 +287,8 @@ Namespace RenraRia.Types
                 V(I) = D(I).ToDouble
             Next
             Select Case Sp
-                Case "O", "R" : Return New Latitude(CInt(V(0)), CInt(V(1)), V(2), Sp)
-                Case "V", "D", "N", "×" : Return New Longitude(CInt(V(0)), CInt(V(1)), V(2), Sp)
+                Case "O", "R", ChrW(1057), ChrW(1070) : Return New Latitude(CInt(V(0)), CInt(V(1)), V(2), Sp)
+                Case "V", "D", "N", "×", ChrW(1042), ChrW(1047) : Return New Longitude(CInt(V(0)), CInt(V(1)), V(2), Sp)
                 Case Else : Return Nothing
             End Select
         End Function
