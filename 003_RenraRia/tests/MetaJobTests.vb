@@ -280,6 +280,37 @@ Public Class MetaJobTests
         End Using
     End Sub
 
+    ' Places (POI, from the main window's menu): a place with its coordinates (as the GPS reading sets them) and a
+    ' name is added; the first place asks for the name of its section.
+    <Fact>
+    Public Sub PlaceIsAddedToTheList()
+        Using form As New Form With {.Name = "frmWPIPTC"} ' POI's window settings go under the main window's name
+            form.Show()
+            Using poi As New POI(FileView(form))
+                poi.Show(form)
+                Named(Of GeoField)(poi, "geoLatitude").Value = New RenraRia.Types.Latitude(-33.5)
+                Named(Of GeoField)(poi, "geoLongitude").Value = New RenraRia.Types.Longitude(151.25)
+                Named(Of TextBox)(poi, "txtPOI").Text = "Sydney"
+                Dim add As Button = Named(Of Button)(poi, "btnPOIAdd")
+                Assert.True(add.Enabled)
+                Dim timer As New Timer With {.Interval = 50}
+                AddHandler timer.Tick, Sub()
+                                           Dim dlg As Form = Application.OpenForms.OfType(Of DlgGridSectionHeaderEdit)().FirstOrDefault()
+                                           If dlg Is Nothing OrElse Not dlg.Visible Then Return
+                                           timer.Stop()
+                                           Named(Of TextBox)(dlg, "txtSectionName").Text = "Orte"
+                                           Named(Of Button)(dlg, "OK_Button").PerformClick()
+                                       End Sub
+                timer.Start()
+                add.PerformClick()
+                timer.Dispose()
+                Dim row As DataGridViewRow = Named(Of RenraRia.Dialog.Routinen.Controls.WPSectionGrid)(poi, "grdPOIList").Rows.Cast(Of DataGridViewRow).Last()
+                Assert.Equal("Sydney", row.Cells(0).Value)
+                Assert.Equal(-33.5, CType(row.Cells(1).Value, RenraRia.Types.Latitude).toDouble, 6)
+            End Using
+        End Using
+    End Sub
+
     ' A file view over an empty folder list, as the main window hands it to its tool windows.
     Private Shared Function FileView(ByVal form As Form) As Thumbnail.View
         Dim list As New ListView With {.VirtualMode = True}, tree As New DirView
@@ -356,7 +387,9 @@ Public Class MetaJobTests
     End Sub
 
     ' XMP tab (XMPView, as the main window's file binder joins it): the XMP packet of the picture chosen in the main
-    ' window's file list is shown in the tab's text view when the tab is chosen.
+    ' window's file list is shown in the tab's text view when the tab is chosen; grid view, sidecar export and import.
+    ' (No DoEvents once the grid shows a section: Mono's DataGridView paints every cell of a row whatever the clip, and
+    ' XMPGrid's section row invalidates its second cell while painting its first, so paint messages never run out.)
     <Fact>
     Public Sub XmpTabShowsThePacketOfTheChosenPicture()
         Dim file As String = MakeJpeg(), withXmp As String = Path.Combine(Path.GetDirectoryName(file), "xmp.jpg")
@@ -392,6 +425,18 @@ Public Class MetaJobTests
                 Dim split As SplitContainer = CType(CType(tabs.TabPages("XMP").Controls(0), ToolStripContainer).ContentPanel.Controls(0), SplitContainer)
                 Dim text As TextBox = CType(split.Panel1.Controls(0), TextBox) ' the text view, where XMPView takes it
                 Assert.Contains("xmp:Rating", text.Text)
+                ' the grid view, all sections opened, lists the property under its section's header
+                Dim strip As ToolStrip = CType(tabs.TabPages("XMP").Controls(0), ToolStripContainer).TopToolStripPanel.Controls.OfType(Of ToolStrip)().First()
+                ClickMenuItem(strip, "btnXMPExpandAll")
+                Dim grid As DataGridView = CType(CType(split.Panel2.Controls(0), SplitContainer).Panel1.Controls(0), DataGridView)
+                Assert.Equal({"xmp", "xmlns;", "Rating;"}, grid.Rows.Cast(Of DataGridViewRow).Take(3).Select(Function(r) CStr(r.Cells(0).Value)))
+                Assert.Equal("3", grid.Rows(2).Cells(1).Value)
+                ' export writes the sidecar file; the sidecar, changed outside, is imported back into the text view
+                ClickMenuItem(strip, "btnSaveXMPSidecar")
+                Dim sidecar As String = Path.ChangeExtension(withXmp, ".xmp")
+                IO.File.WriteAllText(sidecar, IO.File.ReadAllText(sidecar).Replace("Rating=""3""", "Rating=""5"""))
+                ClickMenuItem(strip, "btnReadSideCar")
+                Assert.Contains("xmp:Rating=""5""", text.Text)
             End Using
         Finally
             answer.Dispose()
