@@ -88,18 +88,8 @@ Public Class AppTests
         Using bmp As New Drawing.Bitmap(40, 30)
             bmp.Save(IO.Path.Combine(folder, "start.jpg"), Drawing.Imaging.ImageFormat.Jpeg)
         End Using
-        Dim answer As New Timer With {.Interval = 100}
-        AddHandler answer.Tick, Sub()
-                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
-                                        If TypeOf f Is dlgMessage AndAlso f.Visible Then f.Close()
-                                    Next
-                                End Sub
-        answer.Start()
-        My.CommandLine.AlternativeCommandLine.Clear()
-        My.CommandLine.AlternativeCommandLine.Add(folder)
-        Try
-            Using main As New frmWPIPTC()
-                main.Show()
+        StartMainWindow({folder},
+            Sub(main)
                 Dim tabs As TabControl = Find(Of TabControl)(main, "TabControl")
                 Assert.Equal({"Suchen", "Exif", "XMP", "Kontakt", "ICCProfil", "Information", "tabBatch", "tabSearch"},
                              tabs.TabPages.Cast(Of TabPage).Select(Function(t) t.Name).Take(8).ToArray())
@@ -112,6 +102,41 @@ Public Class AppTests
                     Threading.Thread.Sleep(20)
                 Loop
                 Assert.Contains("start.jpg", names())
+            End Sub)
+    End Sub
+
+    ' The switch -5 starts the main window with its protocol written (the file view protocols its start in it).
+    <Fact>
+    Public Sub SwitchFiveStartsWithTheProtocol()
+        ' the protocol is named after the process's assembly (My.Application.Info)
+        Dim protocol As String = IO.Path.Combine(IO.Path.GetTempPath(), (If(Reflection.Assembly.GetEntryAssembly(), GetType(frmWPIPTC).Assembly)).GetName().Name & ".protocol.txt")
+        IO.File.Delete(protocol)
+        StartMainWindow({"-5"}, Sub(main) Assert.True(main.Visible))
+        AppFunctions.ProtocolSwitch(False)
+        Assert.Contains("View: Init", IO.File.ReadAllText(protocol))
+    End Sub
+
+    ' Starts the main window as My.Forms does, with the command line given, and answers the start's message boxes.
+    Private Shared Sub StartMainWindow(commandLine As String(), act As Action(Of frmWPIPTC))
+        Dim answer As New Timer With {.Interval = 100}
+        AddHandler answer.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                                        If TypeOf f Is dlgMessage AndAlso f.Visible Then f.Close()
+                                    Next
+                                End Sub
+        answer.Start()
+        My.CommandLine.AlternativeCommandLine.Clear()
+        My.CommandLine.AlternativeCommandLine.AddRange(commandLine)
+        Try
+            Using main As New frmWPIPTC()
+                main.Show()
+                act(main)
+                ' the welcome screen fades out on its timer and closes itself through this thread's messages
+                Dim until As Date = Date.Now.AddSeconds(20)
+                Do While Application.OpenForms.OfType(Of Begruessung)().Any() AndAlso Date.Now < until
+                    Application.DoEvents()
+                    Threading.Thread.Sleep(20)
+                Loop
             End Using
         Finally
             answer.Dispose()
