@@ -161,26 +161,12 @@ Public Class AppJobTests
     ' The main window as the program's start makes it, on a folder given on the command line; the message boxes of
     ' the start are answered as they come.
     Private Shared Sub WithMainWindow(ByVal folder As String, ByVal act As Action(Of frmWPIPTC))
-        Dim answer As New Timer With {.Interval = 100}
-        AddHandler answer.Tick, Sub()
-                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
-                                        If TypeOf f Is dlgMessage AndAlso f.Visible Then f.Close()
-                                    Next
-                                End Sub
-        answer.Start()
-        My.CommandLine.AlternativeCommandLine.Clear()
-        My.CommandLine.AlternativeCommandLine.Add(folder)
-        Try
-            Using main As New frmWPIPTC()
-                main.Show()
+        AppTests.StartMainWindow({folder},
+            Sub(main)
                 Dim list As ListView = Find(Of ListView)(main, "ViewList")
                 Assert.True(WaitFor(Function() list.VirtualListSize > 0), "no files")
                 act(main)
-            End Using
-        Finally
-            answer.Dispose()
-            My.CommandLine.AlternativeCommandLine.Clear()
-        End Try
+            End Sub)
     End Sub
 
     ''' <summary>

@@ -117,7 +117,7 @@ Public Class AppTests
     End Sub
 
     ' Starts the main window as My.Forms does, with the command line given, and answers the start's message boxes.
-    Private Shared Sub StartMainWindow(commandLine As String(), act As Action(Of frmWPIPTC))
+    Friend Shared Sub StartMainWindow(commandLine As String(), act As Action(Of frmWPIPTC))
         Dim answer As New Timer With {.Interval = 100}
         AddHandler answer.Tick, Sub()
                                     For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
