@@ -311,6 +311,28 @@ Public Class MetaJobTests
         End Using
     End Sub
 
+    ' Camera profiles (dlgCameraProfiles, from the main window's menu): a profile added for a maker is written into the
+    ' camera index file by OK and listed again when the dialog opens next.
+    <Fact>
+    Public Sub CameraProfileIsAddedAndSaved()
+        Dim name As String = "Profil-" & Guid.NewGuid().ToString("N")
+        Using form As New Form With {.Name = "frmWPIPTC"}
+            form.Show()
+            Using dlg As New dlgCameraProfiles(FileView(form))
+                dlg.Show(form)
+                Named(Of Control)(dlg, "txtProfile").Text = name
+                Named(Of Control)(dlg, "txtMake").Text = "Kamerawerk"
+                Named(Of Button)(dlg, "btnProfileEdit").PerformClick()
+                Named(Of Button)(dlg, "OK_Button").PerformClick()
+            End Using
+            Using dlg As New dlgCameraProfiles(FileView(form))
+                dlg.Show(form)
+                Dim rows = Named(Of DataGridView)(dlg, "dgvProfiles").Rows.Cast(Of DataGridViewRow)()
+                Assert.Contains(rows, Function(r) CStr(r.Cells(0).Value) = name AndAlso CStr(r.Cells(1).Value) = "Kamerawerk")
+            End Using
+        End Using
+    End Sub
+
     ' A file view over an empty folder list, as the main window hands it to its tool windows.
     Private Shared Function FileView(ByVal form As Form) As Thumbnail.View
         Dim list As New ListView With {.VirtualMode = True}, tree As New DirView
