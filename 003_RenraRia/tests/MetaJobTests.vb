@@ -333,6 +333,36 @@ Public Class MetaJobTests
         End Using
     End Sub
 
+    ' Exif tab in the main window: a new tag asked for on an IFD of the picture's tag tree opens the tag editor
+    ' (EditTiffTags, which takes its tool tip and help from the main window) beside the tree.
+    <Fact>
+    Public Sub ExifTabAddsATagInTheMainWindow()
+        Dim file As String = CameraJpeg(RenraRia.Picture.ExifTag.Artist, "Meier")
+        AppTests.StartMainWindow({Path.GetDirectoryName(file)},
+            Sub(main)
+                Dim list As ListView = Named(Of ListView)(main, "ViewList")
+                Assert.True(WaitFor(Function() list.VirtualListSize = 1))
+                list.FocusedItem = list.Items(0)
+                list.SelectedIndices.Add(0)
+                Dim tabs As TabControl = Named(Of TabControl)(main, "TabControl")
+                tabs.SelectedTab = tabs.TabPages("Exif")
+                Dim tree As TreeView = Named(Of TreeView)(main, "TreeExif")
+                Dim ifd As TreeNode = Nothing
+                Dim walk As Action(Of TreeNodeCollection) = Sub(nodes)
+                                                                For Each n As TreeNode In nodes
+                                                                    If ifd Is Nothing AndAlso n.ContextMenuStrip IsNot Nothing AndAlso TypeOf n.Tag Is RenraRia.Picture.IFD Then ifd = n
+                                                                    walk(n.Nodes)
+                                                                Next
+                                                            End Sub
+                walk(tree.Nodes)
+                tree.SelectedNode = ifd
+                ifd.ContextMenuStrip.Show(tree, Point.Empty)
+                ClickMenuItem(ifd.ContextMenuStrip, "cmiNewTag")
+                Dim editor As EditTiffTags = CType(tree.Parent.Parent, SplitContainer).Panel1.Controls.OfType(Of EditTiffTags)().FirstOrDefault()
+                Assert.NotNull(editor)
+            End Sub)
+    End Sub
+
     ' A file view over an empty folder list, as the main window hands it to its tool windows.
     Private Shared Function FileView(ByVal form As Form) As Thumbnail.View
         Dim list As New ListView With {.VirtualMode = True}, tree As New DirView
