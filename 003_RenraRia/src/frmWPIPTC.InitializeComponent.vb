@@ -973,6 +973,7 @@ Partial Class frmWPIPTC
         'lstBatchValueSetMetaType
         '
         DirectCast(Me.lstBatchValueSetMetaType, System.Windows.Forms.Control).Name = "lstBatchValueSetMetaType"
+        Me.lstBatchValueSetMetaType.Items.AddRange(New Object() {"Exif", "IPTC", "XMP", "GPS"}) 'Batch.MetaType: EXIF, IPTC, XMP, GPS
         '
         'lstBatchValueSetVariable
         '
@@ -1039,6 +1040,7 @@ Partial Class frmWPIPTC
         'lstBatchReplaceMetaType
         '
         DirectCast(Me.lstBatchReplaceMetaType, System.Windows.Forms.Control).Name = "lstBatchReplaceMetaType"
+        Me.lstBatchReplaceMetaType.Items.AddRange(New Object() {"Exif", "IPTC", "XMP", "GPS"}) 'Batch.MetaType: EXIF, IPTC, XMP, GPS
         '
         'lstBatchReplaceVariable
         '
