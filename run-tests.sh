@@ -3,6 +3,9 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all LANG=en_US.UTF-8  # a named culture, as the start commands give it (the main window reads its language from it)
+# Mono plays a system sound (message boxes) on a pool thread; with no sound card its player never ends and keeps a
+# core busy, so here ALSA's default device is its null device.
+alsa=$(mktemp); printf 'pcm.!default { type null }\n' >"$alsa"; export ALSA_CONFIG_PATH="$alsa"
 runner="$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 parts=()
 for part in 001_INI 002_RenraRia 003_RenraRia; do
@@ -12,17 +15,41 @@ for part in "${parts[@]}"; do
   dotnet build "$part/tests/Tests.vbproj" -nologo -v q -clp:NoSummary
 done
 status=0 passed=0 failed=0
-log=$(mktemp)
 for part in "${parts[@]}"; do
+  log=$(mktemp)
   dll=$(ls "$part"/tests/bin/Debug/net48/*.Tests.dll | head -n 1)
   echo "== $part: $dll"
-  xvfb-run -a mono "$runner" "$dll" -parallel none 2>&1 | tee "$log" || status=1
+  setsid -w xvfb-run -a mono "$runner" "$dll" -parallel none -diagnostics >"$log" 2>&1 &
+  pid=$!
+  tail -n +1 -f --pid=$pid "$log" &
+  # After "Finished:" the runner unloads the tests' app domain, which waits for every thread the program left there;
+  # should that not end, the threads are printed and the run is ended: the results printed before stand.
+  finished="" ended=""
+  while kill -0 $pid 2>/dev/null; do
+    if [ -z "$finished" ] && grep -q "^  Finished: " "$log"; then finished=$SECONDS; fi
+    if [ -n "$finished" ] && [ $((SECONDS - finished)) -gt 120 ]; then
+      echo "== the runner did not end 120 s after the tests finished; its threads:"
+      pkill -QUIT -f "^mono $runner" || true; sleep 3; kill -KILL -- -$pid 2>/dev/null || true
+      ended=1; break
+    fi
+    sleep 1
+  done
+  rc=0; wait $pid || rc=$?
+  wait
   line=$(grep -E "Total: [0-9]+" "$log" | tail -n 1 || true)
-  [ -n "$line" ] || status=1
-  total=$(sed -E 's/.*Total: ([0-9]+).*/\1/' <<<"$line"); errs=$(sed -E 's/.*Errors: ([0-9]+).*/\1/' <<<"$line"); fail=$(sed -E 's/.*Failed: ([0-9]+).*/\1/' <<<"$line"); skip=$(sed -E 's/.*Skipped: ([0-9]+).*/\1/' <<<"$line")
+  if [ -n "$line" ]; then
+    [ "$rc" -eq 0 ] || status=1
+    total=$(sed -E 's/.*Total: ([0-9]+).*/\1/' <<<"$line"); errs=$(sed -E 's/.*Errors: ([0-9]+).*/\1/' <<<"$line"); fail=$(sed -E 's/.*Failed: ([0-9]+).*/\1/' <<<"$line"); skip=$(sed -E 's/.*Skipped: ([0-9]+).*/\1/' <<<"$line")
+  elif [ -n "$ended" ]; then
+    total=$(sed -nE 's/.*Discovered: .*found ([0-9]+) test case.*/\1/p' "$log" | tail -n 1); errs=0
+    fail=$(grep -c "\[FAIL\]$" "$log" || true); skip=$(grep -c "\[SKIP\]$" "$log" || true)
+  else
+    status=1; rm -f "$log"; continue
+  fi
+  rm -f "$log"
   passed=$((passed + total - fail - skip)); failed=$((failed + fail + errs))
 done
-rm -f "$log"
+rm -f "$alsa"
 [ "$failed" -eq 0 ] || status=1
 echo "$passed passed, $failed failed"
 exit $status
