@@ -215,6 +215,7 @@ Partial Public Class frmWPIPTC
                         Case "-4"
                             _DlgStart.Ready()
                             Dim ini As INI.FileBase = AppFunctions.PropertyFile()
+                            ini.SectionAdd(Me.Name, True)
                             ini.Item(Me.Name, True).Clear()
                             ini.Save(False)
                             RenraRia.MessageBox.Message.Show(_Resources(22), "", eIcon.Information, eButton.Ok, eButton.None, "")
@@ -535,7 +536,7 @@ Partial Public Class frmWPIPTC
             End Try
 
             If My.CommandLine.AlternativeCommandLine.Count > 0 AndAlso _
-                    Not _FastNoParam Then
+                    Not (_FastNoParam OrElse _FastDialog) Then
                 _DlgStart.SetState(_Resources(20)) ' [Einstellungen werden geladen...]
 
                 With mv_WindowsINIT

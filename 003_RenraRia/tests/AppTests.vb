@@ -5,7 +5,7 @@ Public Class AppTests
 
     ' Works the next form of type T once it is shown (a timer ticks inside its modal loop); it is
     ' closed afterwards in any case, so a failing step cannot leave the test waiting.
-    Private Shared Sub WhenShown(Of T As Form)(act As Action(Of T))
+    Friend Shared Sub WhenShown(Of T As Form)(act As Action(Of T))
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick,
             Sub()
@@ -25,7 +25,7 @@ Public Class AppTests
         timer.Start()
     End Sub
 
-    Private Shared Function Find(Of T As Control)(parent As Control, name As String) As T
+    Friend Shared Function Find(Of T As Control)(parent As Control, name As String) As T
         Return DirectCast(parent.Controls.Find(name, True)(0), T)
     End Function
 

@@ -13,7 +13,7 @@ Public Class CardTests
     End Function
 
     ' The card with small JPEGs; a title given goes into each picture's IPTC object name.
-    Private Shared Function MakeCard(ByVal title As String, ParamArray names() As String) As String
+    Friend Shared Function MakeCard(ByVal title As String, ParamArray names() As String) As String
         Dim card As String = TempDir()
         Dim folder As String = Path.Combine(card, "DCIM", "100TEST")
         Directory.CreateDirectory(folder)
@@ -34,7 +34,7 @@ Public Class CardTests
     End Function
 
     ' The IPTC city of a picture, "" where it has none.
-    Private Shared Function City(ByVal file As String) As String
+    Friend Shared Function City(ByVal file As String) As String
         Using pic As New RenraRia.Picture.Picture(file, True, False)
             If Not pic.HasIPTC Then Return ""
             Dim tags = New RenraRia.Metadata.IPTC(pic.IPTCObject).Tag(IPTCApplicationTag.City)
@@ -67,6 +67,36 @@ Public Class CardTests
         timer.Start()
     End Sub
 
+    ' Fills the card dialog (source DCIM, the JPEGs to <target>/Pictures renamed by IPTC title and running number from 7,
+    ' the rest to <target>/Other, pictures kept on the card, the batch list named, if any) and starts the import.
+    Private Shared Sub Import(ByVal dlg As CopyCard, ByVal card As String, ByVal target As String, ByVal batch As String)
+        Find(Of TextBox)(dlg, "txtSourcePathDCF").Text = "DCIM"
+        Find(Of TextBox)(dlg, "txtDestPath").Text = ""
+        WhenShown(Of dlgCopyCardVariable)(
+            Sub(variables)
+                Find(Of TextBox)(variables, "txtFileExt").Text = "*.jpg"
+                Find(Of ComboBox)(variables, "cmbParam").SelectedIndex = 0  ' only these extensions
+                With Find(Of TextBox)(variables, "txtRenameString")
+                    .AppendText(Path.Combine(target, "Pictures", "%IPTC_ObjectName%_%NN%"))
+                    .AppendText(Environment.NewLine & Path.Combine(target, "Other") & Path.DirectorySeparatorChar)
+                End With
+                Find(Of Button)(variables, "OK_Button").PerformClick()
+            End Sub)
+        Find(Of Button)(dlg, "cmdDirectoryBrowse").PerformClick()
+        Find(Of CheckBox)(dlg, "chkBackup").Checked = False
+        Find(Of CheckBox)(dlg, "chkBatch").Checked = batch IsNot Nothing
+        Find(Of ComboBox)(dlg, "cmbBatch").Text = batch
+        Find(Of ComboBox)(dlg, "cmbQuestion").SelectedIndex = 3     ' keep the pictures on the card
+        Find(Of ComboBox)(dlg, "cmbIndex").SelectedIndex = 0
+        Find(Of NumericUpDown)(dlg, "numIndex").Value = 7
+        With Find(Of ListBox)(dlg, "lstDrives")
+            .Items.Clear()
+            .Items.Add(New DictionaryEntry("card", card))
+            .SetSelected(0, True)
+        End With
+        Find(Of Button)(dlg, "OK_Button").PerformClick()
+    End Sub
+
     ' Card import: the target paths are put together in dlgCopyCardVariable (one line for the JPEGs, one for the rest);
     ' the files of the card are copied there under the names the rename pattern gives (IPTC title, running number from
     ' the number set in the dialog), stay on the card when the dialog is told to keep them, and the copies go through
@@ -82,31 +112,7 @@ Public Class CardTests
         batchLists.Save(False)
         Using dlg As New CopyCard()
             dlg.Show()
-            Find(Of TextBox)(dlg, "txtSourcePathDCF").Text = "DCIM"
-            Find(Of TextBox)(dlg, "txtDestPath").Text = ""
-            WhenShown(Of dlgCopyCardVariable)(
-                Sub(variables)
-                    Find(Of TextBox)(variables, "txtFileExt").Text = "*.jpg"
-                    Find(Of ComboBox)(variables, "cmbParam").SelectedIndex = 0  ' only these extensions
-                    With Find(Of TextBox)(variables, "txtRenameString")
-                        .AppendText(Path.Combine(target, "Pictures", "%IPTC_ObjectName%_%NN%"))
-                        .AppendText(Environment.NewLine & Path.Combine(target, "Other") & Path.DirectorySeparatorChar)
-                    End With
-                    Find(Of Button)(variables, "OK_Button").PerformClick()
-                End Sub)
-            Find(Of Button)(dlg, "cmdDirectoryBrowse").PerformClick()
-            Find(Of CheckBox)(dlg, "chkBackup").Checked = False
-            Find(Of CheckBox)(dlg, "chkBatch").Checked = True
-            Find(Of ComboBox)(dlg, "cmbBatch").Text = "CardImport"
-            Find(Of ComboBox)(dlg, "cmbQuestion").SelectedIndex = 3     ' keep the pictures on the card
-            Find(Of ComboBox)(dlg, "cmbIndex").SelectedIndex = 0
-            Find(Of NumericUpDown)(dlg, "numIndex").Value = 7
-            With Find(Of ListBox)(dlg, "lstDrives")
-                .Items.Clear()
-                .Items.Add(New DictionaryEntry("card", card))
-                .SetSelected(0, True)
-            End With
-            Find(Of Button)(dlg, "OK_Button").PerformClick()
+            Import(dlg, card, target, "CardImport")
         End Using
         Dim pictures As String() = Directory.GetFiles(Path.Combine(target, "Pictures")).OrderBy(Function(f) f).ToArray()
         Assert.Equal({"Jane_07.JPG", "Jane_08.JPG"}, pictures.Select(Function(f) Path.GetFileName(f)))
@@ -116,7 +122,7 @@ Public Class CardTests
     End Sub
 
     ' Lets the forms work (invokes of the worker threads) until the condition holds or the time is up.
-    Private Shared Function WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal ms As Integer = 20000) As Boolean
+    Friend Shared Function WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal ms As Integer = 20000) As Boolean
         Dim sw As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
         While sw.ElapsedMilliseconds < ms AndAlso Not condition()
             Application.DoEvents()
@@ -140,6 +146,18 @@ Public Class CardTests
             Assert.True(WaitFor(Function() worker.IsReady), "the worker is not ready")
         End Using
         Assert.Equal({"Berlin", "Berlin"}, Directory.GetFiles(folder).Select(Function(f) City(f)))
+    End Sub
+
+    ' Card import from the main window's start (switch ",2"): the card dialog comes up over the main window, and the
+    ' pictures of the card are copied into the target folder.
+    <Fact>
+    Public Sub SwitchTwoStartsTheCardImport()
+        Dim card As String = MakeCard("Jane", "IMG_0001.JPG")
+        Dim target As String = TempDir()
+        ' the dialog may come up while the main window is still being made (its start lets messages through)
+        WhenShown(Of CopyCard)(Sub(dlg) Import(dlg, card, target, Nothing))
+        AppTests.StartMainWindow({",2"}, Sub(main) Assert.True(WaitFor(Function() Directory.Exists(Path.Combine(target, "Pictures"))), "no import"))
+        Assert.Equal({"Jane_07.JPG"}, Directory.GetFiles(Path.Combine(target, "Pictures")).Select(Function(f) Path.GetFileName(f)))
     End Sub
 
 End Class
