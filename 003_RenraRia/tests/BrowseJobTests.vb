@@ -314,6 +314,40 @@ Public Class BrowseJobTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Batch work built by hand: in the batch tab's value-set and replace pages the meta type is chosen (its lists hold the
+    ''' entries in the order of Batch.MetaType), then a variable of that type and the values; Add puts the value set and the
+    ''' replace into the work list. (Run on a picture they write nothing: the variables' names are hidden, see the saved list's test.)
+    ''' </summary>
+    <Fact>
+    Public Sub BatchTabBuildsAValueSetAndAReplaceByHand()
+        AppTests.StartMainWindow({}, Sub(main)
+            Field(Of ToolStripMenuItem)(main, "mnuExpertMode").PerformClick() ' the tabs after IPTC and Exif work in expert mode
+            Dim tabs As TabControl = Field(Of TabControl)(main, "TabControl")
+            tabs.SelectedTab = tabs.TabPages("tabBatch")
+            Dim batch As Object = Field(Of Object)(main, "mv_BatchView")
+            Field(Of TabControl)(batch, "mv_BatchTabView").SelectedIndex = 1
+            Field(Of ListBox)(batch, "mv_lstValueSetBatchMetaType").SelectedIndex = Global.Batch.MetaType.IPTC
+            Field(Of ListBox)(batch, "mv_lstValueSetBatchVariable").SelectedIndex = 0
+            Field(Of TextBox)(batch, "mv_txtValueSetBatchValue").Text = "Berlin"
+            Field(Of Button)(batch, "mv_cmdValueSetBatchAdd").PerformClick()
+            Field(Of TabControl)(batch, "mv_BatchTabView").SelectedIndex = 2
+            Field(Of ListBox)(batch, "mv_lstBatchReplaceMetaType").SelectedIndex = Global.Batch.MetaType.EXIF
+            Field(Of ListBox)(batch, "mv_lstBatchReplaceVariable").SelectedIndex = 0
+            Field(Of TextBox)(batch, "mv_txtBatchReplaceSearchValue").Text = "Jane"
+            Field(Of TextBox)(batch, "mv_txtBatchReplaceNewValue").Text = "John"
+            Field(Of Button)(batch, "mv_cmdBatchReplaceAdd").PerformClick()
+            Dim work = Field(Of ListBox)(batch, "mv_lstBatchWork").Items.Cast(Of Object)().Reverse().Take(2).Reverse().ToArray()
+            Dim valueSet = DirectCast(work(0), Global.Batch.ValueSet)
+            Dim replace = DirectCast(work(1), Global.Batch.ValueReplace)
+            Assert.Equal(Global.Batch.MetaType.IPTC, valueSet.MetaType)
+            Assert.Equal("Berlin", valueSet.Value)
+            Assert.Equal(Global.Batch.MetaType.EXIF, replace.MetaType)
+            Assert.Equal({"Jane"}, replace.SearchValue)
+            Assert.Equal("John", replace.ReplaceValue)
+        End Sub)
+    End Sub
+
     ' The IPTC city of a picture, "" where it has none.
     Private Shared Function CardTestsCity(ByVal file As String) As String
         Using pic As New RenraRia.Picture.Picture(file, True, False)
