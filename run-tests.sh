@@ -23,14 +23,15 @@ for part in "${parts[@]}"; do
   pid=$!
   tail -n +1 -f --pid=$pid "$log" &
   # After "Finished:" the runner unloads the tests' app domain, which waits for every thread the program left there;
-  # should that not end, the threads are printed and the run is ended: the results printed before stand.
-  finished="" ended=""
+  # should that not end, the threads are printed and the run is ended. Where it ends or breaks off there, the results
+  # printed before stand.
+  finished=""
   while kill -0 $pid 2>/dev/null; do
     if [ -z "$finished" ] && grep -q "^  Finished: " "$log"; then finished=$SECONDS; fi
     if [ -n "$finished" ] && [ $((SECONDS - finished)) -gt 120 ]; then
       echo "== the runner did not end 120 s after the tests finished; its threads:"
       pkill -QUIT -f "^mono $runner" || true; sleep 3; kill -KILL -- -$pid 2>/dev/null || true
-      ended=1; break
+      break
     fi
     sleep 1
   done
@@ -40,7 +41,7 @@ for part in "${parts[@]}"; do
   if [ -n "$line" ]; then
     [ "$rc" -eq 0 ] || status=1
     total=$(sed -E 's/.*Total: ([0-9]+).*/\1/' <<<"$line"); errs=$(sed -E 's/.*Errors: ([0-9]+).*/\1/' <<<"$line"); fail=$(sed -E 's/.*Failed: ([0-9]+).*/\1/' <<<"$line"); skip=$(sed -E 's/.*Skipped: ([0-9]+).*/\1/' <<<"$line")
-  elif [ -n "$ended" ]; then
+  elif grep -q "^  Finished: " "$log"; then
     total=$(sed -nE 's/.*Discovered: .*found ([0-9]+) test case.*/\1/p' "$log" | tail -n 1); errs=0
     fail=$(grep -c "\[FAIL\]$" "$log" || true); skip=$(grep -c "\[SKIP\]$" "$log" || true)
   else
