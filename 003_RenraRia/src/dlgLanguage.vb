@@ -43,7 +43,7 @@ Partial Public Class dlgLanguage
         MyBase.OnLoad(e)
 
         Dim listCultures As New List(Of CultureInfo)
-        listCultures.AddRange(CultureInfo.GetCultures(CultureTypes.InstalledWin32Cultures))
+        listCultures.AddRange(CultureInfo.GetCultures(CultureTypes.InstalledWin32Cultures Or CultureTypes.SpecificCultures)) ' Mono lists no Win32 cultures
         listCultures.Sort(AddressOf CultureSort)
 
         With cmbCulture
@@ -119,8 +119,8 @@ Partial Public Class dlgLanguage
 
         ' Read in INI for current properties
         _INI = AppFunctions.PropertyFile()
-        _INI.SectionAddIfNotExist(String.Empty, True)
-        iniProps = _INI(String.Empty, True)
+        _INI.SectionAddIfNotExist(Me.Name, True)
+        iniProps = _INI(Me.Name, True)
         With iniProps
             ' Init the grid with default parameters
             grdLanguage.InitDefaults()
@@ -167,7 +167,7 @@ Partial Public Class dlgLanguage
         End If
 
         ' Save to INI
-        iniProps = _INI(String.Empty, True)
+        iniProps = _INI(Me.Name, True)
         With iniProps
             grdLanguage.SaveProperties(iniProps)
 
