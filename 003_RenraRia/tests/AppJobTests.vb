@@ -130,10 +130,10 @@ Public Class AppJobTests
                     dlg.FileSource = view
                     dlg.FormParent = host
                     dlg.SaveShow()
-                    Assert.Equal(2, Find(Of ListBox)(dlg, "lstImageDestination").Items.Count)
-                    Find(Of CheckBox)(dlg, "chkWriteRelativ").Checked = False
-                    Find(Of RenraRia.WPDateTimePicker)(dlg, "dtpNewExifDateTimeOriginal").Value = newTime
-                    Find(Of Button)(dlg, "btnOK").PerformClick()
+                    Assert.Equal(2, AppTests.Find(Of ListBox)(dlg, "lstImageDestination").Items.Count)
+                    AppTests.Find(Of CheckBox)(dlg, "chkWriteRelativ").Checked = False
+                    AppTests.Find(Of RenraRia.WPDateTimePicker)(dlg, "dtpNewExifDateTimeOriginal").Value = newTime
+                    AppTests.Find(Of Button)(dlg, "btnOK").PerformClick()
                 End Using
                 Assert.True(WaitFor(Function() done), "no end message")
                 For Each name As String In {"a.jpg", "b.jpg"}
@@ -145,10 +145,6 @@ Public Class AppJobTests
             Threading.Thread.CurrentThread.CurrentCulture = culture
         End Try
     End Sub
-
-    Private Shared Function Find(Of T As Control)(parent As Control, name As String) As T
-        Return DirectCast(parent.Controls.Find(name, True)(0), T)
-    End Function
 
     ' A part of the main window by its field name (its controls are Friend, the parts it makes Private).
     Private Shared Function Field(Of T)(ByVal owner As Object, ByVal name As String) As T
@@ -163,7 +159,7 @@ Public Class AppJobTests
     Private Shared Sub WithMainWindow(ByVal folder As String, ByVal act As Action(Of frmWPIPTC))
         AppTests.StartMainWindow({folder},
             Sub(main)
-                Dim list As ListView = Find(Of ListView)(main, "ViewList")
+                Dim list As ListView = AppTests.Find(Of ListView)(main, "ViewList")
                 Assert.True(WaitFor(Function() list.VirtualListSize > 0), "no files")
                 act(main)
             End Sub)
@@ -184,8 +180,8 @@ Public Class AppJobTests
                 Dim status As ToolStripStatusLabel = Field(Of ToolStripStatusLabel)(main, "staFile")
                 Assert.True(WaitFor(Function() status.Text.StartsWith("a.jpg")), "not opened: " & status.Text)
                 ' the field's box ticked: its text goes into the picture
-                Find(Of CheckBox)(main, "chkHeadline").Checked = True
-                Find(Of TextBox)(main, "txtHeadline").Text = "Harbour at dawn"
+                AppTests.Find(Of CheckBox)(main, "chkHeadline").Checked = True
+                AppTests.Find(Of TextBox)(main, "txtHeadline").Text = "Harbour at dawn"
                 Field(Of ToolStripMenuItem)(main, "SpeichernToolStripMenuItem").PerformClick()
                 Assert.Contains("Harbour at dawn", Bytes(file))
                 Dim recent As ToolStripMenuItem = Field(Of ToolStripMenuItem)(main, "tsmRecentList")
@@ -196,28 +192,6 @@ Public Class AppJobTests
                 menu.HideDropDown()
                 Assert.Contains(file, files)
             End Sub)
-    End Sub
-
-    ' Works the next form of type T once it is shown (a timer ticks inside its modal loop); it is closed afterwards
-    ' in any case, so a failing step cannot leave the test waiting.
-    Private Shared Sub WhenShown(Of T As Form)(act As Action(Of T))
-        Dim timer As New Timer With {.Interval = 50}
-        AddHandler timer.Tick,
-            Sub()
-                For Each f As Form In Application.OpenForms
-                    Dim dialog As T = TryCast(f, T)
-                    If dialog Is Nothing OrElse Not dialog.Visible Then Continue For
-                    timer.Stop()
-                    timer.Dispose()
-                    Try
-                        act(dialog)
-                    Finally
-                        If Not dialog.IsDisposed AndAlso dialog.Visible Then dialog.Close()
-                    End Try
-                    Exit For
-                Next
-            End Sub
-        timer.Start()
     End Sub
 
     ''' <summary>
@@ -240,8 +214,8 @@ Public Class AppJobTests
                 Sub(main)
                     Using dialog As New dlgOptions(Field(Of RenraRia.Initialization.InitClasses)(main, "mv_WindowsINIT"))
                         dialog.Show(main)
-                        Assert.Contains(dir, Find(Of ListBox)(dialog, "lstFavorite").Items.Cast(Of Object).Select(Function(i) i.ToString()))
-                        Find(Of Button)(dialog, "Cancel_Button").PerformClick()
+                        Assert.Contains(dir, AppTests.Find(Of ListBox)(dialog, "lstFavorite").Items.Cast(Of Object).Select(Function(i) i.ToString()))
+                        AppTests.Find(Of Button)(dialog, "Cancel_Button").PerformClick()
                     End Using
                 End Sub)
         Finally
@@ -262,7 +236,7 @@ Public Class AppJobTests
             Sub(main)
                 Dim reset As ToolStripMenuItem = Field(Of ToolStripMenuItem)(main, "ResetDialogdarstellungToolStripMenuItem")
                 Dim restore As ToolStripMenuItem = Field(Of ToolStripMenuItem)(main, "DialogdarstellungWiederherstellenToolStripMenuItem")
-                Dim splitter As SplitContainer = Find(Of SplitContainer)(main, "SplitMaster")
+                Dim splitter As SplitContainer = AppTests.Find(Of SplitContainer)(main, "SplitMaster")
                 Dim layout As RenraRia.Initialization.InitClasses = Field(Of RenraRia.Initialization.InitClasses)(main, "mv_WindowsINIT")
                 splitter.SplitterDistance += 37
                 layout.Save()
@@ -288,11 +262,11 @@ Public Class AppJobTests
         WithMainWindow(dir,
             Sub(main)
                 Dim taxNumberAsked As Boolean = False
-                WhenShown(Of LizenzBestellFormular)(
+                AppTests.WhenShown(Of LizenzBestellFormular)(
                     Sub(order)
-                        Find(Of ComboBox)(order, "cmbUsing").SelectedIndex = 1
-                        taxNumberAsked = Find(Of TextBox)(order, "txtUSIDCode").Enabled
-                        Find(Of Button)(order, "OK_Button").PerformClick()
+                        AppTests.Find(Of ComboBox)(order, "cmbUsing").SelectedIndex = 1
+                        taxNumberAsked = AppTests.Find(Of TextBox)(order, "txtUSIDCode").Enabled
+                        AppTests.Find(Of Button)(order, "OK_Button").PerformClick()
                     End Sub)
                 Field(Of ToolStripMenuItem)(main, "tsmOrderLicense").PerformClick()
                 Assert.True(taxNumberAsked)

@@ -10,30 +10,6 @@ Public Class AppOptionsTests
         Return DirectCast(owner.GetType().GetField(name, flags).GetValue(owner), T)
     End Function
 
-    Private Shared Function Find(Of T As Control)(parent As Control, name As String) As T
-        Return DirectCast(parent.Controls.Find(name, True)(0), T)
-    End Function
-
-    Private Shared Sub WhenShown(Of T As Form)(act As Action(Of T))
-        Dim timer As New Timer With {.Interval = 50}
-        AddHandler timer.Tick,
-            Sub()
-                For Each f As Form In Application.OpenForms
-                    Dim dialog As T = TryCast(f, T)
-                    If dialog Is Nothing OrElse Not dialog.Visible Then Continue For
-                    timer.Stop()
-                    timer.Dispose()
-                    Try
-                        act(dialog)
-                    Finally
-                        If Not dialog.IsDisposed AndAlso dialog.Visible Then dialog.Close()
-                    End Try
-                    Exit For
-                Next
-            End Sub
-        timer.Start()
-    End Sub
-
     ''' <summary>
     ''' Language: the culture chosen in the language dialog (Help menu) is stored in the settings, and the dialog opened
     ''' again takes it up and loads its column of texts.
@@ -46,15 +22,15 @@ Public Class AppOptionsTests
         AppTests.StartMainWindow({},
             Sub(main)
                 Dim menu As ToolStripMenuItem = Field(Of ToolStripMenuItem)(main, "tsmCountryStrings")
-                WhenShown(Of dlgLanguage)(Sub(dialog) Find(Of ComboBox)(dialog, "cmbCulture").SelectedItem = french)
+                AppTests.WhenShown(Of dlgLanguage)(Sub(dialog) AppTests.Find(Of ComboBox)(dialog, "cmbCulture").SelectedItem = french)
                 menu.PerformClick()
                 Assert.Equal("fr-FR", settings.Item("dlgLanguage", True).KeyExt("LanguageCulture", ""))
                 Dim shown As Object = Nothing
                 Dim column As String = ""
-                WhenShown(Of dlgLanguage)(
+                AppTests.WhenShown(Of dlgLanguage)(
                     Sub(dialog)
-                        shown = Find(Of ComboBox)(dialog, "cmbCulture").SelectedItem
-                        column = Find(Of DataGridView)(dialog, "grdLanguage").Columns("colUser").HeaderText
+                        shown = AppTests.Find(Of ComboBox)(dialog, "cmbCulture").SelectedItem
+                        column = AppTests.Find(Of DataGridView)(dialog, "grdLanguage").Columns("colUser").HeaderText
                     End Sub)
                 menu.PerformClick()
                 Assert.Equal(french, shown)

@@ -42,59 +42,34 @@ Public Class CardTests
         End Using
     End Function
 
-    Private Shared Function Find(Of T As Control)(parent As Control, name As String) As T
-        Return DirectCast(parent.Controls.Find(name, True)(0), T)
-    End Function
-
-    ' Works the next form of type T once it is shown (a timer ticks inside its modal loop); closed afterwards in any case.
-    Private Shared Sub WhenShown(Of T As Form)(act As Action(Of T))
-        Dim timer As New Timer With {.Interval = 50}
-        AddHandler timer.Tick,
-            Sub()
-                For Each f As Form In Application.OpenForms
-                    Dim dialog As T = TryCast(f, T)
-                    If dialog Is Nothing OrElse Not dialog.Visible Then Continue For
-                    timer.Stop()
-                    timer.Dispose()
-                    Try
-                        act(dialog)
-                    Finally
-                        If Not dialog.IsDisposed AndAlso dialog.Visible Then dialog.Close()
-                    End Try
-                    Exit For
-                Next
-            End Sub
-        timer.Start()
-    End Sub
-
     ' Fills the card dialog (source DCIM, the JPEGs to <target>/Pictures renamed by IPTC title and running number from 7,
     ' the rest to <target>/Other, pictures kept on the card, the batch list named, if any) and starts the import.
     Private Shared Sub Import(ByVal dlg As CopyCard, ByVal card As String, ByVal target As String, ByVal batch As String)
-        Find(Of TextBox)(dlg, "txtSourcePathDCF").Text = "DCIM"
-        Find(Of TextBox)(dlg, "txtDestPath").Text = ""
-        WhenShown(Of dlgCopyCardVariable)(
+        AppTests.Find(Of TextBox)(dlg, "txtSourcePathDCF").Text = "DCIM"
+        AppTests.Find(Of TextBox)(dlg, "txtDestPath").Text = ""
+        AppTests.WhenShown(Of dlgCopyCardVariable)(
             Sub(variables)
-                Find(Of TextBox)(variables, "txtFileExt").Text = "*.jpg"
-                Find(Of ComboBox)(variables, "cmbParam").SelectedIndex = 0  ' only these extensions
-                With Find(Of TextBox)(variables, "txtRenameString")
+                AppTests.Find(Of TextBox)(variables, "txtFileExt").Text = "*.jpg"
+                AppTests.Find(Of ComboBox)(variables, "cmbParam").SelectedIndex = 0  ' only these extensions
+                With AppTests.Find(Of TextBox)(variables, "txtRenameString")
                     .AppendText(Path.Combine(target, "Pictures", "%IPTC_ObjectName%_%NN%"))
                     .AppendText(Environment.NewLine & Path.Combine(target, "Other") & Path.DirectorySeparatorChar)
                 End With
-                Find(Of Button)(variables, "OK_Button").PerformClick()
+                AppTests.Find(Of Button)(variables, "OK_Button").PerformClick()
             End Sub)
-        Find(Of Button)(dlg, "cmdDirectoryBrowse").PerformClick()
-        Find(Of CheckBox)(dlg, "chkBackup").Checked = False
-        Find(Of CheckBox)(dlg, "chkBatch").Checked = batch IsNot Nothing
-        Find(Of ComboBox)(dlg, "cmbBatch").Text = batch
-        Find(Of ComboBox)(dlg, "cmbQuestion").SelectedIndex = 3     ' keep the pictures on the card
-        Find(Of ComboBox)(dlg, "cmbIndex").SelectedIndex = 0
-        Find(Of NumericUpDown)(dlg, "numIndex").Value = 7
-        With Find(Of ListBox)(dlg, "lstDrives")
+        AppTests.Find(Of Button)(dlg, "cmdDirectoryBrowse").PerformClick()
+        AppTests.Find(Of CheckBox)(dlg, "chkBackup").Checked = False
+        AppTests.Find(Of CheckBox)(dlg, "chkBatch").Checked = batch IsNot Nothing
+        AppTests.Find(Of ComboBox)(dlg, "cmbBatch").Text = batch
+        AppTests.Find(Of ComboBox)(dlg, "cmbQuestion").SelectedIndex = 3     ' keep the pictures on the card
+        AppTests.Find(Of ComboBox)(dlg, "cmbIndex").SelectedIndex = 0
+        AppTests.Find(Of NumericUpDown)(dlg, "numIndex").Value = 7
+        With AppTests.Find(Of ListBox)(dlg, "lstDrives")
             .Items.Clear()
             .Items.Add(New DictionaryEntry("card", card))
             .SetSelected(0, True)
         End With
-        Find(Of Button)(dlg, "OK_Button").PerformClick()
+        AppTests.Find(Of Button)(dlg, "OK_Button").PerformClick()
     End Sub
 
     ' Card import: the target paths are put together in dlgCopyCardVariable (one line for the JPEGs, one for the rest);
@@ -155,7 +130,7 @@ Public Class CardTests
         Dim card As String = MakeCard("Jane", "IMG_0001.JPG")
         Dim target As String = TempDir()
         ' the dialog may come up while the main window is still being made (its start lets messages through)
-        WhenShown(Of CopyCard)(Sub(dlg) Import(dlg, card, target, Nothing))
+        AppTests.WhenShown(Of CopyCard)(Sub(dlg) Import(dlg, card, target, Nothing))
         AppTests.StartMainWindow({",2"}, Sub(main) Assert.True(WaitFor(Function() Directory.Exists(Path.Combine(target, "Pictures"))), "no import"))
         Assert.Equal({"Jane_07.JPG"}, Directory.GetFiles(Path.Combine(target, "Pictures")).Select(Function(f) Path.GetFileName(f)))
     End Sub
