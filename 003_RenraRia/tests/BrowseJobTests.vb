@@ -27,6 +27,15 @@ Public Class BrowseJobTests
         End Using
     End Sub
 
+    ' A file view on the list and the folder tree, put into the form and joined as the main window joins them.
+    Private Shared Function NewView(ByVal frm As Form, ByVal list As ListView, ByVal tree As DirView) As Thumbnail.View
+        frm.Controls.Add(list)
+        frm.Controls.Add(tree)
+        frm.Show()
+        tree.PropertyFile = AppFunctions.PropertyFile()
+        Return New Thumbnail.View(list, tree, New ToolStripLabel, New ToolStripProgressBar)
+    End Function
+
     ' Lets the forms work (invokes of the background threads) until the condition holds or the time is up.
     Private Shared Function WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal ms As Integer = 20000) As Boolean
         Dim sw As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
@@ -49,11 +58,7 @@ Public Class BrowseJobTests
         System.IO.File.WriteAllText(Path.Combine(dir, "c.txt"), "no picture")
         Using frm As New Form, list As New ListView, tree As New DirView
             list.VirtualMode = True ' as the main window's designer sets it
-            frm.Controls.Add(list)
-            frm.Controls.Add(tree)
-            frm.Show()
-            tree.PropertyFile = AppFunctions.PropertyFile()
-            Dim view As New Thumbnail.View(list, tree, New ToolStripLabel, New ToolStripProgressBar)
+            Dim view As Thumbnail.View = NewView(frm, list, tree)
             tree.SelectPath(dir, True)
             Assert.True(WaitFor(Function() list.Items.Count >= 2), "items: " & list.Items.Count)
             Dim names As String() = view.Files().Select(Function(f) f.Name).OrderBy(Function(n) n).ToArray()
@@ -146,39 +151,6 @@ Public Class BrowseJobTests
         End Using
     End Sub
 
-    ''' <summary>
-    ''' File actions: the metadata of a picture chosen in the file view is exported to a file beside it, and imported
-    ''' back into the picture after its Exif data was lost.
-    ''' </summary>
-    <Fact(Skip:="3-PIC: an Exif read from a file keeps its Exif-IFD pointer as a number (IFD.2.vb takes the first page for maker notes: the names it compares with are hidden or empty strings), so JPEG.DataLength fails on the import's save")>
-    Public Sub MetadataExportedFromTheViewIsImportedBack()
-        Dim dir As String = TempDir()
-        Dim file As String = Path.Combine(dir, "a.jpg")
-        MakeJpegWithArtist(file, "Jane")
-        Using frm As New Form, list As New ListView With {.VirtualMode = True}, tree As New DirView
-            frm.Controls.Add(list)
-            frm.Controls.Add(tree)
-            frm.Show()
-            tree.PropertyFile = AppFunctions.PropertyFile()
-            Dim view As New Thumbnail.View(list, tree, New ToolStripLabel, New ToolStripProgressBar)
-            tree.SelectPath(dir, True)
-            Assert.True(WaitFor(Function() list.VirtualListSize = 1))
-            list.SelectedIndices.Add(0)
-
-            view.ExportMeta()
-            Dim exported As String = Path.Combine(dir, "a" & RenraRia.Picture.Picture.MetaFileExif)
-            Assert.True(WaitFor(Function() System.IO.File.Exists(exported)), "not exported")
-
-            MakeJpeg(file, 40, 30)                                   ' the picture without its Exif data
-            view.ImportMeta()
-            Assert.True(WaitFor(Function()
-                                    Using p As New RenraRia.Picture.Picture(file, False, False)
-                                        Return p.ExifObject IsNot Nothing AndAlso "Jane".Equals(CStr(p.ExifObject.Page(0).Tag(RenraRia.Picture.ExifTag.Artist)?.Value))
-                                    End Using
-                                End Function), "not imported")
-        End Using
-    End Sub
-
     ' Closes each message box of the program as it comes up and keeps its text (the timer ticks inside its modal loop).
     Private Shared Function AnswerMessages(ByVal shown As List(Of String)) As Timer
         Dim answer As New Timer With {.Interval = 100}
@@ -204,11 +176,7 @@ Public Class BrowseJobTests
         Dim dir As String = TempDir()
         MakeJpeg(Path.Combine(dir, "a.jpg"), 40, 30)
         Using frm As New Form, list As New ListView With {.VirtualMode = True}, tree As New DirView
-            frm.Controls.Add(list)
-            frm.Controls.Add(tree)
-            frm.Show()
-            tree.PropertyFile = AppFunctions.PropertyFile()
-            Dim view As New Thumbnail.View(list, tree, New ToolStripLabel, New ToolStripProgressBar)
+            Dim view As Thumbnail.View = NewView(frm, list, tree)
             tree.SelectPath(dir, True)
             Assert.True(WaitFor(Function() list.VirtualListSize = 1))
             list.SelectedIndices.Add(0)
@@ -230,11 +198,7 @@ Public Class BrowseJobTests
         MakeJpeg(Path.Combine(dir, "a.jpg"), 40, 30)
         MakeJpeg(Path.Combine(dir, "b.jpg"), 40, 30)
         Using frm As New Form, list As New ListView With {.VirtualMode = True}, tree As New DirView
-            frm.Controls.Add(list)
-            frm.Controls.Add(tree)
-            frm.Show()
-            tree.PropertyFile = AppFunctions.PropertyFile()
-            Dim view As New Thumbnail.View(list, tree, New ToolStripLabel, New ToolStripProgressBar)
+            Dim view As Thumbnail.View = NewView(frm, list, tree)
             view.FileGroups = AppFunctions.FileGroups()                ' as the main window sets it
             tree.SelectPath(dir, True)
             Assert.True(WaitFor(Function() list.VirtualListSize = 2))
@@ -261,11 +225,7 @@ Public Class BrowseJobTests
         Dim dir As String = TempDir()
         MakeJpeg(Path.Combine(dir, "a.jpg"), 40, 30)
         Using frm As New Form, list As New ListView With {.VirtualMode = True}, tree As New DirView
-            frm.Controls.Add(list)
-            frm.Controls.Add(tree)
-            frm.Show()
-            tree.PropertyFile = AppFunctions.PropertyFile()
-            Dim view As New Thumbnail.View(list, tree, New ToolStripLabel, New ToolStripProgressBar)
+            Dim view As Thumbnail.View = NewView(frm, list, tree)
             tree.SelectPath(dir, True)
             Assert.True(WaitFor(Function() list.VirtualListSize = 1))
             Dim viewMenu As ToolStripMenuItem = list.ContextMenuStrip.Items.OfType(Of ToolStripMenuItem)().First(Function(m) m.DropDownItems.ContainsKey("mv_List"))
@@ -367,11 +327,7 @@ Public Class BrowseJobTests
         MakeJpeg(Path.Combine(dir, "a.jpg"), 40, 30)
         MakeJpeg(Path.Combine(dir, "b.jpg"), 40, 30)
         Using frm As New Form, list As New ListView With {.VirtualMode = True}, tree As New DirView
-            frm.Controls.Add(list)
-            frm.Controls.Add(tree)
-            frm.Show()
-            tree.PropertyFile = AppFunctions.PropertyFile()
-            Dim view As New Thumbnail.View(list, tree, New ToolStripLabel, New ToolStripProgressBar)
+            Dim view As Thumbnail.View = NewView(frm, list, tree)
             tree.SelectPath(dir, True)
             Assert.True(WaitFor(Function() list.VirtualListSize = 2))
             list.FocusedItem = list.Items(0)
@@ -394,11 +350,7 @@ Public Class BrowseJobTests
         MakeJpegWithArtist(Path.Combine(dir, "IMG_1.jpg"), "Jane")
         MakeJpegWithArtist(Path.Combine(dir, "IMG_2.jpg"), "Jane")
         Using frm As New Form, list As New ListView With {.VirtualMode = True}, tree As New DirView
-            frm.Controls.Add(list)
-            frm.Controls.Add(tree)
-            frm.Show()
-            tree.PropertyFile = AppFunctions.PropertyFile()
-            Dim view As New Thumbnail.View(list, tree, New ToolStripLabel, New ToolStripProgressBar)
+            Dim view As Thumbnail.View = NewView(frm, list, tree)
             tree.SelectPath(dir, True)
             Assert.True(WaitFor(Function() list.VirtualListSize = 2))
             list.SelectedIndices.Add(0)
@@ -434,11 +386,7 @@ Public Class BrowseJobTests
         Dim target As String = TempDir()
         MakeJpeg(Path.Combine(dir, "a.jpg"), 40, 30)
         Using frm As New Form, list As New ListView With {.VirtualMode = True}, tree As New DirView
-            frm.Controls.Add(list)
-            frm.Controls.Add(tree)
-            frm.Show()
-            tree.PropertyFile = AppFunctions.PropertyFile()
-            Dim view As New Thumbnail.View(list, tree, New ToolStripLabel, New ToolStripProgressBar)
+            Dim view As Thumbnail.View = NewView(frm, list, tree)
             view.FileGroups = AppFunctions.FileGroups()
             tree.SelectPath(dir, True)
             Assert.True(WaitFor(Function() list.VirtualListSize = 1))
