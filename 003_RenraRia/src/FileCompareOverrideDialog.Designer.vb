@@ -80,6 +80,10 @@ Partial Class FileCompareOverrideDialog
         'tlpMaster
         '
         resources.ApplyResources(Me.tlpMaster, "tlpMaster")
+        Me.tlpMaster.ColumnCount = 3 ' the table's layout (LayoutSettings) stands in no resource; InitList sets column 2's width
+        Me.tlpMaster.RowCount = 5
+        For Each columnWidth As Single In New Single() {50, 50, 0} : Me.tlpMaster.ColumnStyles.Add(New ColumnStyle(If(columnWidth = 0, SizeType.Absolute, SizeType.Percent), columnWidth)) : Next
+        For Each rowHeight As Single In New Single() {0, 0, 0, 100, 0} : Me.tlpMaster.RowStyles.Add(New RowStyle(If(rowHeight = 0, SizeType.AutoSize, SizeType.Percent), rowHeight)) : Next
         Me.tlpMaster.Controls.Add(Me.tlpSteuerung, 0, 4)
         Me.tlpMaster.Controls.Add(Me.labQuestion, 0, 0)
         Me.tlpMaster.Controls.Add(Me.labInfo, 0, 1)

@@ -125,6 +125,27 @@ Public Class CtrlTests
         Assert.Equal("neu", IO.File.ReadAllText(Path.Combine(source, "a.txt")))
     End Sub
 
+    ' Overwrite by choice: "choose" opens the compare view of the file on both sides; the source side ticked for all,
+    ' Continue copies it over the target's file.
+    <Fact>
+    Public Sub ChoiceInTheCompareViewReplacesTheTargetFile()
+        Dim source As String = TempDir(), target As String = TempDir()
+        IO.File.WriteAllText(Path.Combine(source, "a.txt"), "neu")
+        IO.File.WriteAllText(Path.Combine(target, "a.txt"), "alt")
+        Dim listed As Integer = 0
+        WhenShown(Of FileCompareOverrideDialog)(
+            Sub(dialog)
+                listed = Member(Of ListBox)(dialog, "lstFiles").Items.Count
+                Click(Member(Of CheckBox)(dialog, "chkFileSource"))
+                Member(Of Button)(dialog, "btnCONTINUE").PerformClick()
+            End Sub, closeAfter:=False)
+        WhenShown(Of RenraRia.Dialog.FileActionDialog)(Sub(dialog) Member(Of Button)(dialog, "btnChoice").PerformClick(), closeAfter:=False)
+        Assert.True(RenraRia.File.FileSystemInfo.Copy({New RenraRia.File.IOFileInfo(Path.Combine(source, "a.txt"))},
+                                                      {New RenraRia.File.DirectoryInfo(target)}, Nothing))
+        Assert.Equal(1, listed)
+        Assert.Equal("neu", IO.File.ReadAllText(Path.Combine(target, "a.txt")))
+    End Sub
+
     ' A rating column of a grid: the cell hands its stars to the rating editor and takes the edited stars back.
     <Fact>
     Public Sub RatingCellEditsTheStarsAndGivesThemBack()
