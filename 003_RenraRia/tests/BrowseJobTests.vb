@@ -377,11 +377,13 @@ Public Class BrowseJobTests
     End Sub
 
     ''' <summary>
-    ''' File actions: the picture chosen in the file view is copied into the folder picked in the folder chooser that the
-    ''' view's context menu (Selection, copy to) opens.
+    ''' File actions: the picture chosen in the file view is copied (Selection, copy to) or moved (Selection, move to)
+    ''' into the folder picked in the folder chooser that the view's context menu opens.
     ''' </summary>
-    <Fact>
-    Public Sub ContextMenuCopiesThePictureToThePickedFolder()
+    <Theory>
+    <InlineData("mv_Paste", True)>
+    <InlineData("mv_Cut", False)>
+    Public Sub ContextMenuCopiesOrMovesThePictureToThePickedFolder(ByVal item As String, ByVal sourceStays As Boolean)
         Dim dir As String = TempDir()
         Dim target As String = TempDir()
         MakeJpeg(Path.Combine(dir, "a.jpg"), 40, 30)
@@ -402,12 +404,10 @@ Public Class BrowseJobTests
                                        chooser.DialogResult = DialogResult.OK
                                    End Sub
             timer.Start()
-            Dim copyTo As ToolStripItem = list.ContextMenuStrip.Items.OfType(Of ToolStripMenuItem)().
-                Select(Function(m) m.DropDownItems("mv_Paste")).First(Function(i) i IsNot Nothing)
-            copyTo.PerformClick()
+            list.ContextMenuStrip.Items.OfType(Of ToolStripMenuItem)().Select(Function(m) m.DropDownItems(item)).First(Function(i) i IsNot Nothing).PerformClick()
             timer.Dispose()
             Assert.True(System.IO.File.Exists(Path.Combine(target, "a.jpg")))
-            Assert.True(System.IO.File.Exists(Path.Combine(dir, "a.jpg")))
+            Assert.Equal(sourceStays, System.IO.File.Exists(Path.Combine(dir, "a.jpg")))
         End Using
     End Sub
 
