@@ -238,8 +238,8 @@ Public Class BrowseJobTests
     End Sub
 
     ''' <summary>
-    ''' Batch work: in the main window's batch tab a saved work list (a value set into IPTC City) is chosen in the tool strip's
-    ''' list and started on the pictures chosen in the file view; frmProcess writes the value into each of them. (The tab's
+    ''' Batch work: in the main window's batch tab a saved work list (a value set into IPTC City, then a replace in it) is
+    ''' chosen in the tool strip's list and started on the pictures chosen in the file view; frmProcess works both on each. (The tab's
     ''' own variable lists carry hidden names: a value set put together there names no variable here.)
     ''' </summary>
     <Fact>
@@ -252,6 +252,7 @@ Public Class BrowseJobTests
         Dim batchLists As New INI.FileBase(AppFunctions.PropertyPath() & "Batch.ini")
         batchLists.SectionAddIfNotExist("TabList", True)
         batchLists.Item("TabList", True).Key("0") = New Global.Batch.ValueSet With {.MetaType = Global.Batch.MetaType.IPTC, .Variable = "City", .Value = "Berlin"}.Save()
+        batchLists.Item("TabList", True).Key("1") = New Global.Batch.ValueReplace With {.MetaType = Global.Batch.MetaType.IPTC, .Variable = "City", .SearchValue = {"Berlin"}, .ReplaceValue = "Paris"}.Save()
         batchLists.Save(False)
         Dim shown As New List(Of String)
         Using answer As Timer = AnswerMessages(shown), main As New frmWPIPTC()
@@ -270,7 +271,7 @@ Public Class BrowseJobTests
             GetType(ComboBox).GetMethod("OnSelectionChangeCommitted", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(sections.Control, {EventArgs.Empty})
             Field(Of ToolStripButton)(batch, "mv_cmdAction").PerformClick()
             Dim cities = Function() Directory.GetFiles(dir).Select(Function(f) CardTestsCity(f)).ToArray()
-            Assert.True(WaitFor(Function() cities().All(Function(c) c = "Berlin")), String.Join(",", cities()) & " " & String.Join(" | ", shown))
+            Assert.True(WaitFor(Function() cities().All(Function(c) c = "Paris")), String.Join(",", cities()) & " " & String.Join(" | ", shown))
         End Using
     End Sub
 
