@@ -147,7 +147,7 @@ Public Class AppJobTests
     End Sub
 
     ' A part of the main window by its field name (its controls are Friend, the parts it makes Private).
-    Private Shared Function Field(Of T)(ByVal owner As Object, ByVal name As String) As T
+    Friend Shared Function Field(Of T)(ByVal owner As Object, ByVal name As String) As T
         Const flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         Dim p As Reflection.PropertyInfo = owner.GetType().GetProperty(name, flags)
         If p IsNot Nothing Then Return DirectCast(p.GetValue(owner), T)

@@ -1,14 +1,7 @@
 Imports System.Windows.Forms
 
-' Tests of the main window's settings jobs (area 7-APP): language, picture type registration, options.
+' Tests of the main window's settings jobs (area 7-APP): the language dialog.
 Public Class AppOptionsTests
-
-    Private Shared Function Field(Of T)(ByVal owner As Object, ByVal name As String) As T
-        Const flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim p As Reflection.PropertyInfo = owner.GetType().GetProperty(name, flags)
-        If p IsNot Nothing Then Return DirectCast(p.GetValue(owner), T)
-        Return DirectCast(owner.GetType().GetField(name, flags).GetValue(owner), T)
-    End Function
 
     ''' <summary>
     ''' Language: the culture chosen in the language dialog (Help menu) is stored in the settings, and the dialog opened
@@ -21,7 +14,7 @@ Public Class AppOptionsTests
         If settings.SectionExists("dlgLanguage") Then settings.Item("dlgLanguage", True).KeyDelete("LanguageCulture")
         AppTests.StartMainWindow({},
             Sub(main)
-                Dim menu As ToolStripMenuItem = Field(Of ToolStripMenuItem)(main, "tsmCountryStrings")
+                Dim menu As ToolStripMenuItem = AppJobTests.Field(Of ToolStripMenuItem)(main, "tsmCountryStrings")
                 AppTests.WhenShown(Of dlgLanguage)(Sub(dialog) AppTests.Find(Of ComboBox)(dialog, "cmbCulture").SelectedItem = french)
                 menu.PerformClick()
                 Assert.Equal("fr-FR", settings.Item("dlgLanguage", True).KeyExt("LanguageCulture", ""))
