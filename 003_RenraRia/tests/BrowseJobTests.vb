@@ -270,7 +270,7 @@ Public Class BrowseJobTests
             sections.SelectedIndex = sections.Items.IndexOf("TabList")
             GetType(ComboBox).GetMethod("OnSelectionChangeCommitted", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(sections.Control, {EventArgs.Empty})
             Field(Of ToolStripButton)(batch, "mv_cmdAction").PerformClick()
-            Dim cities = Function() Directory.GetFiles(dir).Select(Function(f) CardTestsCity(f)).ToArray()
+            Dim cities = Function() Directory.GetFiles(dir).Select(Function(f) CardTests.City(f)).ToArray()
             Assert.True(WaitFor(Function() cities().All(Function(c) c = "Paris")), String.Join(",", cities()) & " " & String.Join(" | ", shown))
         End Using
     End Sub
@@ -308,15 +308,6 @@ Public Class BrowseJobTests
             Assert.Equal("John", replace.ReplaceValue)
         End Sub)
     End Sub
-
-    ' The IPTC city of a picture, "" where it has none.
-    Private Shared Function CardTestsCity(ByVal file As String) As String
-        Using pic As New RenraRia.Picture.Picture(file, True, False)
-            If Not pic.HasIPTC Then Return ""
-            Dim tags = New RenraRia.Metadata.IPTC(pic.IPTCObject).Tag(IPTCApplicationTag.City)
-            Return If(tags.Length = 0, "", CType(tags(0).Value, Binary).getASCIIZ(0, 0))
-        End Using
-    End Function
 
     ''' <summary>
     ''' File search dialog: Ctrl+F in the file view opens it; the text typed into it moves the focus to the first picture
