@@ -45,7 +45,7 @@ for part in "${parts[@]}"; do
     total=$(sed -nE 's/.*Discovered: .*found ([0-9]+) test case.*/\1/p' "$log" | tail -n 1); errs=0
     fail=$(grep -c "\[FAIL\]$" "$log" || true); skip=$(grep -c "\[SKIP\]$" "$log" || true)
   else
-    status=1; rm -f "$log"; continue
+    status=1 total=0 errs=0 fail=0 skip=0
   fi
   rm -f "$log"
   passed=$((passed + total - fail - skip)); failed=$((failed + fail + errs))
