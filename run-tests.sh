@@ -7,6 +7,11 @@ export MONO_IOMAP=all LANG=en_US.UTF-8  # a named culture, as the start commands
 # core busy, so here ALSA's default device is its null device.
 alsa=$(mktemp); printf 'pcm.!default { type null }\n' >"$alsa"; export ALSA_CONFIG_PATH="$alsa"
 runner="$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+# Each part's tests start from fresh settings, as a new user's first start: a new folder is their HOME and
+# XDG_CONFIG_HOME (where Mono keeps application data). The print queue (cups-pdf) writes a user's jobs into PDF/ of the
+# home that the system knows, so the fresh home's PDF leads there.
+pdf="$(getent passwd "$(id -un)" | cut -d: -f6)/PDF"
+mkdir -p "$pdf"
 parts=()
 for part in 001_INI 002_RenraRia 003_RenraRia; do
   [ -f "$part/tests/Tests.vbproj" ] && parts+=("$part")
@@ -19,7 +24,8 @@ for part in "${parts[@]}"; do
   log=$(mktemp)
   dll=$(ls "$part"/tests/bin/Debug/net48/*.Tests.dll | head -n 1)
   echo "== $part: $dll"
-  setsid -w xvfb-run -a mono "$runner" "$dll" -parallel none -diagnostics >"$log" 2>&1 &
+  home=$(mktemp -d); ln -s "$pdf" "$home/PDF"
+  HOME="$home" XDG_CONFIG_HOME="$home/.config" setsid -w xvfb-run -a mono "$runner" "$dll" -parallel none -diagnostics >"$log" 2>&1 &
   pid=$!
   tail -n +1 -f --pid=$pid "$log" &
   # After "Finished:" the runner unloads the tests' app domain, which waits for every thread the program left there;
@@ -47,7 +53,7 @@ for part in "${parts[@]}"; do
   else
     status=1 total=0 errs=0 fail=0 skip=0
   fi
-  rm -f "$log"
+  rm -rf "$log" "$home"
   passed=$((passed + total - fail - skip)); failed=$((failed + fail + errs))
 done
 rm -f "$alsa"

@@ -47,6 +47,7 @@ Public Class dlgCameraProfiles
 
 		If Not IO.File.Exists(CameraIndexFile) Then
 
+         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(CameraIndexFile))
          _CameraINI = New INI.FileBase
 
 			If Not _CameraINI.Create(CameraIndexFile) Then
