@@ -112,6 +112,7 @@ Partial Public Class frmWPIPTC
       Case VCard_Window.Name
         LoadVCardControl(Me)
     End Select
+    If e.Cancel Then BeginInvoke(New MethodInvoker(Sub() TabPageSelected(TabControl.SelectedTab.Name)))
   End Sub
 
   Private Sub TabPageSelected(ByVal TabName As String)

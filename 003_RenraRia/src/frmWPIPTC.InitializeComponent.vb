@@ -455,6 +455,8 @@ Partial Class frmWPIPTC
         'Menuzeile
         '
         Me.Menuzeile.Name = "Menuzeile"
+        Me.Menuzeile.Location = New System.Drawing.Point(0, 0)
+        Me.Menuzeile.Stretch = False
         '
         'ImageListSmallFiles
         '
@@ -504,6 +506,8 @@ Partial Class frmWPIPTC
         'Toolzeile
         '
         Me.Toolzeile.Name = "Toolzeile"
+        Me.Toolzeile.Location = New System.Drawing.Point(3, 24)
+        Me.Toolzeile.Stretch = True
         '
         'SpeichernToolStripButton
         '
@@ -514,11 +518,15 @@ Partial Class frmWPIPTC
         '
         DirectCast(Me.SplitMaster, System.Windows.Forms.Control).Name = "SplitMaster"
         Me.SplitMaster.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.SplitMaster.Size = New System.Drawing.Size(1200, 688)
+        Me.SplitMaster.SplitterDistance = 470
         '
         'SplitFile
         '
         DirectCast(Me.SplitFile, System.Windows.Forms.Control).Name = "SplitFile"
         Me.SplitFile.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.SplitFile.Size = New System.Drawing.Size(470, 688)
+        Me.SplitFile.SplitterDistance = 230
         '
         'CaptionFileView
         '
@@ -567,6 +575,7 @@ Partial Class frmWPIPTC
         '
         DirectCast(Me.TabControl, System.Windows.Forms.Control).Name = "TabControl"
         Me.TabControl.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.TabControl.DrawMode = System.Windows.Forms.TabDrawMode.OwnerDrawFixed
         '
         'TabPageIPTC
         '
@@ -587,6 +596,7 @@ Partial Class frmWPIPTC
         'ToolIPTC
         '
         Me.ToolIPTC.Name = "ToolIPTC"
+        Me.ToolIPTC.Stretch = True
         '
         'ToolStripIPTCCharSet
         '
@@ -716,6 +726,7 @@ Partial Class frmWPIPTC
         'ToolStripExifView
         '
         Me.ToolStripExifView.Name = "ToolStripExifView"
+        Me.ToolStripExifView.Stretch = True
         '
         'cmdExifMainView
         '
@@ -895,6 +906,7 @@ Partial Class frmWPIPTC
         'ToolStripBatchWork
         '
         Me.ToolStripBatchWork.Name = "ToolStripBatchWork"
+        Me.ToolStripBatchWork.Stretch = True
         '
         'tssBatch1
         '
@@ -1121,6 +1133,7 @@ Partial Class frmWPIPTC
         'ToolStripSearchWork
         '
         Me.ToolStripSearchWork.Name = "ToolStripSearchWork"
+        Me.ToolStripSearchWork.Stretch = True
         '
         'tsbSearchWorkRun
         '
@@ -1399,6 +1412,7 @@ Partial Class frmWPIPTC
         'ToolStripXMPView
         '
         Me.ToolStripXMPView.Name = "ToolStripXMPView"
+        Me.ToolStripXMPView.Stretch = True
         '
         'tsbXMPTextView
         '
@@ -1495,6 +1509,7 @@ Partial Class frmWPIPTC
         'ToolStripContactView
         '
         Me.ToolStripContactView.Name = "ToolStripContactView"
+        Me.ToolStripContactView.Stretch = True
         '
         'tsbContactAdd
         '
@@ -1677,16 +1692,26 @@ Partial Class frmWPIPTC
         '
         DirectCast(Me.IPTCMaster, System.Windows.Forms.Control).Name = "IPTCMaster"
         Me.IPTCMaster.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.IPTCMaster.Size = New System.Drawing.Size(718, 610)
+        Me.IPTCMaster.SplitterDistance = 357
         '
         'tlpIPTCLeft
         '
         DirectCast(Me.tlpIPTCLeft, System.Windows.Forms.Control).Name = "tlpIPTCLeft"
         Me.tlpIPTCLeft.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.tlpIPTCLeft.AutoScroll = True
+        Me.tlpIPTCLeft.ColumnCount = 1
+        Me.tlpIPTCLeft.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 100.0F))
+        Me.tlpIPTCLeft.RowCount = 2
+        Me.tlpIPTCLeft.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.AutoSize))
+        Me.tlpIPTCLeft.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.AutoSize))
         '
         'grpHerkunft
         '
         DirectCast(Me.grpHerkunft, System.Windows.Forms.Control).Name = "grpHerkunft"
         Me.grpHerkunft.Text = "Herkunft"
+        Me.grpHerkunft.Dock = System.Windows.Forms.DockStyle.Top
+        Me.grpHerkunft.AutoSize = True
         '
         'labProvinceState
         '
@@ -1864,6 +1889,8 @@ Partial Class frmWPIPTC
         '
         DirectCast(Me.grpObject, System.Windows.Forms.Control).Name = "grpObject"
         Me.grpObject.Text = "Object"
+        Me.grpObject.Dock = System.Windows.Forms.DockStyle.Top
+        Me.grpObject.AutoSize = True
         '
         'chkByLineEx
         '
@@ -1995,11 +2022,21 @@ Partial Class frmWPIPTC
         '
         DirectCast(Me.tlpIPTCRight, System.Windows.Forms.Control).Name = "tlpIPTCRight"
         Me.tlpIPTCRight.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.tlpIPTCRight.AutoScroll = True
+        Me.tlpIPTCRight.ColumnCount = 1
+        Me.tlpIPTCRight.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 100.0F))
+        Me.tlpIPTCRight.RowCount = 4
+        Me.tlpIPTCRight.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.AutoSize))
+        Me.tlpIPTCRight.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.AutoSize))
+        Me.tlpIPTCRight.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.AutoSize))
+        Me.tlpIPTCRight.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.AutoSize))
         '
         'grpRights
         '
         DirectCast(Me.grpRights, System.Windows.Forms.Control).Name = "grpRights"
         Me.grpRights.Text = "Rights"
+        Me.grpRights.Dock = System.Windows.Forms.DockStyle.Top
+        Me.grpRights.AutoSize = True
         '
         'btnOriginalTransmissionReferenceDel
         '
@@ -2168,6 +2205,8 @@ Partial Class frmWPIPTC
         '
         DirectCast(Me.grpCategory, System.Windows.Forms.Control).Name = "grpCategory"
         Me.grpCategory.Text = "Category"
+        Me.grpCategory.Dock = System.Windows.Forms.DockStyle.Top
+        Me.grpCategory.AutoSize = True
         '
         'labFavoritesCategory
         '
@@ -2270,6 +2309,8 @@ Partial Class frmWPIPTC
         '
         DirectCast(Me.grpSeek, System.Windows.Forms.Control).Name = "grpSeek"
         Me.grpSeek.Text = "Seek"
+        Me.grpSeek.Dock = System.Windows.Forms.DockStyle.Top
+        Me.grpSeek.AutoSize = True
         '
         'labKeywords
         '
@@ -2287,6 +2328,8 @@ Partial Class frmWPIPTC
         '
         DirectCast(Me.grpSubjectCode, System.Windows.Forms.Control).Name = "grpSubjectCode"
         Me.grpSubjectCode.Text = "Subject Code"
+        Me.grpSubjectCode.Dock = System.Windows.Forms.DockStyle.Top
+        Me.grpSubjectCode.AutoSize = True
         '
         'chkSubjectCode
         '
@@ -2298,6 +2341,7 @@ Partial Class frmWPIPTC
         '
         Me._grpSubjectCodePanel.Name = "_grpSubjectCodePanel"
         Me._grpSubjectCodePanel.Dock = System.Windows.Forms.DockStyle.Top
+        Me._grpSubjectCodePanel.AutoSize = True
         '
         'lstSubjectReference
         '
@@ -2363,6 +2407,7 @@ Partial Class frmWPIPTC
         'ToolStripICCProfile
         '
         Me.ToolStripICCProfile.Name = "ToolStripICCProfile"
+        Me.ToolStripICCProfile.Stretch = True
         '
         'tsbICCExport
         '
@@ -3048,7 +3093,7 @@ Partial Class frmWPIPTC
         Me.TableLayoutSearchWorks.Controls.Add(Me.cmdSearchDelete)
         Me.Name = "frmWPIPTC"
         Me.Text = "frmWPIPTC"
-        Me.ClientSize = New System.Drawing.Size(1024, 700)
+        Me.ClientSize = New System.Drawing.Size(1200, 760)
         ' Die Registerkarten unter den Namen, mit denen die Ereignisse des TabControl sie vergleichen
         Me.File_Window = Me.TabPageIPTC
         Me.IPTC_Window = Me.TabPageExif

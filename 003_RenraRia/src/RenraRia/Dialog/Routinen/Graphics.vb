@@ -150,8 +150,8 @@ Public Class Graphics
     ''' <param name="q">Graphics: Zeichnet</param>
     Public Shared Sub DrawGlassBarLight(ByVal h As Rectangle, ByVal m As Color, ByVal q As System.Drawing.Graphics)
         ' The upper part covers rows 0 to hf and the lower part starts at hf + 1. Height 21 gives
-        ' rows 0 to 10 and 11 to 20. The transform is cleared at the end, so a transform set by
-        ' the caller does not survive.
+        ' rows 0 to 10 and 11 to 20. The translation is undone at the end, so a transform set by
+        ' the caller (a tool strip item's origin) survives.
         Dim hf As Integer = h.Height >> 1
         ' Loading Graphics To Move The Specified Unit
         q.TranslateTransform(h.X, h.Y)
@@ -168,7 +168,7 @@ Public Class Graphics
                 q.FillRectangle(New LinearGradientBrush(New PointF(0, 0), New Point(0, hf + 1), RGBHSL.ModifyBrightness(m, 1.6), m), 0, 0, h.Width, hf + 1)
         End Select
         ' Reset Graphics State
-        q.ResetTransform()
+        q.TranslateTransform(-h.X, -h.Y)
     End Sub
 
     ''' <summary>
@@ -207,7 +207,7 @@ Public Class Graphics
                 q.FillRectangle(New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(m, 1.6), m), 0, 0, fs2.Width, wheight)
         End Select
         ' Reset Graphics State
-        q.ResetTransform()
+        q.TranslateTransform(-fs2.X, -fs2.Y)
         q.Clip = intersects
     End Sub
 
