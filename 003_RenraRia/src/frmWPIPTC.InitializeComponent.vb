@@ -565,11 +565,13 @@ Partial Class frmWPIPTC
         '
         Me.DetailName.Name = "DetailName"
         Me.DetailName.Text = "Name"
+        Me.DetailName.Width = 150
         '
         'DetailExifDateTimeOriginal
         '
         Me.DetailExifDateTimeOriginal.Name = "DetailExifDateTimeOriginal"
         Me.DetailExifDateTimeOriginal.Text = "Aufnahmedatum"
+        Me.DetailExifDateTimeOriginal.Width = 120
         '
         'TabControl
         '
@@ -1099,6 +1101,8 @@ Partial Class frmWPIPTC
         '
         DirectCast(Me.SeekMaster, System.Windows.Forms.Control).Name = "SeekMaster"
         Me.SeekMaster.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.SeekMaster.Size = New System.Drawing.Size(718, 580)
+        Me.SeekMaster.SplitterDistance = 400
         '
         'grpSearchItems
         '
@@ -1562,6 +1566,8 @@ Partial Class frmWPIPTC
         '
         DirectCast(Me.SplitBatch, System.Windows.Forms.Control).Name = "SplitBatch"
         Me.SplitBatch.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.SplitBatch.Size = New System.Drawing.Size(718, 580)
+        Me.SplitBatch.SplitterDistance = 400
         '
         'tsmViewMenuAppendStart
         '
