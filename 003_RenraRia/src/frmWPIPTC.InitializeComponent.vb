@@ -866,44 +866,64 @@ Partial Class frmWPIPTC
         '
         Me.TableBatchLayoutPanel.Name = "TableBatchLayoutPanel"
         Me.TableBatchLayoutPanel.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.TableBatchLayoutPanel.ColumnCount = 2
+        Me.TableBatchLayoutPanel.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 100.0F))
+        Me.TableBatchLayoutPanel.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.AutoSize))
+        Me.TableBatchLayoutPanel.RowCount = 4
+        Me.TableBatchLayoutPanel.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.AutoSize))
+        Me.TableBatchLayoutPanel.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.AutoSize))
+        Me.TableBatchLayoutPanel.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.AutoSize))
+        Me.TableBatchLayoutPanel.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.Percent, 100.0F))
         '
         'lstBatchIPTC
         '
         DirectCast(Me.lstBatchIPTC, System.Windows.Forms.Control).Name = "lstBatchIPTC"
+        Me.lstBatchIPTC.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'lstBatchExif
         '
         DirectCast(Me.lstBatchExif, System.Windows.Forms.Control).Name = "lstBatchExif"
+        Me.lstBatchExif.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'cmbBatchDirection
         '
         Me.cmbBatchDirection.Name = "cmbBatchDirection"
         Me.cmbBatchDirection.DropDownStyle = ComboBoxStyle.DropDownList
         Me.cmbBatchDirection.Items.AddRange(New Object() {"IPTC -> Exif", "Exif -> IPTC"}) 'Batch.Direction: ToExif, ToIPTC
+        Me.cmbBatchDirection.Anchor = CType(System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'cmdBatchDelete
         '
         Me.cmdBatchDelete.Name = "cmdBatchDelete"
         Me.cmdBatchDelete.Text = "Batch Delete"
+        Me.cmdBatchDelete.AutoSize = True
+        Me.cmdBatchDelete.Anchor = CType(System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'cmdBatchAdd
         '
         Me.cmdBatchAdd.Name = "cmdBatchAdd"
         Me.cmdBatchAdd.Text = "Batch Add"
+        Me.cmdBatchAdd.AutoSize = True
+        Me.cmdBatchAdd.Anchor = CType(System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'lstBatchWork
         '
         DirectCast(Me.lstBatchWork, System.Windows.Forms.Control).Name = "lstBatchWork"
+        Me.lstBatchWork.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'cmdBatchUp
         '
         Me.cmdBatchUp.Name = "cmdBatchUp"
         Me.cmdBatchUp.Text = "Batch Up"
+        Me.cmdBatchUp.AutoSize = True
+        Me.cmdBatchUp.Anchor = CType(System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'cmdBatchDown
         '
         Me.cmdBatchDown.Name = "cmdBatchDown"
         Me.cmdBatchDown.Text = "Batch Down"
+        Me.cmdBatchDown.AutoSize = True
+        Me.cmdBatchDown.Anchor = CType(System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'ToolStripBatchWork
         '
@@ -933,6 +953,13 @@ Partial Class frmWPIPTC
         '
         Me.TableLayoutBatchTransfer.Name = "TableLayoutBatchTransfer"
         Me.TableLayoutBatchTransfer.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.TableLayoutBatchTransfer.ColumnCount = 2
+        Me.TableLayoutBatchTransfer.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 50.0F))
+        Me.TableLayoutBatchTransfer.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 50.0F))
+        Me.TableLayoutBatchTransfer.RowCount = 3
+        Me.TableLayoutBatchTransfer.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.Percent, 100.0F))
+        Me.TableLayoutBatchTransfer.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.AutoSize))
+        Me.TableLayoutBatchTransfer.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.AutoSize))
         '
         'TabPageBatchErsetzen
         '
@@ -973,44 +1000,66 @@ Partial Class frmWPIPTC
         '
         Me.TableLayoutBatchValueSet.Name = "TableLayoutBatchValueSet"
         Me.TableLayoutBatchValueSet.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.TableLayoutBatchValueSet.ColumnCount = 2
+        Me.TableLayoutBatchValueSet.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.AutoSize))
+        Me.TableLayoutBatchValueSet.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 100.0F))
+        Me.TableLayoutBatchValueSet.RowCount = 5
+        Me.TableLayoutBatchValueSet.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.Percent, 50.0F))
+        Me.TableLayoutBatchValueSet.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.Percent, 50.0F))
+        Me.TableLayoutBatchValueSet.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.AutoSize))
+        Me.TableLayoutBatchValueSet.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.AutoSize))
+        Me.TableLayoutBatchValueSet.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.AutoSize))
         '
         'labBatchSetVariable
         '
         Me.labBatchSetVariable.Name = "labBatchSetVariable"
         Me.labBatchSetVariable.Text = "Batch Set Variable"
+        Me.labBatchSetVariable.AutoSize = True
+        Me.labBatchSetVariable.Anchor = System.Windows.Forms.AnchorStyles.Left
         '
         'labBatchSetSource
         '
         Me.labBatchSetSource.Name = "labBatchSetSource"
         Me.labBatchSetSource.Text = "Batch Set Source"
+        Me.labBatchSetSource.AutoSize = True
+        Me.labBatchSetSource.Anchor = System.Windows.Forms.AnchorStyles.Left
         '
         'lstBatchValueSetMetaType
         '
         DirectCast(Me.lstBatchValueSetMetaType, System.Windows.Forms.Control).Name = "lstBatchValueSetMetaType"
         Me.lstBatchValueSetMetaType.Items.AddRange(New Object() {"Exif", "IPTC", "XMP", "GPS"}) 'Batch.MetaType: EXIF, IPTC, XMP, GPS
+        Me.lstBatchValueSetMetaType.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'lstBatchValueSetVariable
         '
         DirectCast(Me.lstBatchValueSetVariable, System.Windows.Forms.Control).Name = "lstBatchValueSetVariable"
+        Me.lstBatchValueSetVariable.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'labBatchSetValue
         '
         Me.labBatchSetValue.Name = "labBatchSetValue"
         Me.labBatchSetValue.Text = "Batch Set Value"
+        Me.labBatchSetValue.AutoSize = True
+        Me.labBatchSetValue.Anchor = System.Windows.Forms.AnchorStyles.Left
         '
         'txtBatchValueSetValue
         '
         Me.txtBatchValueSetValue.Name = "txtBatchValueSetValue"
+        Me.txtBatchValueSetValue.Anchor = CType(System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'cmdBatchValueSetAdd
         '
         Me.cmdBatchValueSetAdd.Name = "cmdBatchValueSetAdd"
         Me.cmdBatchValueSetAdd.Text = "Batch Value Set Add"
+        Me.cmdBatchValueSetAdd.AutoSize = True
+        Me.cmdBatchValueSetAdd.Anchor = CType(System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'cmdBatchValueSetEdit
         '
         Me.cmdBatchValueSetEdit.Name = "cmdBatchValueSetEdit"
         Me.cmdBatchValueSetEdit.Text = "Batch Value Set Edit"
+        Me.cmdBatchValueSetEdit.AutoSize = True
+        Me.cmdBatchValueSetEdit.Anchor = CType(System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'DialogdarstellungWiederherstellenToolStripMenuItem
         '
@@ -1035,67 +1084,100 @@ Partial Class frmWPIPTC
         '
         Me.TableLayoutBatchReplace.Name = "TableLayoutBatchReplace"
         Me.TableLayoutBatchReplace.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.TableLayoutBatchReplace.ColumnCount = 2
+        Me.TableLayoutBatchReplace.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.AutoSize))
+        Me.TableLayoutBatchReplace.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 100.0F))
+        Me.TableLayoutBatchReplace.RowCount = 8
+        Me.TableLayoutBatchReplace.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.Percent, 34.0F))
+        Me.TableLayoutBatchReplace.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.Percent, 33.0F))
+        Me.TableLayoutBatchReplace.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.AutoSize))
+        Me.TableLayoutBatchReplace.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.AutoSize))
+        Me.TableLayoutBatchReplace.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.Percent, 33.0F))
+        Me.TableLayoutBatchReplace.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.AutoSize))
+        Me.TableLayoutBatchReplace.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.AutoSize))
+        Me.TableLayoutBatchReplace.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.AutoSize))
         '
         'labBatchReplaceSearchValue
         '
         Me.labBatchReplaceSearchValue.Name = "labBatchReplaceSearchValue"
         Me.labBatchReplaceSearchValue.Text = "Batch Replace Search Value"
+        Me.labBatchReplaceSearchValue.AutoSize = True
+        Me.labBatchReplaceSearchValue.Anchor = System.Windows.Forms.AnchorStyles.Left
         '
         'labBatchReplaceVariable
         '
         Me.labBatchReplaceVariable.Name = "labBatchReplaceVariable"
         Me.labBatchReplaceVariable.Text = "Batch Replace Variable"
+        Me.labBatchReplaceVariable.AutoSize = True
+        Me.labBatchReplaceVariable.Anchor = System.Windows.Forms.AnchorStyles.Left
         '
         'labBatchReplaceSource
         '
         Me.labBatchReplaceSource.Name = "labBatchReplaceSource"
         Me.labBatchReplaceSource.Text = "Batch Replace Source"
+        Me.labBatchReplaceSource.AutoSize = True
+        Me.labBatchReplaceSource.Anchor = System.Windows.Forms.AnchorStyles.Left
         '
         'lstBatchReplaceMetaType
         '
         DirectCast(Me.lstBatchReplaceMetaType, System.Windows.Forms.Control).Name = "lstBatchReplaceMetaType"
         Me.lstBatchReplaceMetaType.Items.AddRange(New Object() {"Exif", "IPTC", "XMP", "GPS"}) 'Batch.MetaType: EXIF, IPTC, XMP, GPS
+        Me.lstBatchReplaceMetaType.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'lstBatchReplaceVariable
         '
         DirectCast(Me.lstBatchReplaceVariable, System.Windows.Forms.Control).Name = "lstBatchReplaceVariable"
+        Me.lstBatchReplaceVariable.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'cmdBatchReplaceAdd
         '
         Me.cmdBatchReplaceAdd.Name = "cmdBatchReplaceAdd"
         Me.cmdBatchReplaceAdd.Text = "Batch Replace Add"
+        Me.cmdBatchReplaceAdd.AutoSize = True
+        Me.cmdBatchReplaceAdd.Anchor = CType(System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'cmdBatchReplaceEdit
         '
         Me.cmdBatchReplaceEdit.Name = "cmdBatchReplaceEdit"
         Me.cmdBatchReplaceEdit.Text = "Batch Replace Edit"
+        Me.cmdBatchReplaceEdit.AutoSize = True
+        Me.cmdBatchReplaceEdit.Anchor = CType(System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'labBatchReplaceNewValue
         '
         Me.labBatchReplaceNewValue.Name = "labBatchReplaceNewValue"
         Me.labBatchReplaceNewValue.Text = "Batch Replace New Value"
+        Me.labBatchReplaceNewValue.AutoSize = True
+        Me.labBatchReplaceNewValue.Anchor = System.Windows.Forms.AnchorStyles.Left
         '
         'txtBatchReplaceNewValue
         '
         Me.txtBatchReplaceNewValue.Name = "txtBatchReplaceNewValue"
+        Me.txtBatchReplaceNewValue.Anchor = CType(System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'txtBatchReplaceSearchValue
         '
         Me.txtBatchReplaceSearchValue.Name = "txtBatchReplaceSearchValue"
+        Me.txtBatchReplaceSearchValue.Anchor = CType(System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'cmdBatchReplaceSearchValueAdd
         '
         Me.cmdBatchReplaceSearchValueAdd.Name = "cmdBatchReplaceSearchValueAdd"
         Me.cmdBatchReplaceSearchValueAdd.Text = "Batch Replace Search Value Add"
+        Me.cmdBatchReplaceSearchValueAdd.AutoSize = True
+        Me.cmdBatchReplaceSearchValueAdd.Anchor = CType(System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'lstBatchReplaceSearchValue
         '
         DirectCast(Me.lstBatchReplaceSearchValue, System.Windows.Forms.Control).Name = "lstBatchReplaceSearchValue"
+        Me.lstBatchReplaceSearchValue.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'cmdBatchReplaceSearchValueDel
         '
         Me.cmdBatchReplaceSearchValueDel.Name = "cmdBatchReplaceSearchValueDel"
         Me.cmdBatchReplaceSearchValueDel.Text = "Batch Replace Search Value Del"
+        Me.cmdBatchReplaceSearchValueDel.AutoSize = True
+        Me.cmdBatchReplaceSearchValueDel.Anchor = CType(System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'SeekMaster
         '
@@ -1114,25 +1196,40 @@ Partial Class frmWPIPTC
         '
         Me.TableLayoutSearchWorks.Name = "TableLayoutSearchWorks"
         Me.TableLayoutSearchWorks.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.TableLayoutSearchWorks.ColumnCount = 2
+        Me.TableLayoutSearchWorks.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 100.0F))
+        Me.TableLayoutSearchWorks.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.AutoSize))
+        Me.TableLayoutSearchWorks.RowCount = 4
+        Me.TableLayoutSearchWorks.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.AutoSize))
+        Me.TableLayoutSearchWorks.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.AutoSize))
+        Me.TableLayoutSearchWorks.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.AutoSize))
+        Me.TableLayoutSearchWorks.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.Percent, 100.0F))
         '
         'cmdSearchUp
         '
         Me.cmdSearchUp.Name = "cmdSearchUp"
         Me.cmdSearchUp.Text = "Search Up"
+        Me.cmdSearchUp.AutoSize = True
+        Me.cmdSearchUp.Anchor = CType(System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'cmdSearchDown
         '
         Me.cmdSearchDown.Name = "cmdSearchDown"
         Me.cmdSearchDown.Text = "Search Down"
+        Me.cmdSearchDown.AutoSize = True
+        Me.cmdSearchDown.Anchor = CType(System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'lstSearch
         '
         DirectCast(Me.lstSearch, System.Windows.Forms.Control).Name = "lstSearch"
+        Me.lstSearch.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'cmdSearchDelete
         '
         Me.cmdSearchDelete.Name = "cmdSearchDelete"
         Me.cmdSearchDelete.Text = "Search Delete"
+        Me.cmdSearchDelete.AutoSize = True
+        Me.cmdSearchDelete.Anchor = CType(System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'ToolStripSearchWork
         '
@@ -1319,11 +1416,15 @@ Partial Class frmWPIPTC
         '
         Me.cmdVariable.Name = "cmdVariable"
         Me.cmdVariable.Text = "Variable"
+        Me.cmdVariable.AutoSize = True
+        Me.cmdVariable.Anchor = CType(System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'btnReplaceVariable
         '
         Me.btnReplaceVariable.Name = "btnReplaceVariable"
         Me.btnReplaceVariable.Text = "Replace Variable"
+        Me.btnReplaceVariable.AutoSize = True
+        Me.btnReplaceVariable.Anchor = CType(System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'tssBatch2
         '
@@ -1357,24 +1458,32 @@ Partial Class frmWPIPTC
         '
         Me.btnBatchValueSetValueCopyright.Name = "btnBatchValueSetValueCopyright"
         Me.btnBatchValueSetValueCopyright.Text = "Batch Value Set Value Copyright"
+        Me.btnBatchValueSetValueCopyright.AutoSize = True
+        Me.btnBatchValueSetValueCopyright.Anchor = CType(System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'btnBatchReplaceValueCopyright
         '
         Me.btnBatchReplaceValueCopyright.Name = "btnBatchReplaceValueCopyright"
         Me.btnBatchReplaceValueCopyright.Text = "Batch Replace Value Copyright"
+        Me.btnBatchReplaceValueCopyright.AutoSize = True
+        Me.btnBatchReplaceValueCopyright.Anchor = CType(System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'btnBatchReplaceSearchCopyright
         '
         Me.btnBatchReplaceSearchCopyright.Name = "btnBatchReplaceSearchCopyright"
         Me.btnBatchReplaceSearchCopyright.Text = "Batch Replace Search Copyright"
+        Me.btnBatchReplaceSearchCopyright.AutoSize = True
+        Me.btnBatchReplaceSearchCopyright.Anchor = CType(System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'numIPTCArrayPos
         '
         Me.numIPTCArrayPos.Name = "numIPTCArrayPos"
+        Me.numIPTCArrayPos.Anchor = CType(System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'numEXIFArrayPos
         '
         Me.numEXIFArrayPos.Name = "numEXIFArrayPos"
+        Me.numEXIFArrayPos.Anchor = CType(System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'TabPageXMP
         '
@@ -1601,34 +1710,51 @@ Partial Class frmWPIPTC
         '
         Me.TableLayoutBatchXMPAction.Name = "TableLayoutBatchXMPAction"
         Me.TableLayoutBatchXMPAction.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.TableLayoutBatchXMPAction.ColumnCount = 2
+        Me.TableLayoutBatchXMPAction.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.AutoSize))
+        Me.TableLayoutBatchXMPAction.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 100.0F))
+        Me.TableLayoutBatchXMPAction.RowCount = 3
+        Me.TableLayoutBatchXMPAction.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.Percent, 50.0F))
+        Me.TableLayoutBatchXMPAction.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.Percent, 50.0F))
+        Me.TableLayoutBatchXMPAction.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.AutoSize))
         '
         'lstBatchXMPActionType
         '
         DirectCast(Me.lstBatchXMPActionType, System.Windows.Forms.Control).Name = "lstBatchXMPActionType"
+        Me.lstBatchXMPActionType.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'labBatchXMPActionVariable
         '
         Me.labBatchXMPActionVariable.Name = "labBatchXMPActionVariable"
         Me.labBatchXMPActionVariable.Text = "Batch XMPAction Variable"
+        Me.labBatchXMPActionVariable.AutoSize = True
+        Me.labBatchXMPActionVariable.Anchor = System.Windows.Forms.AnchorStyles.Left
         '
         'lstBatchXMPActionVariable
         '
         DirectCast(Me.lstBatchXMPActionVariable, System.Windows.Forms.Control).Name = "lstBatchXMPActionVariable"
+        Me.lstBatchXMPActionVariable.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'labBatchXMPActionType
         '
         Me.labBatchXMPActionType.Name = "labBatchXMPActionType"
         Me.labBatchXMPActionType.Text = "Batch XMPAction Type"
+        Me.labBatchXMPActionType.AutoSize = True
+        Me.labBatchXMPActionType.Anchor = System.Windows.Forms.AnchorStyles.Left
         '
         'cmdBatchXMPActionAdd
         '
         Me.cmdBatchXMPActionAdd.Name = "cmdBatchXMPActionAdd"
         Me.cmdBatchXMPActionAdd.Text = "Batch XMPAction Add"
+        Me.cmdBatchXMPActionAdd.AutoSize = True
+        Me.cmdBatchXMPActionAdd.Anchor = CType(System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'cmdBatchXMPActionEdit
         '
         Me.cmdBatchXMPActionEdit.Name = "cmdBatchXMPActionEdit"
         Me.cmdBatchXMPActionEdit.Text = "Batch XMPAction Edit"
+        Me.cmdBatchXMPActionEdit.AutoSize = True
+        Me.cmdBatchXMPActionEdit.Anchor = CType(System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'TabPageBatchMisc
         '
@@ -1639,34 +1765,51 @@ Partial Class frmWPIPTC
         '
         Me.TableLayoutBatchMisc.Name = "TableLayoutBatchMisc"
         Me.TableLayoutBatchMisc.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.TableLayoutBatchMisc.ColumnCount = 2
+        Me.TableLayoutBatchMisc.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.AutoSize))
+        Me.TableLayoutBatchMisc.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 100.0F))
+        Me.TableLayoutBatchMisc.RowCount = 3
+        Me.TableLayoutBatchMisc.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.Percent, 100.0F))
+        Me.TableLayoutBatchMisc.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.AutoSize))
+        Me.TableLayoutBatchMisc.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.AutoSize))
         '
         'labBatchMiscAction
         '
         Me.labBatchMiscAction.Name = "labBatchMiscAction"
         Me.labBatchMiscAction.Text = "Batch Misc Action"
+        Me.labBatchMiscAction.AutoSize = True
+        Me.labBatchMiscAction.Anchor = System.Windows.Forms.AnchorStyles.Left
         '
         'lstBatchMiscAction
         '
         DirectCast(Me.lstBatchMiscAction, System.Windows.Forms.Control).Name = "lstBatchMiscAction"
+        Me.lstBatchMiscAction.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'labBatchMiscValue
         '
         Me.labBatchMiscValue.Name = "labBatchMiscValue"
         Me.labBatchMiscValue.Text = "Batch Misc Value"
+        Me.labBatchMiscValue.AutoSize = True
+        Me.labBatchMiscValue.Anchor = System.Windows.Forms.AnchorStyles.Left
         '
         'btnBatchMiscAdd
         '
         Me.btnBatchMiscAdd.Name = "btnBatchMiscAdd"
         Me.btnBatchMiscAdd.Text = "Batch Misc Add"
+        Me.btnBatchMiscAdd.AutoSize = True
+        Me.btnBatchMiscAdd.Anchor = CType(System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'btnBatchMiscEdit
         '
         Me.btnBatchMiscEdit.Name = "btnBatchMiscEdit"
         Me.btnBatchMiscEdit.Text = "Batch Misc Edit"
+        Me.btnBatchMiscEdit.AutoSize = True
+        Me.btnBatchMiscEdit.Anchor = CType(System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'txtBatchMiscValue
         '
         Me.txtBatchMiscValue.Name = "txtBatchMiscValue"
+        Me.txtBatchMiscValue.Anchor = CType(System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         '
         'tsmFile_PictureListWork
         '
@@ -3097,6 +3240,17 @@ Partial Class frmWPIPTC
         Me.TableLayoutSearchWorks.Controls.Add(Me.cmdSearchUp)
         Me.TableLayoutSearchWorks.Controls.Add(Me.cmdSearchDown)
         Me.TableLayoutSearchWorks.Controls.Add(Me.cmdSearchDelete)
+        ' Die Zellen der Tabellen
+        Me.TableBatchLayoutPanel.SetCellPosition(Me.lstBatchWork, New System.Windows.Forms.TableLayoutPanelCellPosition(0, 0))
+        Me.TableBatchLayoutPanel.SetRowSpan(Me.lstBatchWork, 4)
+        Me.TableBatchLayoutPanel.SetCellPosition(Me.cmdBatchDelete, New System.Windows.Forms.TableLayoutPanelCellPosition(1, 0))
+        Me.TableBatchLayoutPanel.SetCellPosition(Me.cmdBatchUp, New System.Windows.Forms.TableLayoutPanelCellPosition(1, 1))
+        Me.TableBatchLayoutPanel.SetCellPosition(Me.cmdBatchDown, New System.Windows.Forms.TableLayoutPanelCellPosition(1, 2))
+        Me.TableLayoutSearchWorks.SetCellPosition(Me.lstSearch, New System.Windows.Forms.TableLayoutPanelCellPosition(0, 0))
+        Me.TableLayoutSearchWorks.SetRowSpan(Me.lstSearch, 4)
+        Me.TableLayoutSearchWorks.SetCellPosition(Me.cmdSearchUp, New System.Windows.Forms.TableLayoutPanelCellPosition(1, 0))
+        Me.TableLayoutSearchWorks.SetCellPosition(Me.cmdSearchDown, New System.Windows.Forms.TableLayoutPanelCellPosition(1, 1))
+        Me.TableLayoutSearchWorks.SetCellPosition(Me.cmdSearchDelete, New System.Windows.Forms.TableLayoutPanelCellPosition(1, 2))
         Me.Name = "frmWPIPTC"
         Me.Text = "frmWPIPTC"
         Me.ClientSize = New System.Drawing.Size(1200, 760)
