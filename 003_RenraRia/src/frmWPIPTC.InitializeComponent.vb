@@ -1861,6 +1861,10 @@ Partial Class frmWPIPTC
         Me.grpHerkunft.Text = "Herkunft"
         Me.grpHerkunft.Dock = System.Windows.Forms.DockStyle.Top
         Me.grpHerkunft.AutoSize = True
+        Me.grpHerkunft.HeaderHeight = 20
+        Me.grpHerkunft.BorderWidth = 1
+        Me.grpHerkunft.BorderColor = System.Drawing.SystemColors.Window
+        Me.grpHerkunft.HeaderTextColor = System.Drawing.SystemColors.WindowText
         '
         'labProvinceState
         '
@@ -2040,6 +2044,10 @@ Partial Class frmWPIPTC
         Me.grpObject.Text = "Object"
         Me.grpObject.Dock = System.Windows.Forms.DockStyle.Top
         Me.grpObject.AutoSize = True
+        Me.grpObject.HeaderHeight = 20
+        Me.grpObject.BorderWidth = 1
+        Me.grpObject.BorderColor = System.Drawing.SystemColors.Window
+        Me.grpObject.HeaderTextColor = System.Drawing.SystemColors.WindowText
         '
         'chkByLineEx
         '
@@ -2186,6 +2194,10 @@ Partial Class frmWPIPTC
         Me.grpRights.Text = "Rights"
         Me.grpRights.Dock = System.Windows.Forms.DockStyle.Top
         Me.grpRights.AutoSize = True
+        Me.grpRights.HeaderHeight = 20
+        Me.grpRights.BorderWidth = 1
+        Me.grpRights.BorderColor = System.Drawing.SystemColors.Window
+        Me.grpRights.HeaderTextColor = System.Drawing.SystemColors.WindowText
         '
         'btnOriginalTransmissionReferenceDel
         '
@@ -2356,6 +2368,10 @@ Partial Class frmWPIPTC
         Me.grpCategory.Text = "Category"
         Me.grpCategory.Dock = System.Windows.Forms.DockStyle.Top
         Me.grpCategory.AutoSize = True
+        Me.grpCategory.HeaderHeight = 20
+        Me.grpCategory.BorderWidth = 1
+        Me.grpCategory.BorderColor = System.Drawing.SystemColors.Window
+        Me.grpCategory.HeaderTextColor = System.Drawing.SystemColors.WindowText
         '
         'labFavoritesCategory
         '
@@ -2460,6 +2476,10 @@ Partial Class frmWPIPTC
         Me.grpSeek.Text = "Seek"
         Me.grpSeek.Dock = System.Windows.Forms.DockStyle.Top
         Me.grpSeek.AutoSize = True
+        Me.grpSeek.HeaderHeight = 20
+        Me.grpSeek.BorderWidth = 1
+        Me.grpSeek.BorderColor = System.Drawing.SystemColors.Window
+        Me.grpSeek.HeaderTextColor = System.Drawing.SystemColors.WindowText
         '
         'labKeywords
         '
@@ -2479,6 +2499,10 @@ Partial Class frmWPIPTC
         Me.grpSubjectCode.Text = "Subject Code"
         Me.grpSubjectCode.Dock = System.Windows.Forms.DockStyle.Top
         Me.grpSubjectCode.AutoSize = True
+        Me.grpSubjectCode.HeaderHeight = 20
+        Me.grpSubjectCode.BorderWidth = 1
+        Me.grpSubjectCode.BorderColor = System.Drawing.SystemColors.Window
+        Me.grpSubjectCode.HeaderTextColor = System.Drawing.SystemColors.WindowText
         '
         'chkSubjectCode
         '
