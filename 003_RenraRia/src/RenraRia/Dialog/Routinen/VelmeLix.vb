@@ -1128,6 +1128,7 @@ Partial Public Class VelmeLix
     ' Grafikzeug
     Protected Overrides Sub OnPaint(e As PaintEventArgs)
         MyBase.OnPaint(e)
+        If Items.Count > 0 Then Exit Sub ' the note is drawn on an empty list only (WndProc); Mono calls OnPaint after drawing the items
         If MyBase.Enabled Then
             Using backBrush As New System.Drawing.SolidBrush(MyBase.BackColor)
                 e.Graphics.FillRectangle(backBrush, e.ClipRectangle)
