@@ -121,7 +121,7 @@ Partial Class dlgCompareEditINIKey
         TableLayoutPanel2.Controls.Add(Me.txtOldComment, 1, 3)
         TableLayoutPanel2.Controls.Add(Label3, 1, 0)
         TableLayoutPanel2.Controls.Add(Label1, 2, 0)
-        TableLayoutPanel2.Controls.Add(Me.txtNewComment, 1, 3)
+        TableLayoutPanel2.Controls.Add(Me.txtNewComment, 2, 3)
         TableLayoutPanel2.Controls.Add(Label7, 0, 3)
         TableLayoutPanel2.Controls.Add(Me.txtKeyName, 1, 1)
         TableLayoutPanel2.Name = "TableLayoutPanel2"
