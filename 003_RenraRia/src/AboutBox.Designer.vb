@@ -79,7 +79,7 @@ Partial Public NotInheritable Class AboutBox
         resources.ApplyResources(Me.LogoPictureBox, "LogoPictureBox")
         Me.LogoPictureBox.Image = Global.My.Resources.WPInfo
         Me.LogoPictureBox.Name = "LogoPictureBox"
-        Me.TableLayoutPanel.SetRowSpan(Me.LogoPictureBox, 8)
+        Me.TableLayoutPanel.SetRowSpan(Me.LogoPictureBox, 7)
         Me.LogoPictureBox.TabStop = False
         '
         'LabelProductName
