@@ -29,8 +29,10 @@ Public Class dlgMWGRegion
         _Dirty = False
         _Region = r
         _ViewPicture = vp
-        _AutoComplete = AppFunctions.AutoComplete.Clone
-        _AutoCompleteDelimiter = _AutoComplete.Delimiter
+        If AppFunctions.AutoComplete IsNot Nothing Then ' without a replace file the IPTC tab has no auto completion
+            _AutoComplete = AppFunctions.AutoComplete.Clone
+            _AutoCompleteDelimiter = _AutoComplete.Delimiter
+        End If
     End Sub
 
     Public Sub New(ByVal im As WPImage, ByVal f As WPImage.FigureItem)
