@@ -2,7 +2,7 @@ Namespace RenraRia.Dialog.Routinen.Controls.Basic
     Public Module Basic
         <System.Diagnostics.DebuggerStepThrough>
         Public Function GetControlByHandle(h As IntPtr) As Control
-            For Each OpenForm As Form In Application.OpenForms.Cast(Of Form)().ToArray() ' a copy: creating a handle below may add a form to OpenForms
+            For Each OpenForm As Form In Application.OpenForms
                 If OpenForm.Handle.Equals(h) Then Return OpenForm
                 For Each Ctrl As Control In OpenForm.Controls
                     Ctrl = GetControl(Ctrl, h)
