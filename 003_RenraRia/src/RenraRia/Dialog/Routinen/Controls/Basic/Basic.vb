@@ -18,6 +18,7 @@ Namespace RenraRia.Dialog.Routinen.Controls.Basic
         <System.Diagnostics.DebuggerStepThrough>
         Private Function GetControl(c As Control, h As IntPtr) As Control
             Try
+                If Not c.IsHandleCreated Then Return Nothing ' no window yet: not the one sought (asking for its Handle would create it, and Mono's DataGridView throws there)
                 If c.Handle.Equals(h) Then Return c
                 For Each Ctrl As Control In c.Controls
                     Ctrl = GetControl(Ctrl, h)
