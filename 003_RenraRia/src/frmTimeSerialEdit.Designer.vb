@@ -722,7 +722,7 @@ Partial Class frmTimeSerialEdit
         resources.ApplyResources(Me.tlpDestination, "tlpDestination")
         Me.tlpDestination.ColumnCount = 4 ' the table's layout (LayoutSettings) stands in no resource
         Me.tlpDestination.RowCount = 9
-        Me.tlpDestination.Controls.Add(Me.btnViewDestination, 0, 8)
+        Me.tlpDestination.Controls.Add(Me.btnViewDestination, 1, 8)
         Me.tlpDestination.Controls.Add(Me.lstImageDestination, 0, 1)
         Me.tlpDestination.Controls.Add(Me.labArtistDestination, 1, 1)
         Me.tlpDestination.Controls.Add(Me.staArtistDestination, 2, 1)
