@@ -249,6 +249,7 @@ Public Class BrowseJobTests
         Dim dir As String = TempDir()
         MakeJpeg(Path.Combine(dir, "a.jpg"), 40, 30)
         MakeJpeg(Path.Combine(dir, "b.jpg"), 40, 30)
+        Call New INI.FileBase().Create(AppFunctions.PropertyPath() & "Batch.ini") ' a saved work list: the file is there
         Dim batchLists As New INI.FileBase(AppFunctions.PropertyPath() & "Batch.ini")
         batchLists.SectionAddIfNotExist("TabList", True)
         batchLists.Item("TabList", True).Key("0") = New Global.Batch.ValueSet With {.MetaType = Global.Batch.MetaType.IPTC, .Variable = "City", .Value = "Berlin"}.Save()

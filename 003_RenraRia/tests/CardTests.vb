@@ -81,6 +81,7 @@ Public Class CardTests
         Dim card As String = MakeCard("Jane", "IMG_0001.JPG", "IMG_0002.JPG")
         File.WriteAllText(Path.Combine(card, "DCIM", "100TEST", "IMG_0001.WAV"), "voice memo")
         Dim target As String = TempDir()
+        Call New INI.FileBase().Create(AppFunctions.PropertyPath() & "Batch.ini") ' a saved work list: the file is there
         Dim batchLists As New INI.FileBase(AppFunctions.PropertyPath() & "Batch.ini")
         batchLists.SectionAddIfNotExist("CardImport", True)
         batchLists.Item("CardImport", True).Key("0") = New Batch.ValueSet With {.MetaType = Batch.MetaType.IPTC, .Variable = "City", .Value = "Berlin"}.Save()
@@ -113,6 +114,7 @@ Public Class CardTests
     Public Sub UnattendedBatchSetsTheValueInEveryPicture()
         Dim folder As String = Path.Combine(MakeCard(Nothing, "a.jpg", "b.jpg"), "DCIM", "100TEST")
         Dim files = Directory.GetFiles(folder).Select(Function(f) RenraRia.File.FileInfo.Create(f)).ToArray()
+        Call New INI.FileBase().Create(AppFunctions.PropertyPath() & "Batch.ini") ' a saved work list: the file is there
         Dim batchLists As New INI.FileBase(AppFunctions.PropertyPath() & "Batch.ini")
         batchLists.SectionAddIfNotExist("Unattended", True)
         batchLists.Item("Unattended", True).Key("0") = New Batch.ValueSet With {.MetaType = Batch.MetaType.IPTC, .Variable = "City", .Value = "Berlin"}.Save()
