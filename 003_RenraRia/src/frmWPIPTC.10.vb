@@ -257,6 +257,11 @@ Partial Public Class frmWPIPTC
     Catch ex As Exception
       Message.Show("", "%ST", eIcon.Information, eButton.Ok, eButton.None, "")
     End Try
+    View_FileLoadedWorkWindows()
+  End Sub
+  ' The colour and work windows hold WPF fields: in a method of their own, so that where WPF can't be loaded (Mono)
+  ' only this one fails, not the commands above.
+  Private Sub View_FileLoadedWorkWindows()
     Try
       If Not frmColorInfo Is Nothing Then
         If frmColorInfo.IsDisposed = False Then

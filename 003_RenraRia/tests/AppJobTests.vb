@@ -167,13 +167,15 @@ Public Class AppJobTests
 
     ''' <summary>
     ''' File binding: a picture focused in the file list is opened into the tabs and the recent files; the headline typed
-    ''' into the IPTC tab is saved into the picture by the File menu's Save.
+    ''' into the IPTC tab is saved into the picture by the File menu's Save; the next picture focused closes it and is
+    ''' opened with the picture commands, which its closing disabled.
     ''' </summary>
     <Fact>
     Public Sub OpenedPictureIsEditedAndSaved()
         Dim dir As String = TempDir()
         Dim file As String = Path.Combine(dir, "a.jpg")
         MakeJpeg(file)
+        MakeJpeg(Path.Combine(dir, "b.jpg"))
         WithMainWindow(dir,
             Sub(main)
                 Field(Of Thumbnail.View)(main, "mv_FileView").SetFileFocus(file, True, True)
@@ -191,6 +193,9 @@ Public Class AppJobTests
                 Dim files As String() = recent.DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text).ToArray()
                 menu.HideDropDown()
                 Assert.Contains(file, files)
+                Field(Of Thumbnail.View)(main, "mv_FileView").SetFileFocus(Path.Combine(dir, "b.jpg"), True, True)
+                Assert.True(WaitFor(Function() status.Text.StartsWith("b.jpg")), "not opened: " & status.Text)
+                Assert.True(Field(Of ToolStripButton)(main, "tsbSaveAs").Enabled, "Save As disabled")
             End Sub)
     End Sub
 
