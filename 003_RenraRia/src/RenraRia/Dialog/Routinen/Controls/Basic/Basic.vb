@@ -2,17 +2,13 @@ Namespace RenraRia.Dialog.Routinen.Controls.Basic
     Public Module Basic
         <System.Diagnostics.DebuggerStepThrough>
         Public Function GetControlByHandle(h As IntPtr) As Control
-            Try
-                For Each OpenForm As Form In Application.OpenForms
-                    If OpenForm.Handle.Equals(h) Then Return OpenForm
-                    For Each Ctrl As Control In OpenForm.Controls
-                        Ctrl = GetControl(Ctrl, h)
-                        If Ctrl IsNot Nothing Then Return Ctrl
-                    Next
+            For Each OpenForm As Form In Application.OpenForms
+                If OpenForm.Handle.Equals(h) Then Return OpenForm
+                For Each Ctrl As Control In OpenForm.Controls
+                    Ctrl = GetControl(Ctrl, h)
+                    If Ctrl IsNot Nothing Then Return Ctrl
                 Next
-            Catch ex As InvalidOperationException
-                Return Nothing
-            End Try
+            Next
             Return Nothing
         End Function
         <System.Diagnostics.DebuggerStepThrough>
