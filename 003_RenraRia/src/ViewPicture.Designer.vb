@@ -782,7 +782,7 @@ Partial Class ViewPicture
         'tlpMaster
         '
         resources.ApplyResources(Me.tlpMaster, "tlpMaster")
-        Me.tlpMaster.ColumnCount = 1 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tlpMaster.ColumnCount = 1
         Me.tlpMaster.RowCount = 3
         Me.tlpMaster.Controls.Add(Me.StatusStrip, 0, 2)
         Me.tlpMaster.Controls.Add(Me.ToolStripPicture, 0, 0)

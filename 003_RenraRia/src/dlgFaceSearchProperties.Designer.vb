@@ -52,7 +52,7 @@ Partial Class dlgFaceSearchProperties
         'tlpMaster
         '
         resources.ApplyResources(Me.tlpMaster, "tlpMaster")
-        Me.tlpMaster.ColumnCount = 4 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tlpMaster.ColumnCount = 4
         Me.tlpMaster.RowCount = 8
         Me.tlpMaster.Controls.Add(Me.staSize, 2, 5)
         Me.tlpMaster.Controls.Add(Me.chkFilter, 0, 6)

@@ -144,7 +144,7 @@ Partial Class dlgListworks
         'TLPList
         '
         resources.ApplyResources(Me.TLPList, "TLPList")
-        Me.TLPList.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
+        Me.TLPList.ColumnCount = 2
         Me.TLPList.RowCount = 6
         For Each rowHeight As Single In New Single() {0, 0, 50, 0, 0, 50} : Me.TLPList.RowStyles.Add(New RowStyle(If(rowHeight = 0, SizeType.AutoSize, SizeType.Percent), rowHeight)) : Next
         Me.TLPList.Controls.Add(Me.labListBox, 0, 0)

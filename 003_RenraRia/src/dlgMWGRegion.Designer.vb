@@ -118,7 +118,7 @@ Partial Class dlgMWGRegion
         'tlpMWG
         '
         resources.ApplyResources(Me.tlpMWG, "tlpMWG")
-        Me.tlpMWG.ColumnCount = 1 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tlpMWG.ColumnCount = 1
         Me.tlpMWG.RowCount = 7
         Me.tlpMWG.Controls.Add(Me.txtBarCodeValue, 0, 2)
         Me.tlpMWG.Controls.Add(Me.cmbType, 0, 3)
@@ -239,7 +239,7 @@ Partial Class dlgMWGRegion
         'tlpCoord
         '
         resources.ApplyResources(Me.tlpCoord, "tlpCoord")
-        Me.tlpCoord.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tlpCoord.ColumnCount = 2
         Me.tlpCoord.RowCount = 5
         Me.tlpCoord.Controls.Add(Me.labX, 0, 0)
         Me.tlpCoord.Controls.Add(Me.numX, 1, 0)
@@ -478,7 +478,7 @@ Partial Class dlgMWGRegion
         'tlpAF
         '
         resources.ApplyResources(Me.tlpAF, "tlpAF")
-        Me.tlpAF.ColumnCount = 1 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tlpAF.ColumnCount = 1
         Me.tlpAF.RowCount = 3
         Me.tlpAF.Controls.Add(Me.chkAFActive, 0, 0)
         Me.tlpAF.Controls.Add(Me.chkAFFieldLock, 0, 2)
@@ -518,7 +518,7 @@ Partial Class dlgMWGRegion
         'tlpMaster
         '
         resources.ApplyResources(Me.tlpMaster, "tlpMaster")
-        Me.tlpMaster.ColumnCount = 1 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tlpMaster.ColumnCount = 1
         Me.tlpMaster.RowCount = 3
         Me.tlpMaster.Controls.Add(Me.btnCancel, 0, 2)
         Me.tlpMaster.Controls.Add(Me.tlpNavigation, 0, 1)

@@ -1150,8 +1150,6 @@ Partial Class dlgPictureSaveFormat
         ToolTip.SetToolTip(Me.cmbPCXCompression, resources.GetString("cmbPCXCompression.ToolTip"))
         'tlpDlgButtons
         resources.ApplyResources(Me.tlpDlgButtons, "tlpDlgButtons")
-        Me.tlpDlgButtons.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
-        Me.tlpDlgButtons.RowCount = 1
         Me.tlpDlgButtons.Controls.Add(Me.OK_Button, 0, 0)
         Me.tlpDlgButtons.Controls.Add(Me.Cancel_Button, 1, 0)
         Me.tlpDlgButtons.Name = "tlpDlgButtons"

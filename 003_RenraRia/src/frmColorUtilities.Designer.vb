@@ -58,8 +58,6 @@ Partial Class frmColorUtilities
         'tlpMaster
         '
         resources.ApplyResources(Me.tlpMaster, "tlpMaster")
-        Me.tlpMaster.ColumnCount = 3 ' the table's layout (LayoutSettings) stands in no resource
-        Me.tlpMaster.RowCount = 5
         Me.tlpMaster.Controls.Add(Me.imgHistogramm, 0, 0)
         Me.tlpMaster.Controls.Add(Me.grpBrightness, 0, 2)
         Me.tlpMaster.Controls.Add(Me.grpRGB, 0, 3)
@@ -93,8 +91,6 @@ Partial Class frmColorUtilities
         'tlpBrightness
         '
         resources.ApplyResources(Me.tlpBrightness, "tlpBrightness")
-        Me.tlpBrightness.ColumnCount = 1 ' the table's layout (LayoutSettings) stands in no resource
-        Me.tlpBrightness.RowCount = 1
         Me.tlpBrightness.Controls.Add(Me.chkBrightness, 0, 0)
         Me.tlpBrightness.Name = "tlpBrightness"
         '
@@ -133,8 +129,6 @@ Partial Class frmColorUtilities
         'tlpRGB
         '
         resources.ApplyResources(Me.tlpRGB, "tlpRGB")
-        Me.tlpRGB.ColumnCount = 1 ' the table's layout (LayoutSettings) stands in no resource
-        Me.tlpRGB.RowCount = 3
         Me.tlpRGB.Controls.Add(Me.chkRed, 0, 0)
         Me.tlpRGB.Controls.Add(Me.chkBlue, 0, 2)
         Me.tlpRGB.Controls.Add(Me.chkGreen, 0, 1)
@@ -190,8 +184,6 @@ Partial Class frmColorUtilities
         'tlpCMYK
         '
         resources.ApplyResources(Me.tlpCMYK, "tlpCMYK")
-        Me.tlpCMYK.ColumnCount = 1 ' the table's layout (LayoutSettings) stands in no resource
-        Me.tlpCMYK.RowCount = 4
         Me.tlpCMYK.Controls.Add(Me.chkCyan, 0, 0)
         Me.tlpCMYK.Controls.Add(Me.chkBlack, 0, 3)
         Me.tlpCMYK.Controls.Add(Me.chkYellow, 0, 2)

@@ -302,7 +302,7 @@ Partial Class frmPrint
         Me.HelpProvider.SetShowHelp(Me.splitData, CType(resources.GetObject("splitData.NativeHelp"), Boolean))
         'tlpElements
         resources.ApplyResources(Me.tlpElements, "tlpElements")
-        Me.tlpElements.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tlpElements.ColumnCount = 2
         Me.tlpElements.RowCount = 8
         Me.tlpElements.Controls.Add(Me.labElements, 0, 2)
         Me.tlpElements.Controls.Add(Me.btnFigureEdit, 1, 4)
@@ -406,7 +406,7 @@ Partial Class frmPrint
         Me.btnGroup.UseVisualStyleBackColor = False
         'tableBasic
         resources.ApplyResources(Me.tableBasic, "tableBasic")
-        Me.tableBasic.ColumnCount = 3 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tableBasic.ColumnCount = 3
         Me.tableBasic.RowCount = 2
         Me.tlpElements.SetColumnSpan(Me.tableBasic, 2)
         Me.tableBasic.Controls.Add(Me.cmbUnit, 1, 0)
@@ -535,7 +535,7 @@ Partial Class frmPrint
         Me.HelpProvider.SetShowHelp(Me.labUnit, CType(resources.GetObject("labUnit.NativeHelp"), Boolean))
         'tableCoordinates
         resources.ApplyResources(Me.tableCoordinates, "tableCoordinates")
-        Me.tableCoordinates.ColumnCount = 5 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tableCoordinates.ColumnCount = 5
         Me.tableCoordinates.RowCount = 6
         Me.tlpElements.SetColumnSpan(Me.tableCoordinates, 2)
         Me.tableCoordinates.Controls.Add(Me.labPosY, 0, 1)
@@ -785,7 +785,7 @@ Partial Class frmPrint
         Me.btnHeightPaste.UseVisualStyleBackColor = False
         'tlpOptions
         resources.ApplyResources(Me.tlpOptions, "tlpOptions")
-        Me.tlpOptions.ColumnCount = 1 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tlpOptions.ColumnCount = 1
         Me.tlpOptions.RowCount = 4
         Me.tlpOptions.Controls.Add(Me.grpPicture, 0, 2)
         Me.tlpOptions.Controls.Add(Me.grpRectangle, 0, 1)
@@ -810,7 +810,7 @@ Partial Class frmPrint
         Me.grpPicture.Text3D = WPGroupControl.Text3DDirection.LowerRight
         'tablePicture
         resources.ApplyResources(Me.tablePicture, "tablePicture")
-        Me.tablePicture.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tablePicture.ColumnCount = 2
         Me.tablePicture.RowCount = 4
         Me.tablePicture.Controls.Add(Me.labImageViewStyle, 0, 0)
         Me.tablePicture.Controls.Add(Me.labSkaleFactor, 0, 1)
@@ -908,7 +908,7 @@ Partial Class frmPrint
         Me.grpRectangle.Text3D = WPGroupControl.Text3DDirection.UpperLeft
         'tableRectangle
         resources.ApplyResources(Me.tableRectangle, "tableRectangle")
-        Me.tableRectangle.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tableRectangle.ColumnCount = 2
         Me.tableRectangle.RowCount = 8
         Me.tableRectangle.Controls.Add(Me.labFillColor, 0, 0)
         Me.tableRectangle.Controls.Add(Me.cmbRectangleFrameType, 1, 3)
@@ -1084,7 +1084,7 @@ Partial Class frmPrint
         Me.grpText.Text3D = WPGroupControl.Text3DDirection.UpperLeft
         'tableText
         resources.ApplyResources(Me.tableText, "tableText")
-        Me.tableText.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tableText.ColumnCount = 2
         Me.tableText.RowCount = 9
         Me.tableText.Controls.Add(Me.labText, 0, 0)
         Me.tableText.Controls.Add(Me.labTextForeColor, 0, 3)
@@ -1274,7 +1274,7 @@ Partial Class frmPrint
         Me.HelpProvider.SetShowHelp(Me.labTextServer, CType(resources.GetObject("labTextServer.NativeHelp"), Boolean))
         'tlpTextServer
         resources.ApplyResources(Me.tlpTextServer, "tlpTextServer")
-        Me.tlpTextServer.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tlpTextServer.ColumnCount = 2
         Me.tlpTextServer.RowCount = 1
         Me.tlpTextServer.Controls.Add(Me.txtTextServerName, 0, 0)
         Me.tlpTextServer.Controls.Add(Me.btnTextServerObject, 1, 0)
@@ -1300,7 +1300,7 @@ Partial Class frmPrint
         Me.btnTextServerObject.UseVisualStyleBackColor = False
         'tlpTextField
         resources.ApplyResources(Me.tlpTextField, "tlpTextField")
-        Me.tlpTextField.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tlpTextField.ColumnCount = 2
         Me.tlpTextField.RowCount = 4
         Me.tableText.SetColumnSpan(Me.tlpTextField, 2)
         Me.tlpTextField.Controls.Add(Me.txtTextText, 0, 0)
@@ -1399,7 +1399,7 @@ Partial Class frmPrint
         Me.grpGroup.Text3D = WPGroupControl.Text3DDirection.UpperLeft
         'tableGroup
         resources.ApplyResources(Me.tableGroup, "tableGroup")
-        Me.tableGroup.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
+        Me.tableGroup.ColumnCount = 2
         Me.tableGroup.RowCount = 2
         Me.tableGroup.Controls.Add(Me.labPerform, 0, 0)
         Me.tableGroup.Controls.Add(Me.cmbPrimaryElement, 1, 0)

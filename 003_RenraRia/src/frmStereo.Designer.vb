@@ -133,8 +133,6 @@ Partial Class frmStereo
         'tlpUpper
         '
         resources.ApplyResources(Me.tlpUpper, "tlpUpper")
-        Me.tlpUpper.ColumnCount = 3 ' the table's layout (LayoutSettings) stands in no resource
-        Me.tlpUpper.RowCount = 3
         Me.tlpUpper.Controls.Add(Me.imgLeft, 0, 2)
         Me.tlpUpper.Controls.Add(Me.labRightImage, 2, 0)
         Me.tlpUpper.Controls.Add(Me.labLeftImage, 0, 0)
@@ -194,8 +192,6 @@ Partial Class frmStereo
         'tlpLeftPicture
         '
         resources.ApplyResources(Me.tlpLeftPicture, "tlpLeftPicture")
-        Me.tlpLeftPicture.ColumnCount = 7 ' the table's layout (LayoutSettings) stands in no resource
-        Me.tlpLeftPicture.RowCount = 1
         Me.tlpLeftPicture.Controls.Add(Me.btnLeftDelete, 0, 0)
         Me.tlpLeftPicture.Controls.Add(Me.btnLeftZoom, 0, 0)
         Me.tlpLeftPicture.Controls.Add(Me.btnLeftOpen, 0, 0)
@@ -322,8 +318,6 @@ Partial Class frmStereo
         'tlpRightPicture
         '
         resources.ApplyResources(Me.tlpRightPicture, "tlpRightPicture")
-        Me.tlpRightPicture.ColumnCount = 5 ' the table's layout (LayoutSettings) stands in no resource
-        Me.tlpRightPicture.RowCount = 1
         Me.tlpRightPicture.Controls.Add(Me.btnRightDelete, 0, 0)
         Me.tlpRightPicture.Controls.Add(Me.btnRightZoom, 0, 0)
         Me.tlpRightPicture.Controls.Add(Me.btnRightOpen, 0, 0)
@@ -427,8 +421,6 @@ Partial Class frmStereo
         'tlpLower
         '
         resources.ApplyResources(Me.tlpLower, "tlpLower")
-        Me.tlpLower.ColumnCount = 1 ' the table's layout (LayoutSettings) stands in no resource
-        Me.tlpLower.RowCount = 3
         Me.tlpLower.Controls.Add(Me.lab3DView, 0, 0)
         Me.tlpLower.Controls.Add(Me.cmb3DView, 0, 1)
         Me.tlpLower.Controls.Add(Me.img3DView, 0, 2)
@@ -479,8 +471,6 @@ Partial Class frmStereo
         'tlpMaster
         '
         resources.ApplyResources(Me.tlpMaster, "tlpMaster")
-        Me.tlpMaster.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
-        Me.tlpMaster.RowCount = 3
         Me.tlpMaster.Controls.Add(Me.btnSave3D, 1, 1)
         Me.tlpMaster.Controls.Add(Me.tlpGrpProperties, 1, 0)
         Me.tlpMaster.Controls.Add(Me.btnClose, 1, 2)
@@ -536,8 +526,6 @@ Partial Class frmStereo
         'tlpMPOProperties
         '
         resources.ApplyResources(Me.tlpMPOProperties, "tlpMPOProperties")
-        Me.tlpMPOProperties.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
-        Me.tlpMPOProperties.RowCount = 3
         Me.tlpMPOProperties.Controls.Add(Me.labLeftAngle, 0, 0)
         Me.tlpMPOProperties.Controls.Add(Me.numLeftAngle, 1, 0)
         Me.tlpMPOProperties.Controls.Add(Me.labDistance, 0, 1)
@@ -621,8 +609,6 @@ Partial Class frmStereo
         'tlpJPSProperties
         '
         resources.ApplyResources(Me.tlpJPSProperties, "tlpJPSProperties")
-        Me.tlpJPSProperties.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
-        Me.tlpJPSProperties.RowCount = 4
         Me.tlpJPSProperties.Controls.Add(Me.labArrangement, 0, 0)
         Me.tlpJPSProperties.Controls.Add(Me.chkHalfSize, 0, 2)
         Me.tlpJPSProperties.Controls.Add(Me.labSeparation, 0, 3)
@@ -700,8 +686,6 @@ Partial Class frmStereo
         'tlpProperties
         '
         resources.ApplyResources(Me.tlpProperties, "tlpProperties")
-        Me.tlpProperties.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
-        Me.tlpProperties.RowCount = 2
         Me.tlpProperties.Controls.Add(Me.labQualität, 0, 1)
         Me.tlpProperties.Controls.Add(Me.numQuality, 1, 1)
         Me.tlpProperties.Controls.Add(Me.chkJPEGNewCompress, 0, 0)
@@ -754,8 +738,6 @@ Partial Class frmStereo
         'tlpAdjust
         '
         resources.ApplyResources(Me.tlpAdjust, "tlpAdjust")
-        Me.tlpAdjust.ColumnCount = 2 ' the table's layout (LayoutSettings) stands in no resource
-        Me.tlpAdjust.RowCount = 9
         Me.tlpAdjust.Controls.Add(Me.labAspect, 0, 7)
         Me.tlpAdjust.Controls.Add(Me.labAdjustX, 0, 0)
         Me.tlpAdjust.Controls.Add(Me.numAdjustX, 1, 0)

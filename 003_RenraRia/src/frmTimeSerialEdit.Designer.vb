@@ -93,9 +93,6 @@ Partial Class frmTimeSerialEdit
         'tlpMaster
         '
         resources.ApplyResources(Me.tlpMaster, "tlpMaster")
-        Me.tlpMaster.ColumnCount = 3 ' the table's layout (LayoutSettings) stands in no resource
-        Me.tlpMaster.RowCount = 4
-        For Each rowHeight As Single In New Single() {0, 50, 50, 0} : Me.tlpMaster.RowStyles.Add(New RowStyle(If(rowHeight = 0, SizeType.AutoSize, SizeType.Percent), rowHeight)) : Next
         Me.tlpMaster.Controls.Add(Me.btnOK, 1, 3)
         Me.tlpMaster.Controls.Add(Me.btnCancel, 2, 3)
         Me.tlpMaster.Controls.Add(Me.grpReference, 0, 2)
@@ -161,8 +158,6 @@ Partial Class frmTimeSerialEdit
         'tlpReference
         '
         resources.ApplyResources(Me.tlpReference, "tlpReference")
-        Me.tlpReference.ColumnCount = 4 ' the table's layout (LayoutSettings) stands in no resource
-        Me.tlpReference.RowCount = 9
         Me.tlpReference.Controls.Add(Me.labArtistReference, 1, 1)
         Me.tlpReference.Controls.Add(Me.staArtistReference, 2, 1)
         Me.tlpReference.Controls.Add(Me.labMakeReference, 1, 2)
@@ -575,8 +570,6 @@ Partial Class frmTimeSerialEdit
         'tlpTimeSet
         '
         resources.ApplyResources(Me.tlpTimeSet, "tlpTimeSet")
-        Me.tlpTimeSet.ColumnCount = 4 ' the table's layout (LayoutSettings) stands in no resource
-        Me.tlpTimeSet.RowCount = 3
         Me.tlpTimeSet.Controls.Add(Me.staExifDateTimeOriginal, 2, 0)
         Me.tlpTimeSet.Controls.Add(Me.dtpNewExifDateTimeOriginal, 2, 1)
         Me.tlpTimeSet.Controls.Add(Me.labExifDateTimeOriginal, 1, 0)
@@ -720,8 +713,6 @@ Partial Class frmTimeSerialEdit
         'tlpDestination
         '
         resources.ApplyResources(Me.tlpDestination, "tlpDestination")
-        Me.tlpDestination.ColumnCount = 4 ' the table's layout (LayoutSettings) stands in no resource
-        Me.tlpDestination.RowCount = 9
         Me.tlpDestination.Controls.Add(Me.btnViewDestination, 1, 8)
         Me.tlpDestination.Controls.Add(Me.lstImageDestination, 0, 1)
         Me.tlpDestination.Controls.Add(Me.labArtistDestination, 1, 1)
