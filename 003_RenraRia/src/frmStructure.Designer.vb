@@ -46,7 +46,7 @@ Partial Class frmStructure
         Me.ClientSize = New System.Drawing.Size(284, 261)
         Me.Controls.Add(Me.StrucView)
         Me.Icon = CType(resources.GetObject(""), System.Drawing.Icon)
-        Me.Name = ""
+        Me.Name = "frmStructure" ' the settings section of the window (InitClasses) is named after it
         Me.Text = ""
         Me.ResumeLayout(False)
 

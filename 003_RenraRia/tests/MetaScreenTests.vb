@@ -31,13 +31,13 @@ Public Class MetaScreenTests
         Return Nothing
     End Function
 
-    ' Structure dump (frmStructure): the main window hands the picture's structure text to StrucView; each line is a
-    ' node under the line of the next lower indent (the Exif directories under the JPEG markers), the value after the
-    ' separator is the node's tool tip.
+    ' Structure dump (frmStructure, made with the settings file as the main window's Image Info Dump makes it): the
+    ' main window hands the picture's structure text to StrucView; each line is a node under the line of the next lower
+    ' indent (the Exif directories under the JPEG markers), the value after the separator is the node's tool tip.
     <Fact>
     Public Sub StructureDumpIsShownAsTree()
         Dim b As Char = ChrW(8)
-        Using pic As New RenraRia.Picture.Picture(MakeJpeg()), frm As New frmStructure()
+        Using pic As New RenraRia.Picture.Picture(MakeJpeg()), frm As New frmStructure(AppFunctions.PropertyFile())
             Dim exif As New RenraRia.Picture.Tiff()
             exif.ExifCreate()
             Assert.True(pic.ExifImport(exif))
