@@ -101,11 +101,7 @@ Partial Public Class frmWPIPTC
             If Progress.IsStopped Then Exit For
             Progress.ThreadingSave_SetStatusText(Files(i).DisplayName)
             Try
-                Dim Work As New ConvertThread(New RenraRia.Picture.Picture(Files(i), True, False), Job.Param)
-                Do Until Work.Ready
-                    Thread.Sleep(50)
-                Loop
-                Using Result As RenraRia.Picture.Picture = Work.DstPicture
+                Using Source As New RenraRia.Picture.Picture(Files(i), True, False), Result As RenraRia.Picture.Picture = Job.Param.Convert(Source)
                     If Result IsNot Nothing AndAlso Result.SaveWithXMP(Job.DestFiles(i).FullName) Then
                         Converted += 1
                     Else
