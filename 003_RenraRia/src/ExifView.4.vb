@@ -43,7 +43,7 @@ Partial Public Class ExifView
                         _Page = p.Pages - 1
                     End If
                     _CurrentTiffObject = p.Page(_Page).ExifObject
-                    _CurrentTiffObject.UseEXIF3UTFTagTypes = ExifWriteSupport = ExifCharSet.UTF8
+                    p.Page(_Page).UseEXIF3UTFTagTypes = ExifWriteSupport = ExifCharSet.UTF8
                     If XMP.ConvertData.ImportExif AndAlso p.Page(_Page).HasXMP Then
                         _XMP = New XMP.Document(p.Page(_Page).XMPData)
                         Dim Converter As New XMP.ConvertToExif(_XMP)

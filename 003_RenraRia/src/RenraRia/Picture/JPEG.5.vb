@@ -102,7 +102,7 @@ Namespace RenraRia.Picture
         ''' <returns></returns>
         Public Function ExifObject() As Tiff
             If TryCast(_Tiff, SmartTIFF) IsNot Nothing Then ReadExifMarker(_ExifMarker)
-            CType(_Tiff, Tiff).UseEXIF3UTFTagTypes = _UseEXIF3UTFTagTypes
+            UseEXIF3UTFTagTypes = _UseEXIF3UTFTagTypes
             Return CType(_Tiff, Tiff)
         End Function
 
