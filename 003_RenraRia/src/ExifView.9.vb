@@ -21,7 +21,7 @@ Partial Public Class ExifView
                     Dim parent As Picture.IFD = TryCast(t.Parent, Picture.IFD)
                     If parent IsNot Nothing Then
                         Dim pt As Picture.IFD = CType(t.Parent, Picture.IFD)
-                        Select Case pt.Name.ToLower.Substring(0, 3)
+                        Select Case Left(pt.Name.ToLower, 3)
                             Case "gps", "sub"
                                 sInfo &= CType(mv_Node.Tag, Picture.IFDTag).TiffName
                             Case "mak"
