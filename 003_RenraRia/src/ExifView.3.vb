@@ -217,6 +217,8 @@ Partial Public Class ExifView
             Case EditTiffTags.ActionEventArgs.eAction.OK
                 Me.Dirty = True
                 Call DestroyEditTiffTags()
+                mv_bDrawedTree = False
+                CreateTreeView()
 
             Case EditTiffTags.ActionEventArgs.eAction.APPLY
                 Me.Dirty = True

@@ -334,7 +334,8 @@ Public Class MetaJobTests
     End Sub
 
     ' Exif tab in the main window: a new tag asked for on an IFD of the picture's tag tree opens the tag editor
-    ' (EditTiffTags, which takes its tool tip and help from the main window) beside the tree.
+    ' (EditTiffTags, which takes its tool tip and help from the main window) beside the tree; the tag filled in there
+    ' and taken with OK stands in the tree.
     <Fact>
     Public Sub ExifTabAddsATagInTheMainWindow()
         Dim file As String = CameraJpeg(RenraRia.Picture.ExifTag.Artist, "Meier")
@@ -360,6 +361,20 @@ Public Class MetaJobTests
                 ClickMenuItem(ifd.ContextMenuStrip, "cmiNewTag")
                 Dim editor As EditTiffTags = CType(tree.Parent.Parent, SplitContainer).Panel1.Controls.OfType(Of EditTiffTags)().FirstOrDefault()
                 Assert.NotNull(editor)
+                Named(Of NumericUpDown)(editor, "txtExifTag").Value = RenraRia.Picture.ExifTag.ImageDescription
+                Named(Of ComboBox)(editor, "cmbValueType").SelectedItem = "ASCII"
+                Named(Of TextBox)(editor, "txtExifEditValue").Text = "Neu"
+                Named(Of Button)(editor, "cmdExifValueAdd").PerformClick()
+                Named(Of Button)(editor, "cmdExifWorkOk").PerformClick()
+                Dim added As Boolean = False
+                Dim find As Action(Of TreeNodeCollection) = Sub(nodes)
+                                                                For Each n As TreeNode In nodes
+                                                                    If TypeOf n.Tag Is RenraRia.Picture.IFDTag AndAlso CType(n.Tag, RenraRia.Picture.IFDTag).Tag = RenraRia.Picture.ExifTag.ImageDescription Then added = True
+                                                                    find(n.Nodes)
+                                                                Next
+                                                            End Sub
+                find(tree.Nodes)
+                Assert.True(added)
             End Sub)
     End Sub
 
