@@ -151,6 +151,10 @@ Public Class IPTCView
                     For Each Found As IPTCTag In _IPTC.Tag(IPTCRecord.Application, CByte(Tag))
                         Works.AddIPTCTag(Found)
                     Next
+                ElseIf TypeOf Works Is IPTCByLineGrid Then
+                    For Each Found As IPTCTag In _IPTC.Tag(IPTCApplicationTag.ByLine).Concat(_IPTC.Tag(IPTCApplicationTag.ByLineTitle))
+                        Works.AddIPTCTag(Found)
+                    Next
                 End If
                 Works.LoadFromIPTC(True)
             Finally
