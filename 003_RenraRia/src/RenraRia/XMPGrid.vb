@@ -121,6 +121,7 @@ Partial Public Class XMPGrid
       _ListPlus = New System.Drawing.Bitmap(9, 9)
       _ContextMenu = New ContextMenuStrip
       _ContextMenu.Items.Add(New ToolStripMenuItem(_Resources(ResourceIndex.mnuDelete)) With {.Name = "mnuDelete", .ToolTipText = _Resources(ResourceIndex.mnuDeleteToolTip)})
+      RowHeadersVisible = False
    End Sub
 
 #End Region
