@@ -2129,6 +2129,8 @@ Partial Class frmWPIPTC
         '
         Me.txtCaptionAbstract.Name = "txtCaptionAbstract"
         Me.txtCaptionAbstract.Dock = System.Windows.Forms.DockStyle.Top
+        Me.txtCaptionAbstract.Multiline = True
+        Me.txtCaptionAbstract.Size = New System.Drawing.Size(394, 60)
         '
         'btnCaptionAbstractExif
         '
@@ -2411,6 +2413,8 @@ Partial Class frmWPIPTC
         '
         Me.txtSupplementalCategories.Name = "txtSupplementalCategories"
         Me.txtSupplementalCategories.Dock = System.Windows.Forms.DockStyle.Top
+        Me.txtSupplementalCategories.Multiline = True
+        Me.txtSupplementalCategories.Size = New System.Drawing.Size(395, 22)
         '
         'btnSupplementCategoryAdd
         '
