@@ -492,10 +492,15 @@ Public Class MetaJobTests
                 Dim split As SplitContainer = CType(CType(tabs.TabPages("XMP").Controls(0), ToolStripContainer).ContentPanel.Controls(0), SplitContainer)
                 Dim text As TextBox = CType(split.Panel1.Controls(0), TextBox) ' the text view, where XMPView takes it
                 Assert.Contains("xmp:Rating", text.Text)
-                ' the grid view, all sections opened, lists the property under its section's header
+                ' the grid view, its section opened by a click on the section row's left edge (its +/- sign), lists the
+                ' property under its section's header
                 Dim strip As ToolStrip = CType(tabs.TabPages("XMP").Controls(0), ToolStripContainer).TopToolStripPanel.Controls.OfType(Of ToolStrip)().First()
-                ClickMenuItem(strip, "btnXMPExpandAll")
                 Dim grid As DataGridView = CType(CType(split.Panel2.Controls(0), SplitContainer).Panel1.Controls(0), DataGridView)
+                Dim sign As New Point(5, grid.GetRowDisplayRectangle(0, True).Top + 5), flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+                Cursor.Position = grid.PointToScreen(sign)
+                For Each name As String In {"OnMouseDown", "OnMouseUp", "OnMouseClick"}
+                    GetType(DataGridView).GetMethod(name, flags).Invoke(grid, {New MouseEventArgs(MouseButtons.Left, 1, sign.X, sign.Y, 0)})
+                Next
                 Assert.Equal({"xmp", "xmlns;", "Rating;"}, grid.Rows.Cast(Of DataGridViewRow).Take(3).Select(Function(r) CStr(r.Cells(0).Value)))
                 Assert.Equal("3", grid.Rows(2).Cells(1).Value)
                 ' export writes the sidecar file; the sidecar, changed outside, is imported back into the text view
