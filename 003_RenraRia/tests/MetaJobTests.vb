@@ -334,7 +334,8 @@ Public Class MetaJobTests
     End Sub
 
     ' Exif tab in the main window: a new tag asked for on an IFD of the picture's tag tree opens the tag editor
-    ' (EditTiffTags, which takes its tool tip and help from the main window) beside the tree.
+    ' (EditTiffTags, which takes its tool tip and help from the main window) beside the tree; the tag filled in there
+    ' and taken with OK stands in the tree.
     <Fact>
     Public Sub ExifTabAddsATagInTheMainWindow()
         Dim file As String = CameraJpeg(RenraRia.Picture.ExifTag.Artist, "Meier")
@@ -360,6 +361,20 @@ Public Class MetaJobTests
                 ClickMenuItem(ifd.ContextMenuStrip, "cmiNewTag")
                 Dim editor As EditTiffTags = CType(tree.Parent.Parent, SplitContainer).Panel1.Controls.OfType(Of EditTiffTags)().FirstOrDefault()
                 Assert.NotNull(editor)
+                Named(Of NumericUpDown)(editor, "txtExifTag").Value = RenraRia.Picture.ExifTag.ImageDescription
+                Named(Of ComboBox)(editor, "cmbValueType").SelectedItem = "ASCII"
+                Named(Of TextBox)(editor, "txtExifEditValue").Text = "Neu"
+                Named(Of Button)(editor, "cmdExifValueAdd").PerformClick()
+                Named(Of Button)(editor, "cmdExifWorkOk").PerformClick()
+                Dim added As Boolean = False
+                Dim find As Action(Of TreeNodeCollection) = Sub(nodes)
+                                                                For Each n As TreeNode In nodes
+                                                                    If TypeOf n.Tag Is RenraRia.Picture.IFDTag AndAlso CType(n.Tag, RenraRia.Picture.IFDTag).Tag = RenraRia.Picture.ExifTag.ImageDescription Then added = True
+                                                                    find(n.Nodes)
+                                                                Next
+                                                            End Sub
+                find(tree.Nodes)
+                Assert.True(added)
             End Sub)
     End Sub
 
@@ -477,10 +492,15 @@ Public Class MetaJobTests
                 Dim split As SplitContainer = CType(CType(tabs.TabPages("XMP").Controls(0), ToolStripContainer).ContentPanel.Controls(0), SplitContainer)
                 Dim text As TextBox = CType(split.Panel1.Controls(0), TextBox) ' the text view, where XMPView takes it
                 Assert.Contains("xmp:Rating", text.Text)
-                ' the grid view, all sections opened, lists the property under its section's header
+                ' the grid view, its section opened by a click on the section row's left edge (its +/- sign), lists the
+                ' property under its section's header
                 Dim strip As ToolStrip = CType(tabs.TabPages("XMP").Controls(0), ToolStripContainer).TopToolStripPanel.Controls.OfType(Of ToolStrip)().First()
-                ClickMenuItem(strip, "btnXMPExpandAll")
                 Dim grid As DataGridView = CType(CType(split.Panel2.Controls(0), SplitContainer).Panel1.Controls(0), DataGridView)
+                Dim sign As New Point(5, grid.GetRowDisplayRectangle(0, True).Top + 5), flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+                Cursor.Position = grid.PointToScreen(sign)
+                For Each name As String In {"OnMouseDown", "OnMouseUp", "OnMouseClick"}
+                    GetType(DataGridView).GetMethod(name, flags).Invoke(grid, {New MouseEventArgs(MouseButtons.Left, 1, sign.X, sign.Y, 0)})
+                Next
                 Assert.Equal({"xmp", "xmlns;", "Rating;"}, grid.Rows.Cast(Of DataGridViewRow).Take(3).Select(Function(r) CStr(r.Cells(0).Value)))
                 Assert.Equal("3", grid.Rows(2).Cells(1).Value)
                 ' export writes the sidecar file; the sidecar, changed outside, is imported back into the text view
