@@ -112,6 +112,20 @@ Partial Public Class WPImage
     End Function
 
     ''' <summary>
+    ''' Begins the gesture: a figure handed to DrawFigure is placed at the press point and shown, so that
+    ''' OnMouseMove sizes it and OnMouseUp completes it.
+    ''' </summary>
+    Protected Overrides Sub OnMouseDown(ByVal e As System.Windows.Forms.MouseEventArgs)
+        MyBase.OnMouseDown(e)
+        _MouseDownPoint = e.Location
+        If _ActionType = MouseActionType.FrameDraw AndAlso _CurrentFrame IsNot Nothing AndAlso Not _DrawFigureStarted Then
+            _CurrentFrame.Origin = ValidateGridPoint(PointToImage(e.Location))
+            _Figures.Add(_CurrentFrame)
+            _DrawFigureStarted = True
+        End If
+    End Sub
+
+    ''' <summary>
     ''' Ends the gesture begun on mouse down: finishes a pan, completes a new figure, or commits a
     ''' move or resize.
     ''' </summary>
