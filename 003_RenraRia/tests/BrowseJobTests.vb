@@ -135,7 +135,8 @@ Public Class BrowseJobTests
             Dim view As Thumbnail.View = Field(Of Thumbnail.View)(main, "mv_FileView")
             Dim run As ToolStripButton = Field(Of ToolStripButton)(main, "tsbSearchWorkRun")
             Dim mask As SearchMask = DirectCast(page.Controls.Find("SeekMaster", True)(0), SplitContainer).Panel1.Controls.OfType(Of SearchMask)().Single()
-            Field(Of TextBox)(mask, "txtSearchLocation").Text = dir
+            Field(Of DirView)(main, "ViewFolder").SelectPath(dir, False) ' the folder chosen in the tree is the search location
+            Assert.True(WaitFor(Function() Field(Of TextBox)(mask, "txtSearchLocation").Text = dir))
             Field(Of Button)(mask, "cmdSearchLocationAdd").PerformClick()
             Dim metaType As ListBox = Field(Of ListBox)(mask, "lstSearchMetaType")
             metaType.SelectedIndex = 1                                  ' Exif

@@ -118,6 +118,8 @@ Public Class Formular
             AddHandler .cmdSearchFilterDel.Click, AddressOf cmdSearchFilterDel_Click
             AddHandler .txtSearchValue.KeyDown, AddressOf txtSearchValue_KeyDown
         End With
+        ' das schreibgeschützte Feld zeigt den Ordner des Ordnerbaums, Add übernimmt ihn in die Liste
+        AddHandler mv_FileView.DirView.ChangeFolder, Sub(Path As String, Node As TreeNode) mv_Mask.txtSearchLocation.Text = Path
 
         Dim FileName As String = System.IO.Path.Combine(AppFunctions.PropertyPath, SearchININame)
         If Not System.IO.File.Exists(FileName) Then
