@@ -148,8 +148,8 @@ Partial Public Class DirView
                         Case TypeOf xy Is WindowsLiveNode
                             ' Livecontainer, was gibts denn, oder passt nicht was nicht passen sollte?
                         Case Else
-                            ' ungültiger Node, verschwindet vom Screen
-                            xy.Remove()
+                            ' ungültiger Node, verschwindet vom Screen (die oberste Ebene bleibt, s. u.)
+                            If xy IsNot tv.Nodes(0) Then xy.Remove()
                     End Select
                 Else
                     If xy IsNot tv.Nodes(0) Then

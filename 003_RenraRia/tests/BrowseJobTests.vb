@@ -67,32 +67,40 @@ Public Class BrowseJobTests
     End Sub
 
     ''' <summary>
-    ''' Picture lists: pictures dropped into the picture list window are saved in its list and come back when the
-    ''' window is opened on that list again.
+    ''' Picture lists: with the tool bar's Pic List on, a folder dragged from the folder tree onto the file list (as the
+    ''' tree drags it) puts its pictures into the picture list; the mode goes off and on again and the tree stays.
     ''' </summary>
     <Fact>
     Public Sub PictureListKeepsThePicturesDroppedIntoIt()
         Dim dir As String = TempDir()
-        Dim pictures As String() = {Path.Combine(dir, "a.jpg"), Path.Combine(dir, "b.jpg")}
-        For Each p As String In pictures
-            MakeJpeg(p, 40, 30)
-        Next
-        ' an empty picture list "Holiday" (list type 2: pictures)
-        Dim listFile As String = Path.Combine(dir, "lists.ini")
-        System.IO.File.WriteAllText(listFile, "[Holiday]" & vbCrLf & "Type=2" & vbCrLf)
-
-        Using pictureList As New frmPictureList(Nothing, listFile, "Holiday")
-            pictureList.Show()
-            Dim shown As ListView = DirectCast(pictureList.Controls.Find("ListViewPictureList", True)(0), ListView)
-            Dim drop As New DragEventArgs(New DataObject(DataFormats.FileDrop, pictures), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)
-            GetType(Control).GetMethod("OnDragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(shown, {drop})
-            Assert.True(WaitFor(Function() shown.VirtualListSize = 2), "items: " & shown.VirtualListSize)
-        End Using
-
-        Using again As New frmPictureList(Nothing, listFile, "Holiday")
-            again.Show()
-            Dim shown As ListView = DirectCast(again.Controls.Find("ListViewPictureList", True)(0), ListView)
-            Assert.True(WaitFor(Function() shown.VirtualListSize = 2), "items: " & shown.VirtualListSize)
+        MakeJpeg(Path.Combine(dir, "a.jpg"), 40, 30)
+        MakeJpeg(Path.Combine(dir, "b.jpg"), 40, 30)
+        Using answer As Timer = AnswerMessages(New List(Of String)), main As New frmWPIPTC()
+            main.Show()
+            Dim view As Thumbnail.View = Field(Of Thumbnail.View)(main, "mv_FileView")
+            Field(Of DirView)(main, "ViewFolder").SelectPath(dir, False)
+            Assert.True(WaitFor(Function() view.Files().Length = 2))
+            Dim picList As ToolStripButton = Field(Of ToolStripButton)(main, "tsbPicList")
+            picList.PerformClick()                                              ' Pic List on
+            Assert.Equal(Thumbnail.View.ViewMode.PictureList, view.Mode)
+            Field(Of ToolStripButton)(main, "tsbClearPicList").PerformClick()
+            Assert.True(WaitFor(Function() view.Files().Length = 0))
+            Dim files As New Specialized.StringCollection
+            files.Add(dir)
+            Dim data As New DataObject
+            data.SetFileDropList(files)                                         ' as the folder tree drags a folder
+            Dim list As ListView = Field(Of ListView)(main, "ViewList")
+            Dim drop As New DragEventArgs(data, 0, 0, 0, DragDropEffects.All, DragDropEffects.None)
+            For Each name As String In {"OnDragEnter", "OnDragOver", "OnDragDrop"}
+                GetType(Control).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(list, {drop})
+            Next
+            Assert.True(WaitFor(Function() view.Files().Length = 2), "items: " & view.Files().Length)
+            For i As Integer = 1 To 3                                           ' off, on, off
+                picList.PerformClick()
+                Application.DoEvents()
+            Next
+            Assert.Equal(Thumbnail.View.ViewMode.DirectoryList, view.Mode)
+            Assert.NotEmpty(Field(Of TreeView)(Field(Of DirView)(main, "ViewFolder"), "TreeView").Nodes)
         End Using
     End Sub
 

@@ -95,10 +95,10 @@ Partial Public Class View
                     End If
                     RaiseEvent ModeChanged(ViewMode.PictureList)
                 Case ViewMode.DirectoryList
+                    mv_Mode = ViewMode.DirectoryList
                     If mv_DirView IsNot Nothing Then
                         mv_DirView.RefreshView()
                     End If
-                    mv_Mode = ViewMode.DirectoryList
                     If String.IsNullOrEmpty(mv_SortName) Then
                         If Not String.IsNullOrEmpty(_SortNameSave) Then
                             SortName = _SortNameSave

@@ -13,8 +13,8 @@ Namespace IxteRio.Forms
         Friend Const ptDialogSaveImageList As String = "SaveImageList"
         Friend Const ptDialogSaveImageListPath As String = "SaveImageListPath"
         Friend Const ptDialogSaveImageListSection As String = "SaveImageListSection"
-        ' vorgeschlagene Bildlistendatei im Datenverzeichnis
-        Friend Const ptDataPath As String = "ImageLists.ini"
+        ' vorgeschlagener Ordner der Bildlisten im Datenverzeichnis
+        Friend Const ptDataPath As String = "ImageLists"
         ' Schlüssel eines Abschnitts einer Bildliste (wie die Stapelverarbeitung ihre Listen schreibt):
         ' die Dateien, die Ansicht (ViewMode + 1) und der Ordner einer Ordneransicht
         Friend Const ptKeySource As String = "File"

@@ -54,7 +54,9 @@ Namespace RenraRia.Dialog.Routinen
 			Dim present As Boolean = True
 
 			If e.Data.GetDataPresent(DataFormats.FileDrop) = present Then
-				files = CType(e.Data.GetData(DataFormats.FileDrop), String())
+				Dim dropped As Object = e.Data.GetData(DataFormats.FileDrop)
+				' SetFileDropList (folder tree, file list) hands its StringCollection on as it is under Mono
+				files = If(TypeOf dropped Is Specialized.StringCollection, DirectCast(dropped, Specialized.StringCollection).Cast(Of String).ToArray, CType(dropped, String()))
 			ElseIf e.Data.GetDataPresent(GetType(String)) = present Then
 				Dim text As String = CStr(e.Data.GetData(GetType(String)))
 
