@@ -104,9 +104,7 @@ Public Class AppJobTests
     ''' </summary>
     <Fact>
     Public Sub TimeCorrectionWritesTheRecordingTimeIntoTheSelectedPictures()
-        ' the time correction's texts stand in the code in German only (English ones come from a language file)
-        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        ' in the README's locale: the time correction's texts stand in the code in German only, the English ones are empty
         Dim dir As String = TempDir()
         Dim newTime As New Date(2020, 5, 1, 10, 30, 0)
         ' the list of warnings (file rights can't be copied here) and the closing message are acknowledged
@@ -142,7 +140,6 @@ Public Class AppJobTests
             End Using
         Finally
             closer.Dispose()
-            Threading.Thread.CurrentThread.CurrentCulture = culture
         End Try
     End Sub
 

@@ -579,29 +579,29 @@ Partial Friend Module TimeEdit
                             "Aufnahmezeit", ' StringDateTime
                             "Aufnahmezeit einstellen", ' AdjustRecordTime
                             "Relatives Aktualisieren der Aufnahmezeit aufgrund mangelnder Exif-Daten nicht möglich.", ' ErrorRelativeUpdateNotPossibleNoExif
-                            "Zeit wird relativ zu %1 verändert.", ' WarningTimeFrom
-                            "Relatives Aktualisieren der Aufnahmezeit für %1 nicht möglich.", ' ErrorRelativeUpdateNotPossible 
-                            "Fehler bei der Verarbeitung von %1 aufgrund folgender Meldung:%2%3", ' ErrorItemException 
-                            "Es trat ein kritischer Fehler bei der Verarbeitung von %1 mit folgender Meldung auf:%2%3.", ' ErrorHeavyItemException 
+                            "Zeit wird relativ zu {0} verändert.", ' WarningTimeFrom
+                            "Relatives Aktualisieren der Aufnahmezeit für {0} nicht möglich.", ' ErrorRelativeUpdateNotPossible 
+                            "Fehler bei der Verarbeitung von {0} aufgrund folgender Meldung:{1}{2}", ' ErrorItemException 
+                            "Es trat ein kritischer Fehler bei der Verarbeitung von {0} mit folgender Meldung auf:{1}{2}.", ' ErrorHeavyItemException 
                             "Verarbeiten der Datei wird geschliffen.", ' SentenceAbortProcessFile
                             "Backup konnte nicht erzeugt werden.", ' SentenceBackupNotCreated
                             "Das Bild konnte nicht korrekt gespeichert werden.", ' SentenceImageNotCorrectlySaveable
                             "Das Bild konnte nicht gespeichert werden.", ' SentenceImageNotSaveable
                             "Das Backup wird rücksichtlich wieder zurückgesichert.", ' SentenceBackupRestores
-                            "Das Backup hat den Namen: %1", ' SentenceBackupFileNameIs
+                            "Das Backup hat den Namen: {0}", ' SentenceBackupFileNameIs
                             "Rücksichernen des Backups ist nicht möglich.Die Bearbeitung wird abgebrochen", ' SentenceBackupNotRestorable
-                            "Die Attribute der Datei %1 konnten nicht übertragen werden.", ' WarningAttributesNotTransferable
-                            "Temporäres Backup der Datei %1 konnte nicht gelöscht werden.", ' WarningBackupNotDeletable
+                            "Die Attribute der Datei {0} konnten nicht übertragen werden.", ' WarningAttributesNotTransferable
+                            "Temporäres Backup der Datei {0} konnte nicht gelöscht werden.", ' WarningBackupNotDeletable
                             "Fehlerliste inkorrekte Zeitanpassung", ' TimeCorrectionErrorList
                             "Zeit anpassen", ' AdjustTime
                             "Keine Bilder verarbeitet.", ' ResultNoImagesProcessed
                             "Es wurde eine Datei bearbeitet.", ' ResultOneImageProcessed
-                            "Es wurden %1 Dateien von %2 verarbeitet." ' ResultMoreImageProcessed
+                            "Es wurden {0} Dateien von {1} verarbeitet." ' ResultMoreImageProcessed
                     }
                 Case Else
                     ' English (Default-Language), do not use the suit localization
                     CultureName = vbNullString
-                    Return New String(System.Enum.GetNames(GetType(ResourceIndex)).GetUpperBound(0)) {}
+                    Return Enumerable.Repeat(String.Empty, System.Enum.GetNames(GetType(ResourceIndex)).Length).ToArray()
             End Select
         End Function
 
