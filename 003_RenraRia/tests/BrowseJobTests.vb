@@ -256,8 +256,8 @@ Public Class BrowseJobTests
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
         Threading.Thread.CurrentThread.CurrentUICulture = New Globalization.CultureInfo("en-US")
         Dim dir As String = TempDir()
-        MakeJpeg(Path.Combine(dir, "a.jpg"), 40, 30)
-        MakeJpeg(Path.Combine(dir, "b.jpg"), 40, 30)
+        MakeJpegWithArtist(Path.Combine(dir, "a.jpg"), "Jane")             ' pictures with Exif, as a camera makes them
+        MakeJpegWithArtist(Path.Combine(dir, "b.jpg"), "Joe")
         Call New INI.FileBase().Create(AppFunctions.PropertyPath() & "Batch.ini") ' a saved work list: the file is there
         Dim batchLists As New INI.FileBase(AppFunctions.PropertyPath() & "Batch.ini")
         batchLists.SectionAddIfNotExist("TabList", True)

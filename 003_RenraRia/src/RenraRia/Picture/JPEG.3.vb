@@ -129,7 +129,7 @@ Namespace RenraRia.Picture
             ElseIf TypeOf _Tiff Is Tiff Then
                 bAdded = True
                 If _Tiff.ExifExists() Then
-                    Dim oIFD As IFD = CType(CType(_Tiff, Tiff).Page(0).Tag(ExifTag.ExifIFD).Value, IFD)
+                    Dim oIFD As IFD = TryCast(CType(_Tiff, Tiff).Page(0).Tag(ExifTag.ExifIFD).Value, IFD)
                     If TypeOf oIFD Is IFD Then
                         'Update the size data
                         oIFD.TagAdd(ExifTag.PixelXDimension, Width(), Nothing)
