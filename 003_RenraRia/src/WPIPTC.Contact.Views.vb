@@ -51,11 +51,11 @@ Public Class ContactView
         Public Const ContactDefault As String = "ContactDefault"
     End Class
 
-    ' Abschnitt und Schlüssel des zuletzt für Visitenkarten benutzten Ordners
+    ' Abschnitt und Schlüssel des zuletzt für Visitenkarten benutzten Ordners (im Kontakt-Abschnitt, den Init anlegt)
     Private NotInheritable Class INIFiles
         Public NotInheritable Class IPTC
             Public NotInheritable Class Main
-                Public Const Section As String = "IPTC"
+                Public Const Section As String = IPTCSections.Contact
                 Public Const DoublePath As String = "VCardPath"
             End Class
         End Class
@@ -616,7 +616,7 @@ Public Class ContactView
                 Dim _Description As String = _Document.Description
 
                 If String.IsNullOrEmpty(_Description) Then
-                    RenraRia.MessageBox.Message.Show(String.Format(_Resources(ResourceIndex.MessageVCardCantAddNoName), Environment.NewLine), _Resources(ResourceIndex.MessageTitleVCardAdd), RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
+                    RenraRia.MessageBox.Message.Show(String.Format(_Resources(ResourceIndex.MessageVCardCantAddNoName), Environment.NewLine, _Description), _Resources(ResourceIndex.MessageTitleVCardAdd), RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
                     Return
                 End If
 

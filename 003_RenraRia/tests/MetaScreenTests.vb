@@ -193,7 +193,7 @@ Public Class MetaScreenTests
     End Sub
 
     ' Contact tab (VCardControl): the name of a vCard is shown in the person page; the last name edited there is in
-    ' the vCard the control gives back and in the text written from it.
+    ' the summary page the user turns to next and in the vCard the control gives back and in the text written from it.
     <Fact>
     Public Sub ContactTabEditsTheVCard()
         Dim doc As New RenraRia.Data.Address.VCard.Document
@@ -208,6 +208,7 @@ Public Class MetaScreenTests
             Assert.Equal("Muster", lastName.Text)
             lastName.Text = "Meier"
             lastName.LeaveAction()
+            card.TabPage = VCardControl.Pages.Summery
             Dim edited As RenraRia.Data.Address.VCard.Document = card.VCard
             Assert.Equal("Meier", DirectCast(edited(GetType(RenraRia.Data.Address.VCard.VCardLineType.Name)), RenraRia.Data.Address.VCard.VCardLineType.Name).LastName)
             Assert.Contains("Meier;Max", edited.Raw())
