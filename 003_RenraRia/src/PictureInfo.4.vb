@@ -271,6 +271,18 @@ Partial Public Class PictureInfo
                             'Bild enthält keine Exif-Daten
                             Rating.Rating = 0
                             Rating.Enabled = False
+                            staDateTimeOriginal.Text = ""
+                            staDateTime.Text = ""
+                            staModel.ExifInfo = Nothing
+                            staMake.ExifInfo = Nothing
+                            staExposure.ExifInfo = Nothing
+                            staFNumber.ExifInfo = Nothing
+                            staISO.ExifInfo = Nothing
+                            staProgram.ExifInfo = Nothing
+                            staFlash.Text = ""
+                            staEV.ExifInfo = Nothing
+                            staFocalLength.ExifInfo = Nothing
+                            staExif.BackgroundImage = Nothing
                         End If
 
                         'Das Thumbnail laden

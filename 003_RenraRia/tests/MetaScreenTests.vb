@@ -215,13 +215,15 @@ Public Class MetaScreenTests
         End Using
     End Sub
 
-    ' Info tab (PictureInfo): the picture's file name and the rating kept in its Exif data are shown.
+    ' Info tab (PictureInfo): the picture's file name and the rating kept in its Exif data are shown; the next picture,
+    ' one without Exif, shows no camera of the one before.
     <Fact>
     Public Sub InfoTabShowsFileAndRating()
-        Using pic As New RenraRia.Picture.Picture(MakeJpeg())
+        Using pic As New RenraRia.Picture.Picture(MakeJpeg()), plain As New RenraRia.Picture.Picture(MakeJpeg())
             Dim exif As New RenraRia.Picture.Tiff()
             exif.ExifCreate()
             exif.Page(0).TagAdd(RenraRia.Picture.ExifTag.Rating, 4, RenraRia.Picture.TIFF_IFDType.SHORT)
+            exif.Page(0).TagAdd(RenraRia.Picture.ExifTag.Make, "Canon", RenraRia.Picture.TIFF_IFDType.ASCIIZ)
             Assert.True(pic.ExifImport(exif))
             Using form As New Form
                 Dim info As New PictureInfo With {.Dock = DockStyle.Fill}
@@ -230,6 +232,9 @@ Public Class MetaScreenTests
                 info.Picture = pic
                 Assert.Equal("bild.jpg", Named(Of TextBox)(info, "staFileName").Text)
                 Assert.Equal(4, Named(Of Rating)(info, "Rating").Rating)
+                Assert.Contains("Canon", Named(Of Control)(info, "staMake").Text)
+                info.Picture = plain
+                Assert.Equal("", Named(Of Control)(info, "staMake").Text.Trim(ChrW(0), " "c))
             End Using
         End Using
     End Sub
