@@ -343,6 +343,7 @@ Public Class IPTCView
                     NewFile.Create(FileName)
                 End If
                 _ReplaceINI = New INI.FileBase(FileName)
+                _ReplaceINI.SectionAddIfNotExist("IPTCReplaceStrings", False) ' a fresh file lacks it: the options and the autotext dialog take it as the file's second section
             Catch ex As Exception
                 AppFunctions.ProtokollAppendText(FileName & ": " & ex.Message)
                 Return Nothing

@@ -72,16 +72,20 @@ Public Class MetaScreenTests
         Assert.Equal("Berlin", target.Item("Orte", True).KeyExt("B", ""))
     End Sub
 
-    ' Autotext (frmReplaceEdit): a variable added to the chosen section of the autotext INI is listed and kept there.
+    ' Autotext (frmReplaceEdit): in the fresh autotext file the IPTC tab makes, a section added with the dialog's Add is
+    ' the only one listed; a variable added to it is listed and kept there.
     <Fact>
     Public Sub AutotextEditorAddsAVariable()
-        Dim file As String = Path.Combine(TempDir(), "replace.ini")
-        IO.File.WriteAllText(file, String.Join(vbCrLf, {"[Einstellungen]", "[REPLACE]", "[Orte]", "B=Berlin"}))
-        Dim replaceINI As New INI.FileBase(file)
-        Using frm As New frmReplaceEdit(replaceINI, "Orte")
+        Dim replaceINI As INI.FileBase
+        Using page As New TabPage
+            replaceINI = New IPTCView(page, Nothing, Nothing).GetINIReplace()
+        End Using
+        Using frm As New frmReplaceEdit(replaceINI, "")
             frm.Show()
+            Named(Of ComboBox)(frm, "lstBereich").Text = "Orte"
+            Named(Of Button)(frm, "btnAdd").PerformClick()
+            Assert.Equal({"Orte"}, Named(Of ComboBox)(frm, "lstBereich").Items.Cast(Of String)().ToArray())
             Dim keys As ListBox = Named(Of ListBox)(frm, "lstKey")
-            Assert.Equal({"B"}, keys.Items.Cast(Of String)().ToArray())
             Named(Of TextBox)(frm, "txtKey").Text = "HH"
             Named(Of Button)(frm, "btnAddKey").PerformClick()
             Assert.Contains("HH", keys.Items.Cast(Of String)())
