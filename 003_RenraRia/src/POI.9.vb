@@ -7,7 +7,7 @@ Partial Public Class POI
 
 #Region "POI Setzen"
 
-    Private Sub MetaFileSetPOI(ByVal Handler As Object, ByVal Args As System.EventArgs)
+    Private Sub MetaFileSetPOI(ByVal Handler As Object, ByVal Args As System.EventArgs) Handles btnSetGPS.Click
         If _FileView Is Nothing Then Exit Sub
 
         Dim iRow As Integer = grdPOIList.CurrentCellAddress.Y
@@ -178,7 +178,7 @@ Partial Public Class POI
         End Try
     End Sub
 
-    Private Sub MetaFileGetPOI(ByVal Handler As Object, ByVal Args As System.EventArgs)
+    Private Sub MetaFileGetPOI(ByVal Handler As Object, ByVal Args As System.EventArgs) Handles btnReadGPS.Click
         If _FileView Is Nothing Then Exit Sub
         With _FileView
             Dim PictureInfo As Thumbnail.PictureInfo = Nothing
@@ -295,7 +295,7 @@ Partial Public Class POI
         End Set
     End Property
 
-    Private Sub MetaBatchSetPOI(ByVal Handler As Object, ByVal Args As System.EventArgs)
+    Private Sub MetaBatchSetPOI(ByVal Handler As Object, ByVal Args As System.EventArgs) Handles btnSerialSet.Click
         If _BatchView Is Nothing Then Exit Sub
         With grdPOIList.CurrentCellAddress
             Dim iRow As Integer = .Y
@@ -325,7 +325,7 @@ Partial Public Class POI
         End Set
     End Property
 
-    Private Sub SearchLink(ByVal Handler As Object, ByVal Args As System.EventArgs)
+    Private Sub SearchLink(ByVal Handler As Object, ByVal Args As System.EventArgs) Handles btnSearchSet.Click
         If _SearchView Is Nothing Then Exit Sub
         With grdPOIList.CurrentCellAddress
             Dim iRow As Integer = .Y

@@ -280,7 +280,7 @@ Public Class MetaJobTests
         End Using
     End Sub
 
-    ' Places (POI, from the main window's menu): a place with its coordinates (as the GPS reading sets them) and a
+    ' Places (POI, from the main window's tool bar): a place with its coordinates (as the GPS reading sets them) and a
     ' name is added; the first place asks for the name of its section.
     <Fact>
     Public Sub PlaceIsAddedToTheList()
