@@ -65,7 +65,7 @@ Partial Public Class VCardControl
       .BackColor = Color.GreenYellow
       .Text3D = Text3DDirection.LowerRight
     End With
-    With dgvSummary.Sections.Add("work", _Resources(1)).HeaderRow
+    With dgvSummary.Sections.Add("SŬɰͪ", _Resources(1)).HeaderRow
       .ForeColor = Color.Black
       .BackColor = Color.Yellow
       .Text3D = Text3DDirection.LowerRight

@@ -37,7 +37,7 @@ Partial Public Class VCardControl
                     AddVCardUrlItems(Sektion, _VCard(VCardLineType.Url.BaseTypeName, RenraRia.Data.Address.VCard.Definition.Destination.Unknown))
                     AddVCardItem(Sektion, _VCard(GetType(VCardLineType.Categories)))
                 End With
-                Sektion = dgvSummary.Sections("work")
+                Sektion = dgvSummary.Sections("SŬɰͪ")
                 AddVCardItems(Sektion, _VCard(VCardLineType.Name.BaseTypeName))
                 AddVCardItems(Sektion, _VCard(VCardLineType.Organization.BaseTypeName))
                 AddVCardItems(Sektion, _VCard(VCardLineType.JobTitle.BaseTypeName))
