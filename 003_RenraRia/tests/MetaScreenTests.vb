@@ -72,16 +72,20 @@ Public Class MetaScreenTests
         Assert.Equal("Berlin", target.Item("Orte", True).KeyExt("B", ""))
     End Sub
 
-    ' Autotext (frmReplaceEdit): a variable added to the chosen section of the autotext INI is listed and kept there.
+    ' Autotext (frmReplaceEdit): in the fresh autotext file the IPTC tab makes, a section added with the dialog's Add is
+    ' the only one listed; a variable added to it is listed and kept there.
     <Fact>
     Public Sub AutotextEditorAddsAVariable()
-        Dim file As String = Path.Combine(TempDir(), "replace.ini")
-        IO.File.WriteAllText(file, String.Join(vbCrLf, {"[Einstellungen]", "[REPLACE]", "[Orte]", "B=Berlin"}))
-        Dim replaceINI As New INI.FileBase(file)
-        Using frm As New frmReplaceEdit(replaceINI, "Orte")
+        Dim replaceINI As INI.FileBase
+        Using page As New TabPage
+            replaceINI = New IPTCView(page, Nothing, Nothing).GetINIReplace()
+        End Using
+        Using frm As New frmReplaceEdit(replaceINI, "")
             frm.Show()
+            Named(Of ComboBox)(frm, "lstBereich").Text = "Orte"
+            Named(Of Button)(frm, "btnAdd").PerformClick()
+            Assert.Equal({"Orte"}, Named(Of ComboBox)(frm, "lstBereich").Items.Cast(Of String)().ToArray())
             Dim keys As ListBox = Named(Of ListBox)(frm, "lstKey")
-            Assert.Equal({"B"}, keys.Items.Cast(Of String)().ToArray())
             Named(Of TextBox)(frm, "txtKey").Text = "HH"
             Named(Of Button)(frm, "btnAddKey").PerformClick()
             Assert.Contains("HH", keys.Items.Cast(Of String)())
@@ -193,7 +197,7 @@ Public Class MetaScreenTests
     End Sub
 
     ' Contact tab (VCardControl): the name of a vCard is shown in the person page; the last name edited there is in
-    ' the vCard the control gives back and in the text written from it.
+    ' the summary page the user turns to next and in the vCard the control gives back and in the text written from it.
     <Fact>
     Public Sub ContactTabEditsTheVCard()
         Dim doc As New RenraRia.Data.Address.VCard.Document
@@ -208,19 +212,22 @@ Public Class MetaScreenTests
             Assert.Equal("Muster", lastName.Text)
             lastName.Text = "Meier"
             lastName.LeaveAction()
+            card.TabPage = VCardControl.Pages.Summery
             Dim edited As RenraRia.Data.Address.VCard.Document = card.VCard
             Assert.Equal("Meier", DirectCast(edited(GetType(RenraRia.Data.Address.VCard.VCardLineType.Name)), RenraRia.Data.Address.VCard.VCardLineType.Name).LastName)
             Assert.Contains("Meier;Max", edited.Raw())
         End Using
     End Sub
 
-    ' Info tab (PictureInfo): the picture's file name and the rating kept in its Exif data are shown.
+    ' Info tab (PictureInfo): the picture's file name and the rating kept in its Exif data are shown; the next picture,
+    ' one without Exif, shows no camera of the one before.
     <Fact>
     Public Sub InfoTabShowsFileAndRating()
-        Using pic As New RenraRia.Picture.Picture(MakeJpeg())
+        Using pic As New RenraRia.Picture.Picture(MakeJpeg()), plain As New RenraRia.Picture.Picture(MakeJpeg())
             Dim exif As New RenraRia.Picture.Tiff()
             exif.ExifCreate()
             exif.Page(0).TagAdd(RenraRia.Picture.ExifTag.Rating, 4, RenraRia.Picture.TIFF_IFDType.SHORT)
+            exif.Page(0).TagAdd(RenraRia.Picture.ExifTag.Make, "Canon", RenraRia.Picture.TIFF_IFDType.ASCIIZ)
             Assert.True(pic.ExifImport(exif))
             Using form As New Form
                 Dim info As New PictureInfo With {.Dock = DockStyle.Fill}
@@ -229,6 +236,9 @@ Public Class MetaScreenTests
                 info.Picture = pic
                 Assert.Equal("bild.jpg", Named(Of TextBox)(info, "staFileName").Text)
                 Assert.Equal(4, Named(Of Rating)(info, "Rating").Rating)
+                Assert.Contains("Canon", Named(Of Control)(info, "staMake").Text)
+                info.Picture = plain
+                Assert.Equal("", Named(Of Control)(info, "staMake").Text.Trim(ChrW(0), " "c))
             End Using
         End Using
     End Sub
