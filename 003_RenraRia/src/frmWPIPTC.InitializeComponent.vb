@@ -583,11 +583,13 @@ Partial Class frmWPIPTC
         '
         DirectCast(Me.TabPageIPTC, System.Windows.Forms.Control).Name = "Suchen"
         Me.TabPageIPTC.Text = "IPTC"
+        Me.TabPageIPTC.Size = New System.Drawing.Size(717, 660)
         '
         'TabPageExif
         '
         DirectCast(Me.TabPageExif, System.Windows.Forms.Control).Name = "Exif"
         Me.TabPageExif.Text = "Exif"
+        Me.TabPageExif.Size = New System.Drawing.Size(717, 660)
         '
         'TreeExif
         '
@@ -846,11 +848,13 @@ Partial Class frmWPIPTC
         '
         DirectCast(Me.TabPageBatch, System.Windows.Forms.Control).Name = "tabBatch"
         Me.TabPageBatch.Text = "Stapel"
+        Me.TabPageBatch.Size = New System.Drawing.Size(717, 660)
         '
         'TabPageSearch
         '
         DirectCast(Me.TabPageSearch, System.Windows.Forms.Control).Name = "tabSearch"
         Me.TabPageSearch.Text = "Suche"
+        Me.TabPageSearch.Size = New System.Drawing.Size(717, 660)
         '
         'BatchToolStripContainer
         '
@@ -1369,6 +1373,7 @@ Partial Class frmWPIPTC
         '
         DirectCast(Me.TabPageFTP, System.Windows.Forms.Control).Name = "tabExport"
         Me.TabPageFTP.Text = "FTP"
+        Me.TabPageFTP.Size = New System.Drawing.Size(717, 660)
         '
         'tsbExifCollapseGrid
         '
@@ -1444,6 +1449,7 @@ Partial Class frmWPIPTC
         '
         DirectCast(Me.TabPageInfo, System.Windows.Forms.Control).Name = "Information"
         Me.TabPageInfo.Text = "Info"
+        Me.TabPageInfo.Size = New System.Drawing.Size(717, 660)
         '
         'PictureInfo
         '
@@ -1489,6 +1495,7 @@ Partial Class frmWPIPTC
         '
         DirectCast(Me.TabPageXMP, System.Windows.Forms.Control).Name = "XMP"
         Me.TabPageXMP.Text = "XMP"
+        Me.TabPageXMP.Size = New System.Drawing.Size(717, 660)
         '
         'XMPToolStripContainer
         '
@@ -1613,6 +1620,7 @@ Partial Class frmWPIPTC
         '
         DirectCast(Me.TabPageContact, System.Windows.Forms.Control).Name = "Kontakt"
         Me.TabPageContact.Text = "Kontakt"
+        Me.TabPageContact.Size = New System.Drawing.Size(717, 660)
         '
         'ContactToolStripContainer
         '
@@ -1831,6 +1839,7 @@ Partial Class frmWPIPTC
         '
         DirectCast(Me.TabPageICC, System.Windows.Forms.Control).Name = "ICCProfil"
         Me.TabPageICC.Text = "ICC-Profil"
+        Me.TabPageICC.Size = New System.Drawing.Size(717, 660)
         '
         'tsContainerICC
         '

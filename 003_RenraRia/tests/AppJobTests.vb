@@ -230,8 +230,9 @@ Public Class AppJobTests
     End Sub
 
     ''' <summary>
-    ''' Window layout: the reset clears the stored layout of the main window, and the restore puts a moved splitter
-    ''' back where the layout starts.
+    ''' Window layout: the View menu's restore, clicked right after a start, keeps the menu bar, the tool bar and the
+    ''' status line with their items (and stores them so) and puts a moved splitter and the IPTC tab's columns back where
+    ''' the start laid them out; the reset clears the stored layout.
     ''' </summary>
     <Fact>
     Public Sub LayoutResetAndRestoreBringBackTheStartLayout()
@@ -242,17 +243,22 @@ Public Class AppJobTests
                 Dim reset As ToolStripMenuItem = Field(Of ToolStripMenuItem)(main, "ResetDialogdarstellungToolStripMenuItem")
                 Dim restore As ToolStripMenuItem = Field(Of ToolStripMenuItem)(main, "DialogdarstellungWiederherstellenToolStripMenuItem")
                 Dim splitter As SplitContainer = AppTests.Find(Of SplitContainer)(main, "SplitMaster")
+                Dim iptc As SplitContainer = Field(Of SplitContainer)(main, "IPTCMaster")
                 Dim layout As RenraRia.Initialization.InitClasses = Field(Of RenraRia.Initialization.InitClasses)(main, "mv_WindowsINIT")
-                splitter.SplitterDistance += 37
-                layout.Save()
-                Assert.NotEmpty(layout.PropertySection.Keys())
-                reset.PerformClick()
-                Assert.Empty(layout.PropertySection.Keys())
-                restore.PerformClick()
+                Dim strips As ToolStrip() = {Field(Of ToolStrip)(main, "Menuzeile"), Field(Of ToolStrip)(main, "Toolzeile"), Field(Of ToolStrip)(main, "Statuszeile")}
+                Dim shown As Func(Of String) = Function() String.Join(";", strips.Select(Function(t) t.Name & "=" & String.Join(",", t.Items.Cast(Of ToolStripItem).Select(Function(i) CInt(i.Available)))))
+                Dim before As String = shown()
                 Dim start As Integer = splitter.SplitterDistance
+                Dim columns As Double = iptc.SplitterDistance / iptc.Width
                 splitter.SplitterDistance = start + 37
                 restore.PerformClick()
+                Assert.Equal(before, shown())
                 Assert.Equal(start, splitter.SplitterDistance)
+                Assert.InRange(iptc.SplitterDistance / iptc.Width, columns - 0.05, columns + 0.05)
+                layout.Save()
+                Assert.Equal(before, String.Join(";", strips.Select(Function(t) t.Name & "=" & layout.PropertySection.KeyExt(t.Name & "_ItemsVisible", ""))))
+                reset.PerformClick()
+                Assert.Empty(layout.PropertySection.Keys())
             End Sub)
     End Sub
 

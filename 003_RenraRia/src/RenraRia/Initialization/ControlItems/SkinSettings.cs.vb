@@ -24,7 +24,7 @@ Namespace RenraRia.Initialization.ControlItems
             mv_SrcParent.Controls.Remove(mv_oControl)
             With DirectCast(mv_oControl, ToolStrip)
                 For Each i As ToolStripItem In .Items
-                    mv_ItemsVisible.Add(i.Visible)
+                    mv_ItemsVisible.Add(i.Available)
                     _ItemWidth.Add(i.Width)
                 Next
                 .Parent = Nothing 'Nötig, um zu verhindern, dass GenerateBackgroundImageVistaBar den 'ParentBackColor' zieht
@@ -106,7 +106,7 @@ Namespace RenraRia.Initialization.ControlItems
                 Dim TexteItems As New List(Of String)
                 Dim WidthItems As New List(Of String)
                 For Each ti As ToolStripItem In DirectCast(.Items, System.Collections.IEnumerable)
-                    TexteItems.Add(CInt(ti.Visible).ToString)
+                    TexteItems.Add(CInt(ti.Available).ToString)
                     If TypeOf ti Is ToolStripWPComboBox Then
                         WidthItems.Add(ti.Width)
                     Else
