@@ -198,6 +198,7 @@ Partial Public Class frmWPIPTC
     Private Sub StartProgramExit(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.FormClosed
         'Programm und Thread beenden
         If Not (_tsPrograms Is Nothing) Then _tsPrograms.Dispose()
+        Me.Dispose()
         Me.mv_Thread.Abort()
         If _NewStart Then Call Shell(System.Reflection.Assembly.GetExecutingAssembly.Location)
         Try

@@ -25,7 +25,7 @@ Partial Public Class DirView
                 End If
             End If
         Finally
-            If Not _DirChangeHandler Is Nothing Then
+            If disposing AndAlso Not _DirChangeHandler Is Nothing Then
                 _DirChangeHandler.EnableRaisingEvents = False
                 _DirChangeHandler.Dispose()
                 _DirChangeHandler = Nothing
