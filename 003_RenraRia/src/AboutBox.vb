@@ -162,7 +162,7 @@ Public NotInheritable Class AboutBox
 
 #Region "Events"
 
-    Private Sub AboutBox_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub AboutBox_FormClosed(sender As Object, e As EventArgs) Handles Me.Disposed
         Try : _AreaBrush.Dispose() : Catch : End Try
         _AreaBrush = Nothing
     End Sub

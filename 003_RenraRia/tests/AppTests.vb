@@ -65,17 +65,32 @@ Public Class AppTests
         End Try
     End Sub
 
-    ' About box: it tells that the program is not registered, and its licence button opens the key dialog.
+    ' About box: opened as the Help menu opens it (modal), it tells that the program is not registered, and its licence
+    ' button shows the key dialog over the box, which is still drawn; the box closes after it.
     <Fact>
     Public Sub AboutBoxShowsUnregisteredAndOpensTheKeyDialog()
         Dim keyDialogShown As Boolean = False
+        Dim boxDrawn As Boolean = False
+        Dim unregistered As Boolean = False
         Using about As New AboutBox()
-            about.Show()
-            Assert.Contains(AboutBox.ResourceString(AboutBox.ResourceIndex.Unregistered), Find(Of TextBox)(about, "TextBoxDescription").Text)
-            WhenShown(Of dlgLizenz)(Sub(dialog) keyDialogShown = True)
-            Find(Of Button)(about, "btnLizenz").PerformClick()
+            WhenShown(Of AboutBox)(
+                Sub(box)
+                    unregistered = Find(Of TextBox)(box, "TextBoxDescription").Text.Contains(AboutBox.ResourceString(AboutBox.ResourceIndex.Unregistered))
+                    WhenShown(Of dlgLizenz)(
+                        Sub(dialog)
+                            keyDialogShown = True
+                            Using bmp As New Drawing.Bitmap(box.Width, box.Height)
+                                box.DrawToBitmap(bmp, New Drawing.Rectangle(0, 0, bmp.Width, bmp.Height))
+                            End Using
+                            boxDrawn = box.Visible
+                        End Sub)
+                    Find(Of Button)(box, "btnLizenz").PerformClick()
+                End Sub)
+            about.ShowDialog()
         End Using
+        Assert.True(unregistered)
         Assert.True(keyDialogShown)
+        Assert.True(boxDrawn)
     End Sub
 
     ' Start: the main window as the program's start makes it (My.Forms.frmWPIPTC), with a folder on the command line:
