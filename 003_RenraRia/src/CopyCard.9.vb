@@ -267,7 +267,7 @@ Partial Public Class CopyCard
       End With
     End Using
 
-    sFiles = IO.Directory.GetFiles(sFolder)
+    sFiles = IO.Directory.GetFiles(sFolder, "*", IO.SearchOption.AllDirectories)
     If sFiles.Length = 0 Then
       lstDrives.EndUpdate()
       lstDrives.ResumeLayout()

@@ -64,11 +64,23 @@ Public Class CardTests
         AppTests.Find(Of ComboBox)(dlg, "cmbQuestion").SelectedIndex = 3     ' keep the pictures on the card
         AppTests.Find(Of ComboBox)(dlg, "cmbIndex").SelectedIndex = 0
         AppTests.Find(Of NumericUpDown)(dlg, "numIndex").Value = 7
-        With AppTests.Find(Of ListBox)(dlg, "lstDrives")
-            .Items.Clear()
-            .Items.Add(New DictionaryEntry("card", card))
-            .SetSelected(0, True)
-        End With
+        If card Is Nothing Then
+            ' the card chosen as a user does: Load From Folder, and OK in the folder browser, which opens on the desktop
+            Dim browse As New Timer With {.Interval = 50}
+            AddHandler browse.Tick, Sub()
+                                        For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                                            If f.Visible AndAlso f.Text = "Browse For Folder" Then browse.Dispose() : DirectCast(f.AcceptButton, Button).PerformClick() : Exit For
+                                        Next
+                                    End Sub
+            browse.Start()
+            AppTests.Find(Of Button)(dlg, "cmdLoadFromFolder").PerformClick()
+        Else
+            With AppTests.Find(Of ListBox)(dlg, "lstDrives")
+                .Items.Clear()
+                .Items.Add(New DictionaryEntry("card", card))
+                .SetSelected(0, True)
+            End With
+        End If
         AppTests.Find(Of Button)(dlg, "OK_Button").PerformClick()
     End Sub
 
@@ -125,14 +137,16 @@ Public Class CardTests
         Assert.Equal({"Berlin", "Berlin"}, Directory.GetFiles(folder).Select(Function(f) City(f)))
     End Sub
 
-    ' Card import from the main window's start (switch ",2"): the card dialog comes up over the main window, and the
-    ' pictures of the card are copied into the target folder.
+    ' Card import from the main window's start (switch ",2"): the card dialog comes up over the main window, the card
+    ' (its DCIM folder on the desktop) is chosen with Load From Folder, and its pictures are copied into the target folder.
     <Fact>
     Public Sub SwitchTwoStartsTheCardImport()
-        Dim card As String = MakeCard("Jane", "IMG_0001.JPG")
+        Dim desktop As String = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
+        Directory.CreateDirectory(desktop)
+        Directory.Move(Path.Combine(MakeCard("Jane", "IMG_0001.JPG"), "DCIM"), Path.Combine(desktop, "DCIM"))
         Dim target As String = TempDir()
         ' the dialog may come up while the main window is still being made (its start lets messages through)
-        AppTests.WhenShown(Of CopyCard)(Sub(dlg) Import(dlg, card, target, Nothing))
+        AppTests.WhenShown(Of CopyCard)(Sub(dlg) Import(dlg, Nothing, target, Nothing))
         AppTests.StartMainWindow({",2"}, Sub(main) Assert.True(WaitFor(Function() Directory.Exists(Path.Combine(target, "Pictures"))), "no import"))
         Assert.Equal({"Jane_07.JPG"}, Directory.GetFiles(Path.Combine(target, "Pictures")).Select(Function(f) Path.GetFileName(f)))
     End Sub
