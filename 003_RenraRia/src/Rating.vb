@@ -423,7 +423,7 @@ Partial Public Class Rating
     ''' Berechnet die einzelnen Punkte für die Anzeige der Bewertung als Stern.
     ''' </summary>
     Private Sub CalculateStars()
-        If Me.ClientSize.Width = 0 Then Return
+        If Me.ClientSize.Width < 2 Then Return
         If _Stern IsNot Nothing Then
             _Stern.Dispose()
         End If
