@@ -58,7 +58,7 @@ Partial Public Class ExifView
                 Case Else
                     _Page = 0
                     _CurrentTiffObject = h.ExifObject
-                    _CurrentTiffObject.UseEXIF3UTFTagTypes = ExifWriteSupport = ExifCharSet.UTF8
+                    If _CurrentTiffObject IsNot Nothing Then _CurrentTiffObject.UseEXIF3UTFTagTypes = ExifWriteSupport = ExifCharSet.UTF8
                     If XMP.ConvertData.ImportExif Then
                         If _CurrentTiffObject Is Nothing OrElse _CurrentTiffObject?.IDName <> vbNullString Then
                             If h.HasXMP Then
