@@ -167,7 +167,7 @@ Public Class BrowseJobTests
                                     For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
                                         If TypeOf f Is dlgMessage AndAlso f.Visible Then
                                             shown.Add(Field(Of String)(f, "_Message"))
-                                            f.Close()
+                                            If answer.Tag Is Nothing Then f.Close() Else Field(Of Button)(f, CStr(answer.Tag)).PerformClick() ' the button named in Tag
                                         End If
                                     Next
                                 End Sub
@@ -198,31 +198,32 @@ Public Class BrowseJobTests
     End Sub
 
     ''' <summary>
-    ''' File actions: a picture chosen in the file view is deleted through the view's context menu (Selection, Delete)
-    ''' and leaves the view; the other picture stays.
+    ''' File actions: a picture chosen in the main window's file view is deleted through the view's context menu
+    ''' (Selection, Delete) after a question: No keeps it, Yes deletes it and it leaves the view.
     ''' </summary>
     <Fact>
     Public Sub ContextMenuDeletesTheChosenPicture()
         Dim dir As String = TempDir()
         MakeJpeg(Path.Combine(dir, "a.jpg"), 40, 30)
         MakeJpeg(Path.Combine(dir, "b.jpg"), 40, 30)
-        Using frm As New Form, list As New ListView With {.VirtualMode = True}, tree As New DirView
-            Dim view As Thumbnail.View = NewView(frm, list, tree)
-            view.FileGroups = AppFunctions.FileGroups()                ' as the main window sets it
-            tree.SelectPath(dir, True)
-            Assert.True(WaitFor(Function() list.VirtualListSize = 2))
-            Dim first As String = view.Files()(0).Name
-            list.SelectedIndices.Add(0)
+        Dim shown As New List(Of String)
+        Using answer As Timer = AnswerMessages(shown), main As New frmWPIPTC()
+            main.Show()
+            Dim list As ListView = Field(Of ListView)(main, "ViewList")
+            Field(Of DirView)(main, "ViewFolder").SelectPath(dir, True)
+            Assert.True(WaitFor(Function() list.VirtualListSize = 2), "items: " & list.VirtualListSize)
+            Dim first As String = Path.Combine(dir, Field(Of Thumbnail.View)(main, "mv_FileView").Files()(0).Name)
             Dim delete As ToolStripItem = list.ContextMenuStrip.Items.OfType(Of ToolStripMenuItem)().
                 Select(Function(m) m.DropDownItems("mv_Delete")).First(Function(i) i IsNot Nothing)
-            Dim shown As New List(Of String)
-            Using AnswerMessages(shown)
+            shown.Clear()
+            For Each reply As String In {"cmdNo", "cmdYes"}
+                answer.Tag = reply
+                list.SelectedIndices.Add(0)
                 delete.PerformClick()
-            End Using
-            Assert.Empty(shown)
-            Assert.False(System.IO.File.Exists(Path.Combine(dir, first)))
+                Assert.Equal(reply = "cmdNo", System.IO.File.Exists(first))
+            Next
+            Assert.Equal({first, first}, shown)
             Assert.True(WaitFor(Function() list.VirtualListSize = 1), "items: " & list.VirtualListSize)
-            Assert.NotEqual(first, view.Files()(0).Name)
         End Using
     End Sub
 

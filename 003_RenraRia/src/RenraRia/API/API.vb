@@ -60,6 +60,7 @@ Namespace RenraRia.API
         ''' </summary>
         Public Shared Function ShellErase(ByVal Files As String(), ByVal RecycleBin As Boolean, ByVal Confirm As Boolean, ByVal Owner As IntPtr) As SysReturn
             If Files Is Nothing Then Return SysReturn.Error
+            If Confirm AndAlso RenraRia.MessageBox.Message.Show(Windows.Forms.Control.FromHandle(Owner), String.Join(vbCrLf, Files), "", RenraRia.MessageBox.eIcon.Question, RenraRia.MessageBox.eButton.YesNo, RenraRia.MessageBox.eButton.None, "") <> RenraRia.MessageBox.eButton.Yes Then Return SysReturn.Cancel
             Try
                 For Each Item As String In Files
                     EraseItem(Item, RecycleBin)
