@@ -247,6 +247,7 @@ Partial Public Class DirView
 
     Private Sub TreeView_AfterCollapse(sender As Object, e As TreeViewEventArgs) Handles TreeView.AfterCollapse
         If e.Node IsNot Nothing Then
+            If TreeView.SelectedNode IsNot Nothing AndAlso TreeView.SelectedNode.FullPath.StartsWith(e.Node.FullPath & TreeView.PathSeparator) Then TreeView.SelectedNode = e.Node
             Dim B As TreeNodeCollection = e.Node.Nodes
             If B.Count = 0 Then Exit Sub
 
