@@ -9,7 +9,7 @@ Public Class dlgLizenz
         Dim Diff As TimeSpan = Now - StartZeit
 
         HelpProvider.HelpNamespace = AppFunctions.HelpProvider()
-        Me.Text &= ": " & Diff.TotalDays.ToString("1") & " (" & (CType(Diff.TotalHours, Int64) Mod 24).ToString("00") & ":" & (CType(Diff.TotalMinutes, Int64) Mod 60).ToString("00")
+        Me.Text &= ": " & Diff.Days.ToString & " (" & (CType(Diff.TotalHours, Int64) Mod 24).ToString("00") & ":" & (CType(Diff.TotalMinutes, Int64) Mod 60).ToString("00")
 
     End Sub
 
