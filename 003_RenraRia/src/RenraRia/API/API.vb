@@ -76,10 +76,10 @@ Namespace RenraRia.API
         End Function
 
         ''' <summary>
-        ''' Löscht eine Datei oder einen Ordner (siehe ShellErase); True, wenn es gelang
+        ''' Löscht eine Datei oder einen Ordner (siehe ShellErase); False, wenn es misslang (ein Nein ist kein Fehler)
         ''' </summary>
         Public Shared Function ShellErase(ByVal File As String, ByVal RecycleBin As Boolean, ByVal Confirm As Boolean, ByVal Owner As IntPtr) As Boolean
-            Return ShellErase(New String() {File}, RecycleBin, Confirm, Owner) = SysReturn.Ok
+            Return ShellErase(New String() {File}, RecycleBin, Confirm, Owner) <> SysReturn.Error
         End Function
 
         Private Shared Sub EraseItem(ByVal Item As String, ByVal RecycleBin As Boolean)
