@@ -168,6 +168,7 @@ Partial Public Class ExifView
             mv_cmdExifMainView = CType(.Items.Find("cmdExifMainView", False)(0), ToolStripButton)
             mv_cmdExifTreeView = CType(.Items.Find("cmdExifTreeView", False)(0), ToolStripButton)
             mv_cmdExifDetailView = CType(.Items.Find("cmdExifDetailView", False)(0), ToolStripButton)
+            AddHandler .Items("cmdExifCreate").Click, Sub() RaiseEvent ExifCreate()
 
         End With
 

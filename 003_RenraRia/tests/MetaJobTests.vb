@@ -378,6 +378,36 @@ Public Class MetaJobTests
             End Sub)
     End Sub
 
+    ' Exif tab in the main window: New Exif on the tab's tool bar gives a picture without Exif an Exif tree (its Exif
+    ' directory's version tag stands in it), and Speichern writes that Exif into the file.
+    <Fact>
+    Public Sub ExifTabCreatesExifInTheMainWindow()
+        Dim file As String = MakeJpeg()
+        AppTests.StartMainWindow({Path.GetDirectoryName(file)},
+            Sub(main)
+                Dim list As ListView = Named(Of ListView)(main, "ViewList")
+                Assert.True(WaitFor(Function() list.VirtualListSize = 1))
+                list.FocusedItem = list.Items(0)
+                list.SelectedIndices.Add(0)
+                Dim tabs As TabControl = Named(Of TabControl)(main, "TabControl")
+                tabs.SelectedTab = tabs.TabPages("Exif")
+                Named(Of ToolStrip)(main, "ToolStripExifView").Items("cmdExifCreate").PerformClick()
+                Dim version As Boolean = False
+                Dim find As Action(Of TreeNodeCollection) = Sub(nodes)
+                                                                For Each n As TreeNode In nodes
+                                                                    If TypeOf n.Tag Is RenraRia.Picture.IFDTag AndAlso CType(n.Tag, RenraRia.Picture.IFDTag).Tag = RenraRia.Picture.ExifTag.ExifVersion Then version = True
+                                                                    find(n.Nodes)
+                                                                Next
+                                                            End Sub
+                find(Named(Of TreeView)(main, "TreeExif").Nodes)
+                Assert.True(version)
+                Named(Of ToolStrip)(main, "Toolzeile").Items("Speichern").PerformClick()
+            End Sub)
+        Using pic As New RenraRia.Picture.Picture(file)
+            Assert.True(pic.HasExif(False))
+        End Using
+    End Sub
+
     ' A file view over an empty folder list, as the main window hands it to its tool windows.
     Private Shared Function FileView(ByVal form As Form) As Thumbnail.View
         Dim list As New ListView With {.VirtualMode = True}, tree As New DirView
