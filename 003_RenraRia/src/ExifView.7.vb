@@ -255,7 +255,7 @@ Partial Public Class ExifView
         End If
     End Function
 
-    Private Sub mv_cmdExifMainViewClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub mv_cmdExifMainViewClick(ByVal sender As Object, ByVal e As EventArgs) Handles mv_cmdExifMainView.Click
         If mv_cmdExifMainView.Checked Then
             If mv_cmdExifDetailView.Checked Then
                 mv_DetailContainer.Panel1Collapsed = True
@@ -276,7 +276,7 @@ Partial Public Class ExifView
         End If
     End Sub
 
-    Private Sub mv_cmdExifDetailViewClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub mv_cmdExifDetailViewClick(ByVal sender As Object, ByVal e As EventArgs) Handles mv_cmdExifDetailView.Click
         If mv_cmdExifDetailView.Checked Then
             If mv_cmdExifMainView.Checked Then
                 mv_DetailContainer.Panel2Collapsed = True
@@ -297,7 +297,7 @@ Partial Public Class ExifView
         End If
     End Sub
 
-    Private Sub mv_cmdExifTreeViewClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub mv_cmdExifTreeViewClick(ByVal sender As Object, ByVal e As EventArgs) Handles mv_cmdExifTreeView.Click
         ' If Panel1 is already collapsed, the SplitContainer expands it again when Panel2
         ' collapses.
         mv_MainContainer.Panel2Collapsed = mv_cmdExifTreeView.Checked
