@@ -34,7 +34,7 @@ Partial Public Class frmWPIPTC
       End Select
     End With
   End Sub
-  Private Sub ChangeDisplay(ByVal Mode As Thumbnail.View.ViewMode)
+  Private Sub ChangeDisplay(ByVal Mode As Thumbnail.View.ViewMode) Handles mv_FileView.ModeChanged
 
     Select Case Mode
       Case Thumbnail.View.ViewMode.DirectoryList
