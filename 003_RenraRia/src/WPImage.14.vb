@@ -430,6 +430,11 @@ Partial Public Class WPImage
             End Try
         End Sub
 
+        Public Overrides Sub PrintFigure(ByVal Page As Printing.PageSettings, ByVal g As Graphics)
+            ' The stored top-left and size are used directly, with no zoom.
+            g.DrawRectangle(_Pen.Pen, _Origin.X, _Origin.Y, _Dimensions.Width, _Dimensions.Height)
+        End Sub
+
         Public Overrides Sub DrawSelectedFigure(ByVal Window As WPImage, ByVal g As Graphics, ByVal SelectedBrush As Brush, ByVal LineWidth As Integer)
             If _RelativePenWidth = True Then
                 DrawFigure(Window, g)
