@@ -218,9 +218,9 @@ Partial Public Class CopyCard
                 End If
             Case 2
         End Select
-        _Section.Key(My.Resources.IniKeyCopieToList) = CInt(Me.chkBackup.Checked).ToString
-        _Section.Key(My.Resources.IniKeyCacheAndWait) = CInt(Me.chkCacheAndWait.Checked).ToString
-        _Section.Key(My.Resources.IniKeyDoEject) = Me.chkDoEject.Checked
+        _Section.Key("CopyBackupEnabled") = CInt(Me.chkBackup.Checked).ToString
+        _Section.Key("CopyCacheAndWait") = CInt(Me.chkCacheAndWait.Checked).ToString
+        _Section.Key("CopyDoEjectAlways") = Me.chkDoEject.Checked
         _Section.Key("CopyBatchLabelEnabled") = CInt(Me.chkBatch.Checked).ToString
         _Section.Key("CopyBatchLabelList") = Me.cmbBatch.Text
         _Section.Key("CopyIPTCCharsetActive") = Me.cmbIPTCCharset.Text
