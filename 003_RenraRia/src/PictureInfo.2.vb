@@ -87,17 +87,7 @@ Partial Public Class PictureInfo
         _DPIIntern = True
         staDPI.Text = ""
         _DPIIntern = False
-        staDateTimeOriginal.Text = ""
-        staDateTime.Text = ""
-        staModel.ExifInfo = Nothing
-        staMake.ExifInfo = Nothing
-        staExposure.ExifInfo = Nothing
-        staFNumber.ExifInfo = Nothing
-        staISO.ExifInfo = Nothing
-        staProgram.ExifInfo = Nothing
-        staFlash.Text = ""
-        staEV.ExifInfo = Nothing
-        staFocalLength.ExifInfo = Nothing
+        ClearExifFields()
 
         Routinen.Graphics.GenerateBackgroundImageBarOS(ToolStripLeft, Color.White)
         Routinen.Graphics.GenerateBackgroundImageBarOS(ToolStripRight, Color.White)

@@ -68,18 +68,8 @@ Partial Public Class PictureInfo
                     _DPIDirty = False
                     staDPI.ForeColor = SystemColors.WindowText
                     staDPI.ReadOnly = True
-                    staDateTimeOriginal.Text = ""
-                    staDateTime.Text = ""
-                    staModel.ExifInfo = Nothing
-                    staMake.ExifInfo = Nothing
-                    staExposure.ExifInfo = Nothing
-                    staFNumber.ExifInfo = Nothing
-                    staISO.ExifInfo = Nothing
-                    staProgram.ExifInfo = Nothing
-                    staFlash.Text = ""
+                    ClearExifFields()
                     staFlash.ForeColor = SystemColors.WindowText
-                    staEV.ExifInfo = Nothing
-                    staFocalLength.ExifInfo = Nothing
                     staExif.BackgroundImage = Nothing
                     staIPTC.BackgroundImage = Nothing
                     Rating.Enabled = False
@@ -271,17 +261,7 @@ Partial Public Class PictureInfo
                             'Bild enthält keine Exif-Daten
                             Rating.Rating = 0
                             Rating.Enabled = False
-                            staDateTimeOriginal.Text = ""
-                            staDateTime.Text = ""
-                            staModel.ExifInfo = Nothing
-                            staMake.ExifInfo = Nothing
-                            staExposure.ExifInfo = Nothing
-                            staFNumber.ExifInfo = Nothing
-                            staISO.ExifInfo = Nothing
-                            staProgram.ExifInfo = Nothing
-                            staFlash.Text = ""
-                            staEV.ExifInfo = Nothing
-                            staFocalLength.ExifInfo = Nothing
+                            ClearExifFields()
                             staExif.BackgroundImage = Nothing
                         End If
 
@@ -428,5 +408,22 @@ Partial Public Class PictureInfo
             _IPTCGrid.HotTracking = value
         End Set
     End Property
+
+    ''' <summary>
+    ''' Leert die Exif-Felder (kein Bild, kein Exif)
+    ''' </summary>
+    Private Sub ClearExifFields()
+        staDateTimeOriginal.Text = ""
+        staDateTime.Text = ""
+        staModel.ExifInfo = Nothing
+        staMake.ExifInfo = Nothing
+        staExposure.ExifInfo = Nothing
+        staFNumber.ExifInfo = Nothing
+        staISO.ExifInfo = Nothing
+        staProgram.ExifInfo = Nothing
+        staFlash.Text = ""
+        staEV.ExifInfo = Nothing
+        staFocalLength.ExifInfo = Nothing
+    End Sub
 
 End Class
