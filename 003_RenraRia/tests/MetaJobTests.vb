@@ -341,12 +341,7 @@ Public Class MetaJobTests
         Dim file As String = CameraJpeg(RenraRia.Picture.ExifTag.Artist, "Meier")
         AppTests.StartMainWindow({Path.GetDirectoryName(file)},
             Sub(main)
-                Dim list As ListView = Named(Of ListView)(main, "ViewList")
-                Assert.True(WaitFor(Function() list.VirtualListSize = 1))
-                list.FocusedItem = list.Items(0)
-                list.SelectedIndices.Add(0)
-                Dim tabs As TabControl = Named(Of TabControl)(main, "TabControl")
-                tabs.SelectedTab = tabs.TabPages("Exif")
+                ShowExifTabOfTheOnlyPicture(main)
                 Dim tree As TreeView = Named(Of TreeView)(main, "TreeExif")
                 Dim ifd As TreeNode = Nothing
                 Dim walk As Action(Of TreeNodeCollection) = Sub(nodes)
@@ -366,15 +361,7 @@ Public Class MetaJobTests
                 Named(Of TextBox)(editor, "txtExifEditValue").Text = "Neu"
                 Named(Of Button)(editor, "cmdExifValueAdd").PerformClick()
                 Named(Of Button)(editor, "cmdExifWorkOk").PerformClick()
-                Dim added As Boolean = False
-                Dim find As Action(Of TreeNodeCollection) = Sub(nodes)
-                                                                For Each n As TreeNode In nodes
-                                                                    If TypeOf n.Tag Is RenraRia.Picture.IFDTag AndAlso CType(n.Tag, RenraRia.Picture.IFDTag).Tag = RenraRia.Picture.ExifTag.ImageDescription Then added = True
-                                                                    find(n.Nodes)
-                                                                Next
-                                                            End Sub
-                find(tree.Nodes)
-                Assert.True(added)
+                Assert.True(TreeHoldsTag(tree.Nodes, RenraRia.Picture.ExifTag.ImageDescription))
             End Sub)
     End Sub
 
@@ -385,28 +372,33 @@ Public Class MetaJobTests
         Dim file As String = MakeJpeg()
         AppTests.StartMainWindow({Path.GetDirectoryName(file)},
             Sub(main)
-                Dim list As ListView = Named(Of ListView)(main, "ViewList")
-                Assert.True(WaitFor(Function() list.VirtualListSize = 1))
-                list.FocusedItem = list.Items(0)
-                list.SelectedIndices.Add(0)
-                Dim tabs As TabControl = Named(Of TabControl)(main, "TabControl")
-                tabs.SelectedTab = tabs.TabPages("Exif")
+                ShowExifTabOfTheOnlyPicture(main)
                 Named(Of ToolStrip)(main, "ToolStripExifView").Items("cmdExifCreate").PerformClick()
-                Dim version As Boolean = False
-                Dim find As Action(Of TreeNodeCollection) = Sub(nodes)
-                                                                For Each n As TreeNode In nodes
-                                                                    If TypeOf n.Tag Is RenraRia.Picture.IFDTag AndAlso CType(n.Tag, RenraRia.Picture.IFDTag).Tag = RenraRia.Picture.ExifTag.ExifVersion Then version = True
-                                                                    find(n.Nodes)
-                                                                Next
-                                                            End Sub
-                find(Named(Of TreeView)(main, "TreeExif").Nodes)
-                Assert.True(version)
+                Assert.True(TreeHoldsTag(Named(Of TreeView)(main, "TreeExif").Nodes, RenraRia.Picture.ExifTag.ExifVersion))
                 Named(Of ToolStrip)(main, "Toolzeile").Items("Speichern").PerformClick()
             End Sub)
         Using pic As New RenraRia.Picture.Picture(file)
             Assert.True(pic.HasExif(False))
         End Using
     End Sub
+
+    ' Chooses the one picture of the main window's file list and shows the Exif tab.
+    Private Shared Sub ShowExifTabOfTheOnlyPicture(ByVal main As Form)
+        Dim list As ListView = Named(Of ListView)(main, "ViewList")
+        Assert.True(WaitFor(Function() list.VirtualListSize = 1))
+        list.FocusedItem = list.Items(0)
+        list.SelectedIndices.Add(0)
+        Dim tabs As TabControl = Named(Of TabControl)(main, "TabControl")
+        tabs.SelectedTab = tabs.TabPages("Exif")
+    End Sub
+
+    ' Whether a node of the Exif tree, at any depth, stands for the tag.
+    Private Shared Function TreeHoldsTag(ByVal nodes As TreeNodeCollection, ByVal tag As RenraRia.Picture.ExifTag) As Boolean
+        For Each n As TreeNode In nodes
+            If (TypeOf n.Tag Is RenraRia.Picture.IFDTag AndAlso CType(n.Tag, RenraRia.Picture.IFDTag).Tag = tag) OrElse TreeHoldsTag(n.Nodes, tag) Then Return True
+        Next
+        Return False
+    End Function
 
     ' A file view over an empty folder list, as the main window hands it to its tool windows.
     Private Shared Function FileView(ByVal form As Form) As Thumbnail.View
