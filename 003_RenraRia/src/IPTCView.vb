@@ -217,6 +217,7 @@ Public Class IPTCView
             Return _Dirty
         End Get
         Set(value As Boolean)
+            If _Dirty = value Then Return ' only a change is told: View sets False at each tab choice, where a ClearDirty cleared the main window's own changes (a new Exif)
             _Dirty = value
             If value Then
                 RaiseEvent IsDirty()

@@ -366,7 +366,8 @@ Public Class MetaJobTests
     End Sub
 
     ' Exif tab in the main window: New Exif on the tab's tool bar gives a picture without Exif an Exif tree (its Exif
-    ' directory's version tag stands in it), and Speichern writes that Exif into the file.
+    ' directory's version tag stands in it); after a look at the IPTC tab and back, Speichern writes that Exif into the
+    ' file.
     <Fact>
     Public Sub ExifTabCreatesExifInTheMainWindow()
         Dim file As String = MakeJpeg()
@@ -375,6 +376,9 @@ Public Class MetaJobTests
                 ShowExifTabOfTheOnlyPicture(main)
                 Named(Of ToolStrip)(main, "ToolStripExifView").Items("cmdExifCreate").PerformClick()
                 Assert.True(TreeHoldsTag(Named(Of TreeView)(main, "TreeExif").Nodes, RenraRia.Picture.ExifTag.ExifVersion))
+                Dim tabs As TabControl = Named(Of TabControl)(main, "TabControl")
+                tabs.SelectedTab = tabs.TabPages("Suchen") ' the IPTC tab
+                tabs.SelectedTab = tabs.TabPages("Exif")
                 Named(Of ToolStrip)(main, "Toolzeile").Items("Speichern").PerformClick()
             End Sub)
         Using pic As New RenraRia.Picture.Picture(file)
