@@ -61,6 +61,7 @@ Partial Public Class DirView
         InitializeComponent()
         InitializeResources()
         InitializeImages()
+        InitMenuContext()
 
         '* Index des normalen Ordnersymbols ermitteln
         RenraRia.File.FileIcon.GetDefaultIcon(

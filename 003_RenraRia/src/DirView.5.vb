@@ -220,20 +220,20 @@ Partial Public Class DirView
                 .Add(New ToolStripMenuItem() With {.Text = _Resources(7), .Name = "MenuFavoritesUnPin"})
             End If
             .Add(New ToolStripSeparator())
-            .Add(New ToolStripMenuItem() With {.Text = _Resources(8), .Name = "MenuFileDelete", .Image = My.Resources.FolderDel16})
-            .Add(New ToolStripMenuItem() With {.Text = _Resources(9), .Name = "MenuFileRename", .Image = My.Resources.FolderRen16})
+            .Add(New ToolStripMenuItem() With {.Text = _Resources(8), .Name = "Delete", .Image = My.Resources.FolderDel16})
+            .Add(New ToolStripMenuItem() With {.Text = _Resources(9), .Name = "Rename", .Image = My.Resources.FolderRen16})
             .Add(New ToolStripSeparator())
             _MenuSubContext = .Add(_Resources(10))
             With _MenuSubContext
                 .Name = "MenuFileCreateNew"
                 With .DropDownItems
-                    .Add(New ToolStripMenuItem() With {.Text = _Resources(11), .Name = "MenuFileNewFolder", .Image = My.Resources.FolderNew16})
+                    .Add(New ToolStripMenuItem() With {.Text = _Resources(11), .Name = "Create", .Image = My.Resources.FolderNew16})
                 End With
             End With
             .Add(New ToolStripSeparator())
             .Add(New ToolStripMenuItem() With {.Text = _Resources(12), .Name = "MenuShare", .Image = My.Resources.Lock})
             .Add(New ToolStripMenuItem() With {.Text = _Resources(13), .Name = "MenuPermission", .Image = My.Resources.Key})
-            .Add(New ToolStripMenuItem() With {.Text = _Resources(14), .Name = "MenuFileProperty", .Image = My.Resources.Properties})
+            .Add(New ToolStripMenuItem() With {.Text = _Resources(14), .Name = "Property", .Image = My.Resources.Properties})
         End With
 
         _MenuContextServer = New ContextMenuStrip()

@@ -228,6 +228,47 @@ Public Class BrowseJobTests
     End Sub
 
     ''' <summary>
+    ''' Folder tree: a right click on a folder opens the tree's context menu; its Delete asks first: No keeps the folder,
+    ''' Yes removes it and its node.
+    ''' </summary>
+    <Fact>
+    Public Sub FolderTreeContextMenuDeletesTheFolder()
+        Dim dir As String = TempDir()
+        Dim folder As String = Path.Combine(dir, "sub")
+        Directory.CreateDirectory(folder)
+        Dim shown As New List(Of String)
+        Using answer As Timer = AnswerMessages(shown), main As New frmWPIPTC()
+            main.Show()
+            Dim tree As TreeView = Field(Of TreeView)(Field(Of DirView)(main, "ViewFolder"), "TreeView")
+            Field(Of DirView)(main, "ViewFolder").SelectPath(dir, True)
+            Assert.True(WaitFor(Function() tree.Nodes.Find(folder, True).Length = 1))
+            Dim node As TreeNode = tree.Nodes.Find(folder, True)(0)
+            shown.Clear()
+            For Each reply As String In {"cmdNo", "cmdYes"}
+                answer.Tag = reply
+                node.EnsureVisible()
+                MouseClick(tree, &H204, node.Bounds)                         ' right button down and up on the folder
+                Dim menu As ContextMenuStrip = node.ContextMenuStrip
+                Assert.True(menu.Visible)
+                MouseClick(menu, &H201, menu.Items("Delete").Bounds)        ' Delete clicked
+                Assert.Equal(reply = "cmdNo", Directory.Exists(folder))
+            Next
+            Assert.Equal({folder, folder}, shown)
+            Assert.Empty(tree.Nodes.Find(folder, True))
+        End Using
+    End Sub
+
+    ' A mouse click as the window system hands it to a control: the pointer moves to the middle of the bounds, then the
+    ' button's down message and its up message (the next number).
+    Private Shared Sub MouseClick(ByVal c As Control, ByVal down As Integer, ByVal bounds As Rectangle)
+        Dim at As New IntPtr((bounds.Top + bounds.Height \ 2) << 16 Or (bounds.Left + bounds.Width \ 2))
+        Dim wndProc As Reflection.MethodInfo = GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        For Each msg As Integer In {&H200, down, down + 1}
+            wndProc.Invoke(c, {System.Windows.Forms.Message.Create(c.Handle, msg, If(msg = down, New IntPtr(If(down = &H201, 1, 2)), IntPtr.Zero), at)})
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Browse: the view menu of the file view's context menu shows the folder's pictures as a list, with details and as icons.
     ''' </summary>
     <Fact>
