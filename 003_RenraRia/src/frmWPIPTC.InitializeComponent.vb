@@ -1523,6 +1523,7 @@ Partial Class frmWPIPTC
         '
         DirectCast(Me.GridXMP, System.Windows.Forms.Control).Name = "GridXMP"
         Me.GridXMP.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.GridXMP.AllowUserToAddRows = False
         '
         'TreeViewXMP
         '

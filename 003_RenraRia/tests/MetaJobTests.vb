@@ -525,13 +525,16 @@ Public Class MetaJobTests
                 Next
                 Assert.Equal({"xmp", "xmlns;", "Rating;"}, grid.Rows.Cast(Of DataGridViewRow).Take(3).Select(Function(r) CStr(r.Cells(0).Value)))
                 Assert.Equal("3", grid.Rows(2).Cells(1).Value)
-                ' the next clicks on the sign close the section (its rows hidden, the grid's new row stays) and open it again
+                ' the next clicks on the sign close the section (its rows hidden) and open it again; the tool bar's
+                ' Collapse All closes the opened section
                 For Each shown As Boolean In {False, True}
                     For Each name As String In {"OnMouseDown", "OnMouseUp", "OnMouseClick"}
                         GetType(DataGridView).GetMethod(name, flags).Invoke(grid, {New MouseEventArgs(MouseButtons.Left, 1, sign.X, sign.Y, 0)})
                     Next
                     Assert.Equal(shown, grid.Rows(2).Visible)
                 Next
+                ClickMenuItem(strip, "btnXMPCollapseAll")
+                Assert.False(grid.Rows(2).Visible)
                 ' export writes the sidecar file; the sidecar, changed outside, is imported back into the text view
                 ClickMenuItem(strip, "btnSaveXMPSidecar")
                 Dim sidecar As String = Path.ChangeExtension(withXmp, ".xmp")

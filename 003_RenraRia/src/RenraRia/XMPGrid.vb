@@ -1445,7 +1445,7 @@ Partial Public Class XMPGrid
 
          For i = h_FirstRow To RowCount - 1
             With Rows(i)
-               If TypeOf .Cells(0).Tag Is di OrElse .IsNewRow Then
+               If TypeOf .Cells(0).Tag Is di Then
                   Return
                End If
                .Visible = False
