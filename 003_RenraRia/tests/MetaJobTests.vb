@@ -382,6 +382,39 @@ Public Class MetaJobTests
         End Using
     End Sub
 
+    ' Exif tab in the main window: a wheel notch down with the pointer over the tag tree, while the file list has the
+    ' focus, goes through the main window's message filter (MouseWheelRedirector) to the tree, which scrolls down.
+    <Fact>
+    Public Sub WheelOverTheExifTreeScrollsIt()
+        Dim file As String = CameraJpeg(RenraRia.Picture.ExifTag.Artist, "Meier", RenraRia.Picture.ExifTag.Make, "Werk", RenraRia.Picture.ExifTag.Model, "Eins", RenraRia.Picture.ExifTag.Software, "Prog")
+        AppTests.StartMainWindow({Path.GetDirectoryName(file)},
+            Sub(main)
+                ShowExifTabOfTheOnlyPicture(main)
+                main.Height = 300 ' a short window: the tree's nodes reach below its bottom
+                Dim tree As TreeView = Named(Of TreeView)(main, "TreeExif"), list As ListView = Named(Of ListView)(main, "ViewList")
+                ' the redirector takes the wheel only for the active window: there is no window manager here, so the
+                ' window gets the input focus as a window manager gives it to the window clicked
+                Dim display As IntPtr = XOpenDisplay(IntPtr.Zero)
+                XSetInputFocus(display, main.Handle, 2, IntPtr.Zero)
+                XCloseDisplay(display)
+                Assert.True(WaitFor(Function() Form.ActiveForm Is main))
+                list.Focus()
+                Dim entered As Boolean = False
+                AddHandler tree.MouseEnter, Sub() entered = True
+                Cursor.Position = tree.PointToScreen(New Point(tree.Width \ 2, tree.Height \ 2))
+                Assert.True(WaitFor(Function() entered))
+                Dim top As TreeNode = tree.TopNode
+                Dim wheel As Message = Message.Create(list.Handle, &H20A, New IntPtr(-120 << 16), New IntPtr(Cursor.Position.Y << 16 Or Cursor.Position.X))
+                Assert.True(Application.FilterMessage(wheel))
+                Assert.True(top.Bounds.Bottom <= 0)
+            End Sub)
+    End Sub
+
+    ' the X library of the display the tests run on
+    Private Declare Function XOpenDisplay Lib "libX11" (ByVal name As IntPtr) As IntPtr
+    Private Declare Function XSetInputFocus Lib "libX11" (ByVal display As IntPtr, ByVal window As IntPtr, ByVal revertTo As Integer, ByVal time As IntPtr) As Integer
+    Private Declare Function XCloseDisplay Lib "libX11" (ByVal display As IntPtr) As Integer
+
     ' Chooses the one picture of the main window's file list and shows the Exif tab.
     Private Shared Sub ShowExifTabOfTheOnlyPicture(ByVal main As Form)
         Dim list As ListView = Named(Of ListView)(main, "ViewList")

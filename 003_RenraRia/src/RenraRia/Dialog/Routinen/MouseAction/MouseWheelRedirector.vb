@@ -112,7 +112,7 @@ Namespace RenraRia.Dialog.Routinen.MouseAction
         ' The control that has the focus now. Can be null.
         Private currentFocusControl As Control
 
-        Private Declare Function SendMessage Lib "user32.dll" (ByVal hWnd As IntPtr, ByVal msg As Integer, ByVal wp As IntPtr, ByVal lp As IntPtr) As IntPtr
+        ' SendMessage (user32): stubs/User32.MouseWheelRedirector.vb
 
         ''' <summary>
         ''' Pre-filters the message queue.
