@@ -146,17 +146,24 @@ Public Class AppTests
             Using main As New frmWPIPTC()
                 main.Show()
                 act(main)
-                ' the welcome screen fades out on its timer and closes itself through this thread's messages
-                Dim until As Date = Date.Now.AddSeconds(20)
-                Do While Application.OpenForms.OfType(Of Begruessung)().Any() AndAlso Date.Now < until
-                    Application.DoEvents()
-                    Threading.Thread.Sleep(20)
-                Loop
+                LetTheWelcomeScreenClose()
             End Using
         Finally
             answer.Dispose()
             My.CommandLine.AlternativeCommandLine.Clear()
         End Try
+    End Sub
+
+    ' The main window's welcome screen fades out on its timer and closes itself through the messages of the thread that
+    ' made it: a test that made a main window lets it close before the test ends. (Left open, its timer goes on calling
+    ' into that thread from the thread pool, each call waiting there, and the pool has no thread left for a later test's
+    ' work, say the FTP client's callbacks.)
+    Friend Shared Sub LetTheWelcomeScreenClose()
+        Dim until As Date = Date.Now.AddSeconds(20)
+        Do While Application.OpenForms.OfType(Of Begruessung)().Any() AndAlso Date.Now < until
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
     End Sub
 
 End Class

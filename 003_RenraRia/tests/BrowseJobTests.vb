@@ -101,6 +101,7 @@ Public Class BrowseJobTests
             Next
             Assert.Equal(Thumbnail.View.ViewMode.DirectoryList, view.Mode)
             Assert.NotEmpty(Field(Of TreeView)(Field(Of DirView)(main, "ViewFolder"), "TreeView").Nodes)
+            AppTests.LetTheWelcomeScreenClose()
         End Using
     End Sub
 
@@ -157,6 +158,7 @@ Public Class BrowseJobTests
             run.PerformClick()
             Assert.True(WaitFor(Function() view.Files().Length = 1), "found: " & view.Files().Length)
             Assert.Equal("jane.jpg", view.Files()(0).Name)
+            AppTests.LetTheWelcomeScreenClose()
         End Using
     End Sub
 
@@ -224,6 +226,7 @@ Public Class BrowseJobTests
             Next
             Assert.Equal({first, first}, shown)
             Assert.True(WaitFor(Function() list.VirtualListSize = 1), "items: " & list.VirtualListSize)
+            AppTests.LetTheWelcomeScreenClose()
         End Using
     End Sub
 
@@ -281,8 +284,14 @@ Public Class BrowseJobTests
             sections.SelectedIndex = sections.Items.IndexOf("TabList")
             GetType(ComboBox).GetMethod("OnSelectionChangeCommitted", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(sections.Control, {EventArgs.Empty})
             Field(Of ToolStripButton)(batch, "mv_cmdAction").PerformClick()
-            Dim cities = Function() Directory.GetFiles(dir).Select(Function(f) CardTests.City(f)).ToArray()
-            Assert.True(WaitFor(Function() cities().All(Function(c) c = "Paris")), String.Join(",", cities()) & " " & String.Join(" | ", shown))
+            ' the click shows the job's window, whose thread opens, changes and saves each picture; the pictures are read
+            ' once it is ready (a picture read here while the job saves it would fail the job's save), its output tells what failed
+            Using worker As frmProcess = Application.OpenForms.OfType(Of frmProcess)().Last()
+                Assert.True(WaitFor(Function() worker.IsReady), "the job did not end")
+                Dim cities As String() = Directory.GetFiles(dir).Select(Function(f) CardTests.City(f)).ToArray()
+                Assert.True(cities.All(Function(c) c = "Paris"), String.Join(",", cities) & " " & String.Join(" | ", shown) & " " & Field(Of TextBox)(worker, "txtAusgabe").Text)
+            End Using
+            AppTests.LetTheWelcomeScreenClose()
         End Using
     End Sub
 

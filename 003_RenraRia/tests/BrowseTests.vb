@@ -116,11 +116,9 @@ Public Class BrowseTests
             Dim states As List(Of RenraRia.FTP.FtpState) = client.FilesUpLoadInit({picture}, "/upload")
             Assert.Equal(1, states.Count)
             client.StartUpload()
+            ' the upload goes on in the client's callbacks; its state is set complete when the server has the file or it failed
+            Assert.True(states(0).OperationComplete.WaitOne(20000), "the upload did not end")
             Dim uploaded As String = Path.Combine(dir, "root", "upload", "a.jpg")
-            Dim sw As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
-            While sw.ElapsedMilliseconds < 20000 AndAlso Not (System.IO.File.Exists(uploaded) AndAlso New System.IO.FileInfo(uploaded).Length = New System.IO.FileInfo(picture).Length)
-                Threading.Thread.Sleep(50)
-            End While
             Assert.True(System.IO.File.Exists(uploaded), "not uploaded: " & states(0).OperationException?.ToString())
             Assert.Equal(System.IO.File.ReadAllBytes(picture), System.IO.File.ReadAllBytes(uploaded))
         Finally
