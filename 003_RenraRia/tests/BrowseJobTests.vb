@@ -258,6 +258,7 @@ Public Class BrowseJobTests
             Next
             Assert.Equal({folder, folder}, shown)
             Assert.Empty(tree.Nodes.Find(folder, True))
+            AppTests.LetTheWelcomeScreenClose()
         End Using
     End Sub
 
