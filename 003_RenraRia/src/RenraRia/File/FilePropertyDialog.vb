@@ -38,8 +38,7 @@ Public Class FilePropertyDialog
     Dim hProcess As IntPtr
   End Structure
 
-  Private Declare Auto Function ShellExecuteEx Lib "Shell32" Alias "ShellExecuteEx" _
-    (ByRef ShellExecuteInfo As SHELLEXECUTEINFO) As Boolean
+  ' ShellExecuteEx (shell32): stubs/Shell32.FilePropertyDialog.vb
 
   Private Const SW_SHOW As Int16 = 5
   Private Const SEE_MASK_INVOKEIDLIST As Int16 = 12
