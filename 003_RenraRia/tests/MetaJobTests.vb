@@ -562,6 +562,12 @@ Public Class MetaJobTests
                 Next
                 Assert.Equal({"xmp", "xmlns;", "Rating;"}, grid.Rows.Cast(Of DataGridViewRow).Take(3).Select(Function(r) CStr(r.Cells(0).Value)))
                 Assert.Equal("3", grid.Rows(2).Cells(1).Value)
+                ' a value typed into the grid goes into the packet (the export below writes it) and marks the grid changed
+                grid.CurrentCell = grid.Rows(2).Cells(1)
+                Assert.True(grid.BeginEdit(True))
+                grid.EditingControl.Text = "4"
+                Assert.True(grid.EndEdit())
+                Assert.True(CType(grid, RenraRia.XMPGrid).Dirty)
                 ' the next clicks on the sign close the section (its rows hidden) and open it again; the tool bar's
                 ' Collapse All closes the opened section
                 For Each shown As Boolean In {False, True}
@@ -575,7 +581,7 @@ Public Class MetaJobTests
                 ' export writes the sidecar file; the sidecar, changed outside, is imported back into the text view
                 ClickMenuItem(strip, "btnSaveXMPSidecar")
                 Dim sidecar As String = Path.ChangeExtension(withXmp, ".xmp")
-                IO.File.WriteAllText(sidecar, IO.File.ReadAllText(sidecar).Replace("Rating=""3""", "Rating=""5"""))
+                IO.File.WriteAllText(sidecar, IO.File.ReadAllText(sidecar).Replace("Rating=""4""", "Rating=""5"""))
                 ClickMenuItem(strip, "btnReadSideCar")
                 Assert.Contains("xmp:Rating=""5""", text.Text)
             End Using

@@ -1422,7 +1422,7 @@ Partial Public Class XMPGrid
          Dim w_Keys() As INI.Key = w_Section.Keys
          For i As Integer = 0 To w_Keys.GetUpperBound(0)
             ' AddItem fügt die Zeile selbst an der übergebenen Position ein
-            Dim w_Row As DataGridViewRow = AddItem(w_Keys(i).Name, w_Keys(i).Value, w_Position, w_Keys(i).Name, w_Keys(i))
+            Dim w_Row As DataGridViewRow = AddItem(w_Keys(i).Name, w_Keys(i).Value, w_Position, w_Keys(i).Name, w_Keys(i).Tag)
             If w_Row Is Nothing Then
                Continue For
             End If
