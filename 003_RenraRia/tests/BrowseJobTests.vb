@@ -231,11 +231,12 @@ Public Class BrowseJobTests
     End Sub
 
     ''' <summary>
-    ''' Folder tree: a right click on a folder opens the tree's context menu; its Delete asks first: No keeps the folder,
-    ''' Yes removes it and its node.
+    ''' Folder tree: a right click on a folder opens the tree's context menu; its Rename edits the name in the tree (a new
+    ''' name typed, Enter): the folder and its node carry it. Its Delete asks first: No keeps the folder, Yes removes it
+    ''' and its node.
     ''' </summary>
     <Fact>
-    Public Sub FolderTreeContextMenuDeletesTheFolder()
+    Public Sub FolderTreeContextMenuRenamesAndDeletesTheFolder()
         Dim dir As String = TempDir()
         Dim folder As String = Path.Combine(dir, "sub")
         Directory.CreateDirectory(folder)
@@ -246,10 +247,21 @@ Public Class BrowseJobTests
             Field(Of DirView)(main, "ViewFolder").SelectPath(dir, True)
             Assert.True(WaitFor(Function() tree.Nodes.Find(folder, True).Length = 1))
             Dim node As TreeNode = tree.Nodes.Find(folder, True)(0)
+            node.EnsureVisible()
+            MouseClick(tree, &H204, node.Bounds)                                 ' Rename on the folder
+            MouseClick(node.ContextMenuStrip, &H201, node.ContextMenuStrip.Items("Rename").Bounds)
+            Dim edit As TextBox = tree.Controls.OfType(Of TextBox)().Single()    ' the name's edit box: a new name typed, Enter
+            edit.Text = "renamed"
+            GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(edit, {System.Windows.Forms.Message.Create(edit.Handle, &H100, New IntPtr(Keys.Enter), IntPtr.Zero)})
+            folder = Path.Combine(dir, "renamed")
+            node = tree.Nodes.Find(folder, True).Single()                        ' its node (the tree is read anew) and the folder
+            Assert.Equal("renamed", node.Text)
+            Assert.True(Directory.Exists(folder))
             shown.Clear()
             For Each reply As String In {"cmdNo", "cmdYes"}
                 answer.Tag = reply
                 node.EnsureVisible()
+                Assert.Same(node, tree.GetNodeAt(node.Bounds.Left + node.Bounds.Width \ 2, node.Bounds.Top + node.Bounds.Height \ 2)) ' Delete acts on the node clicked
                 MouseClick(tree, &H204, node.Bounds)                         ' right button down and up on the folder
                 Dim menu As ContextMenuStrip = node.ContextMenuStrip
                 Assert.True(menu.Visible)

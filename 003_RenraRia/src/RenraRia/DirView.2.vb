@@ -281,7 +281,10 @@ Partial Public Class DirView
                     _DirChangeHandler.EnableRaisingEvents = False
                     My.Computer.FileSystem.RenameDirectory(e.Node.Name, e.Label)
                 Finally
-                    _DirChangeHandler.EnableRaisingEvents = PushEnabled
+                    Try
+                        _DirChangeHandler.EnableRaisingEvents = PushEnabled
+                    Catch
+                    End Try
                 End Try
 
                 Dim OldName As String = e.Node.Name
