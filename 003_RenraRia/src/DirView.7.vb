@@ -234,6 +234,7 @@ Partial Public Class DirView
                 End If
             Case "Rename"             ' Information dem TreeView mitteilen 
                 _TreeView.LabelEdit = True
+                Application.DoEvents()
                 _Node.BeginEdit()
             Case "Delete"
                 If _Node Is Nothing Then _Node = _TreeView.SelectedNode
