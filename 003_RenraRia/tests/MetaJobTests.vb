@@ -514,8 +514,6 @@ Public Class MetaJobTests
 
     ' XMP tab (XMPView, as the main window's file binder joins it): the XMP packet of the picture chosen in the main
     ' window's file list is shown in the tab's text view when the tab is chosen; grid view, sidecar export and import.
-    ' (No DoEvents once the grid shows a section: Mono's DataGridView paints every cell of a row whatever the clip, and
-    ' XMPGrid's section row invalidates its second cell while painting its first, so paint messages never run out.)
     <Fact>
     Public Sub XmpTabShowsThePacketOfTheChosenPicture()
         Dim file As String = MakeJpeg(), withXmp As String = Path.Combine(Path.GetDirectoryName(file), "xmp.jpg")
@@ -551,10 +549,19 @@ Public Class MetaJobTests
                 Dim split As SplitContainer = CType(CType(tabs.TabPages("XMP").Controls(0), ToolStripContainer).ContentPanel.Controls(0), SplitContainer)
                 Dim text As TextBox = CType(split.Panel1.Controls(0), TextBox) ' the text view, where XMPView takes it
                 Assert.Contains("xmp:Rating", text.Text)
-                ' the grid view, its section opened by a click on the section row's left edge (its +/- sign), lists the
-                ' property under its section's header
                 Dim strip As ToolStrip = CType(tabs.TabPages("XMP").Controls(0), ToolStripContainer).TopToolStripPanel.Controls.OfType(Of ToolStrip)().First()
                 Dim grid As DataGridView = CType(CType(split.Panel2.Controls(0), SplitContainer).Panel1.Controls(0), DataGridView)
+                ' with the section row shown, the queue that a folder click pumps (DoEvents) runs empty: the grid's
+                ' paints are counted, and past a bound the grid is hidden so that the pump returns
+                Dim paints As Integer = 0
+                AddHandler grid.Paint, Sub()
+                                           paints += 1
+                                           If paints = 200 Then grid.Hide()
+                                       End Sub
+                Application.DoEvents()
+                Assert.InRange(paints, 1, 199)
+                ' the grid view, its section opened by a click on the section row's left edge (its +/- sign), lists the
+                ' property under its section's header
                 Dim sign As New Point(5, grid.GetRowDisplayRectangle(0, True).Top + 5), flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
                 Cursor.Position = grid.PointToScreen(sign)
                 For Each name As String In {"OnMouseDown", "OnMouseUp", "OnMouseClick"}
@@ -584,6 +591,7 @@ Public Class MetaJobTests
                 IO.File.WriteAllText(sidecar, IO.File.ReadAllText(sidecar).Replace("Rating=""4""", "Rating=""5"""))
                 ClickMenuItem(strip, "btnReadSideCar")
                 Assert.Contains("xmp:Rating=""5""", text.Text)
+                AppTests.LetTheWelcomeScreenClose()
             End Using
         Finally
             answer.Dispose()

@@ -1016,7 +1016,7 @@ Partial Public Class XMPGrid
                            e.Paint(e.CellBounds, DataGridViewPaintParts.Border)
                         End If
                         _LastBounds = e.CellBounds
-                        w_SectionRow.DataGridView.InvalidateCell(w_SectionRow.Cells(1))
+                        If Not e.ClipBounds.IntersectsWith(GetCellDisplayRectangle(1, e.RowIndex, False)) Then w_SectionRow.DataGridView.InvalidateCell(w_SectionRow.Cells(1))
                         e.Handled = True
                         Return
                   End Select
