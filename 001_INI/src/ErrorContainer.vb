@@ -94,9 +94,9 @@ Public Class ErrorContainer
         RaiseEvent OnError(oErr)
         RaiseEvent OnResize()
         If RunErrHandler.Invoke(oErr) Then
-            ReDim Preserve Me.mv_aError(Me.mv_lError)
             ' Copies the report into Debug.Root when the switch is on.
             oErr.Raise()
+            ReDim Preserve Me.mv_aError(Me.mv_lError)
             Me.mv_aError(Me.mv_lError) = oErr
 
             Me.mv_lError += 1
@@ -106,8 +106,8 @@ Public Class ErrorContainer
     ''' Bypasses the filter and raises the events only after the report is stored.
     ''' </summary>
     Public Sub Raise(ByVal oErr As ErrorSingle)
-        ReDim Preserve Me.mv_aError(Me.mv_lError)
         oErr.Raise(oErr)
+        ReDim Preserve Me.mv_aError(Me.mv_lError)
         Me.mv_aError(Me.mv_lError) = oErr
 
         Me.mv_lError += 1

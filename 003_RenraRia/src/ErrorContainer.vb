@@ -84,8 +84,8 @@ Public Class ErrorContainer
 
         'If there is no other Errorhandler micro, we will raise the Virtual Error Panel.
         If RunErrHandler(w) Then
-            ReDim Preserve mv_aError(CInt(mv_lError))
             w.Raise()
+            ReDim Preserve mv_aError(CInt(mv_lError))
             mv_aError(mv_lError) = w
             mv_lError += 1
         End If
@@ -93,9 +93,8 @@ Public Class ErrorContainer
 
     'The shared function will also be called from the error Instance if Structure / ErrorSingle..
     Public Sub Raise(ByVal h As ErrorSingle)
-        ReDim Preserve mv_aError(CInt(mv_lError))
-
         h.Raise(h)          'Shared function expects anointent to be raised.
+        ReDim Preserve mv_aError(CInt(mv_lError))
         mv_aError(mv_lError) = h    'add it to the virtual error panel
         mv_lError += 1
 
