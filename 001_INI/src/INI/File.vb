@@ -239,7 +239,7 @@ Inherits FileBase
         End If
 
         Dim sCodeType As String = _
-         System.Text.Encoding.GetEncoding(1252).GetString(aCodeTable, 0, 3)
+         System.Text.Encoding.GetEncoding(1252).GetString(aCodeTable, 0, Math.Min(3, aCodeTable.Length))
 
         If sCodeType = "C1" & vbNullChar Then
             a = XDecode(Me.mv_bCodeKey)
@@ -284,7 +284,7 @@ Inherits FileBase
                 aKey(i) = CByte(aKey(i) Xor 127)
             Next
 
-            Me.mv_CodeType = INI.CodeType.Code2
+            Me.mv_CodeType = INI.CodeType.Code3
             For i = 3 To aCodeTable.GetUpperBound(0)
                 x = aCodeTable(i) - Pre
 
@@ -374,7 +374,7 @@ Inherits FileBase
                     k(i) = CByte(k(i) Xor 127)
                 Next
 
-                Text.Encoding.GetEncoding(1252).GetBytes("C2" & vbNullChar, 0, 3, bTemp, 0)
+                Text.Encoding.GetEncoding(1252).GetBytes("C3" & vbNullChar, 0, 3, bTemp, 0)
                 Text.Encoding.GetEncoding(1252).GetBytes(sContent, 0, sContent.Length, bTemp, 3)
 
                 For i = 3 To bTemp.GetUpperBound(0)

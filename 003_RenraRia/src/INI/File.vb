@@ -239,7 +239,7 @@ Namespace INI
 
             Dim iNo As Integer
 
-            Dim sText As String = System.Text.Encoding.GetEncoding(1252).GetString(Value, 0, 3)
+            Dim sText As String = System.Text.Encoding.GetEncoding(1252).GetString(Value, 0, Math.Min(3, Value.Length))
             ' Überprüfen auf Code (^)1
             If sText = C_HEAD_CODE1 Then
                 Dim bCodeKey() As Byte = XDecode(mv_bCodeKey) ' Code-Schlüssel
