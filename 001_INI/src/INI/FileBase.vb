@@ -277,6 +277,7 @@ Namespace INI
         ''' <param name="oStream"></param>
         ''' <remarks></remarks>
         Public Sub New(ByVal oStream As Stream, ByVal Key As Key)
+            [Error] = New ErrorContainer()
             ' Reads the whole stream into one buffer in blocks of at most 4096 bytes. The loop
             ' stops when Read returns 0 or the buffer is full. An empty stream gives an empty
             ' buffer and an empty first Read.
@@ -302,6 +303,7 @@ Namespace INI
         End Sub
 
         Public Sub New(ByVal oStream As Stream, ByVal StreamLength As Integer, ByVal Key As Key)
+            [Error] = New ErrorContainer()
             Dim oRawData() As Byte
             Dim lDataLen, lAnzahl, lPosition As Integer
 
@@ -476,6 +478,9 @@ Namespace INI
             Dim Section As Section = _LocalizationBase.LoadResourceDataSection(CultureName, GetResourceClassName())
             If Section IsNot Nothing Then
                 _Resources = LanguageResourceBase.LoadLocalizationFromSection(Section, System.Enum.GetNames(GetType(ResourceIndex)), GetLocalResources("", Nothing))
+            Else
+                _Resources = GetLocalResources(CultureName, _CurrentCultureName)
+                Return
             End If
             If _Resources Is Nothing Then
                 _Resources = GetLocalResources(CultureName, _CurrentCultureName)
@@ -831,6 +836,18 @@ Namespace INI
         End Property
 
         ''' <summary>
+        ''' Points the active section at its counterpart in the current section list.
+        ''' </summary>
+        Private Sub RebindActiveSection()
+            If _ActiveSection Is Nothing Then Exit Sub
+            If String.IsNullOrEmpty(_ActiveSection.Name) Then
+                _ActiveSection = If(_aSections.Count > 0, _aSections(0), Nothing)
+            Else
+                _ActiveSection = Item(_ActiveSection.Name, False)
+            End If
+        End Sub
+
+        ''' <summary>
         ''' Runs on a FileSystemWatcher thread. The lock serializes the several Changed events one
         ''' write usually produces. Notifications for a write not newer than _FileTime are ignored,
         ''' so a file state already loaded is not loaded again.
@@ -867,6 +884,7 @@ Namespace INI
                     oSection(lIndexSection)._SetParent(Me)
                 Next
                 _aSections.AddRange(oSection)
+                RebindActiveSection()
                 _FileTime = oFile.SaveTime
                 oFile = Nothing
 
@@ -901,6 +919,7 @@ Namespace INI
             End If
 
             Dim oFile As FileBase = _InternLoad()
+            If Not oFile.LoadSuccess Then Exit Sub
             Dim aSections As New List(Of Section)()
             aSections.AddRange(_aSections)
             _aSections.Clear()
@@ -911,6 +930,7 @@ Namespace INI
                 oSection(lIndexSection)._SetParent(Me)
             Next
             _aSections.AddRange(oSection)
+            RebindActiveSection()
             _FileTime = oFile.SaveTime
             oFile = Nothing
 
@@ -1796,9 +1816,9 @@ CalculateDefault:
                 ' "\data" becomes "C:\data" when the current drive is C:.
                 If sPath.StartsWith(IO.Path.DirectorySeparatorChar) Then
                     If sPath.Length > 1 Then
-                        sPath = My.Computer.FileSystem.GetDriveInfo(sPath).Name + sPath.Substring(1)
+                        sPath = My.Computer.FileSystem.GetDriveInfo(My.Computer.FileSystem.CurrentDirectory).Name + sPath.Substring(1)
                     Else
-                        sPath = My.Computer.FileSystem.GetDriveInfo(sPath).Name
+                        sPath = My.Computer.FileSystem.GetDriveInfo(My.Computer.FileSystem.CurrentDirectory).Name
                     End If
                 Else
                     ' Other relative paths are taken relative to the INI file's folder. Example:
@@ -1821,9 +1841,9 @@ CalculateDefault:
         ''' <remarks></remarks>
         Public Function Normalize(ByVal sValue As String) As String
             Const cn = "FileBase.Normalize"
-            Dim sPlatzhalter, sPfad, sRegPath, sFFPath, sFFDataPath As String
+            Dim sPlatzhalter, sPfad, sRegPath, sFFPath, sFFDataPath, sPrev As String
             Dim iCheck As Integer
-            Dim iCounter, iStart, iEnd As Integer
+            Dim iCounter, iStart, iEnd, iPos As Integer
 
             'Precheck: Do all possible placeholders but only one time.
             For iCounter = 0 To mv_aPlaceHolder.GetUpperBound(0) Step 2
@@ -1841,20 +1861,23 @@ CalculateDefault:
                     If Not String.IsNullOrEmpty(sFFDataPath) Then sValue = Replace(sValue, mv_aPlaceHolder(iCounter) & "fixfotodata" & mv_aPlaceHolder(iCounter + 1), sFFDataPath, , , vbTextCompare)
                 Catch
                 End Try
+                iPos = 1
+                iCheck = 0
                 Do
                     ' Opening and closing characters are matched case-sensitively. Placeholder
                     ' names are then replaced case-insensitively (vbTextCompare), so "{Temp}" and
                     ' "{TEMP}" both resolve.
-                    iStart = InStr(sValue, mv_aPlaceHolder(iCounter), vbBinaryCompare)   'Search for first placeholder
+                    iStart = InStr(iPos, sValue, mv_aPlaceHolder(iCounter), vbBinaryCompare)   'Search for first placeholder
                     If iStart <= 0 Then Exit Do
                     iEnd = InStr(iStart + 1, sValue, mv_aPlaceHolder(iCounter + 1), vbBinaryCompare) 'Search for end placeholder
                     ' With no closing character, the rest of the string is taken as the name and a
                     ' closing character is appended. The Replace below can then remove the
                     ' placeholder, so the loop does not find the same opening character forever.
                     If iEnd = 0 Then            'Do not found end placeholder
-                        iEnd = Len(sValue)        'Take all of following characters => avoid endless loop
+                        iEnd = Len(sValue) + 1        'Take all of following characters => avoid endless loop
                         sValue = sValue & mv_aPlaceHolder(iCounter + 1)
                     End If
+                    sPrev = sValue
                     ' Mid is 1-based. Example: for "%windir%\x", iStart is 1 and iEnd is 8, so the
                     ' name is the 6 characters "windir".
                     sPlatzhalter = Mid(sValue, iStart + 1, iEnd - iStart - 1)
@@ -1916,8 +1939,9 @@ CalculateDefault:
                         End Select
                     End If
                     ' A placeholder that resolves to nothing (for example a name missing from
-                    ' [Strings]) stays in the text and is found again on the next pass. This
+                    ' [Strings]) stays in the text, and the next pass searches behind it. This
                     ' counter ends the loop after 21 passes per placeholder pair.
+                    If sValue = sPrev Then iPos = iEnd + 1 Else iPos = iStart
                     If iCheck = 20 Then Exit Do
                     iCheck += 1
                 Loop Until iStart = 0
@@ -2768,6 +2792,11 @@ CalculateDefault:
                     'Unformatierter Key ohne Namen
                     oZeile.Append(oKey._Value)
                     If mv_lType = Typ.Standard Then
+                        If oZeile.ToString().Contains(";") Then
+                            oZeile.Replace("""", """""")
+                            oZeile.Insert(0, """")
+                            oZeile.Append("""")
+                        End If
                         If Not String.IsNullOrEmpty(oKey.Comment) Then
                             ' Pads with spaces so the comment's ';' lands at zero-based column
                             ' mv_lCommentTabulator. With the default 60, a 10-character line gets
@@ -2862,26 +2891,28 @@ CalculateDefault:
                 If lIndex = 0 Then lIndex = sKuerzer.Length - 2
                 sKuerzer = Mid(sKuerzer, 2, lIndex - 2)
                 ' Content of three or four quote characters is reduced to two, and content of
-                ' exactly two is left as is. Only other content goes through the pair-collapsing
+                ' exactly two is reduced to one. Only other content goes through the pair-collapsing
                 ' loop below.
                 If sKuerzer = """""""""" OrElse sKuerzer = """""""" Then
                     'tripple """ (2+1+2=5) ist 6 oder 5 => 2
                     'tripple """ (1+1+2=4) ist 6 oder 4 => 2
                     sKuerzer = """"""
                 ElseIf sKuerzer = """""" Then
+                    sKuerzer = """"
                 Else
                     'Alle vorhandenen doppelten """" in einfaches " wandeln
                     lIndex = InStr(sKuerzer, """""", vbBinaryCompare)
                     While lIndex > 0
                         ' Keeps the first quote of each pair and drops the second. The search
-                        ' restarts from the beginning after each change.
+                        ' continues behind the kept quote after each change.
                         sKuerzer = Left(sKuerzer, lIndex) & Mid(sKuerzer, lIndex + 2)
-                        lIndex = InStr(sKuerzer, """""", vbBinaryCompare)
+                        lIndex = InStr(lIndex + 1, sKuerzer, """""", vbBinaryCompare)
                     End While
                 End If
             Else
                 'Keine doppelten "" enthalten
                 lIndex = InStr(2, sString, """", vbBinaryCompare)
+                If lIndex = 0 Then lIndex = sString.Length + 1
                 sKuerzer = Mid(sString, 2, lIndex - 2)
             End If
             Return sKuerzer

@@ -43,6 +43,18 @@ Partial Public Class FileBase
 		End Get
 	End Property
 
+	''' <summary>
+	''' Points the active section at its counterpart in the current section list.
+	''' </summary>
+	Private Sub RebindActiveSection()
+		If _ActiveSection Is Nothing Then Exit Sub
+		If String.IsNullOrEmpty(_ActiveSection.Name) Then
+			_ActiveSection = If(_aSections.Count > 0, _aSections(0), Nothing)
+		Else
+			_ActiveSection = Me.Item(_ActiveSection.Name, False)
+		End If
+	End Sub
+
 	Protected Sub ReloadCheck(sender As Object, e As IO.FileSystemEventArgs)
 		SyncLock _LoadByEventSync
 			Dim fTime As New FileInfo(e.FullPath)
@@ -66,6 +78,7 @@ Partial Public Class FileBase
 				aSect(Idx).Parent = Me
 			Next
 			Me._aSections.AddRange(aSect)
+			RebindActiveSection()
 			Me._FileTime = NewContent.SaveTime
 			NewContent = Nothing
 			mv_bDirty = False
@@ -86,6 +99,7 @@ Partial Public Class FileBase
 			mv_sFile = StrFileName
 		End If
 		Dim ReloadINI As FileBase = Me._InternLoad()
+		If Not ReloadINI.LoadSuccess Then Exit Sub
 		Dim OldSection As New List(Of Section)
 		OldSection.AddRange(_aSections)
 		_aSections.Clear()
@@ -95,6 +109,7 @@ Partial Public Class FileBase
 			NewSections(aSectIdx).Parent = Me
 		Next
 		_aSections.AddRange(NewSections)
+		RebindActiveSection()
 		_FileTime = ReloadINI.SaveTime
 		ReloadINI = Nothing
 		mv_bDirty = False

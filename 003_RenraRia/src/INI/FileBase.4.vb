@@ -390,10 +390,10 @@ Namespace INI
 			If Not sPath.Contains(";") Then
 				If sPath.StartsWith(CStr(IO.Path.DirectorySeparatorChar)) Then
 					If sPath.Length > 1 Then
-						sPath = My.Computer.FileSystem.GetDriveInfo(sPath).Name & sPath.Substring(1)
+						sPath = My.Computer.FileSystem.GetDriveInfo(My.Computer.FileSystem.CurrentDirectory).Name & sPath.Substring(1)
 
 					Else
-						sPath = My.Computer.FileSystem.GetDriveInfo(sPath).Name
+						sPath = My.Computer.FileSystem.GetDriveInfo(My.Computer.FileSystem.CurrentDirectory).Name
 
 					End If
 
@@ -444,6 +444,7 @@ Namespace INI
 				Catch
 				End Try
 
+				iCount = 0
 				Do
 
 					iStart = InStr(sPath, mv_aPlaceHolder(stack), CompareMethod.Binary)
@@ -456,7 +457,7 @@ Namespace INI
 					iEnd = InStr(iStart + 1, sPath, mv_aPlaceHolder(stack + 1), CompareMethod.Binary)
 
 					If iEnd = 0 Then
-						iEnd = Len(sPath)
+						iEnd = Len(sPath) + 1
 						sPath = sPath & mv_aPlaceHolder(stack + 1)
 
 					End If

@@ -132,6 +132,11 @@ Namespace INI
                 o.Append(k._Value)
                 Select Case mv_lType
                     Case Typ.Standard
+                        If o.ToString().Contains(";") Then
+                            o.Replace("""", """""")
+                            o.Insert(0, """")
+                            o.Append("""")
+                        End If
                         If Not String.IsNullOrEmpty(k.Comment) Then
                             ' Test if comment tabulator is exceed line legth
                             If o.Length < mv_lCommentTabulator - 1 Then
@@ -200,15 +205,16 @@ Namespace INI
                 h = Microsoft.VisualBasic.Mid(h, 2, m - 2)
                 If h = """""""""" OrElse h = """""""" Then
                     h = """"""
-                ElseIf h <> """""" Then
+                Else
                     l = InStr(h, """""")
                     Do While l > 0
                         h = Microsoft.VisualBasic.Left(h, l) & Microsoft.VisualBasic.Mid(h, l + 2)
-                        l = Microsoft.VisualBasic.InStr(h, """""")
+                        l = Microsoft.VisualBasic.InStr(l + 1, h, """""")
                     Loop
                 End If
             Else
                 m = InStr(2, h, """")
+                If m = 0 Then m = h.Length + 1
                 h = Microsoft.VisualBasic.Mid(h, 2, m - 2)
             End If
             Return h

@@ -260,6 +260,7 @@ Partial Public Class FileBase
     ''' <exception cref="CryptographicException">Invalid key.</exception>
     ''' <exception cref="ObjectDisposedException">The object has already been disposed.</exception>
     Public Sub New(s As Stream, k As Key)
+        Me.Error = New ErrorContainer()
         Dim aData(CInt(s.Length - 1)) As Byte
         Dim lChunk As Integer = Math.Min(CInt(s.Length), 4096)
         Dim lRead As Integer
@@ -296,6 +297,7 @@ Partial Public Class FileBase
     ''' <exception cref="CryptographicException">Invalid key.</exception>
     ''' <exception cref="ObjectDisposedException">The object has already been disposed.</exception>
     Public Sub New(s As Stream, lSize As Integer, k As Key)
+        Me.Error = New ErrorContainer()
         Dim aData(lSize - 1) As Byte
         Dim lChunk As Integer = Math.Min(lSize, 4096)
         Dim lRead As Integer
