@@ -32,7 +32,7 @@ Module MAPIWrapper
     ''' <summary>
     ''' Characters other than letters and digits that are still accepted in the part before the @.
     ''' </summary>
-    Private GuiltyLocalChars As String = ChrW(&H21) & ChrW(&H23) & ChrW(&H24) & ChrW(&H25) & ChrW(&H26) & ChrW(&H2019) & _
+    Private GuiltyLocalChars As String = ChrW(&H21) & ChrW(&H23) & ChrW(&H24) & ChrW(&H25) & ChrW(&H26) & ChrW(&H27) & _
                                          ChrW(&H2A) & ChrW(&H2B) & ChrW(&H2D) & ChrW(&H2F) & ChrW(&H3D) & ChrW(&H3F) & _
                                          ChrW(&H5E) & ChrW(&H5F) & ChrW(&H60) & ChrW(&H2E) & ChrW(&H7B) & ChrW(&H7C) & _
                                          ChrW(&H7D) & ChrW(&H7E)
