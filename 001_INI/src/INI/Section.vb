@@ -534,6 +534,16 @@ Partial Public Class Section
 		End Set
 	End Property
 	Public Property KeyObjectStructuredData(ByVal sName As String, Optional ByVal InclusiveName As Boolean = True) As Key()
+		Get
+			Dim oResult As New List(Of Key)
+			If String.IsNullOrEmpty(sName) Then Return oResult.ToArray()
+			For Each oKey As Key In _aKeys
+				If (InclusiveName AndAlso String.Equals(oKey.Name, sName, StringComparison.OrdinalIgnoreCase)) OrElse (oKey.Name IsNot Nothing AndAlso oKey.Name.StartsWith(sName & ".", StringComparison.OrdinalIgnoreCase)) Then
+					oResult.Add(oKey)
+				End If
+			Next
+			Return oResult.ToArray()
+		End Get
 		Set(ByVal oKeys As Key())
 			' A null or empty name leaves the section unchanged.
 			If String.IsNullOrEmpty(sName) Then Return
@@ -634,6 +644,7 @@ Partial Public Class Section
 					' Kein Wert gefunden
 					Select Case True
 						Case TypeOf oKey Is Key
+							CType(oKey, Key).Name = sName
 							KeyAdd(CType(oKey, Key))
 						Case TypeOf oKey Is String
 							KeyAdd(sName, CStr(oKey))
@@ -1479,7 +1490,7 @@ Partial Public Class Section
 			Case Is >= 0
 				If lIndex > _aKeys.Count Then
 					' Index außerhalb der Liste
-					[Error].Raise(vbObjectError + 1, _Resources(ResourceIndex.ErrorKeyNotFound), Context, lIndex.ToString & ", " & oKey.Name)
+					[Error].Raise(vbObjectError + 1, _Resources(ResourceIndex.ErrorKeyIndexOutOfRange), Context, lIndex.ToString & ", " & oKey.Name)
 					Return False
 				End If
 			Case Else

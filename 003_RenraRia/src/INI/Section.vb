@@ -568,6 +568,7 @@ Partial Public Class Section
 			If alPos.Length = 0 Then
 				Select Case True
 					Case TypeOf Value Is Key
+						DirectCast(Value, Key).Name = sKey
 						KeyAdd(DirectCast(Value, Key))
 					Case TypeOf Value Is String
 						KeyAdd(sKey, CStr(Value), "")
