@@ -10,7 +10,7 @@ Public Class Mail
     ''' Field order and types mirror the native message structure passed to MAPISendMail;
     ''' reordering, inserting or retyping fields corrupts the call.
     ''' </summary>
-    <StructLayout(LayoutKind.Sequential, Pack:=1)> _
+    <StructLayout(LayoutKind.Sequential)> _
     Public Class MAPIMessage
         <MarshalAs(UnmanagedType.U4)> Public Reserved As Integer
         <MarshalAs(UnmanagedType.LPStr)> Public Subject As String
@@ -29,7 +29,7 @@ Public Class Mail
     ''' Field order mirrors the native attachment descriptor; GetAttachments writes these back to
     ''' back into one unmanaged block.
     ''' </summary>
-    <StructLayout(LayoutKind.Sequential, Pack:=1)> _
+    <StructLayout(LayoutKind.Sequential)> _
     Public Class MAPIFileDesc
         <MarshalAs(UnmanagedType.U4)> Public Reserved As Integer
         <MarshalAs(UnmanagedType.U4)> Public Flags As Integer
@@ -45,7 +45,7 @@ Public Class Mail
     ''' Die Klasse wird sowohl als Parameter als auch als Rückgabewert von MAPI-Funktionen genutzt. Deshalb
     ''' müssen deren Funktionen als public deklariert sein.
     ''' </remarks>
-    <StructLayout(LayoutKind.Sequential, Pack:=1)> _
+    <StructLayout(LayoutKind.Sequential)> _
     Public Class MAPIRecipDesc
         Implements ICloneable
         ''' <summary>
@@ -362,19 +362,22 @@ Public Class Mail
         ' between calls.
         SyncLock _ThreadLock
             Threading.Thread.BeginCriticalRegion()
-            oMessage.Subject = sSubject
-            oMessage.Text = sBody
-            oMessage.Flags = MAPIMessageFlags.MAPI_RECEIPT_REQUESTED Or MAPIMessageFlags.MAPI_UNREAD
-            ' Both helpers set the counts ByRef, so each count matches the block its pointer
-            ' refers to.
-            oMessage.Recipients = GetRecipients(oMessage.RecipientsCount)
-            oMessage.Files = GetAttachments(oMessage.FileCount)
-            _Result = MAPISendMail(session, _hWnd, oMessage, how, 0)
-            ' Cleanup must run only after MAPISendMail returns, since the unmanaged blocks and
-            ' strings must stay valid for the whole call.
-            Cleanup(oMessage)
-            Threading.Thread.EndCriticalRegion()
-            Return _Result = MAPIResult.Success
+            Try
+                oMessage.Subject = sSubject
+                oMessage.Text = sBody
+                oMessage.Flags = MAPIMessageFlags.MAPI_RECEIPT_REQUESTED Or MAPIMessageFlags.MAPI_UNREAD
+                ' Both helpers set the counts ByRef, so each count matches the block its pointer
+                ' refers to.
+                oMessage.Recipients = GetRecipients(oMessage.RecipientsCount)
+                oMessage.Files = GetAttachments(oMessage.FileCount)
+                _Result = MAPISendMail(session, _hWnd, oMessage, how, 0)
+                Return _Result = MAPIResult.Success
+            Finally
+                ' Cleanup must run only after MAPISendMail returns, since the unmanaged blocks and
+                ' strings must stay valid for the whole call.
+                Cleanup(oMessage)
+                Threading.Thread.EndCriticalRegion()
+            End Try
         End SyncLock
 
     End Function
@@ -387,7 +390,7 @@ Public Class Mail
     Private Function GetRecipients(ByRef RecipientCount As Integer) As IntPtr
         Dim EmpfängerSize As Integer
         Dim iptrl As IntPtr             ' Zeigervariable auf die Liste
-        Dim lPtr As Integer             ' Speicheradresse soweit
+        Dim lPtr As Long                ' Speicheradresse soweit
 
         RecipientCount = _Empfänger.Count
         ' No recipients leaves a null pointer and a count of 0; Cleanup skips freeing in that
@@ -397,7 +400,7 @@ Public Class Mail
         ' One contiguous array of descriptors; in a 32-bit process each one is 24 bytes, so 3
         ' recipients take 72 bytes.
         iptrl = Marshal.AllocHGlobal(RecipientCount * EmpfängerSize)
-        lPtr = iptrl.ToInt32
+        lPtr = iptrl.ToInt64
 
         For Each r As MAPIRecipDesc In _Empfänger
             ' False because the freshly allocated memory holds no earlier structure that could be
@@ -418,7 +421,7 @@ Public Class Mail
         Dim AttachmentSize As Integer
         Dim attachmentFileDesc As MAPIFileDesc
         Dim iptrl As IntPtr
-        Dim lPtr As Integer
+        Dim lPtr As Long
 
         FileCount = 0
 
@@ -432,7 +435,7 @@ Public Class Mail
         AttachmentSize = Marshal.SizeOf(GetType(MAPIFileDesc))
         iptrl = Marshal.AllocHGlobal(FileCount * AttachmentSize)
         attachmentFileDesc = New MAPIFileDesc
-        lPtr = iptrl.ToInt32
+        lPtr = iptrl.ToInt64
         ' The literal is -1 as an Integer, which tells MAPI not to place the attachment inside the
         ' body text.
         attachmentFileDesc.Position = &HFFFFFFFF
@@ -456,11 +459,11 @@ Public Class Mail
     Private Sub Cleanup(ByRef oMessage As MAPIMessage)
         'release the resource assigned to Empfänger info when finished
         Dim Reclistsize As Integer = Marshal.SizeOf(GetType(MAPIRecipDesc))
-        Dim Recl As Integer = 0
+        Dim Recl As Long = 0
         Dim Empfängercount As Integer = 0
 
         If oMessage.Recipients <> IntPtr.Zero Then
-            Recl = CType(oMessage.Recipients, IntPtr).ToInt32
+            Recl = CType(oMessage.Recipients, IntPtr).ToInt64
 
             ' DestroyStructure releases the ANSI strings that StructureToPtr allocated for each
             ' descriptor before the array itself is freed.
@@ -477,7 +480,7 @@ Public Class Mail
 
             Reclistsize = Marshal.SizeOf(GetType(MAPIFileDesc))
 
-            Recl = CType(oMessage.Files, Integer)
+            Recl = CType(oMessage.Files, IntPtr).ToInt64
 
             For Empfängercount = 0 To oMessage.FileCount - 1
                 Marshal.DestroyStructure(CType(Recl, IntPtr), GetType(MAPIFileDesc))
