@@ -240,7 +240,7 @@ Namespace RenraRia.Localization
                                         Enums = GetResources(Culture, oType)
                                         Values = GetResourceIndicies(oType)
 
-                                        If Enums.Length <> Values.Length Then Stop
+                                        If Enums.Length <> Values.Length Then Continue For
 
                                         oINI.SectionAddIfNotExist(CultureClass, True)
                                         ' Writing a key that already exists overwrites it, so
@@ -252,7 +252,7 @@ Namespace RenraRia.Localization
                                         End With
                                     Catch ex As ApplicationException
                                     Catch ex As Exception
-                                        Stop
+                                        Continue For
                                     End Try
                                 Next
                             Next
@@ -294,7 +294,7 @@ Namespace RenraRia.Localization
                         Enums = GetResources(Culture, oType)
                         Values = GetResourceIndicies(oType)
 
-                        If Enums.Length <> Values.Length Then Stop
+                        If Enums.Length <> Values.Length Then Continue For
 
                         oINI.SectionAddIfNotExist(CultureClass, True)
                         With oINI.Item(CultureClass, True)
@@ -304,7 +304,7 @@ Namespace RenraRia.Localization
                         End With
                     Catch ex As ApplicationException
                     Catch ex As Exception
-                        Stop
+                        Continue For
                     End Try
                 Next
             Next
@@ -352,14 +352,14 @@ Namespace RenraRia.Localization
                                             Enums = GetResources(Culture, oType)
                                             Values = GetResourceIndicies(oType)
 
-                                            If Enums.Length <> Values.Length Then Stop
+                                            If Enums.Length <> Values.Length Then Continue For
 
                                             For n As Integer = 0 To Values.GetUpperBound(0)
                                                 oReader.AddResource(CultureClass & Values(n), Enums(n))
                                             Next
                                         Catch ex As ApplicationException
                                         Catch ex As Exception
-                                            Stop
+                                            Continue For
                                         End Try
                                     Next
                                 Next

@@ -224,7 +224,7 @@ Namespace RenraRia.Localization
                                         Dim Resources As String() = GetAsmStrings(AuthorName, T)
                                         Dim Keys As String() = GetAsmKeys(T)
 
-                                        If Resources.Length <> Keys.Length Then Stop
+                                        If Resources.Length <> Keys.Length Then Continue For
 
                                         WPResFile.SectionAddIfNotExist(SectionName, True)
                                         Dim Sec As INI.Section = WPResFile.Item(SectionName, True)
@@ -234,7 +234,7 @@ Namespace RenraRia.Localization
                                         Sec = Nothing
                                     Catch ex As ApplicationException
                                     Catch ex As Exception
-                                        Stop
+                                        Continue For
                                     End Try
                                 Next
                             Next
@@ -273,7 +273,7 @@ Namespace RenraRia.Localization
                         Dim Resources As String() = GetAsmStrings(AuthorName, T)
                         Dim Keys As String() = GetAsmKeys(T)
 
-                        If Resources.Length <> Keys.Length Then Stop
+                        If Resources.Length <> Keys.Length Then Continue For
 
                         WPResFile.SectionAddIfNotExist(SectionName, True)
                         Dim Sec As INI.Section = WPResFile.Item(SectionName, True)
@@ -283,7 +283,7 @@ Namespace RenraRia.Localization
                         Sec = Nothing
                     Catch ex As ApplicationException
                     Catch ex As Exception
-                        Stop
+                        Continue For
                     End Try
                 Next
             Next
@@ -337,14 +337,14 @@ Namespace RenraRia.Localization
                                             Dim Resources As String() = GetAsmStrings(AuthorName, T)
                                             Dim Keys As String() = GetAsmKeys(T)
 
-                                            If Resources.Length <> Keys.Length Then Stop
+                                            If Resources.Length <> Keys.Length Then Continue For
 
                                             For R As Integer = 0 To Keys.GetUpperBound(0)
                                                 RW.AddResource(SectionName & Keys(R), Resources(R))
                                             Next
                                         Catch ex As ApplicationException
                                         Catch ex As Exception
-                                            Stop
+                                            Continue For
                                         End Try
                                     Next
                                 Next
