@@ -373,6 +373,10 @@ Public Class ColorButton
         _ClientRectangle = ClientRectangle
         If ClientSize.Width < 4 OrElse ClientSize.Height < 4 Then _
             Exit Sub
+        Dim oldPen As Pen = _FramePen
+        Dim oldBorder As GraphicsPath = _DrawPathBorder
+        Dim oldFocus As GraphicsPath = _DrawPathFocus
+        Dim oldArea As GraphicsPath = _DrawPathArea
         Select Case _ButtonStyle
             Case ColorButtonStyle.Standard
                 '3D
@@ -388,6 +392,10 @@ Public Class ColorButton
                 InitStyleModern()
                 _FramePen = New Pen(_FramePen.Color, 2)
         End Select
+        If oldPen IsNot Nothing AndAlso oldPen IsNot _FramePen Then oldPen.Dispose()
+        If oldBorder IsNot Nothing AndAlso oldBorder IsNot _DrawPathBorder Then oldBorder.Dispose()
+        If oldFocus IsNot Nothing AndAlso oldFocus IsNot _DrawPathFocus Then oldFocus.Dispose()
+        If oldArea IsNot Nothing AndAlso oldArea IsNot _DrawPathArea Then oldArea.Dispose()
 
         'Alte Brushes kacken
         Try
