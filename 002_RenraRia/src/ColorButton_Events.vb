@@ -15,6 +15,7 @@ Partial Public Class ColorButton
         Set(value As Color)
             ' The brush is kept in step with ForeColor, which is used only for hovered and pressed
             ' text.
+            If _BrushForeColor IsNot Nothing Then _BrushForeColor.Dispose()
             _BrushForeColor = New SolidBrush(value)
             MyBase.ForeColor = value
         End Set
@@ -161,8 +162,8 @@ Partial Public Class ColorButton
 
     ''' <summary>
     ''' The fill precedence is: mouse inside (left button pressed, otherwise hot), then Space held,
-    ''' then checked, then the standard background. Hover is tested against this paint's clip
-    ''' rectangle, not the whole control.
+    ''' then checked, then the standard background. Hover is tested against the whole client
+    ''' rectangle, not this paint's clip rectangle.
     ''' </summary>
     Protected Overrides Sub OnPaint(e As System.Windows.Forms.PaintEventArgs)
         Dim c As Color
@@ -203,7 +204,7 @@ Partial Public Class ColorButton
         'Enabled-Format anzeigen (unabhängig)
         If Enabled = True Then
             'Aktiviert: Maus über, geklickt, Pressed oder Standard-Hintergrund
-            If e.ClipRectangle.Contains(PointToClient(MousePosition)) Then
+            If ClientRectangle.Contains(PointToClient(MousePosition)) Then
                 Select Case MouseButtons
                     Case Windows.Forms.MouseButtons.Left
                         bMouseClick = True
