@@ -93,13 +93,15 @@ Public Class ErrorContainer
 
     ' The active handler decides whether the entry is kept. Returning False drops it.
     If (RunErrHandler(lobjError)) Then
-      ReDim Preserve mv_aError(mv_lError)
       ' Adds a new entry with the same values to RenraRia.Debug.Root while the switch holds a
       ' container there.
       lobjError.Raise()
 
-      mv_aError(mv_lError) = lobjError
-      mv_lError += 1
+      SyncLock mv_ThreadSync
+        ReDim Preserve mv_aError(mv_lError)
+        mv_aError(mv_lError) = lobjError
+        mv_lError += 1
+      End SyncLock
     End If
   End Sub
 
@@ -107,13 +109,14 @@ Public Class ErrorContainer
   ''' This overload skips the handler chain, so the entry is always stored.
   ''' </summary>
   Public Overloads Sub Raise(ByVal aError As ErrorSingle)
-    ReDim Preserve mv_aError(mv_lError)
-
     ' Forwards this same object to Root, not a rebuilt entry.
     aError.Raise(aError)
 
-    mv_aError(mv_lError) = aError
-    mv_lError += 1
+    SyncLock mv_ThreadSync
+      ReDim Preserve mv_aError(mv_lError)
+      mv_aError(mv_lError) = aError
+      mv_lError += 1
+    End SyncLock
 
     RaiseEvent OnResize()
     RaiseEvent OnError(aError)
@@ -206,7 +209,7 @@ Public Class ErrorContainer
     Dim lsError As New Text.StringBuilder
 
     For Each lError As ErrorSingle In mv_aError
-      lsError.AppendLine(lError.ToString(False))
+      lsError.AppendLine(lError.ToString(abHex))
     Next
 
     Return lsError.ToString
@@ -306,13 +309,13 @@ Public Class ErrorSingle
     If abHex = False Then
       Return Number.ToString & vbTab & Description.ToString
     ElseIf abHex = True Then
-      Return Number.ToString & vbTab & Description.ToString & vbTab & Creator.ToString & ")" & Cause.ToString & "("
+      Return Number.ToString & vbTab & Description.ToString & vbTab & Creator.ToString & ")" & Convert.ToString(Cause) & "("
     End If
     Return Nothing
   End Function
 
   Overloads Function ToStringHex() As String
-    Return Number.ToString("Y") & vbTab & Description.ToString & vbTab & Creator.ToString & ")" & Cause.ToString & "("
+    Return Number.ToString("X") & vbTab & Description.ToString & vbTab & Creator.ToString & ")" & Convert.ToString(Cause) & "("
   End Function
 End Class
 

@@ -85,18 +85,22 @@ Public Class ErrorContainer
         'If there is no other Errorhandler micro, we will raise the Virtual Error Panel.
         If RunErrHandler(w) Then
             w.Raise()
-            ReDim Preserve mv_aError(CInt(mv_lError))
-            mv_aError(mv_lError) = w
-            mv_lError += 1
+            SyncLock mv_ThreadSync
+                ReDim Preserve mv_aError(CInt(mv_lError))
+                mv_aError(mv_lError) = w
+                mv_lError += 1
+            End SyncLock
         End If
     End Sub
 
     'The shared function will also be called from the error Instance if Structure / ErrorSingle..
     Public Sub Raise(ByVal h As ErrorSingle)
         h.Raise(h)          'Shared function expects anointent to be raised.
-        ReDim Preserve mv_aError(CInt(mv_lError))
-        mv_aError(mv_lError) = h    'add it to the virtual error panel
-        mv_lError += 1
+        SyncLock mv_ThreadSync
+            ReDim Preserve mv_aError(CInt(mv_lError))
+            mv_aError(mv_lError) = h    'add it to the virtual error panel
+            mv_lError += 1
+        End SyncLock
 
         RaiseEvent OnResize() 'Raise an resize event to grow the datagrid..
         RaiseEvent OnError(h)       'and finally, click?

@@ -105,7 +105,7 @@ Public Class ErrorSingle
             Case False
                 Return Number.ToString + "|" + Description.ToString()
             Case True
-                Return Number.ToString + "|" + Description.ToString() + "|" + Creator.ToString() + CStr(")") + Cause.ToString() + CStr("(")
+                Return Number.ToString + "|" + Description.ToString() + "|" + Creator.ToString() + CStr(")") + If(Cause Is Nothing, "", Cause.ToString()) + CStr("(")
             Case Else
                 Return Nothing
         End Select
@@ -125,6 +125,6 @@ Public Class ErrorSingle
 
     'ToStringHex - returns a detailed error stack.
     Public Function ToStringHex() As String
-        Return Number.ToString("X") + "|" + Description.ToString() + "|" + Creator.ToString() + CStr(")") + Cause.ToString() + CStr("|")
+        Return Number.ToString("X") + "|" + Description.ToString() + "|" + Creator.ToString() + CStr(")") + If(Cause Is Nothing, "", Cause.ToString()) + CStr("|")
     End Function
 End Class
