@@ -95,7 +95,7 @@ Public Class DataGridView
         Next
 
         ' Aktuelle Zelle wiederherstellen.
-        If curRow > 0 Then .CurrentCell = .Rows(curRow - 1).Cells(curCol)
+        If curRow > 0 AndAlso Array.IndexOf(indices, curRow) >= 0 Then .CurrentCell = .Rows(curRow - 1).Cells(curCol)
 
         ' Rows auswählen.
         For k = 0 To indices.GetUpperBound(0)
@@ -607,7 +607,7 @@ Public Class DataGridView
           Case DataGridViewAdvancedCellBorderStyle.Single
 
             Using gridPen As New Pen(grid.GridColor)
-              gfx.DrawRectangle(gridPen, cellBounds)
+              gfx.DrawRectangle(gridPen, topLeft.X, topLeft.Y, bottomRight.X - topLeft.X, bottomRight.Y - topLeft.Y)
             End Using
             Exit Sub
 
@@ -889,7 +889,7 @@ Public Class DataGridView
 
         Case DataGridViewAdvancedCellBorderStyle.InsetDouble
 
-          bounds.Inflate(0, -1)
+          bounds.Inflate(0, -2)
 
         Case DataGridViewAdvancedCellBorderStyle.Inset
 
@@ -1651,6 +1651,7 @@ Public Class DataGridView
           If .Frozen Then
 
             bounds.X += .Width
+            bounds.Width -= .Width
 
           Else
 
@@ -1672,6 +1673,7 @@ Public Class DataGridView
           If .Frozen Then
 
             bounds.Y += .Height
+            bounds.Height -= .Height
 
           Else
 
