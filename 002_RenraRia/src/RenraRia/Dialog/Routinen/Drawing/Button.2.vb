@@ -73,14 +73,29 @@ Namespace RenraRia.Dialog.Routinen.Drawing
 				Me._ClientRectangle = r
 				Select Case Me._ButtonStyle
 					Case ColorButton.ColorButtonStyle.Standard
+						ReleaseBorder()
 						CalculateStandardBorder()
 					Case ColorButton.ColorButtonStyle.Flat
+						ReleaseBorder()
 						CalculateFlatBorder()
 					Case ColorButton.ColorButtonStyle.UserControl
+						ReleaseBorder()
 						CalculateUserControlBorder()
 					Case ColorButton.ColorButtonStyle.Modern
+						ReleaseBorder()
 						CalculateModernBorder()
 				End Select
+			End Sub
+
+			Private Sub ReleaseBorder()
+				If Me._DrawPathBorder IsNot Nothing Then Me._DrawPathBorder.Dispose()
+				If Me._DrawPathFocus IsNot Nothing Then Me._DrawPathFocus.Dispose()
+				If Me._DrawPathArea IsNot Nothing Then Me._DrawPathArea.Dispose()
+				If Me._Region IsNot Nothing Then Me._Region.Dispose()
+				Me._DrawPathBorder = Nothing
+				Me._DrawPathFocus = Nothing
+				Me._DrawPathArea = Nothing
+				Me._Region = Nothing
 			End Sub
 
 			Private Sub CalculateStandardBorder()
@@ -149,7 +164,8 @@ Namespace RenraRia.Dialog.Routinen.Drawing
 				borderPath(11).X = borderPath(8).X
 				borderPath(11).Y = borderPath(2).Y
 
-				' One type byte per point. All are marked as lines, so the figure has no curves.
+				' One type byte per point. The first starts the figure, the rest are lines and the
+				' last closes it, so the figure has no curves.
 				Dim types As Byte() = New Byte(borderPath.GetUpperBound(0)) {}
 
 			    Dim i = 0
@@ -158,6 +174,9 @@ Namespace RenraRia.Dialog.Routinen.Drawing
 			        types(i) = CByte(PathPointType.Line)
 			        i += 1
 			    End While
+
+				types(0) = CByte(PathPointType.Start)
+				types(upperBound) = CByte(PathPointType.Line Or PathPointType.CloseSubpath)
 
 				Return New GraphicsPath(borderPath, types)
 			End Function
@@ -712,7 +731,7 @@ Namespace RenraRia.Dialog.Routinen.Drawing
             <DefaultValue(GetType(Boolean), "False")>
             <DescriptionAttribute("Legt fest, ob Bild gestreckt werden soll")>
             Public Property StretchImage() As Boolean
-            <DefaultValue(GetType(Boolean), "LowerRight")>
+            <DefaultValue(GetType(Graphics.Text3DDirection), "LowerRight")>
             <DescriptionAttribute("3D-Text-Anzeige festlegen")>
             Public Property Text3D() As Graphics.Text3DDirection
             <Description("Textrichtung"), DefaultValue(GetType(OrientationFlag), "Horizontal")>
