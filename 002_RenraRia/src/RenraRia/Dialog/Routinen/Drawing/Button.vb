@@ -112,11 +112,12 @@ Namespace RenraRia.Dialog.Routinen.Drawing
 		''' </summary>
 		Private Shared Sub PaintImage(graphic As System.Drawing.Graphics, bounds As Rectangle, picture As System.Drawing.Image, Optional alignment As System.Drawing.ContentAlignment = System.Drawing.ContentAlignment.MiddleCenter, Optional enabled As Boolean = True, Optional clip As Boolean = False)
 			Dim OldClip As Region = graphic.Clip
+			Dim NewClip As New Region(bounds)
 
 			Try
 				' Clipping crops an image larger than its slot. An empty bounds clips everything
 				' away, so nothing shows.
-				graphic.Clip = New Region(bounds)
+				graphic.Clip = NewClip
 				If enabled Then
 					Select Case alignment
 						Case System.Drawing.ContentAlignment.BottomCenter
@@ -176,6 +177,8 @@ Namespace RenraRia.Dialog.Routinen.Drawing
 				End If
 			Finally
 				graphic.Clip = OldClip
+				OldClip.Dispose()
+				NewClip.Dispose()
 			End Try
 		End Sub
 #End Region
