@@ -139,7 +139,7 @@ Public Class Graphics
         ' Truncate drops fractions. Bounds (2.6, 4.2, 30.9, 20.5) become (2, 4, 30, 20).
         Dim rc As Rectangle = Rectangle.Truncate(path.GetBounds)
         Dim oldClip As Region = graphic.Clip
-        graphic.Clip.Intersect(New Region(path))
+        graphic.SetClip(path, CombineMode.Intersect)
         ' This sets FillMode on the caller's path object. It stays Alternate after the call.
         path.FillMode = FillMode.Alternate
         Dim halfHeight As Integer = rc.Height >> 1, heightOne As Integer = halfHeight + 1
@@ -194,6 +194,7 @@ Public Class Graphics
         End Using
         bmp.RotateFlip(RotateFlip)
         Dim brush As TextureBrush = New TextureBrush(bmp)
+        bmp.Dispose()
         brush.WrapMode = WrapMode.Tile
         Return brush
     End Function
@@ -294,7 +295,7 @@ Black:
         Dim state As GraphicsState = graphics.Save
         Try
             Dim upper, bottom As Color, rect As Rectangle, VerlaufEndPoint As Point
-            graphics.Clip.Intersect(New Region(path))
+            graphics.SetClip(path, CombineMode.Intersect)
             ' This changes the FillMode of the caller's path, which stays Alternate afterwards.
             path.FillMode = FillMode.Alternate
             Select Case Type
@@ -492,7 +493,7 @@ Black:
         Try
             Dim upperDiv, bottomDiv, upper, bottom As Color, rectDiv As Rectangle, rect As Rectangle
             Dim WhiteLineHeight As Integer = CInt(-3 * drawrect.Height / 100) - 1
-            graphics.Clip.Intersect(New Region(path))
+            graphics.SetClip(path, CombineMode.Intersect)
             path.FillMode = FillMode.Alternate
             Select Case Type
                 Case BarType.Standard
@@ -615,6 +616,7 @@ Black:
         End Using
         bmp.RotateFlip(RotateFlip)
         Dim brush As TextureBrush = New TextureBrush(bmp)
+        bmp.Dispose()
         brush.WrapMode = WrapMode.Tile
         Return brush
     End Function
@@ -639,6 +641,7 @@ Black:
         End Using
         bmp.RotateFlip(RotateFlip)
         Dim brush As TextureBrush = New TextureBrush(bmp)
+        bmp.Dispose()
         brush.WrapMode = WrapMode.Tile
         Return brush
     End Function
@@ -690,34 +693,40 @@ Black:
             ' Only R = G = B = 0 reaches this branch, including Color.Empty and transparent black.
             Case Is = 0
                 ' Schwarze Farben
-                graphic.FillRectangle(New SolidBrush(color), 0, heightOne, rc.Width, halfHeight)
-                graphic.FillRectangle(New LinearGradientBrush(ZeroPoint, VerlaufUpperPoint, SetBrightness(color, 0.6), color), 0, 0, rc.Width, heightOne)
+                FillAndDispose(graphic, New SolidBrush(color), 0, heightOne, rc.Width, halfHeight)
+                FillAndDispose(graphic, New LinearGradientBrush(ZeroPoint, VerlaufUpperPoint, SetBrightness(color, 0.6), color), 0, 0, rc.Width, heightOne)
             Case Is < 0.3F
                 ' dunklere bzw dunkle Farben
-                graphic.FillRectangle(New LinearGradientBrush(ZeroPoint, VerlaufDownerPoint, ModifyBrightness(color, 0.9), ModifyBrightness(color, 0.8)), 0, heightOne, rc.Width, halfHeight)
-                graphic.FillRectangle(New LinearGradientBrush(ZeroPoint, VerlaufUpperPoint, ModifyBrightness(color, 2), color), 0, 0, rc.Width, heightOne)
+                FillAndDispose(graphic, New LinearGradientBrush(ZeroPoint, VerlaufDownerPoint, ModifyBrightness(color, 0.9), ModifyBrightness(color, 0.8)), 0, heightOne, rc.Width, halfHeight)
+                FillAndDispose(graphic, New LinearGradientBrush(ZeroPoint, VerlaufUpperPoint, ModifyBrightness(color, 2), color), 0, 0, rc.Width, heightOne)
             Case Is > 0.8F
                 ' hellere bzw sehr hell Farben
-                graphic.FillRectangle(New LinearGradientBrush(ZeroPoint, VerlaufDownerPoint, ModifyBrightness(color, 0.8), ModifyBrightness(color, 1.3)), 0, heightOne, rc.Width, halfHeight)
-                graphic.FillRectangle(New LinearGradientBrush(ZeroPoint, VerlaufUpperPoint, ModifyBrightness(color, 1.6), color), 0, 0, rc.Width, heightOne)
+                FillAndDispose(graphic, New LinearGradientBrush(ZeroPoint, VerlaufDownerPoint, ModifyBrightness(color, 0.8), ModifyBrightness(color, 1.3)), 0, heightOne, rc.Width, halfHeight)
+                FillAndDispose(graphic, New LinearGradientBrush(ZeroPoint, VerlaufUpperPoint, ModifyBrightness(color, 1.6), color), 0, 0, rc.Width, heightOne)
             ' Colours with lightness from 0.3 to 0.8 get only slight shading, within about 7 % of
             ' the base colour on top.
             Case Else
                 ' normale farben wie hell und dunkler
-                graphic.FillRectangle(New LinearGradientBrush(ZeroPoint, VerlaufDownerPoint, ModifyBrightness(color, 0.85), ModifyBrightness(color, 0.75)), 0, heightOne, rc.Width, halfHeight)
-                graphic.FillRectangle(New LinearGradientBrush(ZeroPoint, VerlaufUpperPoint, ModifyBrightness(color, 1.025), ModifyBrightness(color, 0.935)), 0, 0, rc.Width, heightOne)
+                FillAndDispose(graphic, New LinearGradientBrush(ZeroPoint, VerlaufDownerPoint, ModifyBrightness(color, 0.85), ModifyBrightness(color, 0.75)), 0, heightOne, rc.Width, halfHeight)
+                FillAndDispose(graphic, New LinearGradientBrush(ZeroPoint, VerlaufUpperPoint, ModifyBrightness(color, 1.025), ModifyBrightness(color, 0.935)), 0, 0, rc.Width, heightOne)
         End Select
 
         ' The white highlight is drawn last, over the top band of every brightness class. Drawn
         ' first, the coloured fill would cover it.
-        graphic.FillRectangle(New LinearGradientBrush(ZeroPoint, VerlaufUpperPoint, UpperWhiteColor, UnderWhiteColor), 0, 0, rc.Width, heightOne)
+        FillAndDispose(graphic, New LinearGradientBrush(ZeroPoint, VerlaufUpperPoint, UpperWhiteColor, UnderWhiteColor), 0, 0, rc.Width, heightOne)
         graphic.ResetTransform()
+    End Sub
+
+    Private Shared Sub FillAndDispose(ByVal graphic As System.Drawing.Graphics, ByVal brush As Brush, ByVal x As Integer, ByVal y As Integer, ByVal width As Integer, ByVal height As Integer)
+        Using brush
+            graphic.FillRectangle(brush, x, y, width, height)
+        End Using
     End Sub
 
     Public Shared Sub DrawGlassBar(ByVal path As GraphicsPath, ByVal color As Color, ByVal graphic As System.Drawing.Graphics)
         Dim rc As Rectangle = Rectangle.Truncate(path.GetBounds)
         Dim oldClip As Region = graphic.Clip
-        graphic.Clip.Intersect(New Region(path))
+        graphic.SetClip(path, CombineMode.Intersect)
         path.FillMode = FillMode.Alternate
         Dim halfHeight As Integer = rc.Height >> 1, heightOne As Integer = halfHeight + 1
         Dim VerlaufUpperPoint As New PointF(0, heightOne), VerlaufDownerPoint As New PointF(0, halfHeight)
@@ -767,6 +776,7 @@ Black:
         End Using
         bmp.RotateFlip(RotateFlip)
         Dim brush As TextureBrush = New TextureBrush(bmp)
+        bmp.Dispose()
         brush.WrapMode = WrapMode.Tile
         Return brush
     End Function
@@ -884,6 +894,7 @@ Black:
         End Using
         bmp.RotateFlip(RotateFlip)
         Dim brush As TextureBrush = New TextureBrush(bmp)
+        bmp.Dispose()
         brush.WrapMode = WrapMode.Tile
         Return brush
     End Function
