@@ -72,9 +72,9 @@ Partial Public Class BMP
         JPEG = 4
         PNG = 5
         AlphaBitFields = 6
-        CMYK = 7
-        CMYKRLE8 = 8
-        CMYKRLE4 = 9
+        CMYK = 11
+        CMYKRLE8 = 12
+        CMYKRLE4 = 13
         ' Names under which other parts of the program call the same values
         BI_RGB = RGB
         BI_RLE8 = RLE8
