@@ -330,6 +330,7 @@ Public Class ColorButton
             Return MyBase.ForeColor
         End Get
         Set(value As Color)
+            _BrushForeColor.Dispose()
             _BrushForeColor = New SolidBrush(value)
             MyBase.ForeColor = value
         End Set
@@ -379,6 +380,7 @@ Public Class ColorButton
         ' Paths and brushes are only built when the client area is at least 4 by 4 pixels. Below
         ' that, the previous objects are kept.
         If Me.ClientSize.Width >= 4 AndAlso Me.ClientSize.Height >= 4 Then
+            Dim oldFramePen As Pen = _FramePen
             Select Case _ButtonStyle
                 Case ColorButtonStyle.Standard
                     CreateStandardPaths()
@@ -394,6 +396,7 @@ Public Class ColorButton
                     ' The frame pen is recreated with its current color. Only Modern uses width 2.
                     _FramePen = New Pen(_FramePen.Color, 2)
             End Select
+            If oldFramePen IsNot _FramePen Then oldFramePen.Dispose()
             If _BrushStandard IsNot Nothing Then
                 Try
                     _BrushStandard.Dispose()
@@ -447,6 +450,7 @@ Public Class ColorButton
     End Sub
 
     Private Sub CreateModernPaths()
+        DisposeDrawPaths()
         _ClientRectangle = ClientRectangle
         ' The clip region is 2 pixels larger on each side and its radius is 4 larger than the
         ' border's. This keeps the 2-pixel, anti-aliased Modern border inside the region.
@@ -487,6 +491,7 @@ Public Class ColorButton
     End Function
 
     Private Sub CreateUserControlPaths()
+        DisposeDrawPaths()
         Dim rc As Rectangle = ClientRectangle
         rc.Offset(_UserOffset.Width, _UserOffset.Height)
         rc.Width += _UserResize.Width
@@ -502,6 +507,7 @@ Public Class ColorButton
     End Sub
 
     Private Sub CreateFlatPaths()
+        DisposeDrawPaths()
         _ClientRectangle = ClientRectangle
         Dim rc As Rectangle = ClientRectangle
         ' The region extends 2 pixels past the client area on the right and bottom. The focus and
@@ -528,11 +534,18 @@ Public Class ColorButton
         Return res
     End Function
 
+    Private Sub DisposeDrawPaths()
+        If _DrawPathBorder IsNot Nothing Then _DrawPathBorder.Dispose()
+        If _DrawPathFocus IsNot Nothing Then _DrawPathFocus.Dispose()
+        If _DrawPathArea IsNot Nothing Then _DrawPathArea.Dispose()
+    End Sub
+
     Private Sub CreateStandardPaths()
         Dim rc As Rectangle = ClientRectangle
         ' Skin styles other than Vista and Windows8 leave the Region and paths as they were.
         Select Case Skin.SkinStyle
             Case Skin.SkinStyleMember.Vista
+                DisposeDrawPaths()
                 rc.Width += 1
                 rc.Height += 1
                 Region = New Region(GetStandardBorderPath(rc))
@@ -546,6 +559,7 @@ Public Class ColorButton
             ' drawn rectangle covers width+1 pixels. For example, an 80x24 client gives region
             ' 1,1,78,22 and border 1,1,77,21.
             Case Skin.SkinStyleMember.Windows8
+                DisposeDrawPaths()
                 rc.Inflate(-1, -1)
                 Region = New Region(rc)
                 rc.Width -= 1
@@ -646,6 +660,12 @@ Public Class ColorButton
         MyBase.OnStyleChanged(e)
     End Sub
 
+    Protected Overrides Sub OnForeColorChanged(e As EventArgs)
+        _BrushForeColor.Dispose()
+        _BrushForeColor = New SolidBrush(ForeColor)
+        MyBase.OnForeColorChanged(e)
+    End Sub
+
     Protected Overrides Sub OnKeyDown(kevent As KeyEventArgs)
         ' KeyData must be exactly Space, so Space with a modifier key does not show the pressed
         ' look.
@@ -715,9 +735,9 @@ Public Class ColorButton
         Select Case Me.Enabled
             Case True
                 ' Hot and pressed are decided by whether the current pointer position lies inside
-                ' the clip rectangle. The left mouse button alone selects the pressed look over
+                ' the client rectangle. The left mouse button alone selects the pressed look over
                 ' the hover look.
-                If e.ClipRectangle.Contains(PointToClient(MousePosition)) Then
+                If ClientRectangle.Contains(PointToClient(MousePosition)) Then
                     Select Case MouseButtons
                         Case MouseButtons.Left
                             isPressed = True
@@ -756,7 +776,9 @@ Public Class ColorButton
                                             Exit Do
                                         End If
                                     Loop
-                                    e.Graphics.FillRectangle(New SolidBrush(c), e.ClipRectangle)
+                                    Using cb As SolidBrush = New SolidBrush(c)
+                                        e.Graphics.FillRectangle(cb, e.ClipRectangle)
+                                    End Using
                             End Select
                             Select Case BackColor.A
                                 Case 255
@@ -807,7 +829,9 @@ Public Class ColorButton
                                 Exit Do
                             End If
                         Loop
-                        e.Graphics.FillRectangle(New SolidBrush(upperLeftColor), e.ClipRectangle)
+                        Using ub As SolidBrush = New SolidBrush(upperLeftColor)
+                            e.Graphics.FillRectangle(ub, e.ClipRectangle)
+                        End Using
                     ' A partly transparent BackColor gives a faint tint with alpha 32 of 255,
                     ' about 12.5 percent. The checked color is used when checked.
                     Case Else
