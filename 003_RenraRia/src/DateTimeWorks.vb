@@ -62,6 +62,8 @@ Public Class DateWorks
             tag = Nothing
         Next
 
+        ' The dirty state is reset before the colour is chosen, so the import highlight is kept.
+        If mv_Dirty Then Dirty = False
         If bFromPic Then
             mv_DateTime.BackColor = Color.MediumAquamarine
         Else
@@ -80,10 +82,6 @@ Public Class DateWorks
             End With
         End If
 
-        ' This runs after the colour is chosen, and setting Dirty to False turns MediumAquamarine
-        ' back to Window. A forced reload of an edited field therefore ends without the import
-        ' highlight.
-        If mv_Dirty Then Dirty = False
         mv_bInternWorks = False
 
     End Sub
@@ -268,7 +266,7 @@ Public Class TimeWorks
 
         mv_bInternWorks = True
 
-        ' An exception outside the UTCDateTime branch ends the loop and skips the colour step. The
+        ' A tag whose value fails to convert is skipped, and the earlier value stays. The
         ' dirty reset and flag reset below still run.
         Try
             Dim bFromPic As Boolean = False
@@ -282,6 +280,7 @@ Public Class TimeWorks
                 End If
 
                 Dim tag As IPTCTag = mv_IPTCTags(iIndex)
+                Try
                 Select Case mv_IPTCTags(iIndex).ValueType
                     Case IPTCValueType.String
                         ' String tags go through the IPTCTime item, not Text.
@@ -304,11 +303,15 @@ Public Class TimeWorks
                         'Do nothing
 
                 End Select
+                Catch ex As Exception
+
+                End Try
                 tag = Nothing
             Next
 
             If mv_IPTCTags.Length = 0 Then mv_Time(RenraRia.Dialog.Routinen.TimeBasics.DateTimeType.IPTCTime) = vbNullString
 
+            If mv_Dirty Then Dirty = False
             If bFromPic Then
                 mv_Time.BackColor = Color.MediumAquamarine
             Else
