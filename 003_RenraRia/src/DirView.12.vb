@@ -293,6 +293,8 @@ Partial Public Class DirView
                                                DragDropEffects.Link Or _
                                                DragDropEffects.Scroll)
 
+            _DragNode = Nothing
+
             ' Any effect other than None means the target may have changed the folder tree, so the
             ' view is rebuilt.
             Select Case results
@@ -365,7 +367,7 @@ Partial Public Class DirView
         ' step sideways.
         If PointTV.Y < 5 Then 'Path ScrollUp
 
-            If Not tv.Nodes(0) Is tv.TopNode Then
+            If tv.Nodes.Count > 0 AndAlso Not tv.Nodes(0) Is tv.TopNode Then
 
                 Try
                     tv.SuspendLayout()
