@@ -20,13 +20,13 @@ Namespace Global
         Public Sub ExifNodeAdd(ByVal tnc As TreeNodeCollection, ByRef tg As PT.IFDTag, ByVal imgType As Integer, Optional ByVal append As Boolean = True)
             Select Case TypeOf tg.Value Is PT.IFD
                 Case True
-                    ExifNodeAdd(tnc, DirectCast(tg.Value, PT.IFD), imgType, False, True)
+                    ExifNodeAdd(tnc, DirectCast(tg.Value, PT.IFD), imgType, False, append)
                     Return
                 Case False
             End Select
             Select Case TypeOf tg.Value Is PT.Tiff
                 Case True
-                    ExifNodeAdd(tnc, DirectCast(tg.Value, PT.Tiff).Page(0), imgType, False, True)
+                    ExifNodeAdd(tnc, DirectCast(tg.Value, PT.Tiff).Page(0), imgType, False, append)
                     Return
                 Case False
             End Select
@@ -34,7 +34,7 @@ Namespace Global
                 Case True
                     Select Case DirectCast(tg.Value, PT.MakerNotes).Accessable
                         Case True
-                            ExifNodeAdd(tnc, DirectCast(tg.Value, PT.MakerNotes).IFD, imgType, False, True)
+                            ExifNodeAdd(tnc, DirectCast(tg.Value, PT.MakerNotes).IFD, imgType, False, append)
                             Return
                         Case False
                             '' Dump the raw MakerNotes binary data
