@@ -102,7 +102,7 @@ Partial Public Class IPTCTag
         If _LocalizationBase IsNot Nothing Then
             Dim resLoc As INI.Section = _LocalizationBase.LoadResourceDataSection(cultureName, GetResourceClassName())
             If resLoc IsNot Nothing Then
-                _Resources = LanguageResourceBase.LoadLocalizationFromSection(resLoc, System.Enum.GetNames(GetType(ResourceIndex)), GetLocalResources("", Nothing))
+                _Resources = LanguageResourceBase.LoadLocalizationFromSection(resLoc, System.Enum.GetNames(GetType(ResourceIndex)), GetLocalResources(cultureName, Nothing))
                 If _Resources IsNot Nothing Then
                     _CurrentCultureName = cultureName
                     Return
