@@ -27,7 +27,7 @@ Partial Public Class IPTCTag
                         Case 30
                             Return _Resources(4)
                         Case 40
-                            Return _Resources(6)
+                            Return _Resources(5)
                         Case 50
                             Return _Resources(6)
                         Case 60
@@ -78,7 +78,7 @@ Partial Public Class IPTCTag
                         Case 27
                             Return _Resources(27)
                         Case 30
-                            Return _Resources(35)
+                            Return _Resources(28)
                         Case 35
                             Return _Resources(29)
                         Case 37
