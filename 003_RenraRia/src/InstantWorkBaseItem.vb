@@ -202,6 +202,7 @@ Public Class InstantWorkBaseItem
     ''' </summary>
     Public Overrides Sub Rotate(ByVal Center As SizeF, ByVal Direction As Integer)
         MyBase.Rotate(Center, Direction)
+        If (_Image Is Nothing) Then Return
         Select Case Direction
             Case 90
                 _Image.RotateFlip(Drawing.RotateFlipType.Rotate270FlipNone)
