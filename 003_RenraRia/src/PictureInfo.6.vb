@@ -251,7 +251,7 @@ Partial Public Class PictureInfo
 			If _HotTracking AndAlso rowIndex <> _MouseLeftRow Then
 				' The nearest visible row above the previous hot row is repainted as well. Nothing
 				' is done when the previous row is -1 or 0.
-				For previousRow = _MouseLeftRow - 1 To 0 Step -1
+				For previousRow = Math.Min(_MouseLeftRow, .RowCount) - 1 To 0 Step -1
 					If .Rows.Item(previousRow).Visible Then
 						.InvalidateRow(previousRow)
 						Exit For
@@ -298,7 +298,7 @@ Partial Public Class PictureInfo
 		rowIndex = Me.GetRowAtPoint(DirectCast(sender, System.Windows.Forms.DataGridView), e.Location)
 		With DirectCast(sender, System.Windows.Forms.DataGridView)
 			If _HotTracking AndAlso rowIndex <> _MouseRightRow Then
-				For previousRow = _MouseRightRow - 1 To 0 Step -1
+				For previousRow = Math.Min(_MouseRightRow, .RowCount) - 1 To 0 Step -1
 					If .Rows.Item(previousRow).Visible Then
 						.InvalidateRow(previousRow)
 						Exit For
