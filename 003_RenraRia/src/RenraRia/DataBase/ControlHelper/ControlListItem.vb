@@ -33,7 +33,7 @@ Namespace RenraRia.DataBase.ControlHelper
                 Dim _Buffer As New StringBuilder
                 ' The first listed field is always added, even when blank. Later ones are added
                 ' only when not blank, each behind a separator.
-                _Buffer.Append(CStr(Record.Value(_Indicies(0))))
+                _Buffer.Append(CStrEx(Record.Value(_Indicies(0))))
                 Dim i As Integer
                 Dim strVal As String
                 For i = 1 To _Indicies.GetUpperBound(0)
