@@ -234,6 +234,9 @@ Namespace RenraRia.Dialog.Drawing
         End Sub
 
         Private Sub _Control_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles _Control.VisibleChanged
+            If _Control.Visible AndAlso _Control.IsHandleCreated AndAlso _Target Is Nothing Then
+                CreateDrawingSource()
+            End If
         End Sub
 
     End Class
