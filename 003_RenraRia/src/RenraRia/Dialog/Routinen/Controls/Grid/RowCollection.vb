@@ -95,6 +95,8 @@ Public Class RowCollection
 				r.Visible = True
 				_Rows.Add(r)
 
+				_Section.OnAddedItem(e)
+
 				Return r
 			Else
 				With _Section.Grid.Rows
@@ -222,7 +224,7 @@ Public Class RowCollection
 	Public Function Remove(h As DataGridViewRow) As Boolean Implements ICollection(Of DataGridViewRow).Remove
 		' The grid is touched only where section rows live in it; the result reports the list
 		' removal.
-		If (Not _Section.UseVirtualMode OrElse _Section.IsExpanded) Then _Section.Grid.Rows.Remove(h)
+		If (Not _Section.UseVirtualMode OrElse _Section.IsExpanded) AndAlso h.DataGridView Is _Section.Grid AndAlso h.Index > -1 Then _Section.Grid.Rows.Remove(h)
 
 		Return _Rows.Remove(h)
 	End Function
