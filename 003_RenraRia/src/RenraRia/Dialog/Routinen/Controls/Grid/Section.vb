@@ -45,7 +45,7 @@ Namespace RenraRia.Dialog.Routinen.Controls.Grid
             _Header.Section = Me
             _Grid.Rows.Add(_Header)
             _Rows = New RowCollection(Me)
-            If _DisplayText Is Nothing Then
+            If DisplayText Is Nothing Then
                 _Name = Name
             Else
                 _DisplayText = DisplayText
@@ -97,7 +97,7 @@ Namespace RenraRia.Dialog.Routinen.Controls.Grid
                 End If
             End With
             _Rows = New RowCollection(Me)
-            If _DisplayText Is Nothing Then
+            If DisplayText Is Nothing Then
                 _Name = Name
             Else
                 _DisplayText = DisplayText
@@ -230,7 +230,7 @@ Namespace RenraRia.Dialog.Routinen.Controls.Grid
                         End With
                     End If
 
-                    If _DisplayText Is Nothing Then
+                    If String.IsNullOrEmpty(_DisplayText) Then
                         _DisplayText = Name
                     End If
                 Else
@@ -327,7 +327,11 @@ Namespace RenraRia.Dialog.Routinen.Controls.Grid
                             Case True
                                 If _IsExpanded Then
                                     If _UseVirtualMode Then
-                                        If DoEvent Then
+                                        If DoEvent AndAlso _Header.DataGridView Is Nothing Then
+                                            ' A header outside the grid has no known position, so
+                                            ' the whole grid is rebuilt.
+                                            _Grid.ReBuildRows()
+                                        ElseIf DoEvent Then
                                             _Grid.Rows.InsertRange(_Header.Index + 1, _Rows.List.ToArray)
 
                                             Dim i As Integer
