@@ -58,7 +58,7 @@ Namespace RenraRia.Dialog.Routinen
                 Next
                 ' The current cell is moved before the selection is restored, so the reselection
                 ' is the last change made to the selection.
-                If iRow > 0 Then dg.CurrentCell = dg.Rows(iRow - 1).Cells(iColumn)
+                If iRow > 0 AndAlso Array.IndexOf(arrIndex, iRow) >= 0 Then dg.CurrentCell = dg.Rows(iRow - 1).Cells(iColumn)
                 For i As Integer = 0 To arrIndex.GetUpperBound(0)
                     dg.Rows(arrIndex(i) - 1).Selected = True
                 Next
@@ -146,7 +146,7 @@ Namespace RenraRia.Dialog.Routinen
                             ' SelectedRows is read afresh on each pass. Walking from its end keeps
                             ' i in range as every removal shrinks the collection by one.
                             For i As Integer = dg.SelectedRows.Count - 1 To 0 Step -1
-                                .RemoveAt(dg.SelectedRows.Item(i).Index)
+                                If Not dg.SelectedRows.Item(i).IsNewRow Then .RemoveAt(dg.SelectedRows.Item(i).Index)
                             Next
 
                             ' When no rows stay selected the method returns at once and leaves the
@@ -179,7 +179,7 @@ Namespace RenraRia.Dialog.Routinen
                         dg.CurrentCell = dg.Rows(iRow).Cells(iCol)
                     Case Else
                         ' An index past the end removes the last row instead of throwing.
-                        If idx >= .Count Then .RemoveAt(.Count - 1) : Exit Select
+                        If idx >= .Count Then .RemoveAt(If(dg.NewRowIndex = .Count - 1, .Count - 2, .Count - 1)) : Exit Select
 
                         .RemoveAt(idx)
                 End Select
@@ -347,7 +347,10 @@ Namespace RenraRia.Dialog.Routinen
                             g.DrawLine(gridLinePen, topLeft, bottomLeft)
                         Case DataGridViewAdvancedCellBorderStyle.Single
                             Using gridPen As Pen = New Pen(dgv.GridColor)
-                                g.DrawRectangle(gridPen, cellBounds)
+                                g.DrawLine(gridPen, topLeft, topRight)
+                                g.DrawLine(gridPen, topLeft, bottomLeft)
+                                g.DrawLine(gridPen, topRight, bottomRight)
+                                g.DrawLine(gridPen, bottomLeft, bottomRight)
                             End Using
                         ' With no overall style each side is drawn from its own style; double
                         ' lines are offset inwards the same way as above.
@@ -502,7 +505,7 @@ Namespace RenraRia.Dialog.Routinen
                 Case DataGridViewAdvancedCellBorderStyle.OutsetDouble
                     rcText.Inflate(0, -2)
                 Case DataGridViewAdvancedCellBorderStyle.InsetDouble
-                    rcText.Inflate(0, -1)
+                    rcText.Inflate(0, -2)
                 Case DataGridViewAdvancedCellBorderStyle.OutsetPartial
                     rcText.Inflate(0, -1)
                 Case DataGridViewAdvancedCellBorderStyle.Single
@@ -923,6 +926,7 @@ Namespace RenraRia.Dialog.Routinen
                         If .Item(i).Frozen = False Then Exit For
 
                         rc.X += .Item(i).Width
+                        rc.Width -= .Item(i).Width
                     Next
                 End With
 
@@ -934,6 +938,7 @@ Namespace RenraRia.Dialog.Routinen
                         If .Item(i).Frozen = False Then Exit For
 
                         rc.Y += .Item(i).Height
+                        rc.Height -= .Item(i).Height
                     Next
                 End With
 
