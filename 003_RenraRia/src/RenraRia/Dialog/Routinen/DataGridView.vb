@@ -117,7 +117,7 @@ Namespace RenraRia.Dialog.Routinen
                     rcArrow.X += rcArrow.Width - 18
                     rcArrow.Width = 17
 
-                    _ButtonFace.PaintFrame(rcArrow, g, b, blsSel, blsFocus, False)
+                    _ButtonFace.PaintFrame(rcArrow, g, b, False, blsSel, blsFocus)
 
                     ' DrawRectangle draws one pixel beyond width and height, so both are reduced
                     ' to keep the outline inside the button.
