@@ -34,7 +34,7 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
         Public Sub New(Data As IDataObject, h As Integer, m As Integer, q As Integer, t As DragDropEffects, w As DragDropEffects)
             ' Every member reads and writes this wrapped instance. The EventArgs base carries no
             ' drag state of its own.
-            _DragEventArgs = New DragEventArgs(Data, h, m, q, t, w)
+            _DragEventArgs = New DragEventArgs(Data, q, h, m, t, w)
         End Sub
 
         ''' <summary>
