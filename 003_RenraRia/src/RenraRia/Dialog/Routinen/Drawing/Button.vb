@@ -113,7 +113,7 @@ Namespace RenraRia.Dialog.Routinen.Drawing
 
         Dim clip As Region = g.Clip
         Try
-            g.Clip = New Region(bo)
+            g.SetClip(bo)
 
             If en Then
                 Dim alignment As ContentAlignment = ivz
@@ -166,6 +166,7 @@ Namespace RenraRia.Dialog.Routinen.Drawing
 
         Finally
             g.Clip = clip
+            clip.Dispose()
         End Try
 
     End Sub
@@ -969,6 +970,7 @@ Namespace RenraRia.Dialog.Routinen.Drawing
 
             Dim ico As Rectangle = _ClientRectangle
 
+            DisposeBorderObjects()
             Select Case RenraRia.Skin.Skin.SkinStyle
                 Case RenraRia.Skin.Skin.SkinStyleMember.Windows8
                     ' Windows8 skin: a plain rectangle. Border and focus paths are 1 px smaller in
@@ -995,7 +997,9 @@ Namespace RenraRia.Dialog.Routinen.Drawing
                     ico.Width += 1
                     ico.Height += 1
 
-                    _Region = New Region(CalculateOldStandardPaths(ico))
+                    Using regionPath As GraphicsPath = CalculateOldStandardPaths(ico)
+                        _Region = New Region(regionPath)
+                    End Using
 
                     _DrawPathBorder = CalculateOldStandardPaths(_ClientRectangle)
 
@@ -1009,9 +1013,9 @@ Namespace RenraRia.Dialog.Routinen.Drawing
         ''' <summary>
         ''' Builds a 12-point outline with a 1 px step cut at each corner. It lies 1 px inside the
         ''' left and top of ico and 2 px inside its right and bottom. Example for ico (0, 0, 20,
-        ''' 10): (2,1) (17,1) (17,2) (18,2) (18,7) (17,7) (17,8) (2,8) (2,7) (1,7) (1,2) (2,2). No
-        ''' point carries the CloseSubpath flag, so DrawPath strokes it as an open line, while
-        ''' FillPath and Region treat it as closed.
+        ''' 10): (2,1) (17,1) (17,2) (18,2) (18,7) (17,7) (17,8) (2,8) (2,7) (1,7) (1,2) (2,2). The
+        ''' first point starts the figure and the last closes it, so DrawPath strokes the whole
+        ''' outline.
         ''' </summary>
         Public Shared Function CalculateOldStandardPaths(ico As Rectangle) As GraphicsPath
 
@@ -1072,6 +1076,8 @@ Namespace RenraRia.Dialog.Routinen.Drawing
             For i As Integer = 0 To outerTypes.GetUpperBound(0) Step 1
                 outerTypes(i) = CByte(PathPointType.Line)
             Next i
+            outerTypes(0) = CByte(PathPointType.Start)
+            outerTypes(outerTypes.GetUpperBound(0)) = CByte(PathPointType.Line Or PathPointType.CloseSubpath)
 
             Dim groundPath As New GraphicsPath(outerPath, outerTypes)
 
@@ -1086,6 +1092,7 @@ Namespace RenraRia.Dialog.Routinen.Drawing
         Private Sub CalculateOldFlatBorder()
 
             'Flat Button border
+            DisposeBorderObjects()
             Dim ico As Rectangle = _ClientRectangle
             ico.Width += 2
             ico.Height += 2
@@ -1122,6 +1129,7 @@ Namespace RenraRia.Dialog.Routinen.Drawing
         ''' </summary>
         Private Sub CalculateOldUserControlBorder()
             'User Control border
+            DisposeBorderObjects()
             Dim ico As Rectangle = _ClientRectangle
             ico.X += 1
             ico.Width -= 1
@@ -1141,7 +1149,10 @@ Namespace RenraRia.Dialog.Routinen.Drawing
 
             Dim bowl As Integer = 8
 
-            _Region = New Region(CalculateModernPath(Rectangle.Inflate(_ClientRectangle, 1, 1), bowl + 2))
+            DisposeBorderObjects()
+            Using regionPath As GraphicsPath = CalculateModernPath(Rectangle.Inflate(_ClientRectangle, 1, 1), bowl + 2)
+                _Region = New Region(regionPath)
+            End Using
 
             _DrawPathBorder = CalculateModernPath(_ClientRectangle, bowl)
 
@@ -1151,6 +1162,17 @@ Namespace RenraRia.Dialog.Routinen.Drawing
             ico.X += 1
             ico.Y += 1
             _DrawPathArea = CalculateModernPath(ico, bowl - 2)
+        End Sub
+
+        Private Sub DisposeBorderObjects()
+            If _Region IsNot Nothing Then _Region.Dispose()
+            If _DrawPathBorder IsNot Nothing Then _DrawPathBorder.Dispose()
+            If _DrawPathFocus IsNot Nothing Then _DrawPathFocus.Dispose()
+            If _DrawPathArea IsNot Nothing Then _DrawPathArea.Dispose()
+            _Region = Nothing
+            _DrawPathBorder = Nothing
+            _DrawPathFocus = Nothing
+            _DrawPathArea = Nothing
         End Sub
 
         ''' <summary>
@@ -1663,7 +1685,7 @@ Namespace RenraRia.Dialog.Routinen.Drawing
         ''' ColorButton.Text3DDirection taken by the Button methods.
         ''' </summary>
         <Description("3D-Text-Anzeige festlegen")>
-        <DefaultValue(GetType(Boolean), "LowerRight")>
+        <DefaultValue(GetType(Graphics.Text3DDirection), "LowerRight")>
         Public Property Text3D As Graphics.Text3DDirection = Graphics.Text3DDirection.LowerRight
 
         <DefaultValue(GetType(OrientationFlag), "Horizontal")>
