@@ -142,6 +142,14 @@ Public Class Graphics
         Return q
     End Function
 
+    Private Shared Sub FillAndDispose(ByVal g As System.Drawing.Graphics, ByVal b As Brush, ByVal x As Integer, ByVal y As Integer, ByVal w As Integer, ByVal hh As Integer)
+        Try
+            g.FillRectangle(b, x, y, w, hh)
+        Finally
+            b.Dispose()
+        End Try
+    End Sub
+
     ''' <summary>
     ''' Zeichnet einen Glass Bar in dem größe und die Farbe
     ''' </summary>
@@ -158,14 +166,14 @@ Public Class Graphics
         Dim dk As Single = m.GetBrightness ' Zur Feststellung der Helligkeit
         Select Case dk
             Case 0
-                q.FillRectangle(New LinearGradientBrush(New PointF(0, 0), New Point(0, hf), m, RGBHSL.SetBrightness(m, 0.2)), 0, hf + 1, h.Width, hf)
-                q.FillRectangle(New LinearGradientBrush(New PointF(0, 0), New Point(0, hf + 1), RGBHSL.SetBrightness(m, 0.8), m), 0, 0, h.Width, hf + 1)
+                FillAndDispose(q, New LinearGradientBrush(New PointF(0, 0), New Point(0, hf), m, RGBHSL.SetBrightness(m, 0.2)), 0, hf + 1, h.Width, hf)
+                FillAndDispose(q, New LinearGradientBrush(New PointF(0, 0), New Point(0, hf + 1), RGBHSL.SetBrightness(m, 0.8), m), 0, 0, h.Width, hf + 1)
             Case Is < 0.3F
-                q.FillRectangle(New LinearGradientBrush(New PointF(0, 0), New Point(0, hf), RGBHSL.ModifyBrightness(m, 0.8), RGBHSL.ModifyBrightness(m, 1.3)), 0, hf + 1, h.Width, hf)
-                q.FillRectangle(New LinearGradientBrush(New PointF(0, 0), New Point(0, hf + 1), RGBHSL.ModifyBrightness(m, 2.0), m), 0, 0, h.Width, hf + 1)
+                FillAndDispose(q, New LinearGradientBrush(New PointF(0, 0), New Point(0, hf), RGBHSL.ModifyBrightness(m, 0.8), RGBHSL.ModifyBrightness(m, 1.3)), 0, hf + 1, h.Width, hf)
+                FillAndDispose(q, New LinearGradientBrush(New PointF(0, 0), New Point(0, hf + 1), RGBHSL.ModifyBrightness(m, 2.0), m), 0, 0, h.Width, hf + 1)
             Case Else
-                q.FillRectangle(New LinearGradientBrush(New PointF(0, 0), New Point(0, hf), RGBHSL.ModifyBrightness(m, 0.8), RGBHSL.ModifyBrightness(m, 1.3)), 0, hf + 1, h.Width, hf)
-                q.FillRectangle(New LinearGradientBrush(New PointF(0, 0), New Point(0, hf + 1), RGBHSL.ModifyBrightness(m, 1.6), m), 0, 0, h.Width, hf + 1)
+                FillAndDispose(q, New LinearGradientBrush(New PointF(0, 0), New Point(0, hf), RGBHSL.ModifyBrightness(m, 0.8), RGBHSL.ModifyBrightness(m, 1.3)), 0, hf + 1, h.Width, hf)
+                FillAndDispose(q, New LinearGradientBrush(New PointF(0, 0), New Point(0, hf + 1), RGBHSL.ModifyBrightness(m, 1.6), m), 0, 0, h.Width, hf + 1)
         End Select
         ' Reset Graphics State
         q.TranslateTransform(-h.X, -h.Y)
@@ -184,7 +192,7 @@ Public Class Graphics
         ' The clip is saved here and assigned back at the end, so the caller's clip is the same
         ' after the call.
         Dim intersects = q.Clip
-        q.Clip.Intersect(New Region(h))
+        q.SetClip(h, CombineMode.Intersect)
         ' The fill mode stays changed on the caller's path.
         h.FillMode = FillMode.Alternate
 
@@ -197,14 +205,14 @@ Public Class Graphics
         Dim dk As Single = m.GetBrightness ' Zur Feststellung der Helligkeit
         Select Case dk
             Case 0
-                q.FillRectangle(New LinearGradientBrush(ZeroPoint, ep, m, RGBHSL.SetBrightness(m, 0.2)), 0, wheight, fs2.Width, height)
-                q.FillRectangle(New LinearGradientBrush(ZeroPoint, sp, RGBHSL.SetBrightness(m, 0.8), m), 0, 0, fs2.Width, wheight)
+                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, ep, m, RGBHSL.SetBrightness(m, 0.2)), 0, wheight, fs2.Width, height)
+                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.SetBrightness(m, 0.8), m), 0, 0, fs2.Width, wheight)
             Case Is < 0.3F
-                q.FillRectangle(New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 0.8), RGBHSL.ModifyBrightness(m, 1.3)), 0, wheight, fs2.Width, height)
-                q.FillRectangle(New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(m, 2.0), m), 0, 0, fs2.Width, wheight)
+                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 0.8), RGBHSL.ModifyBrightness(m, 1.3)), 0, wheight, fs2.Width, height)
+                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(m, 2.0), m), 0, 0, fs2.Width, wheight)
             Case Else
-                q.FillRectangle(New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 0.8), RGBHSL.ModifyBrightness(m, 1.3)), 0, wheight, fs2.Width, height)
-                q.FillRectangle(New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(m, 1.6), m), 0, 0, fs2.Width, wheight)
+                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 0.8), RGBHSL.ModifyBrightness(m, 1.3)), 0, wheight, fs2.Width, height)
+                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(m, 1.6), m), 0, 0, fs2.Width, wheight)
         End Select
         ' Reset Graphics State
         q.TranslateTransform(-fs2.X, -fs2.Y)
@@ -246,6 +254,7 @@ Public Class Graphics
 
         k.RotateFlip(q)
         Dim tBrush As New TextureBrush(k)
+        k.Dispose()
         tBrush.WrapMode = WrapMode.Tile
 
         Return tBrush
@@ -351,7 +360,7 @@ BlackBar:
         Dim intersects = m.Clip
         Dim state = m.Save
         Try
-            m.Clip.Intersect(New Region(h))
+            m.SetClip(h, CombineMode.Intersect)
             ' The fill mode stays changed on the caller's path after the call.
             h.FillMode = Drawing2D.FillMode.Alternate
 
@@ -532,7 +541,7 @@ BlackBar:
         Dim intersects = m.Clip
         Dim state = m.Save
         Try
-            m.Clip.Intersect(New Region(h))
+            m.SetClip(h, CombineMode.Intersect)
             h.FillMode = Drawing2D.FillMode.Alternate
 
             ' 3 % für Highlight oben
@@ -653,6 +662,7 @@ BlackBar:
         End Using
         tr.RotateFlip(t)
         Dim tBrush As New TextureBrush(tr)
+        tr.Dispose()
         tBrush.WrapMode = WrapMode.Tile
 
         Return tBrush
@@ -678,6 +688,7 @@ BlackBar:
         End Using
         tr.RotateFlip(t)
         Dim tBrush As New TextureBrush(tr)
+        tr.Dispose()
         tBrush.WrapMode = WrapMode.Tile
 
         Return tBrush
@@ -698,7 +709,7 @@ BlackBar:
                     DrawVistaBar(h, q, BarType.UserDefined, m)
             End Select
         Else
-            q.FillRectangle(New SolidBrush(m), h)
+            FillAndDispose(q, New SolidBrush(m), h.X, h.Y, h.Width, h.Height)
         End If
     End Sub
 
@@ -718,30 +729,30 @@ BlackBar:
                 ' Brightness 0 only occurs for pure black; the lower part stays solid and only the
                 ' upper part lightens.
                 Case 0      ' Selected (Standard)
-                    q.FillRectangle(New SolidBrush(m), 0, wihf, h.Width, hf)    ' Lower gradient
-                    q.FillRectangle(New LinearGradientBrush(ZeroPoint, sp, RGBHSL.SetBrightness(m, 0.6), m), 0, 0, h.Width, wihf) ' Upper gradient
+                    FillAndDispose(q, New SolidBrush(m), 0, wihf, h.Width, hf)    ' Lower gradient
+                    FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.SetBrightness(m, 0.6), m), 0, 0, h.Width, wihf) ' Upper gradient
                 Case Is < 0.3F
                     ' Lower gradient
-                    q.FillRectangle(New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 0.9), RGBHSL.ModifyBrightness(m, 0.8)), 0, wihf, h.Width, hf)
+                    FillAndDispose(q, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 0.9), RGBHSL.ModifyBrightness(m, 0.8)), 0, wihf, h.Width, hf)
                     ' Upper gradient
-                    q.FillRectangle(New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(m, 2.0), m), 0, 0, h.Width, wihf)
+                    FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(m, 2.0), m), 0, 0, h.Width, wihf)
                 Case Is > 0.8F
                     ' Lower gradient
-                    q.FillRectangle(New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 0.8), RGBHSL.ModifyBrightness(m, 1.3)), 0, wihf, h.Width, hf)
+                    FillAndDispose(q, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 0.8), RGBHSL.ModifyBrightness(m, 1.3)), 0, wihf, h.Width, hf)
                     ' Upper gradient
-                    q.FillRectangle(New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(m, 1.6), m), 0, 0, h.Width, wihf)
+                    FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(m, 1.6), m), 0, 0, h.Width, wihf)
                 Case Else
                     ' Lower gradient
-                    q.FillRectangle(New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 0.85), RGBHSL.ModifyBrightness(m, 0.75)), 0, wihf, h.Width, hf)
+                    FillAndDispose(q, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 0.85), RGBHSL.ModifyBrightness(m, 0.75)), 0, wihf, h.Width, hf)
                     ' Upper gradient
-                    q.FillRectangle(New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(m, 1.025), RGBHSL.ModifyBrightness(m, 0.935)), 0, 0, h.Width, wihf)
+                    FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(m, 1.025), RGBHSL.ModifyBrightness(m, 0.935)), 0, 0, h.Width, wihf)
             End Select
             ' White Glass Union
-            q.FillRectangle(New LinearGradientBrush(ZeroPoint, sp, UpperWhiteColor, UnderWhiteColor), 0, 0, h.Width, wihf)
+            FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, UpperWhiteColor, UnderWhiteColor), 0, 0, h.Width, wihf)
             ' Reset Graphics State
             q.ResetTransform()
         Else
-            q.FillRectangle(New SolidBrush(m), h)
+            FillAndDispose(q, New SolidBrush(m), h.X, h.Y, h.Width, h.Height)
         End If
     End Sub
 
@@ -756,7 +767,7 @@ BlackBar:
         ' bands. Bounds (2.7, 3.4, 10.9, 20.6) become (2, 3, 10, 20).
         Dim fs2 As Rectangle = Rectangle.Truncate(h.GetBounds)
         Dim intersects = q.Clip
-        q.Clip.Intersect(New Region(h))
+        q.SetClip(h, CombineMode.Intersect)
         h.FillMode = Drawing2D.FillMode.Alternate
 
         Dim height As Integer = fs2.Height >> 1
@@ -767,26 +778,26 @@ BlackBar:
         q.TranslateTransform(fs2.X, fs2.Y)
         Select Case m.GetBrightness
             Case 0      ' Selected (Standard)
-                q.FillRectangle(New SolidBrush(m), 0, wheight, fs2.Width, height)    ' Lower gradient
-                q.FillRectangle(New LinearGradientBrush(ZeroPoint, sp, RGBHSL.SetBrightness(m, 0.6), m), 0, 0, fs2.Width, wheight) ' Upper gradient
+                FillAndDispose(q, New SolidBrush(m), 0, wheight, fs2.Width, height)    ' Lower gradient
+                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.SetBrightness(m, 0.6), m), 0, 0, fs2.Width, wheight) ' Upper gradient
             Case Is < 0.3F
                 ' Lower gradient
-                q.FillRectangle(New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 0.9), RGBHSL.ModifyBrightness(m, 0.8)), 0, wheight, fs2.Width, height)
+                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 0.9), RGBHSL.ModifyBrightness(m, 0.8)), 0, wheight, fs2.Width, height)
                 ' Upper gradient
-                q.FillRectangle(New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(m, 2.0), m), 0, 0, fs2.Width, wheight)
+                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(m, 2.0), m), 0, 0, fs2.Width, wheight)
             Case Is > 0.8F
                 ' Lower gradient
-                q.FillRectangle(New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 0.8), RGBHSL.ModifyBrightness(m, 1.3)), 0, wheight, fs2.Width, height)
+                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 0.8), RGBHSL.ModifyBrightness(m, 1.3)), 0, wheight, fs2.Width, height)
                 ' Upper gradient
-                q.FillRectangle(New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(m, 1.6), m), 0, 0, fs2.Width, wheight)
+                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(m, 1.6), m), 0, 0, fs2.Width, wheight)
             Case Else
                 ' Lower gradient
-                q.FillRectangle(New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 0.85), RGBHSL.ModifyBrightness(m, 0.75)), 0, wheight, fs2.Width, height)
+                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 0.85), RGBHSL.ModifyBrightness(m, 0.75)), 0, wheight, fs2.Width, height)
                 ' Upper gradient
-                q.FillRectangle(New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(m, 1.025), RGBHSL.ModifyBrightness(m, 0.935)), 0, 0, fs2.Width, wheight)
+                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(m, 1.025), RGBHSL.ModifyBrightness(m, 0.935)), 0, 0, fs2.Width, wheight)
         End Select
         ' White Glass Union
-        q.FillRectangle(New LinearGradientBrush(ZeroPoint, sp, UpperWhiteColor, UnderWhiteColor), 0, 0, fs2.Width, wheight)
+        FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, UpperWhiteColor, UnderWhiteColor), 0, 0, fs2.Width, wheight)
         ' Reset Graphics State
         q.ResetTransform()
         ' The saved clip is assigned back, so the caller keeps its clip.
@@ -815,6 +826,7 @@ BlackBar:
         End Using
         k.RotateFlip(q)
         Dim tBrush As New TextureBrush(k)
+        k.Dispose()
         tBrush.WrapMode = WrapMode.Tile
 
         Return tBrush
@@ -873,7 +885,7 @@ BlackBar:
                     DrawGlassBarPressed(h, m, q)
             End Select
         Else
-            q.FillRectangle(New SolidBrush(m), h)
+            FillAndDispose(q, New SolidBrush(m), h.X, h.Y, h.Width, h.Height)
         End If
     End Sub
 
@@ -888,17 +900,17 @@ BlackBar:
         ' never reach the range cases.
         Select Case m.GetBrightness
             Case 0
-                q.FillRectangle(New LinearGradientBrush(ZeroPoint, ep, RGBHSL.SetBrightness(m, 0.7), m), 0, wihf, h.Width, hf)
-                q.FillRectangle(New LinearGradientBrush(ZeroPoint, sp, m, RGBHSL.SetBrightness(m, 0.5)), 0, 0, h.Width, wihf)
+                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.SetBrightness(m, 0.7), m), 0, wihf, h.Width, hf)
+                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, m, RGBHSL.SetBrightness(m, 0.5)), 0, 0, h.Width, wihf)
             Case 1
-                q.FillRectangle(New LinearGradientBrush(ZeroPoint, ep, m, RGBHSL.SetBrightness(m, 0.95)), 0, wihf, h.Width, hf)
-                q.FillRectangle(New LinearGradientBrush(ZeroPoint, sp, RGBHSL.SetBrightness(m, 0.8), m), 0, 0, h.Width, wihf)
+                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, ep, m, RGBHSL.SetBrightness(m, 0.95)), 0, wihf, h.Width, hf)
+                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.SetBrightness(m, 0.8), m), 0, 0, h.Width, wihf)
             Case Is < 0.3F
-                q.FillRectangle(New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 1.75), RGBHSL.ModifyBrightness(m, 1.2)), 0, wihf, h.Width, hf)
-                q.FillRectangle(New LinearGradientBrush(ZeroPoint, sp, m, RGBHSL.ModifyBrightness(m, 1.6)), 0, 0, h.Width, wihf)
+                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 1.75), RGBHSL.ModifyBrightness(m, 1.2)), 0, wihf, h.Width, hf)
+                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, m, RGBHSL.ModifyBrightness(m, 1.6)), 0, 0, h.Width, wihf)
             Case Else
-                q.FillRectangle(New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 1.4), RGBHSL.ModifyBrightness(m, 1.1)), 0, wihf, h.Width, hf)
-                q.FillRectangle(New LinearGradientBrush(ZeroPoint, sp, m, RGBHSL.ModifyBrightness(m, 1.3)), 0, 0, h.Width, wihf)
+                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 1.4), RGBHSL.ModifyBrightness(m, 1.1)), 0, wihf, h.Width, hf)
+                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, m, RGBHSL.ModifyBrightness(m, 1.3)), 0, 0, h.Width, wihf)
         End Select
 
         ' Reset Graphics State
@@ -926,6 +938,7 @@ BlackBar:
         End Using
         k.RotateFlip(q)
         Dim tBrush As New TextureBrush(k)
+        k.Dispose()
         tBrush.WrapMode = WrapMode.Tile
 
         Return tBrush
