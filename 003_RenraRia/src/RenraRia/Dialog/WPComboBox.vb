@@ -182,6 +182,7 @@ Namespace RenraRia.Dialog
                             _EditBox.Dispose()
                         End Try
                     End If
+                    If _BoldFont IsNot Nothing Then _BoldFont.Dispose()
                     _BoldFont = Nothing
                     Try
                         _BrushForeColor.Dispose()
@@ -329,6 +330,7 @@ Namespace RenraRia.Dialog
             ' Read after the base handler so the timer can tell whether the base class already
             ' opened or closed the list for this click.
             _StateOpenOnMouseDown = DroppedDown
+            If _TimerOnMouseDown IsNot Nothing Then _TimerOnMouseDown.Dispose()
             _TimerOnMouseDown = New Timer With {.Interval = 50}
             _TimerOnMouseDown.Start()
         End Sub
@@ -397,6 +399,7 @@ Namespace RenraRia.Dialog
                     ' applied again through ItemHeight afterwards.
                     Dim s1 As System.Drawing.Size = Size
                     MyBase.Font = value
+                    If _BoldFont IsNot Nothing Then _BoldFont.Dispose()
                     _BoldFont = New Font(value, FontStyle.Bold)
                     SetSize()
                     MyBase.ItemHeight = s1.Height - 6
@@ -1254,7 +1257,9 @@ Namespace RenraRia.Dialog
         End Sub
 
         Protected Overrides Sub OnForeColorChanged(e As EventArgs)
+            If _BrushForeColor IsNot Nothing Then _BrushForeColor.Dispose()
             _BrushForeColor = New SolidBrush(ForeColor)
+            If _BrushArrow IsNot Nothing Then _BrushArrow.Dispose()
             _BrushArrow = New SolidBrush(ForeColor)
             MyBase.OnForeColorChanged(e)
         End Sub
@@ -1307,7 +1312,9 @@ Namespace RenraRia.Dialog
                                 _BrushStandard = GetVistaBarBrush(ClientSize, BarType.UserDefined, value, RotateFlipType.RotateNoneFlipNone)
                         End Select
                 End Select
+                If _BrushForeColor IsNot Nothing Then _BrushForeColor.Dispose()
                 _BrushForeColor = New SolidBrush(ForeColor)
+                If _BrushArrow IsNot Nothing Then _BrushArrow.Dispose()
                 _BrushArrow = New SolidBrush(ForeColor)
             End Set
         End Property
@@ -1388,7 +1395,8 @@ Namespace RenraRia.Dialog
                         Case ColorButtonStyle.Standard
                             SetStandardEditableSize()
                             _FramePen = CType(FramePen.Clone, Pen)
-                        Case ColorButtonStyle.Flat
+                        Case ColorButtonStyle.Flat, ColorButtonStyle.Modern
+                            _FramePen = CType(FramePen.Clone, Pen)
                         Case ColorButtonStyle.UserControl
                             SetControlEditableSize()
                             _FramePen = CType(FramePen.Clone, Pen)
@@ -2099,7 +2107,7 @@ Namespace RenraRia.Dialog
             End Set
         End Property
 
-        <DefaultValue(GetType(Boolean), "True")>
+        <DefaultValue(GetType(Boolean), "False")>
         <Description("Legt ein Feature fest, das bestimmten Text nicht anzeigt abhängig von einem Separator")>
         <Category("Appearance")>
         Public Property HideText As Boolean
