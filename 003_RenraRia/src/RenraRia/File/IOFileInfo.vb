@@ -362,7 +362,7 @@ Namespace RenraRia.File
 
         Public Overrides Sub Refresh()
             ' No disk state is cached, so the hash is the only thing to refresh.
-            _HashCode = _FullName.GetHashCode
+            _HashCode = If(_FullName, String.Empty).GetHashCode
         End Sub
 
         ''' <summary>
