@@ -128,8 +128,8 @@ Partial Public Class BMP
         cFaceOffset = 0
         If BitmapSource.Palette IsNot Nothing Then
             With BitmapSource.Palette
-                ' The source palette must hold at least PaletteColorCount colours.
-                For face = 0 To bih.PaletteColorCount - 1
+                ' At most PaletteColorCount source colours are read; missing entries stay 0.
+                For face = 0 To Math.Min(CInt(bih.PaletteColorCount), .Colors.Count) - 1
                     cFace = .Colors(face)
                     With cFace
                         ' The fourth palette byte is reserved, so alpha is forced to 0.
@@ -140,7 +140,7 @@ Partial Public Class BMP
         End If
 
 
-        face = Marshal.SizeOf(GetType(BMP.FileHeader)) + CType(bih.DefaultSize, Integer) + palette.Length
+        face = Marshal.SizeOf(GetType(BMP.FileHeader)) + CType(bih.DefaultSize, Integer) + palette.Length * 4
         fh.Offset = face
         Try
             ' The Finally block always closes this region, even if CopyPixels throws.
