@@ -62,8 +62,8 @@ Public Class BitmapConverter
         ' dpi becomes about 3780 pixels per metre once narrowed to Integer.
         bmi.biXPelsPerMeter = Bitmap.HorizontalResolution / 0.0254
         bmi.biYPelsPerMeter = Bitmap.VerticalResolution / 0.0254
-        ' Palette size for the indexed depths: 2, 16 or 256 entries.
-        Dim ccount As UInteger = 1UI << NewBPP
+        ' Palette size for the indexed depths: 2, 16 or 256 entries, and 0 for deeper formats.
+        Dim ccount As UInteger = If(NewBPP <= 8, 1UI << NewBPP, 0UI)
         bmi.biClrUsed = ccount
         bmi.biClrImportant = ccount
         ' This must always hold 256 entries to match SizeConst:=256 in BITMAPINFO, even when fewer
@@ -106,29 +106,36 @@ Public Class BitmapConverter
         Dim pBits As IntPtr
         ' The destination pixel memory belongs to hBitmapdest. pBits only points into it and is
         ' freed with that handle.
-        Dim hBitmapdest As IntPtr = GDI.CreateDIBSection(IntPtr.Zero, bmi, GDI.DIB_Color_Mode.DIB_RGB_COLORS, pBits, IntPtr.Zero, 0)
-        ' The screen DC serves only as the template for the two memory DCs.
-        Dim hDC As IntPtr = GDI.GetDC(IntPtr.Zero)
-        Dim hdcsrc As IntPtr = GDI.CreateCompatibleDC(hDC)
-        GDI.SelectObject(hdcsrc, hBitmapSrc)
-        Dim hdcdest As IntPtr = GDI.CreateCompatibleDC(hDC)
-        GDI.SelectObject(hdcdest, hBitmapdest)
-        ' The blit between DCs of different formats lets GDI do the conversion. For an indexed
-        ' target, each pixel is mapped onto the colour table set above.
-        GDI.BitBlt(hdcdest, 0, 0, Width, Height, hdcsrc, 0, 0, GDI.RasterOperations.SRCCOPY)
+        Dim hBitmapdest As IntPtr = IntPtr.Zero
+        Dim hDC As IntPtr = IntPtr.Zero
+        Dim hdcsrc As IntPtr = IntPtr.Zero
+        Dim hdcdest As IntPtr = IntPtr.Zero
+        Dim retbmp As Bitmap = Nothing
+        Try
+            hBitmapdest = GDI.CreateDIBSection(IntPtr.Zero, bmi, GDI.DIB_Color_Mode.DIB_RGB_COLORS, pBits, IntPtr.Zero, 0)
+            ' The screen DC serves only as the template for the two memory DCs.
+            hDC = GDI.GetDC(IntPtr.Zero)
+            hdcsrc = GDI.CreateCompatibleDC(hDC)
+            GDI.SelectObject(hdcsrc, hBitmapSrc)
+            hdcdest = GDI.CreateCompatibleDC(hDC)
+            GDI.SelectObject(hdcdest, hBitmapdest)
+            ' The blit between DCs of different formats lets GDI do the conversion. For an indexed
+            ' target, each pixel is mapped onto the colour table set above.
+            GDI.BitBlt(hdcdest, 0, 0, Width, Height, hdcsrc, 0, 0, GDI.RasterOperations.SRCCOPY)
 
-        ' FromHbitmap copies the pixels into a new GDI+ bitmap, so hBitmapdest can be deleted
-        ' afterwards.
-        Dim retbmp As Bitmap = Image.FromHbitmap(hBitmapdest)
-
-        ' The DCs are deleted before the bitmaps because a bitmap still selected into a DC cannot
-        ' be deleted.
-        GDI.DeleteDC(hdcsrc)
-        GDI.DeleteDC(hdcdest)
-        GDI.ReleaseDC(IntPtr.Zero, hDC)
-        ' GetHbitmap creates a new GDI bitmap that only DeleteObject releases.
-        GDI.DeleteObject(hBitmapSrc)
-        GDI.DeleteObject(hBitmapdest)
+            ' FromHbitmap copies the pixels into a new GDI+ bitmap, so hBitmapdest can be deleted
+            ' afterwards.
+            retbmp = Image.FromHbitmap(hBitmapdest)
+        Finally
+            ' The DCs are deleted before the bitmaps because a bitmap still selected into a DC cannot
+            ' be deleted.
+            GDI.DeleteDC(hdcsrc)
+            GDI.DeleteDC(hdcdest)
+            GDI.ReleaseDC(IntPtr.Zero, hDC)
+            ' GetHbitmap creates a new GDI bitmap that only DeleteObject releases.
+            GDI.DeleteObject(hBitmapSrc)
+            GDI.DeleteObject(hBitmapdest)
+        End Try
 
         Return retbmp
     End Function
@@ -231,11 +238,11 @@ Public Class GDI
     Public Declare Function CreateDIBSection Lib "gdi32.dll" (obhdc As IntPtr, ByRef pbmi As BITMAPINFO, piUsage As DIB_Color_Mode, ByRef ppvBits As IntPtr, hSection As IntPtr, dwOffset As UInteger) As IntPtr
     Public Declare Function GetDIBits Lib "gdi32.dll" (<System.Runtime.InteropServices.In> hdc As IntPtr, <System.Runtime.InteropServices.In> hbmp As IntPtr, uStartScan As UInt32, uScanLines As UInt32, <System.Runtime.InteropServices.Out> lpvBits As Byte(), ByRef lpbi As BITMAPINFO, uUsage As DIB_Color_Mode) As Integer
     ''' <summary>
-    ''' Each argument is masked to 8 bits, so 256 wraps to 0. b goes in the low byte, r in bits 8 to
-    ''' 15 and g in bits 16 to 23.
+    ''' Each argument is masked to 8 bits, so 256 wraps to 0. b goes in the low byte, g in bits 8 to
+    ''' 15 and r in bits 16 to 23.
     ''' </summary>
     Public Shared Function MAKERGB(ByVal r As Integer, ByVal g As Integer, ByVal b As Integer) As UInt32
-        Return (b And &HFFUI) Or ((r And &HFFUI) << 8) Or ((g And &HFFUI) << 16)
+        Return (b And &HFFUI) Or ((g And &HFFUI) << 8) Or ((r And &HFFUI) << 16)
     End Function
 
     ''' <summary>
