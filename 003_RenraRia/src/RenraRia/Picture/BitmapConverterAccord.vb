@@ -163,15 +163,15 @@ Namespace RenraRia.Picture
             Dim quantizer = New Accord.Imaging.ColorReduction.ColorImageQuantizer(New Accord.Imaging.ColorReduction.MedianCutQuantizer)
             ' A WriteableBitmap exposes a native BackBuffer pointer and stride that UnmanagedImage
             ' can wrap.
-            Dim wbmp = New Windows.Media.Imaging.WriteableBitmap(src)
+            Dim wbmp = New Windows.Media.Imaging.WriteableBitmap(If(src.Format = Windows.Media.PixelFormats.Bgr24 OrElse src.Format = Windows.Media.PixelFormats.Bgr32 OrElse src.Format = Windows.Media.PixelFormats.Bgra32 OrElse src.Format = Windows.Media.PixelFormats.Pbgra32, src, New Windows.Media.Imaging.FormatConvertedBitmap(src, Windows.Media.PixelFormats.Bgra32, Nothing, 0)))
             Dim uimage As UnmanagedImage
             Dim cp() As Color = Nothing
             Dim paletteSize As Integer
             Try
                 wbmp.Lock()
-                ' The source format goes through TranslatePixelFormat, so a WPF format with no
-                ' mapping arrives as DontCare.
-                uimage = New Accord.Imaging.UnmanagedImage(wbmp.BackBuffer, wbmp.PixelWidth, wbmp.PixelHeight, wbmp.BackBufferStride, TranslatePixelFormat(src.Format))
+                ' Formats other than the 24- and 32-bit BGR ones are first converted to Bgra32,
+                ' so TranslatePixelFormat always finds a mapping.
+                uimage = New Accord.Imaging.UnmanagedImage(wbmp.BackBuffer, wbmp.PixelWidth, wbmp.PixelHeight, wbmp.BackBufferStride, TranslatePixelFormat(wbmp.Format))
             Finally
                 wbmp.Unlock()
             End Try
@@ -219,11 +219,12 @@ Namespace RenraRia.Picture
                     dither.ColorTable = cp
                     bmp = dither.Apply(uimage)
             End Select
+            GC.KeepAlive(wbmp)
             If bmp IsNot Nothing Then
                 ' FromRgb makes every entry opaque, so any alpha in cp is dropped. A 4-bit target
                 ' gives 16 entries, indices 0 to 15.
                 Dim newPalette(paletteSize - 1) As Windows.Media.Color
-                For i = 0 To paletteSize - 1
+                For i = 0 To cp.Length - 1
                     newPalette(i) = Windows.Media.Color.FromRgb(cp(i).R, cp(i).G, cp(i).B)
                 Next
                 ' The bits are locked in the bitmap's own format so that Scan0 and Stride describe
@@ -248,6 +249,7 @@ Namespace RenraRia.Picture
                     If bmpData IsNot Nothing Then
                         bmp.UnlockBits(bmpData)
                     End If
+                    bmp.Dispose()
                 End Try
             End If
             Return Nothing
