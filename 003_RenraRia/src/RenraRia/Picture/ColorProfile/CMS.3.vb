@@ -63,17 +63,17 @@ Partial Public Class CMS
             Case PixelFormat.Format24bppRgb
                 SourceFormat = CMSEnum.LCMSPixelFormat.BGR_8
             Case PixelFormat.Format32bppRgb
-                SourceFormat = CMSEnum.LCMSPixelFormat.BGRA_16
+                SourceFormat = CMSEnum.LCMSPixelFormat.BGRA_8
             Case PixelFormat.Format32bppArgb
                 SourceFormat = CMSEnum.LCMSPixelFormat.BGRA_8
             Case PixelFormat.Format32bppPArgb
-                SourceFormat = CMSEnum.LCMSPixelFormat.BGRA_8_PLANAR
+                SourceFormat = CMSEnum.LCMSPixelFormat.BGRA_8
             Case PixelFormat.Format48bppRgb
                 SourceFormat = CMSEnum.LCMSPixelFormat.BGR_16
             Case PixelFormat.Format64bppArgb
                 SourceFormat = CMSEnum.LCMSPixelFormat.BGRA_16
             Case PixelFormat.Format64bppPArgb
-                SourceFormat = CMSEnum.LCMSPixelFormat.BGRA_16_SE
+                SourceFormat = CMSEnum.LCMSPixelFormat.BGRA_16
             Case CType(8207, PixelFormat)
                 SourceFormat = CMSEnum.LCMSPixelFormat.CMYK_8_REV
         End Select
@@ -93,17 +93,17 @@ Partial Public Class CMS
             Case PixelFormat.Format24bppRgb
                 TargetFormat = CMSEnum.LCMSPixelFormat.BGR_8
             Case PixelFormat.Format32bppRgb
-                TargetFormat = CMSEnum.LCMSPixelFormat.BGRA_16
+                TargetFormat = CMSEnum.LCMSPixelFormat.BGRA_8
             Case PixelFormat.Format32bppArgb
                 TargetFormat = CMSEnum.LCMSPixelFormat.BGRA_8
             Case PixelFormat.Format32bppPArgb
-                TargetFormat = CMSEnum.LCMSPixelFormat.BGRA_8_PLANAR
+                TargetFormat = CMSEnum.LCMSPixelFormat.BGRA_8
             Case PixelFormat.Format48bppRgb
                 TargetFormat = CMSEnum.LCMSPixelFormat.BGR_16
             Case PixelFormat.Format64bppArgb
                 TargetFormat = CMSEnum.LCMSPixelFormat.BGRA_16
             Case PixelFormat.Format64bppPArgb
-                TargetFormat = CMSEnum.LCMSPixelFormat.BGRA_16_SE
+                TargetFormat = CMSEnum.LCMSPixelFormat.BGRA_16
             Case CType(8207, PixelFormat)
                 TargetFormat = CMSEnum.LCMSPixelFormat.CMYK_8_REV
         End Select
@@ -149,9 +149,9 @@ Partial Public Class CMS
             End Try
         Finally
             Thread.EndCriticalRegion()
+            ' Only the temporary copy is disposed here. The caller's Source is never disposed.
+            If Converted Then Source.Dispose()
         End Try
-        ' Only the temporary copy is disposed here. The caller's Source is never disposed.
-        If Converted Then Source.Dispose()
         Return True
     End Function
 
@@ -264,11 +264,11 @@ Partial Public Class CMS
         Public Shared ReadOnly Property HDTV As cmsCIExyYTRIPLE
             Get
                 Dim Temp As New cmsCIExyYTRIPLE
-                Temp.Red.x = 0.67
+                Temp.Red.x = 0.64
                 Temp.Red.y = 0.33
                 Temp.Red._Y = 1
-                Temp.Green.x = 0.21
-                Temp.Green.y = 0.71
+                Temp.Green.x = 0.3
+                Temp.Green.y = 0.6
                 Temp.Green._Y = 1
                 Temp.Blue.x = 0.15
                 Temp.Blue.y = 0.06
@@ -282,11 +282,11 @@ Partial Public Class CMS
         Public Shared ReadOnly Property sRGB As cmsCIExyYTRIPLE
             Get
                 Dim Temp As New cmsCIExyYTRIPLE
-                Temp.Red.x = 0.67
+                Temp.Red.x = 0.64
                 Temp.Red.y = 0.33
                 Temp.Red._Y = 1
-                Temp.Green.x = 0.21
-                Temp.Green.y = 0.71
+                Temp.Green.x = 0.3
+                Temp.Green.y = 0.6
                 Temp.Green._Y = 1
                 Temp.Blue.x = 0.15
                 Temp.Blue.y = 0.06
