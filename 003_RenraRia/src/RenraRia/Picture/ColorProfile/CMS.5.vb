@@ -57,7 +57,7 @@ Partial Public Class CMS
 
                     Using ms As Stream = WriteStream()
                         Try
-                            RtnBmp = Image.FromStream(ms)
+                            RtnBmp = ImageFromStreamCopy(ms)
                         Catch ex As Exception
 
                         End Try
@@ -88,7 +88,7 @@ Partial Public Class CMS
 
                     Using ms As Stream = WriteStream()
                         Try
-                            RtnBmp = Image.FromStream(ms)
+                            RtnBmp = ImageFromStreamCopy(ms)
                         Catch ex As Exception
 
                         End Try
@@ -99,7 +99,7 @@ Partial Public Class CMS
 
                     Using ms As Stream = WriteStream()
                         Try
-                            RtnBmp = Image.FromStream(ms)
+                            RtnBmp = ImageFromStreamCopy(ms)
                         Catch ex As Exception
 
                         End Try
@@ -110,7 +110,7 @@ Partial Public Class CMS
 
                     Using ms As Stream = WriteStream()
                         Try
-                            RtnBmp = Image.FromStream(ms)
+                            RtnBmp = ImageFromStreamCopy(ms)
                         Catch ex As Exception
 
                         End Try
@@ -120,7 +120,7 @@ Partial Public Class CMS
                 Case CMSEnum.LCMSPixelFormat.RGBA_16
                     Using ms As Stream = WriteStream()
                         Try
-                            RtnBmp = Image.FromStream(ms)
+                            RtnBmp = ImageFromStreamCopy(ms)
                         Catch ex As Exception
 
                         End Try
@@ -130,7 +130,7 @@ Partial Public Class CMS
 
                     Using ms As Stream = WriteStream()
                         Try
-                            RtnBmp = Image.FromStream(ms)
+                            RtnBmp = ImageFromStreamCopy(ms)
                         Catch ex As Exception
 
                         End Try
@@ -139,7 +139,7 @@ Partial Public Class CMS
                 Case CMSEnum.LCMSPixelFormat.CMYK_8_REV
                     Using ms As Stream = WriteStream()
                         Try
-                            RtnBmp = Image.FromStream(ms)
+                            RtnBmp = ImageFromStreamCopy(ms)
                         Catch ex As Exception
 
                         End Try
@@ -152,7 +152,7 @@ Partial Public Class CMS
 
                     Using ms As Stream = WriteStream()
                         Try
-                            RtnBmp = Image.FromStream(ms)
+                            RtnBmp = ImageFromStreamCopy(ms)
                         Catch ex As Exception
 
                         End Try
@@ -217,6 +217,15 @@ Partial Public Class CMS
 
             Return RtnBmp
 
+        End Function
+
+        Private Shared Function ImageFromStreamCopy(source As Stream) As Bitmap
+            ' The image reads from its stream for its whole lifetime, so it is given a copy
+            ' that stays open rather than the stream that the caller closes.
+            Dim copy As New MemoryStream()
+            source.CopyTo(copy)
+            copy.Position = 0
+            Return CType(Image.FromStream(copy), Bitmap)
         End Function
 
 #Region "ClientData Methods"
@@ -403,8 +412,8 @@ Partial Public Class CMS
         ''' <param name="PixelFormat">The LCMSPixelFormat.</param>
         ''' <returns>Is this a compatible LCMSPixelFormat value.</returns>
         Public Shared Function CanMediaPixelFormat(PixelFormat As CMSEnum.LCMSPixelFormat) As Boolean
-            ' True only for the six listed formats; every other value, including both gray
-            ' formats, gives False.
+            ' True only for the seven listed formats; every other value, including GRAY_8,
+            ' gives False.
             Select Case PixelFormat
                 Case CMSEnum.LCMSPixelFormat.BGR_8
                     Return True
@@ -417,6 +426,8 @@ Partial Public Class CMS
                 Case CMSEnum.LCMSPixelFormat.RGBA_16
                     Return True
                 Case CMSEnum.LCMSPixelFormat.CMYK_8_REV
+                    Return True
+                Case CMSEnum.LCMSPixelFormat.GRAY_16
                     Return True
                 Case Else
                     Return False
@@ -504,9 +515,8 @@ Partial Public Class CMS
                 End If
             End If
 
-            ' Size.IsEmpty holds only when both dimensions are zero; a single zero dimension
-            ' passes this check.
-            If Size.IsEmpty Then Return Nothing
+            ' Nothing is returned when either dimension is zero.
+            If Size.Width = 0 OrElse Size.Height = 0 Then Return Nothing
 
             ' If the rect size match Size, return the clientdata for the given rectangle
             If rect.Size = Size Then Return Me.ClientData(rect)
@@ -543,10 +553,9 @@ Partial Public Class CMS
             ' This value is used to increment the destinition pointer below.
             Dim destinationIndex As Integer = 0
 
-            ' Sample positions start 2.5 plus half a window past the crop origin. CInt rounds
-            ' halves to even, so with a half window of 2 and rect.Y = 0 the first window starts at
-            ' CInt(4.5) - 2 = 2.
-            destYSample = 2.5 + avgPixelIndex2 + rect.Y
+            ' Sample positions start half a window past the crop origin, so the first window
+            ' starts at the crop origin.
+            destYSample = avgPixelIndex2 + rect.Y
             Dim DataStruct As New ValteVel.BMPData
             DataStruct.Width = _Width
             DataStruct.Height = _Height
@@ -565,7 +574,7 @@ Partial Public Class CMS
                 DataStruct.ImageBuffer = AccumulatorPointer
 
                 For y As Integer = 0 To Size.Height - 1
-                    destXSample = 2.5 + avgPixelIndex + rect.X
+                    destXSample = avgPixelIndex + rect.X
 
                     ' Start at the beginning of the destination row.
                     sourceOffset = destinationIndex
