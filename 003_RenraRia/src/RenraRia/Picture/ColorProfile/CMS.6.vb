@@ -266,12 +266,12 @@ Partial Public Class CMS
             ' Maps the output position onto the crop with pixel centres at half coordinates. Crop
             ' X=10, Width=100 and fracx=0.5 give xCalc 59.5, so pixels 59 and 60 are blended half
             ' and half.
-            xCalc = (whichpart.X + (fracx * whichpart.Width)) - 0.5
+            xCalc = Math.Max((whichpart.X + (fracx * whichpart.Width)) - 0.5, 0.0R)
             xInt = CInt(Math.Truncate(xCalc))
             FracXDiff = xCalc - xInt
             Dim yInt As Integer 'The top pixel
             Dim yCalc, FracYDiff As Double ' store the fraction lost by Int-ing the calc
-            yCalc = (whichpart.Y + (fracy * whichpart.Height)) - 0.5
+            yCalc = Math.Max((whichpart.Y + (fracy * whichpart.Height)) - 0.5, 0.0R)
             yInt = CInt(Math.Truncate(yCalc))
             FracYDiff = yCalc - yInt
             destPixIndex = (yInt * _Stride) + (xInt * bytesPerPixel)
@@ -292,12 +292,12 @@ Partial Public Class CMS
             Dim xCalc, FracXDiff As Double ' store the fraction lost by Int-ing the calc
             Dim xInt As Integer 'The left pixel
 
-            xCalc = (whichpart.X + (fracx * whichpart.Width)) - 0.5
+            xCalc = Math.Max((whichpart.X + (fracx * whichpart.Width)) - 0.5, 0.0R)
             xInt = CInt(Math.Truncate(xCalc))
             FracXDiff = xCalc - xInt
             Dim yInt As Integer 'The top pixel
             Dim yCalc, FracYDiff As Double ' store the fraction lost by Int-ing the calc
-            yCalc = (whichpart.Y + (fracy * whichpart.Height)) - 0.5
+            yCalc = Math.Max((whichpart.Y + (fracy * whichpart.Height)) - 0.5, 0.0R)
             yInt = CInt(Math.Truncate(yCalc))
             FracYDiff = yCalc - yInt
             destPixIndex = (yInt * _Stride) + (xInt * bytesPerPixel)
