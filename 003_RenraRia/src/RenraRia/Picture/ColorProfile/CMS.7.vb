@@ -117,9 +117,14 @@ Namespace RenraRia.Picture.ColorProfile
                         Length = Convert.getUInteger(source, index)
                         index += 4
 
-                        ' Every setter leaves Data four bytes long, so this copy into the existing
-                        ' array always fits.
-                        Array.Copy(source, index, Data, 0, 4)
+                        ' The four value bytes are read in the file's byte order and kept in the
+                        ' machine's byte order, which the getters use: one or two SHORT values stand
+                        ' in the first bytes, anything else as one number.
+                        If (Type = TIFF_IFDType.SHORT OrElse Type = TIFF_IFDType.SSHORT) AndAlso Length <= 2 Then
+                            SHORTValue = {Convert.getUShort(source, index), Convert.getUShort(source, index + 2)}
+                        Else
+                            Data = BitConverter.GetBytes(Convert.getUInteger(source, index))
+                        End If
                     End Sub
 
                 End Class
