@@ -19,7 +19,7 @@ Namespace RenraRia.Picture.ColorProfile
                 Inherits Stream
 
                 Public Overrides Sub Write(buffer() As Byte, offset As Integer, count As Integer)
-                    If _Ready Then
+                    If _Ready AndAlso (_Position < _StripOffsetPosition(0) OrElse _Position >= _StripOffsetPosition(1)) Then
                         _Position += count
                         _LastWritePos = Math.Max(_Position, _LastWritePos)
                         Exit Sub
@@ -123,7 +123,7 @@ Namespace RenraRia.Picture.ColorProfile
                                                         ' Address of LONG array.
                                                         _DataPosition(1) = Math.Max(_DataPosition(1), Entry.Offset + (count2) * 4I)
                                                         _StripOffsetPosition(0) = Entry.Offset
-                                                        _StripOffsetPosition(1) = Entry.Offset + count2 + 4
+                                                        _StripOffsetPosition(1) = Entry.Offset + count2 * 4I
                                                 End Select
                                             Case ExifTag.SamplesPerPixel
                                                 Select Case Entry.Length
