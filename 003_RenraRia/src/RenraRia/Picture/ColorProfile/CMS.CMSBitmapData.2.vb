@@ -95,7 +95,7 @@ Namespace RenraRia.Picture.ColorProfile
                         ' ConvertToCMYK8 on a CMYK_8 buffer calls back into this function with
                         ' CMYK_8_REV, so skipping it here prevents endless recursion.
                         If Me._Pixelformat <> CMSEnum.LCMSPixelFormat.CMYK_8 Then
-                            If Me.ConvertToCMYK8() Then Return True
+                            Me.ConvertToCMYK8()
                         End If
                         BitsPerPixel = 32
                         NewStrideType = StrideType.BMP
@@ -245,21 +245,27 @@ Namespace RenraRia.Picture.ColorProfile
                             Else
                                 DestArray = Me._PixelArray
                             End If
+                            Dim RowArray(NewStride - 1) As Byte
+                            Dim hr As GCHandle
 
                             Try
                                 dcm = Me.Lock
                                 h = GCHandle.Alloc(DestArray, GCHandleType.Pinned)
+                                hr = GCHandle.Alloc(RowArray, GCHandleType.Pinned)
+                                Dim p3 As IntPtr = Marshal.UnsafeAddrOfPinnedArrayElement(RowArray, 0)
                                 Dim p2 As IntPtr = Me.Scan0
                                 Dim p22 As IntPtr = IntPtr.Add(p2, Me._Stride * (Me._Height - 1))
                                 Dim p1 As IntPtr = Marshal.UnsafeAddrOfPinnedArrayElement(DestArray, 0)
                                 Dim p11 As IntPtr = IntPtr.Add(p1, NewStride * (Me._Height - 1))
                                 Dim Width As UInteger = Me._Width
                                 For i As Integer = 0 To Me._Height - 1
-                                    _CMS.DoTransform(Transform, p22, p11, Width)
+                                    _CMS.DoTransform(Transform, p22, p3, Width)
+                                    System.Runtime.InteropServices.Marshal.Copy(RowArray, 0, p11, NewStride)
                                     p22 -= Me._Stride
                                     p11 -= NewStride
                                 Next
                             Finally
+                                If hr.IsAllocated Then hr.Free()
                                 If h.IsAllocated Then h.Free()
                                 Me.Unlock(dcm)
                             End Try
