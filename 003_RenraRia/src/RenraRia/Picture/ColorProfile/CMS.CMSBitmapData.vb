@@ -362,6 +362,13 @@ Partial Public Class CMS
             ' K is 1 minus the brightest channel. For R = 255, G = 128, B = 0, K = 0, C = 0, M =
             ' 127 and Y = 255.
             dK = 1.0R - Math.Max(Math.Max(dR, dG), dB)
+            If dK >= 1.0R Then
+                C = 0
+                M = 0
+                Y = 0
+                K = 255
+                Exit Sub
+            End If
             C = CByte(Math.Truncate(255.0R * Math.Max((1.0R - dR - dK) / (1.0R - dK), 0.0R)))
             M = CByte(Math.Truncate(255.0R * Math.Max((1.0R - dG - dK) / (1.0R - dK), 0.0R)))
             Y = CByte(Math.Truncate(255.0R * Math.Max((1.0R - dB - dK) / (1.0R - dK), 0.0R)))
