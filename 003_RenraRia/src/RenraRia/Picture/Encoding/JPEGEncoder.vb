@@ -442,6 +442,16 @@ Namespace RenraRia.Picture.Encoding
                 End While
             End Sub
 
+            Private Sub Flush_Huffman_Bits(ByVal Sw As BinaryWriter)
+                ' Pads the pending partial byte with 1 bits so the scan ends on a byte boundary.
+                If HuffBytePos < 7 Then
+                    Dim Pad As New BitString
+                    Pad.length = CByte(HuffBytePos + 1)
+                    Pad.value = CUShort((1 << (HuffBytePos + 1)) - 1)
+                    Write_Single_Huffman_Bit(Pad, Sw)
+                End If
+            End Sub
+
             Private Sub Set_Quantization_Tables(ByVal Quality_Factor As Single)
                 Set_Standard_Quantization_Tables(Quality_Factor)
                 'Fill the Fdct tables
@@ -542,6 +552,7 @@ Namespace RenraRia.Picture.Encoding
                         Write_Huffman_Data_Unit(FDCT(Cr_Data, FDCT_CbCr_Quantization_Table), PrevDCCr, Cb_DC_Huffman_Table, Cb_AC_Huffman_Table, Writer)
                     Next x
                 Next y
+                Flush_Huffman_Bits(Writer)
 
                 Writer.Write(CType(&HFF, Byte))
                 Writer.Write(CType(&HD9, Byte))
@@ -567,6 +578,7 @@ Namespace RenraRia.Picture.Encoding
                                 Write_Huffman_Data_Unit(FDCT(Cr_Data, FDCT_CbCr_Quantization_Table), PrevDCCr, Cb_DC_Huffman_Table, Cb_AC_Huffman_Table, Writer)
                             Next x
                         Next y
+                        Flush_Huffman_Bits(Writer)
                         ' Flush before ToArray so every byte written through the BinaryWriter is
                         ' in the memory stream.
                         Writer.Flush()
