@@ -438,7 +438,7 @@ Namespace RenraRia.Picture
         DNGProfileLookTableData = &HC726
         DNGOpcodeList1 = &HC740
         DNGOpcodeList2 = &HC741
-        DNGOpcodeList3 = &HC741
+        DNGOpcodeList3 = &HC74E
         DNGNoiseProfile = &HC761
 
         DefaultUserCrop = &HC7B5

@@ -107,7 +107,7 @@ Namespace RenraRia.Picture
                      &HC714, &HC715, &HC716, &HC717, &HC718, &HC719, &HC71A, &HC71B, &HC71C, &HC71D, &HC71E, &HC71F,
                      &HC725, &HC726
                     Return IFDPos.Page0
-                Case &HC740, &HC741, &HC741, &HC761
+                Case &HC740, &HC741, &HC74E, &HC761
                     Return IFDPos.Unknown
                 ' A tag added to ExifTag but not listed here falls through to Unknown, so each new
                 ' tag needs a Case of its own.
