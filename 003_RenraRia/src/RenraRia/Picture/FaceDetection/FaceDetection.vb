@@ -98,7 +98,7 @@ Namespace RenraRia.Picture.FaceDetection
                         ' overlapThreshold.
                         intersectionArea = intersection.Width * intersection.Height
                         shareOuter = intersectionArea / areas(outer) : shareInner = intersectionArea / areas(inner)
-                        If shareOuter >= overlapThreshold Then
+                        If shareOuter >= overlapThreshold AndAlso shareOuter >= shareInner Then
                             If shareOuter = shareInner Then
                                 If Not handled(outer) Then : group.Add(h(outer)) : groupAreas.Add(areas(outer)) : End If
                                 If Not handled(inner) Then : group.Add(h(inner)) : groupAreas.Add(areas(inner)) : End If
@@ -108,7 +108,7 @@ Namespace RenraRia.Picture.FaceDetection
                                 handled(outer) = True : handled(inner) = True
                             End If
                         ElseIf shareInner >= overlapThreshold AndAlso shareInner >= shareOuter Then
-                            If Not handled(inner) Then : group.Add(h(outer)) : groupAreas.Add(areas(outer)) : End If
+                            If Not handled(inner) Then : group.Add(h(inner)) : groupAreas.Add(areas(inner)) : End If
                             handled(outer) = True : handled(inner) = True
                         End If
                     End If
