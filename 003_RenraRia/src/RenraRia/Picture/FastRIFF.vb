@@ -39,7 +39,7 @@ Namespace RenraRia.Picture
                 Return False
             End If
             If _Stream.CanSeek = False Then
-                _LastErrCode = ErrCode.NoData
+                _LastErrCode = ErrCode.NoSeekable
                 Return False
             End If
             Dim streamlen As Integer = _Stream.Length
@@ -245,7 +245,7 @@ Namespace RenraRia.Picture
             Return s.ToString(0, s.Length - 2)
         End Function
 
-        Protected EnumeratorIndex As Integer = 0
+        Protected EnumeratorIndex As Integer = -1
 
         ''' <summary>
         ''' Clamps the index to the last chunk, which is -1 when the list is empty. Current treats
@@ -284,14 +284,14 @@ Namespace RenraRia.Picture
         End Property
 
         Public Function MoveNext() As Boolean Implements IEnumerator.MoveNext
-            If Me.EnumeratorIndex >= Me._Chunks.Count Then Return False
+            If Me.EnumeratorIndex + 1 >= Me._Chunks.Count Then Return False
             If Me._Chunks.Count = 0 Then Return False
             Me.EnumeratorIndex += 1
             Return True
         End Function
 
         Public Sub Reset() Implements IEnumerator.Reset
-            Me.EnumeratorIndex = 0
+            Me.EnumeratorIndex = -1
             Me.CheckIsValid()
         End Sub
 
