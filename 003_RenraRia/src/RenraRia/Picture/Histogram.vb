@@ -44,21 +44,21 @@ Namespace RenraRia.Picture
                     dGreenGray(255),
                     dBlueGray(255)
                 ' Each table entry is v² × weight, so brightness is the square root of the
-                ' weighted sum of squares. Example (200, 100, 50): 11960 + 5870 + 360 = 18190,
-                ' whose root ≈ 134.9, rounded to 135.
+                ' weighted sum of squares. Example (200, 100, 50): 11960 + 5870 + 285 = 18115,
+                ' whose root ≈ 134.6, rounded to 135.
                 Dim cPow As Single
                 For cPext As Integer = 0 To 255
                     cPow = cPext * cPext
                     dRedGray(cPext) = cPow * 0.299F
                     dGreenGray(cPext) = cPow * 0.587F
-                    dBlueGray(cPext) = cPow * 0.144F
+                    dBlueGray(cPext) = cPow * 0.114F
                 Next
             End If
         End Sub
         Protected Shared Function GetGray(cR As Integer, cG As Integer, cB As Integer) As Byte
             SetGray()
-            ' The result is clamped because the weights add up to 1.03, so white gives sqrt(65025
-            ' × 1.03) ≈ 258.8.
+            ' The weights add up to 1.0, so white gives sqrt(65025) = 255; the result is still
+            ' clamped to 255.
             Return Math.Min(Math.Round(Math.Sqrt(dRedGray(cR) + dGreenGray(cG) + dBlueGray(cB)), 0), 255)
         End Function
 
@@ -1237,10 +1237,11 @@ Namespace RenraRia.Picture
 
                     Dim nStride As Integer = (((cBmp.PixelWidth * cBmp.Format.BitsPerPixel) + 31) >> 5) << 2
                     Dim objLock As New Object
+                    Dim rowFailed As Boolean = False
                     ' Runs once per row on pool threads. Each row gets its own buffer and local
                     ' counts, which are merged into the shared arrays under objLock, because
                     ' several threads adding to the same bins without the lock would lose counts.
-                    ' A row that throws is left out, and the method still returns True. CopyPixels
+                    ' A row that throws is left out, and the method then returns False. CopyPixels
                     ' runs off the owning thread here, so cBmp has to be usable from other
                     ' threads, for example frozen.
                     Dim fun As Action(Of Integer) = Sub(i)
@@ -1274,6 +1275,7 @@ Namespace RenraRia.Picture
                                                                 Next
                                                             End SyncLock
                                                         Catch ex As Exception
+                                                            rowFailed = True
                                                             Exit Sub
                                                         Finally
                                                             hndl.Free()
@@ -1284,7 +1286,7 @@ Namespace RenraRia.Picture
                     ' complete below. Checking funStop again turns a stop during the loop into
                     ' False, although rows already counted stay in the arrays.
                     System.Threading.Tasks.Parallel.For(0, cBmp.PixelHeight, fun)
-                    If funStop.Invoke Then Return False
+                    If rowFailed OrElse funStop.Invoke Then Return False
 
                     For i As Integer = 0 To 255
                         maxCyan = Math.Max(Cyan(i), maxCyan)
@@ -1392,6 +1394,7 @@ Namespace RenraRia.Picture
 
                     Dim nStride As Integer = cBmp.Stride
                     Dim objLock As New Object
+                    Dim rowFailed As Boolean = False
                     Dim hndl As GCHandle
                     Try
                         ' The lock is held across the whole Parallel.For, which returns only when
@@ -1422,8 +1425,8 @@ Namespace RenraRia.Picture
                                                                 End SyncLock
                                                             Catch ex As Exception
                                                                 ' A failing row is dropped. The other rows still
-                                                                ' count, and the method returns True unless funStop
-                                                                ' reports a stop.
+                                                                ' count, and the method then returns False.
+                                                                rowFailed = True
                                                                 Exit Sub
                                                             End Try
                                                         End Sub
@@ -1434,7 +1437,7 @@ Namespace RenraRia.Picture
                     End Try
                     ' This is checked after the lock is released, so a stop requested at any point
                     ' during the loop returns False.
-                    If funStop.Invoke Then Return False
+                    If rowFailed OrElse funStop.Invoke Then Return False
 
                     For i As Integer = 0 To 255
                         maxCyan = Math.Max(Cyan(i), maxCyan)
