@@ -24,7 +24,7 @@ Partial Public Class IFD
                                 ' The embedded profile is ignored here so that only ICCData is
                                 ' applied, and only once. If ApplyICCProfile returns Nothing, the
                                 ' uncorrected frame is returned.
-                                Dim decoder As New Imaging.JpegBitmapDecoder(Stream, Imaging.BitmapCreateOptions.PreservePixelFormat Or Imaging.BitmapCreateOptions.IgnoreColorProfile, Imaging.BitmapCacheOption.Default)
+                                Dim decoder As New Imaging.JpegBitmapDecoder(Stream, Imaging.BitmapCreateOptions.PreservePixelFormat Or Imaging.BitmapCreateOptions.IgnoreColorProfile, Imaging.BitmapCacheOption.OnLoad)
                                 Dim DD As Imaging.BitmapSource = decoder.Frames(0)
                                 Dim Result As Imaging.BitmapSource = ColorProfile.CMS.ApplyICCProfile(DD, ICCData, CType(17408, ColorProfile.CMS.CMSEnum.LCMSdwFlags), False, False)
                                 Stream.Close()
