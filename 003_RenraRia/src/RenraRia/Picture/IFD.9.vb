@@ -303,8 +303,9 @@ Namespace RenraRia.Picture
                             Dim TileHeight As Integer = CInt(Me.Tag(ExifTag.TileLength).Value)
                             Dim FullWidth As Integer = CInt(Me.Tag(ExifTag.ImageWidth).Value)
                             Dim FullHeight As Integer = CInt(Me.Tag(ExifTag.ImageHeight).Value)
+                            Dim TiledBitmap As Bitmap = Nothing
                             Try
-                                Dim TiledBitmap As New Bitmap(FullWidth, FullHeight, PixelFormat.Format24bppRgb)
+                                TiledBitmap = New Bitmap(FullWidth, FullHeight, PixelFormat.Format24bppRgb)
                                 Using gfx As Graphics = Graphics.FromImage(TiledBitmap)
                                     Dim PosX As Integer = 0
                                     Dim PosY As Integer = 0
@@ -325,6 +326,9 @@ Namespace RenraRia.Picture
                                 End Using
                                 Return TiledBitmap
                             Catch ex As Exception
+                                If (TiledBitmap IsNot Nothing) Then
+                                    TiledBitmap.Dispose()
+                                End If
                                 Return Nothing
                             End Try
                         End If
@@ -337,8 +341,9 @@ DecodeAsTiff:
                         x.Page(0).TagAdd(ExifTag.NewSubFileType, 0, CType(0, TIFF_IFDType))
                         Using memStream As Stream = x.Data().Stream
                             Try
-                                Dim newImage As Bitmap = Image.FromStream(memStream, Me.Root.UseICCProfile)
-                                Return newImage
+                                Using newImage As Image = Image.FromStream(memStream, Me.Root.UseICCProfile)
+                                    Return New Bitmap(newImage)
+                                End Using
                             Catch ex As Exception
                                 Return Nothing
                             Finally
