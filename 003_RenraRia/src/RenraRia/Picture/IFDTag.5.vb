@@ -190,7 +190,7 @@ Namespace RenraRia.Picture
                 Case 531
                     Return TIFF_IFDType.SHORT
                 Case 532
-                    Return TIFF_IFDType.LONG
+                    Return TIFF_IFDType.RATIONAL
                 Case 700
                     Return TIFF_IFDType.BYTE
                 Case 4096
