@@ -47,7 +47,7 @@ Namespace RenraRia.Picture
                      &H9201, &H9202, &H9203, &H9204, &H9205, &H9206, &H9207, &H9208, &H9209, &H920A
                     Return IFDPos.ExifIFD
                 Case &H920B
-                    Return IFDPos.Unknown
+                    Return IFDPos.Page0
                 Case &H9212, &H9213, &H9214, &H927C, &H9286, &H9290, &H9291, &H9292,
                      &H9400, &H9401, &H9402, &H9403, &H9404, &H9405
                     Return IFDPos.ExifIFD
