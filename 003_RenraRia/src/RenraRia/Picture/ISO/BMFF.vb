@@ -49,7 +49,7 @@ Namespace RenraRia.Picture.ISO
                                     'Read on to Buffer
                                     BytesRead = Stream.Read(Buffer, 0, BytesToRead)
                                     MS.Write(Buffer, 0, BytesRead)
-                                    Length -= CUInt(BytesToRead)
+                                    Length -= CUInt(BytesRead)
                                 Loop While BytesRead <> 0 AndAlso Length <> 0
                                 _Data = MS.ToArray
                                 MS.Close()
@@ -62,10 +62,10 @@ Namespace RenraRia.Picture.ISO
                     Dim Buffer(0 To 15) As Byte
                     Stream.Read(Buffer, 0, 8)
                     _LargeLength = _Convert.getULong(Buffer, 0)
-                    If _LargeLength < 8UL Then
+                    If _LargeLength < 16UL Then
                         Throw New InvalidDataException("Box large length is smaller than its header.")
                     End If
-                    Dim RemainingBytes As ULong = _LargeLength - 8UL
+                    Dim RemainingBytes As ULong = _LargeLength - 16UL
                     If _BoxType = "uuid" Then
                         'uuid type - 128 bit unique identifier
                         Stream.Read(Buffer, 0, 16)

@@ -115,7 +115,7 @@ Namespace RenraRia.Picture.ISO
                     _LargeLength = _Convert.getULong(Data, Offset)
                     Offset += 8
                     Dim dl As ULong = _LargeLength
-                    dl -= 8UL
+                    dl -= 16UL
                     If _BoxType = qi.gdo("qŶɫͥ") Then
                         Array.Copy(Data, Offset, b, 0, 16)
                         Offset += 16
@@ -173,7 +173,7 @@ Namespace RenraRia.Picture.ISO
                                     End If
                                     Dim r As Integer = Stream.Read(b, 0, l)
                                     m.Write(b, 0, r)
-                                    Length -= CUInt(l)
+                                    Length -= CUInt(r)
                                     If r = 0 Then Exit Do
                                 Loop While Length > 0
                                 _Data = m.ToArray
@@ -186,7 +186,7 @@ Namespace RenraRia.Picture.ISO
                     Stream.Read(b, 0, 8)
                     _LargeLength = _Convert.getULong(b, 0)
                     Dim dl As ULong = _LargeLength
-                    dl -= 8UL
+                    dl -= 16UL
                     If _BoxType = qi.gdo("qŶɫͥ") Then
                         Stream.Read(b, 0, 16)
                         _ExtendedType = b
@@ -266,7 +266,7 @@ Namespace RenraRia.Picture.ISO
             Dim i, c As Integer
             Dim sb As StringBuilder
 
-            If _Data Is Nothing Then Return qi.gdo("")
+            If Data Is Nothing Then Return qi.gdo("")
 
             i = 1
             c = 0
@@ -274,13 +274,13 @@ Namespace RenraRia.Picture.ISO
 
             Do
                 sb.Append(JPEG.Indent(Indent, IndentChar) & i.ToString(qi.gdo("Fĵ")) & qi.gdo(";") & Delimiter)
-                For j As Integer = 0 To Math.Min(_Data.Length - c, 16) - 1
+                For j As Integer = 0 To Math.Min(_Data.Length - c, bpl) - 1
                     sb.Append(qi.gdo("!") & _Data(c).ToString(qi.gdo("FĲ")))
                     c += 1
                 Next
                 sb.AppendLine()
                 i += 1
-            Loop While i < bpl
+            Loop While c < _Data.Length
             Return sb.ToString(0, sb.Length - 2)
         End Function
 
