@@ -189,12 +189,12 @@ Partial Public Class JPEG
                         pt = FlipPoint(New Size(Width(), Height()), h, pt)
                         ' CUShort raises an OverflowException for a result outside 0..65535.
                         anInfo(0) = CUShort(pt.X) : anInfo(1) = CUShort(pt.Y)
-                    End If
-                    'Change the subject area tag values
-                    If TypeOf _Tiff Is Tiff Then
-                        DirectCast(_Tiff, Tiff).GetIFDByDef(IFDPos.ExifIFD).Tag(ExifTag.SubjectArea).Value = anInfo
-                    ElseIf TypeOf _Tiff Is SmartTIFF Then
-                        DirectCast(_Tiff, SmartTIFF).GetIFDByDef(IFDPos.ExifIFD)(CInt(ExifTag.SubjectArea), 0) = anInfo
+                        'Change the subject area tag values
+                        If TypeOf _Tiff Is Tiff Then
+                            DirectCast(_Tiff, Tiff).GetIFDByDef(IFDPos.ExifIFD).Tag(ExifTag.SubjectArea).Value = anInfo
+                        ElseIf TypeOf _Tiff Is SmartTIFF Then
+                            DirectCast(_Tiff, SmartTIFF).GetIFDByDef(IFDPos.ExifIFD)(CInt(ExifTag.SubjectArea), 0) = anInfo
+                        End If
                     End If
                 End If
             End If
@@ -395,12 +395,12 @@ Partial Public Class JPEG
                         End Select
                         ' CUShort raises an OverflowException for a result outside 0..65535.
                         anInfo(0) = CUShort(pt.X) : anInfo(1) = CUShort(pt.Y)
-                    End If
-                    'Change the subject area tag values
-                    If TypeOf _Tiff Is Tiff Then
-                        DirectCast(_Tiff, Tiff).GetIFDByDef(IFDPos.ExifIFD).Tag(ExifTag.SubjectArea).Value = anInfo
-                    ElseIf TypeOf _Tiff Is SmartTIFF Then
-                        DirectCast(_Tiff, SmartTIFF).GetIFDByDef(IFDPos.ExifIFD)(CInt(ExifTag.SubjectArea), 0) = anInfo
+                        'Change the subject area tag values
+                        If TypeOf _Tiff Is Tiff Then
+                            DirectCast(_Tiff, Tiff).GetIFDByDef(IFDPos.ExifIFD).Tag(ExifTag.SubjectArea).Value = anInfo
+                        ElseIf TypeOf _Tiff Is SmartTIFF Then
+                            DirectCast(_Tiff, SmartTIFF).GetIFDByDef(IFDPos.ExifIFD)(CInt(ExifTag.SubjectArea), 0) = anInfo
+                        End If
                     End If
                 End If
             End If
