@@ -44,7 +44,7 @@ Namespace RenraRia.Picture
         ''' <summary>
         ''' Returns a new 8 bpp indexed image with h's size and resolution, in which each byte is
         ''' the red value of the source pixel. Returns Nothing when h is Nothing. h is locked
-        ''' ReadWrite but its bytes are only read. The caller owns the returned bitmap.
+        ''' ReadOnly, and formats other than 32 bpp are read as 24 bpp RGB. The caller owns the returned bitmap.
         ''' </summary>
         Public Shared Function RedLayer(h As Bitmap) As Bitmap
             If h Is Nothing Then Return Nothing
@@ -62,9 +62,9 @@ Namespace RenraRia.Picture
             Dim hData As BitmapData = Nothing
             Dim tempData As BitmapData = Nothing
             Try
-                ' h is locked in its own format, so its bytes are read as stored, without
-                ' conversion.
-                hData = h.LockBits(New Rectangle(Point.Empty, h.Size), ImageLockMode.ReadWrite, h.PixelFormat)
+                ' A 32 bpp h is locked in its own format, so its bytes are read as stored; any
+                ' other format is converted to 24 bpp RGB.
+                hData = h.LockBits(New Rectangle(Point.Empty, h.Size), ImageLockMode.[ReadOnly], If(Image.GetPixelFormatSize(h.PixelFormat) = 32, h.PixelFormat, PixelFormat.Format24bppRgb))
                 tempData = temp.LockBits(New Rectangle(Point.Empty, temp.Size), ImageLockMode.ReadWrite, temp.PixelFormat)
 
                 ' Stride is negative for a bottom-up bitmap. The buffers therefore take its
@@ -133,7 +133,7 @@ Namespace RenraRia.Picture
             Dim hData As BitmapData = Nothing
             Dim tempData As BitmapData = Nothing
             Try
-                hData = h.LockBits(New Rectangle(Point.Empty, h.Size), ImageLockMode.ReadWrite, h.PixelFormat)
+                hData = h.LockBits(New Rectangle(Point.Empty, h.Size), ImageLockMode.[ReadOnly], If(Image.GetPixelFormatSize(h.PixelFormat) = 32, h.PixelFormat, PixelFormat.Format24bppRgb))
                 tempData = temp.LockBits(New Rectangle(Point.Empty, temp.Size), ImageLockMode.ReadWrite, temp.PixelFormat)
 
                 Dim bytesi(Math.Abs(hData.Stride) - 1) As Byte
@@ -190,7 +190,7 @@ Namespace RenraRia.Picture
             Dim hData As BitmapData = Nothing
             Dim tempData As BitmapData = Nothing
             Try
-                hData = h.LockBits(New Rectangle(Point.Empty, h.Size), ImageLockMode.ReadWrite, h.PixelFormat)
+                hData = h.LockBits(New Rectangle(Point.Empty, h.Size), ImageLockMode.[ReadOnly], If(Image.GetPixelFormatSize(h.PixelFormat) = 32, h.PixelFormat, PixelFormat.Format24bppRgb))
                 tempData = temp.LockBits(New Rectangle(Point.Empty, temp.Size), ImageLockMode.ReadWrite, temp.PixelFormat)
 
                 Dim bytesi(Math.Abs(hData.Stride) - 1) As Byte
@@ -359,9 +359,9 @@ Namespace RenraRia.Picture
 
             If hCrop.IsEmpty OrElse bCrop.IsEmpty Then Return False
             ' hHitHolder is calculated here so that it can be used as the lock rectangle below.
-            Dim hHitHolder As Rectangle = Rectangle.Intersect(New Rectangle(hCrop.Location, b.Size), hCrop)
-            ' The target area starts at hCrop's corner and is at most b's size. With hCrop (90,
-            ' 90, 10, 10) and b 50x50 it stays (90, 90, 10, 10); with b 4x4 it shrinks to (90, 90,
+            Dim hHitHolder As Rectangle = Rectangle.Intersect(New Rectangle(hCrop.Location, bCrop.Size), hCrop)
+            ' The target area starts at hCrop's corner and is at most bCrop's size. With hCrop (90,
+            ' 90, 10, 10) and bCrop 50x50 it stays (90, 90, 10, 10); with bCrop 4x4 it shrinks to (90, 90,
             ' 4, 4).
             If hHitHolder.IsEmpty Then Return False
             ' To simplify things ensure bCrop is the same size as hHitHolder.
@@ -412,6 +412,7 @@ Namespace RenraRia.Picture
                     indexOfIndex1 = 4
                 Case PixelFormat.Format32bppRgb
                     If type = LayerType.Transparency Then Return False
+                    type = type And Not LayerType.Transparency
                     indexOfIndex1 = 4
                 Case PixelFormat.Format16bppArgb1555
                     indexOfIndex1 = 2
@@ -423,22 +424,27 @@ Namespace RenraRia.Picture
                 ' palette. Each index byte maps to its palette entry's red, green and blue. Alpha
                 ' is not taken from an indexed b.
                 Case PixelFormat.Format8bppIndexed
+                    If type = LayerType.Transparency Then Return False
+                    type = type And Not LayerType.Transparency
                     indexOfIndex1 = 1
                     palRed = New Byte(255) {}
                     palGreen = New Byte(255) {}
                     palBlue = New Byte(255) {}
                     Dim pal As ColorPalette = b.Palette
-                    For r As Integer = 0 To 255
+                    For r As Integer = 0 To Math.Min(255, pal.Entries.Length - 1)
                         Dim colors As Color() = pal.Entries
                         palRed(r) = colors(r).R
                         palGreen(r) = colors(r).G
                         palBlue(r) = colors(r).B
                     Next
             End Select
+            Dim bData As BitmapData = Nothing
+            Dim hData As BitmapData = Nothing
+            Try
             ' Both locks have the same size because bCrop was given hHitHolder's size, so one loop
             ' covers both, row by row. b is only read.
-            Dim bData As BitmapData = b.LockBits(bCrop, ImageLockMode.[ReadOnly], b.PixelFormat)
-            Dim hData As BitmapData = h.LockBits(hHitHolder, ImageLockMode.ReadWrite, h.PixelFormat)
+            bData = b.LockBits(bCrop, ImageLockMode.[ReadOnly], b.PixelFormat)
+            hData = h.LockBits(hHitHolder, ImageLockMode.ReadWrite, h.PixelFormat)
             Dim bBytes(Math.Abs(bData.Stride) - 1) As Byte, hBytes(Math.Abs(hData.Stride) - 1) As Byte
             ' Per-row channel values taken from b, one byte per pixel. Only the arrays for
             ' channels in type are filled; the others keep their earlier content and are not read.
@@ -448,7 +454,6 @@ Namespace RenraRia.Picture
             Dim hAlpha(hHitHolder.Width - 1) As Byte
             Dim scan0b As IntPtr = bData.Scan0
             Dim scan0h As IntPtr = hData.Scan0
-            Try
                 For y As Integer = 0 To hHitHolder.Height - 1
                     Marshal.Copy(scan0b, bBytes, 0, bBytes.Length)
                     Marshal.Copy(scan0h, hBytes, 0, hBytes.Length)
@@ -632,7 +637,7 @@ Namespace RenraRia.Picture
                                         For x As Integer = 0 To hHitHolder.Width - 1
                                             ' From a 1555 source the alpha value is 0 or 255,
                                             ' which clears or sets bit 15.
-                                            hPixels(x) = (hPixels(x) And Not &H8000) Or ((CUShort(hAlpha(x)) << 15) And &H8000)
+                                            hPixels(x) = (hPixels(x) And Not &H8000) Or ((CUShort(hAlpha(x)) << 8) And &H8000)
                                         Next
                                     End If
                                     Buffer.BlockCopy(hPixels, 0, hBytes, 0, hBytes.Count)
@@ -719,7 +724,7 @@ Namespace RenraRia.Picture
                                     End If
                                     If (type And LayerType.Transparency) Then
                                         For x As Integer = 0 To hHitHolder.Width - 1
-                                            hPixels(x) = hPixels(x) Or ((CUShort(hAlpha(x)) << 15) And &H8000)
+                                            hPixels(x) = hPixels(x) Or ((CUShort(hAlpha(x)) << 8) And &H8000)
                                         Next
                                     End If
                                     Buffer.BlockCopy(hPixels, 0, hBytes, 0, hBytes.Count)
@@ -804,7 +809,7 @@ Namespace RenraRia.Picture
                                     End If
                                     If (type And LayerType.Transparency) Then
                                         For x As Integer = 0 To hHitHolder.Width - 1
-                                            hPixels(x) = hPixels(x) Xor ((CUShort(hAlpha(x)) << 15) And &H8000)
+                                            hPixels(x) = hPixels(x) Xor ((CUShort(hAlpha(x)) << 8) And &H8000)
                                         Next
                                     End If
                                     Buffer.BlockCopy(hPixels, 0, hBytes, 0, hBytes.Count)
@@ -851,17 +856,17 @@ Namespace RenraRia.Picture
                                     Buffer.BlockCopy(hBytes, 0, hPixels, 0, hBytes.Count)
                                     If (type And LayerType.Red) Then
                                         For x As Integer = 0 To hHitHolder.Width - 1
-                                            hPixels(x) = hPixels(x) And ((CUShort(hRed(x)) << 8) And &HF800)
+                                            hPixels(x) = hPixels(x) And (((CUShort(hRed(x)) << 8) And &HF800) Or Not &HF800)
                                         Next
                                     End If
                                     If (type And LayerType.Green) Then
                                         For x As Integer = 0 To hHitHolder.Width - 1
-                                            hPixels(x) = hPixels(x) And ((CUShort(hGreen(x)) << 3) And &H7E0)
+                                            hPixels(x) = hPixels(x) And (((CUShort(hGreen(x)) << 3) And &H7E0) Or Not &H7E0)
                                         Next
                                     End If
                                     If (type And LayerType.Blue) Then
                                         For x As Integer = 0 To hHitHolder.Width - 1
-                                            hPixels(x) = hPixels(x) And ((hBlue(x) >> 3) And &H1F)
+                                            hPixels(x) = hPixels(x) And (((hBlue(x) >> 3) And &H1F) Or Not &H1F)
                                         Next
                                     End If
                                     Buffer.BlockCopy(hPixels, 0, hBytes, 0, hBytes.Count)
@@ -873,22 +878,22 @@ Namespace RenraRia.Picture
                                     Buffer.BlockCopy(hBytes, 0, hPixels, 0, hBytes.Count)
                                     If (type And LayerType.Red) Then
                                         For x As Integer = 0 To hHitHolder.Width - 1
-                                            hPixels(x) = hPixels(x) And ((CUShort(hRed(x)) << 7) And &H7C00)
+                                            hPixels(x) = hPixels(x) And (((CUShort(hRed(x)) << 7) And &H7C00) Or Not &H7C00)
                                         Next
                                     End If
                                     If (type And LayerType.Green) Then
                                         For x As Integer = 0 To hHitHolder.Width - 1
-                                            hPixels(x) = hPixels(x) And ((CUShort(hGreen(x)) << 2) And &H3E0)
+                                            hPixels(x) = hPixels(x) And (((CUShort(hGreen(x)) << 2) And &H3E0) Or Not &H3E0)
                                         Next
                                     End If
                                     If (type And LayerType.Blue) Then
                                         For x As Integer = 0 To hHitHolder.Width - 1
-                                            hPixels(x) = hPixels(x) And ((hBlue(x) >> 3) And &H1F)
+                                            hPixels(x) = hPixels(x) And (((hBlue(x) >> 3) And &H1F) Or Not &H1F)
                                         Next
                                     End If
                                     If (type And LayerType.Transparency) Then
                                         For x As Integer = 0 To hHitHolder.Width - 1
-                                            hPixels(x) = hPixels(x) And ((CUShort(hAlpha(x)) << 15) And &H8000)
+                                            hPixels(x) = hPixels(x) And (((CUShort(hAlpha(x)) << 8) And &H8000) Or Not &H8000)
                                         Next
                                     End If
                                     Buffer.BlockCopy(hPixels, 0, hBytes, 0, hBytes.Count)
@@ -1014,10 +1019,18 @@ Namespace RenraRia.Picture
                 For y As Integer = 0 To h.Height - 1
                     ii = 0
                     rect.Y = y
-                    hData = h.LockBits(rect, ImageLockMode.UserInputBuffer, h.PixelFormat, hData)
-                    redData = red.LockBits(rect, ImageLockMode.UserInputBuffer, red.PixelFormat, hData)
-                    greenData = green.LockBits(rect, ImageLockMode.UserInputBuffer, green.PixelFormat, hData)
-                    blueData = blue.LockBits(rect, ImageLockMode.UserInputBuffer, blue.PixelFormat, hData)
+                    h.UnlockBits(hData)
+                    hData = Nothing
+                    hData = h.LockBits(rect, ImageLockMode.ReadWrite, h.PixelFormat)
+                    red.UnlockBits(redData)
+                    redData = Nothing
+                    redData = red.LockBits(rect, ImageLockMode.ReadWrite, red.PixelFormat)
+                    green.UnlockBits(greenData)
+                    greenData = Nothing
+                    greenData = green.LockBits(rect, ImageLockMode.ReadWrite, green.PixelFormat)
+                    blue.UnlockBits(blueData)
+                    blueData = Nothing
+                    blueData = blue.LockBits(rect, ImageLockMode.ReadWrite, blue.PixelFormat)
                     Marshal.Copy(hData.Scan0, bytesi, 0, bytesi.Length)
                     ' Source bytes per pixel are blue, green and red, followed by alpha in 4-byte
                     ' formats. The alpha byte is skipped.
