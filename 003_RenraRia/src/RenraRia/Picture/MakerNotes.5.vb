@@ -174,7 +174,7 @@ Partial Public Class MakerNotes
       DataOffset = -1
       t = Conv.getUShortArray(FocusData, 4, SonySize)
       ' Records are read in pairs: the even entry is the key and the odd entry is its data offset.
-      For i As Integer = 0 To t.GetUpperBound(0) Step 2
+      For i As Integer = 0 To t.GetUpperBound(0) - 1 Step 2
          If Not t(i) = FocusOffset Then Continue For
          DataOffset = t(i + 1)
          If i + 3 <= t.GetUpperBound(0) Then
