@@ -208,9 +208,9 @@ Namespace RenraRia.Picture
                 ' Dividing by Height-1 makes fX reach exactly 1 on the last row, so the last
                 ' output row maps onto the last source row. The Min against Height-1 below is
                 ' needed because CInt(1 * Height) equals Height.
-                fX = (y / (NewBitmapData.Height - 1))
+                fX = (y / System.Math.Max(NewBitmapData.Height - 1, 1))
                 For z As Integer = 0 To (NewBitmapData.Width - 1)
-                    x = (z / (NewBitmapData.Width - 1))
+                    x = (z / System.Math.Max(NewBitmapData.Width - 1, 1))
                     Array.Copy(Me._BitmapData.PixelArray, System.Math.Min(System.Math.Max(CInt(fX * Me._BitmapData.Height), 0), (Me._BitmapData.Height - 1)) * Me._BitmapData.Stride + System.Math.Min(System.Math.Max(CInt(x * Me._BitmapData.Width), 0), (Me._BitmapData.Width - 1)) * Me._BytesPerSample, NewBitmapData.PixelArray, Position, Me._BytesPerSample)
                     Position += Me._BytesPerSample
                 Next z
@@ -238,15 +238,15 @@ Namespace RenraRia.Picture
             Dim Sample10(Me._BytesPerSample - 1) As Byte
             Dim Sample11(Me._BytesPerSample - 1) As Byte
 
-            ' The -0.5 puts the sample point on pixel centres. Since fX is at least 0, OffsetX is
-            ' at least -0.5 and truncation toward zero keeps LocationX at 0 or more; since fX
+            ' The -0.5 puts the sample point on pixel centres. OffsetX is held at 0 or more, so
+            ' the first column takes the edge pixel and LocationX is at 0 or more; since fX
             ' stays below 1, LocationX is at most Width-1. Example: width 1000 to 600, z=599 gives
             ' OffsetX of about 997.83, LocationX 997, DeltaX of about 0.83.
-            Dim OffsetX As Double = (fX * Me._BitmapData.Width) - 0.5
+            Dim OffsetX As Double = System.Math.Max((fX * Me._BitmapData.Width) - 0.5, 0)
             Dim LocationX As Integer = CInt(Math.Truncate(OffsetX))
             Dim DeltaX As Double = OffsetX - LocationX
 
-            Dim OffsetY As Double = (fY * Me._BitmapData.Height) - 0.5
+            Dim OffsetY As Double = System.Math.Max((fY * Me._BitmapData.Height) - 0.5, 0)
             Dim LocationY As Integer = CInt(Math.Truncate(OffsetY))
             Dim DeltaY As Double = OffsetY - LocationY
 
@@ -270,11 +270,11 @@ Namespace RenraRia.Picture
             Dim Sample10(Me._SampleCount - 1) As UShort
             Dim Sample11(Me._SampleCount - 1) As UShort
 
-            Dim OffsetX As Double = (fX * Me._BitmapData.Width) - 0.5
+            Dim OffsetX As Double = System.Math.Max((fX * Me._BitmapData.Width) - 0.5, 0)
             Dim LocationX As Integer = CInt(Math.Truncate(OffsetX))
             Dim DeltaX As Double = OffsetX - LocationX
 
-            Dim OffsetY As Double = (fY * Me._BitmapData.Height) - 0.5
+            Dim OffsetY As Double = System.Math.Max((fY * Me._BitmapData.Height) - 0.5, 0)
             Dim LocationY As Integer = CInt(Math.Truncate(OffsetY))
             Dim DeltaY As Double = OffsetY - LocationY
 
