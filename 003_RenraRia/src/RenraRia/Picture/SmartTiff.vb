@@ -543,6 +543,8 @@ Namespace RenraRia.Picture
 							Ifd(ExifTag.ResolutionUnit, 0) = 2
 						ElseIf value.Unit = DPIUnit.DPCM Then
 							Ifd(ExifTag.ResolutionUnit, 0) = 3
+						ElseIf value.Unit = DPIUnit.Unit Then
+							Ifd(ExifTag.ResolutionUnit, 0) = 1
 						Else
 							Ifd(ExifTag.ResolutionUnit, 0) = 2
 						End If

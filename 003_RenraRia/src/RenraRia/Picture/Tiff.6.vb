@@ -161,7 +161,9 @@ Namespace RenraRia.Picture
                             .TagAdd(ExifTag.ResolutionUnit, 2, IFDTag.TiffValueType(ExifTag.ResolutionUnit))
                         Case DPIUnit.DPCM
                             .TagAdd(ExifTag.ResolutionUnit, 3, IFDTag.TiffValueType(ExifTag.ResolutionUnit))
-                        ' Every unit except DPCM, including Unit and Unknown, is written as 2
+                        Case DPIUnit.Unit
+                            .TagAdd(ExifTag.ResolutionUnit, 1, IFDTag.TiffValueType(ExifTag.ResolutionUnit))
+                        ' Every other unit, including Unknown, is written as 2
                         ' (inch). A read followed by a write can therefore change the stored unit.
                         Case Else
                             .TagAdd(ExifTag.ResolutionUnit, 2, IFDTag.TiffValueType(ExifTag.ResolutionUnit))
