@@ -66,7 +66,7 @@
                 Dim Sensitivitaet As Integer = MouseSensitivity >> 1
                 Dim r As Rectangle = Rectangle.Inflate(rectOutRectangle, Sensitivitaet, Sensitivitaet)
                 If Not r.Contains(ptClicked) Then Return MyBase.WorkMouseCursor(ptClicked, rectOutRectangle, e)
-                Dim ptCenter As Point = New Point(rectOutRectangle.X + (rectOutRectangle.Width >> 1), rectOutRectangle.Y + (rectOutRectangle.Width >> 1))
+                Dim ptCenter As Point = New Point(rectOutRectangle.X + (rectOutRectangle.Width >> 1), rectOutRectangle.Y + (rectOutRectangle.Height >> 1))
                 Dim Nearest As Integer = CInt(GetDist(ptClicked, ptCenter))
                 Dim Radius As Integer = rectOutRectangle.Width >> 1
                 Dim WorkMouseCursorDown As Boolean = True
@@ -117,9 +117,10 @@
             End Sub
 
             Public Overrides Function DrawingRegion(sender As WPImage, g As Graphics) As Region
-                Dim Pfad As Drawing2D.GraphicsPath = New Drawing2D.GraphicsPath
-                Pfad.AddEllipse(sender.RectangleToView(New Rectangle(Point.Round(_Origin), Size.Ceiling(_Dimensions))))
-                Return New Region(Pfad)
+                Using Pfad As Drawing2D.GraphicsPath = New Drawing2D.GraphicsPath
+                    Pfad.AddEllipse(sender.RectangleToView(New Rectangle(Point.Round(_Origin), Size.Ceiling(_Dimensions))))
+                    Return New Region(Pfad)
+                End Using
             End Function
 
         End Class
@@ -368,7 +369,8 @@
                                     _Dimensions.Width = CInt(PlanSize.Width)
                                     _Dimensions.Height = CInt(PlanSize.Width / _Aspect)
                                 Else
-                                    _Dimensions = Size.Round(PlanSize)
+                                    _Dimensions.Width = CInt(PlanSize.Width)
+                                    _Dimensions.Height = CInt(PlanSize.Height * 2)
                                 End If
                             Case ChangeFigureMode.ResizeHorizontal
                                 _Dimensions.Width = CInt(PlanSize.Width)
@@ -391,7 +393,7 @@
                                     _Dimensions.Height = CInt(PlanSize.Width * 2 / _Aspect)
                                 Else
                                     _Dimensions.Width = CInt(PlanSize.Width * 2)
-                                    _Dimensions.Height = CInt(PlanSize.Height * 2)
+                                    _Dimensions.Height = CInt(PlanSize.Height)
                                 End If
                             Case ChangeFigureMode.ResizeHorizontal
                                 _Dimensions.Width = CInt(PlanSize.Width * 2)
