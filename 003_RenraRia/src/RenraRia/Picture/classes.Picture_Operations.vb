@@ -147,12 +147,14 @@ Namespace RenraRia.Picture
                             For j = 0 To r.Width - 1 Step 8
                                 Dim t As Byte = a(i)
                                 i += 1
-                                If (t = 0) Then
+                                Dim v As Integer = &HFF And (&HFF << (8 - Math.Min(8, r.Width - j)))
+                                If ((t And v) <> v) Then
                                     If Not (b(0)) Then
                                         b(0) = True
                                         q = q + 1
                                     End If
-                                ElseIf (t > 0) Then
+                                End If
+                                If ((t And v) <> 0) Then
                                     If Not (b(1)) Then
                                         b(1) = True
                                         q = q + 1
@@ -205,8 +207,8 @@ Namespace RenraRia.Picture
                                     Case Else
                                         Dim t As Byte
                                         For cnt = 0 To 1
-                                            t = l And 15
-                                            l = l >> 4
+                                            t = l >> 4
+                                            l = l << 4
                                             If Not (b(t)) Then
                                                 b(t) = True
                                                 q += 1
