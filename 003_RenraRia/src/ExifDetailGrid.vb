@@ -1938,7 +1938,7 @@ Partial Public Class ExifDetailGrid
         End Select
     End Sub
     Private Sub _FilterDelButtonPaint(sender As Object, e As PaintEventArgs) Handles _FilterDelButton.Paint
-        Dim r As Rectangle = Rectangle.Inflate(e.ClipRectangle, -4, -4)
+        Dim r As Rectangle = Rectangle.Inflate(_FilterDelButton.ClientRectangle, -4, -4)
 
         If _FilterDelButtonState = VisualStyles.PushButtonState.Pressed Then
             r.X += 1
@@ -1947,13 +1947,13 @@ Partial Public Class ExifDetailGrid
         e.Graphics.CompositingQuality = Drawing2D.CompositingQuality.HighQuality
 
         If True = _FilterDelButton.Focused Then
-            ButtonRenderer.DrawButton(e.Graphics, e.ClipRectangle,
+            ButtonRenderer.DrawButton(e.Graphics, _FilterDelButton.ClientRectangle,
                        _FilterDelButtonState)
         Else
             If _FilterDelButtonState = VisualStyles.PushButtonState.Normal Then
-                ButtonRenderer.DrawParentBackground(e.Graphics, e.ClipRectangle, _FilterDelButton)
+                ButtonRenderer.DrawParentBackground(e.Graphics, _FilterDelButton.ClientRectangle, _FilterDelButton)
             Else
-                ButtonRenderer.DrawButton(e.Graphics, e.ClipRectangle,
+                ButtonRenderer.DrawButton(e.Graphics, _FilterDelButton.ClientRectangle,
                                       _FilterDelButtonState)
             End If
         End If
@@ -2019,7 +2019,7 @@ Partial Public Class ExifDetailGrid
     End Sub
     Private Sub _PanelPaint(sender As Object, e As System.Windows.Forms.PaintEventArgs) Handles _Panel.Paint
         TextBoxRenderer.DrawTextBox(e.Graphics,
-            e.ClipRectangle, _TextboxState)
+            _Panel.ClientRectangle, _TextboxState)
     End Sub
     Private Sub _Resizer(ByVal sender As Object, ByVal e As System.EventArgs) Handles _Panel.Resize
         _FilterTextBox.Width = _Panel.Width - 3 - _FilterTextBox.Height - 3 - 4 - 3 'Borderstyle none

@@ -99,7 +99,7 @@ Partial Public Class PictureInfo
     Private Sub _FilterDelButton_Paint(sender As Object, e As PaintEventArgs) Handles _FilterDelButton.Paint
       ' The cross sits 4 px inside the button on each side. When pressed it shifts 1 px down and
       ' right.
-      Dim dr As Rectangle = Rectangle.Inflate(e.ClipRectangle, -4, -4)
+      Dim dr As Rectangle = Rectangle.Inflate(_FilterDelButton.ClientRectangle, -4, -4)
 
       If _FilterDelButtonState = VisualStyles.PushButtonState.Pressed Then
         dr.X += 1
@@ -110,13 +110,13 @@ Partial Public Class PictureInfo
       ' When unfocused and Normal, only the parent background is drawn, so the button looks flat
       ' until hovered.
       If _FilterDelButton.Focused Then
-        ButtonRenderer.DrawButton(e.Graphics, e.ClipRectangle, _FilterDelButtonState)
+        ButtonRenderer.DrawButton(e.Graphics, _FilterDelButton.ClientRectangle, _FilterDelButtonState)
 
       ElseIf _FilterDelButtonState = VisualStyles.PushButtonState.Normal Then
-        ButtonRenderer.DrawParentBackground(e.Graphics, e.ClipRectangle, _FilterDelButton)
+        ButtonRenderer.DrawParentBackground(e.Graphics, _FilterDelButton.ClientRectangle, _FilterDelButton)
 
       Else
-        ButtonRenderer.DrawButton(e.Graphics, e.ClipRectangle, _FilterDelButtonState)
+        ButtonRenderer.DrawButton(e.Graphics, _FilterDelButton.ClientRectangle, _FilterDelButtonState)
       End If
 
 
@@ -171,7 +171,7 @@ Partial Public Class PictureInfo
     Private WithEvents _Panel As Panel
 #End If
     Private Sub Panel_Paint(sender As Object, e As PaintEventArgs) Handles _Panel.Paint
-      TextBoxRenderer.DrawTextBox(e.Graphics, e.ClipRectangle, _TextboxState)
+      TextBoxRenderer.DrawTextBox(e.Graphics, _Panel.ClientRectangle, _TextboxState)
     End Sub
     Private Sub Panel_Resize(sender As Object, e As EventArgs) Handles _Panel.Resize
       ' Leaves room for a square button as wide as the textbox is tall, plus gaps. For example, a

@@ -2106,7 +2106,7 @@ Partial Public Class XMPGrid
    End Sub
 
    Private Sub OnClearFilterButtonPaint(ByVal h_Sender As Object, ByVal e As PaintEventArgs) Handles _FilterDelButton.Paint
-      Dim w_Rect = System.Drawing.Rectangle.Inflate(e.ClipRectangle, -4, -4)
+      Dim w_Rect = System.Drawing.Rectangle.Inflate(_FilterDelButton.ClientRectangle, -4, -4)
       Select Case _FilterDelButtonState
          Case Windows.Forms.VisualStyles.PushButtonState.Pressed
             w_Rect.X += 1
@@ -2115,11 +2115,11 @@ Partial Public Class XMPGrid
       e.Graphics.CompositingQuality = System.Drawing.Drawing2D.CompositingQuality.HighQuality
       Select Case True
          Case _FilterDelButton.Focused
-            ButtonRenderer.DrawButton(e.Graphics, e.ClipRectangle, _FilterDelButtonState)
+            ButtonRenderer.DrawButton(e.Graphics, _FilterDelButton.ClientRectangle, _FilterDelButtonState)
          Case _FilterDelButtonState = Windows.Forms.VisualStyles.PushButtonState.Normal
-            ButtonRenderer.DrawParentBackground(e.Graphics, e.ClipRectangle, _FilterDelButton)
+            ButtonRenderer.DrawParentBackground(e.Graphics, _FilterDelButton.ClientRectangle, _FilterDelButton)
          Case Else
-            ButtonRenderer.DrawButton(e.Graphics, e.ClipRectangle, _FilterDelButtonState)
+            ButtonRenderer.DrawButton(e.Graphics, _FilterDelButton.ClientRectangle, _FilterDelButtonState)
       End Select
       Using GradiantPen As New System.Drawing.Pen(System.Drawing.Color.Red, 2.0F)
          e.Graphics.DrawLine(GradiantPen, w_Rect.X, w_Rect.Y, w_Rect.Right - 1, w_Rect.Bottom - 1)
@@ -2170,7 +2170,7 @@ Partial Public Class XMPGrid
    End Sub
 
    Private Sub OnPanelPaint(ByVal h_Sender As Object, ByVal e As PaintEventArgs) Handles _Panel.Paint
-      TextBoxRenderer.DrawTextBox(e.Graphics, e.ClipRectangle, _TextboxState)
+      TextBoxRenderer.DrawTextBox(e.Graphics, _Panel.ClientRectangle, _TextboxState)
    End Sub
 
    Private Sub OnPanelResize(ByVal h_Sender As Object, ByVal e As EventArgs) Handles _Panel.Resize

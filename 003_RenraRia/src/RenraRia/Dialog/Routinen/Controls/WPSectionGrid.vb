@@ -329,7 +329,7 @@ Public Class WPSectionGrid
 
     Dim ClipRect As Rectangle
 
-    ClipRect = Rectangle.Inflate(e.ClipRectangle, -4, -4)
+    ClipRect = Rectangle.Inflate(_FilterDelButton.ClientRectangle, -4, -4)
 
     If _FilterDelButtonState = Windows.Forms.VisualStyles.PushButtonState.Pressed Then
 
@@ -342,15 +342,15 @@ Public Class WPSectionGrid
 
     If _FilterDelButton.Focused = True Then
 
-      Windows.Forms.ButtonRenderer.DrawButton(e.Graphics, e.ClipRectangle, _FilterDelButtonState)
+      Windows.Forms.ButtonRenderer.DrawButton(e.Graphics, _FilterDelButton.ClientRectangle, _FilterDelButtonState)
 
     ElseIf _FilterDelButtonState = Windows.Forms.VisualStyles.PushButtonState.Normal Then
 
-      Windows.Forms.ButtonRenderer.DrawParentBackground(e.Graphics, e.ClipRectangle, _FilterDelButton)
+      Windows.Forms.ButtonRenderer.DrawParentBackground(e.Graphics, _FilterDelButton.ClientRectangle, _FilterDelButton)
 
     Else
 
-      Windows.Forms.ButtonRenderer.DrawButton(e.Graphics, e.ClipRectangle, _FilterDelButtonState)
+      Windows.Forms.ButtonRenderer.DrawButton(e.Graphics, _FilterDelButton.ClientRectangle, _FilterDelButtonState)
 
     End If
 
@@ -436,7 +436,7 @@ Public Class WPSectionGrid
 
   Private Sub _Panel_Paint(sender As Object, e As PaintEventArgs) Handles _Panel.Paint
 
-    Windows.Forms.TextBoxRenderer.DrawTextBox(e.Graphics, e.ClipRectangle, _TextboxState)
+    Windows.Forms.TextBoxRenderer.DrawTextBox(e.Graphics, _Panel.ClientRectangle, _TextboxState)
 
   End Sub
 
