@@ -116,7 +116,7 @@ Namespace RenraRia.PortableDevices
         Invalid_ObjectProp_Value = &H8004A803
         Invalid_ObjectReference = &H8004A804
         Invalid_Dataset = &H8004A806
-        Object_Too_Large = &H8004A807
+        Object_Too_Large = &H8004A809
         Invalid_ServiceID = &H8004A301
         Invalid_ServicePropCode = &H8004A302
 
@@ -129,10 +129,10 @@ Namespace RenraRia.PortableDevices
         ERROR_BUSY = &H800700AA
         ERROR_CANCELLED = &H800704C7
         ''' <summary>
-        ''' ERROR_INVALID_DATATYPE has the same value, so Enum.ToString may return either name and a
-        ''' Select Case matches whichever case comes first.
+        ''' ERROR_INVALID_DATATYPE is a different Win32 error with its own value, so do not confuse
+        ''' the two names.
         ''' </summary>
-        ERROR_DATATYPE_MISMATCH = &H8007070C
+        ERROR_DATATYPE_MISMATCH = &H8007065D
         ERROR_DEVICE_IN_USE = &H80070964
         ERROR_DEVICE_NOT_CONNECTE = &H8007048F
         ERROR_DIR_NOT_EMPTY = &H80070091
