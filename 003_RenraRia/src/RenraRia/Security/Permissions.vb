@@ -241,9 +241,9 @@ Public Class FileRightsReader
         Dim rules As AuthorizationRuleCollection = fif.GetAccessControl.GetAccessRules(True, True, GetType(SecurityIdentifier))
         For FSR As Integer = 0 To rules.Count - 1
             Dim rule As FileSystemAccessRule = CType(rules.Item(FSR), FileSystemAccessRule)
-            ' Only rules naming the user's own SID are consulted; rights held through a group are
-            ' not seen, and such a file returns False.
-            If WindowsIdentity.User.Equals(rule.IdentityReference) Then
+            ' Rules naming the user's own SID or any group in the user's token are consulted.
+            If WindowsIdentity.User.Equals(rule.IdentityReference) OrElse
+                (WindowsIdentity.Groups IsNot Nothing AndAlso WindowsIdentity.Groups.Contains(rule.IdentityReference)) Then
                 If [Enum].Equals(AccessControlType.Deny, rule.AccessControlType) Then
                     ' All Read bits must be present; a rule granting only part of Read is skipped.
                     ' The first rule in collection order that qualifies decides.
@@ -276,12 +276,13 @@ Public Class FileRightsReader
         Dim rules As AuthorizationRuleCollection = fif.GetAccessControl.GetAccessRules(True, True, GetType(SecurityIdentifier))
         For FSR As Integer = 0 To rules.Count - 1
             Dim rule As FileSystemAccessRule = CType(rules.Item(FSR), FileSystemAccessRule)
-            If WindowsIdentity.User.Equals(rule.IdentityReference) Then
+            If WindowsIdentity.User.Equals(rule.IdentityReference) OrElse
+                (WindowsIdentity.Groups IsNot Nothing AndAlso WindowsIdentity.Groups.Contains(rule.IdentityReference)) Then
                 ' Boxing to Enum lets Equals compare both the enum type and the value.
                 Dim dpd As [Enum] = CType(AccessControlType.Deny, [Enum])
                 If dpd.Equals(CType(rule, FileSystemAccessRule).AccessControlType) Then
                     ' All Write bits must be present; the first qualifying rule for the user's SID
-                    ' decides.
+                    ' or one of the user's groups decides.
                     If (FileSystemRights.Write And rule.FileSystemRights) = FileSystemRights.Write Then
                         Return False
                     End If
