@@ -226,9 +226,9 @@ Public Class ExifTime
         ElseIf TypeOf h Is DateTime Then
             Try
                 Dim d As DateTime = h
-                Return mv_Value = d.Year.ToString _
-                                & qi.gdo(";") & d.Month.ToString(qi.gdo("Fĳ")) _
-                                & qi.gdo(";") & d.Day.ToString(qi.gdo("Fĳ"))
+                Return mv_Value = d.Hour.ToString(qi.gdo("Fĳ")) _
+                                & qi.gdo(";") & d.Minute.ToString(qi.gdo("Fĳ")) _
+                                & qi.gdo(";") & d.Second.ToString(qi.gdo("Fĳ"))
             Catch
                 Return False
             End Try
@@ -263,15 +263,15 @@ Public Class ExifYear
     Public Sub New(h As Integer)
         mv_Year = h
         ' Select Case takes the first matching branch, so 80 falls into "0 To 80". With a current
-        ' year of 2024: 5 gives 2024-24-100+5 = 1905, 95 gives 2024-24+95 = 2095, 124 gives
+        ' year of 2024: 5 gives 2024-24+5 = 2005, 95 gives 2024-24-100+95 = 1995, 124 gives
         ' 1900+124 = 2024, and negative input gives 2024.
         Select Case h
             Case Is < 0
                 mv_Year = Now.Year
             Case 0 To 80
-                mv_Year = Now.Year - Now.Year Mod 100 - 100 + h
-            Case 80 To 99
                 mv_Year = Now.Year - Now.Year Mod 100 + h
+            Case 80 To 99
+                mv_Year = Now.Year - Now.Year Mod 100 - 100 + h
             Case 100 To 999
                 mv_Year = 1900 + h
             Case Else
