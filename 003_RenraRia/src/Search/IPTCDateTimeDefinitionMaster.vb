@@ -81,7 +81,7 @@ Public MustInherit Class IPTCDateTimeDefinitionMaster
 
     Protected Function formatIPTCTime(ByVal d As String) As String
         Try
-            Return FormatDateTime(IPTCTime(d), DateFormat.LongTime) & " GMT" & IPTCGMT(d) & ")"
+            Return FormatDateTime(IPTCTime(d), DateFormat.LongTime) & " (GMT" & IPTCGMT(d) & ")"
         Catch ex As Exception
             Return ""
         End Try
