@@ -18,13 +18,13 @@ Public Class IPTCGMT
         End If
     End Sub
     ''' <summary>
-    ''' One or two characters are hours: "-5" gives "-0500" through Right(..., 5). Four digits get
+    ''' One to three characters are hours: "-5" gives "-0500" through Right(..., 5). Four digits get
     ''' "*", five are kept, and anything else becomes empty.
     ''' </summary>
     Public Sub New(ByVal m As String)
         If IsNumeric(m) Then
             Select Case m.Length
-                Case 1 To 2
+                Case 1 To 3
                     mv_Value = Right("*" & CInt(m).ToString("00") & "00", 5)
                 Case 4
                     mv_Value = "*" & m
