@@ -177,10 +177,11 @@ Public Class ThreadPipe_PictureInfo
         Finally
             ' Both flags are reset however the loop ends, so the next Start creates a fresh
             ' thread.
+            Dim wasStopped As Boolean = IsStopped
             IsStopped = True
             _IsCompleted = True
 
-            If Not IsStopped Then
+            If Not wasStopped Then
                 RaiseEvent IsReady()
 
             End If
@@ -194,10 +195,12 @@ Public Class ThreadPipe_PictureInfo
 
             ' Uses the file currently being processed, so that file's picture is not drawn after
             ' the thread is ended.
-            With _GetPictureInfo(_FileInfo.FullName())
-                .DrawInfo = Redraw.NoDraw
+            If _FileInfo IsNot Nothing Then
+                With _GetPictureInfo(_FileInfo.FullName())
+                    .DrawInfo = Redraw.NoDraw
 
-            End With
+                End With
+            End If
             MyBase.Kill()
 
             _IsCompleted = True
