@@ -280,7 +280,7 @@ Partial Public Class View
 					Next
 
 					' "Info: {0} from {1} files were rotated!"
-					mv_FileView.Invoke(_SubInfoMessage, String.Format(_Resources(144), nCount, ofiFiles.Length))
+					mv_FileView.Invoke(_SubInfoMessage, String.Format(_Resources(142), nCount, ofiFiles.Length))
 
 					If sMessage.Count > 0 Then
 						'display result 
