@@ -107,7 +107,7 @@ Namespace Thumbnail
                 rsect = Nothing
             End If
             If rsect IsNot Nothing Then
-                _Resources = LanguageResourceBase.LoadLocalizationFromSection(rsect, System.Enum.GetNames(GetType(ResourceIndex)), GetLocalResources("", Nothing))
+                _Resources = LanguageResourceBase.LoadLocalizationFromSection(rsect, System.Enum.GetNames(GetType(ResourceIndex)), GetLocalResources(CultureName, Nothing))
                 ' The culture name is recorded only after a section was read. Otherwise the
                 ' built-in set is used below.
                 If _Resources IsNot Nothing Then
