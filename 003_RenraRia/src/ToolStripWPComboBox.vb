@@ -146,7 +146,7 @@ Partial Public Class ToolStripWPComboBox
 
 #Region "Dispose, Standmode"
     Protected Overrides Sub OnKeyDown(e As KeyEventArgs)
-        Select Case e.KeyData
+        Select Case e.KeyCode
             Case Keys.ControlKey
                 CheckStatusStrip()
         End Select
@@ -182,14 +182,17 @@ Partial Public Class ToolStripWPComboBox
             ' start point is kept in the inner combo box's client coordinates. The handlers
             ' attached below must match the ones CheckStatusStrip removes, item for item, or a
             ' leftover handler keeps calling OnMouseMove.
+            RemoveHandler Parent.MouseMove, New MouseEventHandler(AddressOf OnMouseMove)
             AddHandler Parent.MouseMove, New MouseEventHandler(AddressOf OnMouseMove)
             Dim Index As Integer = Me.Parent.Items.IndexOf(Me)
             ' Only the next two items get the handler, and only if they exist. If this item is
             ' last, just the parent strip is watched.
             If Me.Parent.Items.Count > Index + 1 Then
+                RemoveHandler Me.Parent.Items(Index + 1).MouseMove, New MouseEventHandler(AddressOf OnMouseMove)
                 AddHandler Me.Parent.Items(Index + 1).MouseMove, New MouseEventHandler(AddressOf OnMouseMove)
             End If
             If Me.Parent.Items.Count > Index + 2 Then
+                RemoveHandler Me.Parent.Items(Index + 2).MouseMove, New MouseEventHandler(AddressOf OnMouseMove)
                 AddHandler Me.Parent.Items(Index + 2).MouseMove, New MouseEventHandler(AddressOf OnMouseMove)
             End If
             _Sizing = True
