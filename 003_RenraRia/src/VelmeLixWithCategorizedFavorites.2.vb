@@ -237,6 +237,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                         e.SuppressKeyPress = Check
                     End With
                 Case Keys.F2
+                    If Me._ContextNode Is Nothing Then Exit Select
                     Me.Favorites.LabelEdit = Check
                     ' F2 is not suppressed, unlike the other shortcuts.
                     Me._ContextNode.BeginEdit()
@@ -526,7 +527,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
         ByVal e As System.ComponentModel.CancelEventArgs _
     )
         If Me._ContextNode Is Nothing Then
-            Me.cmFavorites.Close()
+            e.Cancel = True
             Exit Sub
         End If
 
