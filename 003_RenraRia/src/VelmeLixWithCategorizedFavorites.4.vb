@@ -433,7 +433,9 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                             End Select
 
                             'Search entry up
-                            For i As Integer = Index To 0 Step -1
+                            Dim iStart As Integer = Index
+                            Index = intIndex1
+                            For i As Integer = iStart To 0 Step -1
                                 ' Only a category that is expanded or empty qualifies, so the node
                                 ' is never placed inside a collapsed category that has children.
                                 If Favorites.Nodes(i).IsExpanded OrElse Favorites.Nodes(i).Nodes.Count = 0 Then
@@ -609,7 +611,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                     Case Else
                         Select Case True
                             Case intIndex1 = Favorites.Nodes.Count - 1
-                                iIndex = 1
+                                iIndex = 0
                         End Select
 
                         If iIndex < Favorites.Nodes.Count - 1 Then
@@ -751,8 +753,8 @@ Partial Public Class VelmeLixWithCategorizedFavorites
                             Next
 
                             If Not bFound Then
+                                sectItemIsSel = sectItemParent.Index + 1
                                 sectItemParent = sectItemGrandParent
-                                sectItemIsSel = 0
                             End If
 
                             With Favorites
