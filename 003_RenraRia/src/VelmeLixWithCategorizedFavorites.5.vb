@@ -231,6 +231,10 @@ Partial Public Class VelmeLixWithCategorizedFavorites : Inherits UserControl : I
                 _UnderlyingNode = myUnderlyingNode
                 If myUnderlyingNode Is Nothing = False Then
                     If myUnderlyingNode.IsExpanded = False Then
+                        If Me._OpenTimer Is Nothing = False Then
+                            Me._OpenTimer.Stop()
+                            Me._OpenTimer.Dispose()
+                        End If
                         Me._OpenTimer = New Timer With {.Interval = 1500}
                         Me._OpenTimer.Start()
                     End If
@@ -279,7 +283,7 @@ Partial Public Class VelmeLixWithCategorizedFavorites : Inherits UserControl : I
             Try
                 Dim myTreeView As TreeView = targetTreeView
                 If myCursorPoint.Y < 5 Then ' Scroll-Up-Begin
-                    If myTreeView.Nodes(0) Is myTreeView.TopNode = False Then ' Scrollen
+                    If myTreeView.Nodes.Count > 0 AndAlso myTreeView.Nodes(0) Is myTreeView.TopNode = False Then ' Scrollen
                         Try
                             myTreeView.SuspendLayout()
                             ' The old line is erased before TopNode changes so its pixels are not
