@@ -268,16 +268,21 @@ Public Class WPCheckTreeView
         ' used.
         If _oLColor.IsEmpty Then _oLColor = Color.FromArgb(128, 128, 128)
         Using _oBrush As New Drawing2D.HatchBrush(Drawing2D.HatchStyle.DottedGrid, Color.Transparent, _oLColor)
-          _oGraphics.DrawLine(New Pen(_oBrush), 0, 8, 15, 8)
+          Using _oPen As New Pen(_oBrush)
+            _oGraphics.DrawLine(_oPen, 0, 8, 15, 8)
+          End Using
         End Using
         _oImageList.Images.Add(CType(_oBitmap.Clone, Bitmap))
         ' The bitmap is not cleared after image 3, so image 4 is the horizontal line plus the
         ' vertical stub below it.
         Using _oBrush As New Drawing2D.HatchBrush(Drawing2D.HatchStyle.DottedGrid, _oLColor, Color.Transparent)
-          _oGraphics.DrawLine(New Pen(_oBrush), 8, 9, 8, 14)
+          Using _oPen As New Pen(_oBrush)
+            _oGraphics.DrawLine(_oPen, 8, 9, 8, 14)
+          End Using
         End Using
         _oImageList.Images.Add(CType(_oBitmap.Clone, Bitmap))
       End Using
+      _oBitmap.Dispose()
     End Using
     ImageList = _oImageList
   End Sub
@@ -555,11 +560,11 @@ Public Class WPCheckTreeView
                 Case eDisplayType.CheckBox
                   Select Case .CheckState
                     Case CheckState.Unchecked
-                      .ImageIndex = 0
+                      Node.ImageIndex = 0
                     Case CheckState.Indeterminate
-                      .ImageIndex = 2
+                      Node.ImageIndex = 2
                     Case CheckState.Checked
-                      .ImageIndex = 1
+                      Node.ImageIndex = 1
                   End Select
                 Case eDisplayType.Image
 
@@ -576,6 +581,7 @@ Public Class WPCheckTreeView
       Case Else
         For Each Node As TreeNode In Nodes
           Node.ImageIndex = -1
+          If 0 < Node.Nodes.Count Then SetNodesCheckBox(Node.Nodes, Value)
         Next
     End Select
   End Sub
@@ -758,12 +764,15 @@ Public Class WPCheckTreeView
   Protected Overrides Sub OnMouseWheel(ByVal e As MouseEventArgs)
     MyBase.OnMouseWheel(e)
     ' Den Rest der Bearbeitung in einem anderen Thread ausführen - sonst könnte es zu Problemen bei TabScrollButtonWidth kommen
-    Dim _Thread As New Threading.Thread(AddressOf CallWidth)
-    _Thread.Start(e)
+    Threading.ThreadPool.QueueUserWorkItem(AddressOf CallWidth, e)
   End Sub
   Private Sub CallWidth(ByVal oParameter As Object)
     Threading.Thread.Sleep(10)
-    Invoke(New Action(Of Windows.Forms.MouseEventArgs)(AddressOf SetTabMouseScrollWidth), oParameter)
+    Try
+      Invoke(New Action(Of Windows.Forms.MouseEventArgs)(AddressOf SetTabMouseScrollWidth), oParameter)
+    Catch ex As ObjectDisposedException
+    Catch ex As InvalidOperationException
+    End Try
   End Sub
   Private Sub SetTabMouseScrollWidth(Parameter As Windows.Forms.MouseEventArgs)
     Static _w As Integer = 34
@@ -782,19 +791,23 @@ Public Class WPCheckTreeView
     _FirstTabRect.X -= _w
     _FirstTabRect.Width += _w
     ' Each message moves the node, so Bounds are read again after every send. The loop stops once
-    ' the padded X goes below 0, and the second loop then moves back until it is at least 0.
+    ' the padded X goes below 0 or no longer moves, and the second loop then moves back until it
+    ' is at least 0 or no longer moves.
     While _FirstTabRect.Width + _FirstTabRect.X > DisplayRectangle.Width
+      Dim _OldX As Integer = _FirstTabRect.X
       RenraRia.Dialog.Routinen.DragDropBasics.WPDragDropBasics.SendMessage(Handle, &H114, New System.IntPtr(1), IntPtr.Zero)
       _FirstTabRect = _Node.Bounds
       _FirstTabRect.X -= _w
       _FirstTabRect.Width += _w
-      If _FirstTabRect.X < 0 Then Exit While
+      If _FirstTabRect.X < 0 OrElse _FirstTabRect.X = _OldX Then Exit While
     End While
     While _FirstTabRect.X < 0
+      Dim _OldX As Integer = _FirstTabRect.X
       RenraRia.Dialog.Routinen.DragDropBasics.WPDragDropBasics.SendMessage(Handle, &H114, IntPtr.Zero, IntPtr.Zero)
       _FirstTabRect = _Node.Bounds
       _FirstTabRect.X -= _w
       _FirstTabRect.Width += _w
+      If _FirstTabRect.X = _OldX Then Exit While
     End While
   End Sub
   Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
@@ -1011,7 +1024,9 @@ Public Class WPCheckTreeView
       Select Case e.Cancel
         Case True
         Case Else
+          Dim _OldIntern As Boolean = _InternCheck
           Try
+            _InternCheck = True
             Select Case _ThreeState
               Case False
                 Select Case State
@@ -1051,6 +1066,7 @@ Public Class WPCheckTreeView
             End Select
 
           Finally
+            _InternCheck = _OldIntern
           End Try
 
           OnAfterCheck(New TreeViewEventArgs(Node, Action))
@@ -1080,7 +1096,9 @@ Public Class WPCheckTreeView
       Select Case e.Cancel
         Case True
         Case Else
+          Dim _OldIntern As Boolean = _InternCheck
           Try
+            _InternCheck = True
             Select Case _ThreeState
               Case False
                 Select Case State
@@ -1120,6 +1138,7 @@ Public Class WPCheckTreeView
             End Select
 
           Finally
+            _InternCheck = _OldIntern
           End Try
 
           OnAfterCheck(New TreeViewEventArgs(Node, Action))
