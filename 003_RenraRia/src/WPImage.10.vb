@@ -432,11 +432,11 @@ Partial Public Class WPImage
 						_Dimensions.Width = CInt(newSize.Width * 2)
 					End If
 				Case Drawing.ContentAlignment.MiddleLeft, Drawing.ContentAlignment.MiddleRight
-					_Dimensions.Height = CInt(newSize.Height)
+					_Dimensions.Width = CInt(newSize.Width)
 					If constrained = True Then
 						_Dimensions.Height = _Dimensions.Width
 					Else
-						_Dimensions.Width = CInt(newSize.Height * 2)
+						_Dimensions.Height = CInt(newSize.Height * 2)
 					End If
 				' With a centre anchor the pointer marks a radius, so sizes double; constrained
 				' uses the straight distance, e.g. offsets 3 and 4 give a diameter of 10, a circle
