@@ -47,7 +47,8 @@ Partial Public Class WPImage : Inherits UserControl
                 Case ContentAlignment.TopCenter, ContentAlignment.BottomCenter
                     Select Case Type
                         Case ChangeFigureMode.Resize
-                            _Dimensions = Size.Round(sizePreliminary)
+                            _Dimensions.Width = CInt(sizePreliminary.Width * 2)
+                            _Dimensions.Height = CInt(sizePreliminary.Height)
                         Case ChangeFigureMode.ResizeHorizontal
                             ' With a center anchor on this axis, the anchor sits halfway across
                             ' the figure, so the distance covers only half the width and is
@@ -59,7 +60,8 @@ Partial Public Class WPImage : Inherits UserControl
                 Case ContentAlignment.MiddleLeft, ContentAlignment.MiddleRight
                     Select Case Type
                         Case ChangeFigureMode.Resize
-                            _Dimensions = Size.Round(sizePreliminary)
+                            _Dimensions.Width = CInt(sizePreliminary.Width)
+                            _Dimensions.Height = CInt(sizePreliminary.Height * 2)
                         Case ChangeFigureMode.ResizeHorizontal
                             _Dimensions.Width = CInt(sizePreliminary.Width)
                         Case ChangeFigureMode.ResizeVertical
@@ -82,8 +84,9 @@ Partial Public Class WPImage : Inherits UserControl
             Return True
         End Function
         ''' <summary>
-        ''' This has the same clamping and sizing as SetSizePoint. The only difference is Resize
-        ''' with a TopCenter or BottomCenter anchor, which here doubles both width and height.
+        ''' This has the same clamping and sizing as SetSizePoint. The differences are in Resize:
+        ''' with a TopCenter or BottomCenter anchor it here doubles both width and height, and
+        ''' with a MiddleLeft or MiddleRight anchor it here does not double the height.
         ''' </summary>
         Public Function SetSizePointOld(Value As Point, Optional Type As ChangeFigureMode = ChangeFigureMode.Resize, Optional h As Boolean = False) As Boolean
             Dim inBounds = CalcOriginToViewPosition(_Origin)
