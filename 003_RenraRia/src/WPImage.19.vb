@@ -164,6 +164,8 @@ Partial Public Class WPImage
                                     Select Case alignment
                                         Case ContentAlignment.MiddleCenter, ContentAlignment.MiddleLeft, ContentAlignment.MiddleRight
                                             position.X -= textSize.Width / 2
+                                        Case ContentAlignment.BottomLeft, ContentAlignment.BottomCenter, ContentAlignment.BottomRight
+                                            position.X -= textSize.Width
                                     End Select
                                 Case 270
                                     Select Case alignment
