@@ -148,8 +148,7 @@ Partial Public Class WPImage
                 ' Formats with alpha are converted to Bgra32, whose byte order matches GDI+
                 ' Format32bppArgb. All other formats go through Bgr24, which matches
                 ' Format24bppRgb. This lets CopyPixels write straight into the locked bits.
-                If _BaseItem IsNot Nothing AndAlso
-                    {System.Windows.Media.PixelFormats.Bgra32, System.Windows.Media.PixelFormats.Pbgra32, System.Windows.Media.PixelFormats.Prgba64, System.Windows.Media.PixelFormats.Rgba64}.Contains(value.Format) Then
+                If {System.Windows.Media.PixelFormats.Bgra32, System.Windows.Media.PixelFormats.Pbgra32, System.Windows.Media.PixelFormats.Prgba64, System.Windows.Media.PixelFormats.Rgba64}.Contains(value.Format) Then
                     _CompositeMode = CompositingMode.SourceOver
                     Dim _ConvertBitmap As System.Windows.Media.Imaging.BitmapSource
                     If value.Format = System.Windows.Media.PixelFormats.Bgra32 Then
