@@ -84,7 +84,8 @@ Partial Public Class WPImage
                 For idx As Integer = 0 To _Figures.Count - 1
                     Dim Fig As FigureItem = _Figures(idx)
                     Dim Org As PointF = Fig.Origin
-                    Fig.Origin = New PointF(Org.X * Ratio.Width, Org.Y * Ratio.Height)
+                    Fig.Origin = New PointF(value.X + (Org.X - CurrentRect.X) * Ratio.Width,
+                                            value.Y + (Org.Y - CurrentRect.Y) * Ratio.Height)
                     Dim Siz As SizeF = Fig.Dimensions
                     Fig.Dimensions = New SizeF(Siz.Width * Ratio.Width, Siz.Height * Ratio.Height)
                     Fig = Nothing
