@@ -429,6 +429,7 @@ Partial Public Class WPImage
     Public Sub RotateFigures(ByVal Angle As RotateFlipType)
         ' Uses the same angle mapping as RotateBase, so figures turn together with the picture.
         ' Only top-level entries are rotated here.
+        If _BaseItem Is Nothing Then Exit Sub
         Select Case Angle
             Case RotateFlipType.Rotate180FlipNone
                 For i = 0 To _Figures.Count - 1
@@ -577,6 +578,10 @@ Partial Public Class WPImage
                 If _PositionRectangle.Height > Result.Height Then
                     VScrollBar.Visible = True
                     Result.Width -= VScrollBar.Width
+                    If HScrollBar.Visible = False AndAlso _PositionRectangle.Width > Result.Width Then
+                        HScrollBar.Visible = True
+                        Result.Height -= HScrollBar.Height
+                    End If
                 Else
                     VScrollBar.Visible = False
                 End If
