@@ -166,9 +166,13 @@ Partial Public Class WPImage
             Case MouseActionType.FrameDraw
                 Dim inewFrame As FigureItem = _CurrentFrame
                 If Not (_CurrentFrame Is Nothing) Then
-                    ' The release point is not passed through ValidateGridPoint here, unlike the
+                    ' The release point gets the same Ctrl axis lock and ValidateGridPoint as the
                     ' drag updates in OnMouseMove.
-                    _CurrentFrame.SetSizePoint(PointToImage(e.Location), ChangeFigureMode.Resize, False)
+                    Dim iPointB As Point = e.Location
+                    If (Control.ModifierKeys And Keys.Control) <> 0 Then
+                        If Math.Abs(e.Y - _MouseDownPoint.Y) > Math.Abs(e.X - _MouseDownPoint.X) Then iPointB.X = _MouseDownPoint.X Else iPointB.Y = _MouseDownPoint.Y
+                    End If
+                    _CurrentFrame.SetSizePoint(ValidateGridPoint(PointToImage(iPointB)), ChangeFigureMode.Resize, False)
 
                     RaiseEvent FigureReady(Me, _CurrentFrame)
 
