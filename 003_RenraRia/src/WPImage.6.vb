@@ -147,7 +147,7 @@ Partial Public Class WPImage
                             ' nothing is dimmed.
                             If MyClass._CurrentFrame IsNot Nothing Then
                                 If Not Me._CurrentFrame.Dimensions.IsEmpty Then
-                                    Dim region As New Drawing.Region
+                                    Using region As New Drawing.Region
                                     'Region löschen
                                     region.MakeInfinite()
 
@@ -170,9 +170,12 @@ Partial Public Class WPImage
                                     ' forced here. Only with SourceOver does the semi-transparent
                                     ' black darken the image instead of replacing it.
                                     e.Graphics.CompositingMode = Drawing2D.CompositingMode.SourceOver
-                                    e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(_HighLightingSelectedFigureTransparency, Color.Black)), e.ClipRectangle)
+                                    Using dimBrush As New SolidBrush(Color.FromArgb(_HighLightingSelectedFigureTransparency, Color.Black))
+                                        e.Graphics.FillRectangle(dimBrush, e.ClipRectangle)
+                                    End Using
 
-                                    e.Graphics.Clip.MakeInfinite()
+                                    e.Graphics.ResetClip()
+                                    End Using
                                 End If
                             End If
                         End If
@@ -426,7 +429,9 @@ Partial Public Class WPImage
             Case "+"c
                 Dim fZoom As Double = MyClass._ZoomFaktor
                 If MyClass._ZoomFaktor = -1 Then
+                    If _BaseItem Is Nothing Then Exit Select
                     MyClass._ZoomFaktor = _PositionRectangle.Width / _BaseItem.Dimensions.Width
+                    fZoom = MyClass._ZoomFaktor
                 End If
                 ' 0.1F is a Single, so adding it to a Double leaves a small error, such as 1.0 +
                 ' 0.1F = 1.10000000149. Rounding to one decimal brings it back to 1.1.
@@ -435,7 +440,9 @@ Partial Public Class WPImage
             Case "-"c
                 Dim fZoom As Double = MyClass._ZoomFaktor
                 If MyClass._ZoomFaktor = -1 Then
+                    If _BaseItem Is Nothing Then Exit Select
                     MyClass._ZoomFaktor = _PositionRectangle.Width / _BaseItem.Dimensions.Width
+                    fZoom = MyClass._ZoomFaktor
                 End If
                 fZoom -= 0.1F
                 ZoomFactor = Math.Round(fZoom, 1)
