@@ -70,7 +70,7 @@ Partial Public Class WPImage
                             For n = idx + 1 To t.Count - 1
 
                                 If t(n).ReadOnly = False Then
-                                    Me.SelectFigure(Me._Figures(n), EventSource.KeyDown, True)
+                                    Me.SelectFigure(t(n), EventSource.KeyDown, True)
                                     isFoundReadOnlyF = True
 
                                     Exit For
@@ -80,7 +80,7 @@ Partial Public Class WPImage
                                 For n = 0 To idx - 1
 
                                     If t(n).ReadOnly = False Then
-                                        Me.SelectFigure(Me._Figures(n), EventSource.KeyDown, True)
+                                        Me.SelectFigure(t(n), EventSource.KeyDown, True)
                                         isFoundReadOnlyF = True
 
                                         Exit For
@@ -149,7 +149,7 @@ Partial Public Class WPImage
                             For n = idx - 1 To 0 Step -1
 
                                 If t(n).ReadOnly = False Then
-                                    Me.SelectFigure(Me._Figures(n), EventSource.KeyDown, True)
+                                    Me.SelectFigure(t(n), EventSource.KeyDown, True)
                                     isFoundReadOnlyF = True
 
                                     Exit For
@@ -159,7 +159,7 @@ Partial Public Class WPImage
                                 For n = t.Count - 1 To idx + 1 Step -1
 
                                     If t(n).ReadOnly = False Then
-                                        Me.SelectFigure(Me._Figures(n), EventSource.KeyDown, True)
+                                        Me.SelectFigure(t(n), EventSource.KeyDown, True)
                                         isFoundReadOnlyF = True
 
                                         Exit For
