@@ -39,6 +39,11 @@ Partial Public Class WPImage ' Weitere relevante Ereignisse, Klassen und Funktio
                             OnKeyDown(New KeyEventArgs(m))
                             h.WParam = IntPtr.Zero
 
+                            If _FocusTimer IsNot Nothing AndAlso _FocusTimer.Enabled Then
+                                _FocusTimer.Stop()
+                                _FocusTimer.Dispose()
+                            End If
+
                             Dim q As New Timer
                             q.Interval = 100
                             _FocusTimer = q
