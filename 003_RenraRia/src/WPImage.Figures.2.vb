@@ -67,6 +67,10 @@ Partial Class WPImage : Inherits UserControl
           End If
         End If
 
+        ' The fallback to the figure name comes before measuring, so an empty text is measured as
+        ' the name.
+        If String.IsNullOrEmpty(strTmp) Then strTmp = _Name
+
         ' The measured size is cached and only recomputed when it is empty, so new text or a new
         ' font is not measured again unless something clears this field.
         If _MeasureStringSize.IsEmpty Then
@@ -78,10 +82,6 @@ Partial Class WPImage : Inherits UserControl
                 strTmp, font1, _Dimensions, sf))
           End Using
         End If
-
-        ' The fallback to the figure name comes after measuring, so the cached size is that of the
-        ' text, even when the text is empty.
-        If String.IsNullOrEmpty(strTmp) Then strTmp = _Name
 
         If _RelativeTextSize Then
           '
@@ -118,17 +118,24 @@ Partial Class WPImage : Inherits UserControl
             End If
           End If
 
+          transf.Dispose()
           transf = New Matrix
           transf.Translate(RectIni.Width / 2, RectIni.Height / 2)
           If _Angle <> 0 Then
             transf.Rotate(_Angle)
           End If
           path.Transform(transf)
+          ' Bounds is already turned and placed, so the region is its view rectangle (the frame
+          ' DrawSelectedFigure draws); the transforms act on the empty path or are the identity.
           path.AddRectangle(imgView.RectangleToView(Rectangle.Ceiling(Bounds)))
+          transf.Dispose()
           transf = New Matrix
           path.Transform(transf)
+          transf.Dispose()
 
           rTmp = New Region(path)
+          path.Dispose()
+          g.Restore(StatoGraphic)
 
         ElseIf _Degrees = 0 AndAlso _Angle = 0 Then
           '
@@ -142,19 +149,18 @@ Partial Class WPImage : Inherits UserControl
           '
           Dim ImgBounds As RectangleF = imgView.RectangleToView(New Rectangle(Point.Round(_Origin), Size.Ceiling(_Dimensions)))
 
-          rTmp = New Region
-          rTmp.Translate(ImgBounds.X + (ImgBounds.Width / 2), ImgBounds.Y + (ImgBounds.Height / 2))
+          Dim mx As New Matrix
+          mx.Translate(ImgBounds.X + (ImgBounds.Width / 2), ImgBounds.Y + (ImgBounds.Height / 2))
 
           ' The bounds are recentred on the origin so that the rotation by _Degrees plus _Angle
           ' pivots around the centre of the text; a 100 by 40 box starts at (-50, -20).
           ImgBounds.Location = New PointF(-ImgBounds.Width / 2, -ImgBounds.Height / 2)
 
-          Dim mx As New Matrix
           ' This rotates by the sum of _Degrees and _Angle, while the relative path rotates by
           ' minus _Degrees.
           mx.Rotate(_Degrees + _Angle)
+          rTmp = New Region(ImgBounds)
           rTmp.Transform(mx)
-          rTmp.Union(ImgBounds)
         End If
       Finally
         ' The format is disposed even when measuring or building the region throws; in that case
@@ -379,19 +385,19 @@ Partial Class WPImage : Inherits UserControl
           _Origin.Y += delta.Y
 
           RectTesto.Height += 4
-          ' The selection outline is drawn only together with the background fill, so a label with
-          ' an empty background shows no selection frame.
+          ' The background is filled only when a colour is set; the selection outline is drawn
+          ' in either case.
           If _BackColor.IsEmpty = False Then
             Using bBrush As New SolidBrush(_BackColor)
               g.FillRectangle(bBrush, RectTesto)
             End Using
-            '
-            ' mostriamo la figura con i riferimenti specifici
-            '
-            Using selPen As New Pen(selBrush, penWidth)
-              g.DrawRectangle(selPen, RectTesto)
-            End Using
           End If
+          '
+          ' mostriamo la figura con i riferimenti specifici
+          '
+          Using selPen As New Pen(selBrush, penWidth)
+            g.DrawRectangle(selPen, RectTesto)
+          End Using
           Dim RLocal As Rectangle = imgView.RectangleToImage(RectTesto)
           _Dimensions = RLocal.Size
           _Origin = imgView.RectangleToImage(RectTesto).Location
@@ -601,9 +607,9 @@ Partial Class WPImage : Inherits UserControl
           For I As Integer = 0 To .Count - 1
             With .Item(I)
               Dim sAnchor As PointF = .Origin
-              ' Origins are scaled about the coordinate origin, not about the box corner: with
-              ' factor 2 an origin of (10, 5) becomes (20, 10).
-              .Origin = New PointF(sAnchor.X * nScale, sAnchor.Y * nScaleH)
+              ' Origins are scaled about the box corner and moved to the requested location: with
+              ' factor 2 and both corners at (0, 0) an origin of (10, 5) becomes (20, 10).
+              .Origin = New PointF(Value.X + (sAnchor.X - rBox.X) * nScale, Value.Y + (sAnchor.Y - rBox.Y) * nScaleH)
               Dim lsize As SizeF = .Dimensions
               .Dimensions = New SizeF(lsize.Width * nScale, lsize.Height * nScaleH)
             End With
