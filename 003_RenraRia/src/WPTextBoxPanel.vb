@@ -207,11 +207,11 @@ Imports RenraRia.Skin.Skin
     End Sub
 
     ''' <summary>
-    ''' The inner box leaving or losing focus is reported as this control's Leave or LostFocus.
+    ''' The inner box losing focus is reported as this control's LostFocus. Leave already reaches
+    ''' this control from the framework.
     ''' </summary>
     Private Sub _TextBox_Leave(sender As Object, e As EventArgs) Handles _TextBox.Leave
         _OwnFocus = False
-        OnLeave(e)
         Refresh()
     End Sub
 
@@ -274,6 +274,7 @@ Imports RenraRia.Skin.Skin
     Protected Overrides Sub OnFontChanged(ByVal e As System.EventArgs)
         MyBase.OnFontChanged(e)
         _TextBox.Font = Font
+        Me.OnResize(e)
     End Sub
 
     Protected Overrides Sub OnBackColorChanged(ByVal e As System.EventArgs)
@@ -352,6 +353,7 @@ Imports RenraRia.Skin.Skin
     ''' every resize and border change.
     ''' </summary>
     Private Sub SetupSkin()
+        Dim OldPaths As GraphicsPath() = {_DrawPathBorder, _DrawPathFocus, _DrawPathArea}
         If _Border Then
             Select Case SkinStyle
                 Case SkinStyleMember.Windows8
@@ -400,6 +402,9 @@ Imports RenraRia.Skin.Skin
             _DrawPathArea = New GraphicsPath
             _DrawPathArea.AddRectangle(ClientRectangle)
         End If
+        For Each OldPath As GraphicsPath In OldPaths
+            If OldPath IsNot Nothing Then OldPath.Dispose()
+        Next
     End Sub
 
     Private Function GetBasePath(rect As Rectangle) As GraphicsPath
