@@ -44,20 +44,26 @@ Namespace c.g.j
                     fnFilter = ValteVel.FilterLine_8Mix16
                 End If
                 Dim res As ValteVel.LibResult = 0
+                Dim resLock As New Object()
                 ' Each row is filtered on its own. Row flags are ORed into res, so any nonzero
                 ' flag from any row is kept.
                 Parallel.For(0, src.Height, Sub(i As Integer)
                                                 Try
-                                                    res = res Or fnFilter(i, pGlobal, pSrc, pDst, membuf)
+                                                    Dim rowRes = fnFilter(i, pGlobal, pSrc, pDst, membuf)
+                                                    SyncLock resLock
+                                                        res = res Or rowRes
+                                                    End SyncLock
                                                 Catch
                                                     ' An exception inside a row counts as a failed
                                                     ' result for the whole image.
-                                                    res = ValteVel.LibResult.TestFailed
+                                                    SyncLock resLock
+                                                        res = ValteVel.LibResult.TestFailed
+                                                    End SyncLock
                                                 End Try
                                             End Sub)
                 If res > 0 Then Return False
             Catch ex As AccessViolationException
-
+                Return False
             Catch ex As Exception
                 Return False
             Finally
@@ -124,6 +130,7 @@ Namespace c.g.j
             With FilterMatrizen(filter)
                 mtx = .Item1 : matrixValues = .Item2
             End With
+            Dim hasresult As Boolean = False
             Try
                 bmpDataSrc = src.LockBits(rec, ImageLockMode.ReadWrite, src.PixelFormat)
                 bmpDataDst = dst.LockBits(rec, ImageLockMode.ReadWrite, dst.PixelFormat)
@@ -133,11 +140,12 @@ Namespace c.g.j
                 bmpDst.ImageBuffer = bmpDataDst.Scan0
                 bmpDst.Stride = bmpDataDst.Stride
 
-                Dim hasresult = MatrixFilter(bmpSrc, bmpDst, matrixValues, mtx)
+                hasresult = MatrixFilter(bmpSrc, bmpDst, matrixValues, mtx)
                 If hasresult Then Return dst
             Finally
                 If Not bmpDataSrc Is Nothing Then src.UnlockBits(bmpDataSrc)
                 If Not bmpDataDst Is Nothing Then dst.UnlockBits(bmpDataDst)
+                If Not hasresult Then dst.Dispose()
             End Try
 
             ' Failure returns Nothing rather than an unfiltered copy.
@@ -161,7 +169,7 @@ Namespace c.g.j
                     values = {1, 2, 1, 2, 4, 2, 1, 2, 1}
                     mtx = New FilterMatrix(values)
                 Case FilterMatrixType.LowPassFilter4
-                    values = {1, 4, 7, 4, 1, 4, 46, 26, 16, 4, 7, 26, 41, 26, 7, 4, 46, 26, 16, 4, 1, 4, 7, 4, 1}
+                    values = {1, 4, 7, 4, 1, 4, 16, 26, 16, 4, 7, 26, 41, 26, 7, 4, 16, 26, 16, 4, 1, 4, 7, 4, 1}
                     mtx = New FilterMatrix(values)
 
                 Case FilterMatrixType.HighPassFilter1
