@@ -48,7 +48,7 @@ Partial Public Class dlgOptions
             ' SelectedRows; counting upward would skip rows or run past the shrinking collection.
             For i As Integer = .Count - 1 To 0 Step -1
                 ' With no rows selected the loop does nothing.
-                dgvPrograms.Rows.RemoveAt(.Item(i).Index)
+                If Not .Item(i).IsNewRow Then dgvPrograms.Rows.RemoveAt(.Item(i).Index)
             Next i
         End With
     End Sub
