@@ -56,7 +56,7 @@ Partial Public Class dlgOptions
 
     Private Function GetCultureData(Name As String, ByRef Keys() As String, ByRef Values() As String) As Boolean Implements RenraRia.Localization.ILocalizationResource.GetCultureData
         Keys = [Enum].GetNames(GetType(ResourceIndex))
-        If _Resources Is Nothing Then
+        If _Resources Is Nothing OrElse Name <> GetCurrentCultureName() Then
             Values = GetLocalResources(Name)
         Else
             ' A copy is handed out so the caller cannot change the cached texts.
