@@ -46,6 +46,45 @@ Public Class CoreTests
     End Sub
 
     <Fact>
+    Public Sub QuotedValuesKeepTheirTextOverSaveAndReload()
+        Dim file As String = TempFile("quotes.cfg", String.Join(vbCrLf, {"[S]", """a;b""", "open=""abc"}))
+        Dim cfg As New INI.FileBase(file)
+        Assert.Equal("abc", cfg.Item("S").KeyExt("open", ""))
+        cfg.Item("S").Key("one") = """"
+        cfg.Item("S").Key("two") = "a""""b"
+        Assert.True(cfg.Save(True))
+
+        Dim again As New INI.FileBase(file)
+        With again.Item("S")
+            Assert.Equal("a;b", .Keys()(0).Value)
+            Assert.Equal("abc", .KeyExt("open", ""))
+            Assert.Equal("""", .KeyExt("one", ""))
+            Assert.Equal("a""""b", .KeyExt("two", ""))
+        End With
+    End Sub
+
+    <Fact>
+    Public Sub ReLoadKeepsTheActiveSectionAndTheSectionsOfAFailedLoad()
+        Dim file As String = TempFile("reload.cfg", "[S]" & vbCrLf & "a=1")
+        Dim cfg As New INI.FileBase(file)
+        cfg.Section = "S"
+        IO.File.WriteAllText(file, "[S]" & vbCrLf & "a=2", Latin1)
+        cfg.ReLoad()
+        cfg.Key("b") = "3"
+        Assert.Equal("3", cfg.Item("S").KeyExt("b", ""))
+
+        IO.File.Delete(file)
+        cfg.ReLoad()
+        Assert.Equal("2", cfg.Item("S").KeyExt("a", ""))
+    End Sub
+
+    <Fact>
+    Public Sub PlaceholderWithoutClosingCharacterIsResolved()
+        Dim cfg As INI.FileBase = INI.FileBase.FromString("[S]")
+        Assert.Equal("x" & Environment.SystemDirectory, cfg.Normalize("x{windir"))
+    End Sub
+
+    <Fact>
     Public Sub KeyFindTakesWildcardsOrRegularExpressions()
         Dim cfg As INI.FileBase = INI.FileBase.FromString("[S]" & vbCrLf & "EscSeq.A=1" & vbCrLf & "EscSeq.B=2" & vbCrLf & "Other=3")
         Dim s As INI.Section = cfg.Item("S")
