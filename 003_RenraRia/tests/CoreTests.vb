@@ -154,6 +154,27 @@ Public Class CoreTests
         Assert.Equal(0, errors.Count())
     End Sub
 
+    <Fact>
+    Public Sub ErrorRaisedOnTheDebugRootIsKept()
+        RenraRia.Debug.Switch = RenraRia.Debug.SwitchPosition.On
+        Try
+            Dim root As ErrorContainer = RenraRia.Debug.Root
+            root.Raise(7, "on root")
+            root.Raise(New ErrorSingle(8, "single"))
+            Assert.Contains(root.Errors(), Function(e) e.Number = 7)
+            Assert.Contains(root.Errors(), Function(e) e.Number = 8)
+        Finally
+            RenraRia.Debug.Switch = RenraRia.Debug.SwitchPosition.Off
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ErrorWithoutCauseIsWrittenInFullAndInHex()
+        Dim e As New ErrorSingle(255, "text", "maker")
+        Assert.Equal("255|text|maker)(", e.ToString(True))
+        Assert.Equal("FF|text|maker)|", e.ToStringHex())
+    End Sub
+
     ''' <summary>A dBASE III file: NAME C(10), AGE N(5); the second record is deleted.</summary>
     Private Shared Function DbfBytes() As Byte()
         Dim b As New List(Of Byte) From {3, 124, 1, 1}
