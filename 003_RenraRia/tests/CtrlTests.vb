@@ -184,6 +184,28 @@ Public Class CtrlTests
         End Using
     End Sub
 
+    ' A colour button put on a form with a red fore colour, without one of its own, paints its text in red.
+    <Fact>
+    Public Sub ColorButtonPaintsItsTextInTheForeColorOfItsForm()
+        Using form As New Form With {.ForeColor = Color.Red, .StartPosition = FormStartPosition.Manual, .Location = New Point(-3000, -3000)},
+              button As New ColorButton With {.Text = "WWWW", .Size = New Size(120, 40), .Font = New Font(FontFamily.GenericSansSerif, 16, FontStyle.Bold)},
+              bmp As New Bitmap(120, 40)
+            form.Controls.Add(button)
+            Using g As Graphics = Graphics.FromImage(bmp)
+                g.Clear(Color.White)
+                GetType(ColorButton).GetMethod("OnPaint", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(button, {New PaintEventArgs(g, button.ClientRectangle)})
+            End Using
+            Dim red As Integer = 0
+            For x As Integer = 0 To 119
+                For y As Integer = 0 To 39
+                    Dim c As Color = bmp.GetPixel(x, y)
+                    If c.R > 160 AndAlso c.G < 90 AndAlso c.B < 90 Then red += 1
+                Next
+            Next
+            Assert.True(red > 30, "red text pixels: " & red)
+        End Using
+    End Sub
+
     ' Compare and edit an INI key: old and new value stand side by side; on apply the target key takes the edited value.
     <Fact>
     Public Sub IniKeyCompareAppliesTheEditedValue()
