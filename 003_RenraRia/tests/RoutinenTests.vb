@@ -1,7 +1,7 @@
 Imports System.Windows.Forms
 Imports RenraRia.Dialog.Routinen.Controls
 
-' Tests of area 2-CTRL, RenraRia/Dialog/Routinen: the section grid.
+' Tests of area 2-CTRL, RenraRia/Dialog/Routinen: the section grid and the bar drawing.
 Public Class RoutinenTests
 
     ''' <summary>
@@ -33,6 +33,19 @@ Public Class RoutinenTests
             Assert.False(row.Visible)
             section.Expand()
             Assert.True(row.Visible)
+        End Using
+    End Sub
+
+    ' A Vista bar drawn from a round path (a Modern button's area) stays inside the path: the corner of its bounds
+    ' keeps the background, the middle takes the bar.
+    <Fact>
+    Public Sub VistaBarFromARoundPathLeavesTheCornersOfItsBounds()
+        Using bmp As New System.Drawing.Bitmap(40, 40), g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bmp), path As New System.Drawing.Drawing2D.GraphicsPath
+            g.Clear(System.Drawing.Color.White)
+            path.AddEllipse(0, 0, 40, 40)
+            RenraRia.Dialog.Routinen.Graphics.DrawVistaBar(path, g, RenraRia.Dialog.Routinen.Graphics.BarType.Pressed)
+            Assert.Equal(System.Drawing.Color.White.ToArgb(), bmp.GetPixel(1, 1).ToArgb())
+            Assert.NotEqual(System.Drawing.Color.White.ToArgb(), bmp.GetPixel(20, 20).ToArgb())
         End Using
     End Sub
 
