@@ -49,4 +49,49 @@ Public Class RoutinenTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Row helper (as the options dialog's program list uses it): moving a selected row up past the current row leaves
+    ''' the current cell on its own row, which was not moved.
+    ''' </summary>
+    <Fact>
+    Public Sub GridMoveUpKeepsTheCurrentCellOfARowNotMoved()
+        Using form As New Form
+            Dim grid As New DataGridView With {.Dock = DockStyle.Fill, .SelectionMode = DataGridViewSelectionMode.FullRowSelect}
+            grid.Columns.Add("Name", "Name")
+            form.Controls.Add(grid)
+            form.Show()
+            For Each name As String In {"a", "b", "c", "d"}
+                grid.Rows.Add(name)
+            Next
+            grid.CurrentCell = grid.Rows(1).Cells(0)
+            grid.ClearSelection()
+            grid.Rows(3).Selected = True
+            RenraRia.Dialog.Routinen.DataGridView.MoveUp(grid)
+            Assert.Equal("d", grid.Rows(2).Cells(0).Value)
+            Assert.Equal("b", grid.CurrentRow.Cells(0).Value)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Section grid in virtual mode (as the POI list sets its sections): a section hidden and shown again stands with
+    ''' its header and its rows below it.
+    ''' </summary>
+    <Fact>
+    Public Sub VirtualSectionShownAgainKeepsItsHeader()
+        Using form As New Form
+            Dim grid As New WPSectionGrid With {.Dock = DockStyle.Fill}
+            grid.Columns.Add("Name", "Name")
+            grid.Columns.Add("Wert", "Wert")
+            form.Controls.Add(grid)
+            form.Show()
+            Dim section As Grid.Section = grid.Sections.Add("Kamera", "Kamera")
+            section.UseVirtualMode = True
+            Dim row As DataGridViewRow = section.Rows.Add("Modell", "A")
+            section.Hide()
+            section.Show()
+            Assert.Same(grid, section.HeaderRow.DataGridView)
+            Assert.Equal(section.HeaderRow.Index + 1, row.Index)
+        End Using
+    End Sub
+
 End Class
