@@ -221,4 +221,12 @@ Public Class PicTests
         End Using
     End Sub
 
+    ' Save as 32-bit CMYK (the save dialog of Work Picture): a black pixel becomes pure black ink.
+    <Fact>
+    Public Sub BlackPixelIsConvertedToCmyk()
+        Dim c, m, y, k As Byte
+        ColorProfile.CMS.CMSBitmapData.ConvertRGB2CMYK(0, 0, 0, c, m, y, k)
+        Assert.Equal(New Byte() {0, 0, 0, 255}, {c, m, y, k})
+    End Sub
+
 End Class
