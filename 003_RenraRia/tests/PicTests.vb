@@ -77,6 +77,28 @@ Public Class PicTests
         End Try
     End Sub
 
+    ' Save as JPEG (quality 90): the scan's last bits are written out, so the last block (bottom right) keeps its
+    ' colours.
+    <Fact>
+    Public Sub SaveAsJpegKeepsTheLastBlock()
+        Dim src As String = TempFile("png"), dst As String = TempFile("jpg")
+        Try
+            Using b As Bitmap = MakeBitmap(32, 24)
+                Using g As Graphics = Graphics.FromImage(b)
+                    g.FillRectangle(Brushes.Yellow, 28, 20, 4, 4)
+                End Using
+                b.Save(src, ImageFormat.Png)
+            End Using
+            Dim param As ImageConvert.ParamJPEG = ImageConvert.ParamJPEG.DefaultParam()
+            param.Quality = 90
+            Assert.True(ImageConvert.Convert2JPEG(New RenraRia.Picture.Picture(src, False, False), param).Save(dst))
+            Dim c As Color = New RenraRia.Picture.Picture(dst, False, False).Bitmap(0).GetPixel(31, 23)
+            Assert.True(c.R > 180 AndAlso c.G > 180 AndAlso c.B < 80, "the last block stays yellow: " & c.ToString)
+        Finally
+            File.Delete(src) : File.Delete(dst)
+        End Try
+    End Sub
+
     ' Exif of a JPEG: tags of IFD0 are written into a JPEG without Exif (a changed one with its new value) and
     ' read back from the file.
     <Fact>
