@@ -42,6 +42,13 @@ Public Class ImageJobTests
                 Assert.Equal(2.0, view.ZoomFactor)
                 Member(Of ToolStripMenuItem)(viewer, "InFensterEinpassenToolStripMenuItem").PerformClick()
                 Assert.Equal(-1.0, view.ZoomFactor)
+                ' The zoom keys: + and - step by 0.1 from the zoom of the fitted picture (0 fits it again).
+                Dim fitted As Double = view.GetZoomFactor()
+                PressKey(view, "+"c)
+                Assert.Equal(Math.Round(fitted + 0.1, 1), view.ZoomFactor)
+                PressKey(view, "0"c)
+                PressKey(view, "-"c)
+                Assert.Equal(Math.Round(fitted - 0.1, 1), view.ZoomFactor)
                 viewer.Close()
             End Using
         End Using
@@ -260,6 +267,11 @@ Public Class ImageJobTests
                 frm.Close()
             End Using
         End Using
+    End Sub
+
+    ' A key typed into the picture control, as its window hands it on.
+    Friend Shared Sub PressKey(ByVal view As WPImage, ByVal key As Char)
+        GetType(WPImage).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(view, {New KeyPressEventArgs(key)})
     End Sub
 
     Private Shared Function Member(Of T)(ByVal owner As Object, ByVal name As String) As T

@@ -110,4 +110,15 @@ Public Class ImageTests
         End Using
     End Sub
 
+    ' The picture control's zoom keys before a picture is shown: there is nothing to zoom, and the control stays fitted.
+    <Fact>
+    Public Sub PictureControlZoomKeysWithoutAPictureChangeNothing()
+        Using view As New WPImage
+            view.Size = New Size(400, 300)
+            ImageJobTests.PressKey(view, "+"c)
+            ImageJobTests.PressKey(view, "-"c)
+            Assert.Equal(-1.0, view.ZoomFactor)
+        End Using
+    End Sub
+
 End Class
