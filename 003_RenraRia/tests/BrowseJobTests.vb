@@ -162,6 +162,16 @@ Public Class BrowseJobTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Search: a year of two digits (5, 95) in an Exif date criterion of the search mask stands for 2005 and 1995, and
+    ''' matches the Exif dates of those years.
+    ''' </summary>
+    <Fact>
+    Public Sub SearchYearOfTwoDigitsMatchesTheExifDatesOfThatYear()
+        Assert.True(New Search.ExifYear(5).Test("2005:06:01 12:00:00"))
+        Assert.True(New Search.ExifYear(95).Test("1995:06:01 12:00:00"))
+    End Sub
+
     ' Closes each message box of the program as it comes up and keeps its text (the timer ticks inside its modal loop).
     Private Shared Function AnswerMessages(ByVal shown As List(Of String)) As Timer
         Dim answer As New Timer With {.Interval = 100}
