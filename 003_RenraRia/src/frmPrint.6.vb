@@ -137,11 +137,11 @@ out:
                     btnFigureDn.Enabled = False
                     btnFigureUp.Enabled = False
                 ElseIf e.Node.Index = 0 Then
-                    btnFigureDn.Enabled = True
-                    btnFigureUp.Enabled = False
-                ElseIf e.Node.Index = treeElements.Nodes.Count - 1 Then
                     btnFigureDn.Enabled = False
                     btnFigureUp.Enabled = True
+                ElseIf e.Node.Index = treeElements.Nodes.Count - 1 Then
+                    btnFigureDn.Enabled = True
+                    btnFigureUp.Enabled = False
                 Else
                     btnFigureDn.Enabled = True
                     btnFigureUp.Enabled = True
@@ -151,11 +151,11 @@ out:
                     btnFigureDn.Enabled = False
                     btnFigureUp.Enabled = False
                 ElseIf e.Node.Index = 0 Then
-                    btnFigureDn.Enabled = True
-                    btnFigureUp.Enabled = False
-                ElseIf e.Node.Index = e.Node.Parent.Nodes.Count - 1 Then
                     btnFigureDn.Enabled = False
                     btnFigureUp.Enabled = True
+                ElseIf e.Node.Index = e.Node.Parent.Nodes.Count - 1 Then
+                    btnFigureDn.Enabled = True
+                    btnFigureUp.Enabled = False
                 Else
                     btnFigureDn.Enabled = True
                     btnFigureUp.Enabled = True
@@ -484,6 +484,7 @@ out:
             _ElementsIntern = True
 
             Dim nodes() As TreeNode = treeElements.SelectedNodes
+            Array.Sort(Of TreeNode)(nodes, AddressOf SortNodes)
             ' The selection is cleared first, because the tree is rebuilt below.
             treeElements.ClearSelection(False)
 
@@ -601,10 +602,10 @@ out:
 
                     Try
 
-                        ' Places the group one slot before the first selected figure's old index.
-                        ' If c - 1 falls outside 0..Count (c = 0 gives -1), Insert throws and the
-                        ' group is appended instead.
-                        figures2.Insert(c - 1, grp)
+                        ' Places the group at the slot of its topmost figure (c, first in tree order) less the
+                        ' other grouped figures removed below it, so the figures around keep their drawing order.
+                        ' If that falls outside 0..Count, Insert throws and the group is appended instead.
+                        figures2.Insert(c - figures.Count + 1, grp)
 
                     Catch
 
