@@ -47,7 +47,7 @@ TryAgain:
                 PrintPreview.FigureGridSize = New WPImage.Measure With {.Value = dGridSize, .Unit = WPImage.Unit.dm}
             ElseIf sGridThisCaption.EndsWith("m", StringComparison.OrdinalIgnoreCase) Then
                 PrintPreview.FigureGridSize = New WPImage.Measure With {.Value = dGridSize, .Unit = WPImage.Unit.m}
-            ElseIf sGridThisCaption.EndsWith("""") OrElse sGridThisCaption.EndsWith("in", StringComparison.OrdinalIgnoreCase) Then
+            ElseIf sGridThisCaption.EndsWith("""") OrElse sGridThisCaption.EndsWith("in", StringComparison.OrdinalIgnoreCase) OrElse sGridThisCaption.EndsWith("inch", StringComparison.OrdinalIgnoreCase) Then
                 PrintPreview.FigureGridSize = New WPImage.Measure With {.Value = dGridSize, .Unit = WPImage.Unit.inch}
             ElseIf sGridThisCaption.EndsWith("pt", StringComparison.OrdinalIgnoreCase) Then
                 PrintPreview.FigureGridSize = New WPImage.Measure With {.Value = dGridSize, .Unit = WPImage.Unit.pt}
