@@ -24,8 +24,8 @@ Partial Public Class frmProcess
 
         J2 = arr2.GetUpperBound(0)
 
-        For I = 0 To arr1.Length - 1
-            For J = 0 To J2
+        For J = 0 To J2
+            For I = 0 To arr1.Length - 1
                 If String.Equals(arr1(I), arr2(J), StringComparison.OrdinalIgnoreCase) = True Then
                     iCount += 1
                     If iCount >= arr2.Length Then
