@@ -54,10 +54,12 @@ Partial Public Class frmProcess
                             ElseIf TypeOf strValue Is String() Then
                                 'Split string array
 
-                                Value = Value.Replace(UnknownValue, mValue)
-                                ' The existing entries and the new value are joined with null
-                                ' characters and then split again. Existing {"a","b"} plus "c"
-                                ' gives {"a","b","c"}.
+                                ' The placeholder stands for the existing entries, which are kept, so it
+                                ' is dropped with the line breaks at the ends of the new value. The
+                                ' existing entries and the new value are joined with null characters
+                                ' and then split again. Existing {"a","b"} plus "(placeholder)" + CrLf
+                                ' + "c" gives {"a","b","c"}.
+                                Value = Value.Replace(UnknownValue, "").Trim(ControlChars.Lf, ControlChars.Cr)
                                 Value = String.Join(vbNullChar, CType(strValue, String())) & vbNullChar & Value
                                 TranslateString2IPTC(IPTCObj, vs.Variable, Value.Split(ControlChars.NullChar))
 
@@ -141,7 +143,7 @@ Partial Public Class frmProcess
                     ElseIf TypeOf strValue Is String() Then
                         'Split string array
 
-                        vName = vName.Replace(UnknownValue, mValue)
+                        vName = vName.Replace(UnknownValue, "").Trim(ControlChars.Lf, ControlChars.Cr)
                         vName = String.Join(vbNullChar, CType(strValue, String())) & vbNullChar & vName
                         TranslateString2IPTC(IPTCObj, Bits, vName.Split(ControlChars.NullChar))
 
