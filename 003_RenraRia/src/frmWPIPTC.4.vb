@@ -35,7 +35,7 @@ Partial Public Class frmWPIPTC
 
         ' Without a language resource or a section for this culture, the built-in strings are used
         ' and _CurrentCultureName is left unchanged.
-        Return GetLocalResources(langCultureName, _CurrentCultureName)
+        Return GetLocalResources(langCultureName, Nothing)
 
     End Function
 
@@ -117,7 +117,7 @@ Partial Public Class frmWPIPTC
 
         End If
 
-        _Resources = GetLocalResources(cultureName, _CurrentCultureName)
+        _Resources = GetLocalResources(cultureName, Nothing)
     End Sub
 
 #End Region
