@@ -57,6 +57,7 @@ Partial Public Class frmWorkImage
 			' histogram reflects only the kept area.
 			_HistogrammImageSrc.Dispose()
 			_HistogrammImageSrc = _WorkImage.ScaledClientDataEx(Nothing, New Size(320, -1), CMS.CMSBitmapData.ScaleType.Bicubic)
+			If _ViewImage IsNot Nothing Then _ViewImage.Dispose()
 			_ViewImage = _WorkImage.Clone
 			applyColorProfile(_ViewImage)
 			If imgHistogramm.Enabled Then
@@ -236,13 +237,8 @@ Partial Public Class frmWorkImage
             Image.OriginPosition = ContentAlignment.TopLeft
             _FigureName = WorkType.Crop.ToString
             Image.Figures.RemoveAll(Function(f) f.Name = WorkType.Crop.ToString)
-            ' This follows the source orientation: about 1.414 for a wider source, about 0.707
-            ' otherwise, including square.
-            If _SourceBitmap.Width > _SourceBitmap.Height Then
-                Image.DrawFigure(New AspectRectangleFigure(Point.Empty, Size.Empty, Math.Sqrt(2), Image.GetNewDrawPen, WorkType.Crop.ToString, Image.BaseFigure.Dimensions, False))
-            Else
-                Image.DrawFigure(New AspectRectangleFigure(Point.Empty, Size.Empty, Math.Sqrt(0.5), Image.GetNewDrawPen, WorkType.Crop.ToString, Image.BaseFigure.Dimensions, False))
-            End If
+            ' The ratio is about 1.414 regardless of source orientation, including square.
+            Image.DrawFigure(New AspectRectangleFigure(Point.Empty, Size.Empty, Math.Sqrt(2), Image.GetNewDrawPen, WorkType.Crop.ToString, Image.BaseFigure.Dimensions, False))
         End If
         With CType(sender, ToolStripMenuItem)
             tsbCrop.Tag = sender
