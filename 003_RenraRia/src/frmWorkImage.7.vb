@@ -225,6 +225,8 @@ Partial Public Class frmWorkImage
                 Else
                     dim1.Width = dim1.Height / _Aspect
                 End If
+            Else
+                dim1.Height = dim1.Width * _Aspect
             End If
             _Dimensions = dim1
             ' The anchor's view position is converted back, so a moving edge never shifts the
