@@ -53,7 +53,7 @@ Partial Public Class ExifView
         Loop
 
         '* Return Localization
-        Return GetLocalResources(CultureName, _CurrentCultureName)
+        Return GetLocalResources(CultureName, Nothing)
     End Function
 
     Public Shared Function ResourceNames() As String()
@@ -134,7 +134,7 @@ Partial Public Class ExifView
             Exit Do
         Loop
 
-        _Resources = GetLocalResources(CultureName, _CurrentCultureName)
+        _Resources = GetLocalResources(CultureName, Nothing)
     End Sub
 
 #End Region

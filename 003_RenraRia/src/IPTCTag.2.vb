@@ -36,7 +36,7 @@ Partial Public Class IPTCTag
 
         ' The external module or its section for this culture is missing, so the built-in texts
         ' are used.
-        Return GetLocalResources(currentCultureName, _CurrentCultureName)
+        Return GetLocalResources(currentCultureName, Nothing)
     End Function
 
     Public Shared Function ResourceNames() As String()
@@ -111,7 +111,7 @@ Partial Public Class IPTCTag
         End If
         ' Reached when there is no external module, no section, or nothing was loaded;
         ' _CurrentCultureName is left unchanged.
-        _Resources = GetLocalResources(cultureName, _CurrentCultureName)
+        _Resources = GetLocalResources(cultureName, Nothing)
     End Sub
 
 #End Region

@@ -31,7 +31,7 @@ Partial Public Class dlgOptions
                 Return RenraRia.Localization.LanguageResourceBase.LoadLocalizationFromSection(Data, [Enum].GetNames(GetType(ResourceIndex)), GetLocalResources(CultureName, Nothing))
             End If
         End If
-        Return GetLocalResources(CultureName, _CurrentCultureName)
+        Return GetLocalResources(CultureName, Nothing)
     End Function
 
     Private Function GetResourceClassName() As String Implements RenraRia.Localization.ILocalizationResource.GetResourceClassName
@@ -94,7 +94,7 @@ Partial Public Class dlgOptions
             End If
         End If
         ' No usable section, so the culture name stays as it was.
-        _Resources = GetLocalResources(Name, _CurrentCultureName)
+        _Resources = GetLocalResources(Name, Nothing)
     End Sub
 
 #End Region

@@ -33,7 +33,7 @@ Namespace Thumbnail
                 ' culture.
                 Return LanguageResourceBase.LoadLocalizationFromSection(rsect, System.Enum.GetNames(GetType(ResourceIndex)), GetLocalResources(culture_name, Nothing))
             End If
-            Return GetLocalResources(culture_name, _CurrentCultureName)
+            Return GetLocalResources(culture_name, Nothing)
         End Function
 
         Public Shared Function ResourceNames() As String()
@@ -115,7 +115,7 @@ Namespace Thumbnail
                     Exit Sub
                 End If
             End If
-            _Resources = GetLocalResources(CultureName, _CurrentCultureName)
+            _Resources = GetLocalResources(CultureName, Nothing)
         End Sub
 
 #End Region

@@ -79,7 +79,7 @@ Public Class EditContextMenu
         End If
 
         ' Get built-in default resource data 
-        Return EditContextMenu.GetLocalResources(My.Application.Culture.Name, _CurrentCultureName)
+        Return EditContextMenu.GetLocalResources(My.Application.Culture.Name, Nothing)
     End Function
 
     ' Get localized resource data
@@ -200,7 +200,7 @@ Public Class EditContextMenu
             End If
         End If
 
-        _Resources = GetLocalResources(cultureName, _CurrentCultureName)
+        _Resources = GetLocalResources(cultureName, Nothing)
 
     End Sub
 
