@@ -137,6 +137,32 @@ Public Class CardTests
         Assert.Equal({"Berlin", "Berlin"}, Directory.GetFiles(folder).Select(Function(f) City(f)))
     End Sub
 
+    ' Batch work on a list field: a value set of the current-value placeholder (frmProcess.UnknownValue), a line break and
+    ' a new keyword keeps the picture's two keywords and adds the new one, with neither the placeholder nor the line break.
+    <Fact>
+    Public Sub UnattendedBatchAddsAKeywordBehindThePlaceholder()
+        Dim file As String = Path.Combine(MakeCard(Nothing, "a.jpg"), "DCIM", "100TEST", "a.jpg")
+        Using pic As New RenraRia.Picture.Picture(file, False, True)
+            Dim iptc As New RenraRia.Metadata.IPTC(New EscapeSequence() {})
+            iptc.TagAdd(IPTCRecord.Application, IPTCApplicationTag.Keywords, "alpha")
+            iptc.TagAdd(IPTCRecord.Application, IPTCApplicationTag.Keywords, "beta")
+            pic.IPTCObject = iptc.Data
+            pic.Save(file)
+        End Using
+        Call New INI.FileBase().Create(AppFunctions.PropertyPath() & "Batch.ini") ' a saved work list: the file is there
+        Dim batchLists As New INI.FileBase(AppFunctions.PropertyPath() & "Batch.ini")
+        batchLists.SectionAddIfNotExist("Keywords", True)
+        batchLists.Item("Keywords", True).Key("0") = New Batch.ValueSet With {.MetaType = Batch.MetaType.IPTC, .Variable = "Keywords", .Value = "&ĨȤ" & vbCrLf & "gamma"}.Save()
+        batchLists.Save(False)
+        Using worker As frmProcess = Batch.View.CreateProcessInstance("Keywords", {RenraRia.File.FileInfo.Create(file)})
+            Assert.True(WaitFor(Function() worker.IsReady), "the worker is not ready")
+        End Using
+        Using pic As New RenraRia.Picture.Picture(file, True, False)
+            Dim keywords = New RenraRia.Metadata.IPTC(pic.IPTCObject).Tag(IPTCApplicationTag.Keywords)
+            Assert.Equal({"alpha", "beta", "gamma"}, keywords.Select(Function(t) CType(t.Value, Binary).getASCIIZ(0, 0)))
+        End Using
+    End Sub
+
     ' Card import from the main window's start (switch ",2"): the card dialog comes up over the main window, the card
     ' (its DCIM folder on the desktop) is chosen with Load From Folder, and its pictures are copied into the target folder.
     <Fact>
