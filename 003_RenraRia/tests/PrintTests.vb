@@ -133,6 +133,29 @@ Public Class PrintTests
         End Using
     End Sub
 
+    ' Group (btnGroup) of the figures marked in the elements tree from the second from top down to the page's first
+    ' one, as a Shift-click marks them: the group takes their place under the top figure and keeps their order.
+    <Fact>
+    Public Sub GroupKeepsTheDrawingOrder()
+        Using dlg As New frmPrint
+            dlg.Show()
+            Application.DoEvents()
+            For Each c As Color In {Color.Red, Color.Blue, Color.Lime, Color.Yellow}
+                dlg.AddPicture(New RenraRia.Picture.Picture(MakePicture(c), False, False))
+            Next
+            Dim preview As WPImage = Member(Of WPImage)(dlg, "PrintPreview")
+            Dim figures = preview.Figures.ToArray()
+            Dim tree As WPCheckTreeView = Member(Of WPCheckTreeView)(dlg, "treeElements")
+            tree.SelectedNode = dlg.FindTreeNodeOfFigure(figures(0))
+            tree.AddSelectedNodes = {dlg.FindTreeNodeOfFigure(figures(2)), dlg.FindTreeNodeOfFigure(figures(1))}
+            Member(Of ColorButton)(dlg, "btnGroup").PerformClick()
+            Assert.Equal(2, preview.Figures.Count)
+            Assert.Equal(figures.Take(3), Assert.IsType(Of WPImage.GroupFigure)(preview.Figures(0)).Figures)
+            Assert.Same(figures(3), preview.Figures(1))
+            dlg.Close()
+        End Using
+    End Sub
+
     ' Favourite template (the main window's "print with favourite template": LoadTemplate of the default template,
     ' then AddPictureToTemplate of the chosen files): a picture made a placeholder and emptied is saved as the
     ' default template; a new print screen loads it and fills the placeholder with the first file, a cloned page
