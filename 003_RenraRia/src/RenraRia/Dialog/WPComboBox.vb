@@ -1221,7 +1221,8 @@ Namespace RenraRia.Dialog
                     Try
                         ' _Intern stops OnTextChanged from pushing the text back into the control.
                         _Intern = True
-                        _Text = GetItemText(SelectedItem)
+                        ' With no item selected (Mono's GetItemText throws for Nothing) the text is empty, as in .NET.
+                        _Text = If(SelectedItem Is Nothing, "", GetItemText(SelectedItem))
                     Finally
                         _Intern = False
                     End Try
@@ -1231,7 +1232,7 @@ Namespace RenraRia.Dialog
                     If _EditBoxChanged Then
                     Else
                         Refresh()
-                        _EditBox.Text = GetItemText(SelectedItem)
+                        _EditBox.Text = If(SelectedItem Is Nothing, "", GetItemText(SelectedItem))
                         _EditBox.SelectAll()
                     End If
                 End If
