@@ -156,6 +156,25 @@ Public Class PrintTests
         End Using
     End Sub
 
+    ' Page move in the elements tree: on the last of two pages only Down is enabled, and Down puts that page first.
+    <Fact>
+    Public Sub LastPageMovesDownToTheFront()
+        Using dlg As New frmPrint
+            dlg.AddPicture(New RenraRia.Picture.Picture(MakePicture(Color.Red), False, False))
+            dlg.Show()
+            Application.DoEvents()
+            Member(Of ToolStripButton)(dlg, "tsbPageAdd").PerformClick()
+            Dim tree As WPCheckTreeView = Member(Of WPCheckTreeView)(dlg, "treeElements")
+            Dim added As TreeNode = tree.Nodes(1)
+            tree.SelectedNode = added
+            Assert.False(Member(Of ColorButton)(dlg, "btnFigureUp").Enabled)
+            Assert.True(Member(Of ColorButton)(dlg, "btnFigureDn").Enabled)
+            Member(Of ColorButton)(dlg, "btnFigureDn").PerformClick()
+            Assert.Same(added, tree.Nodes(0))
+            dlg.Close()
+        End Using
+    End Sub
+
     ' Favourite template (the main window's "print with favourite template": LoadTemplate of the default template,
     ' then AddPictureToTemplate of the chosen files): a picture made a placeholder and emptied is saved as the
     ' default template; a new print screen loads it and fills the placeholder with the first file, a cloned page
