@@ -7,44 +7,44 @@ Namespace RenraRia.Picture.Encoding
         Inherits JPEGDLL
 
 #Region "32Bit DLLImport"
-        <DllImport("WPSxdj6Tb.dll", EntryPoint:="tjInitCompress", CallingConvention:=CallingConvention.StdCall)>
+        <DllImport("turbojpeg.dll", EntryPoint:="tjInitCompress", CallingConvention:=CallingConvention.StdCall)>
         Public Shared Shadows Function tjInitCompress() As IntPtr
         End Function
 
-        <DllImport("WPSxdj6Tb.dll", EntryPoint:="tjBufSize", CallingConvention:=CallingConvention.StdCall)>
+        <DllImport("turbojpeg.dll", EntryPoint:="tjBufSize", CallingConvention:=CallingConvention.StdCall)>
         Public Shared Shadows Function tjBufSize(ByVal width As Integer, ByVal height As Integer, ByVal jpegSubsamp As TJSamp) As UInteger
         End Function
 
-        <DllImport("WPSxdj6Tb.dll", EntryPoint:="tjCompress2", CallingConvention:=CallingConvention.StdCall)>
+        <DllImport("turbojpeg.dll", EntryPoint:="tjCompress2", CallingConvention:=CallingConvention.StdCall)>
         Public Shared Shadows Function tjCompress2(ByVal hTurboJpegInstance As IntPtr, ByVal srcBuf As IntPtr, ByVal width As Integer, ByVal pitch As Integer, ByVal height As Integer, ByVal pixelFormat As TJPF, ByVal jpegBuf As IntPtr,
                                                    <Out()> ByRef jpegSize As UInteger, ByVal jpegSubsamp As TJSamp, ByVal jpegQual As Integer, ByVal flags As Integer) As Integer
         End Function
 
-        <DllImport("WPSxdj6Tb.dll", EntryPoint:="tjDestroy", CallingConvention:=CallingConvention.StdCall)>
+        <DllImport("turbojpeg.dll", EntryPoint:="tjDestroy", CallingConvention:=CallingConvention.StdCall)>
         Public Shared Shadows Function tjDestroy(ByVal hTurboJpegInstance As IntPtr) As Integer
         End Function
 
-        <DllImport("WPSxdj6Tb.dll", EntryPoint:="tjAlloc", CallingConvention:=CallingConvention.StdCall)>
+        <DllImport("turbojpeg.dll", EntryPoint:="tjAlloc", CallingConvention:=CallingConvention.StdCall)>
         Public Shared Shadows Function tjAlloc(ByVal bytes As UInteger) As IntPtr
         End Function
 
-        <DllImport("WPSxdj6Tb.dll", EntryPoint:="tjFree", CallingConvention:=CallingConvention.StdCall)>
+        <DllImport("turbojpeg.dll", EntryPoint:="tjFree", CallingConvention:=CallingConvention.StdCall)>
         Public Shared Shadows Sub tjFree(ByVal buffer As IntPtr)
         End Sub
 
-        <DllImport("WPSxdj6Tb.dll", EntryPoint:="tjInitDecompress", CallingConvention:=CallingConvention.StdCall)>
+        <DllImport("turbojpeg.dll", EntryPoint:="tjInitDecompress", CallingConvention:=CallingConvention.StdCall)>
         Public Shared Shadows Function tjInitDecompress() As IntPtr
         End Function
 
-        <DllImport("WPSxdj6Tb.dll", EntryPoint:="tjDecompressHeader2", CallingConvention:=CallingConvention.StdCall)>
+        <DllImport("turbojpeg.dll", EntryPoint:="tjDecompressHeader2", CallingConvention:=CallingConvention.StdCall)>
         Public Shared Shadows Function tjDecompressHeader2(ByVal hTurboJpegInstance As IntPtr, ByVal jpegBuf As Byte(), ByVal jpegSize As UInteger, <Out()> ByRef width As Integer, <Out()> ByRef height As Integer, <Out()> ByRef jpegSubsamp As TJSamp) As Integer
         End Function
 
-        <DllImport("WPSxdj6Tb.dll", EntryPoint:="tjDecompress2", CallingConvention:=CallingConvention.StdCall)>
+        <DllImport("turbojpeg.dll", EntryPoint:="tjDecompress2", CallingConvention:=CallingConvention.StdCall)>
         Public Shared Shadows Function tjDecompress2(ByVal hTurboJpegInstance As IntPtr, ByVal jpegBuf As Byte(), ByVal jpegSize As UInteger, ByVal dstBuf As IntPtr, ByVal desiredWidth As Integer, ByVal pitch As Integer, ByVal desiredHeight As Integer, ByVal pixelFormat As TJPF, ByVal flags As Integer) As Integer
         End Function
 
-        <DllImport("WPSxdj6Tb.dll")>
+        <DllImport("turbojpeg.dll")>
         Public Shared Shadows Function [error]() As IntPtr
         End Function
 #End Region

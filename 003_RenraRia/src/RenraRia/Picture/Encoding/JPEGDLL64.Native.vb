@@ -6,7 +6,7 @@ Namespace RenraRia.Picture.Encoding
     ''' one the 32-bit wrapper uses; the program's .config maps it to the system's libturbojpeg.
     ''' </summary>
     Partial Public Class JPEGDLL64
-        Private Const TurboJPEG As String = "WPSxdj6Tb.dll"
+        Private Const TurboJPEG As String = "turbojpeg.dll"
 
         <DllImport(TurboJPEG, EntryPoint:="tjInitCompress", CallingConvention:=CallingConvention.Cdecl)>
         Private Shared Function tjInitCompress() As IntPtr
