@@ -307,7 +307,7 @@ tagDone:
                                         ReDim byteCounts(stripCount - 1I)
                                         Try
                                             If CInt(Tag(259I).Value) = 1I Then
-                                                bytesPerRow = aur(CInt(Tag(256I).Value), auq(0I))
+                                                bytesPerRow = UncompressedRowBytes(CInt(Tag(256I).Value), PictureBitsPerPixel(0I))
                                                 remaining = bytesPerRow * CLng(Tag(257I).Value)
                                                 bytesPerStrip = (remaining + stripCount - 1I) \ stripCount
                                                 For countIndex = 0I To byteCounts.Length - 2I

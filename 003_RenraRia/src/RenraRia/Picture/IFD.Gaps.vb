@@ -76,12 +76,12 @@ Namespace RenraRia.Picture
         End Function
 
         ''' <summary>Bits of one pixel of the first page: index 0 is the picture, the bits of all its samples.</summary>
-        Private Function auq(ByVal Index As Integer) As Integer
+        Private Function PictureBitsPerPixel(ByVal Index As Integer) As Integer
             Return BitsPerPixel()
         End Function
 
         ''' <summary>Bytes of an uncompressed row of 'Width' pixels.</summary>
-        Private Shared Function aur(ByVal Width As Integer, ByVal BitsPerPixel As Integer) As Integer
+        Private Shared Function UncompressedRowBytes(ByVal Width As Integer, ByVal BitsPerPixel As Integer) As Integer
             Return GetScanLineWidth(Width, BitsPerPixel)
         End Function
     End Class
