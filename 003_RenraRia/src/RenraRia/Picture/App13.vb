@@ -49,7 +49,7 @@ Namespace RenraRia.Picture
     Default Public Property Tag(ByVal TagName As String) As Adobe8BIM
       Get
         Try
-          With New db(TagName)
+          With New TagFilter(TagName)
             Tag = mv_a8BIM.Find(AddressOf .Search)
           End With
         Catch oApp As ApplicationException
@@ -62,7 +62,7 @@ Namespace RenraRia.Picture
       Set(value As Adobe8BIM)
         Dim iIndex As Integer
         Try
-          With New db(TagName)
+          With New TagFilter(TagName)
             iIndex = mv_a8BIM.FindIndex(AddressOf .Search)
           End With
         Catch oApp As ApplicationException
@@ -82,7 +82,7 @@ Namespace RenraRia.Picture
     Default Public Property Tag(ByVal TagNr As Integer) As Adobe8BIM
       Get
         Try
-          With New db(TagNr)
+          With New TagFilter(TagNr)
             Tag = mv_a8BIM.Find(AddressOf .Search)
           End With
         Catch oApp As ApplicationException
@@ -95,7 +95,7 @@ Namespace RenraRia.Picture
       Set(value As Adobe8BIM)
         Dim iIndex As Integer
         Try
-          With New db(TagNr)
+          With New TagFilter(TagNr)
             iIndex = mv_a8BIM.FindIndex(AddressOf .Search)
           End With
         Catch oApp As ApplicationException
@@ -156,7 +156,7 @@ Namespace RenraRia.Picture
 
     Public Function TagDelete(ByVal TagNr As Integer) As Boolean
       Try
-        With New db(TagNr)
+        With New TagFilter(TagNr)
           Dim iIndex As Integer = mv_a8BIM.FindIndex(AddressOf .Search)
 
           If iIndex >= 0 Then
@@ -173,7 +173,7 @@ Namespace RenraRia.Picture
 
     Public Function TagDelete(ByVal TagName As String) As Boolean
       Try
-        With New db(TagName)
+        With New TagFilter(TagName)
           Dim iIndex As Integer = mv_a8BIM.FindIndex(AddressOf .Search)
 
           If iIndex >= 0 Then
@@ -190,7 +190,7 @@ Namespace RenraRia.Picture
 
     Public Function TagExists(ByVal TagName As String) As Boolean
       Try
-        With New db(TagName)
+        With New TagFilter(TagName)
           Return mv_a8BIM.FindIndex(AddressOf .Search) > -1
         End With
       Catch oApp As ApplicationException
@@ -203,7 +203,7 @@ Namespace RenraRia.Picture
 
     Public Function TagExists(ByVal TagNr As Integer) As Boolean
       Try
-        With New db(TagNr)
+        With New TagFilter(TagNr)
           Return mv_a8BIM.FindIndex(AddressOf .Search) > -1
         End With
       Catch oApp As ApplicationException
@@ -336,7 +336,7 @@ Namespace RenraRia.Picture
       Return oText.ToString(0, oText.Length - 2)
     End Function
 
-    Private Class db
+    Private Class TagFilter
       Public TagNr As Integer
 
       Public Sub New()
