@@ -32,12 +32,12 @@ Namespace RenraRia.Picture
             Public Sub New()
                 Value = 0
             End Sub
-            Public Function stg() As MemType
+            Public Function storageType() As MemType
                 Return CType((Value And &HC000) >> 14, MemType)
             End Function
 
-            Public Function stgName() As String
-                Select Case stg()
+            Public Function storageTypeName() As String
+                Select Case storageType()
                     Case MemType.RECORD
                         Return ""
                     Case MemType.HEAP
@@ -223,7 +223,7 @@ Namespace RenraRia.Picture
                     Return ""
                 End If
 
-                Select Case mv_Records(index).TypeCode.stg()
+                Select Case mv_Records(index).TypeCode.storageType()
                     Case MemType.HEAP
                         Dim lPos As Integer = CInt(mv_Records(index).Offset)
                         Dim lLenght As Integer = CInt(mv_Records(index).Length)
@@ -327,7 +327,7 @@ Namespace RenraRia.Picture
                                 .TagName() &
                                 ")" &
                                 .TagNr().ToString("000X") &
-                                "" & .stgName() &
+                                "" & .storageTypeName() &
                                 "" & .dataTypeName() &
                                 "+"
                             )
@@ -421,7 +421,7 @@ Namespace RenraRia.Picture
             For lR As Integer = 0 To currentDir.RecordCount - 1
                 With currentDir.Record(lR)
                     struk &= "" & Space(pos * steps) & .TypeCode.TagName() & ")" & Hex(.TypeCode.TagNr()) & "" &
-                        .TypeCode.stgName() & "" & .TypeCode.dataTypeName & "+"
+                        .TypeCode.storageTypeName() & "" & .TypeCode.dataTypeName & "+"
                     Select Case .TypeCode.dataType
                         Case DataType.HeapTypeProperty1, DataType.HeapTypeProperty2
                             struk &= ")" & GetStruktur(.Directory, pos + 1, steps)
