@@ -132,7 +132,7 @@ Namespace RenraRia.Picture
 #End Region
 
 #Region "Local Class Enums"
-        Private Enum dd As Integer
+        Private Enum TiffFunction As Integer
             None = -1
             [New]
             Data
@@ -168,7 +168,7 @@ Namespace RenraRia.Picture
 
 #Region " Local Error Handler "
         Private Function ErrHandler(ByVal objError As ErrorSingle) As Boolean
-            If _FunctionNo > dd.None Then
+            If _FunctionNo > TiffFunction.None Then
                 objError.Creator = Me.GetType.Name & "/" & _FunctionNo.ToString & "/" & objError.Creator
                 [Error].Raise(objError)
                 Return False
@@ -179,7 +179,7 @@ Namespace RenraRia.Picture
 
         Public [Error] As New ErrorContainer("TiffStruct")
 
-        Private _FunctionNo As dd = dd.None
+        Private _FunctionNo As TiffFunction = TiffFunction.None
 
         Private mv_Tiff As Binary ' TIFF-File in Memory
         Private mv_Init As Boolean = False ' TRUE if mv_Tiff is initialized, otherwise False
@@ -191,7 +191,7 @@ Namespace RenraRia.Picture
 
 #Region " Constructor and Create Functions "
         Public Sub New()
-            _FunctionNo = dd.New
+            _FunctionNo = TiffFunction.New
             mv_Tiff = New Binary(Nothing, "II")
             mv_Tiff.Error.InstallErrhandler(AddressOf ErrHandler)
 
@@ -200,12 +200,12 @@ Namespace RenraRia.Picture
             mv_Tiff.setUShort(2, 42)
             mv_Init = True
 
-            _FunctionNo = dd.None
+            _FunctionNo = TiffFunction.None
         End Sub
 
         Public Sub New(ByVal Binary As Binary, ByVal IDName As String, ByVal bIFDOnly As Boolean, Optional ByVal IFDStart As UInt32 = 0)
             If bIFDOnly Then
-                _FunctionNo = dd.New
+                _FunctionNo = TiffFunction.New
                 mv_Tiff = Binary
                 mv_Tiff.Error.InstallErrhandler(AddressOf ErrHandler)
                 mv_IDName = IDName
@@ -213,12 +213,12 @@ Namespace RenraRia.Picture
                 mv_bIFDOnly = True
                 mv_bIFDOnlyIFDStart = IFDStart
                 mv_Init = True
-                _FunctionNo = dd.None
+                _FunctionNo = TiffFunction.None
             End If
         End Sub
 
         Public Sub New(ByVal Binary As Binary, Optional ByVal ID As UInt16 = 42, Optional ByRef IDName As String = "Tiff")
-            _FunctionNo = dd.New
+            _FunctionNo = TiffFunction.New
             mv_IDNumber = ID
 
             mv_IDName = IDName
@@ -242,11 +242,11 @@ Namespace RenraRia.Picture
                     mv_Init = True
                 End If
             End If
-            _FunctionNo = dd.None
+            _FunctionNo = TiffFunction.None
         End Sub
 
         Friend Sub New(ByVal Binary As Binary, ByVal ByteOrder As String, Optional ByVal ID$ = "")
-            _FunctionNo = dd.New
+            _FunctionNo = TiffFunction.New
             mv_IDNumber = 42
             mv_IDName = ID
             mv_Tiff = Binary
@@ -259,44 +259,44 @@ Namespace RenraRia.Picture
                     mv_Tiff.ByteOrder = "II"
             End Select
             mv_Init = True
-            _FunctionNo = dd.None
+            _FunctionNo = TiffFunction.None
         End Sub
 #End Region
 
 #Region " General-Functions "
         Public Function Data() As Binary
-            _FunctionNo = dd.Data
+            _FunctionNo = TiffFunction.Data
             mv_Tiff.Error.ClearErrhandler()
-            _FunctionNo = dd.None
+            _FunctionNo = TiffFunction.None
             Return mv_Tiff
         End Function
 
         Public Property IDNumber As UInt16
             Get
-                _FunctionNo = dd.None
+                _FunctionNo = TiffFunction.None
                 Return mv_IDNumber
             End Get
             Set(ByVal value As UInt16)
-                _FunctionNo = dd.None
+                _FunctionNo = TiffFunction.None
                 mv_IDNumber = value
             End Set
         End Property
 
         Public Property IDName As String
             Get
-                _FunctionNo = dd.None
+                _FunctionNo = TiffFunction.None
                 Dim s As String = mv_IDName
                 Return s
             End Get
             Set(ByVal value As String)
-                _FunctionNo = dd.None
+                _FunctionNo = TiffFunction.None
                 mv_IDName = value
             End Set
         End Property
 
         Public ReadOnly Property IFDStart As UInt32
             Get
-                _FunctionNo = dd.IFDStart
+                _FunctionNo = TiffFunction.IFDStart
                 Try
                     If mv_bIFDOnly Then
                         Return mv_bIFDOnlyIFDStart
@@ -304,26 +304,26 @@ Namespace RenraRia.Picture
                         Return mv_Tiff.getUInteger(4)
                     End If
                 Finally
-                    _FunctionNo = dd.None
+                    _FunctionNo = TiffFunction.None
                 End Try
             End Get
         End Property
 
         Public Property ByteOrder() As String
             Get
-                _FunctionNo = dd.None
+                _FunctionNo = TiffFunction.None
                 Return mv_Tiff.ByteOrder
             End Get
             Set(ByVal bo As String)
-                _FunctionNo = dd.None
+                _FunctionNo = TiffFunction.None
                 mv_Tiff.ByteOrder = bo
             End Set
         End Property
 
         Public Sub Resize(ByVal Size As UInt32)
-            _FunctionNo = dd.Resize
+            _FunctionNo = TiffFunction.Resize
             mv_Tiff.Resize(Size)
-            _FunctionNo = dd.None
+            _FunctionNo = TiffFunction.None
         End Sub
 
         Public Function Size() As UInt32
@@ -332,7 +332,7 @@ Namespace RenraRia.Picture
 
         Public Function Read(ByVal Typ As TIFF_IFDType, ByVal Position As UInt32, Optional ByVal Count As UInt32 = 1) As Object
             Dim tmp As UInt32
-            _FunctionNo = dd.Read
+            _FunctionNo = TiffFunction.Read
             Try
                 If mv_Init AndAlso Count > 0 AndAlso Position >= 0 AndAlso Position <= mv_Tiff.Count Then
                     Select Case Typ
@@ -470,13 +470,13 @@ Namespace RenraRia.Picture
                 End If
                 Return Nothing
             Finally
-                _FunctionNo = dd.None
+                _FunctionNo = TiffFunction.None
             End Try
         End Function
 
         Public Function Write(ByVal Typ As TIFF_IFDType, ByVal Position As UInt32, ByVal Value As Object,
                               Optional ByVal Count As UInt32 = 1) As Boolean
-            _FunctionNo = dd.Write
+            _FunctionNo = TiffFunction.Write
             Try
                 If Count > 0 AndAlso Position >= 0 AndAlso mv_Init AndAlso Value IsNot Nothing Then
                     Select Case Typ
@@ -676,14 +676,14 @@ Namespace RenraRia.Picture
                 End If
                 Return False
             Finally
-                _FunctionNo = dd.None
+                _FunctionNo = TiffFunction.None
             End Try
         End Function
 #End Region
 
 #Region " ReadFunctions "
         Public Function ReadSTRING(ByVal Position As UInt32, Optional ByVal Count As Integer = -1) As String
-            _FunctionNo = dd.ReadSTRING
+            _FunctionNo = TiffFunction.ReadSTRING
             Select Case Count
                 Case -1
                     If Position >= 0 AndAlso Position < mv_Tiff.Count Then
@@ -704,7 +704,7 @@ Namespace RenraRia.Picture
         End Function
 
         Public Function ReadUTF8(ByVal Position As UInt32, Optional ByVal Count As Integer = -1) As String
-            _FunctionNo = dd.ReadUTF8
+            _FunctionNo = TiffFunction.ReadUTF8
             Select Case Count
                 Case -1
                     If Position >= 0 AndAlso Position < mv_Tiff.Count Then
@@ -725,7 +725,7 @@ Namespace RenraRia.Picture
         End Function
 
         Public Function ReadBYTE(ByVal Position As UInt32) As Byte
-            _FunctionNo = dd.ReadBYTE
+            _FunctionNo = TiffFunction.ReadBYTE
             If Position >= 0 AndAlso Position < mv_Tiff.Count Then
                 Return mv_Tiff.getByte(Position)
             Else
@@ -735,7 +735,7 @@ Namespace RenraRia.Picture
         End Function
 
         Public Function ReadSHORT(ByVal Position As UInt32) As UInt16
-            _FunctionNo = dd.ReadSHORT
+            _FunctionNo = TiffFunction.ReadSHORT
             If Position >= 0 AndAlso Position + 1 < mv_Tiff.Count Then
                 Return mv_Tiff.getUShort(Position)
             Else
@@ -745,7 +745,7 @@ Namespace RenraRia.Picture
         End Function
 
         Public Function ReadLONG(ByVal Position As UInt32) As UInt32
-            _FunctionNo = dd.ReadLONG
+            _FunctionNo = TiffFunction.ReadLONG
             If Position >= 0 AndAlso Position + 3 < mv_Tiff.Count Then
                 Return mv_Tiff.getUInteger(Position)
             Else
@@ -755,7 +755,7 @@ Namespace RenraRia.Picture
         End Function
 
         Public Function ReadRATIONAL(ByVal Position As UInt32) As Bruch_UINT
-            _FunctionNo = dd.ReadRATIONAL
+            _FunctionNo = TiffFunction.ReadRATIONAL
             If Position >= 0 AndAlso Position + 7 < mv_Tiff.Count Then
                 Dim a As UInt32 = mv_Tiff.getUInteger(Position)
                 Return New Bruch_UINT(a, mv_Tiff.getUInteger(Position + 4))
@@ -766,7 +766,7 @@ Namespace RenraRia.Picture
         End Function
 
         Public Function ReadSSHORT(ByVal Position As UInt32) As Int16
-            _FunctionNo = dd.ReadSSHORT
+            _FunctionNo = TiffFunction.ReadSSHORT
             If Position >= 0 AndAlso Position + 1 < mv_Tiff.Count Then
                 Return mv_Tiff.getShort(Position)
             Else
@@ -776,7 +776,7 @@ Namespace RenraRia.Picture
         End Function
 
         Public Function ReadSLONG(ByVal Position As UInt32) As Int32
-            _FunctionNo = dd.ReadSLONG
+            _FunctionNo = TiffFunction.ReadSLONG
             If Position >= 0 AndAlso Position + 3 < mv_Tiff.Count Then
                 Return mv_Tiff.getInteger(Position)
             Else
@@ -786,7 +786,7 @@ Namespace RenraRia.Picture
         End Function
 
         Public Function ReadSRATIONAL(ByVal Position As UInt32) As Bruch_INT
-            _FunctionNo = dd.ReadSRATIONAL
+            _FunctionNo = TiffFunction.ReadSRATIONAL
             If Position >= 0 AndAlso Position + 7 < mv_Tiff.Count Then
                 Dim a As Int32 = mv_Tiff.getInteger(Position)
                 Return New Bruch_INT(a, mv_Tiff.getInteger(Position + 4))
@@ -797,7 +797,7 @@ Namespace RenraRia.Picture
         End Function
 
         Public Function ReadFLOAT(ByVal Position As UInt32) As Single
-            _FunctionNo = dd.ReadFLOAT
+            _FunctionNo = TiffFunction.ReadFLOAT
             If Position >= 0 AndAlso Position + 3 < mv_Tiff.Count Then
                 Return mv_Tiff.getSingle(Position)
             Else
@@ -807,7 +807,7 @@ Namespace RenraRia.Picture
         End Function
 
         Public Function ReadDOUBLE(ByVal Position As UInt32) As Double
-            _FunctionNo = dd.ReadDOUBLE
+            _FunctionNo = TiffFunction.ReadDOUBLE
             If Position >= 0 AndAlso Position + 7 < mv_Tiff.Count Then
                 Return mv_Tiff.getDouble(Position)
             Else
@@ -819,7 +819,7 @@ Namespace RenraRia.Picture
 
 #Region " WriteFunctions "
         Public Function WriteSTRING(ByVal Position As UInt32, ByVal Value As String) As Boolean
-            _FunctionNo = dd.WriteSTRING
+            _FunctionNo = TiffFunction.WriteSTRING
             If Position >= 0 AndAlso Position + Value.Length - 1 < mv_Tiff.Count Then
                 Return mv_Tiff.setString(Position, Value, -1)
             Else
@@ -829,7 +829,7 @@ Namespace RenraRia.Picture
         End Function
 
         Public Function WriteUTF8(ByVal Position As UInt32, ByVal Value As String) As Boolean
-            _FunctionNo = dd.WriteUTF8
+            _FunctionNo = TiffFunction.WriteUTF8
             If Position >= 0 AndAlso Position + Value.Length - 1 < mv_Tiff.Count Then
                 Return mv_Tiff.setString(System.Text.Encoding.UTF8, Position, Value, -1)
             Else
@@ -839,7 +839,7 @@ Namespace RenraRia.Picture
         End Function
 
         Public Function WriteBYTE(ByVal Position As UInt32, ByVal Value As Byte) As Boolean
-            _FunctionNo = dd.WriteBYTE
+            _FunctionNo = TiffFunction.WriteBYTE
             If Position >= 0 AndAlso Position < mv_Tiff.Count Then
                 Dim b As Boolean = mv_Tiff.setByte(Position, Value)
                 Return b
@@ -850,7 +850,7 @@ Namespace RenraRia.Picture
         End Function
 
         Public Function WriteSHORT(ByVal Position As UInt32, ByVal Value As UInt16) As Boolean
-            _FunctionNo = dd.WriteSHORT
+            _FunctionNo = TiffFunction.WriteSHORT
             If Position >= 0 AndAlso Position + 1 < mv_Tiff.Count Then
                 Dim b As Boolean = mv_Tiff.setUShort(Position, Value)
                 Return b
@@ -861,7 +861,7 @@ Namespace RenraRia.Picture
         End Function
 
         Public Function WriteLONG(ByVal Position As UInt32, ByVal Value As UInt32) As Boolean
-            _FunctionNo = dd.WriteLONG
+            _FunctionNo = TiffFunction.WriteLONG
             If Position >= 0 AndAlso Position + 3 < mv_Tiff.Count Then
                 Dim b As Boolean = mv_Tiff.setUInteger(Position, Value)
                 Return b
@@ -872,7 +872,7 @@ Namespace RenraRia.Picture
         End Function
 
         Public Function WriteRATIONAL(ByVal Position As UInt32, ByVal Value As Bruch_UINT) As Boolean
-            _FunctionNo = dd.WriteRATIONAL
+            _FunctionNo = TiffFunction.WriteRATIONAL
             If Position >= 0 AndAlso Position + 7 < mv_Tiff.Count Then
                 mv_Tiff.setUInteger(Position, Value.Numerator)
                 mv_Tiff.setUInteger(Position + 4, Value.Denominator)
@@ -884,7 +884,7 @@ Namespace RenraRia.Picture
         End Function
 
         Public Function WriteSSHORT(ByVal Position As UInt32, ByVal Value As Int16) As Boolean
-            _FunctionNo = dd.WriteSSHORT
+            _FunctionNo = TiffFunction.WriteSSHORT
             If Position >= 0 AndAlso Position + 1 < mv_Tiff.Count Then
                 Dim b As Boolean = mv_Tiff.setShort(Position, Value)
                 Return b
@@ -895,7 +895,7 @@ Namespace RenraRia.Picture
         End Function
 
         Public Function WriteSLONG(ByVal Position As UInt32, ByVal Value As Int32) As Boolean
-            _FunctionNo = dd.WriteSLONG
+            _FunctionNo = TiffFunction.WriteSLONG
             If Position >= 0 AndAlso Position + 3 < mv_Tiff.Count Then
                 Dim b As Boolean = mv_Tiff.setInteger(Position, Value)
                 Return b
@@ -906,7 +906,7 @@ Namespace RenraRia.Picture
         End Function
 
         Public Function WriteSRATIONAL(ByVal Position As Integer, ByVal Value As Bruch_INT) As Boolean
-            _FunctionNo = dd.WriteSRATIONAL
+            _FunctionNo = TiffFunction.WriteSRATIONAL
             If Position >= 0 AndAlso Position + 7 < mv_Tiff.Count Then
                 mv_Tiff.setInteger(Position, Value.Numerator)
                 mv_Tiff.setInteger(Position + 4, Value.Denominator)
@@ -919,7 +919,7 @@ Namespace RenraRia.Picture
         End Function
 
         Public Function WriteFLOAT(ByVal Position As UInt32, ByVal Value As Single) As Boolean
-            _FunctionNo = dd.WriteFLOAT
+            _FunctionNo = TiffFunction.WriteFLOAT
             If Position >= 0 AndAlso Position + 3 < mv_Tiff.Count Then
                 Dim b As Boolean = mv_Tiff.setSingle(Position, Value)
                 Return b
@@ -930,7 +930,7 @@ Namespace RenraRia.Picture
         End Function
 
         Public Function WriteDOUBLE(ByVal Position As UInt32, ByVal Value As Double) As Boolean
-            _FunctionNo = dd.WriteDOUBLE
+            _FunctionNo = TiffFunction.WriteDOUBLE
             If Position >= 0 AndAlso Position + 7 < mv_Tiff.Count Then
                 Dim b As Boolean = mv_Tiff.setDouble(Position, Value)
                 Return b
@@ -942,17 +942,17 @@ Namespace RenraRia.Picture
 #End Region
 
         Public Function Length() As Integer
-            _FunctionNo = dd.None
+            _FunctionNo = TiffFunction.None
             Return mv_Tiff.Count
         End Function
 
         Public Function Init() As Boolean
-            _FunctionNo = dd.None
+            _FunctionNo = TiffFunction.None
             Return mv_Init
         End Function
 
         Public Sub ErrorMerge()
-            _FunctionNo = dd.ErrorMerge
+            _FunctionNo = TiffFunction.ErrorMerge
             Dim Count As Integer = Me.mv_Tiff.Error.Count
             If Count > 0 Then
                 Me.Error.Add(Me.mv_Tiff.Error)
