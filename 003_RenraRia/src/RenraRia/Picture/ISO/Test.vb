@@ -4,7 +4,7 @@ Namespace RenraRia.Picture.ISO
 
 Public Module Test
 
-    Public Sub dsl()
+    Public Sub OpenTestFile()
 
         Dim bmff As BMFF = New BMFF("C:\temp\test.iso", System.IO.FileMode.Open, System.IO.FileAccess.Read)
 
