@@ -4,7 +4,7 @@ Namespace RenraRia.Picture
         ''' <summary>
         ''' Fixed texts of the converter: cultures, resource class, file extensions and the default messages.
         ''' </summary>
-        Friend NotInheritable Class c7
+        Friend NotInheritable Class FixedTexts
             Friend Const CultureDe As String = "de"
             Friend Const CultureDefault As String = "en"
             Friend Const ISO2LetterCodeDe As String = "de"
@@ -30,7 +30,7 @@ Namespace RenraRia.Picture
 
             Friend Const Convert As String = "Convert "
             Friend Const WithError As String = " with error: "
-            Friend Shared ReadOnly sT As String = Environment.NewLine
+            Friend Shared ReadOnly LineBreak As String = Environment.NewLine
             Friend Const XMPDefaultPacketSpace As String = vbTab
         End Class
 

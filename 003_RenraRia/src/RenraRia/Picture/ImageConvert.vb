@@ -23,14 +23,14 @@ Namespace RenraRia.Picture
 			' Returns the locally supported Cultures
 			'
 			Private Function GetLocalCultureNames() As String() Implements Localization.ILocalizationResource.GetLocalCultureNames
-				Return New String() {c7.CultureDe, c7.CultureDefault}
+				Return New String() {FixedTexts.CultureDe, FixedTexts.CultureDefault}
 			End Function
 
 			'
 			' Gets the current Culture for the Help Resources
 			'
 			Private Function GetCurrentCultureName() As String Implements Localization.ILocalizationResource.GetCurrentCultureName
-				Return If(_CurrentCultureName, If(My.Application.Culture.Name.StartsWith(c7.CultureDe), c7.CultureDe, c7.CultureDefault))
+				Return If(_CurrentCultureName, If(My.Application.Culture.Name.StartsWith(FixedTexts.CultureDe), FixedTexts.CultureDe, FixedTexts.CultureDefault))
 			End Function
 
 			Private Sub SetCurrentCultureName(lc As String) Implements Localization.ILocalizationResource.SetCurrentCultureName
@@ -85,7 +85,7 @@ Namespace RenraRia.Picture
 			End Function
 
 			'Make Helper as Legacy Resources
-			Private Shared ReadOnly _ResourceClassName As String = c7.ProgData
+			Private Shared ReadOnly _ResourceClassName As String = FixedTexts.ProgData
 
 			'Load Resource data
 			Private Shared WithEvents _LocalizationBase As Localization.LanguageResourceBase
@@ -112,24 +112,24 @@ Namespace RenraRia.Picture
 
 			Public Shared Function GetLocalResources(CultureInfo As String, ByRef Version As String) As String()
 				Select Case Left(CultureInfo, 2)
-					Case c7.ISO2LetterCodeDe
-						Version = c7.CultureDe
+					Case FixedTexts.ISO2LetterCodeDe
+						Version = FixedTexts.CultureDe
 						Return New String() {
-									c7.JPEGXRICCProfileIsInUse,
-									c7.TitleICCProfile,
-									c7.PCXTransparencyWarning,
-									c7.TitleTransparencyWarning,
-									c7.PCXNoCompressionWarning,
-									c7.TitleNoCompressionWarning}
+									FixedTexts.JPEGXRICCProfileIsInUse,
+									FixedTexts.TitleICCProfile,
+									FixedTexts.PCXTransparencyWarning,
+									FixedTexts.TitleTransparencyWarning,
+									FixedTexts.PCXNoCompressionWarning,
+									FixedTexts.TitleNoCompressionWarning}
 					Case Else
-						Version = c7.CultureDefault
+						Version = FixedTexts.CultureDefault
 						Return New String() {
-									c7.JPEGXRICCProfileIsInUse,
-									c7.TitleICCProfile,
-									c7.PCXTransparencyWarning,
-									c7.TitleTransparencyWarning,
-									c7.PCXNoCompressionWarning,
-									c7.TitleNoCompressionWarning}
+									FixedTexts.JPEGXRICCProfileIsInUse,
+									FixedTexts.TitleICCProfile,
+									FixedTexts.PCXTransparencyWarning,
+									FixedTexts.TitleTransparencyWarning,
+									FixedTexts.PCXNoCompressionWarning,
+									FixedTexts.TitleNoCompressionWarning}
 				End Select
 			End Function
 
@@ -434,7 +434,7 @@ Namespace RenraRia.Picture
 				DefParam._Flags = ParamFlags.UseQuality Or ParamFlags.UseExif Or
 										 ParamFlags.UseIPTCIIM Or ParamFlags.UseXMP Or ParamFlags.UseExifThumbnail
 				With DefParam
-					.Extension = c7.JPEGExtension
+					.Extension = FixedTexts.JPEGExtension
 					.ImageType = Type.JPEG
 				End With
 				Return DefParam
@@ -447,7 +447,7 @@ Namespace RenraRia.Picture
 							Return ._Extension
 						End With
 					Else
-						Return c7.JPEGExtension
+						Return FixedTexts.JPEGExtension
 					End If
 				End Get
 			End Property
@@ -589,7 +589,7 @@ Namespace RenraRia.Picture
 				Dim DefParam As New ParamTIFF
 				DefParam._Flags = ParamFlags.UseExif Or ParamFlags.UseIPTCIIM Or ParamFlags.UseXMP Or ParamFlags.UseExifThumbnail
 				With DefParam
-					.Extension = c7.TIFFExtension
+					.Extension = FixedTexts.TIFFExtension
 					.ImageType = Type.TIFF
 				End With
 				Return DefParam
@@ -694,7 +694,7 @@ Namespace RenraRia.Picture
 				Dim DefParam As New ParamPNG
 				DefParam._Flags = ParamFlags.UseExif Or ParamFlags.UseIPTCIIM Or ParamFlags.UseXMP
 				With DefParam
-					.Extension = c7.PNGExtension
+					.Extension = FixedTexts.PNGExtension
 					.ImageType = Type.PNG
 				End With
 				Return DefParam
@@ -707,7 +707,7 @@ Namespace RenraRia.Picture
 							Return ._Extension
 						End With
 					Else
-						Return c7.PNGExtension
+						Return FixedTexts.PNGExtension
 					End If
 				End Get
 			End Property
@@ -842,7 +842,7 @@ Namespace RenraRia.Picture
 				DefParam._Flags = ParamFlags.UseQuality Or ParamFlags.UseExif Or
 									  ParamFlags.UseIPTCIIM Or ParamFlags.UseXMP Or ParamFlags.UseExifThumbnail
 				With DefParam
-					.Extension = c7.WEBPExtension
+					.Extension = FixedTexts.WEBPExtension
 					.ImageType = Type.WEBP
 				End With
 				Return DefParam
@@ -980,7 +980,7 @@ Namespace RenraRia.Picture
 				DefParam._Flags = ParamFlags.UseQuality Or ParamFlags.UseExif Or
 									  ParamFlags.UseIPTCIIM Or ParamFlags.UseXMP Or ParamFlags.UseJPEGXRThumbnail
 				With DefParam
-					.Extension = c7.JpgXRExtension
+					.Extension = FixedTexts.JpgXRExtension
 					.ImageType = Type.JPEGXR
 				End With
 				Return DefParam
@@ -1001,7 +1001,7 @@ Namespace RenraRia.Picture
 				DefParam._Flags = ParamFlags.UseTransparencyWarning
 
 				With DefParam
-					.Extension = c7.BMPExtension
+					.Extension = FixedTexts.BMPExtension
 					.ImageType = Type.BMP
 					.Compression = False
 				End With
@@ -1084,7 +1084,7 @@ Namespace RenraRia.Picture
 			Public Shared Function DefaultParam() As ParamPPM
 				Dim DefParam As New ParamPPM
 				With DefParam
-					.Extension = c7.PPMExtension
+					.Extension = FixedTexts.PPMExtension
 					.ImageType = Type.PPM
 				End With
 				Return DefParam
@@ -1188,7 +1188,7 @@ Namespace RenraRia.Picture
 				hPic.UseICCProfile = OldUseICC
 				Return True
 			Catch ex As Exception
-				Message.Show(ex.Message, c7.Convert & hPic.ImageType.ToString & c7.WithError & Param.ParamString,
+				Message.Show(ex.Message, FixedTexts.Convert & hPic.ImageType.ToString & FixedTexts.WithError & Param.ParamString,
 										 eIcon.Error, eButton.Ok, eButton.None, String.Empty)
 				Return False
 			End Try
@@ -1215,7 +1215,7 @@ Namespace RenraRia.Picture
 				If Images.RightImage IsNot Nothing Then Images.RightImage = Picture.HQScale(Images.RightImage, NewSize, HQinterpolation, System.Drawing.Drawing2D.InterpolationMode.HighQualityBicubic)
 				Return True
 			Catch ex As Exception
-				Message.Show(ex.Message, c7.Convert & hPic.ImageType.ToString & c7.WithError & Param.ParamString,
+				Message.Show(ex.Message, FixedTexts.Convert & hPic.ImageType.ToString & FixedTexts.WithError & Param.ParamString,
 										 eIcon.Error, eButton.Ok, eButton.None, String.Empty)
 				Return False
 			End Try
@@ -1257,15 +1257,15 @@ Namespace RenraRia.Picture
 
 			Select Case Param.Extension(hPic.Is3D)
 
-				Case c7.MPOExtension
+				Case FixedTexts.MPOExtension
 					NewPic = Picture.Create3DPicture(Images.LeftImage, Images.RightImage, Type.MPO, Param.Quality, Nothing, Nothing, Nothing, Picture.StereoViewType.Unknown, 0)
 					JpegImg = CType(NewPic.SourceClass, JPEG)
 
-				Case c7.JPSExtension
+				Case FixedTexts.JPSExtension
 					NewPic = Picture.Create3DPicture(Images.LeftImage, Images.RightImage, Type.JPS, Param.Quality, Nothing, Nothing, Nothing, Picture.StereoViewType.Unknown, 0)
 					JpegImg = CType(NewPic.SourceClass, JPEG)
 
-				Case c7.SSIExtension
+				Case FixedTexts.SSIExtension
 					NewPic = Picture.Create3DPicture(Images.LeftImage, Images.RightImage, Type.SSI, Param.Quality, Nothing, Nothing, Nothing, Picture.StereoViewType.Unknown, 0)
 					JpegImg = CType(NewPic.SourceClass, JPEG)
 
@@ -1326,7 +1326,7 @@ Namespace RenraRia.Picture
 						End Select
 						If Rotated Then
 							JpegImg.XMPData = New Binary(XmpDoc.BuildXMP(XMP.Optimize.Default,
-								c7.XMPDefaultPacketSpace), Nothing, String.Empty, BinaryCharSet.Default, -1)
+								FixedTexts.XMPDefaultPacketSpace), Nothing, String.Empty, BinaryCharSet.Default, -1)
 						Else
 							JpegImg.XMPData = hPic.XMPDataEx
 						End If
@@ -1432,12 +1432,12 @@ Namespace RenraRia.Picture
 							ParameterList.Param(0) = New System.Drawing.Imaging.EncoderParameter(System.Drawing.Imaging.Encoder.Compression, CLng(System.Drawing.Imaging.EncoderValue.CompressionNone))
 							Images.LeftImage.Save(ms, Tiff.GetEncoderInfo, ParameterList)
 							ms.Position = 0
-							TiffData = Binary.CreateInstance(ms, Nothing, c7.ProgData, BinaryCharSet.Default, -1)
+							TiffData = Binary.CreateInstance(ms, Nothing, FixedTexts.ProgData, BinaryCharSet.Default, -1)
 						Case Tiff.Compression.LZW
 							ParameterList.Param(0) = New System.Drawing.Imaging.EncoderParameter(System.Drawing.Imaging.Encoder.Compression, CLng(System.Drawing.Imaging.EncoderValue.CompressionLZW))
 							Images.LeftImage.Save(ms, Tiff.GetEncoderInfo, ParameterList)
 							ms.Position = 0
-							TiffData = Binary.CreateInstance(ms, Nothing, c7.ProgData, BinaryCharSet.Default, -1)
+							TiffData = Binary.CreateInstance(ms, Nothing, FixedTexts.ProgData, BinaryCharSet.Default, -1)
 						Case Tiff.Compression.JPEG_444
 							Dim JPEG_444 As New JPEG(Images.LeftImage, Param.Quality, SubSampling.Sampling_4_4_4, False)
 							TiffData = JPEG_444.Data
@@ -1450,7 +1450,7 @@ Namespace RenraRia.Picture
 							ParameterList.Param(0) = New System.Drawing.Imaging.EncoderParameter(System.Drawing.Imaging.Encoder.Compression, CLng(System.Drawing.Imaging.EncoderValue.CompressionRle))
 							Images.LeftImage.Save(ms, Tiff.GetEncoderInfo, ParameterList)
 							ms.Position = 0
-							TiffData = Binary.CreateInstance(ms, Nothing, c7.ProgData, BinaryCharSet.Default, -1)
+							TiffData = Binary.CreateInstance(ms, Nothing, FixedTexts.ProgData, BinaryCharSet.Default, -1)
 					End Select
 				End Using
 				ms.Close()
@@ -1466,7 +1466,7 @@ Namespace RenraRia.Picture
 					.TagAdd(ExifTag.NewSubfileType, 0, TIFF_IFDType.Unknown)
 				End With
 			Else
-				hTif = New Tiff(TiffData, &H2A, c7.ProgData, True, Nothing, Nothing, Nothing)
+				hTif = New Tiff(TiffData, &H2A, FixedTexts.ProgData, True, Nothing, Nothing, Nothing)
 			End If
 			If TypeOf CObj(TiffData) Is IDisposable Then
 				DirectCast(CObj(TiffData), IDisposable).Dispose()
@@ -1475,7 +1475,7 @@ Namespace RenraRia.Picture
 			#Region "Exif Section"
 
 			If Param.UseExif Then
-				hTif.ExifImport(hPic.ExifObject, 42, c7.ProgData, True)
+				hTif.ExifImport(hPic.ExifObject, 42, FixedTexts.ProgData, True)
 				Select Case hTif.Orientation
 					Case TiffOrientation.Rotate90
 						Picture.ScaleExifInfo(hTif, New Size(OrgHeight, OrgWidth), Images.LeftImage.Size)
@@ -1520,7 +1520,7 @@ Namespace RenraRia.Picture
 
 						If Rotated Then
 							hTif.XMPData = New Binary(XmpDoc.BuildXMP(XMP.Optimize.Default,
-							   c7.XMPDefaultPacketSpace), Nothing, String.Empty, BinaryCharSet.Default, -1)
+							   FixedTexts.XMPDefaultPacketSpace), Nothing, String.Empty, BinaryCharSet.Default, -1)
 						Else
 							hTif.XMPData = hPic.XMPDataEx
 						End If
@@ -1844,7 +1844,7 @@ Namespace RenraRia.Picture
 						End Select
 
 						If Rotated Then
-							WebPImg.XMPData = New Binary(XmpDoc.BuildXMP(XMP.Optimize.Default, c7.XMPDefaultPacketSpace), Nothing, String.Empty, BinaryCharSet.Default, -1)
+							WebPImg.XMPData = New Binary(XmpDoc.BuildXMP(XMP.Optimize.Default, FixedTexts.XMPDefaultPacketSpace), Nothing, String.Empty, BinaryCharSet.Default, -1)
 						Else
 							WebPImg.XMPData = hPic.XMPDataEx
 						End If
@@ -1908,7 +1908,7 @@ Namespace RenraRia.Picture
 			If Param.CopyICCProfile AndAlso hPic.HasICC AndAlso
 						Param.UseICCWarning Then
 				'Ask for ICC Warning
-				Select Case Message.Show(String.Format(ResourceHelper.Resource(ResourceHelper.ResourceIndex.MsgJXRICCWarning), c7.sT),
+				Select Case Message.Show(String.Format(ResourceHelper.Resource(ResourceHelper.ResourceIndex.MsgJXRICCWarning), FixedTexts.LineBreak),
 										 ResourceHelper.Resource(ResourceHelper.ResourceIndex.MsgTitleICCProfile),
 										 eIcon.Question, eButton.YesNoAllCancel, eButton.No, String.Empty)
 
@@ -1987,7 +1987,7 @@ Namespace RenraRia.Picture
 						End Select
 
 						If Rotated Then
-							JxrImg.XMPData = New Binary(XmpDoc.BuildXMP(XMP.Optimize.Default, c7.XMPDefaultPacketSpace), Nothing, String.Empty, BinaryCharSet.Default, -1)
+							JxrImg.XMPData = New Binary(XmpDoc.BuildXMP(XMP.Optimize.Default, FixedTexts.XMPDefaultPacketSpace), Nothing, String.Empty, BinaryCharSet.Default, -1)
 						Else
 							JxrImg.XMPData = hPic.XMPDataEx
 						End If
@@ -2052,7 +2052,7 @@ Namespace RenraRia.Picture
 			If Param.Compression = PCX.PCXHeader.PCXCompression.None AndAlso
 							Param.UseNoCompressionWarning Then
 				'Ask for no PCX compression warning
-				Select Case Message.Show(String.Format(ResourceHelper.Resource(ResourceHelper.ResourceIndex.MsgPCXNoCompressionWarning), c7.sT),
+				Select Case Message.Show(String.Format(ResourceHelper.Resource(ResourceHelper.ResourceIndex.MsgPCXNoCompressionWarning), FixedTexts.LineBreak),
 										 ResourceHelper.Resource(ResourceHelper.ResourceIndex.MsgTitleNoCompressionWarning),
 										 eIcon.Question, eButton.YesNoAllCancel, eButton.No, String.Empty)
 
@@ -2070,7 +2070,7 @@ Namespace RenraRia.Picture
 			'Ask for PCX transparency neglect option if necessary
 			If Param.UseTransparency AndAlso Param.UseTransparencyWarning Then
 				'Ask for PCX transparency warning
-				Select Case Message.Show(String.Format(ResourceHelper.Resource(ResourceHelper.ResourceIndex.MsgPCXTransparencyWarning), c7.sT),
+				Select Case Message.Show(String.Format(ResourceHelper.Resource(ResourceHelper.ResourceIndex.MsgPCXTransparencyWarning), FixedTexts.LineBreak),
 										 ResourceHelper.Resource(ResourceHelper.ResourceIndex.MsgTitleTransparencyWarning),
 										 eIcon.Question, eButton.YesNoAllCancel, eButton.No, String.Empty)
 
