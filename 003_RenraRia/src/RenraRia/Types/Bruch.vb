@@ -34,46 +34,46 @@ Public MustInherit Class Bruch
     ''' <summary>
     ''' Reduziert ein nicht gekürztes String-Repräsentant eines Bruchs auf die Kürzest-mögliche Darstellung des Bruchs.
     ''' </summary>
-    ''' <param name="h">Nicht gekürzter String-Repräsentant</param>
-    ''' <param name="m">Index ab welchem nach kürzbaren Dezimalstellen gesucht werden soll. Standard: -1 = Ganze Zahl.</param>
+    ''' <param name="Digits">Nicht gekürzter String-Repräsentant</param>
+    ''' <param name="StartIndex">Index ab welchem nach kürzbaren Dezimalstellen gesucht werden soll. Standard: -1 = Ganze Zahl.</param>
     ''' <returns>Reduzierter String-Repräsentant</returns>
-    Protected Shared Function rd(ByVal h As String, Optional ByVal m As Integer = -1) As String
-        If String.IsNullOrEmpty(h) Then Return ""
-        If Not IsNumeric(h) Then Return ""
+    Protected Shared Function RepeatingPattern(ByVal Digits As String, Optional ByVal StartIndex As Integer = -1) As String
+        If String.IsNullOrEmpty(Digits) Then Return ""
+        If Not IsNumeric(Digits) Then Return ""
 
-        If m <= -1 OrElse m <= h.Length Then
+        If StartIndex <= -1 OrElse StartIndex <= Digits.Length Then
 
         Else
             Return ""
         End If
 
-        h = h.Replace(" ", "")
+        Digits = Digits.Replace(" ", "")
         Dim stelle, i As Integer : i = 0
         Dim pattern As String
 
         Do
             i += 1
-            If i >= h.Length Then
+            If i >= Digits.Length Then
                 Return ""
             End If
-            pattern = h.Substring(0, i)
-            Dim p As Boolean = False, index As Integer = h.Length - pattern.Length
+            pattern = Digits.Substring(0, i)
+            Dim p As Boolean = False, index As Integer = Digits.Length - pattern.Length
 
             If pattern.Length < index Then
                 For stelle = pattern.Length To index - 1 Step pattern.Length
-                    If h.Substring(stelle, pattern.Length) <> pattern Then Continue Do
+                    If Digits.Substring(stelle, pattern.Length) <> pattern Then Continue Do
                 Next
-            ElseIf pattern.Length + 1 = h.Length Then
+            ElseIf pattern.Length + 1 = Digits.Length Then
                 stelle = pattern.Length
             Else
-                Dim C_STR_1 As String = h.Substring(pattern.Length), C_STR_2 As String
+                Dim C_STR_1 As String = Digits.Substring(pattern.Length), C_STR_2 As String
                 C_STR_1 = C_STR_1.Substring(0, C_STR_1.Length - 1)
                 C_STR_2 = pattern.Substring(0, C_STR_1.Length)
 
                 If C_STR_1 <> C_STR_2 Then Continue Do
 
                 Dim f, dhs As Integer
-                f = CInt(h.Substring(h.Length - 1, 1))
+                f = CInt(Digits.Substring(Digits.Length - 1, 1))
                 dhs = CInt(pattern.Substring(C_STR_2.Length, 1))
 
                 If f = dhs Then
@@ -87,8 +87,8 @@ Public MustInherit Class Bruch
             Exit Do
         Loop
 
-        If stelle <> h.Length Then
-            Dim rest As String = h.Substring(stelle)
+        If stelle <> Digits.Length Then
+            Dim rest As String = Digits.Substring(stelle)
             Dim v1, pvor As Integer
             Try
                 v1 = CInt(rest)

@@ -46,7 +46,7 @@ Namespace RenraRia.Types
     Public Sub New(ByVal inNumerator As Integer, ByVal inDenominator As Integer, ByVal Reduce As Boolean)
         MyBase.New()
         If Reduce Then
-            re(inNumerator, inDenominator)
+            SetReduced(inNumerator, inDenominator)
         Else
             mv_Numerator = inNumerator
             mv_Denominator = inDenominator
@@ -61,7 +61,7 @@ Namespace RenraRia.Types
     ''' <remarks></remarks>
     Public Sub New(ByVal wholeNumber As Integer, ByVal inDenominator As Integer, ByVal inNumerator As Integer)
         MyBase.New()
-        re(inDenominator, inNumerator)
+        SetReduced(inDenominator, inNumerator)
         mv_Numerator = wholeNumber * mv_Denominator + mv_Numerator
     End Sub
     ''' <summary>
@@ -85,7 +85,7 @@ Namespace RenraRia.Types
             Case Else
                 'falls inDouble einstellig (max. 9) ist
                 sDoubleLaenge = sDoubleLaenge - ganz.ToString.Length - 1
-                Dim rest As String = rd(Mid(No.ToString, 3, 8), IIf(sDoubleLaenge < 5, 5, sDoubleLaenge))
+                Dim rest As String = RepeatingPattern(Mid(No.ToString, 3, 8), IIf(sDoubleLaenge < 5, 5, sDoubleLaenge))
                 If rest.Length > 0 Then
                     'falls inDouble 1,00030000 eingeführt wurde
                     Dim VZ As Integer = Math.Sign(No)
@@ -98,7 +98,7 @@ Namespace RenraRia.Types
                     mv_Numerator = No * mv_Denominator
                 End If
         End Select
-        re(mv_Numerator, mv_Denominator)
+        SetReduced(mv_Numerator, mv_Denominator)
         Try
             mv_Numerator += mv_Denominator * ganz
         Catch ex As OverflowException
@@ -127,17 +127,17 @@ Namespace RenraRia.Types
     ''' <summary>
     ''' Reduce or validate using reciprical
     ''' </summary>
-    ''' <param name="q2"></param>
-    ''' <param name="q1"></param>
+    ''' <param name="inNumerator"></param>
+    ''' <param name="inDenominator"></param>
     ''' <remarks></remarks>
-    Private Sub re(ByVal q2 As Integer, ByVal q1 As Integer)
-        Select Case q1
+    Private Sub SetReduced(ByVal inNumerator As Integer, ByVal inDenominator As Integer)
+        Select Case inDenominator
             Case Is < 0 'invert if neccesary
-                mv_Numerator = -q2
-                mv_Denominator = -q1
+                mv_Numerator = -inNumerator
+                mv_Denominator = -inDenominator
             Case Else ' no change
-                mv_Numerator = q2
-                mv_Denominator = q1
+                mv_Numerator = inNumerator
+                mv_Denominator = inDenominator
         End Select
         Dim ggT As Integer = GCF(mv_Numerator, mv_Denominator)
         Select Case ggT

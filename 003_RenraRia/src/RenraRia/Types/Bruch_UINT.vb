@@ -48,7 +48,7 @@ Namespace RenraRia.Types
     Public Sub New(ByVal inNumerator As UInt32, ByVal inDenominator As UInt32, ByVal Reduce As Boolean)
         MyBase.New()
         If Reduce Then
-            rf(inNumerator, inDenominator)
+            SetReduced(inNumerator, inDenominator)
         Else
             mv_Numerator = inNumerator
             mv_Denominator = inDenominator
@@ -63,7 +63,7 @@ Namespace RenraRia.Types
     ''' <remarks></remarks>
     Public Sub New(ByVal wholeNumber As UInt32, ByVal inDenominator As UInt32, ByVal inNumerator As UInt32)
         MyBase.New()
-        rf(inDenominator, inNumerator)
+        SetReduced(inDenominator, inNumerator)
         mv_Numerator = wholeNumber * mv_Denominator + mv_Numerator
     End Sub
     ''' <summary>
@@ -86,7 +86,7 @@ Namespace RenraRia.Types
             Case Else
                 'falls inDouble einstellig (max. 9) ist
                 sDoubleLaenge = sDoubleLaenge - ganz.ToString.Length - 1
-                Dim rest As String = rd(Mid(No.ToString, 3, 8), IIf(sDoubleLaenge < 6, 6, sDoubleLaenge))
+                Dim rest As String = RepeatingPattern(Mid(No.ToString, 3, 8), IIf(sDoubleLaenge < 6, 6, sDoubleLaenge))
                 If rest.Length > 0 Then
                     'falls inDouble 1,000030000 eingeführt wurde
                     mv_Denominator = Math.Pow(10, rest.Length) - 1
@@ -98,7 +98,7 @@ Namespace RenraRia.Types
                     mv_Numerator = No * mv_Denominator
                 End If
         End Select
-        rf(mv_Numerator, mv_Denominator)
+        SetReduced(mv_Numerator, mv_Denominator)
         Try
             mv_Numerator += mv_Denominator * ganz
         Catch ex As OverflowException
@@ -127,12 +127,12 @@ Namespace RenraRia.Types
     ''' <summary>
     ''' Reduce or validate using reciprical
     ''' </summary>
-    ''' <param name="q2"></param>
-    ''' <param name="q1"></param>
+    ''' <param name="inNumerator"></param>
+    ''' <param name="inDenominator"></param>
     ''' <remarks></remarks>
-    Private Sub rf(ByVal q2 As UInt32, ByVal q1 As UInt32)
-        mv_Numerator = q2
-        mv_Denominator = q1
+    Private Sub SetReduced(ByVal inNumerator As UInt32, ByVal inDenominator As UInt32)
+        mv_Numerator = inNumerator
+        mv_Denominator = inDenominator
         Dim ggT As UInt32 = GCF(mv_Numerator, mv_Denominator)
         Select Case ggT
             Case Is <= 1
