@@ -20,7 +20,7 @@ Namespace RenraRia.Picture
 
     Public Shared ICCProfileHandling As ICCHandling = ICCHandling.Manuell
 
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Private _DefaultQuality As Single = 95
 #End If
     Private _DefaultSubSampling As SubSampling = SubSampling.Sampling_4_4_4
@@ -32,14 +32,14 @@ Namespace RenraRia.Picture
 
 #Region "Property"
 
-#If False Then ' repeat: JPEGXR.2.vb holds this constructor
+#If False Then ' repeat: JPEGXR.Container.vb holds this constructor
     Sub New()
       UseICCProfile = True
       [Error].Name = ""
     End Sub
 #End If
 
-#If False Then ' repeat: JPEGXR.2.vb holds this constructor
+#If False Then ' repeat: JPEGXR.Container.vb holds this constructor
     Sub New(Picture As Bitmap, Optional Quality As Single = 95, Optional _SubSampling As SubSampling = SubSampling.Sampling_4_4_4, Optional Dithering As Boolean = False, Optional AutoDetectGray As Boolean = False)
       UseICCProfile = True
       [Error].Name = ""
@@ -65,7 +65,7 @@ Namespace RenraRia.Picture
       Me.Data(New Binary(Data))
     End Sub
 
-#If False Then ' repeat: JPEGXR.2.vb holds this constructor
+#If False Then ' repeat: JPEGXR.Container.vb holds this constructor
     Sub New(Data As Binary)
       UseICCProfile = True
       [Error].Name = ""
@@ -73,7 +73,7 @@ Namespace RenraRia.Picture
     End Sub
 #End If
 
-#If False Then ' repeat: JPEGXR.2.vb holds this constructor
+#If False Then ' repeat: JPEGXR.Container.vb holds this constructor
     Sub New(Data As IO.Stream)
       UseICCProfile = True
       [Error].Name = ""
@@ -85,7 +85,7 @@ Namespace RenraRia.Picture
     ''' Pixel per Inch.
     ''' </summary>
     ''' <remarks></remarks>
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Public Property DPI As DPI Implements MetaPicture.DPI
       Get
         Dim ret As New DPI
@@ -127,7 +127,7 @@ Namespace RenraRia.Picture
     End Property
 #End If
 
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Public ReadOnly Property Pages As Integer
       Get
         Dim r As Integer = 0
@@ -154,7 +154,7 @@ Namespace RenraRia.Picture
       End Set
     End Property
 
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Public Property Version As Byte
       Get
         Return _XRVersion
@@ -173,7 +173,7 @@ Namespace RenraRia.Picture
       End Set
     End Property
 
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Public Property Orientation As TiffOrientation Implements UNI_Tiff.Orientation
       Get
         If _Init = False Then Return TiffOrientation.None
@@ -427,7 +427,7 @@ Namespace RenraRia.Picture
         Me.Picture(Page, _DefaultQuality) = value
       End Set
     End Property
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Public WriteOnly Property Picture(ByVal Page As Integer, ByVal Quality As Single, Optional Sampling As SubSampling = SubSampling.Sampling_4_4_4, Optional Dithering As Boolean = False, Optional AutoDetectGray As Boolean = True) As Bitmap
       Set(Src As Bitmap)
         If Src Is Nothing Then Exit Property
@@ -549,7 +549,7 @@ Namespace RenraRia.Picture
 
 #End Region
 
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Public Overrides ReadOnly Property MakerNotes As MakerNotes
       Get
         Dim exIFD = GetIFDByDef(IFDPos.ExifIFD)
@@ -572,7 +572,7 @@ Namespace RenraRia.Picture
       Me.Dirty = value
     End Sub
 
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Public Function Data() As Binary
       If Not _Init Then Return Nothing
 
@@ -597,7 +597,7 @@ Namespace RenraRia.Picture
 
 #Region "THM/Thumbnail"
 
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Public ReadOnly Property ThumbnailExists As Boolean
       Get
         For i As Integer = 0 To Me.Pages - 1
@@ -613,7 +613,7 @@ Namespace RenraRia.Picture
     End Property
 #End If
 
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Public Function Thumbnail() As Bitmap
       For i As Integer = 0 To Me.Pages - 1
         Dim page As JPEGXRIFD = Me.Page(i)
@@ -627,7 +627,7 @@ Namespace RenraRia.Picture
     End Function
 #End If
 
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Public Function ThumbnailCreate(Size As ThumbType, Method As JPEG.ThumbCreate) As Boolean
       Select Case Method
         Case JPEG.ThumbCreate.WithNull
@@ -818,7 +818,7 @@ Namespace RenraRia.Picture
       Return ret
     End Function
 
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Public Function Page(ByVal i As Integer) As JPEGXRIFD
       Dim ret As IFD = _Root
       Dim j As Integer = 0
@@ -831,13 +831,13 @@ Namespace RenraRia.Picture
     End Function
 #End If
 
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Private Function Page1(ByVal i As Integer) As UNI_IFD Implements UNI_Tiff.Page
       Return Page(i)
     End Function
 #End If
 
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Public Overrides Function ExifCreate() As Boolean
       If _Root Is Nothing Then
         _Root = New JPEGXRIFD(Me, Me, "")
@@ -874,7 +874,7 @@ Namespace RenraRia.Picture
     End Function
 #End If
 
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Public Function ExifImport(ByVal Tiff As Tiff) As Boolean
       If Tiff IsNot Nothing Then
         Try
@@ -909,7 +909,7 @@ Namespace RenraRia.Picture
     End Function
 #End If
 
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Public Overrides Function GetIFDByDef(IFDPosition As IFDPos) As IFD
       Dim w As IFD = _Root
       Dim iPage As UInt32
@@ -959,7 +959,7 @@ Namespace RenraRia.Picture
     End Function
 #End If
 
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Protected Overridable Function TestImageIFD(ByRef Page As IFD) As Boolean
       If Page Is Nothing Then Return False
 
@@ -975,7 +975,7 @@ Namespace RenraRia.Picture
       Return False
     End Function
 #End If
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Protected Overridable Function TestThumbnailIFD(ByRef Page As IFD) As Boolean
       If Page Is Nothing Then Return False
 
@@ -992,7 +992,7 @@ Namespace RenraRia.Picture
     End Function
 #End If
 
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Protected Overridable Function GetImageIFD(Optional Page As IFD = Nothing) As IFD
       If Page Is Nothing Then Page = _Root
       If Page Is Nothing Then Return Nothing
@@ -1001,7 +1001,7 @@ Namespace RenraRia.Picture
       Return GetImageIFD(Page.Child)
     End Function
 #End If
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Protected Overridable Function GetThumbnailIFD(Optional Page As IFD = Nothing) As IFD
       If Page Is Nothing Then Page = _Root
       If Page Is Nothing Then Return Nothing
@@ -1011,7 +1011,7 @@ Namespace RenraRia.Picture
     End Function
 #End If
 
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Public Function THMExport() As Binary
       If _Init Then
         Dim Thumbnail As JPEGXRIFD = CType(GetThumbnailIFD(_Root), JPEGXRIFD)
@@ -1037,7 +1037,7 @@ Namespace RenraRia.Picture
 
 #Region "ExifTag"
 
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Public Function ExifExists() As Boolean Implements MetaPicture.HasExif, UNI_Tiff.ExifExists
       Try
         Return _Root.TagExists(JPEGXRTAG.ExifMetaData)
@@ -1050,7 +1050,7 @@ Namespace RenraRia.Picture
 #End Region
 
 
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Public Overrides Function ICCExists() As Boolean
       Try
         Return _Root.TagExists(JPEGXRTAG.ICCProfile)
@@ -1059,7 +1059,7 @@ Namespace RenraRia.Picture
       Return False
     End Function
 #End If
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Public Overloads Function ICCExists(Page As Integer) As Boolean
       Try
         Return Me.Page(Page).TagExists(JPEGXRTAG.ICCProfile)
@@ -1069,13 +1069,13 @@ Namespace RenraRia.Picture
     End Function
 #End If
 
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Public Function IPTCExists() As Boolean Implements MetaPicture.HasIPTC, UNI_Tiff.IPTCExists
       Return CType(_Root, IFD).TagExists(ExifTag.IPTC_NAA)
     End Function
 #End If
 
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Public Function XMPExists() As Boolean Implements MetaPicture.HasXMP, UNI_Tiff.XMPExists
       Try
         Return _Root.TagExists(JPEGXRTAG.XMPMetaData)
@@ -1093,12 +1093,12 @@ Namespace RenraRia.Picture
       Return False
     End Function
 
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Private Function ExifObjectUni() As UNI_Tiff Implements UNI_Tiff.ExifObject
       Return ExifObject()
     End Function
 #End If
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Private Function ExifIFD() As UNI_IFD Implements UNI_Tiff.ExifIFD
       Try
         Return DirectCast(_Root.Tag(JPEGXRTAG.ExifMetaData).Value, IFD)
@@ -1107,7 +1107,7 @@ Namespace RenraRia.Picture
       End Try
     End Function
 #End If
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Private Function GPSIFD() As UNI_IFD Implements UNI_Tiff.GPSIFD
       Try
         Return DirectCast(_Root.Tag(JPEGXRTAG.GPSMetaData).Value, IFD)
@@ -1116,7 +1116,7 @@ Namespace RenraRia.Picture
       End Try
     End Function
 #End If
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Private Function IPTCObject() As Binary Implements UNI_Tiff.IPTCObject
       Try
         Return DirectCast(CType(_Root, IFD).Tag(ExifTag.IPTC_NAA).Value, Binary)
@@ -1125,7 +1125,7 @@ Namespace RenraRia.Picture
       End Try
     End Function
 #End If
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Private Function GetIFDByDefX(IFDPosition As IFDPos) As UNI_IFD Implements UNI_Tiff.GetIFDByDef
       Dim w As IFD = _Root
       Dim iPage As UInt32
@@ -1174,7 +1174,7 @@ Namespace RenraRia.Picture
       Return Nothing
     End Function
 #End If
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Public Property XMPData() As Binary
       Get
         If Me.XMPExists Then
@@ -1197,7 +1197,7 @@ Namespace RenraRia.Picture
 #End If
 
     'ICC Profile Handling
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Public Overrides Property ICCData() As Binary
       Get
         Try
@@ -1217,7 +1217,7 @@ Namespace RenraRia.Picture
       End Set
     End Property
 #End If
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Public Overloads Property ICCData(ByVal Page As Integer) As Binary
       Get
         Try
@@ -1308,7 +1308,7 @@ Namespace RenraRia.Picture
       End Set
     End Property
 
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Public Property IPTCCheckSum() As Byte()
       Get
         Dim Photoshop = CType(_Root, IFD).Tag(ExifTag.PhotoshopSettings)
@@ -1357,7 +1357,7 @@ Namespace RenraRia.Picture
     End Property
 #End If
 
-#If False Then ' repeat: JPEGXR.2.vb holds this member
+#If False Then ' repeat: JPEGXR.Container.vb holds this member
     Public Overrides Property UseICCProfile() As Boolean
       Get
         Return _UseICCProfile
