@@ -24,7 +24,7 @@ Partial Public Class JPEG
     ''' nothing and returns True. Values other than Horizontal and Vertical return False before
     ''' anything is modified.
     ''' </summary>
-    Public Function Flip(h As RenraRia.Picture.Flip) As Boolean
+    Public Function Flip(flipType As RenraRia.Picture.Flip) As Boolean
         Dim rtn As Boolean, oFlip As System.Drawing.RotateFlipType, ms As IO.MemoryStream
         Dim orig As IO.MemoryStream, bm As System.Drawing.Bitmap
         Dim codecInfo As System.Drawing.Imaging.ImageCodecInfo, newJpeg As JPEG
@@ -38,7 +38,7 @@ Partial Public Class JPEG
         Dim info As System.Xml.XmlDocument, xmpDoc As XMP.Document
         Dim oTag As UNI_Tag, anInfo As UInt16(), pt As Point
 
-        If CInt(h) = 0 Then Return True
+        If CInt(flipType) = 0 Then Return True
 
         'Get the current picture
         orig = DataMemoryStream(True)
@@ -51,7 +51,7 @@ Partial Public Class JPEG
         myEncoder = System.Drawing.Imaging.Encoder.Transformation
         myEncoderParameters = New System.Drawing.Imaging.EncoderParameters(1)
         'Save the bitmap as a JPG file with lossless rotation.
-        Select Case h
+        Select Case flipType
             Case RenraRia.Picture.Flip.Horizontal
                 myEncoderParameter = New System.Drawing.Imaging.EncoderParameter(myEncoder, System.Drawing.Imaging.EncoderValue.TransformFlipHorizontal)
                 oFlip = System.Drawing.RotateFlipType.RotateNoneFlipX
@@ -162,7 +162,7 @@ Partial Public Class JPEG
             xmpDoc = New XMP.Document(XMPData)
             info = xmpDoc.DataBase()
         End If
-        Select Case h
+        Select Case flipType
             Case RenraRia.Picture.Flip.Horizontal
                 rtn = RenraRia.Picture.Picture.FlipXMPInfo(info, RenraRia.Picture.Flip.Horizontal)
             Case RenraRia.Picture.Flip.Vertical
@@ -186,7 +186,7 @@ Partial Public Class JPEG
                         pt = New Point(CInt(anInfo(0)), CInt(anInfo(1)))
                         ' Example: width 4000 and a subject at (1000,500) flipped horizontally
                         ' gives (3000,500).
-                        pt = FlipPoint(New Size(Width(), Height()), h, pt)
+                        pt = FlipPoint(New Size(Width(), Height()), flipType, pt)
                         ' CUShort raises an OverflowException for a result outside 0..65535.
                         anInfo(0) = CUShort(pt.X) : anInfo(1) = CUShort(pt.Y)
                         'Change the subject area tag values
@@ -207,13 +207,13 @@ Partial Public Class JPEG
     ''' For a mode other than Horizontal or Vertical the function ends without a Return, so it
     ''' yields Point.Empty (0,0).
     ''' </summary>
-    Protected Function FlipPoint(ByVal h As Size, ByVal m As RenraRia.Picture.Flip, ByVal q As Point) As Point
+    Protected Function FlipPoint(ByVal szSize As Size, ByVal flipType As RenraRia.Picture.Flip, ByVal ptIn As Point) As Point
         'Used to calculate a location in the flipped picture
-        Select Case m
+        Select Case flipType
             Case RenraRia.Picture.Flip.Horizontal
-                Return New Point(h.Width - q.X, q.Y)
+                Return New Point(szSize.Width - ptIn.X, ptIn.Y)
             Case RenraRia.Picture.Flip.Vertical
-                Return New Point(q.X, h.Height - q.Y)
+                Return New Point(ptIn.X, szSize.Height - ptIn.Y)
         End Select
 
     End Function
@@ -221,12 +221,12 @@ Partial Public Class JPEG
     ''' <summary>
     ''' Rotates one page of the file. Returns False when that page cannot be obtained.
     ''' </summary>
-    Public Function Rotate(ByVal Page As Integer, ByVal h As JPEG.RotateDegrees) As Boolean
+    Public Function Rotate(ByVal Page As Integer, ByVal Degrees As JPEG.RotateDegrees) As Boolean
         Dim oPage As JPEG
         oPage = Me.Page(Page)
         'If NOTHING then something is wrong and panic!!!
         If Not oPage Is Nothing Then
-            Return oPage.Rotate(h)
+            Return oPage.Rotate(Degrees)
         Else
             Return False
         End If
@@ -234,10 +234,10 @@ Partial Public Class JPEG
 
     ''' <summary>
     ''' Rotates the picture losslessly in the same steps as Flip. The Select further down compares
-    ''' CInt(h) with 90, 180 and 270, so the RotateDegrees values are expected to equal the angle. A
+    ''' CInt(Degrees) with 90, 180 and 270, so the RotateDegrees values are expected to equal the angle. A
     ''' value of 0 is a no-op that returns True.
     ''' </summary>
-    Public Function Rotate(ByVal h As JPEG.RotateDegrees) As Boolean
+    Public Function Rotate(ByVal Degrees As JPEG.RotateDegrees) As Boolean
         Dim rtn As Boolean, oRot As System.Drawing.RotateFlipType, ms As IO.MemoryStream
         Dim orig As IO.MemoryStream, bm As System.Drawing.Bitmap
         Dim codecInfo As System.Drawing.Imaging.ImageCodecInfo, newJpeg As JPEG
@@ -251,7 +251,7 @@ Partial Public Class JPEG
         Dim info As System.Xml.XmlDocument, xmpDoc As XMP.Document
         Dim oTag As UNI_Tag, anInfo As UInt16(), pt As Point, swap As UInt16
 
-        If CInt(h) = 0 Then Return True
+        If CInt(Degrees) = 0 Then Return True
 
         'Get the current picture
         orig = DataMemoryStream(True)
@@ -262,7 +262,7 @@ Partial Public Class JPEG
         myEncoder = System.Drawing.Imaging.Encoder.Transformation
         myEncoderParameters = New System.Drawing.Imaging.EncoderParameters(1)
         'Save the bitmap as a JPG file with lossless rotation.
-        Select Case h
+        Select Case Degrees
             Case JPEG.RotateDegrees.Degrees90
                 myEncoderParameter = New System.Drawing.Imaging.EncoderParameter(myEncoder, System.Drawing.Imaging.EncoderValue.TransformRotate90)
                 oRot = System.Drawing.RotateFlipType.Rotate90FlipNone
@@ -355,7 +355,7 @@ Partial Public Class JPEG
             ' routine reports a change.
             info = xmpDoc.DataBase()
         End If
-        Select Case h
+        Select Case Degrees
             Case JPEG.RotateDegrees.Degrees90
                 rtn = RenraRia.Picture.Picture.RotateXMPInfo(info, TiffOrientation.Rotate90)
             Case JPEG.RotateDegrees.Degrees180
@@ -376,12 +376,12 @@ Partial Public Class JPEG
                     If Not anInfo Is Nothing AndAlso anInfo.Length >= 2 Then
                         'Calculate the new position of the subject.
                         pt = New Point(CInt(anInfo(0)), CInt(anInfo(1)))
-                        Select Case CInt(h)
+                        Select Case CInt(Degrees)
                             Case 90, 270
                                 ' A quarter turn exchanges the picture's axes. The centre is
                                 ' therefore mapped with RotatePoint, and a rectangle's width and
                                 ' height trade places. A circle's diameter needs no change.
-                                pt = RotatePoint(New Size(Width(), Height()), CInt(h), pt)
+                                pt = RotatePoint(New Size(Width(), Height()), CInt(Degrees), pt)
                                 'Swap the width and height of a rectangular subject area
                                 If anInfo.Length = 4 Then
                                     swap = anInfo(2)
@@ -410,18 +410,18 @@ Partial Public Class JPEG
     End Function
 
     ''' <summary>
-    ''' Example: 4000x3000 rotated by 90 gives h = 3000x4000, and (1000,500) becomes (3000-500,
+    ''' Example: 4000x3000 rotated by 90 gives szSize = 3000x4000, and (1000,500) becomes (3000-500,
     ''' 1000) = (2500,1000). Any angle other than 90, 180 or 270 yields Point.Empty.
     ''' </summary>
-    Protected Function RotatePoint(ByVal h As Size, ByVal m As Integer, ByVal q As Point) As Point
-        'Used to calculate a location in the rotated picture; h is the size after rotation
-        Select Case m
+    Protected Function RotatePoint(ByVal szSize As Size, ByVal Angle As Integer, ByVal ptIn As Point) As Point
+        'Used to calculate a location in the rotated picture; szSize is the size after rotation
+        Select Case Angle
             Case 270
-                Return New Point(q.Y, h.Height - q.X)
+                Return New Point(ptIn.Y, szSize.Height - ptIn.X)
             Case 180
-                Return New Point(h.Width - q.X, h.Height - q.Y)
+                Return New Point(szSize.Width - ptIn.X, szSize.Height - ptIn.Y)
             Case 90
-                Return New Point(h.Width - q.Y, q.X)
+                Return New Point(szSize.Width - ptIn.Y, ptIn.X)
         End Select
 
     End Function
