@@ -204,13 +204,13 @@ DecodeStrips:
 #Region "IFD Clone"
 
     ''' <summary>
-    ''' Copies this directory under the new root h and parent m. Tags, strips, tiles and the
+    ''' Copies this directory under the new root NewRoot and the parent NewParent. Tags, strips, tiles and the
     ''' thumbnail are rebuilt from their bytes as new Binary objects.
     ''' </summary>
-    Public Function Clone(ByVal h As TiffContainer, ByVal m As Object) As IFD
+    Public Function Clone(ByVal NewRoot As TiffContainer, ByVal NewParent As Object) As IFD
         Dim Result As New IFD
-        Result.Root = h
-        Result.Parent = m
+        Result.Root = NewRoot
+        Result.Parent = NewParent
         Dim I As Integer
         For I = 0 To Me.mv_Tags.GetUpperBound(0)
             Result.TagAdd(DirectCast(Me.mv_Tags(I).Clone(), IFDTag))

@@ -27,8 +27,8 @@ Namespace RenraRia.Picture
         Private mv_JPEGThumbnail As Binary
 #End If
 
-        Public Function Flip(h As Flip) As Boolean
-            Select Case h
+        Public Function Flip(flipType As Flip) As Boolean
+            Select Case flipType
                 Case RenraRia.Picture.Flip.None
                     Return False
             End Select
@@ -75,7 +75,7 @@ Namespace RenraRia.Picture
                             Dim height As Int32 = CInt(Me.Tag(ExifTag.ImageLength).Value)
                             If Not IsPixelLayoutValid(w, height, bitsperpixel, s.Length) Then Return False
                             Dim rowwidth As Int32 = w * bitsperpixel 'Byte count of a row
-                            Select Case h
+                            Select Case flipType
                                 Case RenraRia.Picture.Flip.Horizontal 'Flips each row
                                     Dim d(s.GetUpperBound(0)) As Byte
                                     'This needs to copy the pixels for each row and flip them
@@ -116,7 +116,7 @@ Namespace RenraRia.Picture
             If TypeOf mv_JPEGThumbnail Is Binary Then
                 Dim j As New JPEG(mv_JPEGThumbnail)
                 j.Type = JPEGType.Thumbnail
-                rdone = j.Flip(h)
+                rdone = j.Flip(flipType)
                 j.ConvertToThumbnail()
                 If rdone = True Then
                     mv_JPEGThumbnail = j.Data
@@ -125,8 +125,8 @@ Namespace RenraRia.Picture
             End If
             Return False
         End Function
-        Public Function Rotate(h As JPEG.RotateDegrees) As Boolean
-            Select Case h
+        Public Function Rotate(Degrees As JPEG.RotateDegrees) As Boolean
+            Select Case Degrees
                 Case JPEG.RotateDegrees._0
                     Return False
             End Select
@@ -173,7 +173,7 @@ Namespace RenraRia.Picture
                             Dim height As Int32 = CInt(Me.Tag(ExifTag.ImageLength).Value)
                             If Not IsPixelLayoutValid(w, height, bitsperpixel, s.Length) Then Return False
                             Dim rowwidth As Int32 = w * bitsperpixel 'Byte count of a row
-                            Select Case h
+                            Select Case Degrees
                                 Case JPEG.RotateDegrees._90
                                     Dim d(s.GetUpperBound(0)) As Byte
                                     'This needs to copy the pixels for each row and put them in a new row
@@ -241,7 +241,7 @@ Namespace RenraRia.Picture
             If TypeOf mv_JPEGThumbnail Is Binary Then
                 Dim j As New JPEG(mv_JPEGThumbnail)
                 j.Type = JPEGType.Thumbnail
-                rdone = j.Rotate(h)
+                rdone = j.Rotate(Degrees)
                 j.ConvertToThumbnail()
                 If rdone = True Then
                     mv_JPEGThumbnail = j.Data
@@ -258,33 +258,33 @@ Namespace RenraRia.Picture
             Return rowbytes * height <= length
         End Function
 
-        Public Sub SetStrips(h() As Binary, Optional m As Int32 = 0)
+        Public Sub SetStrips(Strips() As Binary, Optional RowsPerStrip As Int32 = 0)
             mv_Strips = Nothing
-            ReDim mv_Strips(h.GetUpperBound(0))
-            For i As Int32 = 0 To h.GetUpperBound(0)
-                mv_Strips(i) = h(i)
+            ReDim mv_Strips(Strips.GetUpperBound(0))
+            For i As Int32 = 0 To Strips.GetUpperBound(0)
+                mv_Strips(i) = Strips(i)
             Next
             Me.TagAdd(ExifTag.StripOffsets, Nothing, Nothing).Value = CType(Array.CreateInstance(GetType(Int32), mv_Strips.GetUpperBound(0) + 1), Int32())
             Me.TagAdd(ExifTag.StripByteCounts, Nothing, Nothing).Value = CType(Array.CreateInstance(GetType(Int32), mv_Strips.GetUpperBound(0) + 1), Int32())
-            If m > 0 Then mv_RowsPerStrip = m
+            If RowsPerStrip > 0 Then mv_RowsPerStrip = RowsPerStrip
             If mv_RowsPerStrip > 0 Then Me.TagAdd(ExifTag.RowsPerStrip, mv_RowsPerStrip, Nothing)
         End Sub
-        Public Sub SetStrips(h() As Byte, Optional m As Int32 = 0)
+        Public Sub SetStrips(StripData() As Byte, Optional RowsPerStrip As Int32 = 0)
             mv_Strips = Nothing
             ReDim mv_Strips(0)
-            mv_Strips(0) = New Binary(h, Root.ByteOrder, 0, BinaryCharSet.Default, -1)
+            mv_Strips(0) = New Binary(StripData, Root.ByteOrder, 0, BinaryCharSet.Default, -1)
             Me.TagAdd(ExifTag.StripOffsets, Nothing, Nothing).Value = CType(Array.CreateInstance(GetType(Int32), mv_Strips.GetUpperBound(0) + 1), Int32())
             Me.TagAdd(ExifTag.StripByteCounts, Nothing, Nothing).Value = CType(Array.CreateInstance(GetType(Int32), mv_Strips.GetUpperBound(0) + 1), Int32())
-            If m > 0 Then mv_RowsPerStrip = m
+            If RowsPerStrip > 0 Then mv_RowsPerStrip = RowsPerStrip
             If mv_RowsPerStrip > 0 Then Me.TagAdd(ExifTag.RowsPerStrip, mv_RowsPerStrip, Nothing)
         End Sub
-        Public Sub SetStrips(h As Binary, Optional m As Int32 = 0)
+        Public Sub SetStrips(Strip As Binary, Optional RowsPerStrip As Int32 = 0)
             mv_Strips = Nothing
             ReDim mv_Strips(0)
-            mv_Strips(0) = h
+            mv_Strips(0) = Strip
             Me.TagAdd(ExifTag.StripOffsets, Nothing, Nothing).Value = CType(Array.CreateInstance(GetType(Int32), mv_Strips.GetUpperBound(0) + 1), Int32())
             Me.TagAdd(ExifTag.StripByteCounts, Nothing, Nothing).Value = CType(Array.CreateInstance(GetType(Int32), mv_Strips.GetUpperBound(0) + 1), Int32())
-            If m > 0 Then mv_RowsPerStrip = m
+            If RowsPerStrip > 0 Then mv_RowsPerStrip = RowsPerStrip
             If mv_RowsPerStrip > 0 Then Me.TagAdd(ExifTag.RowsPerStrip, mv_RowsPerStrip, Nothing)
         End Sub
         Public Function GetStripData() As Binary
@@ -302,11 +302,11 @@ Namespace RenraRia.Picture
             Return stripdata
         End Function
 
-        Public Function GetTileData(h As Int32) As Binary
-            If h < 0 Then h = 0
+        Public Function GetTileData(Index As Int32) As Binary
+            If Index < 0 Then Index = 0
             If mv_Tiles.Length = 0 Then Return Nothing
-            If h >= mv_Tiles.Length Then Return Nothing
-            Return mv_Tiles(h)
+            If Index >= mv_Tiles.Length Then Return Nothing
+            Return mv_Tiles(Index)
         End Function
         Public Function GetTileData() As Binary
             Dim params As Int32
@@ -351,10 +351,10 @@ Namespace RenraRia.Picture
         ''' <summary>
         ''' Checks if the image is using Alpha pixels or not
         ''' </summary>
-        ''' <param name="h">A PixelFormat enumerationmember.</param>
-        ''' <returns>True if h has Alpha pixels, false otherwise.</returns>
-        Public Shared Function IsAlphaFormat(h As PixelFormat) As Boolean
-            Select Case h
+        ''' <param name="Format">A PixelFormat enumerationmember.</param>
+        ''' <returns>True if Format has Alpha pixels, false otherwise.</returns>
+        Public Shared Function IsAlphaFormat(Format As PixelFormat) As Boolean
+            Select Case Format
                 Case PixelFormat.Format32bppArgb, PixelFormat.Format32bppPArgb, PixelFormat.Format64bppArgb, PixelFormat.Format64bppPArgb
                     Return True
                 Case Else

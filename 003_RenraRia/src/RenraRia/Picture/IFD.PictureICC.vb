@@ -19,13 +19,13 @@ Namespace RenraRia.Picture
 
 #Region "Picture/Thumbnail Functions"
 
-        Public Function Picture(ByVal h As Size, Optional ByRef m As Boolean = False) As Bitmap
+        Public Function Picture(ByVal MaxSize As Size, Optional ByRef HasAlpha As Boolean = False) As Bitmap
             Dim TargetSize As Size
             Try
                 If CInt(Tag(ExifTag.Compression).Value) <> TIFF_Compression.ThumbJpeg Then _
                     TargetSize = New Size(CInt(Tag(ExifTag.ImageWidth).Value), CInt(Tag(ExifTag.ImageLength).Value))
             Catch ex As NullReferenceException
-                Root.Error.Raise(-2147221474, "", "", h.ToString)
+                Root.Error.Raise(-2147221474, "", "", MaxSize.ToString)
                 Return Nothing
             End Try
             Dim sourceFormat As IFDTag = TryCast(Tag(ExifTag.Compression), IFDTag)
@@ -33,14 +33,14 @@ Namespace RenraRia.Picture
             If sourceFormat IsNot Nothing Then
                 Select Case CType(sourceFormat.Value, TIFF_Compression)
                     Case TIFF_Compression.None
-                        If h.Width >= TargetSize.Width OrElse h.Height >= TargetSize.Height Then
+                        If MaxSize.Width >= TargetSize.Width OrElse MaxSize.Height >= TargetSize.Height Then
                             tb = Picture()
-                            m = IsAlphaFormat(tb.PixelFormat)
+                            HasAlpha = IsAlphaFormat(tb.PixelFormat)
                             Return Picture()
                         End If
                         Dim SourceRatio As New SizeF
-                        SourceRatio.Width = CSng(TargetSize.Width / h.Width)
-                        SourceRatio.Height = CSng(TargetSize.Height / h.Height)
+                        SourceRatio.Width = CSng(TargetSize.Width / MaxSize.Width)
+                        SourceRatio.Height = CSng(TargetSize.Height / MaxSize.Height)
                         Dim IFDData() As Byte = {}
                         Dim SampleFormat As Integer
                         Dim bpp As Integer = GetBitsPerPixel(SampleFormat)
@@ -249,7 +249,7 @@ Namespace RenraRia.Picture
                            CInt(CType(sourceFormat.Value, Array).GetValue(0)) = 8 Then
                             Dim JH As New JPEG(GetStripData) With {.UseICCProfile = Root.UseICCProfile}
                             If ICCExists() Then JH.ICCData = ICCData
-                            m = False
+                            HasAlpha = False
                             Return JH.Picture
                         End If
                     Case Else
@@ -281,12 +281,12 @@ ConvertWithTiff:
             End If
             If tb Is Nothing Then Return Nothing
             Try
-                m = IsAlphaFormat(tb.PixelFormat)
+                HasAlpha = IsAlphaFormat(tb.PixelFormat)
                 If Root.UseICCProfile AndAlso ICCExists() Then
                     ApplyICCProfile(tb, ICCData,
                                     CMSEnum.LCMSdwFlags.SOFTPROOFING Or CMSEnum.LCMSdwFlags.HIGHRESPRECALC)
                 End If
-                Return Tiff.FastResize(tb, h, True)
+                Return Tiff.FastResize(tb, MaxSize, True)
             Finally
                 tb.Dispose()
             End Try

@@ -32,38 +32,38 @@ Namespace RenraRia.Picture
     ''' Adds a specified TIFF-Tag (identified by its address value) to the list of tags or updates it.
     ''' </summary>
     ''' <remarks>if the tag already exists, its values get overwritten</remarks>
-    Public Overloads Function TagAdd(h As IFDTag) As IFDTag
-      h.Root = Root
-      h.Parent = Me
+    Public Overloads Function TagAdd(NewTag As IFDTag) As IFDTag
+      NewTag.Root = Root
+      NewTag.Parent = Me
       Dim up As Integer = mv_Tags.GetUpperBound(0)
       Dim i As Integer, j As Integer
       If up = -1 Then ' new Tags
         ReDim mv_Tags(0)
-        mv_Tags(0) = h
+        mv_Tags(0) = NewTag
         Root.Dirty = True
-        Return h
+        Return NewTag
       Else
         For i = 0 To up
-          If mv_Tags(i).Tag = h.Tag Then ' if the Tag already exists
+          If mv_Tags(i).Tag = NewTag.Tag Then ' if the Tag already exists
             mv_Tags(i) = Nothing
-            mv_Tags(i) = h
+            mv_Tags(i) = NewTag
             Root.Dirty = True
             Return mv_Tags(i) ' if tag exists replace values and return it.
-          ElseIf mv_Tags(i).Tag > h.Tag Then ' insert the tag at the right place to have a sorted list
+          ElseIf mv_Tags(i).Tag > NewTag.Tag Then ' insert the tag at the right place to have a sorted list
             up += 1
             ReDim Preserve mv_Tags(up)
             For j = up - 1 To i Step -1 ' move tags
               mv_Tags(j + 1) = mv_Tags(j)
             Next
-            mv_Tags(i) = h
+            mv_Tags(i) = NewTag
             Root.Dirty = True
-            Return h
+            Return NewTag
           ElseIf i = up Then ' append the tag at the end
             up += 1
             ReDim Preserve mv_Tags(up)
-            mv_Tags(up) = h
+            mv_Tags(up) = NewTag
             Root.Dirty = True
-            Return h
+            Return NewTag
           End If
         Next
       End If
@@ -73,10 +73,10 @@ Namespace RenraRia.Picture
     ''' <summary>
     ''' Compare two <see cref="IFDTag"/>s. 
     ''' </summary>
-    Private Function CompareTags(h As IFDTag, m As IFDTag) As Integer
-      If h.Tag > m.Tag Then
+    Private Function CompareTags(First As IFDTag, Second As IFDTag) As Integer
+      If First.Tag > Second.Tag Then
         Return 1
-      ElseIf h.Tag = m.Tag Then
+      ElseIf First.Tag = Second.Tag Then
         Return 0
       Else
         Return -1
@@ -163,19 +163,19 @@ Namespace RenraRia.Picture
     ''' <summary>
     ''' Writes the structure to the stream. And anything necessary that isn't written yet!
     ''' </summary>
-    ''' <param name="h"></param>
-    ''' <param name="m"></param>
-    Public Overridable Sub Write(h As TiffStruct, m As UInt32)
+    ''' <param name="Data"></param>
+    ''' <param name="Offset"></param>
+    Public Overridable Sub Write(Data As TiffStruct, Offset As UInt32)
       Dim i As Integer, ch As Integer = -1, sb As UInt32, ms As UInt32, tm As String, LastPosition As UInt32
       Dim comment As String
       Dim tl As UInt32, tp As UInt32, bc As UInt32, o As IFDTag
-      sb = m 'save begin of the IFD to calculate relative addresses if needed
+      sb = Offset 'save begin of the IFD to calculate relative addresses if needed
 
       If mv_LocalByteOrder Is Nothing Then
         tm = Nothing
       Else
-        tm = h.ByteOrder ' Save localByteOrder
-        h.ByteOrder = mv_LocalByteOrder
+        tm = Data.ByteOrder ' Save localByteOrder
+        Data.ByteOrder = mv_LocalByteOrder
       End If
 
       If Name = "" AndAlso TagExists(ExifTag.UserComment) Then
@@ -205,22 +205,22 @@ Namespace RenraRia.Picture
       End If
 
       If mv_ID.Count > 0 Then ' write the Identification if needed
-        h.Write(TIFF_IFDType.BYTE, m, mv_ID.getByteArray(0, -1), CUInt(mv_ID.Count))
-        m += CUInt(mv_ID.Count)
+        Data.Write(TIFF_IFDType.BYTE, Offset, mv_ID.getByteArray(0, -1), CUInt(mv_ID.Count))
+        Offset += CUInt(mv_ID.Count)
       End If
 
-      h.WriteSHORT(m, CUShort(mv_Tags.Length))  ' Write the number of following IFDEntries
-      m += 2UI
+      Data.WriteSHORT(Offset, CUShort(mv_Tags.Length))  ' Write the number of following IFDEntries
+      Offset += 2UI
 
       For i = 0 To mv_Tags.GetUpperBound(0) ' Write all IFD TAGs at once
         With mv_Tags(i)
-          h.WriteSHORT(m, CUShort(.Tag)) ' Write Tag id
-          m += 2UI
-          h.WriteSHORT(m, CUShort(.ValueType)) ' Write Value Type
-          m += 2UI
-          h.WriteLONG(m, .Length())
-          m += 4UI
-          .ValueOffset = m
+          Data.WriteSHORT(Offset, CUShort(.Tag)) ' Write Tag id
+          Offset += 2UI
+          Data.WriteSHORT(Offset, CUShort(.ValueType)) ' Write Value Type
+          Offset += 2UI
+          Data.WriteLONG(Offset, .Length())
+          Offset += 4UI
+          .ValueOffset = Offset
           Select Case .Tag ' Check special properties
             Case ExifTag.OffsetSchema ' the offset of the MakerNotes is corrected later
               ch = i
@@ -229,45 +229,45 @@ Namespace RenraRia.Picture
                Not (TypeOf .InternValue Is IFD OrElse TypeOf .InternValue Is MakerNotes) Then
             ms = .Length()
             If ms > 0UI Then ' Write Value Data directly into the IFD entry
-              h.Write(.ValueType, m, .InternValue, ms)
+              Data.Write(.ValueType, Offset, .InternValue, ms)
             End If
           End If
-          m += 4UI
+          Offset += 4UI
         End With
       Next
 
-      LastPosition = m
-      m += 4UI
+      LastPosition = Offset
+      Offset += 4UI
       For i = 0 To mv_Tags.GetUpperBound(0) ' Write all other Value Data at once to the file stream in IFD sequence
         With mv_Tags(i)
           If TypeOf .InternValue Is MakerNotes Then
             If Not DirectCast(.InternValue, MakerNotes).ClearMSOffset AndAlso ch > -1 Then ' Correct MakerNotes offsets and negative offsets
-              h.WriteSLONG(mv_Tags(ch).ValueOffset, mv_MakerNotesOffset + CInt(m - mv_MakerNotesAbsolutOffset))
+              Data.WriteSLONG(mv_Tags(ch).ValueOffset, mv_MakerNotesOffset + CInt(Offset - mv_MakerNotesAbsolutOffset))
             End If
-            h.WriteLONG(.ValueOffset, m)
-            .Write(h, m)
-            m += .DataLength()
-            m += m And 1UI
+            Data.WriteLONG(.ValueOffset, Offset)
+            .Write(Data, Offset)
+            Offset += .DataLength()
+            Offset += Offset And 1UI
           ElseIf .IsOffset() OrElse TypeOf .InternValue Is IFD Then
             If _bAbsoluteAddress Then
-              h.WriteLONG(.ValueOffset, m)
+              Data.WriteLONG(.ValueOffset, Offset)
             Else
-              h.WriteLONG(.ValueOffset, m - sb)
+              Data.WriteLONG(.ValueOffset, Offset - sb)
             End If
-            .Write(h, m)
-            m += .DataLength()
-            m += m And 1UI
+            .Write(Data, Offset)
+            Offset += .DataLength()
+            Offset += Offset And 1UI
           End If
         End With
       Next
 
       If TypeOf mv_JPEGThumbnail Is Binary Then ' Write Thumbnail to stream if it exists
         tl = CUInt(mv_JPEGThumbnail.Count)
-        h.WriteLONG(Tag(ExifTag.JPEGInterchangeFormatLength).ValueOffset, tl)
-        h.WriteLONG(Tag(ExifTag.JPEGInterchangeFormat).ValueOffset, m)
-        h.Write(TIFF_IFDType.BYTE, m, mv_JPEGThumbnail.getByteArray(0, -1), tl)
-        m += tl
-        m += m And 1UI
+        Data.WriteLONG(Tag(ExifTag.JPEGInterchangeFormatLength).ValueOffset, tl)
+        Data.WriteLONG(Tag(ExifTag.JPEGInterchangeFormat).ValueOffset, Offset)
+        Data.Write(TIFF_IFDType.BYTE, Offset, mv_JPEGThumbnail.getByteArray(0, -1), tl)
+        Offset += tl
+        Offset += Offset And 1UI
       End If
 
       ch = mv_Strips.GetUpperBound(0)
@@ -279,29 +279,29 @@ Namespace RenraRia.Picture
           bc = Tag(ExifTag.StripByteCounts).ValueOffset
         End If
         If TagExists(ExifTag.RowsPerStrip) Then
-          h.WriteLONG(Tag(ExifTag.RowsPerStrip).ValueOffset, CUInt(mv_RowsPerStrip))
+          Data.WriteLONG(Tag(ExifTag.RowsPerStrip).ValueOffset, CUInt(mv_RowsPerStrip))
         End If
         If ch = 0 Then ' a single strip, the values are stored in the IFD entries
           tl = CUInt(mv_Strips(0).Count)
           If o IsNot Nothing Then
-            h.WriteLONG(Tag(ExifTag.StripByteCounts).ValueOffset, tl)
+            Data.WriteLONG(Tag(ExifTag.StripByteCounts).ValueOffset, tl)
           End If
-          h.WriteLONG(Tag(ExifTag.StripOffsets).ValueOffset, m)
-          h.Write(TIFF_IFDType.BYTE, m, mv_Strips(0).getByteArray(0, -1), tl)
-          m += tl
-          m += m And 1UI
+          Data.WriteLONG(Tag(ExifTag.StripOffsets).ValueOffset, Offset)
+          Data.Write(TIFF_IFDType.BYTE, Offset, mv_Strips(0).getByteArray(0, -1), tl)
+          Offset += tl
+          Offset += Offset And 1UI
         ElseIf ch > 0 Then
-          tp = h.ReadLONG(tp) ' tp is the start of the StripOffsets
-          bc = h.ReadLONG(bc) ' bc is the start of the StripByteCounts
+          tp = Data.ReadLONG(tp) ' tp is the start of the StripOffsets
+          bc = Data.ReadLONG(bc) ' bc is the start of the StripByteCounts
           For i = 0 To mv_Strips.GetUpperBound(0)
             tl = CUInt(mv_Strips(i).Count)
-            h.WriteLONG(tp, m)
+            Data.WriteLONG(tp, Offset)
             tp += 4UI
-            h.WriteLONG(bc, tl)
+            Data.WriteLONG(bc, tl)
             bc += 4UI
-            h.Write(TIFF_IFDType.BYTE, m, mv_Strips(i).getByteArray(0, -1), tl)
-            m += tl
-            m += m And 1UI
+            Data.Write(TIFF_IFDType.BYTE, Offset, mv_Strips(i).getByteArray(0, -1), tl)
+            Offset += tl
+            Offset += Offset And 1UI
           Next
         End If
       End If
@@ -310,40 +310,40 @@ Namespace RenraRia.Picture
       If ch > -1 Then ' Tile Data to Write
         tp = Tag(ExifTag.TileOffsets).ValueOffset
         bc = Tag(ExifTag.TileByteCounts).ValueOffset
-        h.WriteLONG(Tag(ExifTag.TileLength).ValueOffset, CUInt(mv_RowsPerTile))
-        h.WriteLONG(Tag(ExifTag.TileWidth).ValueOffset, CUInt(mv_ColsPerTile))
+        Data.WriteLONG(Tag(ExifTag.TileLength).ValueOffset, CUInt(mv_RowsPerTile))
+        Data.WriteLONG(Tag(ExifTag.TileWidth).ValueOffset, CUInt(mv_ColsPerTile))
         If ch = 0 Then ' a single tile, the values are stored in the IFD entries
           tl = CUInt(mv_Tiles(0).Count)
-          h.WriteLONG(Tag(ExifTag.TileByteCounts).ValueOffset, tl)
-          h.WriteLONG(Tag(ExifTag.TileOffsets).ValueOffset, m)
-          h.Write(TIFF_IFDType.BYTE, m, mv_Tiles(0).getByteArray(0, -1), tl)
-          m += tl
-          m += m And 1UI
+          Data.WriteLONG(Tag(ExifTag.TileByteCounts).ValueOffset, tl)
+          Data.WriteLONG(Tag(ExifTag.TileOffsets).ValueOffset, Offset)
+          Data.Write(TIFF_IFDType.BYTE, Offset, mv_Tiles(0).getByteArray(0, -1), tl)
+          Offset += tl
+          Offset += Offset And 1UI
         ElseIf ch > 0 Then
-          tp = h.ReadLONG(tp) ' tp is the start of the TileOffsets
-          bc = h.ReadLONG(bc) ' bc is the start of the TileByteCounts
+          tp = Data.ReadLONG(tp) ' tp is the start of the TileOffsets
+          bc = Data.ReadLONG(bc) ' bc is the start of the TileByteCounts
           For i = 0 To ch
             tl = CUInt(mv_Tiles(i).Count)
-            h.WriteLONG(tp, m)
+            Data.WriteLONG(tp, Offset)
             tp += 4UI
-            h.WriteLONG(bc, tl)
+            Data.WriteLONG(bc, tl)
             bc += 4UI
-            h.Write(TIFF_IFDType.BYTE, m, mv_Tiles(i).getByteArray(0, -1), tl)
-            m += tl
-            m += m And 1UI
+            Data.Write(TIFF_IFDType.BYTE, Offset, mv_Tiles(i).getByteArray(0, -1), tl)
+            Offset += tl
+            Offset += Offset And 1UI
           Next
         End If
       End If
 
       If TypeOf Child Is IFD Then ' writes next IFD
-        h.WriteLONG(LastPosition, m) ' Next IFD Offset to this Adress
-        Child.Write(h, m) ' Write Next IFD
-        m += Child.DataLength ' to calculate the offset of the thumbnail.
+        Data.WriteLONG(LastPosition, Offset) ' Next IFD Offset to this Adress
+        Child.Write(Data, Offset) ' Write Next IFD
+        Offset += Child.DataLength ' to calculate the offset of the thumbnail.
       Else
-        h.WriteLONG(LastPosition, 0UI)
+        Data.WriteLONG(LastPosition, 0UI)
       End If
 
-      If Not tm Is Nothing Then h.ByteOrder = tm ' Restore localByteOrder
+      If Not tm Is Nothing Then Data.ByteOrder = tm ' Restore localByteOrder
 
     End Sub
 
@@ -351,8 +351,8 @@ Namespace RenraRia.Picture
 
 #Region "Shared Methods"
 
-    Public Shared Function fromDate(h As System.DateTime) As String
-      Return Format(h, "yyyy:MM:dd HH:mm:ss")
+    Public Shared Function fromDate(Value As System.DateTime) As String
+      Return Format(Value, "yyyy:MM:dd HH:mm:ss")
     End Function
 
 #End Region
@@ -419,20 +419,20 @@ Namespace RenraRia.Picture
     ''' <summary>
     ''' Adds a new page with the specified Name to the end of this IFD.
     ''' </summary>
-    ''' <param name="h">Name of the new Page/IFD</param>
+    ''' <param name="PageName">Name of the new Page/IFD</param>
     ''' <remarks>It is not posible to add a Page in the middle of the TIFF/IFD. (But it is posible to change pages. -> rename pages)</remarks>
-    Public Function PageAdd(Optional h As String = "") As Boolean
-      Dim i As IFD = Child, m As String, li As String, ln As String, a As Integer
+    Public Function PageAdd(Optional PageName As String = "") As Boolean
+      Dim i As IFD = Child, Prefix As String, li As String, ln As String, a As Integer
       If i Is Nothing Then
-        If String.IsNullOrEmpty(h) Then
-          m = Left(mv_Name, 4)
+        If String.IsNullOrEmpty(PageName) Then
+          Prefix = Left(mv_Name, 4)
           li = Mid(mv_Name, 5)
           ln = li
           a = 0
           If IsNumeric(ln) Then a = CInt(ln)
-          h = m & "" & ln.ToString
+          PageName = Prefix & "" & ln.ToString
         End If
-        Child = New IFD(Root, Me, h)
+        Child = New IFD(Root, Me, PageName)
         If _PageNr > -1 Then
           Child.PageNr = _PageNr + 1
         End If
