@@ -351,17 +351,17 @@ Reaj:
     End Function
 #End Region
 
-    ''' <summary>Import all the tags from tiff h in the current Tiff while leaving objects in memory (ColorProfile, Thumbnail etc.) in memory</summary>
+    ''' <summary>Import all the tags from tiff Source in the current Tiff while leaving objects in memory (ColorProfile, Thumbnail etc.) in memory</summary>
     ''' <remarks>This method should be called asynchronously to prevent GUI lockup</remarks>
-    Public Sub ImportLazyTags(h As Tiff)
-        If h Is Nothing Then Return
+    Public Sub ImportLazyTags(Source As Tiff)
+        If Source Is Nothing Then Return
         Dim lo_Tag As IFDTag
         Dim lo_IFD, lo_IFD2 As IFD
 
         Try
             _Intern = True
             lo_IFD = Page(0)
-            lo_IFD2 = h.Page(0)
+            lo_IFD2 = Source.Page(0)
             Dim lay_Tags() As IFDTag = lo_IFD2.Tags(VariantType.Object)
             For llp_Ptr As Integer = 0 To lay_Tags.GetUpperBound(0)
                 Dim lo_Tag2 As IFDTag = lay_Tags(llp_Ptr)
@@ -369,7 +369,7 @@ Reaj:
             Next llp_Ptr
             lo_IFD = Nothing
 
-            lo_IFD2 = h.GetIFDByDef(IFDPos.ExifIFD)
+            lo_IFD2 = Source.GetIFDByDef(IFDPos.ExifIFD)
             lo_IFD = GetIFDByDef(IFDPos.ExifIFD)
             If lo_IFD2 Is Nothing Then Exit Sub
             If lo_IFD Is Nothing Then ExifCreate()

@@ -47,7 +47,7 @@ Namespace RenraRia.Picture
         ''' This is an general function and does an auto determination for the TIFF-Type to call the right method.
         ''' </para>
         ''' </remarks>
-        Public Function THMExport(Optional h As Object = Nothing) As Binary
+        Public Function THMExport(Optional SourcePicture As Object = Nothing) As Binary
             Dim b As Double
             Dim g, c As System.Drawing.Bitmap
 
@@ -117,12 +117,12 @@ Namespace RenraRia.Picture
                     If g Is Nothing Then g = Page(0).Picture
 #Region "Use given SubSampling picture"
                     If g Is Nothing Then
-                        If TypeOf h Is JPEG Then
-                            g = DirectCast(h, JPEG).Picture
-                        ElseIf TypeOf h Is WebP Then
-                            g = DirectCast(h, WebP).Picture
-                        ElseIf TypeOf h Is PNG Then
-                            g = DirectCast(h, PNG).Picture
+                        If TypeOf SourcePicture Is JPEG Then
+                            g = DirectCast(SourcePicture, JPEG).Picture
+                        ElseIf TypeOf SourcePicture Is WebP Then
+                            g = DirectCast(SourcePicture, WebP).Picture
+                        ElseIf TypeOf SourcePicture Is PNG Then
+                            g = DirectCast(SourcePicture, PNG).Picture
                         End If
                     End If
 #End Region
