@@ -8,7 +8,7 @@ Namespace RenraRia.Picture
 #Region "Private Declarations"
 #End Region
 #Region "Private Methods"
-    Private Function IsIgnoredError(ByVal h As ErrorSingle) As Boolean
+    Private Function IsIgnoredError(ByVal ErrorItem As ErrorSingle) As Boolean
     End Function
 #End Region
 #Region "Public Methods"
@@ -349,11 +349,11 @@ Namespace RenraRia.Picture
     Private Sub ResetRoot()
       _Root = Nothing
     End Sub
-    Private Function CompareAFData(ByVal h As Tiff.AFData, ByVal m As Tiff.AFData) As Integer
+    Private Function CompareAFData(ByVal First As Tiff.AFData, ByVal Second As Tiff.AFData) As Integer
       ' Für einen Vergleich des IFDs mit AF-Points
-      If h < m Then
+      If First < Second Then
         Return -1
-      ElseIf h > m Then
+      ElseIf First > Second Then
         Return 1
       Else
         Return 0

@@ -23,10 +23,10 @@ Namespace RenraRia.Picture
 
         Private Sub AddThumbNail(ByVal ThumbNail As Binary)
 
-            Dim m As Integer = mv_ThumbNail.Length
+            Dim newIndex As Integer = mv_ThumbNail.Length
 
-            ReDim Preserve mv_ThumbNail(m)
-            mv_ThumbNail(m) = ThumbNail
+            ReDim Preserve mv_ThumbNail(newIndex)
+            mv_ThumbNail(newIndex) = ThumbNail
 
         End Sub
 
@@ -52,7 +52,7 @@ Namespace RenraRia.Picture
             Return mv_Data
         End Function
 
-        Private Sub DeleteThumbnailPointers(ByVal o As TiffStruct)
+        Private Sub DeleteThumbnailPointers(ByVal Data As TiffStruct)
 
             Dim xIFD As IFD = mv_xIFD
 
@@ -78,17 +78,17 @@ Namespace RenraRia.Picture
                                         j = Debug.Root.Count
                                     End If
 
-                                    Dim eC As ErrorContainer = o.Error
-                                    o.Error = New ErrorContainer
+                                    Dim eC As ErrorContainer = Data.Error
+                                    Data.Error = New ErrorContainer
                                     Dim t_Array As Binary
 
                                     If _bDNG Then
                                         t_Array = New Binary(mv_Data.getByteArray(CInt(.Tag(4).Value), CInt(mv_xIFD.Tag(3).Value)), mv_ByteOrder, qi.gdo(""), BinaryCharSet.Default, -1)
                                     Else
-                                        t_Array = New Binary(CType(o.Read(TIFF_IFDType.BYTE, CUInt(mv_xIFD.Tag(4).Value), CUInt(mv_xIFD.Tag(3).Value)), Byte()), o.ByteOrder, qi.gdo(""), BinaryCharSet.Default, -1)
+                                        t_Array = New Binary(CType(Data.Read(TIFF_IFDType.BYTE, CUInt(mv_xIFD.Tag(4).Value), CUInt(mv_xIFD.Tag(3).Value)), Byte()), Data.ByteOrder, qi.gdo(""), BinaryCharSet.Default, -1)
                                     End If
 
-                                    If o.Error.Count = 0 AndAlso t_Array.Count > 0 Then
+                                    If Data.Error.Count = 0 AndAlso t_Array.Count > 0 Then
 
                                         AddThumbNail(t_Array)
 
@@ -109,7 +109,7 @@ Namespace RenraRia.Picture
 
                                     End If
 
-                                    o.Error = eC
+                                    Data.Error = eC
 
                                 End If
 
@@ -125,26 +125,26 @@ Namespace RenraRia.Picture
 
         End Sub
 
-        Private Sub DeleteThumbnailPointersDNG(ByVal o As Binary, Optional t As TiffStruct = Nothing, Optional z As UInt32 = 0)
+        Private Sub DeleteThumbnailPointersDNG(ByVal Data As Binary, Optional FileData As TiffStruct = Nothing, Optional DataOffset As UInt32 = 0)
 
             If mv_xIFD.TagExists(4149) And mv_xIFD.TagExists(4150) And mv_xIFD.TagExists(4151) Then
 
                 If CInt(mv_xIFD.Tag(4149).Value) = 1 Then
 
-                    Dim eC As Integer = o.Error.Count
+                    Dim eC As Integer = Data.Error.Count
                     Dim j As Integer = 0
 
                     If Debug.Switch = 1 Then
                         j = Debug.Root.Count
                     End If
 
-                    Dim t_Array As Binary = o.getSubBinary(CInt(mv_xIFD.Tag(4150).Value), CInt(mv_xIFD.Tag(4151).Value), o.ByteOrder, qi.gdo(""))
+                    Dim t_Array As Binary = Data.getSubBinary(CInt(mv_xIFD.Tag(4150).Value), CInt(mv_xIFD.Tag(4151).Value), Data.ByteOrder, qi.gdo(""))
 
-                    If eC = o.Error.Count Then
+                    If eC = Data.Error.Count Then
                         AddThumbNail(t_Array)
                     Else
 
-                        o.Error.Resize(eC)
+                        Data.Error.Resize(eC)
 
                         If Debug.Switch = 1 Then
                             If Debug.Root.Count <> j Then
@@ -177,7 +177,7 @@ Namespace RenraRia.Picture
 
                             If CInt(.Tag(256).Value) = 1 Then
 
-                                Dim eC As Integer = o.Error.Count
+                                Dim eC As Integer = Data.Error.Count
                                 Dim j As Integer = 0
 
                                 If Debug.Switch = 1 Then
@@ -188,13 +188,13 @@ Namespace RenraRia.Picture
                                 Dim length As Integer = CInt(.Tag(258).Value)
                                 Dim t_Array As Binary
 
-                                If offset < o.Count Then
+                                If offset < Data.Count Then
 
-                                    t_Array = o.getSubBinary(offset, length, o.ByteOrder, qi.gdo(""))
+                                    t_Array = Data.getSubBinary(offset, length, Data.ByteOrder, qi.gdo(""))
 
-                                    If eC <> o.Error.Count Then
+                                    If eC <> Data.Error.Count Then
 
-                                        o.Error.Resize(eC)
+                                        Data.Error.Resize(eC)
 
                                         If Debug.Switch = 1 Then
                                             If Debug.Root.Count <> j Then
@@ -215,11 +215,11 @@ Namespace RenraRia.Picture
 
                                 End If
 
-                                If t IsNot Nothing AndAlso z > 0 AndAlso z + offset + length <= t.Length Then      ' Try New Binary in File
+                                If FileData IsNot Nothing AndAlso DataOffset > 0 AndAlso DataOffset + offset + length <= FileData.Length Then      ' Try New Binary in File
 
-                                    t_Array = New Binary(t.Read(TIFF_IFDType.UNDEFINED, CUInt(z + offset), CUInt(length)), o.ByteOrder, qi.gdo(""), BinaryCharSet.Default, -1)
+                                    t_Array = New Binary(FileData.Read(TIFF_IFDType.UNDEFINED, CUInt(DataOffset + offset), CUInt(length)), Data.ByteOrder, qi.gdo(""), BinaryCharSet.Default, -1)
 
-                                    If eC = o.Error.Count AndAlso t_Array.Count > 0 Then
+                                    If eC = Data.Error.Count AndAlso t_Array.Count > 0 Then
                                         AddThumbNail(t_Array)
                                     End If
 
