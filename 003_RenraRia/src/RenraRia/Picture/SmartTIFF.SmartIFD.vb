@@ -28,18 +28,18 @@ Namespace RenraRia.Picture
                 Return _Parent.ByteOrder()
             End Function
 
-            Public Sub New(h As SmartTIFFElement, Offset As Int32, m As Int32)
-                _Parent = h : _Root = h.Root()
-                _StartOffset = Offset : _ReadOffset = m
+            Public Sub New(Parent As SmartTIFFElement, Offset As Int32, ReadOffset As Int32)
+                _Parent = Parent : _Root = Parent.Root()
+                _StartOffset = Offset : _ReadOffset = ReadOffset
 
                 Dim Temp() As Byte = _Parent.Root()._Array
                 _Convert = _Parent.Root()._Convert
-                _TagCount = _Convert.getUShort(Temp, Offset + m)
+                _TagCount = _Convert.getUShort(Temp, Offset + ReadOffset)
                 If _TagCount > 1024 Then Throw New ApplicationException(MTPhrases.kl + _TagCount.ToString)
                 Try
                     'Folgende IFD suchen:
                     Offset += 2 + (_TagCount * 12)
-                    _ChildOffset = _Convert.getInteger(Temp, Offset + m)
+                    _ChildOffset = _Convert.getInteger(Temp, Offset + ReadOffset)
                 Catch ex As Exception
                     _ChildOffset = 0
                 End Try
@@ -80,153 +80,153 @@ Namespace RenraRia.Picture
             ''' <summary>
             ''' Writes Data of type TIFF_IFDType to a provided Byte-Array at a specified Position.
             ''' </summary>
-            ''' <param name="h">A <see cref="Byte">Byte</see>-Array (e.g. a Proxy of <see cref="SmartTIFF.SmartIffElement._Array"></see>). A reference to the current array is passed to this variable.</param>
-            ''' <param name="m">The Offset of a tag in the given array.</param>
-            ''' <param name="Type">The TIFF_IFDType describes what Data can be passed to q.</param>
-            ''' <param name="q">The <see cref="Object">Object</see> to write to the given array.</param>
-            ''' <param name="t">The actual Position to write in relation to the data-value-offset</param>
-            ''' <remarks>The passed Data will change the values in the givelable Byte-Array passed to h.</remarks>
-            Public Overloads Sub WriteData(h() As Byte, m As Integer, Type As TIFF_IFDType, q As Object, Optional t As Integer = 0)
-                Dim w As Integer = _Convert.getInteger(h, m + 4)
+            ''' <param name="Buffer">A <see cref="Byte">Byte</see>-Array (e.g. a Proxy of <see cref="SmartTIFF.SmartIffElement._Array"></see>). A reference to the current array is passed to this variable.</param>
+            ''' <param name="TagOffset">The Offset of a tag in the given array.</param>
+            ''' <param name="Type">The TIFF_IFDType describes what Data can be passed to Value.</param>
+            ''' <param name="Value">The <see cref="Object">Object</see> to write to the given array.</param>
+            ''' <param name="Position">The actual Position to write in relation to the data-value-offset</param>
+            ''' <remarks>The passed Data will change the values in the givelable Byte-Array passed to Buffer.</remarks>
+            Public Overloads Sub WriteData(Buffer() As Byte, TagOffset As Integer, Type As TIFF_IFDType, Value As Object, Optional Position As Integer = 0)
+                Dim w As Integer = _Convert.getInteger(Buffer, TagOffset + 4)
                 Dim x As Integer, y As Integer
 
-                If q Is Nothing = True Then Exit Sub
-                If TypeOf q Is String() Then
-                    q = String.Join("", CType(q, String()))
-                    x = CStr(q).Length + 1
-                ElseIf TypeOf q Is Array Then
-                    x = CType(q, Array).Length
+                If Value Is Nothing = True Then Exit Sub
+                If TypeOf Value Is String() Then
+                    Value = String.Join("", CType(Value, String()))
+                    x = CStr(Value).Length + 1
+                ElseIf TypeOf Value Is Array Then
+                    x = CType(Value, Array).Length
                     Select Case x
                         Case 0 : Exit Sub
-                        Case 1 : q = CType(q, System.Array).GetValue(0)
+                        Case 1 : Value = CType(Value, System.Array).GetValue(0)
                     End Select
-                ElseIf TypeOf q Is String Then
-                    x = CStr(q).Length + 1
+                ElseIf TypeOf Value Is String Then
+                    x = CStr(Value).Length + 1
                 Else
                     x = 1
                 End If
                 Select Case Type
                     Case TIFF_IFDType.BYTE, TIFF_IFDType.UNDEFINED
-                        If (1 <= CInt(t + x)) AndAlso (CInt(t + x) <= w) = False AndAlso (1 <= CInt(t + x)) AndAlso (CInt(t + x) <= 4) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
+                        If (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= w) = False AndAlso (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= 4) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
                         Select Case w
                             Case 1, 2, 3, 4
                                 Select Case x
                                     Case 1
-                                        h(m + 8 + t) = CType(q, Byte)
+                                        Buffer(TagOffset + 8 + Position) = CType(Value, Byte)
                                     Case Else
-                                        If TypeOf q Is Byte() Then
-                                            _Convert.setByteArray(h, m + 8 + t, CType(q, Byte()), x)
-                                        ElseIf TypeOf q Is String Then
-                                            Convert.setString(h, m + 8 + t, CStr(q))
+                                        If TypeOf Value Is Byte() Then
+                                            _Convert.setByteArray(Buffer, TagOffset + 8 + Position, CType(Value, Byte()), x)
+                                        ElseIf TypeOf Value Is String Then
+                                            Convert.setString(Buffer, TagOffset + 8 + Position, CStr(Value))
                                         Else
-                                            With CType(q, Array)
-                                                y = m + 8
+                                            With CType(Value, Array)
+                                                y = TagOffset + 8
                                                 For mq As Integer = 0 To x - 1
-                                                    h(y) = CType(.GetValue(mq), Byte)
+                                                    Buffer(y) = CType(.GetValue(mq), Byte)
                                                     y += 1
                                                 Next
                                             End With
                                         End If
                                 End Select
-                                If (CInt(t + x) <= w) = False Then _Convert.setInteger(h, m + 4, t + x)
+                                If (CInt(Position + x) <= w) = False Then _Convert.setInteger(Buffer, TagOffset + 4, Position + x)
                                 Exit Sub
                             Case Else
-                                m = _Convert.getInteger(h, m + 8) + _ReadOffset
+                                TagOffset = _Convert.getInteger(Buffer, TagOffset + 8) + _ReadOffset
                                 Select Case x
                                     Case 1
-                                        h(m + t) = CType(q, Byte)
+                                        Buffer(TagOffset + Position) = CType(Value, Byte)
                                     Case Else
-                                        If TypeOf q Is Byte() Then _Convert.setByteArray(h, m + t, CType(q, Byte()), x) : Exit Sub
-                                        If TypeOf q Is String Then Convert.setString(h, m + t, CStr(q)) : Exit Sub
-                                        With CType(q, Array)
+                                        If TypeOf Value Is Byte() Then _Convert.setByteArray(Buffer, TagOffset + Position, CType(Value, Byte()), x) : Exit Sub
+                                        If TypeOf Value Is String Then Convert.setString(Buffer, TagOffset + Position, CStr(Value)) : Exit Sub
+                                        With CType(Value, Array)
                                             For ab As Integer = 0 To x - 1
-                                                h(m) = CType(.GetValue(ab), Byte)
-                                                m += 1
+                                                Buffer(TagOffset) = CType(.GetValue(ab), Byte)
+                                                TagOffset += 1
                                             Next
                                         End With
                                 End Select
                                 Exit Sub
                         End Select
                     Case TIFF_IFDType.ASCIIZ
-                        q = String.Concat(CType(q, String), ControlChars.NullChar)
-                        x = CStr(q).Length
-                        If 1 <= CInt(t + x) AndAlso CInt(t + x) <= w = False AndAlso 1 <= CInt(t + x) AndAlso CInt(t + x) <= 3 = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
+                        Value = String.Concat(CType(Value, String), ControlChars.NullChar)
+                        x = CStr(Value).Length
+                        If 1 <= CInt(Position + x) AndAlso CInt(Position + x) <= w = False AndAlso 1 <= CInt(Position + x) AndAlso CInt(Position + x) <= 3 = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
                         Select Case w
                             Case 1, 2, 3, 4
-                                Convert.setString(h, m + 8 + t, CStr(q))
-                                If CInt(t + x) <= w = False Then _Convert.setInteger(h, m + 4, t + x)
+                                Convert.setString(Buffer, TagOffset + 8 + Position, CStr(Value))
+                                If CInt(Position + x) <= w = False Then _Convert.setInteger(Buffer, TagOffset + 4, Position + x)
                                 Exit Sub
                             Case Else
-                                m = _Convert.getInteger(h, m + 8) + _ReadOffset
-                                Convert.setString(h, m, CStr(q))
+                                TagOffset = _Convert.getInteger(Buffer, TagOffset + 8) + _ReadOffset
+                                Convert.setString(Buffer, TagOffset, CStr(Value))
                                 Exit Sub
                         End Select
                     Case TIFF_IFDType.SHORT
-                        If (1 <= CInt(t + x)) AndAlso (CInt(t + x) <= w) = False AndAlso (1 <= CInt(t + x)) AndAlso (CInt(t + x) <= 2) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
+                        If (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= w) = False AndAlso (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= 2) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
                         Select Case w
                             Case 1, 2
                                 Select Case x
                                     Case 1
-                                        _Convert.setUShort(h, m + 8 + t, CType(q, UInt16))
+                                        _Convert.setUShort(Buffer, TagOffset + 8 + Position, CType(Value, UInt16))
                                     Case Else
-                                        If TypeOf q Is UInt16() Then
-                                            _Convert.setUShortArray(h, m + 8 + t, CType(q, UInt16()), x)
+                                        If TypeOf Value Is UInt16() Then
+                                            _Convert.setUShortArray(Buffer, TagOffset + 8 + Position, CType(Value, UInt16()), x)
                                         Else
-                                            With CType(q, Array)
-                                                y = m + 8
+                                            With CType(Value, Array)
+                                                y = TagOffset + 8
                                                 For ma As Integer = 0 To x - 1
-                                                    _Convert.setUShort(h, y, CType(.GetValue(ma), UInt16))
+                                                    _Convert.setUShort(Buffer, y, CType(.GetValue(ma), UInt16))
                                                     y += 2
                                                 Next
                                             End With
                                         End If
                                 End Select
-                                If (CInt(t + x) <= w) = False Then _Convert.setInteger(h, m + 4, t + x)
+                                If (CInt(Position + x) <= w) = False Then _Convert.setInteger(Buffer, TagOffset + 4, Position + x)
                                 Exit Sub
                             Case Else
-                                m = _Convert.getInteger(h, m + 8) + _ReadOffset
+                                TagOffset = _Convert.getInteger(Buffer, TagOffset + 8) + _ReadOffset
                                 Select Case x
                                     Case 1
-                                        _Convert.setUShort(h, m + t, CType(q, UInt16))
+                                        _Convert.setUShort(Buffer, TagOffset + Position, CType(Value, UInt16))
                                     Case Else
-                                        If TypeOf q Is UInt16() Then _Convert.setUShortArray(h, m + t, CType(q, UInt16()), x) : Exit Sub
-                                        With CType(q, Array)
+                                        If TypeOf Value Is UInt16() Then _Convert.setUShortArray(Buffer, TagOffset + Position, CType(Value, UInt16()), x) : Exit Sub
+                                        With CType(Value, Array)
                                             For mb As Integer = 0 To x - 1
-                                                _Convert.setUShort(h, m, CType(.GetValue(mb), UInt16))
-                                                m += 2
+                                                _Convert.setUShort(Buffer, TagOffset, CType(.GetValue(mb), UInt16))
+                                                TagOffset += 2
                                             Next
                                         End With
                                 End Select
                                 Exit Sub
                         End Select
                     Case TIFF_IFDType.LONG
-                        If (1 <= CInt(t + x)) AndAlso (CInt(t + x) <= w) = False AndAlso (1 <= CInt(t + x)) AndAlso (CInt(t + x) <= 1) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
+                        If (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= w) = False AndAlso (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= 1) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
                         Select Case w
                             Case 1
-                                _Convert.setUInteger(h, m + 8, CType(q, UInt32)) : Exit Sub
+                                _Convert.setUInteger(Buffer, TagOffset + 8, CType(Value, UInt32)) : Exit Sub
                             Case Else
-                                m = _Convert.getInteger(h, m + 8) + _ReadOffset
+                                TagOffset = _Convert.getInteger(Buffer, TagOffset + 8) + _ReadOffset
                                 Select Case x
                                     Case 1
-                                        _Convert.setUInteger(h, m + t, CType(q, UInt32))
+                                        _Convert.setUInteger(Buffer, TagOffset + Position, CType(Value, UInt32))
                                     Case Else
-                                        If TypeOf q Is UInt32() Then _Convert.setUIntegerArray(h, m + t, CType(q, UInt32()), x) : Exit Sub
-                                        With CType(q, Array)
+                                        If TypeOf Value Is UInt32() Then _Convert.setUIntegerArray(Buffer, TagOffset + Position, CType(Value, UInt32()), x) : Exit Sub
+                                        With CType(Value, Array)
                                             For mc As Integer = 0 To x - 1
-                                                _Convert.setUInteger(h, m, CType(.GetValue(mc), UInt32))
-                                                m += 4
+                                                _Convert.setUInteger(Buffer, TagOffset, CType(.GetValue(mc), UInt32))
+                                                TagOffset += 4
                                             Next
                                         End With
                                 End Select
                                 Exit Sub
                         End Select
                     Case TIFF_IFDType.RATIONAL
-                        If (CInt(t + x) <= w) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
-                        m = _Convert.getInteger(h, m + 8) + _ReadOffset
+                        If (CInt(Position + x) <= w) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
+                        TagOffset = _Convert.getInteger(Buffer, TagOffset + 8) + _ReadOffset
                         Select Case True
-                            Case q Is Nothing
-                            Case TypeOf q Is String
-                                Dim s As String = CType(q, String)
+                            Case Value Is Nothing
+                            Case TypeOf Value Is String
+                                Dim s As String = CType(Value, String)
                                 Dim Parts() As String = s.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
                                 If Parts.Length <= 0 Then Exit Sub
                                 Dim List As New System.Collections.Generic.List(Of Bruch_UINT)
@@ -235,147 +235,147 @@ Namespace RenraRia.Picture
                                     If Bruch.TryParse(Parts(i), NewVal) = True Then List.Add(NewVal)
                                 Next
                                 If List.Count <= 0 Then Exit Sub
-                                q = List.ToArray
-                                m += t
-                                For Each elem As Bruch_UINT In CType(q, Bruch_UINT())
-                                    _Convert.setUInteger(h, m, elem.Numerator) : m += 4
-                                    _Convert.setUInteger(h, m, elem.Denominator) : m += 4
+                                Value = List.ToArray
+                                TagOffset += Position
+                                For Each elem As Bruch_UINT In CType(Value, Bruch_UINT())
+                                    _Convert.setUInteger(Buffer, TagOffset, elem.Numerator) : TagOffset += 4
+                                    _Convert.setUInteger(Buffer, TagOffset, elem.Denominator) : TagOffset += 4
                                 Next
-                            Case TypeOf q Is Bruch_UINT
-                                With CType(q, Bruch_UINT)
-                                    _Convert.setUInteger(h, m + t, .Numerator)
-                                    _Convert.setUInteger(h, m + t + 4, .Denominator)
+                            Case TypeOf Value Is Bruch_UINT
+                                With CType(Value, Bruch_UINT)
+                                    _Convert.setUInteger(Buffer, TagOffset + Position, .Numerator)
+                                    _Convert.setUInteger(Buffer, TagOffset + Position + 4, .Denominator)
                                 End With
-                            Case TypeOf q Is Bruch_UINT()
+                            Case TypeOf Value Is Bruch_UINT()
 
-                                m += t
-                                For Each elem As Bruch_UINT In CType(q, Bruch_UINT())
-                                    _Convert.setUInteger(h, m, elem.Numerator) : m += 4
-                                    _Convert.setUInteger(h, m, elem.Denominator) : m += 4
+                                TagOffset += Position
+                                For Each elem As Bruch_UINT In CType(Value, Bruch_UINT())
+                                    _Convert.setUInteger(Buffer, TagOffset, elem.Numerator) : TagOffset += 4
+                                    _Convert.setUInteger(Buffer, TagOffset, elem.Denominator) : TagOffset += 4
                                 Next
-                            Case TypeOf q Is Array
+                            Case TypeOf Value Is Array
                                 Dim List As New System.Collections.Generic.List(Of Bruch_UINT)
-                                With CType(q, Array)
+                                With CType(Value, Array)
                                     Dim NewVal As Bruch_UINT = Nothing
                                     For mc As Integer = 0 To x - 1
                                         If Bruch.TryParse(.GetValue(mc), NewVal) = True Then List.Add(NewVal)
                                     Next
                                 End With
                                 If List.Count <= 0 Then Exit Sub
-                                q = List.ToArray
-                                m += t
-                                For Each elem As Bruch_UINT In CType(q, Bruch_UINT())
-                                    _Convert.setUInteger(h, m, elem.Numerator) : m += 4
-                                    _Convert.setUInteger(h, m, elem.Denominator) : m += 4
+                                Value = List.ToArray
+                                TagOffset += Position
+                                For Each elem As Bruch_UINT In CType(Value, Bruch_UINT())
+                                    _Convert.setUInteger(Buffer, TagOffset, elem.Numerator) : TagOffset += 4
+                                    _Convert.setUInteger(Buffer, TagOffset, elem.Denominator) : TagOffset += 4
                                 Next
 
                             Case Else
                                 Dim NewVal As Bruch_UINT = Nothing
-                                If Bruch.TryParse(q, NewVal) = True Then
-                                    _Convert.setUInteger(h, m + t, NewVal.Numerator)
-                                    _Convert.setUInteger(h, m + t + 4, NewVal.Denominator)
+                                If Bruch.TryParse(Value, NewVal) = True Then
+                                    _Convert.setUInteger(Buffer, TagOffset + Position, NewVal.Numerator)
+                                    _Convert.setUInteger(Buffer, TagOffset + Position + 4, NewVal.Denominator)
                                 End If
                         End Select
                         Exit Sub
                     Case TIFF_IFDType.SBYTE
-                        If (1 <= CInt(t + x)) AndAlso (CInt(t + x) <= w) = False AndAlso (1 <= CInt(t + x)) AndAlso (CInt(t + x) <= 4) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
+                        If (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= w) = False AndAlso (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= 4) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
                         Select Case w
                             Case 1, 2, 3, 4
                                 Select Case x
                                     Case 1
-                                        _Convert.setSByte(h, m + 8 + t, CType(q, SByte))
+                                        _Convert.setSByte(Buffer, TagOffset + 8 + Position, CType(Value, SByte))
                                     Case Else
-                                        If TypeOf q Is SByte() Then
-                                            _Convert.setSByteArray(h, m + 8 + t, CType(q, SByte()), x)
+                                        If TypeOf Value Is SByte() Then
+                                            _Convert.setSByteArray(Buffer, TagOffset + 8 + Position, CType(Value, SByte()), x)
                                         Else
-                                            With CType(q, Array)
-                                                y = m + 8
+                                            With CType(Value, Array)
+                                                y = TagOffset + 8
                                                 For mc As Integer = 0 To x - 1
-                                                    _Convert.setSByte(h, y, CType(.GetValue(mc), SByte)) : y += 1
+                                                    _Convert.setSByte(Buffer, y, CType(.GetValue(mc), SByte)) : y += 1
                                                 Next
                                             End With
                                         End If
                                 End Select
-                                If (CInt(t + x) <= w) = False Then _Convert.setInteger(h, m + 4, t + x)
+                                If (CInt(Position + x) <= w) = False Then _Convert.setInteger(Buffer, TagOffset + 4, Position + x)
                                 Exit Sub
                             Case Else
-                                m = _Convert.getInteger(h, m + 8) + _ReadOffset
+                                TagOffset = _Convert.getInteger(Buffer, TagOffset + 8) + _ReadOffset
                                 Select Case x
                                     Case 1
-                                        _Convert.setSByte(h, m + t, CType(q, SByte))
+                                        _Convert.setSByte(Buffer, TagOffset + Position, CType(Value, SByte))
                                     Case Else
-                                        If TypeOf q Is SByte() Then _Convert.setSByteArray(h, m + t, CType(q, SByte()), x) : Exit Sub
-                                        With CType(q, Array)
+                                        If TypeOf Value Is SByte() Then _Convert.setSByteArray(Buffer, TagOffset + Position, CType(Value, SByte()), x) : Exit Sub
+                                        With CType(Value, Array)
                                             For ma As Integer = 0 To x - 1
-                                                _Convert.setSByte(h, m, CType(.GetValue(ma), SByte)) : m += 1
+                                                _Convert.setSByte(Buffer, TagOffset, CType(.GetValue(ma), SByte)) : TagOffset += 1
                                             Next
                                         End With
                                 End Select
                                 Exit Sub
                         End Select
                     Case TIFF_IFDType.SSHORT
-                        If (1 <= CInt(t + x)) AndAlso (CInt(t + x) <= w) = False AndAlso (1 <= CInt(t + x)) AndAlso (CInt(t + x) <= 2) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
+                        If (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= w) = False AndAlso (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= 2) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
                         Select Case w
                             Case 1, 2
                                 Select Case x
                                     Case 1
-                                        _Convert.setShort(h, m + 8 + t, CType(q, Int16))
+                                        _Convert.setShort(Buffer, TagOffset + 8 + Position, CType(Value, Int16))
                                     Case Else
-                                        If TypeOf q Is UInt16() Then
-                                            _Convert.setShortArray(h, m + 8 + t, CType(q, Int16()), x)
+                                        If TypeOf Value Is UInt16() Then
+                                            _Convert.setShortArray(Buffer, TagOffset + 8 + Position, CType(Value, Int16()), x)
                                         Else
-                                            With CType(q, Array)
-                                                y = m + 8
+                                            With CType(Value, Array)
+                                                y = TagOffset + 8
                                                 For ma As Integer = 0 To x - 1
-                                                    _Convert.setShort(h, y, CType(.GetValue(ma), Int16)) : y += 2
+                                                    _Convert.setShort(Buffer, y, CType(.GetValue(ma), Int16)) : y += 2
                                                 Next
                                             End With
                                         End If
                                 End Select
-                                If (CInt(t + x) <= w) = False Then _Convert.setInteger(h, m + 4, t + x)
+                                If (CInt(Position + x) <= w) = False Then _Convert.setInteger(Buffer, TagOffset + 4, Position + x)
                                 Exit Sub
                             Case Else
-                                m = _Convert.getInteger(h, m + 8) + _ReadOffset
+                                TagOffset = _Convert.getInteger(Buffer, TagOffset + 8) + _ReadOffset
                                 Select Case x
                                     Case 1
-                                        _Convert.setShort(h, m + t, CType(q, Int16))
+                                        _Convert.setShort(Buffer, TagOffset + Position, CType(Value, Int16))
                                     Case Else
-                                        If TypeOf q Is UInt16() Then _Convert.setShortArray(h, m + t, CType(q, Int16()), x) : Exit Sub
-                                        With CType(q, Array)
+                                        If TypeOf Value Is UInt16() Then _Convert.setShortArray(Buffer, TagOffset + Position, CType(Value, Int16()), x) : Exit Sub
+                                        With CType(Value, Array)
                                             For ma As Integer = 0 To x - 1
-                                                _Convert.setShort(h, m, CType(.GetValue(ma), Int16)) : m += 2
+                                                _Convert.setShort(Buffer, TagOffset, CType(.GetValue(ma), Int16)) : TagOffset += 2
                                             Next
                                         End With
                                 End Select
                                 Exit Sub
                         End Select
                     Case TIFF_IFDType.SLONG
-                        If (1 <= CInt(t + x)) AndAlso (CInt(t + x) <= w) = False AndAlso (1 <= CInt(t + x)) AndAlso (CInt(t + x) <= 1) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
+                        If (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= w) = False AndAlso (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= 1) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
                         Select Case w
                             Case 1
-                                _Convert.setInteger(h, m + 8, CType(q, Int32)) : Exit Sub
+                                _Convert.setInteger(Buffer, TagOffset + 8, CType(Value, Int32)) : Exit Sub
                             Case Else
-                                m = _Convert.getInteger(h, m + 8) + _ReadOffset
+                                TagOffset = _Convert.getInteger(Buffer, TagOffset + 8) + _ReadOffset
                                 Select Case x
                                     Case 1
-                                        _Convert.setInteger(h, m + t, CType(q, Int32))
+                                        _Convert.setInteger(Buffer, TagOffset + Position, CType(Value, Int32))
                                     Case Else
-                                        If TypeOf q Is Int32() Then _Convert.setIntegerArray(h, m + t, CType(q, Int32()), x) : Exit Sub
-                                        With CType(q, Array)
+                                        If TypeOf Value Is Int32() Then _Convert.setIntegerArray(Buffer, TagOffset + Position, CType(Value, Int32()), x) : Exit Sub
+                                        With CType(Value, Array)
                                             For ma As Integer = 0 To x - 1
-                                                _Convert.setInteger(h, m, CType(.GetValue(ma), Int32)) : m += 4
+                                                _Convert.setInteger(Buffer, TagOffset, CType(.GetValue(ma), Int32)) : TagOffset += 4
                                             Next
                                         End With
                                 End Select
                                 Exit Sub
                         End Select
                     Case TIFF_IFDType.SRATIONAL
-                        If (CInt(t + x) <= w) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
-                        m = _Convert.getInteger(h, m + 8) + _ReadOffset
+                        If (CInt(Position + x) <= w) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
+                        TagOffset = _Convert.getInteger(Buffer, TagOffset + 8) + _ReadOffset
                         Select Case True
-                            Case q Is Nothing
-                            Case TypeOf q Is String
-                                Dim s As String = CType(q, String)
+                            Case Value Is Nothing
+                            Case TypeOf Value Is String
+                                Dim s As String = CType(Value, String)
                                 Dim Parts() As String = s.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
                                 If Parts.Length <= 0 Then Exit Sub
                                 Dim List As New System.Collections.Generic.List(Of Bruch_INT)
@@ -384,76 +384,76 @@ Namespace RenraRia.Picture
                                     If Bruch.TryParse(Parts(i), NewVal) = True Then List.Add(NewVal)
                                 Next
                                 If List.Count <= 0 Then Exit Sub
-                                q = List.ToArray
-                                m += t
-                                For Each elem As Bruch_INT In CType(q, Bruch_INT())
-                                    _Convert.setInteger(h, m, elem.Numerator) : m += 4
-                                    _Convert.setInteger(h, m, elem.Denominator) : m += 4
+                                Value = List.ToArray
+                                TagOffset += Position
+                                For Each elem As Bruch_INT In CType(Value, Bruch_INT())
+                                    _Convert.setInteger(Buffer, TagOffset, elem.Numerator) : TagOffset += 4
+                                    _Convert.setInteger(Buffer, TagOffset, elem.Denominator) : TagOffset += 4
                                 Next
-                            Case TypeOf q Is Bruch_INT
-                                With CType(q, Bruch_INT)
-                                    _Convert.setInteger(h, m + t, .Numerator)
-                                    _Convert.setInteger(h, m + t + 4, .Denominator)
+                            Case TypeOf Value Is Bruch_INT
+                                With CType(Value, Bruch_INT)
+                                    _Convert.setInteger(Buffer, TagOffset + Position, .Numerator)
+                                    _Convert.setInteger(Buffer, TagOffset + Position + 4, .Denominator)
                                 End With
-                            Case TypeOf q Is Bruch_INT()
+                            Case TypeOf Value Is Bruch_INT()
 
-                                m += t
-                                For Each elem As Bruch_INT In CType(q, Bruch_INT())
-                                    _Convert.setInteger(h, m, elem.Numerator) : m += 4
-                                    _Convert.setInteger(h, m, elem.Denominator) : m += 4
+                                TagOffset += Position
+                                For Each elem As Bruch_INT In CType(Value, Bruch_INT())
+                                    _Convert.setInteger(Buffer, TagOffset, elem.Numerator) : TagOffset += 4
+                                    _Convert.setInteger(Buffer, TagOffset, elem.Denominator) : TagOffset += 4
                                 Next
                                 Exit Sub
-                            Case TypeOf q Is Array
+                            Case TypeOf Value Is Array
                                 Dim List As New System.Collections.Generic.List(Of Bruch_INT)
-                                With CType(q, Array)
+                                With CType(Value, Array)
                                     Dim NewVal As Bruch_INT = Nothing
                                     For i As Integer = 0 To x - 1
                                         If Bruch.TryParse(.GetValue(i), NewVal) = True Then List.Add(NewVal)
                                     Next
                                 End With
                                 If List.Count <= 0 Then Exit Sub
-                                q = List.ToArray
-                                m += t
-                                For Each elem As Bruch_INT In CType(q, Bruch_INT())
-                                    _Convert.setInteger(h, m, elem.Numerator) : m += 4
-                                    _Convert.setInteger(h, m, elem.Denominator) : m += 4
+                                Value = List.ToArray
+                                TagOffset += Position
+                                For Each elem As Bruch_INT In CType(Value, Bruch_INT())
+                                    _Convert.setInteger(Buffer, TagOffset, elem.Numerator) : TagOffset += 4
+                                    _Convert.setInteger(Buffer, TagOffset, elem.Denominator) : TagOffset += 4
                                 Next
 
                             Case Else
                                 Dim NewVal As Bruch_INT = Nothing
-                                If Bruch.TryParse(q, NewVal) = True Then
-                                    _Convert.setInteger(h, m + t, NewVal.Numerator)
-                                    _Convert.setInteger(h, m + t + 4, NewVal.Denominator)
+                                If Bruch.TryParse(Value, NewVal) = True Then
+                                    _Convert.setInteger(Buffer, TagOffset + Position, NewVal.Numerator)
+                                    _Convert.setInteger(Buffer, TagOffset + Position + 4, NewVal.Denominator)
                                 End If
                         End Select
                         Exit Sub
                     Case TIFF_IFDType.FLOAT
-                        If (1 <= CInt(t + x)) AndAlso (CInt(t + x) <= w) = False AndAlso (1 <= CInt(t + x)) AndAlso (CInt(t + x) <= 1) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
+                        If (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= w) = False AndAlso (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= 1) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
                         Select Case w
                             Case 1
-                                _Convert.setSingle(h, m + 8, CType(q, Single)) : Exit Sub
+                                _Convert.setSingle(Buffer, TagOffset + 8, CType(Value, Single)) : Exit Sub
                             Case Else
-                                m = _Convert.getInteger(h, m + 8) + _ReadOffset
+                                TagOffset = _Convert.getInteger(Buffer, TagOffset + 8) + _ReadOffset
                                 Select Case x
                                     Case 1
-                                        _Convert.setSingle(h, m + t, CType(q, Single))
+                                        _Convert.setSingle(Buffer, TagOffset + Position, CType(Value, Single))
                                     Case Else
-                                        If TypeOf q Is Single() Then _Convert.setSingleArray(h, m + t, CType(q, Single()), x) : Exit Sub
-                                        With CType(q, Array)
+                                        If TypeOf Value Is Single() Then _Convert.setSingleArray(Buffer, TagOffset + Position, CType(Value, Single()), x) : Exit Sub
+                                        With CType(Value, Array)
                                             For mc As Integer = 0 To x - 1
-                                                _Convert.setSingle(h, m, CType(.GetValue(mc), Single)) : m += 4
+                                                _Convert.setSingle(Buffer, TagOffset, CType(.GetValue(mc), Single)) : TagOffset += 4
                                             Next
                                         End With
                                 End Select
                                 Exit Sub
                         End Select
                     Case TIFF_IFDType.DOUBLE
-                        If (CInt(t + x) <= w) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
-                        m = _Convert.getInteger(h, m + 8) + _ReadOffset
+                        If (CInt(Position + x) <= w) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
+                        TagOffset = _Convert.getInteger(Buffer, TagOffset + 8) + _ReadOffset
                         Select Case True
-                            Case q Is Nothing
-                            Case TypeOf q Is String
-                                Dim s As String = CType(q, String)
+                            Case Value Is Nothing
+                            Case TypeOf Value Is String
+                                Dim s As String = CType(Value, String)
                                 Dim Parts() As String = s.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
                                 If Parts.Length <= 0 Then Exit Sub
                                 Dim List As New System.Collections.Generic.List(Of Double)
@@ -465,30 +465,30 @@ Namespace RenraRia.Picture
                                     Catch : End Try
                                 Next
                                 If List.Count <= 0 Then Exit Sub
-                                q = List.ToArray
-                                m += t
-                                For Each elem As Double In CType(q, Double())
-                                    _Convert.setDouble(h, m, elem) : m += 8
+                                Value = List.ToArray
+                                TagOffset += Position
+                                For Each elem As Double In CType(Value, Double())
+                                    _Convert.setDouble(Buffer, TagOffset, elem) : TagOffset += 8
                                 Next
-                            Case TypeOf q Is Double
-                                _Convert.setDouble(h, m + t, CType(q, Double))
-                            Case TypeOf q Is Double()
-                                m += t
-                                For Each elem As Double In CType(q, Double())
-                                    _Convert.setDouble(h, m, elem) : m += 8
+                            Case TypeOf Value Is Double
+                                _Convert.setDouble(Buffer, TagOffset + Position, CType(Value, Double))
+                            Case TypeOf Value Is Double()
+                                TagOffset += Position
+                                For Each elem As Double In CType(Value, Double())
+                                    _Convert.setDouble(Buffer, TagOffset, elem) : TagOffset += 8
                                 Next
-                            Case TypeOf q Is Bruch
-                                With CType(q, Bruch)
-                                    _Convert.setDouble(h, m + t, .ToDouble)
+                            Case TypeOf Value Is Bruch
+                                With CType(Value, Bruch)
+                                    _Convert.setDouble(Buffer, TagOffset + Position, .ToDouble)
                                 End With
-                            Case TypeOf q Is Bruch()
-                                m += t
-                                For Each elem As Bruch In CType(q, Bruch())
-                                    _Convert.setDouble(h, m, elem.ToDouble) : m += 8
+                            Case TypeOf Value Is Bruch()
+                                TagOffset += Position
+                                For Each elem As Bruch In CType(Value, Bruch())
+                                    _Convert.setDouble(Buffer, TagOffset, elem.ToDouble) : TagOffset += 8
                                 Next
                             Case Else
                                 Dim List As New System.Collections.Generic.List(Of Double)
-                                With CType(q, Array)
+                                With CType(Value, Array)
                                     Dim NewVal As Double = Nothing
                                     For mc As Integer = 0 To x - 1
                                         Try
@@ -498,10 +498,10 @@ Namespace RenraRia.Picture
                                     Next
                                 End With
                                 If List.Count <= 0 Then Exit Sub
-                                q = List.ToArray
-                                m += t
-                                For Each elem As Double In CType(q, Double())
-                                    _Convert.setDouble(h, m, elem) : m += 8
+                                Value = List.ToArray
+                                TagOffset += Position
+                                For Each elem As Double In CType(Value, Double())
+                                    _Convert.setDouble(Buffer, TagOffset, elem) : TagOffset += 8
                                 Next
                         End Select
                         Exit Sub
@@ -512,36 +512,36 @@ Namespace RenraRia.Picture
             ''' <summary>
             ''' Reads Data of type TIFF_IFDType at a specified Position in a given Byte-Array.
             ''' </summary>
-            ''' <param name="h">A <see cref="Byte">Byte</see>-Array (e.g. a Proxy of <see cref="SmartTIFF.SmartIffElement._Array"></see>).</param>
-            ''' <param name="m">The Offset of a tag in the given array.</param>
+            ''' <param name="Buffer">A <see cref="Byte">Byte</see>-Array (e.g. a Proxy of <see cref="SmartTIFF.SmartIffElement._Array"></see>).</param>
+            ''' <param name="TagOffset">The Offset of a tag in the given array.</param>
             ''' <param name="Type">The TIFF_IFDType describes what Data can be found in the given array.</param>
-            Public Overloads Function ReadData(h() As Byte, m As Integer, Type As TIFF_IFDType) As Object
-                Dim q As Integer = _Convert.getInteger(h, m + 4)
-                If q = 0 Then Return Nothing
+            Public Overloads Function ReadData(Buffer() As Byte, TagOffset As Integer, Type As TIFF_IFDType) As Object
+                Dim ValueCount As Integer = _Convert.getInteger(Buffer, TagOffset + 4)
+                If ValueCount = 0 Then Return Nothing
                 Select Case Type
                     Case TIFF_IFDType.BYTE, TIFF_IFDType.UNDEFINED
 
-                        Select Case q
+                        Select Case ValueCount
                             Case Is = 1
-                                Return h(m + 8)
+                                Return Buffer(TagOffset + 8)
                             Case 2, 3, 4
-                                Return _Convert.getByteArray(h, m + 8, q)
+                                Return _Convert.getByteArray(Buffer, TagOffset + 8, ValueCount)
                             Case Else
-                                m = _Convert.getInteger(h, m + 8) + _ReadOffset
-                                CheckDataRange(h, m, q, 1)
-                                Return _Convert.getByteArray(h, m, q)
+                                TagOffset = _Convert.getInteger(Buffer, TagOffset + 8) + _ReadOffset
+                                CheckDataRange(Buffer, TagOffset, ValueCount, 1)
+                                Return _Convert.getByteArray(Buffer, TagOffset, ValueCount)
                         End Select
                     Case TIFF_IFDType.ASCIIZ
                         Dim s As String
-                        Select Case q
+                        Select Case ValueCount
                             Case Is = 1
-                                s = Chr(h(m + 8))
+                                s = Chr(Buffer(TagOffset + 8))
                             Case 2, 3, 4
-                                s = Convert.getString(h, m + 8, q)
+                                s = Convert.getString(Buffer, TagOffset + 8, ValueCount)
                             Case Else
-                                m = _Convert.getInteger(h, m + 8) + _ReadOffset
-                                CheckDataRange(h, m, q, 1)
-                                s = Convert.getString(h, m, q)
+                                TagOffset = _Convert.getInteger(Buffer, TagOffset + 8) + _ReadOffset
+                                CheckDataRange(Buffer, TagOffset, ValueCount, 1)
+                                s = Convert.getString(Buffer, TagOffset, ValueCount)
                         End Select
                         If s.EndsWith(vbNullChar) Then
                             With s
@@ -551,121 +551,121 @@ Namespace RenraRia.Picture
                             Return s
                         End If
                     Case TIFF_IFDType.SHORT
-                        Select Case q
+                        Select Case ValueCount
                             Case Is = 1
-                                Return _Convert.getUShort(h, m + 8)
+                                Return _Convert.getUShort(Buffer, TagOffset + 8)
                             Case Is = 2
-                                Return _Convert.getUShortArray(h, m + 8, q)
+                                Return _Convert.getUShortArray(Buffer, TagOffset + 8, ValueCount)
                             Case Else
-                                m = _Convert.getInteger(h, m + 8) + _ReadOffset
-                                CheckDataRange(h, m, q, 2)
-                                Return _Convert.getUShortArray(h, m, q)
+                                TagOffset = _Convert.getInteger(Buffer, TagOffset + 8) + _ReadOffset
+                                CheckDataRange(Buffer, TagOffset, ValueCount, 2)
+                                Return _Convert.getUShortArray(Buffer, TagOffset, ValueCount)
                         End Select
                     Case TIFF_IFDType.LONG
-                        Dim x As Integer = q
+                        Dim x As Integer = ValueCount
                         Select Case x
                             Case 1
-                                Return _Convert.getUInteger(h, m + 8)
+                                Return _Convert.getUInteger(Buffer, TagOffset + 8)
                             Case Else
-                                m = _Convert.getInteger(h, m + 8) + _ReadOffset
-                                CheckDataRange(h, m, q, 4)
-                                Return _Convert.getUIntegerArray(h, m, q)
+                                TagOffset = _Convert.getInteger(Buffer, TagOffset + 8) + _ReadOffset
+                                CheckDataRange(Buffer, TagOffset, ValueCount, 4)
+                                Return _Convert.getUIntegerArray(Buffer, TagOffset, ValueCount)
                         End Select
                     Case TIFF_IFDType.RATIONAL
-                        m = _Convert.getInteger(h, m + 8) + _ReadOffset
-                        CheckDataRange(h, m, q, 8)
-                        Dim x As Integer = q
+                        TagOffset = _Convert.getInteger(Buffer, TagOffset + 8) + _ReadOffset
+                        CheckDataRange(Buffer, TagOffset, ValueCount, 8)
+                        Dim x As Integer = ValueCount
                         Select Case x
                             Case 1
-                                Return New Bruch_UINT(_Convert.getUInteger(h, m), _Convert.getUInteger(h, m + 4))
+                                Return New Bruch_UINT(_Convert.getUInteger(Buffer, TagOffset), _Convert.getUInteger(Buffer, TagOffset + 4))
                             Case Else
-                                Dim List(q - 1) As Bruch_UINT
+                                Dim List(ValueCount - 1) As Bruch_UINT
                                 Dim LB As Integer = List.GetUpperBound(0)
                                 For i As Integer = 0 To LB
-                                    List(i) = New Bruch_UINT(_Convert.getUInteger(h, m), _Convert.getUInteger(h, m + 4)) : m += 8
+                                    List(i) = New Bruch_UINT(_Convert.getUInteger(Buffer, TagOffset), _Convert.getUInteger(Buffer, TagOffset + 4)) : TagOffset += 8
                                 Next
                                 Return List
                         End Select
                     Case TIFF_IFDType.SBYTE
-                        Select Case q
+                        Select Case ValueCount
                             Case 1
-                                Return CType(h(m + 8), SByte)
+                                Return CType(Buffer(TagOffset + 8), SByte)
                             Case 2, 3, 4
-                                Return _Convert.getSByteArray(h, m + 8, q)
+                                Return _Convert.getSByteArray(Buffer, TagOffset + 8, ValueCount)
                             Case Else
-                                m = _Convert.getInteger(h, m + 8) + _ReadOffset
-                                CheckDataRange(h, m, q, 1)
-                                Return _Convert.getSByteArray(h, m, q)
+                                TagOffset = _Convert.getInteger(Buffer, TagOffset + 8) + _ReadOffset
+                                CheckDataRange(Buffer, TagOffset, ValueCount, 1)
+                                Return _Convert.getSByteArray(Buffer, TagOffset, ValueCount)
                         End Select
                     Case TIFF_IFDType.SSHORT
-                        Select Case q
+                        Select Case ValueCount
                             Case 1
-                                Return _Convert.getShort(h, m + 8)
+                                Return _Convert.getShort(Buffer, TagOffset + 8)
                             Case 2
-                                Return _Convert.getShortArray(h, m + 8, q)
+                                Return _Convert.getShortArray(Buffer, TagOffset + 8, ValueCount)
                             Case Else
-                                m = _Convert.getInteger(h, m + 8) + _ReadOffset
-                                CheckDataRange(h, m, q, 2)
-                                Return _Convert.getShortArray(h, m, q)
+                                TagOffset = _Convert.getInteger(Buffer, TagOffset + 8) + _ReadOffset
+                                CheckDataRange(Buffer, TagOffset, ValueCount, 2)
+                                Return _Convert.getShortArray(Buffer, TagOffset, ValueCount)
                         End Select
                     Case TIFF_IFDType.SLONG
-                        Dim x As Integer = q
+                        Dim x As Integer = ValueCount
                         Select Case x
                             Case 1
-                                Return _Convert.getInteger(h, m + 8)
+                                Return _Convert.getInteger(Buffer, TagOffset + 8)
                             Case Else
-                                m = _Convert.getInteger(h, m + 8) + _ReadOffset
-                                CheckDataRange(h, m, q, 4)
-                                Return _Convert.getIntegerArray(h, m, q)
+                                TagOffset = _Convert.getInteger(Buffer, TagOffset + 8) + _ReadOffset
+                                CheckDataRange(Buffer, TagOffset, ValueCount, 4)
+                                Return _Convert.getIntegerArray(Buffer, TagOffset, ValueCount)
                         End Select
                     Case TIFF_IFDType.SRATIONAL
-                        m = _Convert.getInteger(h, m + 8) + _ReadOffset
-                        CheckDataRange(h, m, q, 8)
-                        Dim x As Integer = q
+                        TagOffset = _Convert.getInteger(Buffer, TagOffset + 8) + _ReadOffset
+                        CheckDataRange(Buffer, TagOffset, ValueCount, 8)
+                        Dim x As Integer = ValueCount
                         Select Case x
                             Case 1
-                                Return New Bruch_INT(_Convert.getInteger(h, m), _Convert.getInteger(h, m + 4))
+                                Return New Bruch_INT(_Convert.getInteger(Buffer, TagOffset), _Convert.getInteger(Buffer, TagOffset + 4))
                             Case Else
-                                Dim List(q - 1) As Bruch_INT
+                                Dim List(ValueCount - 1) As Bruch_INT
                                 Dim LB As Integer = List.GetUpperBound(0)
                                 For i As Integer = 0 To LB
-                                    List(i) = New Bruch_INT(_Convert.getInteger(h, m), _Convert.getInteger(h, m + 4)) : m += 8
+                                    List(i) = New Bruch_INT(_Convert.getInteger(Buffer, TagOffset), _Convert.getInteger(Buffer, TagOffset + 4)) : TagOffset += 8
                                 Next
                                 Return List
                         End Select
                     Case TIFF_IFDType.FLOAT
-                        Dim x As Integer = q
+                        Dim x As Integer = ValueCount
                         Select Case x
                             Case 1
-                                Return _Convert.getSingle(h, m + 8)
+                                Return _Convert.getSingle(Buffer, TagOffset + 8)
                             Case Else
-                                m = _Convert.getInteger(h, m + 8) + _ReadOffset
-                                CheckDataRange(h, m, q, 4)
-                                Return _Convert.getSingleArray(h, m, q)
+                                TagOffset = _Convert.getInteger(Buffer, TagOffset + 8) + _ReadOffset
+                                CheckDataRange(Buffer, TagOffset, ValueCount, 4)
+                                Return _Convert.getSingleArray(Buffer, TagOffset, ValueCount)
                         End Select
                     Case TIFF_IFDType.DOUBLE
-                        Select Case q
+                        Select Case ValueCount
                             Case 1
-                                m = _Convert.getInteger(h, m + 8) + _ReadOffset
-                                CheckDataRange(h, m, q, 8)
-                                Return _Convert.getDouble(h, m)
+                                TagOffset = _Convert.getInteger(Buffer, TagOffset + 8) + _ReadOffset
+                                CheckDataRange(Buffer, TagOffset, ValueCount, 8)
+                                Return _Convert.getDouble(Buffer, TagOffset)
                             Case Else
-                                m = _Convert.getInteger(h, m + 8) + _ReadOffset
-                                CheckDataRange(h, m, q, 8)
-                                Return _Convert.getDoubleArray(h, m, q)
+                                TagOffset = _Convert.getInteger(Buffer, TagOffset + 8) + _ReadOffset
+                                CheckDataRange(Buffer, TagOffset, ValueCount, 8)
+                                Return _Convert.getDoubleArray(Buffer, TagOffset, ValueCount)
                         End Select
                     Case TIFF_IFDType.SUBIFD
-                        Dim x As Integer = q
+                        Dim x As Integer = ValueCount
                         Select Case x
                             Case 1
-                                Return New SmartTIFF.SmartIFD(Me, _Convert.getInteger(h, m + 8), _ReadOffset)
+                                Return New SmartTIFF.SmartIFD(Me, _Convert.getInteger(Buffer, TagOffset + 8), _ReadOffset)
                             Case Else
-                                m = _Convert.getInteger(h, m + 8) + _ReadOffset
-                                CheckDataRange(h, m, q, 4)
-                                Dim List(q - 1) As SmartTIFF.SmartIFD
+                                TagOffset = _Convert.getInteger(Buffer, TagOffset + 8) + _ReadOffset
+                                CheckDataRange(Buffer, TagOffset, ValueCount, 4)
+                                Dim List(ValueCount - 1) As SmartTIFF.SmartIFD
                                 Dim LB As Integer = List.GetUpperBound(0)
                                 For i As Integer = 0 To LB
-                                    List(i) = New SmartTIFF.SmartIFD(Me, _Convert.getInteger(h, m), _ReadOffset) : m += 4
+                                    List(i) = New SmartTIFF.SmartIFD(Me, _Convert.getInteger(Buffer, TagOffset), _ReadOffset) : TagOffset += 4
                                 Next
                                 Return List
                         End Select
@@ -673,8 +673,8 @@ Namespace RenraRia.Picture
                 Return Nothing
             End Function
 
-            Private Shared Sub CheckDataRange(h() As Byte, m As Integer, q As Integer, size As Integer)
-                If q < 0 OrElse m < 0 OrElse CLng(q) * size > CLng(h.Length) - m Then Throw New IndexOutOfRangeException(MTPhrases.kk)
+            Private Shared Sub CheckDataRange(Buffer() As Byte, Offset As Integer, Count As Integer, size As Integer)
+                If Count < 0 OrElse Offset < 0 OrElse CLng(Count) * size > CLng(Buffer.Length) - Offset Then Throw New IndexOutOfRangeException(MTPhrases.kk)
             End Sub
 
             ''' <summary>
@@ -685,15 +685,15 @@ Namespace RenraRia.Picture
             ''' <seealso cref="CalcOffsetOfTag(Integer)">Read the offset of a Tag.</seealso>
             ''' <seealso cref="TagType(Integer)">Return the IFDType of a given tag-nr.</seealso>
             Public Overloads Function Tag(ByVal TagNr As Integer) As UNI_Tag Implements UNI_IFD.Tag
-                Dim h As Int32 = CalcOffsetOfTag(TagNr)
-                If h = -1 Then Return Nothing
+                Dim TagOffset As Int32 = CalcOffsetOfTag(TagNr)
+                If TagOffset = -1 Then Return Nothing
                 Dim Temp() As Byte = _Root._Array
-                Dim t As TIFF_IFDType = CType(_Convert.getUShort(Temp, h + 2), TIFF_IFDType)
+                Dim FieldType As TIFF_IFDType = CType(_Convert.getUShort(Temp, TagOffset + 2), TIFF_IFDType)
                 Dim Result As New UNI_Tag
                 With Result
                     .Tag = CType(TagNr, ExifTag)
-                    .ValueType = t
-                    .Value = ReadData(Temp, h, t)
+                    .ValueType = FieldType
+                    .Value = ReadData(Temp, TagOffset, FieldType)
                 End With
                 Return Result
             End Function
@@ -707,15 +707,15 @@ Namespace RenraRia.Picture
             ''' <seealso cref="CalcOffsetOfTag(Integer)">Read the offset of a Tag.</seealso>
             ''' <seealso cref="TagType(Integer)">Return the IFDType of a given tag-nr.</seealso>
             Public Overloads Function Tag(ByVal TagNr As ExifTag) As UNI_Tag Implements UNI_IFD.Tag
-                Dim h As Int32 = CalcOffsetOfTag(CType(TagNr, UInt16))
-                If h = -1 Then Return Nothing
+                Dim TagOffset As Int32 = CalcOffsetOfTag(CType(TagNr, UInt16))
+                If TagOffset = -1 Then Return Nothing
                 Dim Temp() As Byte = _Root._Array
-                Dim t As TIFF_IFDType = CType(_Convert.getUShort(Temp, h + 2), TIFF_IFDType)
+                Dim FieldType As TIFF_IFDType = CType(_Convert.getUShort(Temp, TagOffset + 2), TIFF_IFDType)
                 Dim Result As New UNI_Tag
                 With Result
                     .Tag = TagNr
-                    .ValueType = t
-                    .Value = ReadData(Temp, h, t)
+                    .ValueType = FieldType
+                    .Value = ReadData(Temp, TagOffset, FieldType)
                 End With
                 Return Result
             End Function
@@ -743,9 +743,9 @@ Namespace RenraRia.Picture
             ''' </summary>
             ''' <param name="TagNr">One of the tag-numbers (e.g. 0x10F) defined by Adobe TIFF Revision 6.0.</param>
             Public Function TagLength(ByVal TagNr As Integer) As Integer Implements UNI_IFD.TagLength
-                Dim q As Int32 = Me.CalcOffsetOfTag(TagNr)
-                If q < 0 Then Return 0
-                Return _Convert.getInteger(_Root._Array, q + 4)
+                Dim TagOffset As Int32 = Me.CalcOffsetOfTag(TagNr)
+                If TagOffset < 0 Then Return 0
+                Return _Convert.getInteger(_Root._Array, TagOffset + 4)
             End Function
 
             ''' <summary>
@@ -753,9 +753,9 @@ Namespace RenraRia.Picture
             ''' </summary>
             ''' <param name="TagNr">A member of <see cref="ExifTag">ExifTag</see> enumeration.</param>
             Public Function TagLength(ByVal TagNr As ExifTag) As Integer Implements UNI_IFD.TagLength
-                Dim q As Int32 = Me.CalcOffsetOfTag(CType(TagNr, UInt16))
-                If q < 0 Then Return 0
-                Return _Convert.getInteger(_Root._Array, q + 4)
+                Dim TagOffset As Int32 = Me.CalcOffsetOfTag(CType(TagNr, UInt16))
+                If TagOffset < 0 Then Return 0
+                Return _Convert.getInteger(_Root._Array, TagOffset + 4)
             End Function
 
             ''' <summary>
@@ -763,9 +763,9 @@ Namespace RenraRia.Picture
             ''' </summary>
             ''' <param name="TagNr">One of the tag-numbers (e.g. 0x10F) defined by Adobe TIFF Revision 6.0.</param>
             Public Function TagType(ByVal TagNr As Integer) As TIFF_IFDType Implements UNI_IFD.TagType
-                Dim q As Integer = Me.CalcOffsetOfTag(TagNr)
-                If q < 0 Then Return TIFF_IFDType.Unknown
-                Return CType(_Convert.getUShort(_Root._Array, q + 2), TIFF_IFDType)
+                Dim TagOffset As Integer = Me.CalcOffsetOfTag(TagNr)
+                If TagOffset < 0 Then Return TIFF_IFDType.Unknown
+                Return CType(_Convert.getUShort(_Root._Array, TagOffset + 2), TIFF_IFDType)
             End Function
 
             ''' <summary>
@@ -773,23 +773,23 @@ Namespace RenraRia.Picture
             ''' </summary>
             ''' <param name="TagNr">A member of <see cref="ExifTag">ExifTag</see> enumeration.</param>
             Public Function TagType(ByVal TagNr As ExifTag) As TIFF_IFDType Implements UNI_IFD.TagType
-                Dim q As Integer = Me.CalcOffsetOfTag(CType(TagNr, UInt16))
-                If q < 0 Then Return TIFF_IFDType.Unknown
-                Return CType(_Convert.getUShort(_Root._Array, q + 2), TIFF_IFDType)
+                Dim TagOffset As Integer = Me.CalcOffsetOfTag(CType(TagNr, UInt16))
+                If TagOffset < 0 Then Return TIFF_IFDType.Unknown
+                Return CType(_Convert.getUShort(_Root._Array, TagOffset + 2), TIFF_IFDType)
             End Function
 
             ''' <summary>
             ''' Sets the Value of a given Tag-Number.
             ''' </summary>
             ''' <param name="TagNr">One of the tag-numbers (e.g. 0x10F) defined by Adobe TIFF Revision 6.0.</param>
-            ''' <param name="h">The relative start-position of tag-data to write. For instance 2 if the last two-byte value is not to be rewritten</param>
-            Default Public Overloads WriteOnly Property TagValueWrite(ByVal TagNr As Integer, Optional h As Integer = 0) As Object
+            ''' <param name="Position">The relative start-position of tag-data to write. For instance 2 if the last two-byte value is not to be rewritten</param>
+            Default Public Overloads WriteOnly Property TagValueWrite(ByVal TagNr As Integer, Optional Position As Integer = 0) As Object
                 Set(value As Object)
-                    Dim q As Integer = Me.CalcOffsetOfTag(TagNr)
-                    If q = -1 Then Exit Property
+                    Dim TagOffset As Integer = Me.CalcOffsetOfTag(TagNr)
+                    If TagOffset = -1 Then Exit Property
                     Dim Temp() As Byte = _Root._Array
-                    Dim t As TIFF_IFDType = CType(_Convert.getUShort(Temp, q + 2), TIFF_IFDType)
-                    Me.WriteData(Temp, q, t, value, h)
+                    Dim FieldType As TIFF_IFDType = CType(_Convert.getUShort(Temp, TagOffset + 2), TIFF_IFDType)
+                    Me.WriteData(Temp, TagOffset, FieldType, value, Position)
                 End Set
             End Property
 
@@ -800,11 +800,11 @@ Namespace RenraRia.Picture
             ''' <seealso cref="TagLength(Integer)">Number of elements that will be read in this function.</seealso>
             ''' <seealso cref="CalcOffsetOfTag(Integer)">Offset-Address of Tag in relation to UNI_IFD.StartOffset.</seealso>
             Public Overloads Function TagValue(ByVal TagNr As Integer) As Object Implements UNI_IFD.TagValue
-                Dim h As Integer = Me.CalcOffsetOfTag(TagNr)
-                If h = -1 Then Return Nothing
+                Dim TagOffset As Integer = Me.CalcOffsetOfTag(TagNr)
+                If TagOffset = -1 Then Return Nothing
                 Dim Temp() As Byte = _Root._Array
-                Dim q As TIFF_IFDType = CType(_Convert.getUShort(Temp, h + 2), TIFF_IFDType)
-                Return Me.ReadData(Temp, h, q)
+                Dim FieldType As TIFF_IFDType = CType(_Convert.getUShort(Temp, TagOffset + 2), TIFF_IFDType)
+                Return Me.ReadData(Temp, TagOffset, FieldType)
             End Function
 
             ''' <summary>
@@ -814,11 +814,11 @@ Namespace RenraRia.Picture
             ''' <seealso cref="TagLength(Integer)">Number of elements that will be read in this function.</seealso>
             ''' <seealso cref="CalcOffsetOfTag(Integer)">Offset-Address of Tag in relation to UNI_IFD.StartOffset.</seealso>
             Public Overloads Function TagValue(ByVal TagNr As ExifTag) As Object Implements UNI_IFD.TagValue
-                Dim h As Integer = Me.CalcOffsetOfTag(CType(TagNr, UInt16))
-                If h = -1 Then Return Nothing
+                Dim TagOffset As Integer = Me.CalcOffsetOfTag(CType(TagNr, UInt16))
+                If TagOffset = -1 Then Return Nothing
                 Dim Temp() As Byte = _Root._Array
-                Dim q As TIFF_IFDType = CType(_Convert.getUShort(Temp, h + 2), TIFF_IFDType)
-                Return Me.ReadData(Temp, h, q)
+                Dim FieldType As TIFF_IFDType = CType(_Convert.getUShort(Temp, TagOffset + 2), TIFF_IFDType)
+                Return Me.ReadData(Temp, TagOffset, FieldType)
             End Function
 
             ''' <summary>
@@ -827,10 +827,10 @@ Namespace RenraRia.Picture
             ''' <param name="TagNr">A member of <see cref="ExifTag">ExifTag</see> enumeration.</param>
             ''' <seealso cref="TagLength(Integer)">Number of elements that will be read in this function.</seealso>
             ''' <seealso cref="CalcOffsetOfTag(Integer)">Offset-Address of Tag in relation to UNI_IFD.StartOffset.</seealso>
-            Public Overloads Function TagValue(ByVal TagNr As ExifTag, h As TIFF_IFDType) As Object
-                Dim q As Integer = Me.CalcOffsetOfTag(CType(TagNr, UInt16))
-                If q = -1 Then Return Nothing
-                Return Me.ReadData(_Root._Array, q, h)
+            Public Overloads Function TagValue(ByVal TagNr As ExifTag, FieldType As TIFF_IFDType) As Object
+                Dim TagOffset As Integer = Me.CalcOffsetOfTag(CType(TagNr, UInt16))
+                If TagOffset = -1 Then Return Nothing
+                Return Me.ReadData(_Root._Array, TagOffset, FieldType)
             End Function
 
             ''' <summary>
