@@ -10,12 +10,12 @@ Namespace RenraRia.Picture
 
 #Region "EXIF, ICC Management"
 
-        Public Function ExifImport(ByVal H As Tiff) As Boolean
-            If H Is Nothing Then Return False
+        Public Function ExifImport(ByVal Source As Tiff) As Boolean
+            If Source Is Nothing Then Return False
             If TryCast(_Tiff, SmartTIFF) IsNot Nothing Then ReadExifMarker(_ExifMarker)
             If Not HasExif() Then ExifCreate()
             CType(_Tiff, Tiff).UseEXIF3UTFTagTypes = Me.UseEXIF3UTFTagTypes
-            Return CType(_Tiff, Tiff).ExifImport(H, 42, "EXIF", True)
+            Return CType(_Tiff, Tiff).ExifImport(Source, 42, "EXIF", True)
         End Function
 
         Public Function THMExport() As Binary
@@ -242,20 +242,20 @@ Namespace RenraRia.Picture
             Return True
         End Function
 
-        Private Function MPOCreateLargeThumb(B As Bitmap) As Bitmap
-            If B Is Nothing Then Return Nothing
+        Private Function MPOCreateLargeThumb(Source As Bitmap) As Bitmap
+            If Source Is Nothing Then Return Nothing
             Try
-                Dim s As New Size(640, 480), m As Double, i2 As Integer
-                m = B.Width / B.Height
-                If B.Width >= B.Height Then
-                    i2 = CInt(640 / m)
+                Dim s As New Size(640, 480), Ratio As Double, i2 As Integer
+                Ratio = Source.Width / Source.Height
+                If Source.Width >= Source.Height Then
+                    i2 = CInt(640 / Ratio)
                     If i2 <= 480 Then
                         s.Height = i2
                     Else
-                        s.Width = CInt(480 * m)
+                        s.Width = CInt(480 * Ratio)
                     End If
                 Else
-                    s.Width = CInt(480 * m)
+                    s.Width = CInt(480 * Ratio)
                 End If
                 Dim bmp As New Bitmap(s.Width, s.Height, Imaging.PixelFormat.Format24bppRgb)
                 Using g As Graphics = Graphics.FromImage(bmp)
@@ -263,7 +263,7 @@ Namespace RenraRia.Picture
                         .CompositingMode = CompositingMode.SourceCopy
                         .CompositingQuality = CompositingQuality.GammaCorrected
                         .InterpolationMode = InterpolationMode.HighQualityBicubic
-                        .DrawImage(B, New Rectangle(Point.Empty, s), New Rectangle(Point.Empty, B.Size), GraphicsUnit.Pixel)
+                        .DrawImage(Source, New Rectangle(Point.Empty, s), New Rectangle(Point.Empty, Source.Size), GraphicsUnit.Pixel)
                     End With
                 End Using
                 Return bmp
@@ -272,20 +272,20 @@ Namespace RenraRia.Picture
             End Try
         End Function
 
-        Private Function MPOCreateLargeThumb2(B As Bitmap) As Bitmap
-            If B Is Nothing Then Return Nothing
+        Private Function MPOCreateLargeThumb2(Source As Bitmap) As Bitmap
+            If Source Is Nothing Then Return Nothing
             Try
-                Dim s As New Size(1920, 1080), m As Double, i2 As Integer
-                m = B.Width / B.Height
-                If B.Width >= B.Height Then
-                    i2 = CInt(1920 / m)
+                Dim s As New Size(1920, 1080), Ratio As Double, i2 As Integer
+                Ratio = Source.Width / Source.Height
+                If Source.Width >= Source.Height Then
+                    i2 = CInt(1920 / Ratio)
                     If i2 <= 1080 Then
                         s.Height = i2
                     Else
-                        s.Width = CInt(1080 * m)
+                        s.Width = CInt(1080 * Ratio)
                     End If
                 Else
-                    s.Width = CInt(1080 * m)
+                    s.Width = CInt(1080 * Ratio)
                 End If
                 Dim bmp As New Bitmap(s.Width, s.Height, Imaging.PixelFormat.Format24bppRgb)
                 Using g As Graphics = Graphics.FromImage(bmp)
@@ -293,7 +293,7 @@ Namespace RenraRia.Picture
                         .CompositingMode = CompositingMode.SourceCopy
                         .CompositingQuality = CompositingQuality.GammaCorrected
                         .InterpolationMode = InterpolationMode.HighQualityBicubic
-                        .DrawImage(B, New Rectangle(Point.Empty, s), New Rectangle(Point.Empty, B.Size), GraphicsUnit.Pixel)
+                        .DrawImage(Source, New Rectangle(Point.Empty, s), New Rectangle(Point.Empty, Source.Size), GraphicsUnit.Pixel)
                     End With
                 End Using
                 Return bmp
@@ -302,8 +302,8 @@ Namespace RenraRia.Picture
             End Try
         End Function
 
-        Public Function MPOAddStereoPicture(H As JPEG, Rotation As Bruch_INT, Convergence As Bruch_INT, Distance As Bruch_UINT) As Boolean
-            If H.Width() <> Width() OrElse H.Height() <> Height() Then Return False
+        Public Function MPOAddStereoPicture(StereoPicture As JPEG, Rotation As Bruch_INT, Convergence As Bruch_INT, Distance As Bruch_UINT) As Boolean
+            If StereoPicture.Width() <> Width() OrElse StereoPicture.Height() <> Height() Then Return False
             If Rotation Is Nothing Then Rotation = New Bruch_INT(0, 1) 'Default
             If Convergence Is Nothing Then Convergence = New Bruch_INT(22, 10) 'Default (edge of picture)
             If _MPF Is Nothing Then
@@ -321,13 +321,13 @@ Namespace RenraRia.Picture
                 .TagAdd(CType(&HB205US, ExifTag), Rotation, TIFF_IFDType.ssRATIONAL)
                 .TagAdd(CType(&HB206US, ExifTag), Distance.Clone, TIFF_IFDType.ssRATIONAL)
             End With
-            _MPOJPEGs.Add(H)
+            _MPOJPEGs.Add(StereoPicture)
 
             Dim m As New MPEntry With {.MPTypeCode = MPTypeCode.MultiFrameImageDisparity, .ImageDataFormat = MPFileFormat.JPEG}
             _MPEntries.Add(m)
-            H.ClearAll3DData()
-            H.CreateMPO(MPOStructureType.Property, 0)
-            With H.MPOPropertyIFD()
+            StereoPicture.ClearAll3DData()
+            StereoPicture.CreateMPO(MPOStructureType.Property, 0)
+            With StereoPicture.MPOPropertyIFD()
                 .TagAdd(CType(&HB101US, ExifTag), MPOEntries.Count, TIFF_IFDType.ssLONG)
                 .TagAdd(CType(&HB204US, ExifTag), 1, TIFF_IFDType.ssLONG)
                 .TagAdd(CType(&HB205US, ExifTag), Convergence, TIFF_IFDType.ssRATIONAL)

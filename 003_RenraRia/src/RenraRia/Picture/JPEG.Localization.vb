@@ -221,12 +221,12 @@ Partial Public Class JPEG
 #End If
     End Sub
 
-    ''' <param name="M">JPEG Marker.</param>
+    ''' <param name="MarkerType">JPEG Marker.</param>
     ''' <param name="BytesFromZero">0 (Zero) based occurrence of the marker.</param>
-    Default Public Property Marker(M As JPEG_Marker, Optional BytesFromZero As Integer = 0) As JPEGMarker
+    Default Public Property Marker(MarkerType As JPEG_Marker, Optional BytesFromZero As Integer = 0) As JPEGMarker
         Get
             If BytesFromZero < 0 Then BytesFromZero = 0
-            Dim MarkerSearch As New MarkerFilter(M)
+            Dim MarkerSearch As New MarkerFilter(MarkerType)
             Dim MarkerPos As Integer = -1
             Dim pos As Integer
             Try
@@ -242,7 +242,7 @@ Partial Public Class JPEG
         Set(ByVal Value As JPEGMarker)
             If BytesFromZero < 0 Then BytesFromZero = 0
             Try
-                Dim MarkerSearch As New MarkerFilter(M)
+                Dim MarkerSearch As New MarkerFilter(MarkerType)
                 Dim MarkerPos As Integer = -1
                 Try
                     For pos As Integer = 0 To BytesFromZero
