@@ -127,9 +127,9 @@ Namespace RenraRia.Picture
         ''' Takes over the metadata of another TIFF: the tags of its first page that do not describe the image data,
         ''' with the Exif, GPS and interoperability IFDs (copied); tags of the same number are replaced.
         ''' </summary>
-        Public Function ExifImport(ByVal H As Tiff, Optional ByVal ID As UShort = ID_TIFF, Optional ByVal Name As String = "EXIF", Optional ByVal MetaDataOnly As Boolean = True) As Boolean
-            If H Is Nothing OrElse H.Pages = 0 Then Return False
-            Dim src As IFD = H.Page(0)
+        Public Function ExifImport(ByVal Source As Tiff, Optional ByVal ID As UShort = ID_TIFF, Optional ByVal Name As String = "EXIF", Optional ByVal MetaDataOnly As Boolean = True) As Boolean
+            If Source Is Nothing OrElse Source.Pages = 0 Then Return False
+            Dim src As IFD = Source.Page(0)
             If mv_IFD Is Nothing Then
                 mv_IFD = New IFD(Me, Me, "")
                 mv_IFD.PageNr = 0
