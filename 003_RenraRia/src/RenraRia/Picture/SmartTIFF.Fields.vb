@@ -15,8 +15,8 @@ Namespace RenraRia.Picture
     ''' Texts of the exceptions that SmartTIFF throws.
     ''' </summary>
     Friend Module MTPhrases
-        Friend Const kl As String = "Wrong tag count value: "
-        Friend Const kk As String = "Access on Offset is out of Index."
-        Friend Const gf As String = "Unsupported Tag type detected: "
+        Friend Const WrongTagCount As String = "Wrong tag count value: "
+        Friend Const OffsetOutOfIndex As String = "Access on Offset is out of Index."
+        Friend Const UnsupportedTagType As String = "Unsupported Tag type detected: "
     End Module
 End Namespace

@@ -35,7 +35,7 @@ Namespace RenraRia.Picture
                 Dim Temp() As Byte = _Parent.Root()._Array
                 _Convert = _Parent.Root()._Convert
                 _TagCount = _Convert.getUShort(Temp, Offset + ReadOffset)
-                If _TagCount > 1024 Then Throw New ApplicationException(MTPhrases.kl + _TagCount.ToString)
+                If _TagCount > 1024 Then Throw New ApplicationException(MTPhrases.WrongTagCount + _TagCount.ToString)
                 Try
                     'Folgende IFD suchen:
                     Offset += 2 + (_TagCount * 12)
@@ -107,7 +107,7 @@ Namespace RenraRia.Picture
                 End If
                 Select Case Type
                     Case TIFF_IFDType.BYTE, TIFF_IFDType.UNDEFINED
-                        If (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= w) = False AndAlso (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= 4) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
+                        If (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= w) = False AndAlso (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= 4) = False Then Throw New IndexOutOfRangeException(MTPhrases.OffsetOutOfIndex)
                         Select Case w
                             Case 1, 2, 3, 4
                                 Select Case x
@@ -150,7 +150,7 @@ Namespace RenraRia.Picture
                     Case TIFF_IFDType.ASCIIZ
                         Value = String.Concat(CType(Value, String), ControlChars.NullChar)
                         x = CStr(Value).Length
-                        If 1 <= CInt(Position + x) AndAlso CInt(Position + x) <= w = False AndAlso 1 <= CInt(Position + x) AndAlso CInt(Position + x) <= 3 = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
+                        If 1 <= CInt(Position + x) AndAlso CInt(Position + x) <= w = False AndAlso 1 <= CInt(Position + x) AndAlso CInt(Position + x) <= 3 = False Then Throw New IndexOutOfRangeException(MTPhrases.OffsetOutOfIndex)
                         Select Case w
                             Case 1, 2, 3, 4
                                 Convert.setString(Buffer, TagOffset + 8 + Position, CStr(Value))
@@ -162,7 +162,7 @@ Namespace RenraRia.Picture
                                 Exit Sub
                         End Select
                     Case TIFF_IFDType.SHORT
-                        If (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= w) = False AndAlso (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= 2) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
+                        If (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= w) = False AndAlso (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= 2) = False Then Throw New IndexOutOfRangeException(MTPhrases.OffsetOutOfIndex)
                         Select Case w
                             Case 1, 2
                                 Select Case x
@@ -200,7 +200,7 @@ Namespace RenraRia.Picture
                                 Exit Sub
                         End Select
                     Case TIFF_IFDType.LONG
-                        If (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= w) = False AndAlso (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= 1) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
+                        If (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= w) = False AndAlso (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= 1) = False Then Throw New IndexOutOfRangeException(MTPhrases.OffsetOutOfIndex)
                         Select Case w
                             Case 1
                                 _Convert.setUInteger(Buffer, TagOffset + 8, CType(Value, UInt32)) : Exit Sub
@@ -221,7 +221,7 @@ Namespace RenraRia.Picture
                                 Exit Sub
                         End Select
                     Case TIFF_IFDType.RATIONAL
-                        If (CInt(Position + x) <= w) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
+                        If (CInt(Position + x) <= w) = False Then Throw New IndexOutOfRangeException(MTPhrases.OffsetOutOfIndex)
                         TagOffset = _Convert.getInteger(Buffer, TagOffset + 8) + _ReadOffset
                         Select Case True
                             Case Value Is Nothing
@@ -278,7 +278,7 @@ Namespace RenraRia.Picture
                         End Select
                         Exit Sub
                     Case TIFF_IFDType.SBYTE
-                        If (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= w) = False AndAlso (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= 4) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
+                        If (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= w) = False AndAlso (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= 4) = False Then Throw New IndexOutOfRangeException(MTPhrases.OffsetOutOfIndex)
                         Select Case w
                             Case 1, 2, 3, 4
                                 Select Case x
@@ -314,7 +314,7 @@ Namespace RenraRia.Picture
                                 Exit Sub
                         End Select
                     Case TIFF_IFDType.SSHORT
-                        If (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= w) = False AndAlso (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= 2) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
+                        If (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= w) = False AndAlso (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= 2) = False Then Throw New IndexOutOfRangeException(MTPhrases.OffsetOutOfIndex)
                         Select Case w
                             Case 1, 2
                                 Select Case x
@@ -350,7 +350,7 @@ Namespace RenraRia.Picture
                                 Exit Sub
                         End Select
                     Case TIFF_IFDType.SLONG
-                        If (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= w) = False AndAlso (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= 1) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
+                        If (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= w) = False AndAlso (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= 1) = False Then Throw New IndexOutOfRangeException(MTPhrases.OffsetOutOfIndex)
                         Select Case w
                             Case 1
                                 _Convert.setInteger(Buffer, TagOffset + 8, CType(Value, Int32)) : Exit Sub
@@ -370,7 +370,7 @@ Namespace RenraRia.Picture
                                 Exit Sub
                         End Select
                     Case TIFF_IFDType.SRATIONAL
-                        If (CInt(Position + x) <= w) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
+                        If (CInt(Position + x) <= w) = False Then Throw New IndexOutOfRangeException(MTPhrases.OffsetOutOfIndex)
                         TagOffset = _Convert.getInteger(Buffer, TagOffset + 8) + _ReadOffset
                         Select Case True
                             Case Value Is Nothing
@@ -428,7 +428,7 @@ Namespace RenraRia.Picture
                         End Select
                         Exit Sub
                     Case TIFF_IFDType.FLOAT
-                        If (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= w) = False AndAlso (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= 1) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
+                        If (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= w) = False AndAlso (1 <= CInt(Position + x)) AndAlso (CInt(Position + x) <= 1) = False Then Throw New IndexOutOfRangeException(MTPhrases.OffsetOutOfIndex)
                         Select Case w
                             Case 1
                                 _Convert.setSingle(Buffer, TagOffset + 8, CType(Value, Single)) : Exit Sub
@@ -448,7 +448,7 @@ Namespace RenraRia.Picture
                                 Exit Sub
                         End Select
                     Case TIFF_IFDType.DOUBLE
-                        If (CInt(Position + x) <= w) = False Then Throw New IndexOutOfRangeException(MTPhrases.kk)
+                        If (CInt(Position + x) <= w) = False Then Throw New IndexOutOfRangeException(MTPhrases.OffsetOutOfIndex)
                         TagOffset = _Convert.getInteger(Buffer, TagOffset + 8) + _ReadOffset
                         Select Case True
                             Case Value Is Nothing
@@ -506,7 +506,7 @@ Namespace RenraRia.Picture
                         End Select
                         Exit Sub
                 End Select
-                Throw New NotSupportedException(MTPhrases.gf + Type.ToString)
+                Throw New NotSupportedException(MTPhrases.UnsupportedTagType + Type.ToString)
             End Sub
 
             ''' <summary>
@@ -674,7 +674,7 @@ Namespace RenraRia.Picture
             End Function
 
             Private Shared Sub CheckDataRange(Buffer() As Byte, Offset As Integer, Count As Integer, size As Integer)
-                If Count < 0 OrElse Offset < 0 OrElse CLng(Count) * size > CLng(Buffer.Length) - Offset Then Throw New IndexOutOfRangeException(MTPhrases.kk)
+                If Count < 0 OrElse Offset < 0 OrElse CLng(Count) * size > CLng(Buffer.Length) - Offset Then Throw New IndexOutOfRangeException(MTPhrases.OffsetOutOfIndex)
             End Sub
 
             ''' <summary>
