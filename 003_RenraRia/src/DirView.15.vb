@@ -118,14 +118,14 @@ Partial Public Class DirView
 #End Region
 
   Private Delegate Sub bt(ByVal p0 As Boolean)
-  Private Delegate Sub bv(ByVal p0 As String, ByVal p1 As Color)
-  Private Delegate Sub bw(ByVal p0 As Color)
+  Private Delegate Sub StatusSetCallback(ByVal Text As String, ByVal TextColor As Color)
+  Private Delegate Sub StatusColorCallback(ByVal TextColor As Color)
   Private Delegate Function bz() As TreeNode
   Private Delegate Function ca(ByVal p0 As TreeNode, ByRef p1 As Exception) As Boolean
   Private Delegate Sub ck(ByVal p0 As Boolean)
-  Private Delegate Function cl(ByVal p0 As TreeNode, ByVal p1 As Boolean, ByVal p2 As Boolean) As Boolean
+  Private Delegate Function SeekFolderDirsCallback(ByVal Node As TreeNode, ByVal Deletes As Boolean, ByVal SuspendView As Boolean) As Boolean
   Private Delegate Sub co(ByVal p0 As TreeNode)
-  Private Delegate Function bx(ByVal p0 As String, ByVal Refresh As Boolean) As Boolean
+  Private Delegate Function SelectPathCallback(ByVal Path As String, ByVal Refresh As Boolean) As Boolean
 
   Public Delegate Sub InvokeChangeFolder()
 
@@ -145,8 +145,8 @@ Partial Public Class DirView
 
 #Region "[Public]"
 
-  Private Delegate Sub cb(ByVal Picture As Drawing.Image, ByVal Name As String)
-  Private Delegate Sub cc(ByVal p0 As TreeNode, ByVal p1 As String, ByVal p2 As String, ByVal p3 As String)
+  Private Delegate Sub AddTriStateImageCallback(ByVal Picture As Drawing.Image, ByVal Name As String)
+  Private Delegate Sub SetNodeImageKeyCallback(ByVal Node As TreeNode, ByVal NodeText As String, ByVal Key As String, ByVal SelectedKey As String)
   Private Delegate Sub cj()
 
   Partial Private Class DriveInfoEnumerator
@@ -341,10 +341,10 @@ Partial Public Class DirView
 
   End Class
 
-  Private Class ci
+  Private Class DriveReadyTest
     Implements IDisposable
 
-#Region "ci: Member"
+#Region "DriveReadyTest: Member"
 
     Private _DriveInfo As DriveInfo
     Private _Thread As Thread
@@ -355,7 +355,7 @@ Partial Public Class DirView
 
 #End Region
 
-#Region "ci: Methoden"
+#Region "DriveReadyTest: Methoden"
 
 #Region "Private"
 
@@ -431,7 +431,7 @@ Partial Public Class DirView
 
 #End Region
 
-#Region "ci: Eigenschaften"
+#Region "DriveReadyTest: Eigenschaften"
 
 #Region "[Public]"
 
@@ -459,7 +459,7 @@ Partial Public Class DirView
 
   End Class
 
-  Private Class cn
+  Private Class SeekFolderDirsArgs
     Public Node As TreeNode
     Public Deletes As Boolean = True
     Public SuspendView As Boolean = False

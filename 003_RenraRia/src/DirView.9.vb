@@ -204,9 +204,9 @@ Partial Public Class DirView
     Private Sub FillDrives()
         _NodeComputer.Nodes.Clear()
 
-        Dim allDrives As List(Of ci) = New List(Of ci)
+        Dim allDrives As List(Of DriveReadyTest) = New List(Of DriveReadyTest)
         For Each onedrive As DriveInfo In My.Computer.FileSystem.Drives
-            allDrives.Add(New ci(onedrive))
+            allDrives.Add(New DriveReadyTest(onedrive))
         Next
 
         Dim DriveRes As RenraRia.MessageBox.eButton

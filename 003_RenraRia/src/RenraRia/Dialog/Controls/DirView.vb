@@ -185,7 +185,7 @@ Partial Public Class DirView
 
     Public Sub StatusSet(ByVal Text As String, ByVal TextColor As Color)
         If _Status IsNot Nothing Then
-            Me.Invoke(New bv(AddressOf InvokeStatusSet), New Object() {Text, TextColor})
+            Me.Invoke(New StatusSetCallback(AddressOf InvokeStatusSet), New Object() {Text, TextColor})
         End If
     End Sub
 
@@ -197,7 +197,7 @@ Partial Public Class DirView
                 Text = Text.Substring(Pos + 1)
             End If
         End If
-        Me.Invoke(New bv(AddressOf InvokeStatusSet), New Object() {Text, _StatusForeColor})
+        Me.Invoke(New StatusSetCallback(AddressOf InvokeStatusSet), New Object() {Text, _StatusForeColor})
     End Sub
 
     Private Sub InvokeStatusSet(ByVal Text As String, ByVal TextColor As Color)
@@ -209,7 +209,7 @@ Partial Public Class DirView
     Public Sub StatusColor(ByVal TextColor As Color)
         Try
             If _Status IsNot Nothing Then
-                Me.Invoke(New bw(AddressOf InvokeStatusColor), New Object() {TextColor})
+                Me.Invoke(New StatusColorCallback(AddressOf InvokeStatusColor), New Object() {TextColor})
             End If
         Catch
         End Try
@@ -227,7 +227,7 @@ Partial Public Class DirView
                 If Me.IsDisposed Then
                     Return False
                 Else
-                    Return CBool(Me.Invoke(New bx(AddressOf SelectPathInternal), New Object() {Path, Refresh}))
+                    Return CBool(Me.Invoke(New SelectPathCallback(AddressOf SelectPathInternal), New Object() {Path, Refresh}))
                 End If
             Else
                 Return SelectPathInternal(Path, False)
