@@ -73,7 +73,7 @@ Partial Public Class FTPControl
 
 #Region "FTPControl (class events)"
     Private Sub FTP_DownLoadFileFinished(FTPEs As FtpState) Handles _FTP.DownLoadFileFinished, _FTP.UpLoadFileFinished
-        lvTransAction.Invoke(New jc(AddressOf FileDirectoryCreation), FTPEs)
+        lvTransAction.Invoke(New FileDirectoryCreationCallback(AddressOf FileDirectoryCreation), FTPEs)
     End Sub
 
     Private Sub FTP_UpLoadFinished() Handles _FTP.UpLoadFinished

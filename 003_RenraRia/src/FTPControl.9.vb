@@ -527,7 +527,7 @@ Partial Public Class FTPControl
             _Uri = FileUri
             _Credentials = Credentials
             _UseSSL = UseSSL
-            _Thread = New Thread(AddressOf fds)
+            _Thread = New Thread(AddressOf LoadInfos)
             _Thread.Start()
         End Sub
 

@@ -33,7 +33,7 @@ Partial Public Class FTPControl
     Partial Private Class PreviewInfoLoader
         Implements IDisposable
 
-        Private Sub fds()
+        Private Sub LoadInfos()
             Try
                 _Stream = New FTPBufferedReadFileStream(_Uri, _Credentials, _UseSSL)
             Catch
@@ -210,8 +210,8 @@ Partial Public Class FTPControl
             GC.SuppressFinalize(Me)
         End Sub
 
-        Public Delegate Sub InfoErrorEventHandler(p0 As PreviewInfoLoader, p1 As String)
-        Public Delegate Sub InfoReadyEventHandler(p0 As PreviewInfoLoader, p1 As String)
+        Public Delegate Sub InfoErrorEventHandler(sender As PreviewInfoLoader, Message As String)
+        Public Delegate Sub InfoReadyEventHandler(sender As PreviewInfoLoader, Message As String)
 
     End Class
 
@@ -325,21 +325,21 @@ Partial Public Class FTPControl
         [Continue]
     End Enum
 
-    Public Delegate Sub DelegateSubBoolean(p0 As Boolean)
+    Public Delegate Sub DelegateSubBoolean(Value As Boolean)
 
     Public Delegate Sub RefreshFileSystemEventHandler()
 
     Private Delegate Sub DelegateSubString(Text As String)
     Private Delegate Sub iw()
-    Private Delegate Sub ix(p0 As List(Of FTPListItem), p1 As TreeNode, p2 As String)
+    Private Delegate Sub DirectoryListShowCallback(Files As List(Of FTPListItem), ParentNode As TreeNode, Path As String)
     Private Delegate Function iy(Files() As String) As Boolean
     Private Delegate Function DelegateFunctionTreeNode() As TreeNode
-    Private Delegate Function DelegateFunctionIntegerTreeNode(p0 As Integer) As TreeNode
-    Private Delegate Sub DelegateSubListViewItem(p0 As ListViewItem, p1 As ProgressBar, p2 As Label)
-    Private Delegate Sub jc(p0 As FtpState)
+    Private Delegate Function DelegateFunctionIntegerTreeNode(Index As Integer) As TreeNode
+    Private Delegate Sub DelegateSubListViewItem(Item As ListViewItem, pbr As ProgressBar, lbl As Label)
+    Private Delegate Sub FileDirectoryCreationCallback(State As FtpState)
     Private Delegate Sub jd()
     Private Delegate Sub je(p0 As Boolean)
     Private Delegate Function GetListViewItemCallback() As ListViewItem
     Private Delegate Function GetTreeViewItemCallback() As TreeNode
-    Private Delegate Sub LoadPreviewInfoToGuiCallback(p0 As Integer)
+    Private Delegate Sub LoadPreviewInfoToGuiCallback(Index As Integer)
 End Class
