@@ -317,7 +317,7 @@ Namespace Thumbnail
             End Try
         End Sub
 
-        Private Sub elu(sender As Object, e As LabelEditEventArgs) Handles mv_FileView.AfterLabelEdit
+        Private Sub mv_FileView_AfterLabelEdit(sender As Object, e As LabelEditEventArgs) Handles mv_FileView.AfterLabelEdit
             Me.mv_FileView.LabelEdit = False
 
             If String.IsNullOrEmpty(e.Label) = True Then
