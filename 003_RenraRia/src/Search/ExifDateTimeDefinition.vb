@@ -18,22 +18,22 @@ Public MustInherit Class ExifDateTimeDefinitionMaster
 #Region "  --- functions ---"
 
     ''' <summary>
-    ''' Tests given object <paramref name="h"/> and returns <c>true</c> if this object has the same value as contained in this search class.
+    ''' Tests given object <paramref name="Value"/> and returns <c>true</c> if this object has the same value as contained in this search class.
     ''' </summary>
-    ''' <remarks>If the Value <paramref name="h"/> is a <see cref="String"/>, then generally only a Substring has to be identical 
-    ''' with the internal Value-<see cref="String"/>. ) With a given <paramref name="h"/> of the type <see cref="DateTime"/> 
+    ''' <remarks>If the Value <paramref name="Value"/> is a <see cref="String"/>, then generally only a Substring has to be identical 
+    ''' with the internal Value-<see cref="String"/>. ) With a given <paramref name="Value"/> of the type <see cref="DateTime"/> 
     ''' special handling for substrings will be done (derived classes).</remarks>
-    ''' <param name="h">The Value to test with. Accepted types: String, DateTime.</param>
+    ''' <param name="Value">The Value to test with. Accepted types: String, DateTime.</param>
     ''' <returns>Boolean result.</returns>
-    Overridable Function Test(h As Object) As Boolean Implements SearchDefinition.Test
-        If TypeOf h Is String Then
+    Overridable Function Test(Value As Object) As Boolean Implements SearchDefinition.Test
+        If TypeOf Value Is String Then
             ' The whole string has to hash equal to the stored value, so no substring matching
             ' happens at this level. Equal strings always match.
-            Return _HashCode = DirectCast(h, String).GetHashCode
-        ElseIf TypeOf h Is DateTime Then
+            Return _HashCode = DirectCast(Value, String).GetHashCode
+        ElseIf TypeOf Value Is DateTime Then
             Try
-                ' If eqm returns Nothing, GetHashCode throws and the Catch turns that into False.
-                Return _HashCode = eqm(h).GetHashCode
+                ' If FormatExifDateTime returns Nothing, GetHashCode throws and the Catch turns that into False.
+                Return _HashCode = FormatExifDateTime(Value).GetHashCode
             Catch
                 Return False
             End Try
@@ -50,19 +50,19 @@ Public MustInherit Class ExifDateTimeDefinitionMaster
 #Region "  --- private/protected functions ---"
 
     ''' <summary>
-    ''' Parses given String <paramref name="h"/> and returns a <see cref="DateTime"/> value.
+    ''' Parses given String <paramref name="Text"/> and returns a <see cref="DateTime"/> value.
     ''' </summary>
     ''' <remarks>Returns <see cref="DateTime.MinValue"/> on error.</remarks>
-    ''' <param name="h">Exif dateTime String to parse.</param>
+    ''' <param name="Text">Exif dateTime String to parse.</param>
     ''' <returns>DateTime result of parsed string</returns>
-    Protected Function eql(h As String) As DateTime
+    Protected Function ParseExifDateTime(Text As String) As DateTime
         Try
             ' Fixed positions: year at 0-3, month 5-6, day 8-9, hour 11-12, minute 14-15, second
             ' 17-18. The characters at 4, 7, 10, 13 and 16 are skipped and never checked. A string
             ' that is too short, not numeric, or holds an impossible date (month 13, day 31 in a
             ' 30-day month) throws and ends in the Catch.
-            Return New DateTime(CInt(h.Substring(0, 4)), CInt(h.Substring(5, 2)), CInt(h.Substring(8, 2)),
-                                CInt(h.Substring(11, 2)), CInt(h.Substring(14, 2)), CInt(h.Substring(17, 2)))
+            Return New DateTime(CInt(Text.Substring(0, 4)), CInt(Text.Substring(5, 2)), CInt(Text.Substring(8, 2)),
+                                CInt(Text.Substring(11, 2)), CInt(Text.Substring(14, 2)), CInt(Text.Substring(17, 2)))
         Catch ex As Exception
             ' DateTime.MinValue stands for "not parseable", so a caller cannot tell it apart from
             ' a real MinValue.
@@ -71,23 +71,23 @@ Public MustInherit Class ExifDateTimeDefinitionMaster
     End Function
 
     ''' <summary>
-    ''' Converts given <see cref="DateTime"/> <paramref name="h"/> into the format of this class
+    ''' Converts given <see cref="DateTime"/> <paramref name="Value"/> into the format of this class
     ''' and returns the <see cref="String"/>.
     ''' </summary>
     ''' <remarks>Returns null on error.</remarks>
-    ''' <param name="h">DateTime value to convert.</param>
+    ''' <param name="Value">DateTime value to convert.</param>
     ''' <returns>String result of converted DateTime.</returns>
-    Protected Function eqm(h As DateTime) As String
+    Protected Function FormatExifDateTime(Value As DateTime) As String
         Try
             ' The year is concatenated without a format, so a year below 1000 gives fewer than
-            ' four digits. Every later part then sits left of the positions eql and the component
+            ' four digits. Every later part then sits left of the positions ParseExifDateTime and the component
             ' Test methods read.
-            Return h.Year & qi.gdo(";") &
-               h.Month.ToString(qi.gdo("Fĳ")) & qi.gdo(";") &
-               h.Day.ToString(qi.gdo("Fĳ")) & qi.gdo("!") &
-               h.Hour.ToString(qi.gdo("Fĳ")) & qi.gdo(";") &
-               h.Minute.ToString(qi.gdo("Fĳ")) & qi.gdo(";") &
-               h.Second.ToString(qi.gdo("Fĳ"))
+            Return Value.Year & qi.gdo(";") &
+               Value.Month.ToString(qi.gdo("Fĳ")) & qi.gdo(";") &
+               Value.Day.ToString(qi.gdo("Fĳ")) & qi.gdo("!") &
+               Value.Hour.ToString(qi.gdo("Fĳ")) & qi.gdo(";") &
+               Value.Minute.ToString(qi.gdo("Fĳ")) & qi.gdo(";") &
+               Value.Second.ToString(qi.gdo("Fĳ"))
         Catch ex As Exception
             Return Nothing
         End Try
@@ -114,16 +114,16 @@ End Class
 Public Class ExifDateTime
     Inherits ExifDateTimeDefinitionMaster
 
-    Public Sub New(h As DateTime)
-        Me.mv_Value = eqm(h)
+    Public Sub New(Value As DateTime)
+        Me.mv_Value = FormatExifDateTime(Value)
         _HashCode = mv_Value.GetHashCode
     End Sub
 
     ''' <summary>
     ''' The string is stored as given, so Nothing makes GetHashCode throw here.
     ''' </summary>
-    Public Sub New(h As String)
-        mv_Value = h
+    Public Sub New(Text As String)
+        mv_Value = Text
         _HashCode = mv_Value.GetHashCode
     End Sub
 
@@ -147,11 +147,11 @@ Public Class ExifDate
 
 #Region "  --- constructors ---"
 
-    Public Sub New(h As String)
+    Public Sub New(Text As String)
         ' Only the first 10 characters (the date part) are kept. The separator is replaced with
-        ' the same character eqm writes between date parts, so the value lines up with the text
+        ' the same character FormatExifDateTime writes between date parts, so the value lines up with the text
         ' Test builds.
-        mv_Value = Replace(Left(h, 10), qi.gdo("/"), qi.gdo(";"))
+        mv_Value = Replace(Left(Text, 10), qi.gdo("/"), qi.gdo(";"))
         _HashCode = mv_Value.GetHashCode
     End Sub
 
@@ -160,22 +160,22 @@ Public Class ExifDate
 #Region "  --- functions ---"
 
     ''' <summary>
-    ''' Tests given object <paramref name="h"/> and returns <c>true</c> if this object has the same value as contained in this search class.
+    ''' Tests given object <paramref name="Value"/> and returns <c>true</c> if this object has the same value as contained in this search class.
     ''' </summary>
-    ''' <remarks>If the Value <paramref name="h"/> is a <see cref="String"/>, then generally only a Substring has to be identical 
-    ''' with the internal Value-<see cref="String"/>. ) With a given <paramref name="h"/> of the type <see cref="DateTime"/> 
+    ''' <remarks>If the Value <paramref name="Value"/> is a <see cref="String"/>, then generally only a Substring has to be identical 
+    ''' with the internal Value-<see cref="String"/>. ) With a given <paramref name="Value"/> of the type <see cref="DateTime"/> 
     ''' special handling for substrings will be done (derived classes).</remarks>
-    ''' <param name="h">The object to test with. Accepted types: String, DateTime.</param>
+    ''' <param name="Value">The object to test with. Accepted types: String, DateTime.</param>
     ''' <returns>Boolean result.</returns>
-    Public Overrides Function Test(h As Object) As Boolean
-        If TypeOf h Is String Then
+    Public Overrides Function Test(Value As Object) As Boolean
+        If TypeOf Value Is String Then
             ' Only the first 10 characters take part, so a full date-time string matches on its
             ' date alone.
-            Return _HashCode = Left(DirectCast(h, String), 10).GetHashCode
-        ElseIf TypeOf h Is DateTime Then
+            Return _HashCode = Left(DirectCast(Value, String), 10).GetHashCode
+        ElseIf TypeOf Value Is DateTime Then
             Try
-                Dim d As DateTime = h
-                ' Rebuilds the date part with the same separator and two-digit format that eqm
+                Dim d As DateTime = Value
+                ' Rebuilds the date part with the same separator and two-digit format that FormatExifDateTime
                 ' uses, so the hash is comparable to the one from the constructor.
                 Return _HashCode = (d.Year.ToString _
                                  & qi.gdo(";") & d.Month.ToString(qi.gdo("Fĳ")) _
@@ -208,9 +208,9 @@ Public Class ExifTime
 
 #Region "  --- constructors ---"
 
-    Public Sub New(h As String)
+    Public Sub New(Text As String)
         ' Keeps the first 8 characters, the length of the time part.
-        mv_Value = Replace(Left(h, 8), qi.gdo("/"), qi.gdo(";"))
+        mv_Value = Replace(Left(Text, 8), qi.gdo("/"), qi.gdo(";"))
         _HashCode = mv_Value.GetHashCode
     End Sub
 
@@ -218,14 +218,14 @@ Public Class ExifTime
 
 #Region "  --- functions ---"
 
-    Public Overrides Function Test(h As Object) As Boolean
-        If TypeOf h Is String Then
-            ' Mid is 1-based: start 12, length 8 covers zero-based 11-18, the time positions eql
+    Public Overrides Function Test(Value As Object) As Boolean
+        If TypeOf Value Is String Then
+            ' Mid is 1-based: start 12, length 8 covers zero-based 11-18, the time positions ParseExifDateTime
             ' reads.
-            Return _HashCode = Mid(DirectCast(h, String), 12, 8).GetHashCode
-        ElseIf TypeOf h Is DateTime Then
+            Return _HashCode = Mid(DirectCast(Value, String), 12, 8).GetHashCode
+        ElseIf TypeOf Value Is DateTime Then
             Try
-                Dim d As DateTime = h
+                Dim d As DateTime = Value
                 Return mv_Value = d.Hour.ToString(qi.gdo("Fĳ")) _
                                 & qi.gdo(";") & d.Minute.ToString(qi.gdo("Fĳ")) _
                                 & qi.gdo(";") & d.Second.ToString(qi.gdo("Fĳ"))
@@ -260,22 +260,22 @@ Public Class ExifYear
 
 #Region "  --- constructors ---"
 
-    Public Sub New(h As Integer)
-        mv_Year = h
+    Public Sub New(Year As Integer)
+        mv_Year = Year
         ' Select Case takes the first matching branch, so 80 falls into "0 To 80". With a current
         ' year of 2024: 5 gives 2024-24+5 = 2005, 95 gives 2024-24-100+95 = 1995, 124 gives
         ' 1900+124 = 2024, and negative input gives 2024.
-        Select Case h
+        Select Case Year
             Case Is < 0
                 mv_Year = Now.Year
             Case 0 To 80
-                mv_Year = Now.Year - Now.Year Mod 100 + h
+                mv_Year = Now.Year - Now.Year Mod 100 + Year
             Case 80 To 99
-                mv_Year = Now.Year - Now.Year Mod 100 - 100 + h
+                mv_Year = Now.Year - Now.Year Mod 100 - 100 + Year
             Case 100 To 999
-                mv_Year = 1900 + h
+                mv_Year = 1900 + Year
             Case Else
-                mv_Year = h
+                mv_Year = Year
         End Select
         mv_Value = mv_Year.ToString
         _HashCode = mv_Value.GetHashCode
@@ -285,14 +285,14 @@ Public Class ExifYear
 
 #Region "  --- functions ---"
 
-    Public Overrides Function Test(h As Object) As Boolean
-        If TypeOf h Is String Then
+    Public Overrides Function Test(Value As Object) As Boolean
+        If TypeOf Value Is String Then
             ' The first four characters are taken as the year, so only four-digit years at the
             ' string start can match.
-            Return _HashCode = Mid(DirectCast(h, String), 1, 4).GetHashCode
-        ElseIf TypeOf h Is DateTime Then
+            Return _HashCode = Mid(DirectCast(Value, String), 1, 4).GetHashCode
+        ElseIf TypeOf Value Is DateTime Then
             Try
-                Dim d As DateTime = h
+                Dim d As DateTime = Value
                 Return mv_Year = d.Year
             Catch
                 Return False
@@ -334,13 +334,13 @@ Public Class ExifMonth
 
 #Region "  --- constructors ---"
 
-    Public Sub New(h As Integer)
-        mv_Month = h
+    Public Sub New(Month As Integer)
+        mv_Month = Month
         ' Months outside 1-12 silently become 1. _HashCode is not set because Test here compares
         ' mv_Value directly.
-        Select Case h
+        Select Case Month
             Case 1 To 12
-                mv_Month = h
+                mv_Month = Month
             Case Else
                 mv_Month = 1
         End Select
@@ -351,13 +351,13 @@ Public Class ExifMonth
 
 #Region "  --- functions ---"
 
-    Public Overrides Function Test(h As Object) As Boolean
-        If TypeOf h Is String Then
-            ' Mid start 6, length 2 is zero-based 5-6, the month positions eql reads.
-            Return (mv_Value = Mid(DirectCast(h, String), 6, 2))
-        ElseIf TypeOf h Is DateTime Then
+    Public Overrides Function Test(Value As Object) As Boolean
+        If TypeOf Value Is String Then
+            ' Mid start 6, length 2 is zero-based 5-6, the month positions ParseExifDateTime reads.
+            Return (mv_Value = Mid(DirectCast(Value, String), 6, 2))
+        ElseIf TypeOf Value Is DateTime Then
             Try
-                Dim d As DateTime = h
+                Dim d As DateTime = Value
                 Return mv_Month = d.Month
             Catch
                 Return False
@@ -395,12 +395,12 @@ Public Class ExifDay
 
 #Region "  --- constructors ---"
 
-    Public Sub New(h As Integer)
-        mv_Day = h
+    Public Sub New(Day As Integer)
+        mv_Day = Day
         ' Days outside 1-31 become 1. No check against the month's length is made.
-        Select Case h
+        Select Case Day
             Case 1 To 31
-                mv_Day = h
+                mv_Day = Day
             Case Else
                 mv_Day = 1
         End Select
@@ -411,13 +411,13 @@ Public Class ExifDay
 
 #Region "  --- functions ---"
 
-    Public Overrides Function Test(h As Object) As Boolean
-        If TypeOf h Is String Then
-            ' Zero-based 8-9, the day positions eql reads.
-            Return (mv_Value = Mid(DirectCast(h, String), 9, 2))
-        ElseIf TypeOf h Is DateTime Then
+    Public Overrides Function Test(Value As Object) As Boolean
+        If TypeOf Value Is String Then
+            ' Zero-based 8-9, the day positions ParseExifDateTime reads.
+            Return (mv_Value = Mid(DirectCast(Value, String), 9, 2))
+        ElseIf TypeOf Value Is DateTime Then
             Try
-                Dim d As DateTime = h
+                Dim d As DateTime = Value
                 Return mv_Day = d.Day
             Catch
                 Return False
@@ -455,12 +455,12 @@ Public Class ExifHour
 
 #Region "  --- constructors ---"
 
-    Public Sub New(h As Integer)
-        mv_Hour = h
+    Public Sub New(Hour As Integer)
+        mv_Hour = Hour
         ' Hours outside 0-23 become 1, not 0.
-        Select Case h
+        Select Case Hour
             Case 0 To 23
-                mv_Hour = h
+                mv_Hour = Hour
             Case Else
                 mv_Hour = 1
         End Select
@@ -471,13 +471,13 @@ Public Class ExifHour
 
 #Region "  --- functions ---"
 
-    Public Overrides Function Test(h As Object) As Boolean
-        If TypeOf h Is String Then
-            ' Zero-based 11-12, the hour positions eql reads.
-            Return (mv_Value = Mid(DirectCast(h, String), 12, 2))
-        ElseIf TypeOf h Is DateTime Then
+    Public Overrides Function Test(Value As Object) As Boolean
+        If TypeOf Value Is String Then
+            ' Zero-based 11-12, the hour positions ParseExifDateTime reads.
+            Return (mv_Value = Mid(DirectCast(Value, String), 12, 2))
+        ElseIf TypeOf Value Is DateTime Then
             Try
-                Dim d As DateTime = h
+                Dim d As DateTime = Value
                 Return mv_Hour = d.Hour
             Catch
                 Return False
@@ -515,12 +515,12 @@ Public Class ExifMinute
 
 #Region "  --- constructors ---"
 
-    Public Sub New(h As Integer)
-        mv_Minute = h
+    Public Sub New(Minute As Integer)
+        mv_Minute = Minute
         ' Minutes outside 0-59 become 1.
-        Select Case h
+        Select Case Minute
             Case 0 To 59
-                mv_Minute = h
+                mv_Minute = Minute
             Case Else
                 mv_Minute = 1
         End Select
@@ -531,13 +531,13 @@ Public Class ExifMinute
 
 #Region "  --- functions ---"
 
-    Public Overrides Function Test(h As Object) As Boolean
-        If TypeOf h Is String Then
-            ' Zero-based 14-15, the minute positions eql reads.
-            Return (mv_Value = Mid(DirectCast(h, String), 15, 2))
-        ElseIf TypeOf h Is DateTime Then
+    Public Overrides Function Test(Value As Object) As Boolean
+        If TypeOf Value Is String Then
+            ' Zero-based 14-15, the minute positions ParseExifDateTime reads.
+            Return (mv_Value = Mid(DirectCast(Value, String), 15, 2))
+        ElseIf TypeOf Value Is DateTime Then
             Try
-                Dim d As DateTime = h
+                Dim d As DateTime = Value
                 Return mv_Minute = d.Minute
             Catch
                 Return False
@@ -575,12 +575,12 @@ Public Class ExifSecond
 
 #Region "  --- constructors ---"
 
-    Public Sub New(h As Integer)
-        mv_Second = h
+    Public Sub New(Second As Integer)
+        mv_Second = Second
         ' Seconds outside 0-59 become 1.
-        Select Case h
+        Select Case Second
             Case 0 To 59
-                mv_Second = h
+                mv_Second = Second
             Case Else
                 mv_Second = 1
         End Select
@@ -591,13 +591,13 @@ Public Class ExifSecond
 
 #Region "  --- functions ---"
 
-    Public Overrides Function Test(h As Object) As Boolean
-        If TypeOf h Is String Then
-            ' Zero-based 17-18, the second positions eql reads.
-            Return (mv_Value = Mid(DirectCast(h, String), 18, 2))
-        ElseIf TypeOf h Is DateTime Then
+    Public Overrides Function Test(Value As Object) As Boolean
+        If TypeOf Value Is String Then
+            ' Zero-based 17-18, the second positions ParseExifDateTime reads.
+            Return (mv_Value = Mid(DirectCast(Value, String), 18, 2))
+        ElseIf TypeOf Value Is DateTime Then
             Try
-                Dim d As DateTime = h
+                Dim d As DateTime = Value
                 Return mv_Second = d.Second
             Catch
                 Return False
