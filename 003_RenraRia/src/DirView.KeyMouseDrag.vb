@@ -19,10 +19,10 @@ Partial Public Class DirView
     Private _dragBoxFromMouseDown As Rectangle
 
 
-    Private Sub TreeView_KeyDown(h As Object, m As KeyEventArgs) Handles TreeView.KeyDown
+    Private Sub TreeView_KeyDown(sender As Object, e As KeyEventArgs) Handles TreeView.KeyDown
 
 
-        Select Case m.KeyData
+        Select Case e.KeyData
             Case Keys.Alt Or Keys.Up
                 If Me._TreeView.Nodes.Count = 0 Then Return
                 Dim c As TreeNode = _TreeView.SelectedNode
@@ -35,7 +35,7 @@ Partial Public Class DirView
                 End If
                 ' SuppressKeyPress also marks the key handled, so the tree's own Alt+arrow
                 ' handling does not also run.
-                m.SuppressKeyPress = True
+                e.SuppressKeyPress = True
             Case Keys.Alt Or Keys.Down
                 If Me._TreeView.Nodes.Count = 0 Then Return
                 Dim c As TreeNode = _TreeView.SelectedNode
@@ -46,9 +46,9 @@ Partial Public Class DirView
                     Me._TreeView.SelectedNode = c.NextNode
                     _TreeView.SelectedNode.EnsureVisible()
                 End If
-                m.SuppressKeyPress = True
+                e.SuppressKeyPress = True
             Case Keys.Alt Or Keys.End
-                m.Handled = True
+                e.Handled = True
                 If Me._TreeView.Nodes.Count = 0 Then Return
                 Dim c As TreeNode = _TreeView.SelectedNode
                 If c Is Nothing OrElse c.Parent Is Nothing Then
@@ -58,7 +58,7 @@ Partial Public Class DirView
                 End If
                 _TreeView.SelectedNode.EnsureVisible()
             Case Keys.Alt Or Keys.Home
-                m.Handled = True
+                e.Handled = True
                 If Me._TreeView.Nodes.Count = 0 Then Return
                 Dim c As TreeNode = _TreeView.SelectedNode
                 If c Is Nothing OrElse c.Parent Is Nothing Then
@@ -83,7 +83,7 @@ Partial Public Class DirView
 
 
 
-    Private Sub TreeView_KeyUp(h As Object, m As KeyEventArgs) Handles TreeView.KeyUp
+    Private Sub TreeView_KeyUp(sender As Object, e As KeyEventArgs) Handles TreeView.KeyUp
         ' Consumes exactly one KeyUp after SuppressNextKeyUp is called.
         If _SuppressNextKeyUp Then
             Me._SuppressNextKeyUp = False
@@ -92,17 +92,17 @@ Partial Public Class DirView
 
         _TastaturEventCount = 0
 
-        Select Case m.KeyData
+        Select Case e.KeyData
             Case Keys.F5
-                If m.Handled Then Return
+                If e.Handled Then Return
                 Me.RefreshView()
                 _MustTransfer = False
-                m.Handled = True
+                e.Handled = True
             Case Keys.F7
-                If m.Handled Then Return
+                If e.Handled Then Return
                 If Not TreeView.SelectedNode Is Nothing Then TreeView.SelectedNode.EnsureVisible()
                 _MustTransfer = False
-                m.Handled = True
+                e.Handled = True
             ' Releasing a modifier alone changes nothing.
             Case Keys.Control, Keys.Shift, Keys.Alt, Keys.ControlKey, Keys.ShiftKey, Keys.Menu
             ' Navigation keys, including the Alt+arrow moves made in KeyDown, land here, so the
@@ -117,32 +117,32 @@ Partial Public Class DirView
 
     End Sub
 
-    Private Sub TreeView_MouseWheel(h As Object, m As MouseEventArgs) Handles TreeView.MouseWheel
+    Private Sub TreeView_MouseWheel(sender As Object, e As MouseEventArgs) Handles TreeView.MouseWheel
         Dim th As New System.Threading.Thread(AddressOf _MouseWheel)
-        th.Start(m)
+        th.Start(e)
 
     End Sub
 
-    Private Sub _MouseWheel(h As Object)
+    Private Sub _MouseWheel(e As Object)
 
 
         ' The short wait on a worker thread lets the tree finish its own wheel scroll first.
         ' Invoke then runs the horizontal adjustment on the UI thread, where node bounds and
         ' handle calls are valid.
         Threading.Thread.Sleep(10)
-        Me.Invoke(New Action(Of MouseEventArgs)(AddressOf _MouseWheelTreeViewControl), h)
+        Me.Invoke(New Action(Of MouseEventArgs)(AddressOf _MouseWheelTreeViewControl), e)
 
     End Sub
-    Private Sub _MouseWheelTreeViewControl(h As MouseEventArgs)
+    Private Sub _MouseWheelTreeViewControl(e As MouseEventArgs)
 
         ' Extra width counted to the left of a node's text bounds.
         Static MinWidth As Integer = 34
 
 
         If TreeView.Nodes.Count <= 0 Then Return
-        If h.Delta = 0 Then Return
+        If e.Delta = 0 Then Return
 
-        Dim zu As TreeNode = TreeView.GetNodeAt(h.X, h.Y)
+        Dim zu As TreeNode = TreeView.GetNodeAt(e.X, e.Y)
         If zu Is Nothing Then zu = TreeView.TopNode
 
 
@@ -172,25 +172,25 @@ Partial Public Class DirView
         Loop
 
     End Sub
-    Private Sub TreeView_MouseDown(h As Object, m As MouseEventArgs) Handles TreeView.MouseDown
+    Private Sub TreeView_MouseDown(sender As Object, e As MouseEventArgs) Handles TreeView.MouseDown
         Me._TastaturEventCount = 0
         Dim _hasMouseNext As Boolean = True
 
         ' Select Case True style: the first matching button wins, so the left button takes
         ' priority when several are pressed.
         Select Case _hasMouseNext
-            Case (m.Button And Windows.Forms.MouseButtons.Left) <> 0
+            Case (e.Button And Windows.Forms.MouseButtons.Left) <> 0
                 Dim c As TreeNode = Me._TreeView.SelectedNode
                 If c Is Nothing Then Return
 
                 Dim r As Rectangle = c.Bounds
-                If r.Contains(m.Location) = True Then
+                If r.Contains(e.Location) = True Then
 
                     ' A drag can only start from a press on the already selected node.
-                    Me._dragBoxFromMouseDown = GetDragBoxFromMouseDown(DirectCast(h, System.Windows.Forms.TreeView), m)
+                    Me._dragBoxFromMouseDown = GetDragBoxFromMouseDown(DirectCast(sender, System.Windows.Forms.TreeView), e)
                 End If
 
-            Case (m.Button And Windows.Forms.MouseButtons.XButton1) <> 0
+            Case (e.Button And Windows.Forms.MouseButtons.XButton1) <> 0
                 Dim node As TreeNode = _TreeView.SelectedNode
                 If node Is Nothing Then Return
 
@@ -214,7 +214,7 @@ Partial Public Class DirView
                     myRect.Width += 35
                 Loop
 
-            Case (m.Button And Windows.Forms.MouseButtons.XButton2) <> 0
+            Case (e.Button And Windows.Forms.MouseButtons.XButton2) <> 0
                 If _TreeView.Nodes.Count = 0 Then Return
                 Dim c As TreeNode = TreeView.SelectedNode
                 ' XButton2 toggles between the first and last sibling, using the root collection
@@ -244,17 +244,17 @@ Partial Public Class DirView
 
     End Sub
 
-    Private Sub TreeView_MouseUp(h As Object, m As MouseEventArgs) Handles TreeView.MouseUp
+    Private Sub TreeView_MouseUp(sender As Object, e As MouseEventArgs) Handles TreeView.MouseUp
         _MustTransfer = False
 
         _dragBoxFromMouseDown = New Rectangle()
 
     End Sub
-    Private Sub TreeView_MouseMove(h As Object, m As MouseEventArgs) Handles TreeView.MouseMove
+    Private Sub TreeView_MouseMove(sender As Object, e As MouseEventArgs) Handles TreeView.MouseMove
         ' An empty Rectangle means no press on the selected node is pending. The drag starts only
         ' after the pointer leaves the box recorded at mouse down.
         Dim _MouseMoveNext As Boolean = ((_dragBoxFromMouseDown <> New Rectangle()) And _
-                                         (Not _dragBoxFromMouseDown.Contains(m.X, m.Y)))
+                                         (Not _dragBoxFromMouseDown.Contains(e.X, e.Y)))
 
         If _MouseMoveNext = True Then
             Dim c As TreeNode = Me._TreeView.SelectedNode
@@ -263,7 +263,7 @@ Partial Public Class DirView
                     _dragBoxFromMouseDown = New Rectangle()
                     _DragNode = Nothing
                     Exit Sub
-                Case c.Bounds.Contains(m.Location)
+                Case c.Bounds.Contains(e.Location)
                     Exit Sub
                 Case TypeOf (c) Is DirView.BaseNode
                     Dim b As DirView.BaseNode = CType(CType(c, Object), DirView.BaseNode)
@@ -304,13 +304,13 @@ Partial Public Class DirView
             End Select
         End If
     End Sub
-    Private Sub TreeView_DragEnter(h As Object, m As DragEventArgs) Handles TreeView.DragEnter
+    Private Sub TreeView_DragEnter(sender As Object, e As DragEventArgs) Handles TreeView.DragEnter
         _bDragDropTreeView = True
         ' Kept because DragOver moves the selection to the node under the pointer.
         _DragDropTreeViewSelectedBefore = _TreeView.SelectedNode
 
 
-        Dim tv As System.Windows.Forms.TreeView = DirectCast(h, System.Windows.Forms.TreeView)
+        Dim tv As System.Windows.Forms.TreeView = DirectCast(sender, System.Windows.Forms.TreeView)
         tv.FindForm().Activate()
         tv.Select()
         For Each handler As DragAndDropInterface In _DropHandler
@@ -318,23 +318,23 @@ Partial Public Class DirView
 
             ' The first handler whose DropType is present decides alone; later handlers and the
             ' file check are skipped. Only this path sets Effect here.
-            If m.Data.GetDataPresent(handler.DropType, True) = True Then
-                If handler.DropTestData(CStr(m.Data.GetData(handler.DropType)), True, True, Nothing) = True Then
+            If e.Data.GetDataPresent(handler.DropType, True) = True Then
+                If handler.DropTestData(CStr(e.Data.GetData(handler.DropType)), True, True, Nothing) = True Then
 
 
                     _bOK_DragDrop = True
-                    m.Effect = DragDropEffects.Copy
+                    e.Effect = DragDropEffects.Copy
                 Else
                     _bOK_DragDrop = False
 
 
-                    m.Effect = DragDropEffects.None
+                    e.Effect = DragDropEffects.None
                 End If
                 Return
             End If
         Next
 
-        Dim file() As String = DragFiles(m)
+        Dim file() As String = DragFiles(e)
         For i = 0 To file.GetUpperBound(0)
             ' Any existing folder or file in the drop marks the drop as acceptable.
             If IO.Directory.Exists(file(i)) = True Then
@@ -349,13 +349,13 @@ Partial Public Class DirView
     End Sub
 
 
-    Private Sub TreeView_DragOver(h As Object, m As DragEventArgs) Handles TreeView.DragOver
+    Private Sub TreeView_DragOver(sender As Object, e As DragEventArgs) Handles TreeView.DragOver
 
-        Dim tv As System.Windows.Forms.TreeView = CType(h, System.Windows.Forms.TreeView)
+        Dim tv As System.Windows.Forms.TreeView = CType(sender, System.Windows.Forms.TreeView)
 
 
         ' DragEventArgs coordinates are in screen space.
-        Dim PointTV As System.Drawing.Point = CType(tv, Control).PointToClient(New System.Drawing.Point(m.X, m.Y))
+        Dim PointTV As System.Drawing.Point = CType(tv, Control).PointToClient(New System.Drawing.Point(e.X, e.Y))
 
 
         Dim node As TreeNode = tv.GetNodeAt(PointTV)
@@ -405,7 +405,7 @@ Partial Public Class DirView
         ' Refuses a drop onto the node being dragged out. Over empty space with no drag started
         ' here, both sides are Nothing, so the drop is refused as well.
         If node Is _DragNode = True Then
-            m.Effect = DragDropEffects.None
+            e.Effect = DragDropEffects.None
             Return
         End If
 
@@ -416,7 +416,7 @@ Partial Public Class DirView
                 ' clear the effect is None.
                 Select Case CInt(.WorkFlags And DirView.BaseNode.BaseNodeWorkFlags.StopDraggingTo)
                     Case 0
-                        m.Effect = DragDropEffects.None
+                        e.Effect = DragDropEffects.None
                         Exit Sub
                     Case Else
                 End Select
@@ -430,15 +430,15 @@ Partial Public Class DirView
                     For Each handler As DragAndDropInterface In _DropHandler
 
 
-                        If m.Data.GetDataPresent(handler.DropType, True) = True Then
-                            m.Effect = DragDropEffects.None
+                        If e.Data.GetDataPresent(handler.DropType, True) = True Then
+                            e.Effect = DragDropEffects.None
                             Exit Sub
                         End If
                     Next
-                    Dim files() As String = DragFiles(m)
+                    Dim files() As String = DragFiles(e)
                     For i = 0 To files.GetUpperBound(0)
                         If IO.File.Exists(files(i)) = False Then
-                            m.Effect = DragDropEffects.None
+                            e.Effect = DragDropEffects.None
                             Exit Sub
                         End If
                     Next
@@ -448,7 +448,7 @@ Partial Public Class DirView
         tv = Nothing
 
 
-        DragScroll(m)
+        DragScroll(e)
 
     End Sub
 

@@ -17,45 +17,45 @@ Partial Public Class DirView
         Get
             Return UseWaitCursor
         End Get
-        Set(h As Boolean)
-            SetThreadSaveUseWaitCursor(h)
+        Set(value As Boolean)
+            SetThreadSaveUseWaitCursor(value)
         End Set
     End Property
 
-    Private Sub SetThreadSaveUseWaitCursor(ByVal h As Object)
+    Private Sub SetThreadSaveUseWaitCursor(ByVal Value As Object)
         'https://stackoverflow.com/questions/435599/get-ready-to-invoke-a-text-change-on-a-windows-control-created-in-a-different
         'https://stackoverflow.com/questions/11824627/cross-thread-operation-not-valid-in-this-context
 
         If Me.IsHandleCreated Then
             Try
-                Me.Invoke(New New_Scope(AddressOf ThreadSaveUseWaitCursor_), CBool(h))
+                Me.Invoke(New New_Scope(AddressOf ThreadSaveUseWaitCursor_), CBool(Value))
             Catch ex As Exception
 
             End Try
         ElseIf Favorites.IsHandleCreated Then
             Try
-                Favorites.Invoke(New New_Scope(AddressOf ThreadSaveUseWaitCursor_), CBool(h))
+                Favorites.Invoke(New New_Scope(AddressOf ThreadSaveUseWaitCursor_), CBool(Value))
             Catch ex As Exception
 
             End Try
         ElseIf EditFavorites.IsHandleCreated Then
             Try
-                EditFavorites.Invoke(New New_Scope(AddressOf ThreadSaveUseWaitCursor_), CBool(h))
+                EditFavorites.Invoke(New New_Scope(AddressOf ThreadSaveUseWaitCursor_), CBool(Value))
             Catch ex As Exception
 
             End Try
         ElseIf TreeView.IsHandleCreated Then
             Try
-                TreeView.Invoke(New New_Scope(AddressOf ThreadSaveUseWaitCursor_), CBool(h))
+                TreeView.Invoke(New New_Scope(AddressOf ThreadSaveUseWaitCursor_), CBool(Value))
             Catch ex As Exception
 
             End Try
         Else
             Try
-                ThreadSaveUseWaitCursor_(CBool(h))
+                ThreadSaveUseWaitCursor_(CBool(Value))
             Catch ex As Exception
                 Try
-                    Me.Invoke(New New_Scope(AddressOf ThreadSaveUseWaitCursor_), CBool(h))
+                    Me.Invoke(New New_Scope(AddressOf ThreadSaveUseWaitCursor_), CBool(Value))
                 Catch
 
                 End Try

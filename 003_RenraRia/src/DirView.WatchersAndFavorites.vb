@@ -20,17 +20,17 @@ Partial Public Class DirView
     ''' <summary>
     ''' File watcher triggert
     ''' </summary>
-    Private Sub _DirChangeHandler_Deleted(h As Object, m As IO.FileSystemEventArgs) Handles _DirChangeHandler.Deleted
-        Select Case m.ChangeType
+    Private Sub _DirChangeHandler_Deleted(sender As Object, e As IO.FileSystemEventArgs) Handles _DirChangeHandler.Deleted
+        Select Case e.ChangeType
             Case IO.WatcherChangeTypes.Deleted
-                Dim _DelNode() As TreeNode = TreeView.Nodes.Find(m.FullPath, True)
+                Dim _DelNode() As TreeNode = TreeView.Nodes.Find(e.FullPath, True)
                 Dim iOldSelectedPath As String = _Path
 
                 For iR As Integer = 0 To _DelNode.GetUpperBound(0)
                     _DelNode(iR).Remove()
                 Next
 
-                Dim iPath As String = IO.Path.GetDirectoryName(m.FullPath)
+                Dim iPath As String = IO.Path.GetDirectoryName(e.FullPath)
                 Try
                     If IO.Directory.GetDirectories(iPath).Length = 0 Then
                         _DelNode = TreeView.Nodes.Find(iPath, True)
@@ -45,37 +45,37 @@ Partial Public Class DirView
                 Catch ex As IO.DirectoryNotFoundException
                 Catch ex As IO.IOException
                     'Logging
-                    ProtokollAppendText("" & m.FullPath & Environment.NewLine & Environment.NewLine & ex.Message)
+                    ProtokollAppendText("" & e.FullPath & Environment.NewLine & Environment.NewLine & ex.Message)
                 Catch ex As Security.SecurityException
-                    ProtokollAppendText("" & m.FullPath & Environment.NewLine & Environment.NewLine & ex.Message)
+                    ProtokollAppendText("" & e.FullPath & Environment.NewLine & Environment.NewLine & ex.Message)
                 Catch ex As Exception
-                    ProtokollAppendText("" & m.FullPath & Environment.NewLine & Environment.NewLine & ex.Message)
+                    ProtokollAppendText("" & e.FullPath & Environment.NewLine & Environment.NewLine & ex.Message)
                 End Try
 
                 Try
-                    If iOldSelectedPath.StartsWith(m.FullPath, StringComparison.OrdinalIgnoreCase) Then
+                    If iOldSelectedPath.StartsWith(e.FullPath, StringComparison.OrdinalIgnoreCase) Then
                         SelectPath(iPath, False)
                     End If
                 Catch : End Try
         End Select
     End Sub
 
-    Private Sub _DirChangeHandler_Renamed(h As Object, m As System.IO.RenamedEventArgs) Handles _DirChangeHandler.Renamed
-        Select Case m.ChangeType
+    Private Sub _DirChangeHandler_Renamed(sender As Object, e As System.IO.RenamedEventArgs) Handles _DirChangeHandler.Renamed
+        Select Case e.ChangeType
             Case IO.WatcherChangeTypes.Renamed
                 Dim iOldSelectedPath As String = _Path
-                Dim iNewpath As String = IO.Path.GetDirectoryName(m.OldFullPath)
+                Dim iNewpath As String = IO.Path.GetDirectoryName(e.OldFullPath)
 
-                Dim _RenamedNode() As TreeNode = TreeView.Nodes.Find(m.OldFullPath, True)
-                Dim NewName As String = IO.Path.GetFileName(m.Name)
+                Dim _RenamedNode() As TreeNode = TreeView.Nodes.Find(e.OldFullPath, True)
+                Dim NewName As String = IO.Path.GetFileName(e.Name)
 
                 For I As Integer = 0 To _RenamedNode.GetUpperBound(0)
-                    ChangeNodes(_RenamedNode(I), m.OldFullPath, m.FullPath)
+                    ChangeNodes(_RenamedNode(I), e.OldFullPath, e.FullPath)
                     _RenamedNode(I).Text = NewName
                 Next
 
-                If iOldSelectedPath.StartsWith(m.OldFullPath, StringComparison.OrdinalIgnoreCase) Then
-                    Dim sSelectedPath As String = IO.Path.Combine(CType(m.FullPath, String).TrimEnd("\"c), CType(iOldSelectedPath, String).Substring(m.OldFullPath.Length).TrimStart("\"c))
+                If iOldSelectedPath.StartsWith(e.OldFullPath, StringComparison.OrdinalIgnoreCase) Then
+                    Dim sSelectedPath As String = IO.Path.Combine(CType(e.FullPath, String).TrimEnd("\"c), CType(iOldSelectedPath, String).Substring(e.OldFullPath.Length).TrimStart("\"c))
                     SelectPath(sSelectedPath, False)
                 End If
         End Select
@@ -94,10 +94,10 @@ Partial Public Class DirView
 
 #Region "Volume"
 
-    Private Sub _DriveChangeHandler_DriveArrived(h As Object, m() As String) Handles _DriveChangeHandler.DriveArrived
+    Private Sub _DriveChangeHandler_DriveArrived(sender As Object, e() As String) Handles _DriveChangeHandler.DriveArrived
         Dim iSelected As String = _TreeView.SelectedNode.Name
 
-        For Each sDrive As String In m
+        For Each sDrive As String In e
             Dim DriveInfo As New IO.DriveInfo(sDrive)
 
             Dim iC As Integer = 0
@@ -178,10 +178,10 @@ Partial Public Class DirView
         SelectPath(iSelected, False)
     End Sub
 
-    Private Sub _DriveChangeHandler_DriveRemoved(h As Object, m() As String) Handles _DriveChangeHandler.DriveRemoved
+    Private Sub _DriveChangeHandler_DriveRemoved(sender As Object, e() As String) Handles _DriveChangeHandler.DriveRemoved
         Dim iSelected As String = _TreeView.SelectedNode.Name
         If _NodeComputer.IsExpanded Then
-            For Each Drive As String In m
+            For Each Drive As String In e
                 If _NodeComputer.Nodes.ContainsKey(Drive) Then
                     _NodeComputer.Nodes(Drive).Remove()
                 End If
@@ -190,7 +190,7 @@ Partial Public Class DirView
         SelectPath(iSelected, False)
     End Sub
 
-    Private Sub _DriveChangeHandler_PortableDeviceArrived(h As Object, m() As RenraRia.File.DriveChangeWatcher.MTPDetect.MTPDeviceInfo) Handles _DriveChangeHandler.PortableDeviceArrived
+    Private Sub _DriveChangeHandler_PortableDeviceArrived(sender As Object, e() As RenraRia.File.DriveChangeWatcher.MTPDetect.MTPDeviceInfo) Handles _DriveChangeHandler.PortableDeviceArrived
     End Sub
 
     Private Function GetDisplayNameAndImageKey(ByVal Path As String) As Tuple(Of String, String)
@@ -222,12 +222,12 @@ Partial Public Class DirView
         Return Result
     End Function
 
-    Private Sub _DriveChangeHandler_PortableDeviceRemoved(h As Object, m() As RenraRia.File.DriveChangeWatcher.MTPDetect.MTPDeviceInfo) Handles _DriveChangeHandler.PortableDeviceRemoved
+    Private Sub _DriveChangeHandler_PortableDeviceRemoved(sender As Object, e() As RenraRia.File.DriveChangeWatcher.MTPDetect.MTPDeviceInfo) Handles _DriveChangeHandler.PortableDeviceRemoved
         For I As Integer = _NodeComputer.Nodes.Count - 1 To 0 Step -1
             Dim iNode As DriveNode = CType(_NodeComputer.Nodes.Item(I), DriveNode)
             If Not iNode.Name.StartsWith("::") Then Continue For
             Dim doRemove As Boolean = True
-            For Each iMtp In m
+            For Each iMtp In e
                 If iNode.Name = iMtp.WDPShellID Then
                     doRemove = False
                     Exit For
@@ -348,8 +348,8 @@ Partial Public Class DirView
         End If
     End Sub
 
-    Private Sub Favorites_KeyDown(h As Object, m As KeyEventArgs) Handles Favorites.KeyDown
-        Select Case m.KeyData
+    Private Sub Favorites_KeyDown(sender As Object, e As KeyEventArgs) Handles Favorites.KeyDown
+        Select Case e.KeyData
             Case Keys.Enter
                 Dim isTextChanged As Boolean = True
 
@@ -357,7 +357,7 @@ Partial Public Class DirView
                 Dim Path As String
 
                 Try
-                    m.SuppressKeyPress = True
+                    e.SuppressKeyPress = True
 
                     If String.IsNullOrEmpty(iText) Then Exit Sub
 

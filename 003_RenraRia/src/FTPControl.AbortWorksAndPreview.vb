@@ -34,17 +34,17 @@ Partial Public Class FTPControl
 #End Region
 
 #Region "Convert"
-    Public Shared Function String2Hex(ByVal h As String) As String
-        Dim hex = New System.Text.StringBuilder(h.Length)
-        For Each c As Char In h
+    Public Shared Function String2Hex(ByVal Text As String) As String
+        Dim hex = New System.Text.StringBuilder(Text.Length)
+        For Each c As Char In Text
             hex.Append(Asc(c).ToString("X4"))
         Next
         Return hex.ToString()
     End Function
-    Public Shared Function Hex2String(ByVal h As String) As String
-        Dim txt = New System.Text.StringBuilder(h.Length >> 1)
-        For i As Integer = 0 To h.Length - 1 Step 2
-            txt.Append(Chr(Integer.Parse(h.Substring(i, 2), System.Globalization.NumberStyles.AllowHexSpecifier)))
+    Public Shared Function Hex2String(ByVal HexText As String) As String
+        Dim txt = New System.Text.StringBuilder(HexText.Length >> 1)
+        For i As Integer = 0 To HexText.Length - 1 Step 2
+            txt.Append(Chr(Integer.Parse(HexText.Substring(i, 2), System.Globalization.NumberStyles.AllowHexSpecifier)))
         Next
         Return txt.ToString()
     End Function

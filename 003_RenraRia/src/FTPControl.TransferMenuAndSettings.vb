@@ -340,27 +340,27 @@ Partial Public Class FTPControl
         _SplitFTP_SplitterDistance = SplitFTP.SplitterDistance
     End Sub
 #End Region
-    Public Sub LoadProperties(h As INI.Section) Implements Initialization.Initable.LoadProperties
-        Dim ftppr As String = h.KeyExt(Name & StringCodec.Decode(""), StringCodec.Decode(""))
+    Public Sub LoadProperties(section As INI.Section) Implements Initialization.Initable.LoadProperties
+        Dim ftppr As String = section.KeyExt(Name & StringCodec.Decode(""), StringCodec.Decode(""))
         tscProfileList.SelectedIndex = tscProfileList.FindStringExact(ftppr)
         tscProfileList.Text = ftppr
 
-        _DownLoadDirectory = h.KeyExt(Name & StringCodec.Decode(""), INI.FileBase.GetSpecialFolderPath(INI.FileBase.SpecialFolderNames.MyDownloads))
-        colDirection.Width = h.KeyExt(Name & StringCodec.Decode(""), colDirection.Width)
-        colFileLocal.Width = h.KeyExt(Name & StringCodec.Decode(""), colFileLocal.Width)
-        colFTPAttribute.Width = h.KeyExt(Name & StringCodec.Decode(""), colFTPAttribute.Width)
-        colFTPFile.Width = h.KeyExt(Name & StringCodec.Decode(""), colFTPFile.Width)
-        colFTPGroup.Width = h.KeyExt(Name & StringCodec.Decode(""), colFTPGroup.Width)
-        colFTPLastModified.Width = h.KeyExt(Name & StringCodec.Decode(""), colFTPLastModified.Width)
-        colFTPSize.Width = h.KeyExt(Name & StringCodec.Decode(""), colFTPSize.Width)
-        colFTPType.Width = h.KeyExt(Name & StringCodec.Decode(""), colFTPType.Width)
-        colServer.Width = h.KeyExt(Name & StringCodec.Decode(""), colServer.Width)
-        colSize.Width = h.KeyExt(Name & StringCodec.Decode(""), colSize.Width)
-        colSpeed.Width = h.KeyExt(Name & StringCodec.Decode(""), colSpeed.Width)
-        colState.Width = h.KeyExt(Name & StringCodec.Decode(""), colState.Width)
-        colUser.Width = h.KeyExt(Name & StringCodec.Decode(""), colUser.Width)
+        _DownLoadDirectory = section.KeyExt(Name & StringCodec.Decode(""), INI.FileBase.GetSpecialFolderPath(INI.FileBase.SpecialFolderNames.MyDownloads))
+        colDirection.Width = section.KeyExt(Name & StringCodec.Decode(""), colDirection.Width)
+        colFileLocal.Width = section.KeyExt(Name & StringCodec.Decode(""), colFileLocal.Width)
+        colFTPAttribute.Width = section.KeyExt(Name & StringCodec.Decode(""), colFTPAttribute.Width)
+        colFTPFile.Width = section.KeyExt(Name & StringCodec.Decode(""), colFTPFile.Width)
+        colFTPGroup.Width = section.KeyExt(Name & StringCodec.Decode(""), colFTPGroup.Width)
+        colFTPLastModified.Width = section.KeyExt(Name & StringCodec.Decode(""), colFTPLastModified.Width)
+        colFTPSize.Width = section.KeyExt(Name & StringCodec.Decode(""), colFTPSize.Width)
+        colFTPType.Width = section.KeyExt(Name & StringCodec.Decode(""), colFTPType.Width)
+        colServer.Width = section.KeyExt(Name & StringCodec.Decode(""), colServer.Width)
+        colSize.Width = section.KeyExt(Name & StringCodec.Decode(""), colSize.Width)
+        colSpeed.Width = section.KeyExt(Name & StringCodec.Decode(""), colSpeed.Width)
+        colState.Width = section.KeyExt(Name & StringCodec.Decode(""), colState.Width)
+        colUser.Width = section.KeyExt(Name & StringCodec.Decode(""), colUser.Width)
 
-        SplitFTP.LoadProperties(h)
+        SplitFTP.LoadProperties(section)
 
         tsbAbortWorksDelete.Visible = False
         tsbAbortWorksNow.Visible = False
@@ -393,22 +393,22 @@ Partial Public Class FTPControl
         colUser.Width = _colUser_Width
         SplitFTP.ResetProperties()
     End Sub
-    Public Sub SaveProperties(h As INI.Section) Implements Initialization.Initable.SaveProperties
-        h.Key(Name & StringCodec.Decode("")) = tscProfileList.Text
-        If Not String.IsNullOrEmpty(_DownLoadDirectory) Then h.Key(Name & StringCodec.Decode("")) = _DownLoadDirectory
-        h.Key(Name & StringCodec.Decode("")) = colDirection.Width.ToString
-        h.Key(Name & StringCodec.Decode("")) = colFileLocal.Width.ToString
-        h.Key(Name & StringCodec.Decode("")) = colFTPAttribute.Width.ToString
-        h.Key(Name & StringCodec.Decode("")) = colFTPFile.Width.ToString
-        h.Key(Name & StringCodec.Decode("")) = colFTPGroup.Width.ToString
-        h.Key(Name & StringCodec.Decode("")) = colFTPLastModified.Width.ToString
-        h.Key(Name & StringCodec.Decode("")) = colFTPSize.Width.ToString
-        h.Key(Name & StringCodec.Decode("")) = colFTPType.Width.ToString
-        h.Key(Name & StringCodec.Decode("")) = colServer.Width.ToString
-        h.Key(Name & StringCodec.Decode("")) = colSize.Width.ToString
-        h.Key(Name & StringCodec.Decode("")) = colSpeed.Width.ToString
-        h.Key(Name & StringCodec.Decode("")) = colState.Width.ToString
-        h.Key(Name & StringCodec.Decode("")) = colUser.Width.ToString
-        SplitFTP.SaveProperties(h)
+    Public Sub SaveProperties(section As INI.Section) Implements Initialization.Initable.SaveProperties
+        section.Key(Name & StringCodec.Decode("")) = tscProfileList.Text
+        If Not String.IsNullOrEmpty(_DownLoadDirectory) Then section.Key(Name & StringCodec.Decode("")) = _DownLoadDirectory
+        section.Key(Name & StringCodec.Decode("")) = colDirection.Width.ToString
+        section.Key(Name & StringCodec.Decode("")) = colFileLocal.Width.ToString
+        section.Key(Name & StringCodec.Decode("")) = colFTPAttribute.Width.ToString
+        section.Key(Name & StringCodec.Decode("")) = colFTPFile.Width.ToString
+        section.Key(Name & StringCodec.Decode("")) = colFTPGroup.Width.ToString
+        section.Key(Name & StringCodec.Decode("")) = colFTPLastModified.Width.ToString
+        section.Key(Name & StringCodec.Decode("")) = colFTPSize.Width.ToString
+        section.Key(Name & StringCodec.Decode("")) = colFTPType.Width.ToString
+        section.Key(Name & StringCodec.Decode("")) = colServer.Width.ToString
+        section.Key(Name & StringCodec.Decode("")) = colSize.Width.ToString
+        section.Key(Name & StringCodec.Decode("")) = colSpeed.Width.ToString
+        section.Key(Name & StringCodec.Decode("")) = colState.Width.ToString
+        section.Key(Name & StringCodec.Decode("")) = colUser.Width.ToString
+        SplitFTP.SaveProperties(section)
     End Sub
 End Class

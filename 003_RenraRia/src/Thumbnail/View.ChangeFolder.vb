@@ -20,12 +20,12 @@ Partial Public Class View
 #End Region
 
 
-    Public Function CreateColumnHeader(ByVal h As String, ByVal m As Integer) As System.Windows.Forms.ColumnHeader
+    Public Function CreateColumnHeader(ByVal Name As String, ByVal Width As Integer) As System.Windows.Forms.ColumnHeader
         Dim nColHead As New System.Windows.Forms.ColumnHeader     'Die Spalten nicht als Objekt anlegen, sonst kann man doppelte Spalten anlegen
         With nColHead
-            .Name = h
-            .Width = m
-            Select Case h
+            .Name = Name
+            .Width = Width
+            Select Case Name
                 Case "!"
                     .Text = "!"
                     .TextAlign = HorizontalAlignment.Left
@@ -84,7 +84,7 @@ Partial Public Class View
                     .Text = _Resources(93)
                     .TextAlign = HorizontalAlignment.Center
                 Case Else
-                    .Text = h
+                    .Text = Name
                     .TextAlign = HorizontalAlignment.Center
             End Select
         End With
