@@ -399,14 +399,14 @@ Partial Public Class DirView
                 If TreeView Is Nothing Then
                     __SetSeekState(value)
                 ElseIf TreeView.IsHandleCreated Then
-                    TreeView.Invoke(New __SetSeekState_(AddressOf __SetSeekState), value)
+                    TreeView.Invoke(New SetSeekStateCallback(AddressOf __SetSeekState), value)
                 Else
                     ' Before the handle exists a direct call is tried first. Invoke is only the
                     ' fallback if that throws.
                     Try
                         __SetSeekState(value)
                     Catch ex As Exception
-                        TreeView.Invoke(New __SetSeekState_(AddressOf __SetSeekState), value)
+                        TreeView.Invoke(New SetSeekStateCallback(AddressOf __SetSeekState), value)
                     End Try
                 End If
             End Set

@@ -282,11 +282,11 @@ Partial Public Class DirView
     Private Delegate Sub DirView_Delegate()
     Private Delegate Sub DirView_Delegate_Node(ByVal Node As TreeNode)
     Private Delegate Function DirView_Delegate_SeekFolderDirs(ByVal Node As TreeNode, ByVal Deletes As Boolean, ByVal SuspendView As Boolean) As Boolean
-    Private Delegate Sub New_Scope(ByVal Value As Boolean)
-    Private Delegate Function New_CcParam_TreeView_Node_Exception(ByVal Node As TreeNode, ByVal ex As Exception) As Boolean
+    Private Delegate Sub UseWaitCursorCallback(ByVal Value As Boolean)
+    Private Delegate Function SetNoAdministratorPermissionsCallback(ByVal Node As TreeNode, ByVal ex As Exception) As Boolean
     Private Delegate Sub DirView_Image_String(ByVal Picture As Image, ByVal Name As String)
-    Private Delegate Sub New_CcParam_TreeNode_String_String_String(ByVal Node As TreeNode, ByVal NodeText As String, ByVal Key As String, ByVal SelectedKey As String)
-    Private Delegate Sub __SetSeekState_(ByVal Value As Boolean)
+    Private Delegate Sub SetCurNodeImageKeyCallback(ByVal Node As TreeNode, ByVal NodeText As String, ByVal Key As String, ByVal SelectedKey As String)
+    Private Delegate Sub SetSeekStateCallback(ByVal Value As Boolean)
 
     ''' <summary>Knoten und Schalter, mit denen __DirData die Unterordner eines Knotens liest</summary>
     Private Class SeekDirectorysClass

@@ -28,25 +28,25 @@ Partial Public Class DirView
 
         If Me.IsHandleCreated Then
             Try
-                Me.Invoke(New New_Scope(AddressOf ThreadSaveUseWaitCursor_), CBool(Value))
+                Me.Invoke(New UseWaitCursorCallback(AddressOf ThreadSaveUseWaitCursor_), CBool(Value))
             Catch ex As Exception
 
             End Try
         ElseIf Favorites.IsHandleCreated Then
             Try
-                Favorites.Invoke(New New_Scope(AddressOf ThreadSaveUseWaitCursor_), CBool(Value))
+                Favorites.Invoke(New UseWaitCursorCallback(AddressOf ThreadSaveUseWaitCursor_), CBool(Value))
             Catch ex As Exception
 
             End Try
         ElseIf EditFavorites.IsHandleCreated Then
             Try
-                EditFavorites.Invoke(New New_Scope(AddressOf ThreadSaveUseWaitCursor_), CBool(Value))
+                EditFavorites.Invoke(New UseWaitCursorCallback(AddressOf ThreadSaveUseWaitCursor_), CBool(Value))
             Catch ex As Exception
 
             End Try
         ElseIf TreeView.IsHandleCreated Then
             Try
-                TreeView.Invoke(New New_Scope(AddressOf ThreadSaveUseWaitCursor_), CBool(Value))
+                TreeView.Invoke(New UseWaitCursorCallback(AddressOf ThreadSaveUseWaitCursor_), CBool(Value))
             Catch ex As Exception
 
             End Try
@@ -55,7 +55,7 @@ Partial Public Class DirView
                 ThreadSaveUseWaitCursor_(CBool(Value))
             Catch ex As Exception
                 Try
-                    Me.Invoke(New New_Scope(AddressOf ThreadSaveUseWaitCursor_), CBool(Value))
+                    Me.Invoke(New UseWaitCursorCallback(AddressOf ThreadSaveUseWaitCursor_), CBool(Value))
                 Catch
 
                 End Try
@@ -113,7 +113,7 @@ Partial Public Class DirView
                         _Node.ForeColor = Nothing
                         _Node.ToolTipText = Nothing
 
-                        If CBool(TreeView.Invoke(New New_CcParam_TreeView_Node_Exception(AddressOf ThreadSaveSharedSetNoAdministratorPermissions), _Node, ErrorEx)) Then
+                        If CBool(TreeView.Invoke(New SetNoAdministratorPermissionsCallback(AddressOf ThreadSaveSharedSetNoAdministratorPermissions), _Node, ErrorEx)) Then
                             Dim Icon As Icon
                             Dim Text As String = String.Empty
                             Dim ImageList As ImageList = TreeView.ImageList
@@ -137,7 +137,7 @@ Partial Public Class DirView
                                 End If
 
                                 ThreadSaveSuspend(True)
-                                TreeView.Invoke(New New_CcParam_TreeNode_String_String_String(AddressOf ThreadSaveSharedSetCurNodeImagekey), _Node, Text, IconKey, IconKey)
+                                TreeView.Invoke(New SetCurNodeImageKeyCallback(AddressOf ThreadSaveSharedSetCurNodeImagekey), _Node, Text, IconKey, IconKey)
 
                                 If TypeOf _Node Is FolderNode Then
                                     Dim Fd As FolderNode = DirectCast(_Node, FolderNode)
