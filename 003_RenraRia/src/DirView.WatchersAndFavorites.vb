@@ -75,7 +75,7 @@ Partial Public Class DirView
                 Next
 
                 If iOldSelectedPath.StartsWith(e.OldFullPath, StringComparison.OrdinalIgnoreCase) Then
-                    Dim sSelectedPath As String = IO.Path.Combine(CType(e.FullPath, String).TrimEnd("\"c), CType(iOldSelectedPath, String).Substring(e.OldFullPath.Length).TrimStart("\"c))
+                    Dim sSelectedPath As String = IO.Path.Combine(e.FullPath.TrimEnd("\"c), iOldSelectedPath.Substring(e.OldFullPath.Length).TrimStart("\"c))
                     SelectPath(sSelectedPath, False)
                 End If
         End Select
