@@ -9,7 +9,7 @@ Namespace RenraRia.Picture
 Partial Public Class BMP
     Implements MetaPicture
 #If False Then ' repeat: declared in another file of this class
-    Protected _Dirty As gg
+    Protected _Dirty As DirtyFlags
 #End If
     Protected _FileHeader As FileHeader
     Protected _InfoHeader As BitmapInfoHeaderCore
@@ -541,7 +541,7 @@ Partial Public Class BMP
         _FileHeader = iFileHeader
         _InfoHeader = ImageInfoHeader
         _ImageData = New Binary(abBuffer, "", "", BinaryCharSet.Default, -1)
-        _Dirty = gg.None
+        _Dirty = DirtyFlags.None
 
         Return True
     End Function

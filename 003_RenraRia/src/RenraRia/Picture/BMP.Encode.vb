@@ -82,7 +82,7 @@ Namespace RenraRia.Picture
         ''' <summary>
         ''' The palette of the BMP file for a WPF picture, Nothing where the file has none.
         ''' </summary>
-        Private Function dpn() As Windows.Media.Imaging.BitmapPalette
+        Private Function GetWPFPalette() As Windows.Media.Imaging.BitmapPalette
             If _Palette Is Nothing OrElse _Palette.Length = 0 Then Return Nothing
             Dim colors As New List(Of Windows.Media.Color)
             For Each p As Integer In _Palette

@@ -15,7 +15,7 @@ Partial Public Class BMP
     Public Event ValueChanged As ValueChangedEventHandler
 #End Region
 #Region "Public Fields"
-    Protected _Dirty As gg = gg.None
+    Protected _Dirty As DirtyFlags = DirtyFlags.None
 #If False Then ' repeat: declared in another file of this class
     Protected _FileHeader As FileHeader
 #End If
@@ -384,7 +384,7 @@ Partial Public Class BMP
         _FileHeader = FH
         _InfoHeader = IH
         _ImageData = New Binary(data, qi.gdo("Kň"), qi.gdo("Aŏɑ"))
-        _Dirty = gg.None
+        _Dirty = DirtyFlags.None
         Return True
     End Function
 #End Region

@@ -15,7 +15,7 @@ Partial Public Class BMP
     Implements MetaPicture
 #Region "Private"
 #If False Then ' repeat: declared in another file of this class
-    Protected _Dirty As gg
+    Protected _Dirty As DirtyFlags
 #End If
 #If False Then ' repeat: declared in another file of this class
     Protected _FileHeader As BMP.FileHeader
@@ -187,7 +187,7 @@ Partial Public Class BMP
         _FileHeader = fh
         _InfoHeader = bih
         _ImageData = New Binary(imageData, qi.gdo("Kň"), qi.gdo("Aŏɑ"), BinaryCharSet.Default, -1)
-        _Dirty = gg.None
+        _Dirty = DirtyFlags.None
         Return True
     End Function
 #End Region

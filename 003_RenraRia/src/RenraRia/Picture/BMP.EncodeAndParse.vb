@@ -194,7 +194,7 @@ Namespace RenraRia.Picture
 
             _FileHeader = FH
             _InfoHeader = IH
-            _Dirty = gg.None
+            _Dirty = DirtyFlags.None
 
             Return nb
         End Function

@@ -18,7 +18,7 @@ Namespace RenraRia.Picture
             Dim r As Integer = h
             Select Case r
                 Case 1
-                    Dim f As BitmapPalette = dpn()
+                    Dim f As BitmapPalette = GetWPFPalette()
                     If f IsNot Nothing Then
                         Dim da As PixelFormat = PixelFormats.Indexed1
                         dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, da, f)
@@ -27,9 +27,9 @@ Namespace RenraRia.Picture
                         dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, da, f)
                     End If
                 Case 4
-                    dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Indexed4, dpn())
+                    dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Indexed4, GetWPFPalette())
                 Case 8
-                    dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Indexed8, dpn())
+                    dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Indexed8, GetWPFPalette())
                 Case 16
                     If TypeOf _InfoHeader Is BitmapInfoHeaderAdobe2 Then
                         Dim InfoHeader As BitmapInfoHeaderAdobe2 = DirectCast(_InfoHeader, BitmapInfoHeaderAdobe2)
@@ -37,23 +37,23 @@ Namespace RenraRia.Picture
                             Case BitmapCompressionMode.BI_BITFIELDS
                                 If InfoHeader.RedChannelBitMask = &H7C00 AndAlso InfoHeader.GreenChannelBitMask = &H3E0 _
                                     AndAlso InfoHeader.BlueChannelBitMask = &H1F Then
-                                    dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Bgr555, dpn())
+                                    dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Bgr555, GetWPFPalette())
                                 ElseIf InfoHeader.RedChannelBitMask = &HF800 AndAlso InfoHeader.GreenChannelBitMask = &H7E0 _
                                     AndAlso InfoHeader.BlueChannelBitMask = &H1F Then
-                                    dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Bgr565, dpn())
+                                    dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Bgr565, GetWPFPalette())
                                 End If
                             Case BitmapCompressionMode.BI_RGB
-                                dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Bgr555, dpn())
+                                dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Bgr555, GetWPFPalette())
                         End Select
                     ElseIf TypeOf _InfoHeader Is BitmapInfoHeader Then
                         Dim InfoHeader As BitmapInfoHeader = DirectCast(_InfoHeader, BitmapInfoHeader)
                         Select Case InfoHeader.Compression
                             Case BitmapCompressionMode.BI_RGB
-                                dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Bgr555, dpn())
+                                dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Bgr555, GetWPFPalette())
                         End Select
                     End If
                 Case 24
-                    dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Bgr24, dpn())
+                    dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Bgr24, GetWPFPalette())
                 Case 32
                     If TypeOf _InfoHeader Is BitmapInfoHeaderAdobe2 Then
                         Dim InfoHeader As BitmapInfoHeaderAdobe2 = DirectCast(_InfoHeader, BitmapInfoHeaderAdobe2)
@@ -64,30 +64,30 @@ Namespace RenraRia.Picture
                                     If TypeOf _InfoHeader Is BitmapInfoHeaderAdobe3 Then
                                         Dim InfoHeaderAdobe3 As BitmapInfoHeaderAdobe3 = DirectCast(_InfoHeader, BitmapInfoHeaderAdobe3)
                                         If InfoHeaderAdobe3.AlphaChannelBitMask = &HFF000000UI Then
-                                            dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Bgra32, dpn())
+                                            dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Bgra32, GetWPFPalette())
                                         ElseIf InfoHeaderAdobe3.AlphaChannelBitMask = &H0 Then
-                                            dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Bgr32, dpn())
+                                            dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Bgr32, GetWPFPalette())
                                         End If
                                     Else
-                                        dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Bgr32, dpn())
+                                        dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Bgr32, GetWPFPalette())
                                     End If
                                 End If
                             Case BitmapCompressionMode.BI_RGB
-                                dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Bgr32, dpn())
+                                dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Bgr32, GetWPFPalette())
                             Case BitmapCompressionMode.BI_CMYK
-                                dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Cmyk32, dpn())
+                                dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Cmyk32, GetWPFPalette())
                         End Select
                     Else
                         If TypeOf _InfoHeader Is BitmapInfoHeader AndAlso DirectCast(_InfoHeader, BitmapInfoHeader).Compression = BitmapCompressionMode.BI_CMYK Then
-                            dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Cmyk32, dpn())
+                            dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Cmyk32, GetWPFPalette())
                         Else
-                            dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Bgr32, dpn())
+                            dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Bgr32, GetWPFPalette())
                         End If
                     End If
                 Case 48
-                    dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Rgb48, dpn())
+                    dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Rgb48, GetWPFPalette())
                 Case 64
-                    dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Rgba64, dpn())
+                    dst = New WriteableBitmap(_InfoHeader.Width, _InfoHeader.Height, DPI.CalcDPIX, DPI.CalcDPIY, PixelFormats.Rgba64, GetWPFPalette())
             End Select
             If dst Is Nothing Then
 

@@ -589,7 +589,7 @@ Partial Public Class BMP
         _FileHeader = FileHeader
         _InfoHeader = InfoHeader
         _ImageData = New Binary(Data, "", "", BinaryCharSet.Default, -1)
-        _Dirty = gg.None
+        _Dirty = DirtyFlags.None
 
         Return True
 

@@ -235,11 +235,11 @@ Namespace RenraRia.Picture
 			End Get
 			Set(value As Boolean)
 				If value = True AndAlso _Dirty = 0 Then
-					_Dirty = (_Dirty Or gg.Manual)
+					_Dirty = (_Dirty Or DirtyFlags.Manual)
 
 					RaiseEvent DataChanged(Me)
 				Else
-					_Dirty = (_Dirty Or gg.Manual)
+					_Dirty = (_Dirty Or DirtyFlags.Manual)
 				End If
 			End Set
 		End Property

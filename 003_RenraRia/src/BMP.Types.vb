@@ -117,7 +117,7 @@ Partial Public Class BMP
     ''' set.
     ''' </summary>
     <Flags>
-    Protected Enum gg
+    Protected Enum DirtyFlags
         None = 0
         Manual = 1
         Image = 2
@@ -132,7 +132,7 @@ Partial Public Class BMP
     ''' <summary>
     ''' These are the codes that follow a zero byte in an RLE stream.
     ''' </summary>
-    Private Enum gh As Byte
+    Private Enum RLEEscape As Byte
         EndOfLine = 0
         EndOfBitmap = 1
         Delta = 2
@@ -176,7 +176,7 @@ Partial Public Class BMP
     ''' Structure used when loading and saving the info header.
     ''' </summary>
     <StructLayout(LayoutKind.Sequential, Pack:=2, Size:=124)>
-    Private Class gi
+    Private Class InfoHeaderStructure
 
         Public Enum eColorSpaceType
             Calibrated_RGB = 0

@@ -205,7 +205,7 @@ Namespace RenraRia.Picture
 
 #End Region
 
-        Protected Sub MarkDirty(ByVal Type As gg)
+        Protected Sub MarkDirty(ByVal Type As DirtyFlags)
             If _Dirty = 0 Then
                 _Dirty = _Dirty Or Type
                 RaiseEvent ValueChanged(Me)
@@ -258,7 +258,7 @@ Namespace RenraRia.Picture
             Set(value As DPI)
                 If value IsNot Nothing Then
                     _DPI = value.Clone
-                    MarkDirty(gg.DPI)
+                    MarkDirty(DirtyFlags.DPI)
                 End If
             End Set
         End Property
@@ -292,7 +292,7 @@ Namespace RenraRia.Picture
                         .ICCProfileSize = 0
                     End With
                 End If
-                MarkDirty(gg.ICC)
+                MarkDirty(DirtyFlags.ICC)
             End Set
         End Property
 
