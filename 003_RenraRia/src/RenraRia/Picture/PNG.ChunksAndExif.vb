@@ -99,14 +99,14 @@ Namespace RenraRia.Picture
 
         Public Function GetChunks(ByVal Type As System.Type, ByVal ParamArray Name() As String) As Object
             Dim found As List(Of Chunk)
-            Dim nameFilter As gy
+            Dim nameFilter As ChunkNameFilter
             Dim names() As String
             Dim index As Integer
 
             If Name.Length = 0 Then
                 Return Nothing
             End If
-            nameFilter = New gy(Name)
+            nameFilter = New ChunkNameFilter(Name)
             found = _Chunks.FindAll(AddressOf nameFilter.Compare)
 
             If Type Is GetType(String()) Then

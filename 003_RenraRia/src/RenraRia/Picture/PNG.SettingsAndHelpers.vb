@@ -27,7 +27,7 @@ Namespace RenraRia.Picture
         ''' <summary>
         ''' Finds the chunks of the given names.
         ''' </summary>
-        Private Class gy
+        Private Class ChunkNameFilter
             Private ReadOnly _Names As String()
             Public Sub New(ByVal Names As String())
                 _Names = Names
