@@ -116,34 +116,34 @@ Public Class ConvertFromMWG
             RNode.SetAttribute("rdf:parseType", _URI_Rdf, "Resource")
         End If
         If ImportType = eImportType.Adobe Then
-            dyh(RNode, ConvertData.Layout.Modern)
+            WriteAppliedToDimensions(RNode, ConvertData.Layout.Modern)
         Else
-            dyh(RNode)
+            WriteAppliedToDimensions(RNode)
         End If
-        Dim li As XmlElement = dyi(RNode)
+        Dim li As XmlElement = GetRegionList(RNode)
         If createThumb Then li.RemoveAll()
         Select Case ImportType
             Case eImportType.MWG
                 Select Case ConvertData.ExportLayout
                     Case ConvertData.Layout.Modern
                         For DataNum As Integer = 0 To _Data.GetUpperBound(0)
-                            dye(li, _Data(DataNum))
+                            AddRegionModern(li, _Data(DataNum))
                         Next
                     Case ConvertData.Layout.Classic
                         For DataNum As Integer = 0 To _Data.GetUpperBound(0)
-                            dyf(li, _Data(DataNum))
+                            AddRegionClassic(li, _Data(DataNum))
                         Next
                 End Select
 
             Case eImportType.Adobe
                 For DataNum As Integer = 0 To _Data.GetUpperBound(0)
-                    dyg(li, _Data(DataNum))
+                    AddRegionAdobe(li, _Data(DataNum))
                 Next
 
         End Select
     End Sub
 
-    Private Function dye(ByVal RDF As XmlElement, ByVal MWG As MWGRegion) As XmlElement
+    Private Function AddRegionModern(ByVal RDF As XmlElement, ByVal MWG As MWGRegion) As XmlElement
         Dim RDFR As XmlElement = _XML.CreateElement(_Prefix_Rdf, _URI_Rdf)
         RDFR.SetAttribute("rdf:parseType", _URI_Rdf, "Resource")
         Dim XMP As XmlElement = _XML.CreateElement(_Prefix_Regions, _URI_Regions)
@@ -249,7 +249,7 @@ Public Class ConvertFromMWG
         Return RDFR
     End Function
 
-    Private Function dyf(ByVal RDF As XmlElement, ByVal MWG As MWGRegion) As XmlElement
+    Private Function AddRegionClassic(ByVal RDF As XmlElement, ByVal MWG As MWGRegion) As XmlElement
         Dim RDFR As XmlElement = _XML.CreateElement(_Prefix_Rdf, _URI_Rdf)
         RDFR.SetAttribute("rdf:parseType", _URI_Rdf, "Resource")
         Dim XMP As XmlElement = _XML.CreateElement(_Prefix_Regions, _URI_Regions)
@@ -370,7 +370,7 @@ Public Class ConvertFromMWG
         Return RDFR
     End Function
 
-    Private Function dyg(ByVal RDF As XmlElement, ByVal MWG As MWGRegion) As XmlElement
+    Private Function AddRegionAdobe(ByVal RDF As XmlElement, ByVal MWG As MWGRegion) As XmlElement
         Dim RDFR As XmlElement = _XML.CreateElement(_Prefix_Rdf, _URI_Rdf)
         Dim LI As XmlElement = _XML.CreateElement(_Prefix_Rdf, _URI_Rdf)
         RDFR.AppendChild(LI)
@@ -480,7 +480,7 @@ Public Class ConvertFromMWG
         Return RDFR
     End Function
 
-    Private Function dyh(ByVal RegionsNode As XmlElement, Optional ByVal sized As ConvertData.Layout = ConvertData.Layout.Auto) As XmlElement
+    Private Function WriteAppliedToDimensions(ByVal RegionsNode As XmlElement, Optional ByVal sized As ConvertData.Layout = ConvertData.Layout.Auto) As XmlElement
         Dim XMPNode As XmlElement = Nothing
         ' Find the node that holds the picture dimensions
         If RegionsNode.HasChildNodes Then
@@ -530,7 +530,7 @@ Public Class ConvertFromMWG
         Return XMPNode
     End Function
 
-    Private Function dyi(ByVal RegionsNode As XmlElement) As XmlElement
+    Private Function GetRegionList(ByVal RegionsNode As XmlElement) As XmlElement
         Dim li As XmlElement = Nothing
         If RegionsNode.HasChildNodes Then
             Dim nodeList As XmlNodeList = RegionsNode.GetElementsByTagName("li")
