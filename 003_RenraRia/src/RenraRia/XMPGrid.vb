@@ -25,7 +25,7 @@ Partial Public Class XMPGrid
    ''' <summary>
    ''' Struktur zur Speicherung einer Section. Die Daten werden aus einer Section-Datei geladen.
    ''' </summary>
-   Private Class di
+   Private Class SectionInfo
       ''' <summary>
       ''' Name der Section
       ''' </summary>
@@ -68,7 +68,7 @@ Partial Public Class XMPGrid
    ''' Struktur für die Suche nach Daten.
    ''' </summary>
    ''' <remarks>Such-Konzept existiert weil in dieser Struktur zusätzliche Daten abgelegt werden sollen.</remarks>
-   Private Class dj
+   Private Class SectionFinder
       Public Property Name As String
          Get
             Return _Name
@@ -89,7 +89,7 @@ Partial Public Class XMPGrid
          _Name = h_Name
       End Sub
 
-      Public Function Found(h_Section As di) As Boolean
+      Public Function Found(h_Section As SectionInfo) As Boolean
          Select Case StrComp(h_Section.Name, _Name, CompareMethod.Text)
             Case 0 : Return True
          End Select
@@ -114,7 +114,7 @@ Partial Public Class XMPGrid
    ''' (leere Platzhalter: sie sind keine Ressource dieses Builds) und das Kontextmenü zum Löschen an.
    ''' </summary>
    Public Sub New()
-      _Sections = New List(Of di)
+      _Sections = New List(Of SectionInfo)
       _ColDescription = New DataGridViewTextBoxColumn With {.Name = "Description", .ReadOnly = True}
       _ColValues = New DataGridViewTextBoxColumn With {.Name = "Values"}
       _ListMinus = New System.Drawing.Bitmap(9, 9)
@@ -144,7 +144,7 @@ Partial Public Class XMPGrid
    ''' <summary>
    ''' Liste der geladenen Sections.
    ''' </summary>
-   Private _Sections As List(Of di)
+   Private _Sections As List(Of SectionInfo)
    Private _ListMinus As System.Drawing.Image
    Private _ListPlus As System.Drawing.Image
    Private _Dirty As Boolean
@@ -438,7 +438,7 @@ Partial Public Class XMPGrid
             SuspendLayout()
             If h_Picture Is Nothing Then
                Columns.Clear()
-               Dim Section As di
+               Dim Section As SectionInfo
                _XMP = Nothing
                For Each Section In _Sections
                   Section.Clear()
@@ -446,7 +446,7 @@ Partial Public Class XMPGrid
             Else
                If Columns.Count > 0 Then
                   Columns.Clear()
-                  Dim Section As di
+                  Dim Section As SectionInfo
                   For Each Section In _Sections
                      Section.Clear()
                   Next
@@ -460,10 +460,10 @@ Partial Public Class XMPGrid
                Dim ValueColor As Color = Color.White
                Dim SectionText3D As Text3DDirection
                Dim DisplayName As String
-               Dim SectionSearch As New dj
+               Dim SectionSearch As New SectionFinder
                For c As Integer = 1 To Sections.GetUpperBound(0)
                   Dim idx As Integer
-                  Dim Section As di
+                  Dim Section As SectionInfo
                   Select Case Sections(c).ToLower()
                      Case "pŪɤͧ" : FieldColor = Color.White : ValueColor = Color.Green : SectionText3D = Text3DDirection.UpperLeft : DisplayName = "PŪɤͧ"
                      Case "aŻɫͧ" : FieldColor = Color.Black : ValueColor = Color.Yellow : SectionText3D = Text3DDirection.LowerRight : DisplayName = "AŻɫͧ"
@@ -485,7 +485,7 @@ Partial Public Class XMPGrid
                   SectionSearch.Name = Sections(c)
                   idx = _Sections.FindIndex(AddressOf SectionSearch.Found)
                   If idx = -1 Then
-                     Section = New di
+                     Section = New SectionInfo
                      With Section
                         .RawName = Sections(c)
                         .Name = .RawName.ToLower()
@@ -501,7 +501,7 @@ Partial Public Class XMPGrid
                   End With
                Next c
             End If
-            For Each Section As di In _Sections
+            For Each Section As SectionInfo In _Sections
                If Not Section.IsExisting OrElse Not Section.IsVisible OrElse Section.IsLoaded Then
                   Continue For
                End If
@@ -566,7 +566,7 @@ Partial Public Class XMPGrid
          _Dirty = value
          If Not value Then
             For Each x As DataGridViewRow In Rows
-               Dim y As di = TryCast(x.Cells(0).Tag, di)
+               Dim y As SectionInfo = TryCast(x.Cells(0).Tag, SectionInfo)
                If Not y Is Nothing Then
                   Continue For
                End If
@@ -578,7 +578,7 @@ Partial Public Class XMPGrid
             Dim xe = DefaultCellStyle.Clone()
             xe.Font = New System.Drawing.Font(xe.Font, FontStyle.Bold)
             For Each x As DataGridViewRow In Rows
-               Dim y As di = TryCast(x.Cells(0).Tag, di)
+               Dim y As SectionInfo = TryCast(x.Cells(0).Tag, SectionInfo)
                If Not y Is Nothing Then
                   Continue For
                End If
@@ -635,7 +635,7 @@ Partial Public Class XMPGrid
 #Region "Static functions"
 
    Private Function AddItem(ByVal h_Field As String, ByVal h_FieldColor As System.Drawing.Color, _
-                            ByVal h_ValueColor As System.Drawing.Color, h_Section As di) As Integer
+                            ByVal h_ValueColor As System.Drawing.Color, h_Section As SectionInfo) As Integer
 
       Dim Row As New DataGridViewRow
       Dim Cell As DataGridViewTextBoxCell
@@ -889,8 +889,8 @@ Partial Public Class XMPGrid
          If e.ColumnIndex = -1 Then
             Return
          End If
-         If TypeOf Rows(e.RowIndex).Cells(0).Tag Is di Then
-            Dim h_DataGroup As di = DirectCast(Rows(e.RowIndex).Cells(0).Tag, di)
+         If TypeOf Rows(e.RowIndex).Cells(0).Tag Is SectionInfo Then
+            Dim h_DataGroup As SectionInfo = DirectCast(Rows(e.RowIndex).Cells(0).Tag, SectionInfo)
             Dim p = PointToClient(MousePosition)
             Dim w_Rect = GetRowDisplayRectangle(e.RowIndex, True)
             Dim w = w_Rect.Width
@@ -921,7 +921,7 @@ Partial Public Class XMPGrid
       Select Case e.RowIndex
          Case -1
          Case Else
-            If TypeOf Rows(e.RowIndex).Cells(0).Tag Is di Then
+            If TypeOf Rows(e.RowIndex).Cells(0).Tag Is SectionInfo Then
                OnCellClick(e)
             End If
             MyBase.OnCellDoubleClick(e)
@@ -939,7 +939,7 @@ Partial Public Class XMPGrid
          e.Paint(e.ClipBounds, e.PaintParts)
          Return
       End If
-      If TypeOf Grid.Rows(e.RowIndex).Cells(0).Tag Is di Then
+      If TypeOf Grid.Rows(e.RowIndex).Cells(0).Tag Is SectionInfo Then
          Dim w_r As DataGridViewRow = Grid.Rows(e.RowIndex)
          Select Case e.ColumnIndex
             Case 0
@@ -963,7 +963,7 @@ Partial Public Class XMPGrid
             w_Rect.X = _LastBounds.X + 1
             e.Paint(e.CellBounds, DataGridViewPaintParts.Border)
             Graphics.DrawGlassBar(w_Rect, e.CellStyle.BackColor, e.Graphics)
-            Select Case DirectCast(w_r.Cells(0).Tag, di).IsVisible
+            Select Case DirectCast(w_r.Cells(0).Tag, SectionInfo).IsVisible
                Case False : e.Graphics.DrawImage(_ListPlus, ms + w_Rect.X, ms + w_Rect.Y, 9, 9)
                Case True : e.Graphics.DrawImage(_ListMinus, ms + w_Rect.X, ms + w_Rect.Y, 9, 9)
             End Select
@@ -1005,11 +1005,11 @@ Partial Public Class XMPGrid
                'Dim working variables
                Dim w_rowFontBrush As SolidBrush = Nothing
                Dim w_strFormat As StringFormat = Nothing
-               Dim w_DataGroup As di
+               Dim w_DataGroup As SectionInfo
 
-               If TypeOf Rows(e.RowIndex).Cells(0).Tag Is di Then
+               If TypeOf Rows(e.RowIndex).Cells(0).Tag Is SectionInfo Then
                   Dim w_SectionRow As DataGridViewRow = Rows(e.RowIndex)
-                  w_DataGroup = DirectCast(w_SectionRow.Cells(0).Tag, di)
+                  w_DataGroup = DirectCast(w_SectionRow.Cells(0).Tag, SectionInfo)
                   Select Case e.ColumnIndex
                      Case 0
                         If (e.State And DataGridViewElementStates.Selected) = 0 Then
@@ -1075,7 +1075,7 @@ Partial Public Class XMPGrid
                         w_rowFontBrush = New SolidBrush(e.CellStyle.ForeColor)
                      End If
                      If Not w_DataGroup.IsLoaded OrElse _
-                        (e.RowIndex < (RowCount - 1) AndAlso Not TypeOf Rows(e.RowIndex + 1).Cells(0).Tag Is di) Then
+                        (e.RowIndex < (RowCount - 1) AndAlso Not TypeOf Rows(e.RowIndex + 1).Cells(0).Tag Is SectionInfo) Then
                         Select Case w_DataGroup.IsVisible
                            Case False : e.Graphics.DrawImage(_ListPlus, w_Cross + r.X, w_Cross + r.Y, 9, 9)
                            Case True : e.Graphics.DrawImage(_ListMinus, w_Cross + r.X, w_Cross + r.Y, 9, 9)
@@ -1282,13 +1282,13 @@ Partial Public Class XMPGrid
          End If
       End If
 
-      If w_HitRow > -1 AndAlso TypeOf Rows(w_HitRow).Cells(0).Tag Is di Then
+      If w_HitRow > -1 AndAlso TypeOf Rows(w_HitRow).Cells(0).Tag Is SectionInfo Then
          Dim w_Rect = GetRowDisplayRectangle(w_HitRow, True)
          Dim w_pointWidth = w_Rect.Width
-         Dim w_SectionHeader As di = DirectCast(Rows(w_HitRow).Cells(0).Tag, di)
+         Dim w_SectionHeader As SectionInfo = DirectCast(Rows(w_HitRow).Cells(0).Tag, SectionInfo)
 
          If Not w_SectionHeader.IsLoaded OrElse _
-            (w_HitRow < (RowCount - 1) AndAlso Not TypeOf Rows(w_HitRow + 1).Cells(0).Tag Is di) Then
+            (w_HitRow < (RowCount - 1) AndAlso Not TypeOf Rows(w_HitRow + 1).Cells(0).Tag Is SectionInfo) Then
             If Not ToggleFullRowClick Then
                w_Rect.Width = w_Rect.Height
             End If
@@ -1408,7 +1408,7 @@ Partial Public Class XMPGrid
    ''' <summary>
    ''' Lädt die Einträge einer Section aus den XMP-Daten und fügt sie unter ihrer Kopfzeile ein.
    ''' </summary>
-   Private Sub AddItems(ByVal h_Section As di)
+   Private Sub AddItems(ByVal h_Section As SectionInfo)
       If _XMP Is Nothing OrElse h_Section.Header Is Nothing Then
          Return
       End If
@@ -1445,7 +1445,7 @@ Partial Public Class XMPGrid
 
          For i = h_FirstRow To RowCount - 1
             With Rows(i)
-               If TypeOf .Cells(0).Tag Is di Then
+               If TypeOf .Cells(0).Tag Is SectionInfo Then
                   Return
                End If
                .Visible = False
@@ -1469,7 +1469,7 @@ Partial Public Class XMPGrid
    End Function
 
    Public Sub Collapse(Optional ByVal h_rowIndex As Integer = -1)
-      Dim Rec As di
+      Dim Rec As SectionInfo
       If RowCount = 0 Then
          Return
       End If
@@ -1477,9 +1477,9 @@ Partial Public Class XMPGrid
          h_rowIndex = _CurrentRow
       End If
       If h_rowIndex >= 0 AndAlso h_rowIndex <= RowCount - 1 Then
-         If TypeOf Rows(_CurrentRow).Cells(0).Tag Is di Then
+         If TypeOf Rows(_CurrentRow).Cells(0).Tag Is SectionInfo Then
             Dim Row As DataGridViewRow = Rows(_CurrentRow)
-            Rec = DirectCast(Row.Cells(0).Tag, di)
+            Rec = DirectCast(Row.Cells(0).Tag, SectionInfo)
             If Rec.IsVisible Then
                Rec.IsVisible = False
             Else
@@ -1492,7 +1492,7 @@ Partial Public Class XMPGrid
    End Sub
 
    Public Sub Expand(Optional ByVal h_rowIndex As Integer = -1)
-      Dim Rec As di
+      Dim Rec As SectionInfo
       If RowCount = 0 Then
          Return
       End If
@@ -1500,9 +1500,9 @@ Partial Public Class XMPGrid
          h_rowIndex = _CurrentRow
       End If
       If h_rowIndex >= 0 AndAlso h_rowIndex <= RowCount - 1 Then
-         If TypeOf Rows(_CurrentRow).Cells(0).Tag Is di Then
+         If TypeOf Rows(_CurrentRow).Cells(0).Tag Is SectionInfo Then
             Dim Row As DataGridViewRow = Rows(_CurrentRow)
-            Rec = DirectCast(Row.Cells(0).Tag, di)
+            Rec = DirectCast(Row.Cells(0).Tag, SectionInfo)
             If Not Rec.IsVisible Then
                Rec.IsVisible = True
             Else
@@ -1520,15 +1520,15 @@ Partial Public Class XMPGrid
    End Sub
 
    Public Sub CollapseAll()
-      Dim w_DataGroup As di
+      Dim w_DataGroup As SectionInfo
       If _XMP Is Nothing Then
          Return
       End If
       Try
          SuspendLayout()
          For Each Row As DataGridViewRow In Rows
-            If TypeOf Row.Cells(0).Tag Is di Then
-               w_DataGroup = DirectCast(Row.Cells(0).Tag, di)
+            If TypeOf Row.Cells(0).Tag Is SectionInfo Then
+               w_DataGroup = DirectCast(Row.Cells(0).Tag, SectionInfo)
                w_DataGroup.IsVisible = False
             Else
                Row.Visible = False
@@ -1574,7 +1574,7 @@ Partial Public Class XMPGrid
 
          For i = h_FirstRow To RowCount - 1
             With Rows(i)
-               If TypeOf .Cells(0).Tag Is di Then
+               If TypeOf .Cells(0).Tag Is SectionInfo Then
                   Return
                End If
                .Visible = True
@@ -1747,7 +1747,7 @@ Partial Public Class XMPGrid
                   Exit Select
                End If
                For iii = w_cell.Y + 1 To RowCount - 1
-                  If TypeOf Rows(iii).Cells(0).Tag Is di Then
+                  If TypeOf Rows(iii).Cells(0).Tag Is SectionInfo Then
                      CurrentCell = Rows(iii).Cells(w_cell.X)
                      Exit Sub
                   End If
@@ -1767,20 +1767,20 @@ Partial Public Class XMPGrid
                   Exit Select
                End If
                For iii = w_cell.Y - 1 To 0 Step -1
-                  If TypeOf Rows(iii).Cells(0).Tag Is di Then
+                  If TypeOf Rows(iii).Cells(0).Tag Is SectionInfo Then
                      CurrentCell = Rows(iii).Cells(w_cell.X)
                      Exit Sub
                   End If
                Next iii
                CurrentCell = Rows(0).Cells(w_cell.X)
             Case Keys.Add, Keys.Oemplus
-               If TypeOf Rows(_CurrentRow).Cells(0).Tag Is di Then
+               If TypeOf Rows(_CurrentRow).Cells(0).Tag Is SectionInfo Then
                   Expand()
                   e.SuppressKeyPress = True
                   Exit Sub
                End If
             Case Keys.Subtract, Keys.OemMinus
-               If TypeOf Rows(_CurrentRow).Cells(0).Tag Is di Then
+               If TypeOf Rows(_CurrentRow).Cells(0).Tag Is SectionInfo Then
                   Collapse()
                   e.SuppressKeyPress = True
                   Exit Sub
@@ -1816,8 +1816,8 @@ Partial Public Class XMPGrid
                For Each Row In SelectedRows
                   cell = Row.Cells(0)
                   Select Case True
-                     Case TypeOf cell.Tag Is di
-                        Dim ds = DirectCast(cell.Tag, di)
+                     Case TypeOf cell.Tag Is SectionInfo
+                        Dim ds = DirectCast(cell.Tag, SectionInfo)
                         descriptions.Add(ds.RawName)
                      Case cell.ToolTipText.Contains(")")
                         fields.Add(cell.ToolTipText.Split("("c)(0))
@@ -1928,8 +1928,8 @@ Partial Public Class XMPGrid
             ' Alle Zeilen durchlaufen und sichtbar oder unsichtbar machen
             For iRow As Integer = 0 To RowCount - 1
                Dim aktRow As DataGridViewRow = Rows(iRow)
-               If TypeOf aktRow.Cells(0).Tag Is di Then
-                  With DirectCast(aktRow.Cells(0).Tag, di)
+               If TypeOf aktRow.Cells(0).Tag Is SectionInfo Then
+                  With DirectCast(aktRow.Cells(0).Tag, SectionInfo)
                      ' Zeilen mit Überschrift => Status neu setzen und speichern
                      w_bVisible = .IsVisible
                   End With
@@ -2061,8 +2061,8 @@ Partial Public Class XMPGrid
          For i = 0 To RowCount - 1
             Dim r As DataGridViewRow = Rows(i)
             ' Header-Cell bestimmen
-            If TypeOf r.Cells(0).Tag Is XMPGrid.di Then
-               Dim ds As XMPGrid.di = DirectCast(r.Cells(0).Tag, XMPGrid.di)
+            If TypeOf r.Cells(0).Tag Is XMPGrid.SectionInfo Then
+               Dim ds As XMPGrid.SectionInfo = DirectCast(r.Cells(0).Tag, XMPGrid.SectionInfo)
                vis = ds.IsVisible
                ds = Nothing
             Else
