@@ -625,8 +625,7 @@ RLE8_Repeat:
                 c = _Palette(i)
                 colors(i) = System.Windows.Media.Color.FromRgb(CByte(c >> 16 And 255), CByte(c >> 8 And 255), CByte(c And 255))
             Next
-            Dim palette As BitmapPalette = New BitmapPalette(colors)
-            Return palette
+            Return New BitmapPalette(colors)
         End If
         Return Nothing
     End Function

@@ -167,7 +167,7 @@ Namespace RenraRia.Picture
 
 					DecodeUncompressed = newbitmap
 				Finally
-					If stream IsNot Nothing Then DirectCast(stream, IDisposable).Dispose()
+					If stream IsNot Nothing Then stream.Dispose()
 				End Try
 			Else
 				Try
@@ -231,10 +231,10 @@ Namespace RenraRia.Picture
 
 		Public Property Dirty As Boolean
 			Get
-				Return (_Dirty > 0)
+				Return (_Dirty > DirtyFlags.None)
 			End Get
 			Set(value As Boolean)
-				If value = True AndAlso _Dirty = 0 Then
+				If value = True AndAlso _Dirty = DirtyFlags.None Then
 					_Dirty = (_Dirty Or DirtyFlags.Manual)
 
 					RaiseEvent DataChanged(Me)

@@ -218,11 +218,11 @@ Namespace RenraRia.Picture
                     Dim pixels As IntPtr = _bmpData.Scan0
 
                     Dim stride As Integer = _bmpData.Stride
-                    Dim diff As Integer = (stride * (CType(_Bitmap, Bitmap).Height - 1))
+                    Dim diff As Integer = (stride * (_Bitmap.Height - 1))
 
                     Dim arr As Byte() = New Byte(stride - 1) {}
 
-                    For y = 0 To CType(_Bitmap, Bitmap).Height - 1
+                    For y = 0 To _Bitmap.Height - 1
                         'Интерпретируем данные в массив
 
                         _ImageData.WriteToByteArray(arr, 0, diff, stride)
@@ -238,7 +238,7 @@ Namespace RenraRia.Picture
                         End If
                     Next
                 Finally
-                    CType(_Bitmap, Bitmap).UnlockBits(_bmpData)
+                    _Bitmap.UnlockBits(_bmpData)
                     Thread.EndCriticalRegion()
                 End Try
             End If

@@ -206,7 +206,7 @@ Namespace RenraRia.Picture
 #End Region
 
         Protected Sub MarkDirty(ByVal Type As DirtyFlags)
-            If _Dirty = 0 Then
+            If _Dirty = DirtyFlags.None Then
                 _Dirty = _Dirty Or Type
                 RaiseEvent ValueChanged(Me)
                 RaiseEvent DataChanged(Me)
