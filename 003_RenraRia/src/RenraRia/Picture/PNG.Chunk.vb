@@ -262,7 +262,7 @@ Namespace RenraRia.Picture
         For n = 0 To cdhau
           c = _CRC_Table(cdha(n) Xor (c And &HFFUI)) Xor (c >> 8)
         Next
-        Return CType(c Xor UInteger.MaxValue, UInteger)
+        Return c Xor UInteger.MaxValue
       End Function
 
 #End Region

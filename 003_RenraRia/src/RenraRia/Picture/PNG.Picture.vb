@@ -155,7 +155,7 @@ Namespace RenraRia.Picture
                     bin = Binary.CreateInstance(ms, StringCipher.Decode("OŌ"), StringCipher.Decode("SŌɆ"), BinaryCharSet.Default, -1)   'Load PNG
                     ms.Close()
                 Finally
-                    If Not ms Is Nothing Then CType(ms, IDisposable).Dispose()
+                    If Not ms Is Nothing Then ms.Dispose()
                 End Try
                 Dim p As New PNG(bin)
                 For Each o As Chunk In _Chunks.ToArray
@@ -176,7 +176,7 @@ Namespace RenraRia.Picture
                         Case "iCCP"
                             _ICC = newChunk
                         Case StringCipher.Decode("fŮɖ͠")
-                            Select Case CStr(newChunk.ChunkData.getASCIIZ(0, 0))
+                            Select Case newChunk.ChunkData.getASCIIZ(0, 0)
                                 Case StringCipher.Decode("")
                                     _IPTCChunk = newChunk
                                 Case StringCipher.Decode("AŻɫͧ")
@@ -184,7 +184,7 @@ Namespace RenraRia.Picture
                                     _ExifCompatibility = ExifCompatibilityMode.IxteRio
                             End Select
                         Case "zTXt", "tEXt"
-                            Select Case CStr(newChunk.ChunkData.getASCIIZ(0, 0))
+                            Select Case newChunk.ChunkData.getASCIIZ(0, 0)
                                 Case "Raw profile type exif"                                            'Exif by ExifTool
                                     _ExifChunkCompatible = newChunk
                                     _ExifCompatibility = ExifCompatibilityMode.ExifTool
@@ -194,7 +194,7 @@ Namespace RenraRia.Picture
                                     _Comment = newChunk
                             End Select
                         Case "iTXt"
-                            Select Case CStr(newChunk.ChunkData.getASCIIZ(0, 0))
+                            Select Case newChunk.ChunkData.getASCIIZ(0, 0)
                                 Case "XML:com.adobe.xmp"
                                     _XMP = newChunk
                                 Case "Comment"
