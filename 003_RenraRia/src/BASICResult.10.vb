@@ -46,13 +46,13 @@ Partial Public Class BASICResult
         'Eine urbekannte Zeichenfolge
         Unknown = -1
     End Enum
-    Partial Private Class hm
+    Partial Private Class OperatorPriority
         Public Priority As Integer = -1
-        Public Sub New(ByRef h As hl, m As Integer)
-            Index = m
-            Select Case h.Type
+        Public Sub New(ByRef OperatorToken As Token, Position As Integer)
+            Index = Position
+            Select Case OperatorToken.Type
                 Case TokenType.Operator
-                    Select Case h.Value.ToUpper
+                    Select Case OperatorToken.Value.ToUpper
                         Case CPQ("'")
                             Priority = 4
                         Case CPQ("_")
@@ -66,19 +66,19 @@ Partial Public Class BASICResult
                         Case CPQ("BŌɅ"), CPQ("Mœ"), CPQ("[ōɓ"), CPQ("Mōɕ")
                             Priority = 6
                         Case Else
-                            RenraRia.MessageBox.Message.Show(h.Value, "", RenraRia.MessageBox.eIcon.None, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
+                            RenraRia.MessageBox.Message.Show(OperatorToken.Value, "", RenraRia.MessageBox.eIcon.None, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
                     End Select
             End Select
         End Sub
-        Public Shared Function SortPriorityIndex(h As hm, m As hm) As Integer
-            If h.Priority < m.Priority Then
+        Public Shared Function SortPriorityIndex(First As OperatorPriority, Second As OperatorPriority) As Integer
+            If First.Priority < Second.Priority Then
                 Return -1
-            ElseIf h.Priority > m.Priority Then
+            ElseIf First.Priority > Second.Priority Then
                 Return 1
-            ElseIf h.Priority = m.Priority Then
-                If h.Index < m.Index Then
+            ElseIf First.Priority = Second.Priority Then
+                If First.Index < Second.Index Then
                     Return -1
-                ElseIf h.Index > m.Index Then
+                ElseIf First.Index > Second.Index Then
                     Return 1
                 End If
             End If

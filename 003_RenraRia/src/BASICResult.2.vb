@@ -12,10 +12,10 @@ Partial Public Class BASICResult
                 Case CharTypeName.WhiteChar
 
                 Case CharTypeName.BracketOpen
-                    mv_Token.Add(New hl(mv_BASIC.Chars(lv_Index), Me) With {.Type = TokenType.BracketOpen})
+                    mv_Token.Add(New Token(mv_BASIC.Chars(lv_Index), Me) With {.Type = TokenType.BracketOpen})
                     lv_BasisIndent += 1
                 Case CharTypeName.BracketClose
-                    mv_Token.Add(New hl(mv_BASIC.Chars(lv_Index), Me) With {.Type = TokenType.BracketClose})
+                    mv_Token.Add(New Token(mv_BASIC.Chars(lv_Index), Me) With {.Type = TokenType.BracketClose})
                 Case CharTypeName.Quotationmark
                     Dim lv_QuotCount As Integer = lv_Index + 1
                     Do
@@ -37,7 +37,7 @@ Partial Public Class BASICResult
                     If lv_QuotCount = -1 Then
                         lv_QuotCount = mv_BASIC.Length - 1
                     End If
-                    mv_Token.Add(New hl(mv_BASIC.Substring(lv_Index + 1, lv_QuotCount - lv_Index - 1), Me) With {.Type = TokenType.String})
+                    mv_Token.Add(New Token(mv_BASIC.Substring(lv_Index + 1, lv_QuotCount - lv_Index - 1), Me) With {.Type = TokenType.String})
                     lv_Index = lv_QuotCount
                 Case CharTypeName.Operator
                     Dim lv_Last As String = mv_BASIC.Chars(lv_Index)
@@ -51,10 +51,10 @@ Partial Public Class BASICResult
                         End While
                         Dim lv_SignNumber As String = mv_BASIC.Substring(lv_Index, lv_SignEnd - lv_Index)
                         If lv_SignNumber.Length = 1 Then
-                            mv_Token.Add(New hl(lv_SignNumber & "0", Me) With {.Type = TokenType.Number})
-                            mv_Token.Add(New hl("+", Me) With {.Type = TokenType.Operator})
+                            mv_Token.Add(New Token(lv_SignNumber & "0", Me) With {.Type = TokenType.Number})
+                            mv_Token.Add(New Token("+", Me) With {.Type = TokenType.Operator})
                         Else
-                            mv_Token.Add(New hl(lv_SignNumber, Me) With {.Type = TokenType.Number})
+                            mv_Token.Add(New Token(lv_SignNumber, Me) With {.Type = TokenType.Number})
                         End If
                         lv_Index = lv_SignEnd - 1
                     ElseIf lv_Last = "'" AndAlso CStr(mv_BASIC.Chars(lv_Index + 1)).ToUpper() = "I" Then
@@ -62,23 +62,23 @@ Partial Public Class BASICResult
                         While lv_HexEnd < mv_BASIC.Length AndAlso (CharType(mv_BASIC.Chars(lv_HexEnd)) = CharTypeName.Number OrElse CharType(mv_BASIC.Chars(lv_HexEnd)) = CharTypeName.Alpha)
                             lv_HexEnd += 1
                         End While
-                        mv_Token.Add(New hl(mv_BASIC.Substring(lv_Index, lv_HexEnd - lv_Index), Me) With {.Type = TokenType.Number})
+                        mv_Token.Add(New Token(mv_BASIC.Substring(lv_Index, lv_HexEnd - lv_Index), Me) With {.Type = TokenType.Number})
                         lv_Index = lv_HexEnd - 1
                     Else
                         If lv_Index < mv_BASIC.Length - 1 AndAlso CharType(mv_BASIC.Chars(lv_Index + 1)) = CharTypeName.Operator AndAlso mv_BASIC.Chars(lv_Index + 1) <> "-"c Then
                             lv_Last = lv_Last & mv_BASIC.Chars(lv_Index + 1)
                             lv_Index += 1
                         End If
-                        mv_Token.Add(New hl(lv_Last, Me) With {.Type = TokenType.Operator})
+                        mv_Token.Add(New Token(lv_Last, Me) With {.Type = TokenType.Operator})
                     End If
                 Case CharTypeName.Separator
-                    mv_Token.Add(New hl(mv_BASIC.Chars(lv_Index), Me) With {.Type = TokenType.Separator})
+                    mv_Token.Add(New Token(mv_BASIC.Chars(lv_Index), Me) With {.Type = TokenType.Separator})
                 Case CharTypeName.Number
                     Dim lv_Zahl As Integer = lv_Index
                     While lv_Zahl < mv_BASIC.Length AndAlso CharType(mv_BASIC.Chars(lv_Zahl)) = CharTypeName.Number
                         lv_Zahl += 1
                     End While
-                    mv_Token.Add(New hl(mv_BASIC.Substring(lv_Index, lv_Zahl - lv_Index), Me) With {.Type = TokenType.Number})
+                    mv_Token.Add(New Token(mv_BASIC.Substring(lv_Index, lv_Zahl - lv_Index), Me) With {.Type = TokenType.Number})
                     lv_Index = lv_Zahl - 1
                 Case CharTypeName.Alpha
                     Dim lv_AlphaEnd As Integer = lv_Index
@@ -89,13 +89,13 @@ Partial Public Class BASICResult
                     Dim lv_Operator As String = mv_BASIC.Substring(lv_Index, lv_AlphaEnd - lv_Index).ToUpper()
                     Select Case lv_Operator
                         Case "BŌɅ", "Mœ", "Mōɕ", "[ōɓ", "NōɅ"
-                            mv_Token.Add(New hl(lv_Operator, Me) With {.Type = TokenType.Operator})
+                            mv_Token.Add(New Token(lv_Operator, Me) With {.Type = TokenType.Operator})
                         Case """"
-                            mv_Token.Add(New hl(Nothing, Me) With {.Type = TokenType.String})
+                            mv_Token.Add(New Token(Nothing, Me) With {.Type = TokenType.String})
                         Case ""
-                            mv_Token.Add(New hl("", Me) With {.Type = TokenType.String})
+                            mv_Token.Add(New Token("", Me) With {.Type = TokenType.String})
                         Case Else
-                            mv_Token.Add(New hl(lv_Operator, Me) With {.Type = TokenType.Function})
+                            mv_Token.Add(New Token(lv_Operator, Me) With {.Type = TokenType.Function})
                     End Select
                     lv_Index = lv_AlphaEnd - 1
             End Select
@@ -108,32 +108,32 @@ Partial Public Class BASICResult
         End With
     End Sub
 
-    Private Function Parsen(h As List(Of hl)) As List(Of hl)
+    Private Function Parsen(Tokens As List(Of Token)) As List(Of Token)
         Dim lv_Index2 As Integer = 0
-        Dim lv_Bracket As hl
-        Dim lv_Base As New List(Of hl)
+        Dim lv_Bracket As Token
+        Dim lv_Base As New List(Of Token)
         Dim lv_Offene As Integer = 0
-        For lv_Index = 0 To h.Count - 1 Step 1
-            Select Case h(lv_Index).Type
+        For lv_Index = 0 To Tokens.Count - 1 Step 1
+            Select Case Tokens(lv_Index).Type
                 Case TokenType.BracketOpen
-                    Dim lv_BracketNew As New hl(Me) With {.Type = TokenType.Bracket}
+                    Dim lv_BracketNew As New Token(Me) With {.Type = TokenType.Bracket}
                     lv_Bracket = lv_BracketNew
                     Dim lv_Schachtel As Integer = lv_Index
-                    While lv_Schachtel < h.Count - 1
-                        Select Case h(lv_Schachtel).Type
+                    While lv_Schachtel < Tokens.Count - 1
+                        Select Case Tokens(lv_Schachtel).Type
                             Case TokenType.BracketOpen
                                 lv_Offene += 1
                                 If lv_Offene > 1 Then
-                                    lv_Bracket.Child.Add(h(lv_Schachtel))
+                                    lv_Bracket.Child.Add(Tokens(lv_Schachtel))
                                 End If
                             Case TokenType.BracketClose
                                 lv_Offene -= 1
                                 If lv_Offene = 0 Then
                                     Exit While
                                 End If
-                                lv_Bracket.Child.Add(h(lv_Schachtel))
+                                lv_Bracket.Child.Add(Tokens(lv_Schachtel))
                             Case Else
-                                lv_Bracket.Child.Add(h(lv_Schachtel))
+                                lv_Bracket.Child.Add(Tokens(lv_Schachtel))
                         End Select
                         lv_Schachtel += 1
                     End While
@@ -141,7 +141,7 @@ Partial Public Class BASICResult
                     lv_Base.Add(lv_Bracket)
                     lv_Bracket = Nothing
                 Case Else
-                    lv_Base.Add(h(lv_Index))
+                    lv_Base.Add(Tokens(lv_Index))
             End Select
         Next
 
@@ -155,19 +155,19 @@ Partial Public Class BASICResult
         Return lv_Base
     End Function
 
-    Private Function Priority(h As List(Of hl)) As List(Of hl)
-        Dim lv_Re As New List(Of hl)
+    Private Function Priority(Tokens As List(Of Token)) As List(Of Token)
+        Dim lv_Re As New List(Of Token)
         Dim lv_Index As Integer = 0
-        For lv_Index = 0 To h.Count - 1 Step 1
-            Select Case h(lv_Index).Type
+        For lv_Index = 0 To Tokens.Count - 1 Step 1
+            Select Case Tokens(lv_Index).Type
                 Case TokenType.Function
-                    lv_Re.Add(h(lv_Index))
-                    If lv_Index < h.Count - 1 AndAlso h(lv_Index + 1).Type = TokenType.Bracket Then
-                        h(lv_Index).Child = h(lv_Index + 1).Child
+                    lv_Re.Add(Tokens(lv_Index))
+                    If lv_Index < Tokens.Count - 1 AndAlso Tokens(lv_Index + 1).Type = TokenType.Bracket Then
+                        Tokens(lv_Index).Child = Tokens(lv_Index + 1).Child
                         lv_Index += 1
                     End If
                 Case Else
-                    lv_Re.Add(h(lv_Index))
+                    lv_Re.Add(Tokens(lv_Index))
             End Select
         Next
 
@@ -180,55 +180,55 @@ Partial Public Class BASICResult
         Return lv_Re
     End Function
 
-    Private Function Suchen(h As List(Of hl)) As List(Of hl)
-        Dim lv_Suchen As New List(Of hl)
-        Dim lv_Result As New List(Of hm)
+    Private Function Suchen(Tokens As List(Of Token)) As List(Of Token)
+        Dim lv_Suchen As New List(Of Token)
+        Dim lv_Result As New List(Of OperatorPriority)
         Dim lv_Index4 As Integer = 0
-        For lv_Index = 0 To h.Count - 1 Step 1
-            If h(lv_Index).Type = TokenType.Operator Then
-                lv_Result.Add(New hm(h(lv_Index), lv_Index))
+        For lv_Index = 0 To Tokens.Count - 1 Step 1
+            If Tokens(lv_Index).Type = TokenType.Operator Then
+                lv_Result.Add(New OperatorPriority(Tokens(lv_Index), lv_Index))
             End If
         Next
 
-        lv_Result.Sort(AddressOf hm.SortPriorityIndex)
+        lv_Result.Sort(AddressOf OperatorPriority.SortPriorityIndex)
 
         For lv_Index = 0 To lv_Result.Count - 1 Step 1
             Dim lv_Left As Integer = lv_Result.Item(lv_Index).Index - 1
-            Dim lv_Zuklein As hl = h(lv_Result.Item(lv_Index).Index)
+            Dim lv_Zuklein As Token = Tokens(lv_Result.Item(lv_Index).Index)
             If lv_Zuklein Is Nothing Then
                 Return lv_Suchen
             End If
 
             Dim lv_argeschachtelt As Integer = lv_Left
             While lv_argeschachtelt > -1
-                Dim lv_Zurechts As hl = h(lv_argeschachtelt)
+                Dim lv_Zurechts As Token = Tokens(lv_argeschachtelt)
                 If lv_Zurechts Is Nothing Then
                     lv_argeschachtelt -= 1
                 Else
-                    h(lv_Result.Item(lv_Index).Index).Child.Add(h(lv_argeschachtelt))
-                    h(lv_argeschachtelt) = Nothing
+                    Tokens(lv_Result.Item(lv_Index).Index).Child.Add(Tokens(lv_argeschachtelt))
+                    Tokens(lv_argeschachtelt) = Nothing
                     Exit While
                 End If
             End While
 
             Dim lv_Rechts As Integer = lv_Result.Item(lv_Index).Index + 1
-            While lv_Rechts < h.Count
-                Dim lv_RechtsHit As hl = h(lv_Rechts)
+            While lv_Rechts < Tokens.Count
+                Dim lv_RechtsHit As Token = Tokens(lv_Rechts)
                 If lv_RechtsHit Is Nothing Then
                     lv_Rechts += 1
                 Else
-                    h(lv_Result.Item(lv_Index).Index).Child.Add(h(lv_Rechts))
-                    h(lv_Rechts) = Nothing
+                    Tokens(lv_Result.Item(lv_Index).Index).Child.Add(Tokens(lv_Rechts))
+                    Tokens(lv_Rechts) = Nothing
                     Exit While
                 End If
             End While
-            h(lv_Result.Item(lv_Index).Index).Type = TokenType.Result
+            Tokens(lv_Result.Item(lv_Index).Index).Type = TokenType.Result
         Next
 
         lv_Index4 = 0
-        While lv_Index4 < h.Count
-            If h(lv_Index4) IsNot Nothing Then
-                lv_Suchen.Add(h(lv_Index4))
+        While lv_Index4 < Tokens.Count
+            If Tokens(lv_Index4) IsNot Nothing Then
+                lv_Suchen.Add(Tokens(lv_Index4))
             End If
             lv_Index4 += 1
         End While
@@ -245,36 +245,36 @@ Partial Public Class BASICResult
         Return lv_Suchen
     End Function
 
-    Public Function CharType(h As String) As CharTypeName
-        If String.IsNullOrEmpty(h) = True Then
+    Public Function CharType(Character As String) As CharTypeName
+        If String.IsNullOrEmpty(Character) = True Then
             Return CharTypeName.Empty
         End If
-        Select Case h
+        Select Case Character
             Case "-"
                 Return CharTypeName.Separator
             Case Else
-                If mv_WhiteChar.Contains(h) = True Then
+                If mv_WhiteChar.Contains(Character) = True Then
                     Return CharTypeName.WhiteChar
                 End If
         End Select
-        If "".Contains(h) = True Then
+        If "".Contains(Character) = True Then
             Return CharTypeName.Operator
         End If
-        Select Case h
+        Select Case Character
             Case ")"
                 Return CharTypeName.BracketOpen
             Case "("
                 Return CharTypeName.BracketClose
             Case Else
-                If "".Contains(h) = True Then
+                If "".Contains(Character) = True Then
                     Return CharTypeName.Number
                 End If
         End Select
-        Select Case h
+        Select Case Character
             Case "#"
                 Return CharTypeName.Quotationmark
             Case Else
-                If Char.IsLetter(h, 0) Then
+                If Char.IsLetter(Character, 0) Then
                     Return CharTypeName.Alpha
                 End If
         End Select

@@ -7,27 +7,27 @@ Partial Public Class BASICResult
 #Region "Interfaces"
     ''' <summary>A syntax token</summary>
     <DebuggerDisplay("Token: Type={Type.toString}, Value={Value}, Childs={Child.Count}, Result={Result}")>
-    Partial Private Class hl
+    Partial Private Class Token
 
         Public Value As String = qi.gdo("")
         Public Type As TokenType = BASICResult.TokenType.Empty
-        Public Child As New List(Of hl)
+        Public Child As New List(Of Token)
 
         Private _Parent As BASICResult
 
-        Public Sub New(h As BASICResult)
-            Me._Parent = h
+        Public Sub New(Parent As BASICResult)
+            Me._Parent = Parent
         End Sub
 
-        Public Sub New(h As String, m As BASICResult)
-            Me.Value = h
-            Me._Parent = m
+        Public Sub New(Value As String, Parent As BASICResult)
+            Me.Value = Value
+            Me._Parent = Parent
         End Sub
 
         Public Function Result() As Object
             Select Case Me.Type
                 Case TokenType.Function
-                    Return Me.efm()
+                    Return Me.EvaluateFunction()
                 Case TokenType.Result
                     Return Me.oper()
                 Case TokenType.Bracket
@@ -42,25 +42,25 @@ Partial Public Class BASICResult
         End Function
 
         ''' <summary>Returns the type of the value of a token</summary>
-        Private Function GetResultType(h As hl) As TokenType
-            Select Case h.Type
+        Private Function GetResultType(Item As Token) As TokenType
+            Select Case Item.Type
                 Case TokenType.String : Return TokenType.String
                 Case TokenType.Number : Return TokenType.Number
                 Case TokenType.Bracket, TokenType.Result
-                    For i As Integer = 0 To h.Child.Count - 1
-                        Select Case h.Child(i).Type
+                    For i As Integer = 0 To Item.Child.Count - 1
+                        Select Case Item.Child(i).Type
                             Case TokenType.Separator
                             Case TokenType.Operator
                             Case TokenType.BracketOpen
                             Case TokenType.BracketClose
                             Case TokenType.String : Return TokenType.String
                             Case TokenType.Number : Return TokenType.Number
-                            Case TokenType.Function, TokenType.Bracket : Return Me.GetResultType(h.Child(i))
-                            Case TokenType.Result : Return Me.GetResultType(h.Child(i))
+                            Case TokenType.Function, TokenType.Bracket : Return Me.GetResultType(Item.Child(i))
+                            Case TokenType.Result : Return Me.GetResultType(Item.Child(i))
                         End Select
                     Next
                 Case TokenType.Function
-                    Dim res As Object = h.Result()
+                    Dim res As Object = Item.Result()
                     Select Case True
                         Case res.GetType().Equals(GetType(String)) : Return TokenType.String
                         Case res.GetType().Equals(GetType(Integer))

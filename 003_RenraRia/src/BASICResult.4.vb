@@ -9,9 +9,9 @@ Partial Public Class BASICResult
     ''' a single 'Token' (a value -or- an operator) of the Expression
     ''' </summary>
     ''' <remarks></remarks>
-    Partial Private Class hl
+    Partial Private Class Token
 
-        Private Function efm() As Object
+        Private Function EvaluateFunction() As Object
             Try
                 Select Case Value
                     Case qi.gdo("Jŋɇ") 'If
@@ -39,30 +39,30 @@ Partial Public Class BASICResult
                     Case qi.gdo("")
                         Return TranslateDate()
                     Case qi.gdo("")
-                        Dim m As Double = CDbl(Child(0).Result)
-                        Select Case m
+                        Dim ExposureTime As Double = CDbl(Child(0).Result)
+                        Select Case ExposureTime
                             Case 0
-                                Return Math.Round(m, 1).ToString & qi.gdo("#")
+                                Return Math.Round(ExposureTime, 1).ToString & qi.gdo("#")
                             Case Is > 1
-                                Return Math.Round(m, 1).ToString & qi.gdo("#")
+                                Return Math.Round(ExposureTime, 1).ToString & qi.gdo("#")
                             Case Else
-                                Dim b As Bruch_INT
+                                Dim Fraction As Bruch_INT
                                 If Child(0).Value = qi.gdo(".") Then
                                     Try
-                                        b = New Bruch_INT(CInt(Child(0).Child(0).Value), CInt(Child(0).Child(1).Value))
+                                        Fraction = New Bruch_INT(CInt(Child(0).Child(0).Value), CInt(Child(0).Child(1).Value))
                                     Catch
-                                        b = New Bruch_INT(CDbl(Child(0).Result))
+                                        Fraction = New Bruch_INT(CDbl(Child(0).Result))
                                     End Try
                                 Else
-                                    b = New Bruch_INT(CDbl(Child(0).Result))
+                                    Fraction = New Bruch_INT(CDbl(Child(0).Result))
                                 End If
 
-                                If m < 0.1 Then
-                                    Return qi.gdo("3Į") & Math.Round(1 / m, 0).ToString
-                                ElseIf b.Numerator > 1 Then
-                                    Return Math.Round(m, 2).ToString & qi.gdo("#")
+                                If ExposureTime < 0.1 Then
+                                    Return qi.gdo("3Į") & Math.Round(1 / ExposureTime, 0).ToString
+                                ElseIf Fraction.Numerator > 1 Then
+                                    Return Math.Round(ExposureTime, 2).ToString & qi.gdo("#")
                                 Else
-                                    Return qi.gdo("3Į") & Math.Round(1 / m, 0).ToString
+                                    Return qi.gdo("3Į") & Math.Round(1 / ExposureTime, 0).ToString
                                 End If
                         End Select
                     Case qi.gdo("UŃɍ") 'Val
@@ -90,23 +90,23 @@ Partial Public Class BASICResult
                         End Select
 
                         Try
-                            Dim H As Array = CType(Child(0).Result, Array)
+                            Dim Values As Array = CType(Child(0).Result, Array)
                             Select Case True
-                                Case TypeOf H Is String()
-                                    Return String.Join(Concat_text, CType(H, String()))
-                                Case TypeOf H Is Byte(), TypeOf H Is SByte(), TypeOf H Is Integer(), TypeOf H Is UInteger(), _
-                                            TypeOf H Is Short(), TypeOf H Is UShort(), TypeOf H Is Char()
-                                    Dim r(H.GetUpperBound(0)) As String
-                                    For m = 0 To H.GetUpperBound(0)
-                                        r(m) = CStr(H.GetValue(m))
+                                Case TypeOf Values Is String()
+                                    Return String.Join(Concat_text, CType(Values, String()))
+                                Case TypeOf Values Is Byte(), TypeOf Values Is SByte(), TypeOf Values Is Integer(), TypeOf Values Is UInteger(), _
+                                            TypeOf Values Is Short(), TypeOf Values Is UShort(), TypeOf Values Is Char()
+                                    Dim Texts(Values.GetUpperBound(0)) As String
+                                    For ValueIndex = 0 To Values.GetUpperBound(0)
+                                        Texts(ValueIndex) = CStr(Values.GetValue(ValueIndex))
                                     Next
-                                    Return String.Join(Concat_text, r)
-                                Case TypeOf H Is Bruch()
-                                    Dim r(H.GetUpperBound(0)) As String
-                                    For m = 0 To H.GetUpperBound(0)
-                                        r(m) = CType(H, Bruch())(m).ToString
+                                    Return String.Join(Concat_text, Texts)
+                                Case TypeOf Values Is Bruch()
+                                    Dim Texts(Values.GetUpperBound(0)) As String
+                                    For ValueIndex = 0 To Values.GetUpperBound(0)
+                                        Texts(ValueIndex) = CType(Values, Bruch())(ValueIndex).ToString
                                     Next
-                                    Return String.Join(Concat_text, r)
+                                    Return String.Join(Concat_text, Texts)
                                 Case Else
                                     Return Nothing
                             End Select
@@ -130,7 +130,7 @@ Partial Public Class BASICResult
                     Case qi.gdo("DŏɌ͆")
                         Return getValue()
                     Case qi.gdo("")
-                        Return egc()
+                        Return UnknownFunction()
                     Case qi.gdo("HņɄ͕") 'Links
                         Return Left(CStr(Child(0).Result), CInt(Child(2).Result))
                     Case qi.gdo("WōɄ͊ѕ") 'Rechts
@@ -149,15 +149,15 @@ Partial Public Class BASICResult
                     Case qi.gdo("" & "€Ő") 'IsNumeric
                         Return IsNumeric(Child(0).Result)
                     Case qi.gdo("ClearRecentDocuments")
-                        Return PP415(Child(0).Result)
+                        Return FormatVersion(Child(0).Result)
                     Case qi.gdo("")
-                        Return PP67()
+                        Return GetFaceDataList()
                     Case qi.gdo("")
-                        Return PP759()
+                        Return GetAFDataList()
                     Case qi.gdo("")
-                        Return egi(Child(0).Result, Child(2).Result)
+                        Return GetCanonBlockValue(Child(0).Result, Child(2).Result)
                     Case qi.gdo("")
-                        Return egh(Child(0).Result, Child(2).Result)
+                        Return FindMakerNoteByte(Child(0).Result, Child(2).Result)
                     Case qi.gdo("6rö")
                         Dim Key As INI.Key
                         Try
@@ -180,30 +180,30 @@ Partial Public Class BASICResult
                     Case qi.gdo("") 'APERTURE
                         Return FormatNumber(2 ^ (CDbl(Child(0).Result) / 2), 1)
                     Case qi.gdo("")
-                        Return ege(Child(0).Result, Child(2).Result, Child(4).Result)
+                        Return GetMakerNoteArray(Child(0).Result, Child(2).Result, Child(4).Result)
                     Case qi.gdo("")
-                        Return egf(Child(0).Result, Child(2).Result, Child(4).Result, Child(6).Result)
+                        Return JoinMakerNoteValues(Child(0).Result, Child(2).Result, Child(4).Result, Child(6).Result)
                     Case qi.gdo("")
-                        Return egg(Child(0).Result, Child(2).Result, Child(4).Result, Child(6).Result, Child(8).Result, Child(10).Result, Child(12).Result)
+                        Return JoinMakerNotePairs(Child(0).Result, Child(2).Result, Child(4).Result, Child(6).Result, Child(8).Result, Child(10).Result, Child(12).Result)
                     Case qi.gdo("FŐɚ͒ф")
-                        Return egd()
+                        Return GetByteTagValue()
                     Case qi.gdo("")
-                        Return PP8(Child(0).Result, Child(2).Result)
+                        Return GetAFPoints(Child(0).Result, Child(2).Result)
                     Case qi.gdo("")
-                        Return PP45(Child(0).Result, Child(2).Result)
+                        Return GetAFAreas(Child(0).Result, Child(2).Result)
                     Case qi.gdo("")
-                        Return egp()
+                        Return GetNikonLensId()
                     Case qi.gdo("")
                         Return GetAFDataRect(CUInt(Child(0).Result))
                     Case qi.gdo("")
                         Return UnicodeTranslate(CStr(Child(0).Result), CInt(Child(2).Result))
                     Case qi.gdo("")
-                        Dim i As Object = Child(0).Result
-                        Dim t As Object = Child(2).Result
-                        If Not IsArray(i) Then Return qi.gdo("") & _Resources(3) & qi.gdo("\")
-                        If Not IsNumeric(t) Then Return qi.gdo("") & _Resources(2) & qi.gdo("\")
-                        Dim m As Integer = CInt(t)
-                        If m > -1 AndAlso m < DirectCast(i, Array).Length Then Return DirectCast(i, Array).GetValue(m)
+                        Dim Values As Object = Child(0).Result
+                        Dim IndexValue As Object = Child(2).Result
+                        If Not IsArray(Values) Then Return qi.gdo("") & _Resources(3) & qi.gdo("\")
+                        If Not IsNumeric(IndexValue) Then Return qi.gdo("") & _Resources(2) & qi.gdo("\")
+                        Dim ItemIndex As Integer = CInt(IndexValue)
+                        If ItemIndex > -1 AndAlso ItemIndex < DirectCast(Values, Array).Length Then Return DirectCast(Values, Array).GetValue(ItemIndex)
                         Return qi.gdo("") & _Resources(1) & qi.gdo("\")
                     Case qi.gdo("")
                         Return MakerNotePreview(CUShort(Child(0).Result), CInt(Child(2).Result), CInt(Child(4).Result))
@@ -225,20 +225,20 @@ Partial Public Class BASICResult
             Catch ex As ApplicationException
                 Return Nothing
             Catch ex As Exception
-                Dim mm As String = qi.gdo("")
-                For mo = 0 To Child.Count - 1
-                    mm = mm & qi.gdo(".ġ") & Child(mo).Type.ToString
-                    If Child(mo).Type = TokenType.Result Or Child(mo).Type = TokenType.Number Then
-                        mm = mm & qi.gdo(")") & Child(mo).Value & qi.gdo("(")
+                Dim ChildTypes As String = qi.gdo("")
+                For ChildIndex = 0 To Child.Count - 1
+                    ChildTypes = ChildTypes & qi.gdo(".ġ") & Child(ChildIndex).Type.ToString
+                    If Child(ChildIndex).Type = TokenType.Result Or Child(ChildIndex).Type = TokenType.Number Then
+                        ChildTypes = ChildTypes & qi.gdo(")") & Child(ChildIndex).Value & qi.gdo("(")
                     End If
                 Next
-                Return qi.gdo("") & Value & qi.gdo("") & Mid(mm, 3) & qi.gdo("8Ļ") & ex.Message & qi.gdo("\")
+                Return qi.gdo("") & Value & qi.gdo("") & Mid(ChildTypes, 3) & qi.gdo("8Ļ") & ex.Message & qi.gdo("\")
             End Try
 
         End Function
 
         ''' <summary>A function of the evaluator that no file holds: answers as an unknown function does.</summary>
-        Private Function egc() As Object
+        Private Function UnknownFunction() As Object
             Return qi.gdo("") & Value & qi.gdo("8Ļ") & _Resources(4) & qi.gdo("\")
         End Function
 

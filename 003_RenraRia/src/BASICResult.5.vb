@@ -6,7 +6,7 @@ Imports RenraRia.Types
 Partial Public Class BASICResult
     Implements ILocalizationResource
 
-    Partial Private Class hl
+    Partial Private Class Token
 
 #Region "BasicFunctions"
 

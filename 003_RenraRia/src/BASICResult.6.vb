@@ -12,9 +12,9 @@ Partial Public Class BASICResult
 
 #Region "Member Objects"
   ' Token (BASIC)
-  Partial Private Class hl
+  Partial Private Class Token
 
-    Private Function egd() As Object
+    Private Function GetByteTagValue() As Object
       Dim data() As Byte
       Dim conv As Convert
       Dim offset As Integer
@@ -105,7 +105,7 @@ Partial Public Class BASICResult
       End Select
     End Function
 
-    Private Function ege(TiffTag As Object, Offset As Object, Count As Object) As Array
+    Private Function GetMakerNoteArray(TiffTag As Object, Offset As Object, Count As Object) As Array
       If Not IsNumeric(TiffTag) Then
         Throw New ApplicationException(qi.gdo("") & _Resources(9))
       End If
@@ -186,7 +186,7 @@ Partial Public Class BASICResult
       Throw New ApplicationException(qi.gdo("") & _Resources(12))
     End Function
 
-    Private Function egf(TiffTag As Object, Offset As Object, Count As Object, Separator As Object) As String
+    Private Function JoinMakerNoteValues(TiffTag As Object, Offset As Object, Count As Object, Separator As Object) As String
       If Not IsNumeric(TiffTag) Then
         Throw New ApplicationException(qi.gdo("") & _Resources(9))
       End If

@@ -5,12 +5,12 @@ Partial Public Class BASICResult
 
 #Region "Structures"
 
-	' the token class (hl): its Value and _Parent stand in BASICResult.3.vb
-	Partial Private Class hl
+	' the token class: its Value and _Parent stand in BASICResult.3.vb
+	Partial Private Class Token
 
 #Region "Post-processing"
 
-		Private Function PP8(ByVal TiffTag As Object, ByVal instruction As Object) As String
+		Private Function GetAFPoints(ByVal TiffTag As Object, ByVal instruction As Object) As String
 			Dim ifdTag As RenraRia.Picture.IFDTag = Nothing, values As Short(), points As String(), halfWidth As Integer, halfHeight As Integer, count As Integer, secondValue As Integer, xOffset As Integer, yOffset As Integer, focusMask As Integer, scaleX As Double, scaleY As Double
 
 			If (IsNumeric(TiffTag) = False) Then Throw New ApplicationException("" & _Parent._Resources(13))
@@ -102,7 +102,7 @@ Partial Public Class BASICResult
 
 		End Function
 
-		Private Function PP45(ByVal TiffTag As Object, ByVal instruction As Object) As String
+		Private Function GetAFAreas(ByVal TiffTag As Object, ByVal instruction As Object) As String
 			Dim ifdTag As RenraRia.Picture.IFDTag = Nothing, values() As Short, words() As UShort, points() As String, selectedIndex As Integer, halfWidth As Integer, halfHeight As Integer, selectedPoint As String, blockCount As Integer, focusMask As ULong, shift As Integer, count As Integer, validCount As Integer, maskIndex As Integer, xOffset As Integer, yOffset As Integer, widthOffset As Integer, heightOffset As Integer, scaleX As Double, scaleY As Double
 
 			If (IsNumeric(TiffTag) = False) Then Throw New ApplicationException("" & _Parent._Resources(13))
@@ -220,7 +220,7 @@ Partial Public Class BASICResult
 
 #Region "Face detection"
 
-		Private Function PP67() As String
+		Private Function GetFaceDataList() As String
 			Dim faces As RenraRia.Picture.Tiff.AFData() = _Parent.mv_ExifTranslateTags.Root.GetFaceData()
 
 			If (faces.Length = 0) Then Return Nothing
@@ -234,7 +234,7 @@ Partial Public Class BASICResult
 			Return text.ToString(0, text.Length - 2)
 		End Function
 
-		Private Function PP759() As String
+		Private Function GetAFDataList() As String
 			Dim areas As RenraRia.Picture.Tiff.AFData() = _Parent.mv_ExifTranslateTags.Root.GetAFData()
 
 			If (areas.Length = 0) Then Return Nothing
@@ -252,7 +252,7 @@ Partial Public Class BASICResult
 
 #Region "Others"
 
-		Private Function PP415(ByVal value As Object) As String
+		Private Function FormatVersion(ByVal value As Object) As String
 			Dim i As Integer, version As String = ""
 
 			If (TypeOf value Is Byte()) Then
@@ -306,7 +306,7 @@ Partial Public Class BASICResult
 
 #End Region
 
-		Private Function PP67108881(ByVal value As Object, ByVal startIndex As Integer, ByVal length As Integer) As Object
+		Private Function CopySubArray(ByVal value As Object, ByVal startIndex As Integer, ByVal length As Integer) As Object
 			If ((IsArray(value) = False) OrElse (IsNumeric(startIndex) = False) Or (IsNumeric(length) = False)) Then Return Nothing
 
 			If (TypeOf value Is Byte()) Then

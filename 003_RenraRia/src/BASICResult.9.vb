@@ -4,9 +4,9 @@ Imports RenraRia.Picture
 Partial Public Class BASICResult
     Implements RenraRia.Localization.ILocalizationResource
 
-    Partial Private Class hl ' Token
+    Partial Private Class Token
 
-        Private Function egp() As String
+        Private Function GetNikonLensId() As String
             Dim lensData As Byte()
             Dim lensType As Integer
             Dim makerNotes, rootIfd As IFD
@@ -35,37 +35,37 @@ Partial Public Class BASICResult
             Catch
                 Return notAvailable
             End Try
-            Select Case PP415(lensData)
+            Select Case FormatVersion(lensData)
                 Case qi.gdo("5ĭȲ̱")
-                    Return egq(PP67108881(lensData, 6, 7), lensType)
+                    Return FormatLensId(CopySubArray(lensData, 6, 7), lensType)
                 Case qi.gdo("5ĭȲ̰"), qi.gdo("6ĭȲ̱")
-                    Return egq(PP67108881(lensData, 11, 7), lensType)
+                    Return FormatLensId(CopySubArray(lensData, 11, 7), lensType)
                 Case qi.gdo("6ĭȲ̰"), qi.gdo("6ĭȲ̳"), qi.gdo("6ĭȲ̲")
                     Dim countTag As IFDTag = makerNotes.Tag(ExifTag.ShutterCount)
                     Dim serialTag As IFDTag = makerNotes.Tag(ExifTag.SerialNumber)
                     If countTag Is Nothing OrElse serialTag Is Nothing Then
                         Return notAvailable
                     End If
-                    Return egq(PP67108881(egr(lensData, countTag.Value, serialTag.Value, 4, -1), 11, 7), lensType)
+                    Return FormatLensId(CopySubArray(DecryptNikonData(lensData, countTag.Value, serialTag.Value, 4, -1), 11, 7), lensType)
                 Case qi.gdo("6ĭȲ̵")
                     Dim countTag As IFDTag = makerNotes.Tag(ExifTag.ShutterCount)
                     Dim serialTag As IFDTag = makerNotes.Tag(ExifTag.SerialNumber)
                     If countTag Is Nothing OrElse serialTag Is Nothing Then
                         Return notAvailable
                     End If
-                    Return egq(PP67108881(egr(lensData, countTag.Value, serialTag.Value, 4, -1), 12, 7), lensType)
+                    Return FormatLensId(CopySubArray(DecryptNikonData(lensData, countTag.Value, serialTag.Value, 4, -1), 12, 7), lensType)
                 Case qi.gdo("0ĭȲ̱"), qi.gdo("0ĭȲ̰")
                     Dim countTag As IFDTag = makerNotes.Tag(ExifTag.ShutterCount)
                     Dim serialTag As IFDTag = makerNotes.Tag(ExifTag.SerialNumber)
-                    Return TextExtension.ASCIIZ(Encoding.Default.GetString(egr(lensData, countTag.Value, serialTag.Value, 4, -1), 396, 64))
+                    Return TextExtension.ASCIIZ(Encoding.Default.GetString(DecryptNikonData(lensData, countTag.Value, serialTag.Value, 4, -1), 396, 64))
                 Case Else
                     Dim countTag As IFDTag = makerNotes.Tag(ExifTag.ShutterCount)
                     Dim serialTag As IFDTag = makerNotes.Tag(ExifTag.SerialNumber)
-                    Return BASICResult._Resources(21) & qi.gdo("8ġ") & PP415(lensData)
+                    Return BASICResult._Resources(21) & qi.gdo("8ġ") & FormatVersion(lensData)
             End Select
         End Function
 
-        Private Function egq(data As Byte(), lensType As Integer) As String
+        Private Function FormatLensId(data As Byte(), lensType As Integer) As String
             If Not IsArray(data) Then
                 Return BASICResult._Resources(22)
             End If
@@ -87,7 +87,7 @@ Partial Public Class BASICResult
             Return result
         End Function
 
-        Private Function egr(data As Byte(), countValue As Object, serialValue As Object, startIndex As Integer, length As Integer) As Byte()
+        Private Function DecryptNikonData(data As Byte(), countValue As Object, serialValue As Object, startIndex As Integer, length As Integer) As Byte()
             ' 256-byte lookup tables
             Static serialTable As Byte() = New Byte(255) {}
             Static countTable As Byte() = New Byte(255) {}
@@ -139,19 +139,19 @@ Partial Public Class BASICResult
             Return result
         End Function
 
-        Friend Class pr
-            Public gcb As String
+        Friend Class LowerCaseText
+            Public Text As String
 
-            Public ReadOnly Property gcc(h As String) As Boolean
+            Public ReadOnly Property Contains(Word As String) As Boolean
                 Get
-                    Return gcb.Contains(h.ToLower())
+                    Return Text.Contains(Word.ToLower())
                 End Get
             End Property
         End Class
 
     End Class
 
-    Partial Private Class hm
+    Partial Private Class OperatorPriority
         Public Index As Integer
 
         Public Sub New()

@@ -165,7 +165,7 @@ Partial Public Class BASICResult
   End Sub
 
   Private mv_BASIC As String
-  Private mv_Token As New System.Collections.Generic.List(Of hl)
+  Private mv_Token As New System.Collections.Generic.List(Of Token)
   Private mv_WhiteChar As String
   Private mv_ExifTranslateTags As ExifTranslateTags
 
@@ -222,7 +222,7 @@ Partial Public Class BASICResult
 
   End Function
 
-  Private Function Result(ByRef e As hl) As String
+  Private Function Result(ByRef e As Token) As String
 
     Result = ""
     For Index As Integer = 0 To e.Child.Count - 1
