@@ -448,7 +448,7 @@ Namespace RenraRia.Picture
         ''' </summary>
         MSPadding = &HEA1C
         MSOffsetMakerNotes = &HEA1D 'Contains the offset to the location of MakerNotes used to trick the TIFF_IFD.
-        ' Nikon maker-note tags the BASIC lens evaluator reads (BASICResult.9)
+        ' Nikon maker-note tags the BASIC lens evaluator reads (BASICResult.NikonLens.vb)
         SerialNumber = &H1D
         LensType = &H83
         LensData = &H98

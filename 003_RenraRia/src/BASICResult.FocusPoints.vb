@@ -5,7 +5,7 @@ Partial Public Class BASICResult
 
 #Region "Structures"
 
-	' the token class: its Value and _Parent stand in BASICResult.3.vb
+	' the token class: its Value and _Parent stand in BASICResult.Token.vb
 	Partial Private Class Token
 
 #Region "Post-processing"
