@@ -63,58 +63,58 @@ Namespace INI
             Return obj
         End Function
 
-        Protected Overridable Function SplitLine(h As String) As Key
+        Protected Overridable Function SplitLine(Line As String) As Key
             Dim k As New Key()
             Try
                 Dim l As Integer
-                h = Microsoft.VisualBasic.Trim(h)
-                Do While Not String.IsNullOrEmpty(h)
-                    If h.StartsWith(";") Then
+                Line = Microsoft.VisualBasic.Trim(Line)
+                Do While Not String.IsNullOrEmpty(Line)
+                    If Line.StartsWith(";") Then
                         k.Name = ";"
-                        k.Comment = h.Substring(1)
+                        k.Comment = Line.Substring(1)
                         Exit Do
-                    ElseIf h.StartsWith("rem ", StringComparison.OrdinalIgnoreCase) Then
-                        k.Name = h.Substring(0, 4)
-                        k.Comment = h.Substring(4)
+                    ElseIf Line.StartsWith("rem ", StringComparison.OrdinalIgnoreCase) Then
+                        k.Name = Line.Substring(0, 4)
+                        k.Comment = Line.Substring(4)
                         Exit Do
-                    ElseIf Not h.Contains("=") Then
+                    ElseIf Not Line.Contains("=") Then
                         Select Case mv_lType
                             Case Typ.Standard
-                                k._Value = ClearComment(h)
-                                If h.StartsWith("""") Then
-                                    l = h.IndexOf(";"c, k._Value.Length + 2)
+                                k._Value = ClearComment(Line)
+                                If Line.StartsWith("""") Then
+                                    l = Line.IndexOf(";"c, k._Value.Length + 2)
                                 Else
-                                    l = h.IndexOf(";"c, k._Value.Length)
+                                    l = Line.IndexOf(";"c, k._Value.Length)
                                 End If
                                 If l > 0 AndAlso l > k.Value.Length - 1 Then
-                                    k.Comment = h.Substring(l + 1)
+                                    k.Comment = Line.Substring(l + 1)
                                 End If
                             Case Else
-                                k._Value = h
+                                k._Value = Line
                         End Select
                         Exit Do
                     End If
-                    l = h.IndexOf("=")
-                    Dim o As String = h.Substring(0, l).Trim({" "c, ControlChars.Tab})
+                    l = Line.IndexOf("=")
+                    Dim o As String = Line.Substring(0, l).Trim({" "c, ControlChars.Tab})
                     If o.Contains("""") OrElse o.Contains(",") Then
-                        h = h.Trim({" "c, ControlChars.Tab})
+                        Line = Line.Trim({" "c, ControlChars.Tab})
                     Else
                         k.Name = o
-                        h = h.Substring(l + 1).Trim({" "c, ControlChars.Tab})
+                        Line = Line.Substring(l + 1).Trim({" "c, ControlChars.Tab})
                     End If
                     Select Case mv_lType
                         Case Typ.Standard
-                            k._Value = ClearComment(h)
-                            If h.StartsWith("""") Then
-                                l = h.IndexOf(";"c, k._Value.Length + 2)
+                            k._Value = ClearComment(Line)
+                            If Line.StartsWith("""") Then
+                                l = Line.IndexOf(";"c, k._Value.Length + 2)
                             Else
-                                l = h.IndexOf(";"c, k._Value.Length)
+                                l = Line.IndexOf(";"c, k._Value.Length)
                             End If
                             If l > 0 AndAlso l > k.Value.Length - 1 Then
-                                k.Comment = h.Substring(l + 1)
+                                k.Comment = Line.Substring(l + 1)
                             End If
                         Case Else
-                            k._Value = h
+                            k._Value = Line
                     End Select
                     Exit Do
                 Loop
@@ -178,46 +178,46 @@ Namespace INI
             Return o.ToString()
         End Function
 
-        Protected Overridable Function ClearComment(h As String) As String
-            If h.StartsWith("""") Then Return BasicStr(h)
-            If h.Contains(";") Then
-                Return h.Substring(0, h.IndexOf(";"c)).TrimEnd({" "c, ControlChars.Tab})
+        Protected Overridable Function ClearComment(Text As String) As String
+            If Text.StartsWith("""") Then Return BasicStr(Text)
+            If Text.Contains(";") Then
+                Return Text.Substring(0, Text.IndexOf(";"c)).TrimEnd({" "c, ControlChars.Tab})
             Else
-                Return h.TrimEnd({" "c, ControlChars.Tab})
+                Return Text.TrimEnd({" "c, ControlChars.Tab})
             End If
         End Function
 
-        Protected Overridable Function BasicStr(h As String) As String
+        Protected Overridable Function BasicStr(Text As String) As String
             Dim l, m As Integer
-            l = Microsoft.VisualBasic.InStr(2, h, """""")
+            l = Microsoft.VisualBasic.InStr(2, Text, """""")
             If l > 0 Then
-                h += "  "
+                Text += "  "
                 l = 2
                 Do
-                    m = InStr(l, h, """")
-                    If m <> 0 AndAlso Mid(h, m + 1, 1) = """" Then
+                    m = InStr(l, Text, """")
+                    If m <> 0 AndAlso Mid(Text, m + 1, 1) = """" Then
                         l = m + 2
                     Else
                         Exit Do
                     End If
                 Loop
-                If m = 0 Then m = h.Length - 2
-                h = Microsoft.VisualBasic.Mid(h, 2, m - 2)
-                If h = """""""""" OrElse h = """""""" Then
-                    h = """"""
+                If m = 0 Then m = Text.Length - 2
+                Text = Microsoft.VisualBasic.Mid(Text, 2, m - 2)
+                If Text = """""""""" OrElse Text = """""""" Then
+                    Text = """"""
                 Else
-                    l = InStr(h, """""")
+                    l = InStr(Text, """""")
                     Do While l > 0
-                        h = Microsoft.VisualBasic.Left(h, l) & Microsoft.VisualBasic.Mid(h, l + 2)
-                        l = Microsoft.VisualBasic.InStr(l + 1, h, """""")
+                        Text = Microsoft.VisualBasic.Left(Text, l) & Microsoft.VisualBasic.Mid(Text, l + 2)
+                        l = Microsoft.VisualBasic.InStr(l + 1, Text, """""")
                     Loop
                 End If
             Else
-                m = InStr(2, h, """")
-                If m = 0 Then m = h.Length + 1
-                h = Microsoft.VisualBasic.Mid(h, 2, m - 2)
+                m = InStr(2, Text, """")
+                If m = 0 Then m = Text.Length + 1
+                Text = Microsoft.VisualBasic.Mid(Text, 2, m - 2)
             End If
-            Return h
+            Return Text
         End Function
 #End Region 'Methods
 
@@ -228,27 +228,27 @@ Namespace INI
     Partial Public Class FileBase
 
 #Region "SectionNotFound"
-        Public Delegate Sub SectionNotFoundEventHandler(p0 As FileBase, p1 As INIEventArgs)
+        Public Delegate Sub SectionNotFoundEventHandler(sender As FileBase, e As INIEventArgs)
 #End Region 'SectionNotFound
 
 #Region "Modified"
-        Public Delegate Sub ModifiedEventHandler(p0 As FileBase, p1 As INIEventArgs)
+        Public Delegate Sub ModifiedEventHandler(sender As FileBase, e As INIEventArgs)
 #End Region 'Modifieed
 
 #Region "AutoSaveModified"
-        Public Delegate Sub AutoSaveModifiedEventHandler(p0 As FileBase, p1 As INIEventArgs)
+        Public Delegate Sub AutoSaveModifiedEventHandler(sender As FileBase, e As INIEventArgs)
 #End Region 'AutoSaveModified
 
 #Region "AutoSaveIntervalModified"
-        Public Delegate Sub AutoSaveIntervalModifiedEventHandler(p0 As FileBase, p1 As INIEventArgs)
+        Public Delegate Sub AutoSaveIntervalModifiedEventHandler(sender As FileBase, e As INIEventArgs)
 #End Region 'AutoSaveIntervalModified
 
 #Region "AutoLoadModified"
-        Public Delegate Sub AutoLoadModifiedEventHandler(p0 As FileBase, p1 As INIEventArgs)
+        Public Delegate Sub AutoLoadModifiedEventHandler(sender As FileBase, e As INIEventArgs)
 #End Region 'AutoLoadModified
 
 #Region "AutoLoaded"
-        Public Delegate Sub AutoLoadedEventHandler(p0 As FileBase, p1 As INIEventArgs)
+        Public Delegate Sub AutoLoadedEventHandler(sender As FileBase, e As INIEventArgs)
 #End Region 'AutoLoaded
 
     End Class
