@@ -43,7 +43,7 @@ Partial Public Class Edit
     Private _TextFormat As New StringFormat
     Private _Blink As Boolean = False
     Protected WithEvents oTimer As Timer
-    Private _HandlerState As bf = bf.Empty
+    Private _HandlerState As HandlerState = HandlerState.Empty
     Private _LayoutCounter As Integer = 0
     Private _ReadOnly As Boolean = False
     Private _Enabled As Boolean = True
@@ -54,7 +54,7 @@ Partial Public Class Edit
     Private _bDoubleClickOutTime As Date = System.DateTime.MinValue
     Private _SaveCursor As Cursor
 
-    Private Enum bf
+    Private Enum HandlerState
         Empty = 0
         All = 1
         Difference = 2
@@ -275,7 +275,7 @@ Partial Public Class Edit
             _PaintControl = value
             _ActionControl = value
             If value IsNot Nothing Then
-                ApplyFocusedStateToDraw(bf.All)
+                ApplyFocusedStateToDraw(HandlerState.All)
                 _Font = _ActionControl.Font
                 If _ClientRectangle.IsEmpty Then
                     ClientRectangle = _PaintControl.ClientRectangle
@@ -291,7 +291,7 @@ Partial Public Class Edit
         Set(value As Control)
             StopCursor()
             _ActionControl = value
-            ApplyFocusedStateToDraw(bf.Difference)
+            ApplyFocusedStateToDraw(HandlerState.Difference)
             If _ActionControl Is Nothing Then Exit Property
             _Font = _ActionControl.Font
         End Set
@@ -304,7 +304,7 @@ Partial Public Class Edit
         Set(value As Control)
             StopCursor()
             _PaintControl = value
-            ApplyFocusedStateToDraw(bf.Difference)
+            ApplyFocusedStateToDraw(HandlerState.Difference)
             If _PaintControl IsNot Nothing Then
                 If _ClientRectangle.IsEmpty Then
                     ClientRectangle = _PaintControl.ClientRectangle
@@ -563,12 +563,12 @@ Partial Public Class Edit
             RemoveHandler _HandlerControl.PreviewKeyDown, AddressOf _PaintControl_PreviewKeyDown
             _HandlerControl = Nothing
         End If
-        _HandlerState = bf.Empty
+        _HandlerState = HandlerState.Empty
     End Sub
 
     ' Hängt die Tastatur-Handler an das PaintControl und übernimmt dessen Fokuszustand in die Darstellung
     ' (All: Paint- und ActionControl sind dasselbe, Difference: sie sind verschieden).
-    Private Sub ApplyFocusedStateToDraw(state As bf)
+    Private Sub ApplyFocusedStateToDraw(state As HandlerState)
         If _PaintControl Is Nothing Then Exit Sub
         If _HandlerControl IsNot _PaintControl Then
             AddHandler _PaintControl.KeyDown, AddressOf _PaintControl_KeyDown
