@@ -393,13 +393,13 @@ Partial Public Class EditTiffTags
   Protected _Create As Boolean = False
   Protected _ModifyStrg As Boolean = False
   Protected _ProgWork As Boolean = False
-  Protected Enum ip
+  Protected Enum IFDKind
     GPS
     Tiff
     Exif = Tiff
     Unknown
   End Enum
-  Protected _IFDType As ip = ip.Tiff
+  Protected _IFDType As IFDKind = IFDKind.Tiff
   Protected _TypeValue As String
   Public Enum BinaryType
     Undefined = -1
@@ -428,33 +428,33 @@ Partial Public Class EditTiffTags
           If Not (String.IsNullOrEmpty(TagGroup)) Then
             Select Case TagGroup.Substring(0, 3).ToLower()
               Case "ifd", "sub"
-                _IFDType = ip.Tiff
+                _IFDType = IFDKind.Tiff
                 .Items.AddRange([Enum].GetNames(GetType(ExifTag)))
 
               Case "mak", "pri"
                 If TagGroup.Length <= 6 Then
-                  _IFDType = ip.Tiff
+                  _IFDType = IFDKind.Tiff
                   .Items.AddRange([Enum].GetNames(GetType(ExifTag)))
                 Else
-                  _IFDType = ip.Unknown
+                  _IFDType = IFDKind.Unknown
                 End If
 
               Case "gps"
-                _IFDType = ip.GPS
+                _IFDType = IFDKind.GPS
                 .Items.AddRange([Enum].GetNames(GetType(GPSTag)))
 
               Case Else
-                _IFDType = ip.Unknown
+                _IFDType = IFDKind.Unknown
             End Select
           Else
-            _IFDType = ip.Unknown
+            _IFDType = IFDKind.Unknown
           End If
         Catch ex As NullReferenceException
-          _IFDType = ip.Unknown
+          _IFDType = IFDKind.Unknown
         Catch ex As ArgumentNullException
-          _IFDType = ip.Unknown
+          _IFDType = IFDKind.Unknown
         Catch
-          _IFDType = ip.Unknown
+          _IFDType = IFDKind.Unknown
         End Try
 
       Finally
@@ -466,9 +466,9 @@ Partial Public Class EditTiffTags
   Private Function ToExifTag(ByVal Name As String) As ExifTag
     Try
       Select Case _IFDType
-        Case ip.Tiff
+        Case IFDKind.Tiff
           Return CType([Enum].Parse(GetType(ExifTag), Name), ExifTag)
-        Case ip.GPS
+        Case IFDKind.GPS
           Return CType([Enum].Parse(GetType(GPSTag), Name), ExifTag)
       End Select
       Return ExifTag.VersionID
@@ -479,13 +479,13 @@ Partial Public Class EditTiffTags
 
   Private Function ToExifTagName(ByVal Value As UShort) As String
     Select Case _IFDType
-      Case ip.Tiff
+      Case IFDKind.Tiff
         Try
           Return CType(Value, ExifTag).ToString()
         Catch ex As Exception
           Return CStr(Value)
         End Try
-      Case ip.GPS
+      Case IFDKind.GPS
         Try
           Return CType(Value, GPSTag).ToString()
         Catch ex As Exception
