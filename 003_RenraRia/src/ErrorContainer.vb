@@ -21,8 +21,8 @@ Public Class ErrorContainer
     Private mv_ErrExtern As Integer = 0
     Private mv_HandlerStack() As ErrHandler = {}
 
-    Private RunErrHandler As ErrHandler = AddressOf rv
-    Private Function rv(ByVal h As ErrorSingle) As Boolean
+    Private RunErrHandler As ErrHandler = AddressOf DefaultErrHandler
+    Private Function DefaultErrHandler(ByVal ErrorItem As ErrorSingle) As Boolean
         Return True
     End Function
 
