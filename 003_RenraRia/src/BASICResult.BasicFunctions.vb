@@ -84,19 +84,17 @@ Partial Public Class BASICResult
         ''' <param name="Value">String to compare with the array.</param>
         ''' <returns>True if string is contained in the array, else false.</returns>
         Private Function CompareString(ByVal Values As String(), ByVal Value As String) As Boolean
-            Dim tmp As String() = Values
-            If tmp Is Nothing Then Return False
-            Return Array.IndexOf(Of String)(tmp, Value) > -1
+            If Values Is Nothing Then Return False
+            Return Array.IndexOf(Of String)(Values, Value) > -1
         End Function
         ''' <summary>Compares single string 'Value' with a string array 'Values' case-insensitive.</summary>
         ''' <param name="Values">Specifical string to compare with string.</param>
         ''' <param name="Value">String to compare with the array.</param>
         ''' <returns>True if string is contained in the array, else false.</returns>
         Private Function CompareStringInsensitive(ByVal Values As String(), ByVal Value As String) As Boolean
-            Dim tmp As String() = Values
-            If tmp Is Nothing Then Return False
+            If Values Is Nothing Then Return False
             Value = CStr(Value.Clone()).ToLower()
-            Return Array.FindIndex(Of String)(tmp, Function(Item As String) Item.ToLower() = Value) > -1
+            Return Array.FindIndex(Of String)(Values, Function(Item As String) Item.ToLower() = Value) > -1
         End Function
 
         ''' <summary>Build a Nikon MakerNote key ...</summary>
@@ -110,13 +108,13 @@ Partial Public Class BASICResult
                     Case Else : ByteOrder = New MConvert()
                 End Select    'Check ByteOrder...
                 Dim KeyTag As IFDTag = MakerNotes.Tag(6)
-                If Not KeyTag Is Nothing AndAlso KeyTag.Length = 4 AndAlso KeyTag.ValueType = 7 Then
+                If Not KeyTag Is Nothing AndAlso KeyTag.Length = 4 AndAlso KeyTag.ValueType = TIFF_IFDType.UNDEFINED Then
                     Dim Key1 As UInteger = ByteOrder.getUInteger(KeyTag.Value, 0)
                     KeyTag = MakerNotes.Tag(93)
-                    If Not KeyTag Is Nothing AndAlso KeyTag.Length = 4 AndAlso KeyTag.ValueType = 7 Then
+                    If Not KeyTag Is Nothing AndAlso KeyTag.Length = 4 AndAlso KeyTag.ValueType = TIFF_IFDType.UNDEFINED Then
                         Key1 = Key1 Xor ByteOrder.getUInteger(KeyTag.Value, 0)
                         KeyTag = MakerNotes.Tag(7)
-                        If Not KeyTag Is Nothing AndAlso KeyTag.Length = 3 AndAlso KeyTag.ValueType = 7 Then
+                        If Not KeyTag Is Nothing AndAlso KeyTag.Length = 3 AndAlso KeyTag.ValueType = TIFF_IFDType.UNDEFINED Then
                             Dim tmp() As Byte = CType(KeyTag.Value, Byte())
                             ReDim Preserve tmp(3)
                             Key1 = Key1 Xor (UInteger.MaxValue - ByteOrder.getUInteger(tmp, 0))
