@@ -85,7 +85,7 @@ Partial Public Class ExifView
 
 #Region "Context menu events"
 
-  Private Sub ContextMenuOpening(h As Object, m As CancelEventArgs) Handles mv_ContextMenu.Opening
+  Private Sub ContextMenuOpening(sender As Object, e As CancelEventArgs) Handles mv_ContextMenu.Opening
     'We have to define something to present in the context menu if the
     'drop down is invoked
     If mv_Edit = True Then
@@ -127,7 +127,7 @@ Partial Public Class ExifView
 
   'After the edit action has performed the structure changes
   'have to get refreshed, too.
-  Private Sub ContextMenu_Closing(h As Object, m As ToolStripDropDownClosingEventArgs) Handles mv_ContextMenu.Closing
+  Private Sub ContextMenu_Closing(sender As Object, e As ToolStripDropDownClosingEventArgs) Handles mv_ContextMenu.Closing
     mv_ContextClpBrdInsertMenu.Owner = mv_ContextClipboardMenu.DropDown
 
     For cnt = 0 To mv_ContextMenu.Items.Count - 1

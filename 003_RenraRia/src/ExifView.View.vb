@@ -29,16 +29,16 @@ Imports RenraRia.Picture
 Partial Public Class ExifView
     Implements ILocalizationResource
 
-    Public Sub View(ByVal h As RenraRia.Picture.Picture, Optional ByVal Open As Boolean = False, Optional ByVal m As Boolean = True)
+    Public Sub View(ByVal SourcePicture As RenraRia.Picture.Picture, Optional ByVal Open As Boolean = False, Optional ByVal Editable As Boolean = True)
         mv_bExifInitial = False
         _XMPFullImport = False
         _XMP = Nothing
-        _Picture = h
+        _Picture = SourcePicture
         _CurrentTiffObject = Nothing
-        While Not (h Is Nothing)
-            Select Case h.ImageType
+        While Not (SourcePicture Is Nothing)
+            Select Case SourcePicture.ImageType
                 Case RenraRia.Picture.Type.JPEG
-                    Dim p As JPEG = DirectCast(h.SourceClass, JPEG)
+                    Dim p As JPEG = DirectCast(SourcePicture.SourceClass, JPEG)
                     If _Page >= p.Pages Then
                         _Page = p.Pages - 1
                     End If
@@ -57,12 +57,12 @@ Partial Public Class ExifView
                     p = Nothing
                 Case Else
                     _Page = 0
-                    _CurrentTiffObject = h.ExifObject
+                    _CurrentTiffObject = SourcePicture.ExifObject
                     If _CurrentTiffObject IsNot Nothing Then _CurrentTiffObject.UseEXIF3UTFTagTypes = ExifWriteSupport = ExifCharSet.UTF8
                     If XMP.ConvertData.ImportExif Then
                         If _CurrentTiffObject Is Nothing OrElse _CurrentTiffObject?.IDName <> vbNullString Then
-                            If h.HasXMP Then
-                                _XMP = h.XMPDocument
+                            If SourcePicture.HasXMP Then
+                                _XMP = SourcePicture.XMPDocument
                                 Dim Converter As New XMP.ConvertToExif(_XMP)
                                 If _CurrentTiffObject Is Nothing Then
                                     _CurrentTiffObject = Converter.Export
@@ -80,9 +80,9 @@ Partial Public Class ExifView
         mv_bDrawedMain = False
         mv_bDrawedTree = False
         mv_bDrawedDetail = False
-        ExifEdit = m
+        ExifEdit = Editable
         If _CurrentTiffObject Is Nothing Then
-            If m Then mv_ToolStrip.Items("cmdExifCreate").Enabled = True Else mv_ToolStrip.Items("cmdExifCreate").Enabled = False
+            If Editable Then mv_ToolStrip.Items("cmdExifCreate").Enabled = True Else mv_ToolStrip.Items("cmdExifCreate").Enabled = False
         Else
             If _CurrentTiffObject.ExifExists Then mv_ToolStrip.Items("cmdExifCreate").Enabled = False Else mv_ToolStrip.Items("cmdExifCreate").Enabled = True
         End If

@@ -26,8 +26,8 @@ Namespace Global
 #End If
 
 
-        Private Sub mv_TreeView_KeyDown(h As Object, m As KeyEventArgs) Handles mv_TreeView.KeyDown
-            Select Case m.KeyData
+        Private Sub mv_TreeView_KeyDown(sender As Object, e As KeyEventArgs) Handles mv_TreeView.KeyDown
+            Select Case e.KeyData
                 Case Keys.Control Or Keys.ControlKey
                     Dim nrel As Point = mv_TreeView.PointToClient(Control.MousePosition)
                     Dim node As TreeNode = mv_TreeView.GetNodeAt(nrel)
@@ -76,11 +76,11 @@ Namespace Global
 
             If mv_Node IsNot Nothing Then
                 If mv_Node.ContextMenuStrip IsNot Nothing Then
-                    Select Case m.KeyData
+                    Select Case e.KeyData
                         Case Keys.Control Or Keys.C, Keys.Control Or Keys.Insert
                             mv_ContextClipboardMenu.DropDownItems("mv_ContextClpBrdDetailsMenu").PerformClick()
-                            m.Handled = True
-                            m.SuppressKeyPress = True
+                            e.Handled = True
+                            e.SuppressKeyPress = True
                         Case Keys.Control Or Keys.V, Keys.Shift Or Keys.Insert
                             For i As Integer = 0 To mv_ContextMenu.Items.Count - 1
                                 mv_ContextMenu.Items(i).Visible = False
@@ -90,14 +90,14 @@ Namespace Global
                                 mv_Node.ContextMenuStrip.Show(mv_TreeView.PointToScreen(New Point(mv_Node.Bounds.Location.X + 5, mv_Node.Bounds.Location.Y + mv_Node.Bounds.Height)))
                             Catch
                             End Try
-                            m.Handled = True
-                            m.SuppressKeyPress = True
+                            e.Handled = True
+                            e.SuppressKeyPress = True
                     End Select
                 Else
-                    Select Case m.KeyData
+                    Select Case e.KeyData
                         Case Keys.Control Or Keys.C, Keys.Control Or Keys.Insert
-                            m.Handled = True
-                            m.SuppressKeyPress = True
+                            e.Handled = True
+                            e.SuppressKeyPress = True
                             If String.IsNullOrEmpty(mv_Node.ToolTipText) Then
                                 Clipboard.SetText(mv_Node.Text)
                             Else
@@ -108,21 +108,21 @@ Namespace Global
             End If
         End Sub
 
-        Private Sub mv_TreeView_NodeMouseClick(h As Object, m As TreeNodeMouseClickEventArgs) Handles mv_TreeView.NodeMouseClick
-            Select Case m.Button
+        Private Sub mv_TreeView_NodeMouseClick(sender As Object, e As TreeNodeMouseClickEventArgs) Handles mv_TreeView.NodeMouseClick
+            Select Case e.Button
                 Case MouseButtons.Right
-                    mv_Node = mv_TreeView.GetNodeAt(m.Location)
+                    mv_Node = mv_TreeView.GetNodeAt(e.Location)
             End Select
         End Sub
 
 
-        Private Sub mv_TreeView_NodeMouseDoubleClick(h As Object, m As TreeNodeMouseClickEventArgs) Handles mv_TreeView.NodeMouseDoubleClick
+        Private Sub mv_TreeView_NodeMouseDoubleClick(sender As Object, e As TreeNodeMouseClickEventArgs) Handles mv_TreeView.NodeMouseDoubleClick
 
             If mv_Edit Then
-                Dim _Ifd As IFDTag = TryCast(m.Node.Tag, IFDTag)
+                Dim _Ifd As IFDTag = TryCast(e.Node.Tag, IFDTag)
                 If _Ifd IsNot Nothing Then
-                    If m.Node.ContextMenuStrip Is Nothing Then
-                        Dim _IfdTag As IFDTag = CType(m.Node.Tag, IFDTag)
+                    If e.Node.ContextMenuStrip Is Nothing Then
+                        Dim _IfdTag As IFDTag = CType(e.Node.Tag, IFDTag)
                         Select Case _IfdTag.ValueType
                             Case TIFF_IFDType.ASCII, TIFF_IFDType.ASCIIZ
                                 Select Case _IfdTag.Tag
@@ -138,7 +138,7 @@ Namespace Global
                                             Case Windows.Forms.DialogResult.OK
                                                 _Datetime = dialog.GetExifDateTime
                                                 _IfdTag.Value = _Datetime
-                                                m.Node.Text = _Datetime
+                                                e.Node.Text = _Datetime
                                                 Dirty = True
                                                 If _IfdTag.Root Is _CurrentTiffObject Then
                                                     mv_bDrawedDetail = False
@@ -150,7 +150,7 @@ Namespace Global
                                         dialog.Dispose()
                                     Case Else
                                         mv_TreeView.LabelEdit = True
-                                        m.Node.BeginEdit()
+                                        e.Node.BeginEdit()
                                 End Select
                         End Select
                         _IfdTag = Nothing
@@ -159,25 +159,25 @@ Namespace Global
             End If
         End Sub
 
-        Private Sub mv_TreeView_AfterLabelEdit(h As Object, m As NodeLabelEditEventArgs) Handles mv_TreeView.AfterLabelEdit
+        Private Sub mv_TreeView_AfterLabelEdit(sender As Object, e As NodeLabelEditEventArgs) Handles mv_TreeView.AfterLabelEdit
             Try
-                If String.IsNullOrEmpty(m.Label) Then
+                If String.IsNullOrEmpty(e.Label) Then
                     Exit Sub
                 End If
-                Dim _Ifd As IFDTag = TryCast(m.Node.Tag, IFDTag)
+                Dim _Ifd As IFDTag = TryCast(e.Node.Tag, IFDTag)
                 If _Ifd IsNot Nothing Then
-                    Dim _IfdTag As IFDTag = CType(m.Node.Tag, IFDTag)
+                    Dim _IfdTag As IFDTag = CType(e.Node.Tag, IFDTag)
                     Select Case _IfdTag.ValueType
                         Case TIFF_IFDType.ASCII, TIFF_IFDType.ASCIIZ
                             Dim _Value As String
                             If AppFunctions.ExifWriteSupport = AppFunctions.ExifCharSet.UTF8 AndAlso TypeOf _IfdTag.Parent Is IFD AndAlso
                                (DirectCast(_IfdTag.Parent, IFD).Name = "EXIF" OrElse DirectCast(_IfdTag.Parent, IFD).Name = "GPS") Then
-                                _Value = m.Label
+                                _Value = e.Label
                                 If _Value.IsCharSetUTF8 Then
                                     _Value = TextExtension.ConvertUTF82Ansi(_Value)
                                 End If
                                 If AppFunctions.ExifWriteSupport = AppFunctions.ExifCharSet.UTF8 Then
-                                    If m.Label.IsCharSetASCII7 Then
+                                    If e.Label.IsCharSetASCII7 Then
                                         _IfdTag.ValueType = TIFF_IFDType.ASCIIZ
                                     Else
                                         _IfdTag.ValueType = TIFF_IFDType.UTF8
@@ -188,14 +188,14 @@ Namespace Global
                                     _IfdTag.Value = _Value
                                 End If
                             Else
-                                If m.Label.CanConvertFromDefault Then
-                                    _IfdTag.Value = m.Label
+                                If e.Label.CanConvertFromDefault Then
+                                    _IfdTag.Value = e.Label
                                 Else
-                                    _IfdTag.Value = m.Label.ConvertAnsi2UTF8
+                                    _IfdTag.Value = e.Label.ConvertAnsi2UTF8
                                 End If
                             End If
                         Case Else
-                            _IfdTag.Value = m.Label
+                            _IfdTag.Value = e.Label
                     End Select
 
                     Dirty = True
@@ -215,8 +215,8 @@ Namespace Global
 
         End Sub
 
-        Private Sub mv_ContextMenu_ItemClicked(h As Object, m As ToolStripItemClickedEventArgs) Handles mv_ContextClipboardMenu.DropDownItemClicked
-            Select Case m.ClickedItem.Name
+        Private Sub mv_ContextMenu_ItemClicked(sender As Object, e As ToolStripItemClickedEventArgs) Handles mv_ContextClipboardMenu.DropDownItemClicked
+            Select Case e.ClickedItem.Name
                 Case ExifTranslateTags.ClpBrdInsertMenuKey
                     If TypeOf mv_Node.Tag Is IFDTag Then
                         Dim _Item As ToolStripMenuItem = New ToolStripMenuItem
