@@ -386,7 +386,7 @@ Partial Public Class WPImage
                 Return _Angle
             End Get
             Set(ByVal value As Integer)
-                _Angle = ang(value)
+                _Angle = NormalizeAngle(value)
             End Set
         End Property
 
@@ -486,7 +486,7 @@ Partial Public Class WPImage
                     _Origin = CalcViewPositionToOrigin(relpos)
             End Select
             ' Adjust angle
-            _Angle = ang(_Angle + Degrees)
+            _Angle = NormalizeAngle(_Angle + Degrees)
         End Sub
 
         Public Overrides Function WorkMouseDown(ByVal Cursor As Cursor, ByVal ChangeFigure As ChangeFigureMode) As ChangeFigureMode

@@ -21,21 +21,21 @@ Partial Public Class WPImage
         Private _IsTemplate As Boolean
 
         ''' <summary>
-        ''' Converts twips to pixels, with 1440 twips to an inch: h and m are the horizontal and
-        ''' vertical pixels per inch. A width of 2880 twips at h = 96 becomes 192 pixels. The pen
-        ''' width is scaled by h only. Clearing _IsWorld makes a second call do nothing, so values
+        ''' Converts twips to pixels, with 1440 twips to an inch: dpiX and dpiY are the horizontal and
+        ''' vertical pixels per inch. A width of 2880 twips at dpiX = 96 becomes 192 pixels. The pen
+        ''' width is scaled by dpiX only. Clearing _IsWorld makes a second call do nothing, so values
         ''' are never divided twice.
         ''' </summary>
-        Public Overridable Sub ConvertToPixel(ByVal h As Double, ByVal m As Double)
+        Public Overridable Sub ConvertToPixel(ByVal dpiX As Double, ByVal dpiY As Double)
             If _IsWorld Then
                 If _Pen IsNot Nothing Then
-                    _Pen.Width = CSng(_Pen.Width * h / 1440.0)
+                    _Pen.Width = CSng(_Pen.Width * dpiX / 1440.0)
                     _Pen.Update()
                 End If
-                _Dimensions.Width = (CSng(_Dimensions.Width * h / 1440.0))
-                _Dimensions.Height = (CSng(_Dimensions.Height * m / 1440.0))
-                _Origin.X = (CSng(_Origin.X * h / 1440.0))
-                _Origin.Y = (CSng(_Origin.Y * m / 1440.0))
+                _Dimensions.Width = (CSng(_Dimensions.Width * dpiX / 1440.0))
+                _Dimensions.Height = (CSng(_Dimensions.Height * dpiY / 1440.0))
+                _Origin.X = (CSng(_Origin.X * dpiX / 1440.0))
+                _Origin.Y = (CSng(_Origin.Y * dpiY / 1440.0))
                 _IsWorld = False
             End If
         End Sub 'ConvertToPixel
@@ -44,7 +44,7 @@ Partial Public Class WPImage
         ''' Wraps an angle into 0 to 359, so -90 becomes 270 and 720 becomes 0. Each loop pass moves
         ''' by one full turn, so the work grows with the size of the value.
         ''' </summary>
-        Protected Shared Function ang(ByVal x As Integer) As Integer
+        Protected Shared Function NormalizeAngle(ByVal x As Integer) As Integer
             While x < 0
                 x += 360
             End While
@@ -52,12 +52,12 @@ Partial Public Class WPImage
                 x -= 360
             End While
             Return x
-        End Function 'ang
+        End Function 'NormalizeAngle
 
         ''' <summary>
-        ''' Single version of ang, with the result in [0, 360).
+        ''' Single version of NormalizeAngle, with the result in [0, 360).
         ''' </summary>
-        Protected Shared Function ang(ByVal x As Single) As Single
+        Protected Shared Function NormalizeAngle(ByVal x As Single) As Single
             While x < 0
                 x += 360
             End While
@@ -65,7 +65,7 @@ Partial Public Class WPImage
                 x -= 360
             End While
             Return x
-        End Function 'ang
+        End Function 'NormalizeAngle
 
         Public Overridable Property OriginPosition() As ContentAlignment
             Get
@@ -90,7 +90,7 @@ Partial Public Class WPImage
             End If
         End Sub 'DrawAutoSelectFigure
 
-        Public Overridable Sub PrintFigure(ByVal Page As PageSettings, ByVal m As Drawing.Graphics)
+        Public Overridable Sub PrintFigure(ByVal Page As PageSettings, ByVal Graphics As Drawing.Graphics)
         End Sub 'PrintFigure
 
         ''' <summary>
