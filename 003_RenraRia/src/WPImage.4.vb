@@ -18,92 +18,92 @@ Partial Public Class WPImage
     ''' <summary>
     ''' Transformiert einen Punkt vom Bild in die Ansicht
     ''' </summary>
-    ''' <param name="h"></param>
-    ''' <param name="m"></param>
+    ''' <param name="x"></param>
+    ''' <param name="y"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function PointToView(ByVal h As Integer, ByVal m As Integer) As Drawing.Point
+    Public Function PointToView(ByVal x As Integer, ByVal y As Integer) As Drawing.Point
         ' In fit mode (-1) the scale is derived as displayed width / image width. Example: 400 /
         ' 800 = 0.5, so image point (100,50) maps to (50,25) plus the position offset.
-        Dim t As Double = _ZoomFaktor
-        Select Case t
+        Dim factor As Double = _ZoomFaktor
+        Select Case factor
             Case -1
-                Dim w As BaseItem = Me._BaseItem
-                If w Is Nothing Then Return New Point(h, m)
-                t = Me._PositionRectangle.Width / Me._BaseItem.Dimensions.Width
+                Dim item As BaseItem = Me._BaseItem
+                If item Is Nothing Then Return New Point(x, y)
+                factor = Me._PositionRectangle.Width / Me._BaseItem.Dimensions.Width
         End Select
-        PointToView = New Point(h * t, m * t)
+        PointToView = New Point(x * factor, y * factor)
         PointToView.Offset(_PositionRectangle.Location)
     End Function
 
     ''' <summary>
     ''' Transformiert einen Punkt von der Ansicht auf das Bild
     ''' </summary>
-    ''' <param name="h"></param>
+    ''' <param name="Value"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function PointToImage(ByVal h As Point) As Point
-        h.Offset(-_PositionRectangle.X, -_PositionRectangle.Y)
-        Dim m As Double = _ZoomFaktor
-        Select Case m
+    Public Function PointToImage(ByVal Value As Point) As Point
+        Value.Offset(-_PositionRectangle.X, -_PositionRectangle.Y)
+        Dim factor As Double = _ZoomFaktor
+        Select Case factor
             Case -1
-                Dim t As BaseItem = _BaseItem
-                If t Is Nothing Then Return h
-                m = _PositionRectangle.Width / Me._BaseItem.Dimensions.Width
+                Dim item As BaseItem = _BaseItem
+                If item Is Nothing Then Return Value
+                factor = _PositionRectangle.Width / Me._BaseItem.Dimensions.Width
         End Select
         Try
             ' Absicherung
-            h.X = h.X / m
-            h.Y = h.Y / m
+            Value.X = Value.X / factor
+            Value.Y = Value.Y / factor
         Catch
         End Try
-        Return h
+        Return Value
     End Function
 
     ''' <summary>
     ''' Transformiert ein Rechteck vom Bild in die Ansicht
     ''' </summary>
-    ''' <param name="h"></param>
+    ''' <param name="Value"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function RectangleToView(ByVal h As Rectangle) As Rectangle
-        Dim m As Double = _ZoomFaktor
-        Select Case m
+    Public Function RectangleToView(ByVal Value As Rectangle) As Rectangle
+        Dim factor As Double = _ZoomFaktor
+        Select Case factor
             Case -1
-                Dim t As BaseItem = Me._BaseItem
-                If t Is Nothing Then Return h
-                m = Me._PositionRectangle.Width / Me._BaseItem.Dimensions.Width
+                Dim item As BaseItem = Me._BaseItem
+                If item Is Nothing Then Return Value
+                factor = Me._PositionRectangle.Width / Me._BaseItem.Dimensions.Width
         End Select
-        h.X *= m
-        h.Y *= m
-        h.Width *= m
-        h.Height *= m
-        h.Offset(_PositionRectangle.Location)
-        Return h
+        Value.X *= factor
+        Value.Y *= factor
+        Value.Width *= factor
+        Value.Height *= factor
+        Value.Offset(_PositionRectangle.Location)
+        Return Value
     End Function
 
     ''' <summary>
     ''' Transformiert ein Rechteck von der Ansicht in das Bild
     ''' </summary>
-    ''' <param name="h"></param>
+    ''' <param name="Value"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function RectangleToImage(ByVal h As Rectangle) As Rectangle
-        Dim m As Double = _ZoomFaktor
-        Select Case m
+    Public Function RectangleToImage(ByVal Value As Rectangle) As Rectangle
+        Dim factor As Double = _ZoomFaktor
+        Select Case factor
             Case -1
-                Dim t As BaseItem = Me._BaseItem
-                If t Is Nothing Then Return h
-                m = Me._PositionRectangle.Width / Me._BaseItem.Dimensions.Width
+                Dim item As BaseItem = Me._BaseItem
+                If item Is Nothing Then Return Value
+                factor = Me._PositionRectangle.Width / Me._BaseItem.Dimensions.Width
         End Select
-        h.Offset(-_PositionRectangle.X, -_PositionRectangle.Y)
+        Value.Offset(-_PositionRectangle.X, -_PositionRectangle.Y)
         ' Double-to-Integer assignment rounds half to even, so view/image round trips can be off
         ' by one pixel. There is no Catch here, so a zero scale throws to the caller.
-        h.X /= m
-        h.Y /= m
-        h.Width /= m
-        h.Height /= m
-        Return h
+        Value.X /= factor
+        Value.Y /= factor
+        Value.Width /= factor
+        Value.Height /= factor
+        Return Value
     End Function
 
 #End Region
@@ -216,8 +216,8 @@ Partial Public Class WPImage
         End Try
     End Sub
 
-    Protected Overrides Sub OnResize(ByVal h As EventArgs)
-        MyBase.OnResize(h)
+    Protected Overrides Sub OnResize(ByVal e As EventArgs)
+        MyBase.OnResize(e)
         ' Layout is deferred while updates are suspended.
         If _UpdateCount > 0 Then Return
         Try
@@ -229,8 +229,8 @@ Partial Public Class WPImage
         End Try
     End Sub
 
-    Protected Overrides Sub OnSizeChanged(ByVal h As EventArgs)
-        MyBase.OnSizeChanged(h)
+    Protected Overrides Sub OnSizeChanged(ByVal e As EventArgs)
+        MyBase.OnSizeChanged(e)
         If _UpdateCount > 0 Then Return
         Try
             SuspendLayout()
@@ -249,24 +249,24 @@ Partial Public Class WPImage
     Protected Sub RepaintGUI()
         ' Keeps the scroll bars on the bottom and right edges, with btnAktion in the corner
         ' between them. Assigning only on change avoids extra layout passes.
-        Dim h As Integer = ClientSize.Height - HScrollBar.Height
-        If HScrollBar.Top <> h Then
-            HScrollBar.Top = h
-            btnAktion.Top = h
+        Dim newValue As Integer = ClientSize.Height - HScrollBar.Height
+        If HScrollBar.Top <> newValue Then
+            HScrollBar.Top = newValue
+            btnAktion.Top = newValue
         End If
-        h = ClientSize.Width - VScrollBar.Width
-        If VScrollBar.Left <> h Then
-            VScrollBar.Left = h
-            btnAktion.Left = h
+        newValue = ClientSize.Width - VScrollBar.Width
+        If VScrollBar.Left <> newValue Then
+            VScrollBar.Left = newValue
+            btnAktion.Left = newValue
         End If
-        h = ClientSize.Width - VScrollBar.Width
-        If HScrollBar.Width <> h Then HScrollBar.Width = h
-        h = ClientSize.Height - HScrollBar.Height
-        If VScrollBar.Height <> h Then VScrollBar.Height = h
+        newValue = ClientSize.Width - VScrollBar.Width
+        If HScrollBar.Width <> newValue Then HScrollBar.Width = newValue
+        newValue = ClientSize.Height - HScrollBar.Height
+        If VScrollBar.Height <> newValue Then VScrollBar.Height = newValue
     End Sub
 
-    Protected Overrides Sub OnEnter(ByVal h As EventArgs)
-        MyBase.OnEnter(h)
+    Protected Overrides Sub OnEnter(ByVal e As EventArgs)
+        MyBase.OnEnter(e)
         ' Mouse wheel messages go to the focused control, so entering the control takes focus.
         Focus()
     End Sub
@@ -291,9 +291,9 @@ Partial Public Class WPImage
     ''' <summary>
     ''' Zeichenrechteck vergrößern oder verkleinern
     ''' </summary>
-    ''' <param name="h"></param>
+    ''' <param name="e"></param>
     ''' <remarks></remarks>
-    Protected Overrides Sub OnMouseWheel(ByVal h As MouseEventArgs)
+    Protected Overrides Sub OnMouseWheel(ByVal e As MouseEventArgs)
         Try
             Dim FigureScale As Boolean = True
             ' This branch is taken only when a frame is current and Ctrl is held. The frame's
@@ -301,7 +301,7 @@ Partial Public Class WPImage
             ' before. Example: 110x55 becomes 121x60, since 60.5 rounds to even.
             If FigureScale = ((_CurrentFrame IsNot Nothing) AndAlso (Control.ModifierKeys And Keys.Control) <> 0) Then
                 Dim FigureRatio As Double = _CurrentFrame.Dimensions.Width / _CurrentFrame.Dimensions.Height
-                Select Case Math.Sign(h.Delta)
+                Select Case Math.Sign(e.Delta)
                     Case Is = 1
                         _CurrentFrame.Dimensions = New Size(_CurrentFrame.Dimensions.Width * 1.1, _CurrentFrame.Dimensions.Width * 1.1 / FigureRatio)
                     Case Else
@@ -319,22 +319,22 @@ Partial Public Class WPImage
                 Dim FaktorenSicht As PointF = _CurrentFrame.ScaleCalcFactors(Me)
                 ' phuu... 
                 Dim AlteLageAuswahl As New PointF(
-                                                            ((h.Location.X - BildSichtRechteck.X) * FaktorenSicht.X),
-                                                            ((h.Location.Y - BildSichtRechteck.Y) * FaktorenSicht.Y))
+                                                            ((e.Location.X - BildSichtRechteck.X) * FaktorenSicht.X),
+                                                            ((e.Location.Y - BildSichtRechteck.Y) * FaktorenSicht.Y))
                 ' Faktor
                 Select Case _CurrentFrame.ScaleFactor
                     Case Is <= 0.19F
-                        _CurrentFrame.ScaleFactor = Math.Round(_CurrentFrame.ScaleFactor + Math.Sign(h.Delta) / 100.0F, 2)
+                        _CurrentFrame.ScaleFactor = Math.Round(_CurrentFrame.ScaleFactor + Math.Sign(e.Delta) / 100.0F, 2)
                     Case Is <= 1.1F
-                        _CurrentFrame.ScaleFactor = Math.Round(_CurrentFrame.ScaleFactor + Math.Sign(h.Delta) / 10.0F, 1)
+                        _CurrentFrame.ScaleFactor = Math.Round(_CurrentFrame.ScaleFactor + Math.Sign(e.Delta) / 10.0F, 1)
                     Case Is <= 3
-                        _CurrentFrame.ScaleFactor = Math.Round(_CurrentFrame.ScaleFactor + Math.Sign(h.Delta) / 5.0F, 1)
+                        _CurrentFrame.ScaleFactor = Math.Round(_CurrentFrame.ScaleFactor + Math.Sign(e.Delta) / 5.0F, 1)
                     Case Else
-                        _CurrentFrame.ScaleFactor = Math.Round(_CurrentFrame.ScaleFactor + Math.Sign(h.Delta), 0)
+                        _CurrentFrame.ScaleFactor = Math.Round(_CurrentFrame.ScaleFactor + Math.Sign(e.Delta), 0)
                 End Select
                 Dim aktSichtRechteck As Rectangle = _CurrentFrame.ScaledToViewRectangle(Me)
                 FaktorenSicht = _CurrentFrame.ScaleCalcFactors(Me)
-                Dim NeueLageAuswahl As New PointF(((h.Location.X - BildSichtRechteck.X) * FaktorenSicht.X), ((h.Location.Y - BildSichtRechteck.Y) * FaktorenSicht.Y))
+                Dim NeueLageAuswahl As New PointF(((e.Location.X - BildSichtRechteck.X) * FaktorenSicht.X), ((e.Location.Y - BildSichtRechteck.Y) * FaktorenSicht.Y))
                 aktSichtRechteck.Location = New Point(aktSichtRechteck.X - (neuGrößeSichtRechteck.X - aktSichtRechteck.X) - NeueLageAuswahl.X + AlteLageAuswahl.X, aktSichtRechteck.Y - (neuGrößeSichtRechteck.Y - aktSichtRechteck.Y) - NeueLageAuswahl.Y + AlteLageAuswahl.Y)
                 ' innerhalb des Bildes?
                 If aktSichtRechteck.X > 0 AndAlso aktSichtRechteck.X + aktSichtRechteck.Width > BildSichtRechteck.Width Then
@@ -385,13 +385,13 @@ Partial Public Class WPImage
                 ' so the steps are never truncated to zero.
                 Select Case _ZoomFaktor
                     Case Is <= 0.19
-                        ZoomFactor = Math.Round((_ZoomFaktor + Math.Sign(h.Delta) / 100), 2)
+                        ZoomFactor = Math.Round((_ZoomFaktor + Math.Sign(e.Delta) / 100), 2)
                     Case Is <= 1.1
-                        ZoomFactor = Math.Round((_ZoomFaktor + Math.Sign(h.Delta) / 10), 1)
+                        ZoomFactor = Math.Round((_ZoomFaktor + Math.Sign(e.Delta) / 10), 1)
                     Case Is <= 3
-                        ZoomFactor = Math.Round((_ZoomFaktor + Math.Sign(h.Delta) / 5), 1)
+                        ZoomFactor = Math.Round((_ZoomFaktor + Math.Sign(e.Delta) / 5), 1)
                     Case Else
-                        ZoomFactor = Math.Round((_ZoomFaktor + Math.Sign(h.Delta)), 0)
+                        ZoomFactor = Math.Round((_ZoomFaktor + Math.Sign(e.Delta)), 0)
                 End Select
                 ValidateBounds()
             Catch
@@ -400,14 +400,14 @@ Partial Public Class WPImage
             End Try
         Finally
             ' Runs on every path, including the early Returns above.
-            MyBase.OnMouseWheel(h)
+            MyBase.OnMouseWheel(e)
         End Try
     End Sub
 
 
-    Protected Overrides Sub OnDoubleClick(ByVal h As EventArgs)
+    Protected Overrides Sub OnDoubleClick(ByVal e As EventArgs)
         Dim FigureScale As Boolean = True
-        MyBase.OnDoubleClick(h)
+        MyBase.OnDoubleClick(e)
         If (_CurrentFrame IsNot Nothing) AndAlso _CurrentFrame.CanScaleWork Then
             With _CurrentFrame
                 ' Xor with True toggles ScaleWork. This happens only for frames that allow it.
@@ -422,19 +422,19 @@ Partial Public Class WPImage
     ''' <summary>
     ''' Auffinden der ersten Zeichnung unter dem Mauszeiger, kann vom Client-Code überlagert werden
     ''' </summary>
-    ''' <param name="h"></param>
+    ''' <param name="e"></param>
     ''' <remarks></remarks>
-    Protected Overrides Sub OnMouseClick(ByVal h As MouseEventArgs)
-        MyBase.OnMouseClick(h)
+    Protected Overrides Sub OnMouseClick(ByVal e As MouseEventArgs)
+        MyBase.OnMouseClick(e)
         Try
             ' Only a release inside the area recorded at mouse down counts as a click. The Finally
             ' clears both values even on this early Return, so one press yields at most one click.
-            If Not _MouseClickArea.Contains(h.Location) Then Return
+            If Not _MouseClickArea.Contains(e.Location) Then Return
         Finally
             _MouseClickArea = Rectangle.Empty
             _MouseDownPoint = Point.Empty
         End Try
-        ' Uses the current cursor position rather than h.Location.
+        ' Uses the current cursor position rather than e.Location.
         Dim bildPunkt As Point = PointToImage(Me.PointToClient(Control.MousePosition))
         Dim Index As Integer
         Select Case _ActionType
@@ -452,7 +452,7 @@ Partial Public Class WPImage
                                     If ZTufen.ContainsPoint(bildPunkt) AndAlso Not ZTufen.ReadOnly Then
                                         _bPictureMove = False
                                         SelectFigure(ZTufen.Self, True)
-                                        RaiseEvent FigureClicked(Me, ZTufen.Self, h)
+                                        RaiseEvent FigureClicked(Me, ZTufen.Self, e)
                                         Return
                                     End If
                                 Next
@@ -467,7 +467,7 @@ Partial Public Class WPImage
                         If Zeichnung.ContainsPoint(bildPunkt) AndAlso Not Zeichnung.ReadOnly Then
                             _bPictureMove = False
                             SelectFigure(Zeichnung.Self, True)
-                            RaiseEvent FigureClicked(Me, Zeichnung.Self, h)
+                            RaiseEvent FigureClicked(Me, Zeichnung.Self, e)
                             Return
                         End If
                     Next
@@ -477,7 +477,7 @@ Partial Public Class WPImage
                 For i As Integer = _Figures.Count - 1 To 0 Step -1
                     Dim Zeichnung As FigureItem = _Figures.Item(i)
                     If Zeichnung.ContainsPoint(bildPunkt) AndAlso Not Zeichnung.ReadOnly Then
-                        RaiseEvent FigureClicked(Me, Zeichnung.Self, h)
+                        RaiseEvent FigureClicked(Me, Zeichnung.Self, e)
                         Return
                     End If
                 Next
@@ -487,7 +487,7 @@ Partial Public Class WPImage
                 For i As Integer = _Figures.Count - 1 To 0 Step -1
                     Dim Zeichnung As FigureItem = _Figures.Item(i)
                     If Zeichnung.ContainsPoint(bildPunkt) Then
-                        RaiseEvent FigureClicked(Me, _Figures(i), h)
+                        RaiseEvent FigureClicked(Me, _Figures(i), e)
                         Return
                     End If
                 Next
@@ -496,8 +496,8 @@ Partial Public Class WPImage
     End Sub
 
 
-    Protected Overrides Sub OnMouseDoubleClick(ByVal h As MouseEventArgs)
-        MyBase.OnMouseDoubleClick(h)
+    Protected Overrides Sub OnMouseDoubleClick(ByVal e As MouseEventArgs)
+        MyBase.OnMouseDoubleClick(e)
         Dim _MousePosition As Point = PointToImage(PointToClient(Control.MousePosition))
         ' Same search from the end of the list, ReadOnly figures included.
         For i As Integer = _Figures.Count - 1 To 0 Step -1

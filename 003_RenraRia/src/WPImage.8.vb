@@ -12,23 +12,23 @@ Partial Public Class WPImage ' Weitere relevante Ereignisse, Klassen und Funktio
     ''' instead. Only keys handled in FrameResize mode reach the repaint and events at the end, and
     ''' every other key returns from the base handler at once.
     ''' </summary>
-    Protected Overrides Function ProcessCmdKey(ByRef h As Message, m As Keys) As Boolean
+    Protected Overrides Function ProcessCmdKey(ByRef msg As Message, keyData As Keys) As Boolean
         ' Without a current frame every key goes straight to the base handler.
-        If _CurrentFrame Is Nothing Then Return MyBase.ProcessCmdKey(h, m)
+        If _CurrentFrame Is Nothing Then Return MyBase.ProcessCmdKey(msg, keyData)
 
 
         Select Case _ActionType
             Case MouseActionType.FrameResize
                 ' Each case matches the whole key value including modifiers, so Alt+Left, for
                 ' example, falls to Case Else.
-                Select Case m
+                Select Case keyData
                     Case Keys.Enter
 
                         If _CurrentFrame IsNot Nothing Then
-                            OnKeyDown(New KeyEventArgs(m))
+                            OnKeyDown(New KeyEventArgs(keyData))
                         End If
 
-                        Return MyBase.ProcessCmdKey(h, m)
+                        Return MyBase.ProcessCmdKey(msg, keyData)
 
                     ' Tab and Shift+Tab raise KeyDown for the frame, then the message goes on to
                     ' the base handler with WParam cleared. A new 100 ms timer is started each
@@ -36,21 +36,21 @@ Partial Public Class WPImage ' Weitere relevante Ereignisse, Klassen und Funktio
                     Case Keys.Tab, Keys.Shift Or Keys.Tab
 
                         If _CurrentFrame IsNot Nothing Then
-                            OnKeyDown(New KeyEventArgs(m))
-                            h.WParam = IntPtr.Zero
+                            OnKeyDown(New KeyEventArgs(keyData))
+                            msg.WParam = IntPtr.Zero
 
                             If _FocusTimer IsNot Nothing AndAlso _FocusTimer.Enabled Then
                                 _FocusTimer.Stop()
                                 _FocusTimer.Dispose()
                             End If
 
-                            Dim q As New Timer
-                            q.Interval = 100
-                            _FocusTimer = q
+                            Dim focusTimer As New Timer
+                            focusTimer.Interval = 100
+                            _FocusTimer = focusTimer
                             Me._FocusTimer.Start()
                         End If
 
-                        Return MyBase.ProcessCmdKey(h, m)
+                        Return MyBase.ProcessCmdKey(msg, keyData)
 
                     Case Keys.Left
                         Dim prect As Rectangle
@@ -182,19 +182,19 @@ Partial Public Class WPImage ' Weitere relevante Ereignisse, Klassen und Funktio
                         _CurrentFrame.Dimensions = New SizeF(_CurrentFrame.Dimensions.Width, _CurrentFrame.Dimensions.Height + 10)
 
                     Case Else
-                        Return MyBase.ProcessCmdKey(h, m)
+                        Return MyBase.ProcessCmdKey(msg, keyData)
 
                 End Select
 
             Case Else
-                Return MyBase.ProcessCmdKey(h, m)
+                Return MyBase.ProcessCmdKey(msg, keyData)
 
         End Select
 
 
         ' Reached only for keys handled above. WParam is cleared before the message is handed to
         ' the base handler at the end.
-        h.WParam = IntPtr.Zero
+        msg.WParam = IntPtr.Zero
         Invalidate()
 
         ' A nonzero _UpdateCount skips the immediate Update, so only the invalidated area is
@@ -209,12 +209,12 @@ Partial Public Class WPImage ' Weitere relevante Ereignisse, Klassen und Funktio
         RaiseEvent FigureReady(Me, _CurrentFrame)
 
 
-        Return MyBase.ProcessCmdKey(h, m)
+        Return MyBase.ProcessCmdKey(msg, keyData)
 
     End Function
 
 
-    Private Sub btnAktion_Click(ByVal h As Object, ByVal m As EventArgs) Handles btnAktion.Click
+    Private Sub btnAktion_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnAktion.Click
         ZoomFactor = -1
     End Sub
 
@@ -222,19 +222,19 @@ Partial Public Class WPImage ' Weitere relevante Ereignisse, Klassen und Funktio
     ''' Flattens the given figures and everything nested in them; Nothing gives an empty list.
     ''' Nothing removes duplicates, so an item reachable twice appears twice.
     ''' </summary>
-    Private Shared Function GetAllFigures(ByVal h As IEnumerable(Of FigureItem)) As List(Of FigureItem)
-        Dim m As New List(Of FigureItem)
+    Private Shared Function GetAllFigures(ByVal figures As IEnumerable(Of FigureItem)) As List(Of FigureItem)
+        Dim result As New List(Of FigureItem)
 
-        If h Is Nothing Then
-            Return m
+        If figures Is Nothing Then
+            Return result
         End If
 
 
-        For Each q In h
-            m.AddRange(GetAllFigures(q))
+        For Each figure In figures
+            result.AddRange(GetAllFigures(figure))
         Next
 
-        Return m
+        Return result
     End Function
 
     ''' <summary>
@@ -242,38 +242,38 @@ Partial Public Class WPImage ' Weitere relevante Ereignisse, Klassen und Funktio
     ''' order, recursing into child containers, which list themselves first. Nothing gives an empty
     ''' list.
     ''' </summary>
-    Private Shared Function GetAllFigures(ByVal h As FigureItem) As List(Of FigureItem)
-        Dim m As New List(Of FigureItem)
+    Private Shared Function GetAllFigures(ByVal figure As FigureItem) As List(Of FigureItem)
+        Dim result As New List(Of FigureItem)
 
-        If h Is Nothing Then
-            Return m
+        If figure Is Nothing Then
+            Return result
         End If
 
-        m.Add(h)
+        result.Add(figure)
 
 
-        Dim v As WPImage.FigureContainer = TryCast(h, WPImage.FigureContainer)
+        Dim container As WPImage.FigureContainer = TryCast(figure, WPImage.FigureContainer)
 
-        If v IsNot Nothing Then
-            Dim q As FigureItem
+        If container IsNot Nothing Then
+            Dim child As FigureItem
 
-            For k As Integer = 0 To v.Figures.Count - 1
-                q = v.Figures(k)
-                Dim x As WPImage.FigureContainer = TryCast(q, WPImage.FigureContainer)
+            For k As Integer = 0 To container.Figures.Count - 1
+                child = container.Figures(k)
+                Dim childContainer As WPImage.FigureContainer = TryCast(child, WPImage.FigureContainer)
 
-                If x IsNot Nothing Then
-                    m.AddRange(GetAllFigures(q))
+                If childContainer IsNot Nothing Then
+                    result.AddRange(GetAllFigures(child))
                 Else
-                    m.Add(q)
+                    result.Add(child)
                 End If
 
 
             Next
         End If
 
-        v = Nothing
+        container = Nothing
 
-        Return m
+        Return result
     End Function
 
     Public Class WPImageEventArgs
