@@ -10,7 +10,7 @@ Partial Public Class WPImage
         Inherits FigureItem
         Implements FigureTextServer
 
-        Public Overrides Sub PrintFigure(Page As Printing.PageSettings, h As Graphics)
+        Public Overrides Sub PrintFigure(Page As Printing.PageSettings, g As Graphics)
 
             Dim mBoundsRectangle As New Rectangle(Point.Round(_Origin), Size.Ceiling(_Dimensions))
 
@@ -34,7 +34,7 @@ Partial Public Class WPImage
                                 For Each mErr As ErrorSingle In mPicture.Error.Errors()
                                     mError.AppendLine("Error " & mErr.Number & " => " & mErr.Description)
                                 Next
-                                h.DrawString(mError.ToString, Control.DefaultFont, Brushes.Black, mBoundsRectangle)
+                                g.DrawString(mError.ToString, Control.DefaultFont, Brushes.Black, mBoundsRectangle)
                                 mPicture.Dispose()
                                 Return
                             Case RenraRia.Picture.Type.IOError
@@ -44,7 +44,7 @@ Partial Public Class WPImage
                                 For Each mErr As ErrorSingle In mPicture.Error.Errors()
                                     mError.AppendLine("Error " & mErr.Number & " => " & mErr.Description)
                                 Next
-                                h.DrawString(mError.ToString, Control.DefaultFont, Brushes.Black, mBoundsRectangle)
+                                g.DrawString(mError.ToString, Control.DefaultFont, Brushes.Black, mBoundsRectangle)
                                 mPicture.Dispose()
                                 Return
                         End Select
@@ -58,7 +58,7 @@ Partial Public Class WPImage
                                 mError.AppendLine("Error " & mErr.Number & " => " & mErr.Description)
                             Next
                         End If
-                        h.DrawString(mError.ToString, Control.DefaultFont, Brushes.Black, mBoundsRectangle)
+                        g.DrawString(mError.ToString, Control.DefaultFont, Brushes.Black, mBoundsRectangle)
                         If Not mPicture Is Nothing Then mPicture.Dispose()
                         Return
 
@@ -95,7 +95,7 @@ Partial Public Class WPImage
 
             If _CacheBitmap Is Nothing Then Return
 
-            h.CompositingMode = CompositingMode.SourceOver
+            g.CompositingMode = CompositingMode.SourceOver
 
             If _Flags And FrameFlags.Fit Then
 
@@ -112,7 +112,7 @@ Partial Public Class WPImage
                         mBoundsRectangle.Width = mWidth
                     End If
                 End If
-                h.DrawImage(_CacheBitmap, mBoundsRectangle)
+                g.DrawImage(_CacheBitmap, mBoundsRectangle)
 
             ElseIf _Flags And FrameFlags.Fill Then
 
@@ -131,7 +131,7 @@ Partial Public Class WPImage
                     End If
                 End If
 
-                h.DrawImage(_CacheBitmap, mBoundsRectangle, mImageRectangle, GraphicsUnit.Pixel)
+                g.DrawImage(_CacheBitmap, mBoundsRectangle, mImageRectangle, GraphicsUnit.Pixel)
 
             ElseIf _Flags And FrameFlags.Crop Then
                 Dim mImageRectangle As New Rectangle(0, 0, _CacheBitmap.Width, _CacheBitmap.Height)
@@ -177,7 +177,7 @@ Partial Public Class WPImage
                     End If
                 End If
 
-                h.DrawImage(_CacheBitmap, mBoundsRectangle, mImageRectangle, GraphicsUnit.Pixel)
+                g.DrawImage(_CacheBitmap, mBoundsRectangle, mImageRectangle, GraphicsUnit.Pixel)
 
             ElseIf _Flags And FrameFlags.Scale Then
 
@@ -198,12 +198,12 @@ Partial Public Class WPImage
 
                 Dim mRenderedImage As New Rectangle(_ScaleOrigin.X * mImageDpiX, _ScaleOrigin.Y * mImageDpiY, _CacheBitmap.Width * mImageDpiX, _CacheBitmap.Height * mImageDpiY)
 
-                Dim mGraphicsState As GraphicsState = h.Save
+                Dim mGraphicsState As GraphicsState = g.Save
 
-                h.SetClip(mBoundsRectangle)
-                h.TranslateTransform(mBoundsRectangle.X, mBoundsRectangle.Y)
-                h.DrawImage(_CacheBitmap, mRenderedImage, 0, 0, _CacheBitmap.Width, _CacheBitmap.Height, GraphicsUnit.Pixel)
-                h.Restore(mGraphicsState)
+                g.SetClip(mBoundsRectangle)
+                g.TranslateTransform(mBoundsRectangle.X, mBoundsRectangle.Y)
+                g.DrawImage(_CacheBitmap, mRenderedImage, 0, 0, _CacheBitmap.Width, _CacheBitmap.Height, GraphicsUnit.Pixel)
+                g.Restore(mGraphicsState)
 
             End If
 

@@ -17,7 +17,7 @@ Partial Public Class WPImage
         Inherits FigureItem
         Implements FigureTextClient
 
-        Public Overrides Sub PrintFigure(ByVal Page As PageSettings, ByVal h As Graphics)
+        Public Overrides Sub PrintFigure(ByVal Page As PageSettings, ByVal PrintGraphics As Graphics)
             ' Trailing spaces count toward the measured width and the alignment.
             Using FustyStrin As New StringFormat(StringFormatFlags.MeasureTrailingSpaces)
                 Select Case _Alignment
@@ -72,29 +72,29 @@ Partial Public Class WPImage
                     If _Degrees = 0 AndAlso _Angle = 0 Then
                         Using NotRotatedFont As New Font(_FontFamilyName, _FontSize),
                             NotRotated As New SolidBrush(_TextColor)
-                            h.DrawString(TextToDraw, NotRotatedFont, NotRotated, New RectangleF(_Origin, _Dimensions), FustyStrin)
+                            PrintGraphics.DrawString(TextToDraw, NotRotatedFont, NotRotated, New RectangleF(_Origin, _Dimensions), FustyStrin)
                         End Using
                         Return
                     End If
                     ' Preview rotates about the rectangle centre by the quarter turn plus the free
                     ' angle in one transform; the saved state undoes it.
-                    Dim gs = h.Save
+                    Dim gs = PrintGraphics.Save
                     Dim r As RectangleF = New RectangleF(_Origin, _Dimensions)
-                    h.TranslateTransform(r.X + r.Width / 2, r.Y + r.Height / 2)
+                    PrintGraphics.TranslateTransform(r.X + r.Width / 2, r.Y + r.Height / 2)
                     r.Location = New PointF(-r.Width / 2, -r.Height / 2)
-                    h.RotateTransform(_Degrees + _Angle)
+                    PrintGraphics.RotateTransform(_Degrees + _Angle)
                     Using RotatedFont As New Font(_FontFamilyName, _FontSize),
                         Rotated As New SolidBrush(_TextColor)
-                        h.DrawString(TextToDraw, RotatedFont, Rotated, r, FustyStrin)
+                        PrintGraphics.DrawString(TextToDraw, RotatedFont, Rotated, r, FustyStrin)
                     End Using
-                    h.Restore(gs)
+                    PrintGraphics.Restore(gs)
                     Return
                 End If
                 ' The measured size is cached and only reset when a text server is set and
                 ' _Dimensions is empty, so formatted text is measured again on each print.
                 If _MeasureStringSize.IsEmpty Then
                     Using MeasureFont As New Font(_FontFamilyName, _FontSize, _FontStyle)
-                        _MeasureStringSize = Size.Ceiling(h.MeasureString(TextToDraw, MeasureFont, _Dimensions, FustyStrin))
+                        _MeasureStringSize = Size.Ceiling(PrintGraphics.MeasureString(TextToDraw, MeasureFont, _Dimensions, FustyStrin))
                     End Using
                 End If
                 ' _Degrees is held at 0 only while Bounds is read, then restored, so XX is taken
@@ -122,7 +122,7 @@ Partial Public Class WPImage
                 Dim BB As New Bitmap(XX.Width, XX.Height, PixelFormat.Format32bppPArgb)
                 ' Matching the target DPI keeps font point sizes at the same scale once the bitmap
                 ' is drawn onto the page.
-                BB.SetResolution(h.DpiX, h.DpiY)
+                BB.SetResolution(PrintGraphics.DpiX, PrintGraphics.DpiY)
                 Using g = Graphics.FromImage(BB)
                     ' A transparent background means only the glyphs cover the page beneath.
                     g.Clear(Color.Transparent)
@@ -155,7 +155,7 @@ Partial Public Class WPImage
                             g.DrawString(TextToDraw, NotRotatedFont, NotRotated, New RectangleF(P, _Dimensions), FustyStrin)
                         End Using
                     Else
-                        Dim gs = h.Save
+                        Dim gs = PrintGraphics.Save
                         Dim r As RectangleF = New RectangleF(_Origin, _Dimensions)
                         g.TranslateTransform(XX.Width / 2, XX.Height / 2)
                         r.Location = New PointF(-r.Width / 2, -r.Height / 2)
@@ -192,7 +192,7 @@ Partial Public Class WPImage
                             Rotated As New SolidBrush(_TextColor)
                             g.DrawString(TextToDraw, RotatedFont, Rotated, r, FustyStrin)
                         End Using
-                        h.Restore(gs)
+                        PrintGraphics.Restore(gs)
                     End If
                 End Using
                 ' Quarter turns are applied by turning the finished bitmap, not by a transform;
@@ -210,7 +210,7 @@ Partial Public Class WPImage
 
                 ' The bitmap is stretched into Bounds taken with _Degrees restored, so it is
                 ' scaled to whatever rectangle Bounds gives for the turned figure.
-                h.DrawImage(BB, Rectangle.Ceiling(Bounds), New Rectangle(0, 0, BB.Width, BB.Height), GraphicsUnit.Pixel)
+                PrintGraphics.DrawImage(BB, Rectangle.Ceiling(Bounds), New Rectangle(0, 0, BB.Width, BB.Height), GraphicsUnit.Pixel)
 
             End Using
 

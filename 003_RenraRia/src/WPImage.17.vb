@@ -10,93 +10,93 @@ Partial Public Class WPImage
         Inherits FigureItem
         Implements FigureTextClient
 
-        Public Overrides Sub DrawFigure(ByVal h As WPImage, ByVal m As Graphics)
+        Public Overrides Sub DrawFigure(ByVal imgView As WPImage, ByVal g As Graphics)
 
 
             Using strf As New StringFormat(StringFormatFlags.MeasureTrailingSpaces)
 
-                Dim t As String
+                Dim drawText As String
 
                 Select Case _Alignment
-                    Case 512
+                    Case ContentAlignment.BottomCenter
                         strf.Alignment = StringAlignment.Center
                         strf.LineAlignment = StringAlignment.Far
-                    Case 256
+                    Case ContentAlignment.BottomLeft
                         strf.Alignment = StringAlignment.Near
                         strf.LineAlignment = StringAlignment.Far
-                    Case 1024
+                    Case ContentAlignment.BottomRight
                         strf.Alignment = StringAlignment.Far
                         strf.LineAlignment = StringAlignment.Far
-                    Case 32
+                    Case ContentAlignment.MiddleCenter
                         strf.Alignment = StringAlignment.Center
                         strf.LineAlignment = StringAlignment.Center
-                    Case 16
+                    Case ContentAlignment.MiddleLeft
                         strf.Alignment = StringAlignment.Near
                         strf.LineAlignment = StringAlignment.Center
-                    Case 64
+                    Case ContentAlignment.MiddleRight
                         strf.Alignment = StringAlignment.Far
                         strf.LineAlignment = StringAlignment.Center
-                    Case 2
+                    Case ContentAlignment.TopCenter
                         strf.Alignment = StringAlignment.Center
                         strf.LineAlignment = StringAlignment.Near
-                    Case 1
+                    Case ContentAlignment.TopLeft
                         strf.Alignment = StringAlignment.Near
                         strf.LineAlignment = StringAlignment.Near
-                    Case 4
+                    Case ContentAlignment.TopRight
                         strf.Alignment = StringAlignment.Far
                         strf.LineAlignment = StringAlignment.Near
                 End Select
 
 
                 If _TextServer Is Nothing Then
-                    t = _Text
+                    drawText = _Text
                 Else
-                    t = _TextServer.FormattedText(_Text)
+                    drawText = _TextServer.FormattedText(_Text)
                     If _Dimensions.IsEmpty Then
                         _MeasureStringSize = Size.Empty
                     End If
                 End If
 
                 If _MeasureStringSize.IsEmpty Then
-                    Using f As New Font(_FontFamilyName, _FontSize / m.DpiX * h._BaseItem.VerticalResolution)
+                    Using f As New Font(_FontFamilyName, _FontSize / g.DpiX * imgView._BaseItem.VerticalResolution)
                         If _MeasureStringSize.IsEmpty Then
-                            _MeasureStringSize = Size.Ceiling(m.MeasureString(t, f, _Dimensions, strf))
+                            _MeasureStringSize = Size.Ceiling(g.MeasureString(drawText, f, _Dimensions, strf))
                         End If
                     End Using
                 End If
                 If _RelativeTextSize Then
-                    Dim s = m.Save()
-                    Dim r = CType(h.RectangleToView(New Rectangle(Point.Round(_Origin), Size.Ceiling(_Dimensions))), RectangleF)
+                    Dim s = g.Save()
+                    Dim r = CType(imgView.RectangleToView(New Rectangle(Point.Round(_Origin), Size.Ceiling(_Dimensions))), RectangleF)
 
-                    Dim zoomF As Single = h.ZoomFactor
+                    Dim zoomF As Single = imgView.ZoomFactor
                     If zoomF < 0 Then
-                        zoomF = h.GetZoomFactor
+                        zoomF = imgView.GetZoomFactor
                     End If
-                    m.TranslateTransform(r.X, r.Y)
-                    m.RotateTransform(-_Degrees)
+                    g.TranslateTransform(r.X, r.Y)
+                    g.RotateTransform(-_Degrees)
                     r.Location = New PointF(-r.Width / 2, -r.Height / 2)
                     If r.Width = 0 Then
                         Select Case _Alignment
-                            Case 1, 2, 4
-                            Case 16, 32, 64
+                            Case ContentAlignment.TopLeft, ContentAlignment.TopCenter, ContentAlignment.TopRight
+                            Case ContentAlignment.MiddleLeft, ContentAlignment.MiddleCenter, ContentAlignment.MiddleRight
                                 r.Y -= r.Height / 2 'Rahmen  ist verschoben
-                            Case 256, 512, 1024
+                            Case ContentAlignment.BottomLeft, ContentAlignment.BottomCenter, ContentAlignment.BottomRight
                                 r.Y -= r.Height
                         End Select
                     End If
-                    m.TranslateTransform(r.Width / 2, r.Height / 2)
-                    If _Angle <> 0 Then m.RotateTransform(_Angle)
-                    Using fnt2 As New Font(_FontFamilyName, CSng(_FontSize / m.DpiX * h._BaseItem.VerticalResolution * zoomF), _FontStyle), b As New SolidBrush(_TextColor)
-                        m.DrawString(t, fnt2, b, r, strf)
+                    g.TranslateTransform(r.Width / 2, r.Height / 2)
+                    If _Angle <> 0 Then g.RotateTransform(_Angle)
+                    Using fnt2 As New Font(_FontFamilyName, CSng(_FontSize / g.DpiX * imgView._BaseItem.VerticalResolution * zoomF), _FontStyle), b As New SolidBrush(_TextColor)
+                        g.DrawString(drawText, fnt2, b, r, strf)
                     End Using
 
 
-                    m.Restore(s)
+                    g.Restore(s)
                 ElseIf _Degrees = 0 AndAlso _Angle = 0 Then
 
                     Using fnt2 As New Font(_FontFamilyName, _FontSize, _FontStyle), b As New SolidBrush(_TextColor)
                         Try
-                            m.DrawString(t, fnt2, b, CType(h.RectangleToView(New Rectangle(Point.Round(_Origin), Size.Ceiling(_Dimensions))), RectangleF), strf)
+                            g.DrawString(drawText, fnt2, b, CType(imgView.RectangleToView(New Rectangle(Point.Round(_Origin), Size.Ceiling(_Dimensions))), RectangleF), strf)
                         Catch ex As ArgumentException
                             Dim txt As New System.Text.StringBuilder
                             ProtokollAppendText(ex.Message & vbNewLine & "Param: " & ex.ParamName)
@@ -112,104 +112,104 @@ Partial Public Class WPImage
                     End Using
 
                 Else 'turntext
-                    Dim s = m.Save
-                    Dim r = CType(h.RectangleToView(New Rectangle(Point.Round(_Origin), Size.Ceiling(_Dimensions))), RectangleF)
+                    Dim s = g.Save
+                    Dim r = CType(imgView.RectangleToView(New Rectangle(Point.Round(_Origin), Size.Ceiling(_Dimensions))), RectangleF)
 
-                    m.TranslateTransform(r.X + r.Width / 2, r.Y + r.Height / 2)
+                    g.TranslateTransform(r.X + r.Width / 2, r.Y + r.Height / 2)
                     r.Location = New PointF(-r.Width / 2, -r.Height / 2)
-                    m.RotateTransform(_Degrees + _Angle)
+                    g.RotateTransform(_Degrees + _Angle)
 
                     Using fnt2 As New Font(_FontFamilyName, _FontSize), b As New SolidBrush(_TextColor)
-                        m.DrawString(t, fnt2, b, r, strf)
+                        g.DrawString(drawText, fnt2, b, r, strf)
                     End Using
 
-                    m.Restore(s)
+                    g.Restore(s)
                 End If
 
             End Using
 
         End Sub
 
-        Public Overrides Sub DrawSelectedFigure(ByVal h As WPImage, ByVal m As Graphics, ByVal q As Brush, t As Integer)
+        Public Overrides Sub DrawSelectedFigure(ByVal imgView As WPImage, ByVal g As Graphics, ByVal selBrush As Brush, penWidth As Integer)
             Using strf As New StringFormat(StringFormatFlags.MeasureTrailingSpaces)
-                Dim x As String
+                Dim drawText As String
                 Select Case _Alignment
-                    Case 512
+                    Case ContentAlignment.BottomCenter
                         strf.Alignment = StringAlignment.Center
                         strf.LineAlignment = StringAlignment.Far
-                    Case 256
+                    Case ContentAlignment.BottomLeft
                         strf.Alignment = StringAlignment.Near
                         strf.LineAlignment = StringAlignment.Far
-                    Case 1024
+                    Case ContentAlignment.BottomRight
                         strf.Alignment = StringAlignment.Far
                         strf.LineAlignment = StringAlignment.Far
-                    Case 32
+                    Case ContentAlignment.MiddleCenter
                         strf.Alignment = StringAlignment.Center
                         strf.LineAlignment = StringAlignment.Center
-                    Case 16
+                    Case ContentAlignment.MiddleLeft
                         strf.Alignment = StringAlignment.Near
                         strf.LineAlignment = StringAlignment.Center
-                    Case 64
+                    Case ContentAlignment.MiddleRight
                         strf.Alignment = StringAlignment.Far
                         strf.LineAlignment = StringAlignment.Center
-                    Case 2
+                    Case ContentAlignment.TopCenter
                         strf.Alignment = StringAlignment.Center
                         strf.LineAlignment = StringAlignment.Near
-                    Case 1
+                    Case ContentAlignment.TopLeft
                         strf.Alignment = StringAlignment.Near
                         strf.LineAlignment = StringAlignment.Near
-                    Case 4
+                    Case ContentAlignment.TopRight
                         strf.Alignment = StringAlignment.Far
                         strf.LineAlignment = StringAlignment.Near
                 End Select
 
 
                 If _TextServer Is Nothing Then
-                    x = _Text
+                    drawText = _Text
                 Else
-                    x = _TextServer.FormattedText(_Text)
+                    drawText = _TextServer.FormattedText(_Text)
                     If _Dimensions.IsEmpty Then
                         _MeasureStringSize = Size.Empty
                     End If
                 End If
 
                 If _MeasureStringSize.IsEmpty Then
-                    Using f As New Font(_FontFamilyName, _FontSize / m.DpiX * h._BaseItem.VerticalResolution)
-                        _MeasureStringSize = Size.Ceiling(m.MeasureString(x, f, _Dimensions, strf))
+                    Using f As New Font(_FontFamilyName, _FontSize / g.DpiX * imgView._BaseItem.VerticalResolution)
+                        _MeasureStringSize = Size.Ceiling(g.MeasureString(drawText, f, _Dimensions, strf))
                     End Using
                 End If
-                If String.IsNullOrEmpty(x) Then x = _Name
+                If String.IsNullOrEmpty(drawText) Then drawText = _Name
                 If _RelativeTextSize Then
-                    Dim s = m.Save
-                    Dim r = CType(h.RectangleToView(New Rectangle(Point.Round(_Origin), Size.Ceiling(_Dimensions))), RectangleF)
-                    Dim zoomF As Single = h.ZoomFactor
+                    Dim s = g.Save
+                    Dim r = CType(imgView.RectangleToView(New Rectangle(Point.Round(_Origin), Size.Ceiling(_Dimensions))), RectangleF)
+                    Dim zoomF As Single = imgView.ZoomFactor
                     If zoomF < 0 Then
-                        zoomF = h.GetZoomFactor
+                        zoomF = imgView.GetZoomFactor
                     End If
 
-                    m.TranslateTransform(r.X, r.Y)
-                    m.RotateTransform(-_Degrees)
+                    g.TranslateTransform(r.X, r.Y)
+                    g.RotateTransform(-_Degrees)
                     r.Location = New PointF(-r.Width / 2, -r.Height / 2)
                     If r.Width = 0 Then
                         Select Case _Alignment
-                            Case 1, 2, 4
-                            Case 16, 32, 64
+                            Case ContentAlignment.TopLeft, ContentAlignment.TopCenter, ContentAlignment.TopRight
+                            Case ContentAlignment.MiddleLeft, ContentAlignment.MiddleCenter, ContentAlignment.MiddleRight
                                 r.Y -= r.Height / 2 'Rahmen  ist verschoben
-                            Case 256, 512, 1024
+                            Case ContentAlignment.BottomLeft, ContentAlignment.BottomCenter, ContentAlignment.BottomRight
                                 r.Y -= r.Height
                         End Select
                     End If
-                    m.TranslateTransform(r.Width / 2, r.Height / 2)
-                    If _Angle <> 0 Then m.RotateTransform(_Angle)
-                    Using fnt2 As New Font(_FontFamilyName, CSng(_FontSize / m.DpiX * h._BaseItem.VerticalResolution * zoomF), _FontStyle), b As New SolidBrush(_TextColor)
-                        m.DrawString(x, fnt2, b, r, strf)
-                        Using p As New Pen(q, t)
-                            m.DrawRectangle(p, r.X, r.Y, Math.Max(r.Width, 5), r.Height)
+                    g.TranslateTransform(r.Width / 2, r.Height / 2)
+                    If _Angle <> 0 Then g.RotateTransform(_Angle)
+                    Using fnt2 As New Font(_FontFamilyName, CSng(_FontSize / g.DpiX * imgView._BaseItem.VerticalResolution * zoomF), _FontStyle), b As New SolidBrush(_TextColor)
+                        g.DrawString(drawText, fnt2, b, r, strf)
+                        Using p As New Pen(selBrush, penWidth)
+                            g.DrawRectangle(p, r.X, r.Y, Math.Max(r.Width, 5), r.Height)
 
-                            m.Restore(s)
-                            m.DrawRectangle(p, h.RectangleToView(Rectangle.Ceiling(Bounds)))
-                            m.DrawString(
-                                "Y", New Font(_FontFamilyName, 10), Brushes.Red, CType(h.PointToView(Point.Truncate(_Origin)), PointF),
+                            g.Restore(s)
+                            g.DrawRectangle(p, imgView.RectangleToView(Rectangle.Ceiling(Bounds)))
+                            g.DrawString(
+                                "Y", New Font(_FontFamilyName, 10), Brushes.Red, CType(imgView.PointToView(Point.Truncate(_Origin)), PointF),
                                 New StringFormat With {
                                     .Alignment = StringAlignment.Center,
                                     .LineAlignment = StringAlignment.Center
@@ -221,29 +221,29 @@ Partial Public Class WPImage
                 ElseIf _Degrees = 0 AndAlso _Angle = 0 Then
 
                     Using fnt2 As New Font(_FontFamilyName, _FontSize), b As New SolidBrush(_TextColor)
-                        m.DrawString(x, fnt2, b, CType(h.RectangleToView(New Rectangle(Point.Round(_Origin), Size.Ceiling(_Dimensions))), RectangleF), strf)
+                        g.DrawString(drawText, fnt2, b, CType(imgView.RectangleToView(New Rectangle(Point.Round(_Origin), Size.Ceiling(_Dimensions))), RectangleF), strf)
                     End Using
-                    Using p As New Pen(q, t)
-                        m.DrawRectangle(p, h.RectangleToView(New Rectangle(Point.Round(_Origin), Size.Ceiling(_Dimensions))))
+                    Using p As New Pen(selBrush, penWidth)
+                        g.DrawRectangle(p, imgView.RectangleToView(New Rectangle(Point.Round(_Origin), Size.Ceiling(_Dimensions))))
                     End Using
                 Else 'turntext
-                    Dim mm = m.Save
+                    Dim mm = g.Save
 
-                    Dim r = CType(h.RectangleToView(New Rectangle(Point.Round(_Origin), Size.Ceiling(_Dimensions))), RectangleF)
+                    Dim r = CType(imgView.RectangleToView(New Rectangle(Point.Round(_Origin), Size.Ceiling(_Dimensions))), RectangleF)
 
 
-                    m.TranslateTransform(r.X + r.Width / 2, r.Y + r.Height / 2)
+                    g.TranslateTransform(r.X + r.Width / 2, r.Y + r.Height / 2)
                     r.Location = New PointF(-r.Width / 2, -r.Height / 2)
-                    m.RotateTransform(_Degrees + _Angle)
+                    g.RotateTransform(_Degrees + _Angle)
 
                     Using fnt3 As New Font(_FontFamilyName, _FontSize), b As New SolidBrush(_TextColor)
-                        m.DrawString(x, fnt3, b, r, strf)
+                        g.DrawString(drawText, fnt3, b, r, strf)
                     End Using
 
-                    Using p As New Pen(q, t)
-                        m.DrawRectangle(p, r.X, r.Y, r.Width, r.Height)
+                    Using p As New Pen(selBrush, penWidth)
+                        g.DrawRectangle(p, r.X, r.Y, r.Width, r.Height)
                     End Using
-                    m.Restore(mm)
+                    g.Restore(mm)
                 End If
 
             End Using

@@ -1,6 +1,6 @@
 Partial Public Class WPImage : Inherits UserControl
     Partial Public Class TextFigure : Inherits FigureItem : Implements FigureTextClient
-        Public Overrides Function SetSizePoint(Value As Point, Optional Type As ChangeFigureMode = ChangeFigureMode.Resize, Optional h As Boolean = False) As Boolean
+        Public Overrides Function SetSizePoint(Value As Point, Optional Type As ChangeFigureMode = ChangeFigureMode.Resize, Optional Constrained As Boolean = False) As Boolean
             Dim inBounds = CalcOriginToViewPosition(_Origin)
             Dim sizePreliminary As SizeF
             Dim newLocation As PointF = Value
@@ -88,7 +88,7 @@ Partial Public Class WPImage : Inherits UserControl
         ''' with a TopCenter or BottomCenter anchor it here doubles both width and height, and
         ''' with a MiddleLeft or MiddleRight anchor it here does not double the height.
         ''' </summary>
-        Public Function SetSizePointOld(Value As Point, Optional Type As ChangeFigureMode = ChangeFigureMode.Resize, Optional h As Boolean = False) As Boolean
+        Public Function SetSizePointOld(Value As Point, Optional Type As ChangeFigureMode = ChangeFigureMode.Resize, Optional Constrained As Boolean = False) As Boolean
             Dim inBounds = CalcOriginToViewPosition(_Origin)
             Dim sizePreliminary As SizeF
             Dim newLocation As PointF = Value

@@ -9,7 +9,7 @@ Partial Public Class WPImage
         Implements FigureContainer
 
 #Region "Properties"
-        Public Overrides Function SetSizePoint(ByVal Value As Drawing.Point, Optional ByVal Type As ChangeFigureMode = ChangeFigureMode.Resize, Optional ByVal h As Boolean = False) As Boolean
+        Public Overrides Function SetSizePoint(ByVal Value As Drawing.Point, Optional ByVal Type As ChangeFigureMode = ChangeFigureMode.Resize, Optional ByVal Constrained As Boolean = False) As Boolean
             Dim O As PointF = Origin
             Dim P As PointF = Value
             Dim tOP = OriginPosition
