@@ -311,12 +311,12 @@ Partial Public Class frmWorkImage
 
             RebuildHelligkeit(_ViewImage)
 
-            Dim _i As Bitmap
+            Dim oldImage As Bitmap
 
-            _i = Image.Image
+            oldImage = Image.Image
             _WorkFigure.CropImage = _ViewImage.toBitmap
 
-            If _i IsNot Nothing Then _i.Dispose()
+            If oldImage IsNot Nothing Then oldImage.Dispose()
 
             Image.Invalidate()
             Image.Update()
@@ -417,11 +417,11 @@ Partial Public Class frmWorkImage
             ' Temperatur anpassen
             RebuildHelligkeit(_ViewImage)
 
-            Dim _i As Bitmap
+            Dim oldImage As Bitmap
 
-            _i = Image.Image
+            oldImage = Image.Image
             _WorkFigure.CropImage = _ViewImage.toBitmap
-            If _i IsNot Nothing Then _i.Dispose()
+            If oldImage IsNot Nothing Then oldImage.Dispose()
 
             Image.Invalidate()
             Image.Update()

@@ -292,13 +292,13 @@ Partial Public Class frmWorkImage
     ''' <returns>Bearbeitetes Bild</returns>
     Public ReadOnly Property DestImage As Bitmap
         Get
-            Dim a As RenraRia.Picture.ColorProfile.CMS.CMSBitmapData = _SourceBitmap.Clone
-            applyColorProfile(a) 'Color Profile
-            If a.PixelFormat <> _SourcePixelFormat Then a.ConvertToPixelFormat(_SourcePixelFormat)
+            Dim bitmapData As RenraRia.Picture.ColorProfile.CMS.CMSBitmapData = _SourceBitmap.Clone
+            applyColorProfile(bitmapData) 'Color Profile
+            If bitmapData.PixelFormat <> _SourcePixelFormat Then bitmapData.ConvertToPixelFormat(_SourcePixelFormat)
             Try
-                Return a.toBitmap
+                Return bitmapData.toBitmap
             Finally
-                a.Dispose()
+                bitmapData.Dispose()
             End Try
 
         End Get
