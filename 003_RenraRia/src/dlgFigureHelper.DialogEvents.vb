@@ -181,15 +181,15 @@ Partial Public Class dlgFigureHelper
         Me.Close()
     End Sub
 
-    Protected Function mm_inchl(Value As Double) As Double
+    Protected Function mm_pix(Value As Double) As Double
         Return Value * _DPIX / 25.4
     End Function
 
-    Protected Function cm_inchl(Value As Double) As Double
+    Protected Function cm_pix(Value As Double) As Double
         Return Value * _DPIX / 2.54
     End Function
 
-    Protected Function inch_inchl(Value As Double) As Double
+    Protected Function inch_pix(Value As Double) As Double
         Return Value * _DPIX
     End Function
 
@@ -208,11 +208,11 @@ Partial Public Class dlgFigureHelper
     Protected Function Convert_toPixel(Value As Double) As Integer
         Select Case cmbUnit.SelectedIndex
             Case 1   'cm
-                Return cm_inchl(Value)
+                Return cm_pix(Value)
             Case 0   'mm
-                Return mm_inchl(Value)
+                Return mm_pix(Value)
             Case 2   'inch
-                Return inch_inchl(Value)
+                Return inch_pix(Value)
             Case Else   'Pixel
                 Return Value
         End Select
@@ -226,14 +226,14 @@ Partial Public Class dlgFigureHelper
         'Convert to pixel
         Select Case _Unit
             Case WorldUnit.mm
-                FrameWidth = mm_inchl(FrameWidth)
-                PrevioustWidth = mm_inchl(PrevioustWidth)
+                FrameWidth = mm_pix(FrameWidth)
+                PrevioustWidth = mm_pix(PrevioustWidth)
             Case WorldUnit.cm
-                FrameWidth = cm_inchl(FrameWidth)
-                PrevioustWidth = cm_inchl(PrevioustWidth)
+                FrameWidth = cm_pix(FrameWidth)
+                PrevioustWidth = cm_pix(PrevioustWidth)
             Case WorldUnit.inch
-                FrameWidth = inch_inchl(FrameWidth)
-                PrevioustWidth = inch_inchl(PrevioustWidth)
+                FrameWidth = inch_pix(FrameWidth)
+                PrevioustWidth = inch_pix(PrevioustWidth)
         End Select
         'Convert
         Select Case mycmb.SelectedIndex
