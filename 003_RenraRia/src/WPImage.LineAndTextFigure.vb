@@ -8,42 +8,42 @@ Partial Public Class WPImage
     Partial Public Class RectangleFigure
         Inherits FigureItem
 
-        Public Overrides Function WorkMouseCursor(mouloc As Point, viewarea As Rectangle, mouevar As MouseEventArgs) As Cursor
+        Public Overrides Function WorkMouseCursor(mouseLocation As Point, viewarea As Rectangle, e As MouseEventArgs) As Cursor
             ' Integer division halves the sensitivity, so a sensitivity of 7 gives a 3 pixel grip
             ' band on each side of every edge.
             Dim sense As Integer = MouseSensitivity \ 2
             ' The hit area is grown by the grip band so that points just outside the frame still
             ' count as being on an edge.
-            Dim ssd As Rectangle = Rectangle.Inflate(viewarea, sense, sense)
-            If ssd.Contains(mouloc) Then
+            Dim hitArea As Rectangle = Rectangle.Inflate(viewarea, sense, sense)
+            If hitArea.Contains(mouseLocation) Then
                 ' The first matching case wins. Corners are tested before edges, so a point near a
                 ' corner gets a diagonal cursor and never a straight one.
                 Select Case True
-                    Case Math.Abs(mouloc.X - viewarea.Left) < sense AndAlso Math.Abs(mouloc.Y - viewarea.Y) < sense
+                    Case Math.Abs(mouseLocation.X - viewarea.Left) < sense AndAlso Math.Abs(mouseLocation.Y - viewarea.Y) < sense
                         ' If the origin test fails, no later case is tried and the point falls
                         ' through to SizeAll.
                         If _OriginPosition > ContentAlignment.TopRight AndAlso (_OriginPosition And 273) = 0 Then Return Cursors.SizeNWSE
-                    Case Math.Abs(mouloc.X - viewarea.Right) < sense AndAlso Math.Abs(mouloc.Y - viewarea.Bottom) < sense
+                    Case Math.Abs(mouseLocation.X - viewarea.Right) < sense AndAlso Math.Abs(mouseLocation.Y - viewarea.Bottom) < sense
                         If _OriginPosition < ContentAlignment.BottomLeft AndAlso (_OriginPosition And 1092) = 0 Then Return Cursors.SizeNWSE
-                    Case Math.Abs(mouloc.X - viewarea.X) < sense AndAlso Math.Abs(mouloc.Y - viewarea.Bottom) < sense
+                    Case Math.Abs(mouseLocation.X - viewarea.X) < sense AndAlso Math.Abs(mouseLocation.Y - viewarea.Bottom) < sense
                         If _OriginPosition < ContentAlignment.BottomLeft AndAlso (_OriginPosition And 273) = 0 Then Return Cursors.SizeNESW
-                    Case Math.Abs(mouloc.X - viewarea.Right) < sense AndAlso Math.Abs(mouloc.Y - viewarea.Y) < sense
+                    Case Math.Abs(mouseLocation.X - viewarea.Right) < sense AndAlso Math.Abs(mouseLocation.Y - viewarea.Y) < sense
                         If _OriginPosition > ContentAlignment.TopRight AndAlso (_OriginPosition And 1092) = 0 Then Return Cursors.SizeNESW
-                    Case Math.Abs(mouloc.X - viewarea.X) < sense
+                    Case Math.Abs(mouseLocation.X - viewarea.X) < sense
                         If (_OriginPosition And 273) = 0 Then Return Cursors.SizeWE
-                    Case Math.Abs(mouloc.X - viewarea.Right) < sense
+                    Case Math.Abs(mouseLocation.X - viewarea.Right) < sense
                         If (_OriginPosition And 1092) = 0 Then Return Cursors.SizeWE
-                    Case Math.Abs(mouloc.Y - viewarea.Y) < sense
+                    Case Math.Abs(mouseLocation.Y - viewarea.Y) < sense
                         ' Any value above TopRight is not in the top row of ContentAlignment.
                         If _OriginPosition > ContentAlignment.TopRight Then Return Cursors.SizeNS
-                    Case Math.Abs(mouloc.Y - viewarea.Bottom) < sense
+                    Case Math.Abs(mouseLocation.Y - viewarea.Bottom) < sense
                         ' Any value below BottomLeft is not in the bottom row of ContentAlignment.
                         If _OriginPosition < ContentAlignment.BottomLeft Then Return Cursors.SizeNS
                 End Select
                 ' Inside the grip area but not on a resizable edge, the whole figure is moved.
                 Return Cursors.SizeAll
             End If
-            Return MyBase.WorkMouseCursor(mouloc, viewarea, mouevar)
+            Return MyBase.WorkMouseCursor(mouseLocation, viewarea, e)
         End Function
 
         Public Enum RectangleFrameType

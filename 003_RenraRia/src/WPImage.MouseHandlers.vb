@@ -150,8 +150,8 @@ Partial Public Class WPImage
 
                     ' Applies the remaining offset since the last move event, so the image lands
                     ' exactly under the release point.
-                    Dim iPozycj As System.Drawing.Size = e.Location - _MouseOrigin
-                    _PositionRectangle.Location += iPozycj
+                    Dim iOffset As System.Drawing.Size = e.Location - _MouseOrigin
+                    _PositionRectangle.Location += iOffset
                     Me.ValidateBounds()
                     Me.Invalidate(Me.iGetFrame())
 
@@ -242,25 +242,23 @@ Partial Public Class WPImage
         ' 10 and the point is (10,30). On a tie, Y is held.
         Dim lICtrl As Boolean = (Control.ModifierKeys And Keys.Control) <> 0
         If lICtrl Then
-            Dim ipozaa As Point = CType(e, Windows.Forms.MouseEventArgs).Location - _MouseDownPoint
-            Dim iDX As Integer = Math.Abs(ipozaa.X)
-            Dim iDY As Integer = Math.Abs(ipozaa.Y)
+            Dim iDelta As Point = e.Location - _MouseDownPoint
+            Dim iDX As Integer = Math.Abs(iDelta.X)
+            Dim iDY As Integer = Math.Abs(iDelta.Y)
 
             If iDY > iDX Then
-                Dim iXX As Integer = 0
-                iXX = _MouseDownPoint.X
-                iPointB.X = iXX
+                iPointB.X = _MouseDownPoint.X
             Else
                 iPointB.Y = _MouseDownPoint.Y
             End If
         End If
 
-        Dim ipaq As Point = PointToImage(iPointB)
+        Dim iImagePoint As Point = PointToImage(iPointB)
         Select Case _ActionType
             Case MouseActionType.Move
                 If Me._bPictureMove Then
-                    Dim iPozycj As System.Drawing.Size = iPointB - _MouseOrigin
-                    _PositionRectangle.Location += iPozycj
+                    Dim iOffset As System.Drawing.Size = iPointB - _MouseOrigin
+                    _PositionRectangle.Location += iOffset
 
                     ' Resetting the origin each step makes every offset incremental rather than
                     ' cumulative.
@@ -301,7 +299,7 @@ Partial Public Class WPImage
                     If (bResult AndAlso _DrawFigureStarted) Then
                         ' When SetSizePoint returns False, the handler exits without repainting
                         ' and without the position event.
-                        If (_CurrentFrame.SetSizePoint(ValidateGridPoint(ipaq), ChangeFigureMode.Resize, False)) Then
+                        If (_CurrentFrame.SetSizePoint(ValidateGridPoint(iImagePoint), ChangeFigureMode.Resize, False)) Then
                             Me.Invalidate()
 
                             Dim iUpdateCount As Integer = Me._UpdateCount
@@ -321,7 +319,7 @@ Partial Public Class WPImage
                     Dim iMoveRectangle As Rectangle = iRect
                     Dim Punkt As Point = iPointB
                     Dim i As Integer = Me._MouseSensitivity >> 1
-                    Dim iMoveFrame As FigureItem = GetFigureAtPointOfImage(ipaq)
+                    Dim iMoveFrame As FigureItem = GetFigureAtPointOfImage(iImagePoint)
 
                     Select Case True
                         ' Not transforming and not over the current frame: show the default
@@ -343,7 +341,7 @@ Partial Public Class WPImage
                                 Case ChangeFigureMode.Resize
                                     ' Both coordinates are snapped. Holding Shift turns the third
                                     ' argument to False.
-                                    If (Me._CurrentFrame.SetSizePoint(ValidateGridPoint(ipaq), Me._FigureWork, Not ((Control.ModifierKeys And Keys.Shift) <> 0))) Then
+                                    If (Me._CurrentFrame.SetSizePoint(ValidateGridPoint(iImagePoint), Me._FigureWork, Not ((Control.ModifierKeys And Keys.Shift) <> 0))) Then
                                         Me.Invalidate()
 
                                         Dim iUpdateCount As Integer = Me._UpdateCount
@@ -358,7 +356,7 @@ Partial Public Class WPImage
 
                                 Case ChangeFigureMode.ResizeHorizontal
                                     ' Only X is snapped, and Y follows the pointer unchanged.
-                                    If (_CurrentFrame.SetSizePoint(New System.Drawing.Point(ValidateGridPoint(ipaq).X, ipaq.Y), Me._FigureWork, Not ((Control.ModifierKeys And Keys.Shift) <> 0))) Then
+                                    If (_CurrentFrame.SetSizePoint(New System.Drawing.Point(ValidateGridPoint(iImagePoint).X, iImagePoint.Y), Me._FigureWork, Not ((Control.ModifierKeys And Keys.Shift) <> 0))) Then
                                         Me.Invalidate()
 
                                         Dim iUpdateCount As Integer = Me._UpdateCount
@@ -373,7 +371,7 @@ Partial Public Class WPImage
 
                                 Case ChangeFigureMode.ResizeVertical
                                     ' Only Y is snapped, and X follows the pointer unchanged.
-                                    If (_CurrentFrame.SetSizePoint(New System.Drawing.Point(ipaq.X, ValidateGridPoint(ipaq).Y), Me._FigureWork, Not ((Control.ModifierKeys And Keys.Shift) <> 0))) Then
+                                    If (_CurrentFrame.SetSizePoint(New System.Drawing.Point(iImagePoint.X, ValidateGridPoint(iImagePoint).Y), Me._FigureWork, Not ((Control.ModifierKeys And Keys.Shift) <> 0))) Then
                                         Me.Invalidate()
 
                                         Dim iUpdateCount As Integer = Me._UpdateCount
@@ -388,7 +386,7 @@ Partial Public Class WPImage
 
                                 Case ChangeFigureMode.Move
                                     'przesunicie punktw
-                                    Dim iMoveFigure As Boolean = Me._CurrentFrame.WorkMouseMove(ipaq - PointToImage(_MouseOrigin), Me)
+                                    Dim iMoveFigure As Boolean = Me._CurrentFrame.WorkMouseMove(iImagePoint - PointToImage(_MouseOrigin), Me)
 
                                     _MouseOrigin = iPointB
 
@@ -415,7 +413,7 @@ Partial Public Class WPImage
 
         ' Reports the image position of the pointer after the Ctrl axis lock, not the raw pointer
         ' position.
-        RaiseEvent MousePositionAtPicture(Me, New MouseEventArgs(e.Button, e.Clicks, ipaq.X, ipaq.Y, e.Delta))
+        RaiseEvent MousePositionAtPicture(Me, New MouseEventArgs(e.Button, e.Clicks, iImagePoint.X, iImagePoint.Y, e.Delta))
     End Sub
 
     ''' <summary>

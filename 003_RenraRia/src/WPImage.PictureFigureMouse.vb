@@ -113,10 +113,10 @@ waitload:
             End If
 
             If _Flags And FrameFlags.Fit Then
-                Dim va As Double = rect.Width / rect.Height
-                If Math.Round(_Aspect, 3) <> Math.Round(va, 3) Then
+                Dim viewAspect As Double = rect.Width / rect.Height
+                If Math.Round(_Aspect, 3) <> Math.Round(viewAspect, 3) Then
                     ' Klammer <> Abfrage, die verschiedenen Detla's ohne Probleme zu vergleichen
-                    If _Aspect > va Then
+                    If _Aspect > viewAspect Then
                         Dim x As Int32 = rect.Width / _Aspect
                         rect.Y += (rect.Height - x) >> 1
                         rect.Height = x
@@ -128,92 +128,92 @@ waitload:
                 End If
                 graph.DrawImage(_CacheBitmap, rect, 0, 0, _CacheBitmap.Width, _CacheBitmap.Height, GraphicsUnit.Pixel)
             ElseIf _Flags And FrameFlags.Fill Then
-                Dim IA As New Rectangle(0, 0, _CacheBitmap.Width, _CacheBitmap.Height)
-                Dim va As Double = rect.Width / rect.Height
-                If Math.Round(_Aspect, 3) <> Math.Round(va, 3) Then
+                Dim imageArea As New Rectangle(0, 0, _CacheBitmap.Width, _CacheBitmap.Height)
+                Dim viewAspect As Double = rect.Width / rect.Height
+                If Math.Round(_Aspect, 3) <> Math.Round(viewAspect, 3) Then
                     ' Klammer <> Abfrage, die verschiedenen Delta's ohne Probleme zu vergleichen
-                    If _Aspect > va Then
-                        Dim x As Int32 = IA.Height * va
-                        IA.X = (IA.Width - x) >> 1
-                        IA.Width = x
+                    If _Aspect > viewAspect Then
+                        Dim x As Int32 = imageArea.Height * viewAspect
+                        imageArea.X = (imageArea.Width - x) >> 1
+                        imageArea.Width = x
                     Else
-                        Dim x As Int32 = IA.Width / va
-                        IA.Y = (IA.Height - x) >> 1
-                        IA.Height = x
+                        Dim x As Int32 = imageArea.Width / viewAspect
+                        imageArea.Y = (imageArea.Height - x) >> 1
+                        imageArea.Height = x
                     End If
                 End If
-                graph.DrawImage(_CacheBitmap, rect, IA.X, IA.Y, IA.Width, IA.Height, GraphicsUnit.Pixel)
+                graph.DrawImage(_CacheBitmap, rect, imageArea.X, imageArea.Y, imageArea.Width, imageArea.Height, GraphicsUnit.Pixel)
             ElseIf _Flags And FrameFlags.Crop Then
-                Dim IA As New Rectangle(0, 0, _CacheBitmap.Width, _CacheBitmap.Height)
-                Dim va As Double = rect.Width / rect.Height
-                If Math.Round(_Aspect, 3) <> Math.Round(va, 3) Then
+                Dim imageArea As New Rectangle(0, 0, _CacheBitmap.Width, _CacheBitmap.Height)
+                Dim viewAspect As Double = rect.Width / rect.Height
+                If Math.Round(_Aspect, 3) <> Math.Round(viewAspect, 3) Then
                     ' Klammer <> Abfrage, die verschiedenen Delta's ohne Probleme zu vergleichen
-                    If _Aspect > va Then
-                        Dim x As Int32 = IA.Height * va
-                        IA.X = IA.Width - x
+                    If _Aspect > viewAspect Then
+                        Dim x As Int32 = imageArea.Height * viewAspect
+                        imageArea.X = imageArea.Width - x
 
                         ' Check valid Values
-                        If _CropValue > IA.X Then
-                            _CropValue = IA.X
+                        If _CropValue > imageArea.X Then
+                            _CropValue = imageArea.X
                         End If
                         Select Case _Angle
                             Case 180
-                                IA.X -= CropValue
-                                If IA.X < 0 Then
-                                    IA.X = 0
+                                imageArea.X -= CropValue
+                                If imageArea.X < 0 Then
+                                    imageArea.X = 0
                                 End If
                             Case 270
-                                IA.X -= CropValue
-                                If IA.X < 0 Then
-                                    IA.X = 0
+                                imageArea.X -= CropValue
+                                If imageArea.X < 0 Then
+                                    imageArea.X = 0
                                 End If
                             Case Else
-                                If _CropValue < IA.X Then
-                                    IA.X = _CropValue
+                                If _CropValue < imageArea.X Then
+                                    imageArea.X = _CropValue
                                 Else
-                                    _CropValue = IA.X
+                                    _CropValue = imageArea.X
                                 End If
                         End Select
-                        IA.Width = x
+                        imageArea.Width = x
                     Else
-                        Dim x As Int32 = IA.Width / va
-                        IA.Y = IA.Height - x
+                        Dim x As Int32 = imageArea.Width / viewAspect
+                        imageArea.Y = imageArea.Height - x
 
                         ' Check valid Values
-                        If _CropValue > IA.Y Then
-                            _CropValue = IA.Y
+                        If _CropValue > imageArea.Y Then
+                            _CropValue = imageArea.Y
                         End If
                         Select Case _Angle
                             Case 180
-                                IA.Y -= CropValue
-                                If IA.Y < 0 Then
-                                    IA.Y = 0
+                                imageArea.Y -= CropValue
+                                If imageArea.Y < 0 Then
+                                    imageArea.Y = 0
                                 End If
                             Case 270
-                                IA.Y -= CropValue
-                                If IA.Y < 0 Then
-                                    IA.Y = 0
+                                imageArea.Y -= CropValue
+                                If imageArea.Y < 0 Then
+                                    imageArea.Y = 0
                                 End If
                             Case Else
-                                IA.Y = _CropValue
+                                imageArea.Y = _CropValue
                         End Select
 
-                        IA.Height = x
+                        imageArea.Height = x
                     End If
                 End If
-                graph.DrawImage(_CacheBitmap, rect, IA, GraphicsUnit.Pixel)
+                graph.DrawImage(_CacheBitmap, rect, imageArea, GraphicsUnit.Pixel)
 
                 Using f As New Font("Arial", 10)
                     graph.DrawString(String.Format("Crop {0}", _CropValue), f, Brushes.Black, rect.X + 4, rect.Y + 4)
                     graph.DrawString(String.Format("Crop {0}", _CropValue), f, Brushes.Red, rect.X + 5, rect.Y + 5)
                 End Using
             ElseIf _Flags And FrameFlags.Scale Then
-                Dim va As Double = rect.Width / rect.Height
-                Dim lzm As Double = sender._ZoomFaktor
-                If lzm = -1 Then
-                    lzm = sender.GetZoomFactor()
+                Dim viewAspect As Double = rect.Width / rect.Height
+                Dim zoom As Double = sender._ZoomFaktor
+                If zoom = -1 Then
+                    zoom = sender.GetZoomFactor()
                 End If
-                If lzm > 0 Then
+                If zoom > 0 Then
 
                     Dim r = ScaledToViewRectangle(sender)
 
@@ -236,8 +236,8 @@ waitload:
 
             ' Mark Complete Image if Selected Picture
             If Not _ScaleWork AndAlso MarkSelection Then
-                Using Hb As New System.Drawing.Drawing2D.HatchBrush(Drawing2D.HatchStyle.ForwardDiagonal, Color.FromArgb(128, Drawing.Color.Gray), Drawing.Color.Transparent)
-                    graph.FillRectangle(Hb, rect)
+                Using hatchBrush As New System.Drawing.Drawing2D.HatchBrush(Drawing2D.HatchStyle.ForwardDiagonal, Color.FromArgb(128, Drawing.Color.Gray), Drawing.Color.Transparent)
+                    graph.FillRectangle(hatchBrush, rect)
                 End Using
             End If
 
@@ -296,9 +296,9 @@ waitload:
                         _ScaleOrigin.Y += CInt(CSng(delta.Height / _ScaleFactor))
                         Return True
                     Case FrameFlags.Crop ' Cropping Hälfte
-                        Dim zf As Double = sender._ZoomFaktor
-                        Select Case zf
-                            Case -1 : zf = sender.GetZoomFactor()
+                        Dim zoom As Double = sender._ZoomFaktor
+                        Select Case zoom
+                            Case -1 : zoom = sender.GetZoomFactor()
                             Case Else
                         End Select
                         Dim va As Double = (_Dimensions.Width / _Dimensions.Height)
@@ -306,9 +306,9 @@ waitload:
                         If _Aspect > va Then
                             Select Case _Angle
                                 Case 270, 180
-                                    _CropValue += CInt(delta.Width * _CacheBitmapSize.Width / _Dimensions.Width * zf)
+                                    _CropValue += CInt(delta.Width * _CacheBitmapSize.Width / _Dimensions.Width * zoom)
                                 Case Else
-                                    _CropValue -= CInt(delta.Width * _CacheBitmapSize.Width / _Dimensions.Width * zf)
+                                    _CropValue -= CInt(delta.Width * _CacheBitmapSize.Width / _Dimensions.Width * zoom)
                             End Select
                             If _CropValue < 0 Then
                                 _CropValue = 0
@@ -316,9 +316,9 @@ waitload:
                         Else
                             Select Case _Angle
                                 Case 270, 180
-                                    _CropValue += CInt(delta.Height * _CacheBitmapSize.Height / _Dimensions.Height * zf)
+                                    _CropValue += CInt(delta.Height * _CacheBitmapSize.Height / _Dimensions.Height * zoom)
                                 Case Else
-                                    _CropValue -= CInt(delta.Height * _CacheBitmapSize.Height / _Dimensions.Height * zf)
+                                    _CropValue -= CInt(delta.Height * _CacheBitmapSize.Height / _Dimensions.Height * zoom)
                             End Select
                             If _CropValue < 0 Then
                                 _CropValue = 0

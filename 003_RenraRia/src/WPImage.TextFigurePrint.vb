@@ -19,43 +19,43 @@ Partial Public Class WPImage
 
         Public Overrides Sub PrintFigure(ByVal Page As PageSettings, ByVal PrintGraphics As Graphics)
             ' Trailing spaces count toward the measured width and the alignment.
-            Using FustyStrin As New StringFormat(StringFormatFlags.MeasureTrailingSpaces)
+            Using textFormat As New StringFormat(StringFormatFlags.MeasureTrailingSpaces)
                 Select Case _Alignment
                     Case ContentAlignment.BottomCenter
-                        FustyStrin.Alignment = StringAlignment.Center
-                        FustyStrin.LineAlignment = StringAlignment.Far
+                        textFormat.Alignment = StringAlignment.Center
+                        textFormat.LineAlignment = StringAlignment.Far
 
                     Case ContentAlignment.BottomLeft
-                        FustyStrin.Alignment = StringAlignment.Near
-                        FustyStrin.LineAlignment = StringAlignment.Far
+                        textFormat.Alignment = StringAlignment.Near
+                        textFormat.LineAlignment = StringAlignment.Far
 
                     Case ContentAlignment.BottomRight
-                        FustyStrin.Alignment = StringAlignment.Far
-                        FustyStrin.LineAlignment = StringAlignment.Far
+                        textFormat.Alignment = StringAlignment.Far
+                        textFormat.LineAlignment = StringAlignment.Far
 
                     Case ContentAlignment.MiddleCenter
-                        FustyStrin.Alignment = StringAlignment.Center
-                        FustyStrin.LineAlignment = StringAlignment.Center
+                        textFormat.Alignment = StringAlignment.Center
+                        textFormat.LineAlignment = StringAlignment.Center
 
                     Case ContentAlignment.MiddleLeft
-                        FustyStrin.Alignment = StringAlignment.Near
-                        FustyStrin.LineAlignment = StringAlignment.Center
+                        textFormat.Alignment = StringAlignment.Near
+                        textFormat.LineAlignment = StringAlignment.Center
 
                     Case ContentAlignment.MiddleRight
-                        FustyStrin.Alignment = StringAlignment.Far
-                        FustyStrin.LineAlignment = StringAlignment.Center
+                        textFormat.Alignment = StringAlignment.Far
+                        textFormat.LineAlignment = StringAlignment.Center
 
                     Case ContentAlignment.TopCenter
-                        FustyStrin.Alignment = StringAlignment.Center
-                        FustyStrin.LineAlignment = StringAlignment.Near
+                        textFormat.Alignment = StringAlignment.Center
+                        textFormat.LineAlignment = StringAlignment.Near
 
                     Case ContentAlignment.TopLeft
-                        FustyStrin.Alignment = StringAlignment.Near
-                        FustyStrin.LineAlignment = StringAlignment.Near
+                        textFormat.Alignment = StringAlignment.Near
+                        textFormat.LineAlignment = StringAlignment.Near
 
                     Case ContentAlignment.TopRight
-                        FustyStrin.Alignment = StringAlignment.Far
-                        FustyStrin.LineAlignment = StringAlignment.Near
+                        textFormat.Alignment = StringAlignment.Far
+                        textFormat.LineAlignment = StringAlignment.Near
                 End Select
                 Dim TextToDraw As String
                 If Not _TextServer Is Nothing Then
@@ -72,7 +72,7 @@ Partial Public Class WPImage
                     If _Degrees = 0 AndAlso _Angle = 0 Then
                         Using NotRotatedFont As New Font(_FontFamilyName, _FontSize),
                             NotRotated As New SolidBrush(_TextColor)
-                            PrintGraphics.DrawString(TextToDraw, NotRotatedFont, NotRotated, New RectangleF(_Origin, _Dimensions), FustyStrin)
+                            PrintGraphics.DrawString(TextToDraw, NotRotatedFont, NotRotated, New RectangleF(_Origin, _Dimensions), textFormat)
                         End Using
                         Return
                     End If
@@ -85,7 +85,7 @@ Partial Public Class WPImage
                     PrintGraphics.RotateTransform(_Degrees + _Angle)
                     Using RotatedFont As New Font(_FontFamilyName, _FontSize),
                         Rotated As New SolidBrush(_TextColor)
-                        PrintGraphics.DrawString(TextToDraw, RotatedFont, Rotated, r, FustyStrin)
+                        PrintGraphics.DrawString(TextToDraw, RotatedFont, Rotated, r, textFormat)
                     End Using
                     PrintGraphics.Restore(gs)
                     Return
@@ -94,36 +94,36 @@ Partial Public Class WPImage
                 ' _Dimensions is empty, so formatted text is measured again on each print.
                 If _MeasureStringSize.IsEmpty Then
                     Using MeasureFont As New Font(_FontFamilyName, _FontSize, _FontStyle)
-                        _MeasureStringSize = Size.Ceiling(PrintGraphics.MeasureString(TextToDraw, MeasureFont, _Dimensions, FustyStrin))
+                        _MeasureStringSize = Size.Ceiling(PrintGraphics.MeasureString(TextToDraw, MeasureFont, _Dimensions, textFormat))
                     End Using
                 End If
-                ' _Degrees is held at 0 only while Bounds is read, then restored, so XX is taken
+                ' _Degrees is held at 0 only while Bounds is read, then restored, so printRect is taken
                 ' with no quarter turn; no early return may sit between these lines.
                 Dim Degrees As Integer = _Degrees
                 _Degrees = 0
-                Dim XX As Rectangle = Rectangle.Ceiling(Bounds)
+                Dim printRect As Rectangle = Rectangle.Ceiling(Bounds)
                 _Degrees = Degrees
                 Dim W, HH As Boolean
                 ' A zero width or height falls back to the measured text size and shifts the edge
-                ' back by half. For example, text 120 wide at X 300 gives XX.X 240 and Width 120.
-                If XX.Width = 0 OrElse XX.Height = 0 Then
+                ' back by half. For example, text 120 wide at X 300 gives printRect.X 240 and Width 120.
+                If printRect.Width = 0 OrElse printRect.Height = 0 Then
                     Dim TextSize As Size = Size.Ceiling(_MeasureStringSize)
-                    If XX.Width = 0 Then
-                        XX.Width = TextSize.Width
-                        XX.X = XX.X - (TextSize.Width >> 1)
+                    If printRect.Width = 0 Then
+                        printRect.Width = TextSize.Width
+                        printRect.X = printRect.X - (TextSize.Width >> 1)
                     End If
-                    If XX.Height = 0 Then
-                        XX.Height = TextSize.Height
-                        XX.Y = XX.Y - (TextSize.Height >> 1)
+                    If printRect.Height = 0 Then
+                        printRect.Height = TextSize.Height
+                        printRect.Y = printRect.Y - (TextSize.Height >> 1)
                     End If
                 End If
                 ' Bitmap throws on a zero width or height, so nothing is printed in that case.
-                If XX.Size.IsEmpty Then Return
-                Dim BB As New Bitmap(XX.Width, XX.Height, PixelFormat.Format32bppPArgb)
+                If printRect.Size.IsEmpty Then Return
+                Dim printBitmap As New Bitmap(printRect.Width, printRect.Height, PixelFormat.Format32bppPArgb)
                 ' Matching the target DPI keeps font point sizes at the same scale once the bitmap
                 ' is drawn onto the page.
-                BB.SetResolution(PrintGraphics.DpiX, PrintGraphics.DpiY)
-                Using g = Graphics.FromImage(BB)
+                printBitmap.SetResolution(PrintGraphics.DpiX, PrintGraphics.DpiY)
+                Using g = Graphics.FromImage(printBitmap)
                     ' A transparent background means only the glyphs cover the page beneath.
                     g.Clear(Color.Transparent)
                     If _Angle = 0 Then
@@ -136,28 +136,28 @@ Partial Public Class WPImage
                             If _Dimensions.Width = 0 Then
                                 Select Case _Alignment
                                     Case ContentAlignment.BottomCenter, ContentAlignment.MiddleCenter, ContentAlignment.TopCenter
-                                        P.X = XX.Width >> 1
+                                        P.X = printRect.Width >> 1
 
                                     Case ContentAlignment.BottomRight, ContentAlignment.MiddleRight, ContentAlignment.TopRight
-                                        P.X = XX.Width
+                                        P.X = printRect.Width
                                 End Select
                             End If
                             If _Dimensions.Height = 0 Then
                                 Select Case _Alignment
                                     Case ContentAlignment.MiddleLeft, ContentAlignment.MiddleCenter, ContentAlignment.MiddleRight
-                                        P.Y = XX.Height >> 1
+                                        P.Y = printRect.Height >> 1
 
                                     Case ContentAlignment.BottomLeft, ContentAlignment.BottomCenter, ContentAlignment.BottomRight
-                                        P.Y = XX.Height
+                                        P.Y = printRect.Height
                                 End Select
                             End If
 
-                            g.DrawString(TextToDraw, NotRotatedFont, NotRotated, New RectangleF(P, _Dimensions), FustyStrin)
+                            g.DrawString(TextToDraw, NotRotatedFont, NotRotated, New RectangleF(P, _Dimensions), textFormat)
                         End Using
                     Else
                         Dim gs = PrintGraphics.Save
                         Dim r As RectangleF = New RectangleF(_Origin, _Dimensions)
-                        g.TranslateTransform(XX.Width / 2, XX.Height / 2)
+                        g.TranslateTransform(printRect.Width / 2, printRect.Height / 2)
                         r.Location = New PointF(-r.Width / 2, -r.Height / 2)
                         ' With no layout width, r.X places the aligned text so it spans the bitmap
                         ' centre. Near starts at -w/2, Center centres on 0, and Far ends at w/2,
@@ -190,7 +190,7 @@ Partial Public Class WPImage
                         g.RotateTransform(_Angle)
                         Using RotatedFont As New Font(_FontFamilyName, _FontSize),
                             Rotated As New SolidBrush(_TextColor)
-                            g.DrawString(TextToDraw, RotatedFont, Rotated, r, FustyStrin)
+                            g.DrawString(TextToDraw, RotatedFont, Rotated, r, textFormat)
                         End Using
                         PrintGraphics.Restore(gs)
                     End If
@@ -201,16 +201,16 @@ Partial Public Class WPImage
                 ' as RotateTransform.
                 Select Case _Degrees
                     Case 90
-                        BB.RotateFlip(RotateFlipType.Rotate270FlipNone)
+                        printBitmap.RotateFlip(RotateFlipType.Rotate270FlipNone)
                     Case 180
-                        BB.RotateFlip(RotateFlipType.Rotate180FlipNone)
+                        printBitmap.RotateFlip(RotateFlipType.Rotate180FlipNone)
                     Case 270
-                        BB.RotateFlip(RotateFlipType.Rotate90FlipNone)
+                        printBitmap.RotateFlip(RotateFlipType.Rotate90FlipNone)
                 End Select
 
                 ' The bitmap is stretched into Bounds taken with _Degrees restored, so it is
                 ' scaled to whatever rectangle Bounds gives for the turned figure.
-                PrintGraphics.DrawImage(BB, Rectangle.Ceiling(Bounds), New Rectangle(0, 0, BB.Width, BB.Height), GraphicsUnit.Pixel)
+                PrintGraphics.DrawImage(printBitmap, Rectangle.Ceiling(Bounds), New Rectangle(0, 0, printBitmap.Width, printBitmap.Height), GraphicsUnit.Pixel)
 
             End Using
 
