@@ -295,12 +295,12 @@ Partial Public Class frmPrint
 
         Protected _Document As PrintDocument = Nothing
 
-        Public MustOverride Sub Print(EncodeBytes As PrintPageEventArgs)
+        Public MustOverride Sub Print(e As PrintPageEventArgs)
 
         ''' <summary>
         ''' Auflösung des Druckers (Punkte je Zoll).
         ''' </summary>
-        Protected Function den() As PointF
+        Protected Function GetPrinterDpi() As PointF
             With _Document.DefaultPageSettings.PrinterResolution
                 If .X > 0 AndAlso .Y > 0 Then Return New PointF(.X, .Y)
             End With
@@ -310,7 +310,7 @@ Partial Public Class frmPrint
         Public Function PrintWindowToPixel() As Rectangle
             If _Document Is Nothing Then Return Rectangle.Truncate(PrintWindow)
             Dim pixels As New Rectangle
-            Dim resolution As PointF = den()
+            Dim resolution As PointF = GetPrinterDpi()
             With PrintWindow
                 pixels.X = CInt(.X / 25.4 * resolution.X)
                 pixels.Y = CInt(.Y / 25.4 * resolution.Y)
