@@ -267,7 +267,7 @@ Partial Public Class ViewPicture
 		Next
 
 		If Figures.Count <= 0 Then Exit Sub
-		din(Figures)
+		SaveRegionsAsPictures(Figures)
 	End Sub
 
 	Private Sub ViewMWGPetFieldsToolStripeExptAndDeleteAll(sender As Object, e As EventArgs)
@@ -286,7 +286,7 @@ Partial Public Class ViewPicture
 		Next
 
 		If Figures.Count <= 0 Then Exit Sub
-		din(Figures)
+		SaveRegionsAsPictures(Figures)
 	End Sub
 
 End Class

@@ -21,7 +21,7 @@ Partial Public Class ViewPicture
     ''' Shows the picture as WPF BitmapSource (SetPicture with SupportBitmapSource). Set apart from SetPicture: a method
     ''' that names WPF types does not run at all where WPF is missing (Mono).
     ''' </summary>
-    Private Function SetBitmapSource(ByVal h As RenraRia.Picture.Picture, ByRef _Changed As Boolean, ByRef _ActualSize As Size) As Boolean
+    Private Function SetBitmapSource(ByVal NewPicture As RenraRia.Picture.Picture, ByRef _Changed As Boolean, ByRef _ActualSize As Size) As Boolean
         Try
             ImageView.BeginUpdate()
             _Changed = True
@@ -31,13 +31,13 @@ Partial Public Class ViewPicture
             ImageView.BitmapSource = _BitmapSource
             Return True
         Catch ex As Exception
-            Message.Show(String.Format(_Resources(0), Environment.NewLine, ex.Message), h.FileName, eIcon.Exclamation, eButton.Ok, eButton.None, "")
+            Message.Show(String.Format(_Resources(0), Environment.NewLine, ex.Message), NewPicture.FileName, eIcon.Exclamation, eButton.Ok, eButton.None, "")
             Me.Hide()
             Return False
         End Try
     End Function
 
-    Public Sub SetPicture(ByVal h As RenraRia.Picture.Picture, Optional ByVal m As Boolean = False)
+    Public Sub SetPicture(ByVal NewPicture As RenraRia.Picture.Picture, Optional ByVal IsReadOnly As Boolean = False)
         SaveTimer.Stop()
         _RotateAngle = 0
         If Not _dlgMWGRegion Is Nothing Then
@@ -52,15 +52,15 @@ Partial Public Class ViewPicture
                 If _ViewThread.IsAlive = True Then _ViewThread.Abort()
             End If
 
-            _ReadOnly = m
+            _ReadOnly = IsReadOnly
 
-            If h Is Nothing OrElse h.ImageType = Type.[Nothing] OrElse h.ImageType = Type.IOError Then
+            If NewPicture Is Nothing OrElse NewPicture.ImageType = Type.[Nothing] OrElse NewPicture.ImageType = Type.IOError Then
                 ImageView.Image = Nothing
-                If h Is Nothing Then
+                If NewPicture Is Nothing Then
                     staFile.Text = "-"
                     AppFunctions.StatusLine.Update()
                 Else
-                    staFile.Text = System.IO.Path.GetFileName(h.FileName)
+                    staFile.Text = System.IO.Path.GetFileName(NewPicture.FileName)
                     AppFunctions.StatusLine.Update()
                 End If
                 _Exif = Nothing
@@ -73,43 +73,43 @@ Partial Public Class ViewPicture
                 Me.Text = _Title
                 Exit Sub
             End If
-            _Picture = h
-            _Exif = h.ExifObject
-            If h.HasXMP = True OrElse h.HasXMPSideCar = True Then _XMP = h.XMPDocument Else _XMP = Nothing
+            _Picture = NewPicture
+            _Exif = NewPicture.ExifObject
+            If NewPicture.HasXMP = True OrElse NewPicture.HasXMPSideCar = True Then _XMP = NewPicture.XMPDocument Else _XMP = Nothing
 
             Dim _Value As Image = Nothing
             Me.SuspendLayout()
-            Dim w As Boolean
+            Dim Show3D As Boolean
 
-            If _SupportBitmapSource = False OrElse (h.PreferredImageSupport() And SupportedFeatures.BitmapSource) = 0 Then
-                _Value = h.Bitmap(0)
+            If _SupportBitmapSource = False OrElse (NewPicture.PreferredImageSupport() And SupportedFeatures.BitmapSource) = 0 Then
+                _Value = NewPicture.Bitmap(0)
             End If
 
-            w = _Picture.Is3D
+            Show3D = _Picture.Is3D
 
-            If _SupportBitmapSource = True AndAlso (h.PreferredImageSupport() And SupportedFeatures.BitmapSource) <> 0 Then
-                If Not SetBitmapSource(h, _Changed, _ActualSize) Then Exit Sub
-            ElseIf _Value Is Nothing AndAlso String.IsNullOrEmpty(h.FileName) = False Then
+            If _SupportBitmapSource = True AndAlso (NewPicture.PreferredImageSupport() And SupportedFeatures.BitmapSource) <> 0 Then
+                If Not SetBitmapSource(NewPicture, _Changed, _ActualSize) Then Exit Sub
+            ElseIf _Value Is Nothing AndAlso String.IsNullOrEmpty(NewPicture.FileName) = False Then
                 Try
-                    _Value = Image.FromFile(h.FileName, True)
+                    _Value = Image.FromFile(NewPicture.FileName, True)
                     ImageView.BeginUpdate()
                     _Changed = True
                     ResizeView(_Value.Size, ResizeType.DiagonaleDefault)
                     ImageView.Image = _Value
                     _Value = Nothing
                 Catch ex As Exception
-                    Message.Show(String.Format(_Resources(0), Environment.NewLine, ex.Message), h.FileName, eIcon.Exclamation, eButton.Ok, eButton.None, "")
+                    Message.Show(String.Format(_Resources(0), Environment.NewLine, ex.Message), NewPicture.FileName, eIcon.Exclamation, eButton.Ok, eButton.None, "")
                     Me.Hide()
                     Exit Sub
                 End Try
-            ElseIf w = True Then
-                If TypeOf h.SourceClass Is JPEG Then
-                    Dim _JPEG As JPEG = h.SourceClass
+            ElseIf Show3D = True Then
+                If TypeOf NewPicture.SourceClass Is JPEG Then
+                    Dim _JPEG As JPEG = NewPicture.SourceClass
                     If _JPEG.IsJPS = True Then
                         Dim _JPS As New JPEG.JPSMarker(_JPEG.JPSData)
                         Select Case _JPS.Layout
                             Case JPEG.JPSMarker.LayoutView.NotUsable, JPEG.JPSMarker.LayoutView.Anaglyph
-                                w = False
+                                Show3D = False
                         End Select
                     End If
                 End If
@@ -120,13 +120,13 @@ Partial Public Class ViewPicture
                     ResizeView(_Value.Size, ResizeType.DiagonaleDefault)
                     ImageView.Image = _Value
                 Catch ex As Exception
-                    Message.Show(String.Format(_Resources(0), Environment.NewLine, ex.Message), h.FileName, eIcon.Exclamation, eButton.Ok, eButton.None, "")
+                    Message.Show(String.Format(_Resources(0), Environment.NewLine, ex.Message), NewPicture.FileName, eIcon.Exclamation, eButton.Ok, eButton.None, "")
                     Me.Hide()
                     Exit Sub
                 End Try
             End If
 
-            If w = False Then
+            If Show3D = False Then
                 If ImageView.Image Is Nothing = False Then
                     _ActualSize = New Size(ImageView.Image.Width, ImageView.Image.Height)
                 End If
@@ -168,12 +168,12 @@ Partial Public Class ViewPicture
                     With _INI(MOD_STRING, True)
                         Dim _src As String = Nothing
                         Dim ifd0 As IFD = _Exif.Page(0)
-                        Dim mo As IFDTag = ifd0.Tag(ExifTag.Make)
-                        If Not mo Is Nothing Then
-                            _src = CStr(mo.Value).Trim({Chr(0)})
-                            mo = ifd0.Tag(ExifTag.Model)
-                            If Not mo Is Nothing Then
-                                _src = _src & _4_7DiagonalSlash & CStr(mo.Value).Trim({Chr(0)})
+                        Dim CameraTag As IFDTag = ifd0.Tag(ExifTag.Make)
+                        If Not CameraTag Is Nothing Then
+                            _src = CStr(CameraTag.Value).Trim({Chr(0)})
+                            CameraTag = ifd0.Tag(ExifTag.Model)
+                            If Not CameraTag Is Nothing Then
+                                _src = _src & _4_7DiagonalSlash & CStr(CameraTag.Value).Trim({Chr(0)})
                                 _src = _src.Replace(Chr(0), "°"c).Replace(_DFs, "").Replace(_DFv, "") & _4_7DiagonalSlash
                             End If
                         End If
@@ -206,54 +206,54 @@ Partial Public Class ViewPicture
 
                 'Rating
                 With _Exif.Page(0)
-                    Dim mo As IFDTag = .Tag(ExifTag.Rating)
-                    If mo Is Nothing = False Then
+                    Dim RatingTag As IFDTag = .Tag(ExifTag.Rating)
+                    If RatingTag Is Nothing = False Then
                         Try
-                            Rating.Rating = CInt(mo.Value)
+                            Rating.Rating = CInt(RatingTag.Value)
                         Catch
                         End Try
                     End If
                 End With
 
-                If w = False Then
-                    Dim _E As IFD = _Exif.GetIFDByDef(IFDPos.ExifIFD)
-                    If _E Is Nothing = False AndAlso mnuViewSubjectArea.Checked = True Then DrawSubjectAreaData()
+                If Show3D = False Then
+                    Dim _ExifIFD As IFD = _Exif.GetIFDByDef(IFDPos.ExifIFD)
+                    If _ExifIFD Is Nothing = False AndAlso mnuViewSubjectArea.Checked = True Then DrawSubjectAreaData()
 
                     Dim _Mark As IFDTag = _Exif.GetIFDByDef(IFDPos.Page0).Tag(ExifTag.Orientation)
-                    Dim _se As Integer = 1
+                    Dim _Orientation As Integer = 1
                     If _Mark Is Nothing = False Then
                         Select Case _Mark.Length
                             Case 1
-                                _se = CInt(_Mark.Value)
+                                _Orientation = CInt(_Mark.Value)
                             Case Is > 1
-                                _se = CType(_Mark.Value, UShort())(0)
+                                _Orientation = CType(_Mark.Value, UShort())(0)
                         End Select
                     End If
 
                     'AF-Data
                     If mnuViewAFFields.Checked = True Then
-                        DrawFocusFields(_Exif.GetAFData, mnuViewActiveAFFields.Checked, _se, WdSz, _ActualSize, _AFGoodPen, _AFBadPen, New Pen(Color.FromArgb(128, Color.White), 2), _AFPreDefinedGoodPen, _AFPreDefinedBadPen)
+                        DrawFocusFields(_Exif.GetAFData, mnuViewActiveAFFields.Checked, _Orientation, WdSz, _ActualSize, _AFGoodPen, _AFBadPen, New Pen(Color.FromArgb(128, Color.White), 2), _AFPreDefinedGoodPen, _AFPreDefinedBadPen)
                     End If
 
                     'FaceDetect
                     If mnuViewFaceDetect.Checked = True Then
-                        DrawFocusFields(_Exif.GetFaceData, False, _se, WdPrsn, _ActualSize, _AFGoodPen, _AFBadPen, _FacePen, _AFPreDefinedGoodPen, _AFPreDefinedBadPen)
+                        DrawFocusFields(_Exif.GetFaceData, False, _Orientation, WdPrsn, _ActualSize, _AFGoodPen, _AFBadPen, _FacePen, _AFPreDefinedGoodPen, _AFPreDefinedBadPen)
                     End If
                 End If
             End If
 
             'Selection
             If Not _XMP Is Nothing AndAlso mnuViewSelection.Checked = True Then
-                ImportMWGRegionsXMP(h.Orientation)
+                ImportMWGRegionsXMP(NewPicture.Orientation)
             End If
 
 
-            Select Case h.ImageType
+            Select Case NewPicture.ImageType
                 Case Type.JPEG, Type.SSI
                     Try
                         tscImagePage.Control.SuspendLayout()
                         tscImagePage.Items.Clear()
-                        If w = True Then
+                        If Show3D = True Then
                             With tscImagePage.Items
                                 .Add(New PictureListItem(_Resources(3), PictureListItem.ItemType.SpezializeColorAnaglyph, -1))
                                 .Add(New PictureListItem(_Resources(4), PictureListItem.ItemType.OptimizedColorAnaglyph, -1))
@@ -270,7 +270,7 @@ Partial Public Class ViewPicture
                         ElseIf CType(_Picture.SourceClass, JPEG).Pages <= 0 Then
                             tscImagePage.Visible = False
                         Else
-                            With CType(h.SourceClass, JPEG)
+                            With CType(NewPicture.SourceClass, JPEG)
                                 If .Pages > 1 Then
                                     Dim _JPEG As JPEG
                                     For u As Integer = 0 To .Pages - 1
@@ -289,7 +289,7 @@ Partial Public Class ViewPicture
                         tscImagePage.Control.ResumeLayout()
                     End Try
                 Case Type.TIFF
-                    Dim _Tiff As Tiff = h.SourceClass
+                    Dim _Tiff As Tiff = NewPicture.SourceClass
                     Try
                         tscImagePage.Control.SuspendLayout()
                         tscImagePage.Items.Clear()
@@ -321,7 +321,7 @@ Partial Public Class ViewPicture
                         tscImagePage.Control.ResumeLayout()
                     End Try
                 Case Type.JPEGXR
-                    Dim _JPEGXR As JPEGXR = h.SourceClass
+                    Dim _JPEGXR As JPEGXR = NewPicture.SourceClass
                     Try
                         tscImagePage.Control.SuspendLayout()
                         tscImagePage.Items.Clear()
@@ -349,7 +349,7 @@ Partial Public Class ViewPicture
                     Try
                         tscImagePage.Control.SuspendLayout()
                         tscImagePage.Items.Clear()
-                        If w = True Then
+                        If Show3D = True Then
                             With tscImagePage.Items
                                 .Add(New PictureListItem(_Resources(3), PictureListItem.ItemType.SpezializeColorAnaglyph, -1))
                                 .Add(New PictureListItem(_Resources(4), PictureListItem.ItemType.OptimizedColorAnaglyph, -1))
@@ -359,7 +359,7 @@ Partial Public Class ViewPicture
                                 .Add(New PictureListItem(_Resources(8), PictureListItem.ItemType.RBAnaglyph, -1))
                             End With
                         End If
-                        With CType(h.SourceClass, JPEG)
+                        With CType(NewPicture.SourceClass, JPEG)
                             If .Pages > 1 Then
                                 Dim _JPEG As JPEG
                                 For u As Integer = 0 To .Pages - 1
@@ -367,7 +367,7 @@ Partial Public Class ViewPicture
                                     tscImagePage.Items.Add(New PictureListItem(String.Format(_Resources(2), u + 1, _JPEG.Width(), _JPEG.Height()), PictureListItem.ItemType.Picture, u))
                                 Next
                                 tscImagePage.Visible = True
-                                If w = False Then tscImagePage.SelectedIndex = 0
+                                If Show3D = False Then tscImagePage.SelectedIndex = 0
                             Else
                                 tscImagePage.Visible = False
                             End If
@@ -410,7 +410,7 @@ Partial Public Class ViewPicture
                         tscImagePage.Control.ResumeLayout()
                     End Try
                 Case Type.CR3
-                    With CType(h.SourceClass, CR3)
+                    With CType(NewPicture.SourceClass, CR3)
                         Try
                             tscImagePage.Control.SuspendLayout()
                             tscImagePage.Items.Clear()
@@ -431,7 +431,7 @@ Partial Public Class ViewPicture
                         End Try
                     End With
                 Case Type.PCD
-                    With CType(h.SourceClass, PCD)
+                    With CType(NewPicture.SourceClass, PCD)
                         Try
                             ImageView.Image = _Picture.Bitmap(6)
                             tscImagePage.Control.SuspendLayout()
@@ -465,7 +465,7 @@ Partial Public Class ViewPicture
                         End Try
                     End With
                 Case Type.PNG, Type.JPS, Type.PNS
-                    If w = True OrElse h.ImageType <> Type.PNG Then
+                    If Show3D = True OrElse NewPicture.ImageType <> Type.PNG Then
                         Try
                             tscImagePage.Control.SuspendLayout()
                             tscImagePage.Items.Clear()
@@ -491,7 +491,7 @@ Partial Public Class ViewPicture
                     tscImagePage.Visible = False
             End Select
 
-            If w = True Then
+            If Show3D = True Then
                 Try
                     If tscImagePage.Items.Count > 0 AndAlso _3DIndex < tscImagePage.Items.Count Then
                         tscImagePage.SelectedIndex = _3DIndex

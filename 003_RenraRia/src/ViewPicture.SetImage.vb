@@ -14,18 +14,18 @@ Partial Public Class ViewPicture
     ' ========================================================================================================
     '   SetPicture
     '
-    '   h: the image to be visualized.
-    '   m: mediafile. Name of the picture file.
-    '   q: read only flag for the images.
-    '   t: Tiff class instance. ( provides a path to work with exif properties ).
-    '   w: for the support xmp
+    '   NewImage: the image to be visualized.
+    '   PictureFile: mediafile. Name of the picture file.
+    '   IsReadOnly: read only flag for the images.
+    '   ExifTiff: Tiff class instance. ( provides a path to work with exif properties ).
+    '   XMPDocument: for the support xmp
     '
     ' ========================================================================================================
-    Public Sub SetPicture(ByVal h As Image,
-                          Optional ByVal m As String = "",
-                          Optional ByVal q As Boolean = False,
-                          Optional ByVal t As Tiff = Nothing,
-                          Optional ByVal w As XMP.Document = Nothing)
+    Public Sub SetPicture(ByVal NewImage As Image,
+                          Optional ByVal PictureFile As String = "",
+                          Optional ByVal IsReadOnly As Boolean = False,
+                          Optional ByVal ExifTiff As Tiff = Nothing,
+                          Optional ByVal XMPDocument As XMP.Document = Nothing)
 
         ' Initializate data
         _RotateAngle = 0
@@ -39,17 +39,17 @@ Partial Public Class ViewPicture
         ' picture's.
         SaveTimer.Stop()
         Try ' direct set from main form.
-            _Exif = t     ' need a picture load with exif
-            _XMP = w     ' support xmp
+            _Exif = ExifTiff     ' need a picture load with exif
+            _XMP = XMPDocument     ' support xmp
             ' Every early Return still runs the outer Finally, so this SuspendLayout is always
             ' balanced.
             Me.SuspendLayout()
-            If h Is Nothing AndAlso Not String.IsNullOrEmpty(m) Then
+            If NewImage Is Nothing AndAlso Not String.IsNullOrEmpty(PictureFile) Then
                 Try
                     Me.SuspendLayout()
                     ' True applies the file's embedded colour management. GDI+ keeps the file
                     ' locked while this image is alive.
-                    Dim temp As Image = Image.FromFile(m, True)
+                    Dim temp As Image = Image.FromFile(PictureFile, True)
                     ImageView.BeginUpdate()
                     ResizeView(temp.Size, ResizeType.DiagonaleDefault)
                     ImageView.Image = temp
@@ -61,7 +61,7 @@ Partial Public Class ViewPicture
                     Message.Show(String.Format(_Resources(0),
                                                Environment.NewLine,
                                                ex.Message),
-                                 m,
+                                 PictureFile,
                                  eIcon.Exclamation, eButton.Ok, eButton.None,
                                  "")
                     ' On a load failure the window is hidden, and rating, orientation and the
@@ -72,7 +72,7 @@ Partial Public Class ViewPicture
                     Me.ResumeLayout()
                 End Try
 
-            ElseIf h Is Nothing AndAlso String.IsNullOrEmpty(m) Then
+            ElseIf NewImage Is Nothing AndAlso String.IsNullOrEmpty(PictureFile) Then
 
                 ' With no image and no file nothing is shown, and the status label keeps its old
                 ' text.
@@ -85,14 +85,14 @@ Partial Public Class ViewPicture
                 Try
                     Me.SuspendLayout()
                     ImageView.BeginUpdate()
-                    ResizeView(h.Size, ResizeType.DiagonaleDefault)
-                    ImageView.Image = h
+                    ResizeView(NewImage.Size, ResizeType.DiagonaleDefault)
+                    ImageView.Image = NewImage
                     ImageView.EndUpdate(True)
                 Catch ex As Exception
                     Message.Show(String.Format(_Resources(0),
                                                Environment.NewLine,
                                                ex.Message),
-                                 m,
+                                 PictureFile,
                                  eIcon.Exclamation, eButton.Ok, eButton.None,
                                  "")
                     Me.Hide()
@@ -107,7 +107,7 @@ Partial Public Class ViewPicture
             ' rating.
             Rating.Rating = 0 ' initilazed with 0
             ' Check if exif info
-            If t Is Nothing Then
+            If ExifTiff Is Nothing Then
                 ' Without Exif the rating cannot be read, so it is hidden, but figures stay
                 ' editable.
                 Rating.Visible = False
@@ -119,7 +119,7 @@ Partial Public Class ViewPicture
                 tslSelection.Visible = True
                 Rating.Visible = True
                 ' Read-only blocks both figure editing and rating changes.
-                If q Then
+                If IsReadOnly Then
                     ImageView.WorkFigures = False
                     Rating.Enabled = False
                 Else
@@ -127,7 +127,7 @@ Partial Public Class ViewPicture
                     Rating.Enabled = True
                 End If
                 ' --- IFD for work with rating 
-                Dim _Ifd As IFD = t.Page(0UI)
+                Dim _Ifd As IFD = ExifTiff.Page(0UI)
                 Dim _iftag As IFDTag = _Ifd.Tag(ExifTag.Rating)
                 If _iftag IsNot Nothing Then
                     ' A value that cannot convert is ignored and the rating stays 0.
@@ -141,16 +141,16 @@ Partial Public Class ViewPicture
             End If
             ' --- XMP Detect.
             If _XMP IsNot Nothing Then
-                ' When t is Nothing this keeps the enum's default value.
-                Dim i As TiffOrientation
+                ' When ExifTiff is Nothing this keeps the enum's default value.
+                Dim Orientation As TiffOrientation
                 ' if exif, load data
-                If t IsNot Nothing Then
-                    i = t.Orientation
+                If ExifTiff IsNot Nothing Then
+                    Orientation = ExifTiff.Orientation
                 End If
                 ' Rotation is applied only while the selection view is checked.
                 If mnuViewSelection.Checked Then
                     ' xmp and exif rotate detect.
-                    ImportMWGRegionsXMP(i)
+                    ImportMWGRegionsXMP(Orientation)
                 End If
             End If
 
@@ -158,7 +158,7 @@ Partial Public Class ViewPicture
             Me.ResumeLayout()
         End Try
         ' Shows only the file name, which is empty when just an image was passed.
-        staFile.Text = Path.GetFileName(m)
+        staFile.Text = Path.GetFileName(PictureFile)
 
     End Sub
 

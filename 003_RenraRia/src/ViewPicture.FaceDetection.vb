@@ -265,10 +265,10 @@ Partial Public Class ViewPicture
 
 #Region ""
 
-    Private Sub cmnuDeleteSelection_Click(h As Object, m As EventArgs)
+    Private Sub cmnuDeleteSelection_Click(sender As Object, e As EventArgs)
         If ImageViewContextMenu.Visible Then ImageViewContextMenu.Hide()
-        Dim q = ImageView.SelectedFigure
-        If q Is Nothing Then
+        Dim CurrentFigure = ImageView.SelectedFigure
+        If CurrentFigure Is Nothing Then
             If ImageView.ExistFigureByName("##ItemActionCopyTo", False) Then
                 If (System.Windows.Forms.Control.ModifierKeys And Keys.Control) = 0 Then
                     If RenraRia.MessageBox.Message.Show(Me, _Resources(11), _Resources(10), RenraRia.MessageBox.eIcon.Question, RenraRia.MessageBox.eButton.YesNo, RenraRia.MessageBox.eButton.No, "CopyTo") = RenraRia.MessageBox.eButton.Yes Then
@@ -278,7 +278,7 @@ Partial Public Class ViewPicture
                 End If
                 mnuDeleteSelection.PerformClick()
             End If
-        ElseIf q.Name = "##ItemActionCopyTo" Then
+        ElseIf CurrentFigure.Name = "##ItemActionCopyTo" Then
             If ImageView.ExistFigureByName("##ItemActionCopyTo", False) Then
                 If (System.Windows.Forms.Control.ModifierKeys And Keys.Control) = 0 Then
                     If RenraRia.MessageBox.Message.Show(Me, _Resources(11), _Resources(10), RenraRia.MessageBox.eIcon.Question, RenraRia.MessageBox.eButton.YesNo, RenraRia.MessageBox.eButton.No, "CopyTo") = RenraRia.MessageBox.eButton.Yes Then
@@ -288,9 +288,9 @@ Partial Public Class ViewPicture
                 End If
                 mnuDeleteSelection.PerformClick()
             End If
-        ElseIf q.Name.StartsWith("##ItemMWGXMPRegion:") Then
-            Dim SelectDirection As Integer = ImageView.GetIndexOfFigure(q)
-            Dim _XMPFigure As MWGFigureItem = _GetMWGFigure(q)
+        ElseIf CurrentFigure.Name.StartsWith("##ItemMWGXMPRegion:") Then
+            Dim SelectDirection As Integer = ImageView.GetIndexOfFigure(CurrentFigure)
+            Dim _XMPFigure As MWGFigureItem = _GetMWGFigure(CurrentFigure)
             If (System.Windows.Forms.Control.ModifierKeys And Keys.Control) = 0 Then
                 If RenraRia.MessageBox.Message.Show(Me, _Resources(11) & " (" & (_XMPFigure.Region.Title & " " & _XMPFigure.Region.Name).Trim, _Resources(10), RenraRia.MessageBox.eIcon.Question, RenraRia.MessageBox.eButton.YesNo, RenraRia.MessageBox.eButton.None, "MWG") = RenraRia.MessageBox.eButton.Yes Then
                 Else
@@ -299,10 +299,10 @@ Partial Public Class ViewPicture
             End If
             Select Case _XMPFigure.Region.Type
                 Case MWGRegionType.Nothing
-                    If q Is Nothing Then Exit Sub
-                    If q.Name.StartsWith("##ItemFace") Then
+                    If CurrentFigure Is Nothing Then Exit Sub
+                    If CurrentFigure.Name.StartsWith("##ItemFace") Then
                         ImageView.RemoveFigure(_XMPFigure, False)
-                        ImageView.RemoveFigure(q, False)
+                        ImageView.RemoveFigure(CurrentFigure, False)
                         SetDirty(ChangeType.XMP)
                     End If
                 Case MWGRegionType.Face
@@ -312,10 +312,10 @@ Partial Public Class ViewPicture
                 Case MWGRegionType.BarCode
                     mnuBarCodeXMPDelete.PerformClick()
                 Case MWGRegionType.Focus
-                    If q Is Nothing Then Exit Sub
-                    If q.Name.StartsWith("##ItemFace") Then
+                    If CurrentFigure Is Nothing Then Exit Sub
+                    If CurrentFigure.Name.StartsWith("##ItemFace") Then
                         ImageView.RemoveFigure(_XMPFigure, False)
-                        ImageView.RemoveFigure(q, False)
+                        ImageView.RemoveFigure(CurrentFigure, False)
                         SetDirty(ChangeType.XMP)
                     End If
                 Case MWGRegionType.Face Or MWGRegionType.Pet
@@ -349,15 +349,15 @@ Partial Public Class ViewPicture
                 Next
             End If
         Else
-            If TypeOf q Is GroupFigure Then
-                Dim SelectDirection As Integer = ImageView.GetIndexOfFigure(q)
+            If TypeOf CurrentFigure Is GroupFigure Then
+                Dim SelectDirection As Integer = ImageView.GetIndexOfFigure(CurrentFigure)
                 If (System.Windows.Forms.Control.ModifierKeys And Keys.Control) = 0 Then
                     If RenraRia.MessageBox.Message.Show(Me, _Resources(11), _Resources(10), RenraRia.MessageBox.eIcon.Question, RenraRia.MessageBox.eButton.YesNo, RenraRia.MessageBox.eButton.None, "MWG") = RenraRia.MessageBox.eButton.Yes Then
                     Else
                         Exit Sub
                     End If
                 End If
-                With DirectCast(q, GroupFigure)
+                With DirectCast(CurrentFigure, GroupFigure)
                     Dim Contained As Boolean = False
 
                     For Each figure In .Figures
@@ -366,7 +366,7 @@ Partial Public Class ViewPicture
                         End If
                     Next
                 End With
-                ImageView.RemoveFigure(q, True)
+                ImageView.RemoveFigure(CurrentFigure, True)
                 If SelectDirection >= ImageView.Figures.Count Then SelectDirection = ImageView.Figures.Count - 1
                 If SelectDirection = -1 Then
                 Else
@@ -386,12 +386,12 @@ Partial Public Class ViewPicture
                     Next
                 End If
             Else
-                ImageView.RemoveFigure(q, True)
+                ImageView.RemoveFigure(CurrentFigure, True)
             End If
         End If
     End Sub
 
-	Private Sub mnuSelectionAsPicture_Click(h As Object, m As EventArgs)
+	Private Sub mnuSelectionAsPicture_Click(sender As Object, e As EventArgs)
 		mnuSaveSelectedAreaAsPicture.PerformClick()
 	End Sub
 

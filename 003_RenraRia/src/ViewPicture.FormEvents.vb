@@ -151,9 +151,9 @@ Partial Public Class ViewPicture
 	Private Sub ZoomFactor()
 		With DropDownZoom.DropDownItems
 			For iMenü = 0 To .Count - 1
-				Dim m = TryCast(.Item(iMenü), ToolStripMenuItem)
+				Dim MenuItem = TryCast(.Item(iMenü), ToolStripMenuItem)
 
-				If m IsNot Nothing Then
+				If MenuItem IsNot Nothing Then
 					DirectCast(.Item(iMenü), System.Windows.Forms.ToolStripMenuItem).Checked = False
 				End If
 			Next iMenü

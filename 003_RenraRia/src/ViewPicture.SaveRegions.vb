@@ -20,10 +20,10 @@ Partial Public Class ViewPicture
 #Region "Private Methods"
 
     ''' <summary>
-    ''' Exports each figure in h as a separate cropped file in the format chosen in the save-format
-    ''' dialog. Every item in h must be an MWGFigureItem, or the cast in the loop throws.
+    ''' Exports each figure in Figures as a separate cropped file in the format chosen in the save-format
+    ''' dialog. Every item in Figures must be an MWGFigureItem, or the cast in the loop throws.
     ''' </summary>
-    Private Sub din(ByVal h As List(Of WPImage.FigureItem))
+    Private Sub SaveRegionsAsPictures(ByVal Figures As List(Of WPImage.FigureItem))
         ' Runs before the format dialog appears, so it happens even if the user then cancels.
         Save()
         ' The dialog stays alive for the whole export because its controls are read again for
@@ -51,15 +51,15 @@ Partial Public Class ViewPicture
                             ' The keyword is trimmed and so is the region text, and String.Equals
                             ' compares case-sensitively. For example, the keyword " Anna " matches
                             ' a Name of "Anna", but "anna" does not.
-                            Dim strate As String = CType(AppTagValues.Item(j).Value, Binary).getASCIIZ(0, 0).Trim
+                            Dim keyword As String = CType(AppTagValues.Item(j).Value, Binary).getASCIIZ(0, 0).Trim
                             'Remove tag:
                             For i As Integer = 0 To RegionCollection.Count - 1
                                 With CType(RegionCollection.Item(i), MWGFigureItem).Region
-                                    If strate.Equals(.Name.Trim) Then
+                                    If keyword.Equals(.Name.Trim) Then
                                         AppTagValues.RemoveAt(j)
                                         Exit For
                                     End If
-                                    If strate.Equals(.Title.Trim) Then
+                                    If keyword.Equals(.Title.Trim) Then
                                         AppTagValues.RemoveAt(j)
                                         Exit For
                                     End If
@@ -98,18 +98,18 @@ Partial Public Class ViewPicture
                                 Return
                         End Select
                     End Using
-                    ' strHash is put in front of every region label that is passed to dio.
+                    ' strHash is put in front of every region label that is passed to GetSuffixedFileName.
                     Dim strHash As String = "_"
                     Dim counter As Integer = 0
                     Dim SourceAsBitmap As Bitmap = CType(ImageView.Image, Bitmap)
                     Dim SourceRectangle As Rectangle = New Rectangle(Point.Empty, SourceAsBitmap.Size)
-                    For i As Integer = 0 To h.Count - 1
+                    For i As Integer = 0 To Figures.Count - 1
                         Dim iptagnames As List(Of String) = New List(Of String)
                         ' The base path is the chosen folder plus the source file name without its
                         ' extension, for example "D:\out" and "IMG_1.jpg" give "D:\out\IMG_1".
                         ' Each format branch appends its own extension.
                         Dim targetImageFile As String = IO.Path.Combine(SaveDirectory, IO.Path.GetFileNameWithoutExtension(_Picture.FileName))
-                        Dim mwgfi As MWGFigureItem = CType(h(i), MWGFigureItem)
+                        Dim mwgfi As MWGFigureItem = CType(Figures(i), MWGFigureItem)
                         If mwgfi.ParentFigure.Dimensions.IsEmpty Then Continue For
                         ' ActionBounds is rounded outwards to whole pixels and clipped to the
                         ' source image. For example, (10.2, 5.7, 99.1, 50.0) becomes (11, 6, 100,
@@ -246,12 +246,12 @@ Partial Public Class ViewPicture
                                 ' written unchanged.
                                 If fSaveFormat.chkJPEGIPTC.Checked Then
                                     If iptagnames.Count > 0 Then
-                                        Dim x3 As New IPTC(pIPTC.Data, _Sequences)
+                                        Dim cropIPTC As New IPTC(pIPTC.Data, _Sequences)
                                         For n As Integer = 0 To iptagnames.Count - 1
-                                            x3.TagAdd(IPTCApplicationTag.Keywords, iptagnames(n))
+                                            cropIPTC.TagAdd(IPTCApplicationTag.Keywords, iptagnames(n))
                                         Next n
-                                        MetaPicture.IPTCData = x3.Data
-                                        x3 = Nothing
+                                        MetaPicture.IPTCData = cropIPTC.Data
+                                        cropIPTC = Nothing
                                     Else
                                         MetaPicture.IPTCData = pIPTC.Data
                                     End If
@@ -261,11 +261,11 @@ Partial Public Class ViewPicture
                                     ' on _Picture.XMPDocument, so the open picture keeps its
                                     ' region data. MWG regions give positions in the full image,
                                     ' and those positions do not fit the crop.
-                                    Dim x As XMP.Document = _Picture.XMPDocument.CloneMe
-                                    Dim MP As XMP.ConvertFromMP = New XMP.ConvertFromMP(Nothing, x.DataBase, 0, 0) : MP.Delete(False)
-                                    Dim MWG As XMP.ConvertFromMWG = New XMP.ConvertFromMWG(Nothing, x.DataBase) : MWG.Delete(False)
+                                    Dim cropXMP As XMP.Document = _Picture.XMPDocument.CloneMe
+                                    Dim MP As XMP.ConvertFromMP = New XMP.ConvertFromMP(Nothing, cropXMP.DataBase, 0, 0) : MP.Delete(False)
+                                    Dim MWG As XMP.ConvertFromMWG = New XMP.ConvertFromMWG(Nothing, cropXMP.DataBase) : MWG.Delete(False)
                                     MP = Nothing : MWG = Nothing
-                                    MetaPicture.XMPData = New Binary(x.BuildXMP(XMP.Optimize.Default), Nothing, "", BinaryCharSet.Default, -1)
+                                    MetaPicture.XMPData = New Binary(cropXMP.BuildXMP(XMP.Optimize.Default), Nothing, "", BinaryCharSet.Default, -1)
                                 End If
                                 Dim pic = New RenraRia.Picture.Picture(CType(MetaPicture, RenraRia.Picture.MetaPicture), RenraRia.Picture.Type.JPEG)
                                 ' counter rises only for files that SaveWithXMP reports as saved.
@@ -311,43 +311,43 @@ Partial Public Class ViewPicture
                                 End If
                                 If fSaveFormat.chkTIFFIPTC.Checked Then
                                     If iptagnames.Count > 0 Then
-                                        Dim x3 As New IPTC(pIPTC.Data, _Sequences)
+                                        Dim cropIPTC As New IPTC(pIPTC.Data, _Sequences)
                                         For n As Integer = 0 To iptagnames.Count - 1
-                                            x3.TagAdd(IPTCApplicationTag.Keywords, iptagnames(n))
+                                            cropIPTC.TagAdd(IPTCApplicationTag.Keywords, iptagnames(n))
                                         Next n
-                                        MetaPicture.IPTCData = x3.Data
-                                        x3 = Nothing
+                                        MetaPicture.IPTCData = cropIPTC.Data
+                                        cropIPTC = Nothing
                                     Else
                                         MetaPicture.IPTCData = pIPTC.Data
                                     End If
                                 End If
                                 If fSaveFormat.chkTIFFXMP.Checked Then
-                                    Dim x As XMP.Document = _Picture.XMPDocument.CloneMe
-                                    Dim MP As XMP.ConvertFromMP = New XMP.ConvertFromMP(Nothing, x.DataBase, 0, 0) : MP.Delete(False)
-                                    Dim MWG As XMP.ConvertFromMWG = New XMP.ConvertFromMWG(Nothing, x.DataBase) : MWG.Delete(False)
+                                    Dim cropXMP As XMP.Document = _Picture.XMPDocument.CloneMe
+                                    Dim MP As XMP.ConvertFromMP = New XMP.ConvertFromMP(Nothing, cropXMP.DataBase, 0, 0) : MP.Delete(False)
+                                    Dim MWG As XMP.ConvertFromMWG = New XMP.ConvertFromMWG(Nothing, cropXMP.DataBase) : MWG.Delete(False)
                                     MP = Nothing : MWG = Nothing
-                                    MetaPicture.XMPData = New Binary(x.BuildXMP(XMP.Optimize.Default), Nothing, "", BinaryCharSet.Default, -1)
+                                    MetaPicture.XMPData = New Binary(cropXMP.BuildXMP(XMP.Optimize.Default), Nothing, "", BinaryCharSet.Default, -1)
                                 End If
                                 Dim pic = New RenraRia.Picture.Picture(CType(MetaPicture, RenraRia.Picture.MetaPicture), RenraRia.Picture.Type.TIFF)
                                 If pic.SaveWithXMP(targetImageFile) Then counter += 1
                             Case 2
                                 targetImageFile &= ".png"
                                 Dim MetaPicture = New PNG(CType(targetbmp, Bitmap))
-                                Dim x As XMP.Document = Nothing
+                                Dim cropXMP As XMP.Document = Nothing
                                 If fSaveFormat.chkPNGXMP.Checked Then
-                                    x = _Picture.XMPDocument.CloneMe
-                                    ' PNG collects all of its XMP in the single document x: the
+                                    cropXMP = _Picture.XMPDocument.CloneMe
+                                    ' PNG collects all of its XMP in the single document cropXMP: the
                                     ' cleaned clone, plus Exif and IPTC converted to XMP when
                                     ' their combos ask for it. It is serialised once, at the end
-                                    ' of this branch. Resuming events in Finally keeps x usable
+                                    ' of this branch. Resuming events in Finally keeps cropXMP usable
                                     ' even if a conversion throws.
-                                    x.SuspendEvents()
+                                    cropXMP.SuspendEvents()
                                     Try
-                                        Dim MP As XMP.ConvertFromMP = New XMP.ConvertFromMP(Nothing, x.DataBase, 0, 0) : MP.Delete(False)
-                                        Dim MWG As XMP.ConvertFromMWG = New XMP.ConvertFromMWG(Nothing, x.DataBase) : MWG.Delete(False)
+                                        Dim MP As XMP.ConvertFromMP = New XMP.ConvertFromMP(Nothing, cropXMP.DataBase, 0, 0) : MP.Delete(False)
+                                        Dim MWG As XMP.ConvertFromMWG = New XMP.ConvertFromMWG(Nothing, cropXMP.DataBase) : MWG.Delete(False)
                                         MP = Nothing : MWG = Nothing
                                     Finally
-                                        x.ResumeEvents()
+                                        cropXMP.ResumeEvents()
                                     End Try
                                 End If
                                 If fSaveFormat.chkPNGExif.Checked Then
@@ -366,15 +366,15 @@ Partial Public Class ViewPicture
                                             ' header is created to hold the converted Exif. A PNG
                                             ' can therefore carry XMP even when chkPNGXMP is
                                             ' unchecked.
-                                            If x Is Nothing Then
-                                                x = New XMP.Document With {.hasXMPHeader = True}
+                                            If cropXMP Is Nothing Then
+                                                cropXMP = New XMP.Document With {.hasXMPHeader = True}
                                             End If
                                             Try
-                                                x.SuspendEvents()
-                                                Dim CV As XMP.ConvertFromTiff = New XMP.ConvertFromTiff(_Picture.ExifObject, x.DataBase)
+                                                cropXMP.SuspendEvents()
+                                                Dim CV As XMP.ConvertFromTiff = New XMP.ConvertFromTiff(_Picture.ExifObject, cropXMP.DataBase)
                                                 CV.Import(False, False, True)
                                             Finally
-                                                x.ResumeEvents()
+                                                cropXMP.ResumeEvents()
                                             End Try
                                     End Select
                                 End If
@@ -395,15 +395,15 @@ Partial Public Class ViewPicture
                                     Select Case CType(fSaveFormat.cmbPNGFormatIPTC, System.Windows.Forms.ComboBox).SelectedIndex
                                         Case 0
                                             If iptagnames.Count > 0 Then
-                                                Dim x3 As New IPTC(pIPTC.Data, _Sequences)
+                                                Dim cropIPTC As New IPTC(pIPTC.Data, _Sequences)
                                                 For n As Integer = 0 To iptagnames.Count - 1
-                                                    x3.TagAdd(IPTCApplicationTag.Keywords, iptagnames(n))
+                                                    cropIPTC.TagAdd(IPTCApplicationTag.Keywords, iptagnames(n))
                                                 Next n
                                                 Dim temp As Boolean = PNG.ConvertExifIPTC2XMP
                                                 PNG.ConvertExifIPTC2XMP = False
-                                                MetaPicture.IPTCData = x3.Data
+                                                MetaPicture.IPTCData = cropIPTC.Data
                                                 PNG.ConvertExifIPTC2XMP = temp
-                                                x3 = Nothing
+                                                cropIPTC = Nothing
                                             Else
                                                 MetaPicture.IPTCData = pIPTC.Data
                                             End If
@@ -411,32 +411,32 @@ Partial Public Class ViewPicture
                                             ' As with Exif, IPTC-as-XMP creates the document when
                                             ' needed. It converts the per-crop keyword set when
                                             ' one exists, and otherwise the filtered base set.
-                                            If x Is Nothing Then
-                                                x = New XMP.Document With {.hasXMPHeader = True}
+                                            If cropXMP Is Nothing Then
+                                                cropXMP = New XMP.Document With {.hasXMPHeader = True}
                                             End If
                                             Try
-                                                x.SuspendEvents()
+                                                cropXMP.SuspendEvents()
                                                 If iptagnames.Count > 0 Then
-                                                    Dim x3 As New IPTC(pIPTC.Data, _Sequences)
+                                                    Dim cropIPTC As New IPTC(pIPTC.Data, _Sequences)
                                                     For n As Integer = 0 To iptagnames.Count - 1
-                                                        x3.TagAdd(IPTCApplicationTag.Keywords, iptagnames(n))
+                                                        cropIPTC.TagAdd(IPTCApplicationTag.Keywords, iptagnames(n))
                                                     Next n
-                                                    Dim CV As XMP.ConvertFromIPTC = New XMP.ConvertFromIPTC(x3, x.DataBase)
+                                                    Dim CV As XMP.ConvertFromIPTC = New XMP.ConvertFromIPTC(cropIPTC, cropXMP.DataBase)
                                                     CV.Import(False, False, True)
-                                                    x3 = Nothing
+                                                    cropIPTC = Nothing
                                                 Else
-                                                    Dim CV As XMP.ConvertFromIPTC = New XMP.ConvertFromIPTC(pIPTC, x.DataBase)
+                                                    Dim CV As XMP.ConvertFromIPTC = New XMP.ConvertFromIPTC(pIPTC, cropXMP.DataBase)
                                                     CV.Import(False, False, True)
                                                 End If
                                             Finally
-                                                x.ResumeEvents()
+                                                cropXMP.ResumeEvents()
                                             End Try
                                     End Select
                                 End If
                                 ' XMP is written only when one of the three options above produced
                                 ' a document.
-                                If x IsNot Nothing Then
-                                    MetaPicture.XMPData = x.BuildXMP(XMP.Optimize.Default)
+                                If cropXMP IsNot Nothing Then
+                                    MetaPicture.XMPData = cropXMP.BuildXMP(XMP.Optimize.Default)
                                 End If
                                 Dim pic = New RenraRia.Picture.Picture(CType(MetaPicture, RenraRia.Picture.MetaPicture), RenraRia.Picture.Type.PNG)
                                 If pic.SaveWithXMP(targetImageFile) Then counter += 1
@@ -464,22 +464,22 @@ Partial Public Class ViewPicture
                                 End If
                                 If fSaveFormat.chkWebPIPTC.Checked Then
                                     If iptagnames.Count > 0 Then
-                                        Dim x3 As New IPTC(pIPTC.Data, _Sequences)
+                                        Dim cropIPTC As New IPTC(pIPTC.Data, _Sequences)
                                         For n As Integer = 0 To iptagnames.Count - 1
-                                            x3.TagAdd(IPTCApplicationTag.Keywords, iptagnames(n))
+                                            cropIPTC.TagAdd(IPTCApplicationTag.Keywords, iptagnames(n))
                                         Next n
-                                        MetaPicture.IPTCData = x3.Data
-                                        x3 = Nothing
+                                        MetaPicture.IPTCData = cropIPTC.Data
+                                        cropIPTC = Nothing
                                     Else
                                         MetaPicture.IPTCData = pIPTC.Data
                                     End If
                                 End If
                                 If fSaveFormat.chkWebPXMP.Checked Then
-                                    Dim x As XMP.Document = _Picture.XMPDocument.CloneMe
-                                    Dim MP As XMP.ConvertFromMP = New XMP.ConvertFromMP(Nothing, x.DataBase, 0, 0) : MP.Delete(False)
-                                    Dim MWG As XMP.ConvertFromMWG = New XMP.ConvertFromMWG(Nothing, x.DataBase) : MWG.Delete(False)
+                                    Dim cropXMP As XMP.Document = _Picture.XMPDocument.CloneMe
+                                    Dim MP As XMP.ConvertFromMP = New XMP.ConvertFromMP(Nothing, cropXMP.DataBase, 0, 0) : MP.Delete(False)
+                                    Dim MWG As XMP.ConvertFromMWG = New XMP.ConvertFromMWG(Nothing, cropXMP.DataBase) : MWG.Delete(False)
                                     MP = Nothing : MWG = Nothing
-                                    MetaPicture.XMPData = New Binary(x.BuildXMP(XMP.Optimize.Default), Nothing, "", BinaryCharSet.Default, -1)
+                                    MetaPicture.XMPData = New Binary(cropXMP.BuildXMP(XMP.Optimize.Default), Nothing, "", BinaryCharSet.Default, -1)
                                 End If
                                 Dim pic = New RenraRia.Picture.Picture(CType(MetaPicture, RenraRia.Picture.MetaPicture), RenraRia.Picture.Type.WEBP)
                                 If pic.SaveWithXMP(targetImageFile) Then counter += 1
@@ -519,22 +519,22 @@ Partial Public Class ViewPicture
                                 End If
                                 If fSaveFormat.chkJXRIPTC.Checked Then
                                     If iptagnames.Count > 0 Then
-                                        Dim x3 As New IPTC(pIPTC.Data, _Sequences)
+                                        Dim cropIPTC As New IPTC(pIPTC.Data, _Sequences)
                                         For n As Integer = 0 To iptagnames.Count - 1
-                                            x3.TagAdd(IPTCApplicationTag.Keywords, iptagnames(n))
+                                            cropIPTC.TagAdd(IPTCApplicationTag.Keywords, iptagnames(n))
                                         Next n
-                                        MetaPicture.IPTCData = x3.Data
-                                        x3 = Nothing
+                                        MetaPicture.IPTCData = cropIPTC.Data
+                                        cropIPTC = Nothing
                                     Else
                                         MetaPicture.IPTCData = pIPTC.Data
                                     End If
                                 End If
                                 If fSaveFormat.chkJXRXMP.Checked Then
-                                    Dim x As XMP.Document = _Picture.XMPDocument.CloneMe
-                                    Dim MP As XMP.ConvertFromMP = New XMP.ConvertFromMP(Nothing, x.DataBase, 0, 0) : MP.Delete(False)
-                                    Dim MWG As XMP.ConvertFromMWG = New XMP.ConvertFromMWG(Nothing, x.DataBase) : MWG.Delete(False)
+                                    Dim cropXMP As XMP.Document = _Picture.XMPDocument.CloneMe
+                                    Dim MP As XMP.ConvertFromMP = New XMP.ConvertFromMP(Nothing, cropXMP.DataBase, 0, 0) : MP.Delete(False)
+                                    Dim MWG As XMP.ConvertFromMWG = New XMP.ConvertFromMWG(Nothing, cropXMP.DataBase) : MWG.Delete(False)
                                     MP = Nothing : MWG = Nothing
-                                    MetaPicture.XMPData = New Binary(x.BuildXMP(XMP.Optimize.Default), Nothing, "", BinaryCharSet.Default, -1)
+                                    MetaPicture.XMPData = New Binary(cropXMP.BuildXMP(XMP.Optimize.Default), Nothing, "", BinaryCharSet.Default, -1)
                                 End If
                                 Dim pic = New RenraRia.Picture.Picture(CType(MetaPicture, RenraRia.Picture.MetaPicture), RenraRia.Picture.Type.JPEGXR)
                                 If pic.SaveWithXMP(targetImageFile) Then counter += 1

@@ -421,16 +421,16 @@ Partial Public Class ViewPicture
 
 #Region " Threadsave invocation "
 
-    Private Delegate Sub DSetText(ByVal h As String)
+    Private Delegate Sub DSetText(ByVal StatusText As String)
     ''' <summary>
     ''' Before the handle exists, the label can be set directly. After that, Invoke runs the setter
     ''' on the UI thread and waits for it to finish.
     ''' </summary>
-    Private Sub SetText(ByVal h As String)
+    Private Sub SetText(ByVal StatusText As String)
         If Not IsHandleCreated Then
-            SetTextClassic(h)
+            SetTextClassic(StatusText)
         Else
-            Invoke(New DSetText(AddressOf SetTextClassic), New Object() {h})
+            Invoke(New DSetText(AddressOf SetTextClassic), New Object() {StatusText})
         End If
     End Sub
 
@@ -439,8 +439,8 @@ Partial Public Class ViewPicture
 
 #Region " Threadsave invocation "
 
-    Private Sub SetTextClassic(ByVal h As String)
-        staSize.Text = h
+    Private Sub SetTextClassic(ByVal StatusText As String)
+        staSize.Text = StatusText
     End Sub
 
 #End Region

@@ -46,20 +46,20 @@ Partial Public Class ViewPicture
     End Sub
 
     Private Sub _ChangeMeta_RotateMirror(fig As WPImage.FigureItem)
-        Dim dr As JPEG.RotateDegrees = JPEG.RotateDegrees.Rotate_0
-        Dim s As Size
+        Dim Rotation As JPEG.RotateDegrees = JPEG.RotateDegrees.Rotate_0
+        Dim PictureSize As Size
 
         Select Case _Picture.Orientation
             Case TiffOrientation.Rotate90
-                dr = JPEG.RotateDegrees.Rotate_270
-                s = New Size(_Picture.Height, _Picture.Width)
+                Rotation = JPEG.RotateDegrees.Rotate_270
+                PictureSize = New Size(_Picture.Height, _Picture.Width)
             Case TiffOrientation.Rotate270
-                dr = JPEG.RotateDegrees.Rotate_90
-                s = New Size(_Picture.Height, _Picture.Width)
+                Rotation = JPEG.RotateDegrees.Rotate_90
+                PictureSize = New Size(_Picture.Height, _Picture.Width)
             Case TiffOrientation.MirrorHorizontalRotate90
-                s = New Size(_Picture.Width, _Picture.Height)
+                PictureSize = New Size(_Picture.Width, _Picture.Height)
             Case Else
-                s = New Size(_Picture.Width, _Picture.Height)
+                PictureSize = New Size(_Picture.Width, _Picture.Height)
         End Select
 
         For Each item As MWGFigureItem In ImageView.GetFiguresByType(GetType(MWGFigureItem), False)
@@ -77,12 +77,12 @@ Partial Public Class ViewPicture
                 dt.AFSize = Size.Ceiling(fig.Dimensions)
                 p = True
             End If
-            If dt.PictureSize <> s Then
-                dt.PictureSize = s
+            If dt.PictureSize <> PictureSize Then
+                dt.PictureSize = PictureSize
                 p = True
             End If
 
-            dt = dt.Rotate(dr)
+            dt = dt.Rotate(Rotation)
 
             If p = True Then
                 item.Region.Data = dt
@@ -106,8 +106,8 @@ Partial Public Class ViewPicture
 
         If n1 <> n2 Then Return False
 
-        For l1 As Integer = 0 To arr1.GetUpperBound(0)
-            If arr1(l1) <> arr2(l1) Then Return False
+        For i As Integer = 0 To arr1.GetUpperBound(0)
+            If arr1(i) <> arr2(i) Then Return False
         Next
 
         Return True
@@ -155,12 +155,12 @@ Partial Public Class ViewPicture
         End If
     End Sub
 
-    Private Sub _FigureSelected(ByVal sender As Object, ByVal Figure As WPImage.FigureItem, ByVal AddToSelection As WPImage.FigureItem, ByVal EvS As WPImage.EventSource) Handles ImageView.FigureSelected
+    Private Sub _FigureSelected(ByVal sender As Object, ByVal Figure As WPImage.FigureItem, ByVal AddToSelection As WPImage.FigureItem, ByVal Source As WPImage.EventSource) Handles ImageView.FigureSelected
         If _InternGroup = True Then Return
 
         staFigure.Text = Figure.Name & "; " & Figure.Origin.X & "-" & Figure.Origin.Y & "; " & Figure.Dimensions.Width & "×" & Figure.Dimensions.Height
 
-        If (EvS And WPImage.EventSource.KeyDown) <> 0 Then GoTo LabelNext
+        If (Source And WPImage.EventSource.KeyDown) <> 0 Then GoTo LabelNext
         If (System.Windows.Forms.Control.ModifierKeys And Keys.Control) = 0 Then GoTo LabelNext
 
         Const GB As Boolean = True
@@ -256,9 +256,9 @@ LabelNext:
         End If
     End Sub
 
-    Private Sub _FigureDeSelected(ByVal sender As Object, ByVal Figure As WPImage.FigureItem, ByVal EvS As WPImage.EventSource) Handles ImageView.FigureDeSelected
+    Private Sub _FigureDeSelected(ByVal sender As Object, ByVal Figure As WPImage.FigureItem, ByVal Source As WPImage.EventSource) Handles ImageView.FigureDeSelected
         If TypeOf Figure Is WPImage.GroupFigure AndAlso (System.Windows.Forms.Control.ModifierKeys And Keys.Control) <> 0 Then
-            If (EvS And WPImage.EventSource.MouseClick) <> 0 Then Return
+            If (Source And WPImage.EventSource.MouseClick) <> 0 Then Return
         End If
 
         staFigure.Text = ""
@@ -268,39 +268,39 @@ LabelNext:
 
         Const GB As Boolean = True
 
-        If (TypeOf Figure Is WPImage.GroupFigure AndAlso EvS <> WPImage.EventSource.EndFrameWork) = GB Then
+        If (TypeOf Figure Is WPImage.GroupFigure AndAlso Source <> WPImage.EventSource.EndFrameWork) = GB Then
             Dim gr As WPImage.GroupFigure
 
             'Gruppe einzeln hinzufügen
-            Dim ft As JPEG.RotateDegrees = JPEG.RotateDegrees.Rotate_0
-            Dim bp As Size
+            Dim Rotation As JPEG.RotateDegrees = JPEG.RotateDegrees.Rotate_0
+            Dim PictureSize As Size
 
             Select Case _Picture.Orientation
                 Case TiffOrientation.Rotate90
-                    ft = JPEG.RotateDegrees.Rotate_270
-                    bp = New Size(_Picture.Height, _Picture.Width)
+                    Rotation = JPEG.RotateDegrees.Rotate_270
+                    PictureSize = New Size(_Picture.Height, _Picture.Width)
                 Case TiffOrientation.Rotate270
-                    ft = JPEG.RotateDegrees.Rotate_90
-                    bp = New Size(_Picture.Height, _Picture.Width)
+                    Rotation = JPEG.RotateDegrees.Rotate_90
+                    PictureSize = New Size(_Picture.Height, _Picture.Width)
                 Case TiffOrientation.MirrorHorizontalRotate90
-                    bp = New Size(_Picture.Width, _Picture.Height)
+                    PictureSize = New Size(_Picture.Width, _Picture.Height)
                 Case Else
-                    bp = New Size(_Picture.Width, _Picture.Height)
+                    PictureSize = New Size(_Picture.Width, _Picture.Height)
             End Select
 
 
             gr = DirectCast(Figure, WPImage.GroupFigure)
-            Dim mih As Boolean = False
+            Dim RegionMoved As Boolean = False
             For Each item As WPImage.FigureItem In gr.Figures
                 If item.Name = _InternalName Then
                     _RestoreMWGFigure(item)
                 ElseIf TypeOf item Is MWGFigureItem Then
-                    _ChangeMeta_RotateMirror(DirectCast(item, MWGFigureItem), bp, ft)
-                    mih = True
+                    _ChangeMeta_RotateMirror(DirectCast(item, MWGFigureItem), PictureSize, Rotation)
+                    RegionMoved = True
                 End If
                 ImageView.AddFigure(item)
             Next
-            If mih = True Then
+            If RegionMoved = True Then
                 SetDirty(ChangeType.IPTC Or ChangeType.XMP)
             End If
 
@@ -323,7 +323,7 @@ LabelNext:
 
         If Figure.Name.StartsWith(_MWGMarkerPrefix) = True Then
 
-            Dim fg As WPImage.LabelFigure = _GetFirmLabelByDraw(Figure)
+            Dim FirmLabel As WPImage.LabelFigure = _GetFirmLabelByDraw(Figure)
             Dim mwg As MWGFigureItem = _GetMWGFigure(Figure)
             If mwg Is Nothing Then Return
 
@@ -386,15 +386,15 @@ jumpNext:
         If TypeOf fig Is WPImage.GroupFigure Then
             If System.Windows.Forms.Control.ModifierKeys = Keys.Control Then
                 Dim gr As WPImage.GroupFigure = CType(fig, WPImage.GroupFigure)
-                Dim ft As WPImage.FigureItem = gr.GetChildAtPoint(ImageView.PointToImage(e.Location))
-                If ft IsNot Nothing Then
-                    ImageView.AddFigure(ft)
-                    gr.Figures.Remove(ft)
+                Dim Child As WPImage.FigureItem = gr.GetChildAtPoint(ImageView.PointToImage(e.Location))
+                If Child IsNot Nothing Then
+                    ImageView.AddFigure(Child)
+                    gr.Figures.Remove(Child)
 
                     For Each item As WPImage.FigureItem In gr.Figures
                         If Not TypeOf item Is MWGFigureItem Then Continue For
-                        Dim mf As MWGFigureItem = CType(item, MWGFigureItem)
-                        If mf.ParentFigure IsNot ft Then Continue For
+                        Dim MWGItem As MWGFigureItem = CType(item, MWGFigureItem)
+                        If MWGItem.ParentFigure IsNot Child Then Continue For
                         ImageView.AddFigure(item)
                         gr.Figures.Remove(item)
                         SetDirty(ChangeType.IPTC Or ChangeType.XMP)
@@ -403,20 +403,20 @@ jumpNext:
 
                     If gr.Figures.Count <= 2 Then
 
-                        Dim gq As Boolean
+                        Dim HasMWGItem As Boolean
                         For Each item As WPImage.FigureItem In gr.Figures
-                            If TypeOf item Is MWGFigureItem Then gq = True
+                            If TypeOf item Is MWGFigureItem Then HasMWGItem = True
                         Next
 
-                        If gq = True OrElse gr.Figures.Count <= 1 Then
-                            Dim fj As WPImage.FigureItem = gr.Figures(0)
+                        If HasMWGItem = True OrElse gr.Figures.Count <= 1 Then
+                            Dim FirstFigure As WPImage.FigureItem = gr.Figures(0)
 
                             For Each item As WPImage.FigureItem In gr.Figures
                                 ImageView.AddFigure(item)
                             Next
                             gr.Figures.Clear()
                             ImageView.RemoveFigure(fig, False)
-                            ImageView.SelectFigure(fj, True)
+                            ImageView.SelectFigure(FirstFigure, True)
                         End If
                     End If
                 End If
