@@ -217,11 +217,11 @@ Partial Public Class frmStereo
                 _LeftImage = New RenraRia.Picture.Picture(Files(0), False, False)
             Else
                 Dim Info As Thumbnail.PictureInfo = Nothing
-                Dim t As RenraRia.File.FileInfo = _Source.GetFileFocus(Info)
-                If t Is Nothing Then
+                Dim focusFile As RenraRia.File.FileInfo = _Source.GetFileFocus(Info)
+                If focusFile Is Nothing Then
                     Return
                 End If
-                File = t
+                File = focusFile
                 If String.IsNullOrEmpty(File.FullName) Then
                     Return
                 End If
@@ -249,26 +249,26 @@ Partial Public Class frmStereo
                     Dim mpo As RenraRia.Picture.JPEG = CType(_LeftImage.SourceClass, RenraRia.Picture.JPEG)
                     Dim page As RenraRia.Picture.JPEG = mpo.Page(_LeftImageNr)
                     imgLeft.Image = page.Picture
-                    Dim idf As RenraRia.Picture.IFD = page.MPOPropertyIFD
-                    If idf.TagExists(RenraRia.Picture.ExifTag.MPConvergenceAngle) Then
-                        numLeftAngle.Value = CDec(CType(idf.Tag(RenraRia.Picture.ExifTag.MPConvergenceAngle).Value, RenraRia.Types.Bruch).ToDouble)
+                    Dim propertyIFD As RenraRia.Picture.IFD = page.MPOPropertyIFD
+                    If propertyIFD.TagExists(RenraRia.Picture.ExifTag.MPConvergenceAngle) Then
+                        numLeftAngle.Value = CDec(CType(propertyIFD.Tag(RenraRia.Picture.ExifTag.MPConvergenceAngle).Value, RenraRia.Types.Bruch).ToDouble)
                     Else
                         numLeftAngle.Value = 0
                     End If
-                    If idf.TagExists(RenraRia.Picture.ExifTag.MPBaselineLength) Then
-                        numDistance.Value = CDec(CType(idf.Tag(RenraRia.Picture.ExifTag.MPBaselineLength).Value, RenraRia.Types.Bruch).ToDouble)
+                    If propertyIFD.TagExists(RenraRia.Picture.ExifTag.MPBaselineLength) Then
+                        numDistance.Value = CDec(CType(propertyIFD.Tag(RenraRia.Picture.ExifTag.MPBaselineLength).Value, RenraRia.Types.Bruch).ToDouble)
                     End If
-                    idf = Nothing
+                    propertyIFD = Nothing
                     page = Nothing
                     page = mpo.Page(_RightImageNr)
                     imgRight.Image = page.Picture
-                    idf = page.MPOPropertyIFD
-                    If idf.TagExists(RenraRia.Picture.ExifTag.MPConvergenceAngle) Then
-                        numRightAngle.Value = CDec(CType(idf.Tag(RenraRia.Picture.ExifTag.MPConvergenceAngle).Value, RenraRia.Types.Bruch).ToDouble)
+                    propertyIFD = page.MPOPropertyIFD
+                    If propertyIFD.TagExists(RenraRia.Picture.ExifTag.MPConvergenceAngle) Then
+                        numRightAngle.Value = CDec(CType(propertyIFD.Tag(RenraRia.Picture.ExifTag.MPConvergenceAngle).Value, RenraRia.Types.Bruch).ToDouble)
                     Else
                         numRightAngle.Value = 0
                     End If
-                    idf = Nothing
+                    propertyIFD = Nothing
                     page = Nothing
                 Case Else
                     numLeftAngle.Value = 0
@@ -323,31 +323,31 @@ Partial Public Class frmStereo
 
     Public Sub CaptionPicture()
 
-        Dim t As String
+        Dim captionText As String
 
         If _LeftImage IsNot Nothing Then
-            t = "1. " & IO.Path.GetFileName(_LeftImage.FileName)
+            captionText = "1. " & IO.Path.GetFileName(_LeftImage.FileName)
             If _LeftImageNr > -1 Then
-                t = t & "; Nr: " & _LeftImageNr.ToString
+                captionText = captionText & "; Nr: " & _LeftImageNr.ToString
             End If
-            t &= ", 3D: "
+            captionText &= ", 3D: "
         Else
-            t = "Nothing"
+            captionText = "Nothing"
         End If
         If _RightImage IsNot Nothing Then
 
-            t = t & "    2. " & IO.Path.GetFileName(_RightImage.FileName)
+            captionText = captionText & "    2. " & IO.Path.GetFileName(_RightImage.FileName)
             If _RightImageNr > -1 Then
-                t = t & "; Nr: " & _RightImageNr.ToString
+                captionText = captionText & "; Nr: " & _RightImageNr.ToString
             End If
-            t &= "\"
+            captionText &= "\"
         ElseIf _RightImageNr <> -1 Then
-            t = t & "    2. " & _RightImageNr & "\"
+            captionText = captionText & "    2. " & _RightImageNr & "\"
         Else
-            t &= "Xįɜ"
+            captionText &= "Xįɜ"
         End If
 
-        Caption(t)
+        Caption(captionText)
 
     End Sub
 
@@ -370,8 +370,8 @@ Partial Public Class frmStereo
                 If Not String.IsNullOrEmpty(FileName) Then
                     .InitialDirectory = IO.Path.GetDirectoryName(FileName)
                     ' Standard Extension setzen.
-                    Dim s As String = IO.Path.GetExtension(FileName).ToLower
-                    Select Case s
+                    Dim extension As String = IO.Path.GetExtension(FileName).ToLower
+                    Select Case extension
                         Case "*.jpg"
                             .FilterIndex = 2
                         Case "*.jpeg"

@@ -7,19 +7,19 @@ Partial Public Class frmStereo
     Inherits Form
     Implements ILocalizationResource
 
-    Private Sub img3DView_FigureResize(sender As Object, name As WPImage.FigureItem) Handles img3DView.FigureResize
+    Private Sub img3DView_FigureResize(sender As Object, figure As WPImage.FigureItem) Handles img3DView.FigureResize
 
-        Select Case name.Name
+        Select Case figure.Name
             Case Captions.Configuration.CropEntry
-                numCropWidth.Value = name.Dimensions.Width
-                numCropHeight.Value = name.Dimensions.Height
+                numCropWidth.Value = figure.Dimensions.Width
+                numCropHeight.Value = figure.Dimensions.Height
         End Select
 
     End Sub
 
-    Private Sub img3DView_FigureSelected(sender As Object, name As WPImage.FigureItem, colission As WPImage.FigureItem, by As WPImage.EventSource) Handles img3DView.FigureSelected
+    Private Sub img3DView_FigureSelected(sender As Object, figure As WPImage.FigureItem, colission As WPImage.FigureItem, source As WPImage.EventSource) Handles img3DView.FigureSelected
 
-        Select Case name.Name
+        Select Case figure.Name
             Case ""
                 labAdjustX.Enabled = True
                 labAdjustY.Enabled = True
@@ -29,9 +29,9 @@ Partial Public Class frmStereo
 
     End Sub
 
-    Private Sub img3DView_FigureDeSelected(sender As Object, name As WPImage.FigureItem, by As WPImage.EventSource) Handles img3DView.FigureDeSelected
+    Private Sub img3DView_FigureDeSelected(sender As Object, figure As WPImage.FigureItem, source As WPImage.EventSource) Handles img3DView.FigureDeSelected
 
-        Select Case name.Name
+        Select Case figure.Name
             Case Captions.Configuration.CropEntry
                 btnCropEntry.Checked = False
             Case ""
@@ -43,13 +43,13 @@ Partial Public Class frmStereo
 
     End Sub
 
-    Private Sub UpdateAnaglyph(e As WPImage.FigureItem)
+    Private Sub UpdateAnaglyph(figure As WPImage.FigureItem)
 
-        Dim ar = Rectangle.Truncate(e.ActionBounds)
-        numAdjustX.Value = ar.X
-        numAdjustY.Value = ar.Y
+        Dim bounds = Rectangle.Truncate(figure.ActionBounds)
+        numAdjustX.Value = bounds.X
+        numAdjustY.Value = bounds.Y
 
-        If TypeOf e Is WPImage.PictureFigure Then Return
+        If TypeOf figure Is WPImage.PictureFigure Then Return
 
         Dim bmp As Bitmap = CType(img3DView.Image, Bitmap)
 
@@ -62,53 +62,53 @@ Partial Public Class frmStereo
         Dim rectLayer1 As New Rectangle(Point.Empty, imgLeft.Image.Size)
         Dim rectLayer2 As New Rectangle(Point.Empty, imgRight.Image.Size)
 
-        If ar.X < 0 Then rectLayer2.X = -ar.X
-        If ar.X > 0 Then rectLayer1.X = ar.X
+        If bounds.X < 0 Then rectLayer2.X = -bounds.X
+        If bounds.X > 0 Then rectLayer1.X = bounds.X
 
-        If ar.Y < 0 Then rectLayer2.Y = -ar.Y
-        If ar.Y > 0 Then rectLayer1.Y = ar.Y
+        If bounds.Y < 0 Then rectLayer2.Y = -bounds.Y
+        If bounds.Y > 0 Then rectLayer1.Y = bounds.Y
 
         ValteVel.InCopy(bmp, rectLayer1, CType(imgLeft.Image, Bitmap), rectLayer2, ValteVel.LayerType.Red, ValteVel.PixelLink.SET)
 
     End Sub
 
-    Private Sub numCropLocation_ValueChanged(sender As Object, name As EventArgs) Handles numCropX.ValueChanged, numCropY.ValueChanged
+    Private Sub numCropLocation_ValueChanged(sender As Object, e As EventArgs) Handles numCropX.ValueChanged, numCropY.ValueChanged
 
-        Dim da = img3DView.SelectedFigure()
+        Dim cropFigure = img3DView.SelectedFigure()
 
-        If da IsNot Nothing Then
-            If da.Name <> Captions.Configuration.CropEntry Then Return
-            Dim nAlignment = da.OriginPosition
-            da.OriginPosition = ContentAlignment.TopLeft
-            da.Origin = New PointF(CSng(numCropX.Value), CSng(numCropY.Value))
-            da.OriginPosition = nAlignment
+        If cropFigure IsNot Nothing Then
+            If cropFigure.Name <> Captions.Configuration.CropEntry Then Return
+            Dim nAlignment = cropFigure.OriginPosition
+            cropFigure.OriginPosition = ContentAlignment.TopLeft
+            cropFigure.Origin = New PointF(CSng(numCropX.Value), CSng(numCropY.Value))
+            cropFigure.OriginPosition = nAlignment
             img3DView.Invalidate()
             img3DView.Update()
         End If
 
     End Sub
 
-    Private Sub numCropSize_ValueChanged(sender As Object, name As EventArgs) Handles numCropWidth.ValueChanged, numCropHeight.ValueChanged
+    Private Sub numCropSize_ValueChanged(sender As Object, e As EventArgs) Handles numCropWidth.ValueChanged, numCropHeight.ValueChanged
 
-        Dim da = img3DView.SelectedFigure()
+        Dim cropFigure = img3DView.SelectedFigure()
 
-        If da IsNot Nothing Then
-            If da.Name <> Captions.Configuration.CropEntry Then Return
-            Dim nAlignment = da.OriginPosition
-            da.OriginPosition = ContentAlignment.TopLeft
-            da.Dimensions = New SizeF(CSng(numCropWidth.Value), CSng(numCropHeight.Value))
-            da.OriginPosition = nAlignment
+        If cropFigure IsNot Nothing Then
+            If cropFigure.Name <> Captions.Configuration.CropEntry Then Return
+            Dim nAlignment = cropFigure.OriginPosition
+            cropFigure.OriginPosition = ContentAlignment.TopLeft
+            cropFigure.Dimensions = New SizeF(CSng(numCropWidth.Value), CSng(numCropHeight.Value))
+            cropFigure.OriginPosition = nAlignment
             img3DView.Invalidate()
             img3DView.Update()
         End If
 
     End Sub
 
-    Private Sub img3DView_FigureMove(sender As Object, name As WPImage.FigureItem, by As Boolean) Handles img3DView.FigureMove
+    Private Sub img3DView_FigureMove(sender As Object, figure As WPImage.FigureItem, moved As Boolean) Handles img3DView.FigureMove
 
-        Select Case name.Name
+        Select Case figure.Name
             Case Captions.Configuration.CropEntry
-                Dim rect = Rectangle.Truncate(name.ActionBounds)
+                Dim rect = Rectangle.Truncate(figure.ActionBounds)
                 Try
                     numCropX.Value = rect.X
                     numCropY.Value = rect.Y
@@ -117,7 +117,7 @@ Partial Public Class frmStereo
                 End Try
 
             Case Else
-                UpdateAnaglyph(name)
+                UpdateAnaglyph(figure)
         End Select
 
     End Sub
@@ -148,7 +148,7 @@ Partial Public Class frmStereo
 
     End Sub
 
-    Private Sub Image_SizeChanged(sender As Object, name As EventArgs) Handles img3DView.SizeChanged, imgLeft.SizeChanged, imgRight.SizeChanged
+    Private Sub Image_SizeChanged(sender As Object, e As EventArgs) Handles img3DView.SizeChanged, imgLeft.SizeChanged, imgRight.SizeChanged
 
         With CType(sender, WPImage)
             .Refresh()
@@ -156,7 +156,7 @@ Partial Public Class frmStereo
 
     End Sub
 
-    Private Sub btnCropEntry_CheckedChanged(sender As Object, name As ColorButton.CheckedEventArgs) Handles btnCropEntry.CheckedChanged
+    Private Sub btnCropEntry_CheckedChanged(sender As Object, e As ColorButton.CheckedEventArgs) Handles btnCropEntry.CheckedChanged
 
         Const enable = True
 
@@ -173,31 +173,31 @@ Partial Public Class frmStereo
                 numCropWidth.Enabled = enable
                 numCropHeight.Enabled = enable
 
-                Dim v = img3DView.GetFiguresByName("", False)
-                Dim iLast = v.Count
+                Dim pictureFigures = img3DView.GetFiguresByName("", False)
+                Dim iLast = pictureFigures.Count
 
                 If iLast <> 0 Then
 
-                    Dim z = Rectangle.Truncate(v(0).ActionBounds)
+                    Dim pictureBounds = Rectangle.Truncate(pictureFigures(0).ActionBounds)
                     Dim rect = New Rectangle(0, 0, img3DView.Image.Width, img3DView.Image.Height)
 
-                    Dim Y = Rectangle.Intersect(rect, z)
-                    Dim p As New Point(Math.Max(z.X, Y.X) + (Y.Width >> 1), Math.Max(z.Y, Y.Y) + (Y.Height >> 1))
+                    Dim cropBounds = Rectangle.Intersect(rect, pictureBounds)
+                    Dim p As New Point(Math.Max(pictureBounds.X, cropBounds.X) + (cropBounds.Width >> 1), Math.Max(pictureBounds.Y, cropBounds.Y) + (cropBounds.Height >> 1))
 
-                    Dim figure As New WPImage.RectangleFigure(p, Y.Size, New Pen(Brushes.Blue, 2), Captions.Configuration.CropEntry, Y, False)
+                    Dim figure As New WPImage.RectangleFigure(p, cropBounds.Size, New Pen(Brushes.Blue, 2), Captions.Configuration.CropEntry, cropBounds, False)
 
                     img3DView.Figures.Add(figure)
 
                     Dim rectLayer = Rectangle.Truncate(figure.ActionBounds)
 
-                    numCropX.Minimum = -2147483648
-                    numCropX.Maximum = 2147483647
-                    numCropY.Minimum = -2147483648
-                    numCropY.Maximum = 2147483647
-                    numCropWidth.Minimum = -2147483648
-                    numCropWidth.Maximum = 2147483647
-                    numCropHeight.Minimum = -2147483648
-                    numCropHeight.Maximum = 2147483647
+                    numCropX.Minimum = Integer.MinValue
+                    numCropX.Maximum = Integer.MaxValue
+                    numCropY.Minimum = Integer.MinValue
+                    numCropY.Maximum = Integer.MaxValue
+                    numCropWidth.Minimum = Integer.MinValue
+                    numCropWidth.Maximum = Integer.MaxValue
+                    numCropHeight.Minimum = Integer.MinValue
+                    numCropHeight.Maximum = Integer.MaxValue
 
                     numCropX.Value = rectLayer.X
                     numCropY.Value = rectLayer.Y
@@ -233,26 +233,26 @@ Partial Public Class frmStereo
 
     End Sub
 
-    Private Sub btnCrop_Click(sender As Object, name As EventArgs) Handles btnCrop.Click
+    Private Sub btnCrop_Click(sender As Object, e As EventArgs) Handles btnCrop.Click
 
-        Dim da0 = img3DView.SelectedFigure()
+        Dim selectedFigure = img3DView.SelectedFigure()
 
-        If da0 Is Nothing Then Return
+        If selectedFigure Is Nothing Then Return
 
-        Dim v = img3DView.GetFiguresByName("", False)
+        Dim pictureFigures = img3DView.GetFiguresByName("", False)
 
-        If v.Count = 0 Then Return
+        If pictureFigures.Count = 0 Then Return
 
-        Dim z = Rectangle.Truncate(v(0).ActionBounds)
+        Dim pictureBounds = Rectangle.Truncate(pictureFigures(0).ActionBounds)
         Dim rect As Rectangle
 
-        Select Case da0.Name
+        Select Case selectedFigure.Name
             Case Captions.Configuration.CropEntry
-                rect = Rectangle.Truncate(da0.ActionBounds)
+                rect = Rectangle.Truncate(selectedFigure.ActionBounds)
                 btnCropEntry.Checked = False
             Case Else
                 rect = New Rectangle(0, 0, img3DView.Image.Width, img3DView.Image.Height)
-                rect = Rectangle.Intersect(rect, z)
+                rect = Rectangle.Intersect(rect, pictureBounds)
         End Select
 
         Dim bmp As Bitmap
@@ -283,7 +283,7 @@ Partial Public Class frmStereo
             g.CompositingQuality = Drawing2D.CompositingQuality.HighQuality
             g.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
             g.DrawImage(bmp, New Rectangle(Point.Empty, rect.Size),
-                        New Rectangle(Point.Subtract(rect.Location, CType(z.Location, Size)), rect.Size), GraphicsUnit.Pixel)
+                        New Rectangle(Point.Subtract(rect.Location, CType(pictureBounds.Location, Size)), rect.Size), GraphicsUnit.Pixel)
 
         End Using
 
@@ -297,7 +297,7 @@ Partial Public Class frmStereo
 
     End Sub
 
-    Private Sub btnImageSwap_Click(sender As Object, name As EventArgs) Handles btnImageSwap.Click
+    Private Sub btnImageSwap_Click(sender As Object, e As EventArgs) Handles btnImageSwap.Click
 
         Dim Tmp As Picture, iNr As Integer, img As Image
 
@@ -319,7 +319,7 @@ Partial Public Class frmStereo
 
     End Sub
 
-    Private Sub OnPictureLoaded(name As Thumbnail.PictureInfo)
+    Private Sub OnPictureLoaded(info As Thumbnail.PictureInfo)
 
         _Dirty = False
 
@@ -329,7 +329,7 @@ Partial Public Class frmStereo
 
     End Sub
 
-    Private Sub btnLeftOpen_Click(sender As Object, name As EventArgs) Handles btnLeftOpen.Click
+    Private Sub btnLeftOpen_Click(sender As Object, e As EventArgs) Handles btnLeftOpen.Click
 
         Dim sFile As String = ""
 
@@ -406,7 +406,7 @@ Partial Public Class frmStereo
 
     End Sub
 
-    Private Sub btnRightOpen_Click(sender As Object, name As EventArgs) Handles btnRightOpen.Click
+    Private Sub btnRightOpen_Click(sender As Object, e As EventArgs) Handles btnRightOpen.Click
 
         Dim sFile As String = ""
 

@@ -80,13 +80,13 @@ Partial Public Class frmStereo : Inherits Form : Implements ILocalizationResourc
 #Region "btnLeftZoom_ZoomFactorChanged"
 
     Private Sub btnLeftZoom_ZoomFactorChanged(ByVal sender As Object, ByVal e As WPImage.WPImageEventArgs) Handles imgLeft.ZoomFactorChanged
-        Dim fct As Double = imgLeft.ZoomFactor
-        Select Case fct
+        Dim zoom As Double = imgLeft.ZoomFactor
+        Select Case zoom
             Case -1
                 btnLeftZoom.Checked = False
             Case Else
                 If Not btnLeftZoom.Checked Then btnLeftZoom.Checked = True
-                _LeftZoomFaktor = fct
+                _LeftZoomFaktor = zoom
         End Select
     End Sub
 
@@ -99,13 +99,13 @@ Partial Public Class frmStereo : Inherits Form : Implements ILocalizationResourc
 #Region "btnRightZoom_ZoomFactorChanged"
 
     Private Sub btnRightZoom_ZoomFactorChanged(ByVal sender As Object, ByVal e As WPImage.WPImageEventArgs) Handles imgRight.ZoomFactorChanged
-        Dim fct As Double = imgRight.ZoomFactor
-        Select Case fct
+        Dim zoom As Double = imgRight.ZoomFactor
+        Select Case zoom
             Case -1
                 btnRightZoom.Checked = False
             Case Else
                 If Not btnRightZoom.Checked Then btnRightZoom.Checked = True
-                _RightZoomFaktor = fct
+                _RightZoomFaktor = zoom
         End Select
     End Sub
 
@@ -198,7 +198,7 @@ Partial Public Class frmStereo : Inherits Form : Implements ILocalizationResourc
 #Region "cmbCropFormat_SelectionChangeCommitted"
 
     Private Sub cmbCropFormat_SelectionChangeCommitted(ByVal sender As Object, ByVal e As EventArgs) Handles cmbCropFormat.SelectionChangeCommitted
-        Dim dim1 As SizeF
+        Dim cropSize As SizeF
         Dim fig As WPImage.FigureItem = img3DView.SelectedFigure()
         Select Case True
             Case fig Is Nothing : Exit Sub
@@ -208,51 +208,51 @@ Partial Public Class frmStereo : Inherits Form : Implements ILocalizationResourc
         'Größe anpassen
         Select Case cmbCropFormat.SelectedIndex
             Case 0 : 'Ratio 16/9
-                dim1 = New SizeF(fig.Dimensions.Width, fig.Dimensions.Width / 16 * 9)
+                cropSize = New SizeF(fig.Dimensions.Width, fig.Dimensions.Width / 16 * 9)
             Case 1 : 'Ratio 3/2
-                dim1 = New SizeF(fig.Dimensions.Width, fig.Dimensions.Width / 3 * 2)
+                cropSize = New SizeF(fig.Dimensions.Width, fig.Dimensions.Width / 3 * 2)
             Case 2 : 'Ratio 4/3
-                dim1 = New SizeF(fig.Dimensions.Width, fig.Dimensions.Width / 4 * 3)
+                cropSize = New SizeF(fig.Dimensions.Width, fig.Dimensions.Width / 4 * 3)
             Case 3 : 'Ratio 1.414
-                dim1 = New SizeF(fig.Dimensions.Width, CSng(fig.Dimensions.Width / Math.Sqrt(2)))
+                cropSize = New SizeF(fig.Dimensions.Width, CSng(fig.Dimensions.Width / Math.Sqrt(2)))
             Case 4 : 'Ratio 1
-                dim1 = New SizeF(fig.Dimensions.Width, fig.Dimensions.Width)
+                cropSize = New SizeF(fig.Dimensions.Width, fig.Dimensions.Width)
 
             Case 5 : 'Ratio 9/16
-                dim1 = New SizeF(fig.Dimensions.Height / 16 * 9, fig.Dimensions.Height)
+                cropSize = New SizeF(fig.Dimensions.Height / 16 * 9, fig.Dimensions.Height)
             Case 6 : 'Ratio 2/3
-                dim1 = New SizeF(fig.Dimensions.Height / 3 * 2, fig.Dimensions.Height)
+                cropSize = New SizeF(fig.Dimensions.Height / 3 * 2, fig.Dimensions.Height)
             Case 7 : 'Ratio 3/4
-                dim1 = New SizeF(fig.Dimensions.Height / 4 * 3, fig.Dimensions.Height)
+                cropSize = New SizeF(fig.Dimensions.Height / 4 * 3, fig.Dimensions.Height)
             Case 8 : 'Ratio 1.414
-                dim1 = New SizeF(CSng(fig.Dimensions.Height / Math.Sqrt(2)), fig.Dimensions.Height)
+                cropSize = New SizeF(CSng(fig.Dimensions.Height / Math.Sqrt(2)), fig.Dimensions.Height)
             Case 9 : 'Ratio 1
-                dim1 = New SizeF(fig.Dimensions.Height, fig.Dimensions.Height)
+                cropSize = New SizeF(fig.Dimensions.Height, fig.Dimensions.Height)
         End Select
-        If fig.Dimensions <> dim1 Then fig.Dimensions = dim1
+        If fig.Dimensions <> cropSize Then fig.Dimensions = cropSize
         Select Case cmbCropFormat.SelectedIndex
             Case 10 : 'Orientation Landscape
-                dim1 = New SizeF(fig.Dimensions.Height * 16 / 9, fig.Dimensions.Height)
+                cropSize = New SizeF(fig.Dimensions.Height * 16 / 9, fig.Dimensions.Height)
             Case 11 : 'Orientation Landscape
-                dim1 = New SizeF(fig.Dimensions.Height * 3 / 2, fig.Dimensions.Height)
+                cropSize = New SizeF(fig.Dimensions.Height * 3 / 2, fig.Dimensions.Height)
             Case 12 : 'Orientation Landscape
-                dim1 = New SizeF(fig.Dimensions.Height * 4 / 3, fig.Dimensions.Height)
+                cropSize = New SizeF(fig.Dimensions.Height * 4 / 3, fig.Dimensions.Height)
             Case 13 : 'Orientation Landscape
-                dim1 = New SizeF(CSng(fig.Dimensions.Height * Math.Sqrt(2)), fig.Dimensions.Height)
+                cropSize = New SizeF(CSng(fig.Dimensions.Height * Math.Sqrt(2)), fig.Dimensions.Height)
             Case 14 : 'Orientation Landscape
-                dim1 = New SizeF(fig.Dimensions.Height, fig.Dimensions.Height)
+                cropSize = New SizeF(fig.Dimensions.Height, fig.Dimensions.Height)
 
             Case 15 : 'Orientation Portrait
-                dim1 = New SizeF(fig.Dimensions.Width, fig.Dimensions.Width * 16 / 9)
+                cropSize = New SizeF(fig.Dimensions.Width, fig.Dimensions.Width * 16 / 9)
             Case 16 : 'Orientation Portrait
-                dim1 = New SizeF(fig.Dimensions.Width, fig.Dimensions.Width * 3 / 2)
+                cropSize = New SizeF(fig.Dimensions.Width, fig.Dimensions.Width * 3 / 2)
             Case 17 : 'Orientation Portrait
-                dim1 = New SizeF(fig.Dimensions.Width, fig.Dimensions.Width * 4 / 3)
+                cropSize = New SizeF(fig.Dimensions.Width, fig.Dimensions.Width * 4 / 3)
             Case 18 : 'Orientation Portrait
-                dim1 = New SizeF(fig.Dimensions.Width, CSng(fig.Dimensions.Width * Math.Sqrt(2)))
+                cropSize = New SizeF(fig.Dimensions.Width, CSng(fig.Dimensions.Width * Math.Sqrt(2)))
             Case 19 : 'Orientation Portrait
         End Select
-        If fig.Dimensions <> dim1 Then fig.Dimensions = dim1
+        If fig.Dimensions <> cropSize Then fig.Dimensions = cropSize
         'Einstellen Größe in NumericUpDown
         With fig.Dimensions
             numCropWidth.Value = CDec(.Width)
