@@ -450,26 +450,26 @@ jumpNext:
     Private Sub mnuAFDataMirrorVertical_CheckedChanged(sender As Object, e As EventArgs) Handles mnuAFDataMirrorVertical.CheckedChanged
         If _AFDataIntern = True Then Return
         Try
-            Dim file1 As INI.FileBase = AppFunctions.PropertyFile()
-            file1.SectionAddIfNotExist(_IFD1, True)
+            Dim propertyFile As INI.FileBase = AppFunctions.PropertyFile()
+            propertyFile.SectionAddIfNotExist(_AFMirrorSection, True)
 
-            Dim s1 As INI.Section = file1.Item(_IFD1, True), d1 As String = Nothing
+            Dim section As INI.Section = propertyFile.Item(_AFMirrorSection, True), cameraKey As String = Nothing
             Dim exifPage As IFD = _Exif.Page(0), tag As IFDTag = exifPage.Tag(ExifTag.Make)
 
             If Not tag Is Nothing Then
-                d1 = CType(tag.Value, String).Trim(ChrW(&H0))
+                cameraKey = CType(tag.Value, String).Trim(ChrW(&H0))
                 tag = exifPage.Tag(ExifTag.Model)
 
                 If Not tag Is Nothing Then
-                    d1 &= _4_7DiagonalSlash & CType(tag.Value, String).Trim(ChrW(&H0))
+                    cameraKey &= _KeySeparator & CType(tag.Value, String).Trim(ChrW(&H0))
 
-                    d1 = d1.Replace(ChrW(0), "°"c).Replace(_DFs, "").Replace(_DFv, "") & _4_7DiagonalSlash
+                    cameraKey = cameraKey.Replace(ChrW(0), "°"c).Replace(_FormFeed, "").Replace(_VerticalTab, "") & _KeySeparator
                 End If
 
             End If
 
-            If String.IsNullOrEmpty(d1) = False Then
-                s1.Key(d1) = mnuAFDataMirrorVertical.Checked
+            If String.IsNullOrEmpty(cameraKey) = False Then
+                section.Key(cameraKey) = mnuAFDataMirrorVertical.Checked
             End If
         Catch
 

@@ -173,8 +173,8 @@ Partial Public Class ViewPicture
                             _src = CStr(CameraTag.Value).Trim({Chr(0)})
                             CameraTag = ifd0.Tag(ExifTag.Model)
                             If Not CameraTag Is Nothing Then
-                                _src = _src & _4_7DiagonalSlash & CStr(CameraTag.Value).Trim({Chr(0)})
-                                _src = _src.Replace(Chr(0), "°"c).Replace(_DFs, "").Replace(_DFv, "") & _4_7DiagonalSlash
+                                _src = _src & _KeySeparator & CStr(CameraTag.Value).Trim({Chr(0)})
+                                _src = _src.Replace(Chr(0), "°"c).Replace(_FormFeed, "").Replace(_VerticalTab, "") & _KeySeparator
                             End If
                         End If
                         If String.IsNullOrEmpty(_src) = False Then

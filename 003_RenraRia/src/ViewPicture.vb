@@ -94,12 +94,12 @@ Partial Public Class ViewPicture
     Private _TopMost As Boolean
 
     ' Einstellungen: Abschnitt für gespiegelte AF-Felder je Kamera, Schlüssel "Hersteller/Modell/".
-    Private Const _IFD1 As String = "AFDataMirrorVertical"
-    Private Const MOD_STRING As String = _IFD1
+    Private Const _AFMirrorSection As String = "AFDataMirrorVertical"
+    Private Const MOD_STRING As String = _AFMirrorSection
     Private Const MOD_AUTHOR As String = "IxteRio"
-    Private Const _4_7DiagonalSlash As String = "/"
-    Private Shared ReadOnly _DFs As String = ChrW(12)
-    Private Shared ReadOnly _DFv As String = ChrW(11)
+    Private Const _KeySeparator As String = "/"
+    Private Shared ReadOnly _FormFeed As String = ChrW(12)
+    Private Shared ReadOnly _VerticalTab As String = ChrW(11)
     ' Einstellungen des Fensters: Schlüssel für Stift, Schriftgröße und Schrift der Bearbeitung.
     Private Const _PenWidthKey As String = "WorkPenWidth"
     Private Const _FontSizeKey As String = "WorkFontSize"
