@@ -232,12 +232,12 @@ Partial Public Class ViewPicture
 
                     'AF-Data
                     If mnuViewAFFields.Checked = True Then
-                        DrawFocusFields(_Exif.GetAFData, mnuViewActiveAFFields.Checked, _Orientation, WdSz, _ActualSize, _AFGoodPen, _AFBadPen, New Pen(Color.FromArgb(128, Color.White), 2), _AFPreDefinedGoodPen, _AFPreDefinedBadPen)
+                        DrawFocusFields(_Exif.GetAFData, mnuViewActiveAFFields.Checked, _Orientation, _AFFigureName, _ActualSize, _AFGoodPen, _AFBadPen, New Pen(Color.FromArgb(128, Color.White), 2), _AFPreDefinedGoodPen, _AFPreDefinedBadPen)
                     End If
 
                     'FaceDetect
                     If mnuViewFaceDetect.Checked = True Then
-                        DrawFocusFields(_Exif.GetFaceData, False, _Orientation, WdPrsn, _ActualSize, _AFGoodPen, _AFBadPen, _FacePen, _AFPreDefinedGoodPen, _AFPreDefinedBadPen)
+                        DrawFocusFields(_Exif.GetFaceData, False, _Orientation, _FaceFigureName, _ActualSize, _AFGoodPen, _AFBadPen, _FacePen, _AFPreDefinedGoodPen, _AFPreDefinedBadPen)
                     End If
                 End If
             End If

@@ -108,8 +108,8 @@ Partial Public Class ViewPicture
     Friend Const _MWGMarkerPrefix As String = "NŕɆ"
     Private Const _InternalName As String = _MWGMarkerPrefix & "1"
     Private Const TAG_NAME_MARKER As String = "Marker"
-    Private Const WdSz As String = "AF"
-    Private Const WdPrsn As String = "Face"
+    Private Const _AFFigureName As String = "AF"
+    Private Const _FaceFigureName As String = "Face"
 
     ''' <summary>
     ''' Namen der Figuren, die die Ansicht selbst anlegt.
