@@ -76,7 +76,7 @@ Namespace RenraRia.Grid
     ' Das angegebene Editing-Control bearbeiten und passent für die Zelle vorbereiten.
     Public Overrides Sub InitializeEditingControl(ByVal RowIndex As Integer, ByVal InitialFormattedValue As Object, ByVal CellStyle As DataGridViewCellStyle)
       MyBase.InitializeEditingControl(RowIndex, InitialFormattedValue, CellStyle)
-      Dim ctl As Global.c.e.ColorButtonEditingControl = DirectCast(DataGridView.EditingControl, Global.c.e.ColorButtonEditingControl)
+      Dim ctl As ColorButtonEditingControl = DirectCast(DataGridView.EditingControl, ColorButtonEditingControl)
       With ctl
         .Format = _Format
         .TextImageRelation = _TextImageRelation
@@ -122,7 +122,7 @@ Namespace RenraRia.Grid
     ' Der Typ des Editor-Control.
     Public Overrides ReadOnly Property EditType As Type
       Get
-        Return GetType(Global.c.e.ColorButtonEditingControl)
+        Return GetType(ColorButtonEditingControl)
       End Get
     End Property
 

@@ -17,7 +17,7 @@ Namespace RenraRia.Grid
             _StarColor = BColor
         End Sub
 
-        Private WithEvents _Rating As Global.c.e.RatingEditingColumn
+        Private WithEvents _Rating As RatingEditingColumn
 
 
 
@@ -85,7 +85,7 @@ Namespace RenraRia.Grid
                dataGridViewCellStyle)
 
             ' Store a reference to the editing control
-            Me._Rating = CType(Me.DataGridView.EditingControl(), Global.c.e.RatingEditingColumn)
+            Me._Rating = CType(Me.DataGridView.EditingControl(), RatingEditingColumn)
             With _Rating
                 .BorderStyle = BorderStyle.None
                 .StarsCount = _Stars
@@ -170,7 +170,7 @@ Namespace RenraRia.Grid
         Public Overrides ReadOnly Property EditType() As Type
             Get
                 ' Return the type of the editing contol that this cell uses.
-                Return GetType(Global.c.e.RatingEditingColumn)
+                Return GetType(RatingEditingColumn)
 
             End Get
         End Property

@@ -2,7 +2,7 @@
 Imports System.ComponentModel
 #End Region
 
-Namespace c.e
+Namespace RenraRia.Grid
     ''' <summary>
     ''' Rating bar column used for DataGridView
     ''' </summary>

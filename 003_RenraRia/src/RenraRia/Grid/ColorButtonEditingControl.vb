@@ -1,6 +1,6 @@
 Imports RenraRia.Grid
 
-Namespace c.e
+Namespace RenraRia.Grid
 
 ''' <summary>
 ''' Editing control that lets a grid cell host a colour button and read or set its text and image.
