@@ -708,7 +708,7 @@ Partial Public Class BaseWorks
                 If String.IsNullOrEmpty(CameraName) Then
                   Parts(x) = ""
                 Else
-                  With c.g.LensDataSettings.LensData()
+                  With RenraRia.Camera.LensDataSettings.LensData()
                     CropFactor = .KeyExt(CameraName.Trim(), "")
                     If String.IsNullOrEmpty(CropFactor) Then
                       Parts(x) = ""

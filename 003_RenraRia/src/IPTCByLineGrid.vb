@@ -1302,7 +1302,7 @@ Partial Public Class IPTCByLineGrid
                                 If String.IsNullOrEmpty(Camera) Then
                                     Parts(i) = ""
                                 Else
-                                    Dim LensData As INI.Section = c.g.LensDataSettings.LensData()
+                                    Dim LensData As INI.Section = RenraRia.Camera.LensDataSettings.LensData()
                                     CropFactor = LensData.KeyExt(Camera.Trim(), "")
                                     If String.IsNullOrEmpty(CropFactor) Then
                                         Parts(i) = ""

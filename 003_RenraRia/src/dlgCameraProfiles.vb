@@ -1364,7 +1364,7 @@ Public Class dlgCameraProfiles
 
                         Else
 
-                           Dim lensData As INI.Section = c.g.LensDataSettings.LensData(), lensInfo As String = lensData.KeyExt(lens.Trim, "")
+                           Dim lensData As INI.Section = RenraRia.Camera.LensDataSettings.LensData(), lensInfo As String = lensData.KeyExt(lens.Trim, "")
 
                            If String.IsNullOrEmpty(lensInfo) Then
 

@@ -229,7 +229,7 @@ Partial Public Class frmProcess
                                     u(n) = VariableNames.NoTagValue
                                 Else
                                     'Look up camera body data
-                                    Dim lensdata As INI.Section = c.g.LensDataSettings.LensData()
+                                    Dim lensdata As INI.Section = RenraRia.Camera.LensDataSettings.LensData()
                                     Dim factor As String = lensdata.KeyExt(lensmodel.Trim, "")
                                     If String.IsNullOrEmpty(factor) Then
                                         u(n) = VariableNames.defaultBlank

@@ -408,7 +408,7 @@ Partial Public Class frmWPIPTC
             mv_WindowsINIT = New RenraRia.Initialization.InitClasses(Me, AppFunctions.PropertyFile(), "WPService", ToolStripManager)
 
             _DlgStart.SetState(_Resources(9)) ' [Eigenschaften-Klasse wird initialisiert...]
-            c.g.LensDataSettings.PropertyFile = AppFunctions.PropertyFile()
+            RenraRia.Camera.LensDataSettings.PropertyFile = AppFunctions.PropertyFile()
 
             _DlgStart.SetState(_Resources(10)) ' [ContextMenu wird eingebunden...]
             mv_ContextMenu = New RenraRia.ContextMenu.EditContextMenu(Nothing)

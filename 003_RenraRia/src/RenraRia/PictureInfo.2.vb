@@ -578,7 +578,7 @@ Partial Public Class PictureInfo
                   If String.IsNullOrEmpty(crop) = True Then
                     p(x) = qi.gdo("&ĨȤ")
                   Else
-                    Dim l As INI.Section = c.g.LensDataSettings.LensData()
+                    Dim l As INI.Section = RenraRia.Camera.LensDataSettings.LensData()
                     Dim mult As String = l.KeyExt(crop.Trim, qi.gdo(""))
                     If String.IsNullOrEmpty(mult) = True Then
                       p(x) = ""

@@ -282,7 +282,7 @@ Public Class CameraDefinition
                             If String.IsNullOrEmpty(sCam) Then
                                 tmp(I) = ErrorString
                             Else
-                                Dim cam As INI.Section = c.g.LensDataSettings.LensData()
+                                Dim cam As INI.Section = LensDataSettings.LensData()
                                 sLens = cam.KeyExt(sCam.Trim, "")
                                 If String.IsNullOrEmpty(sLens) Then
                                     tmp(I) = ""

@@ -1,4 +1,4 @@
-Namespace c.g
+Namespace RenraRia.Camera
 ''' <summary>Holds the settings file and its lens data section.</summary>
 Friend Module LensDataSettings
    Private _Section As INI.Section
