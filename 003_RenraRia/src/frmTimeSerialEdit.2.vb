@@ -416,16 +416,16 @@ Partial Public Class frmTimeSerialEdit
             Files(idx) = DirectCast(lstImageDestination.Items(idx), ReferenceListItem).File
         Next
 
-        Dim TimeTags As c.g.i.TimeEdit.ChangeDateTimeTags
+        Dim TimeTags As RenraRia.Dialog.Routinen.TimeBasics.TimeEdit.ChangeDateTimeTags
 
         If chkDateTimeOriginalSet.Checked Then
-            TimeTags = c.g.i.TimeEdit.ChangeDateTimeTags.DateTimeOriginal
+            TimeTags = RenraRia.Dialog.Routinen.TimeBasics.TimeEdit.ChangeDateTimeTags.DateTimeOriginal
         End If
         If chkDateTimeDigitizedSet.Checked Then
-            TimeTags = TimeTags Or c.g.i.TimeEdit.ChangeDateTimeTags.DateTimeDigitized
+            TimeTags = TimeTags Or RenraRia.Dialog.Routinen.TimeBasics.TimeEdit.ChangeDateTimeTags.DateTimeDigitized
         End If
 
-        c.g.i.TimeEdit.RunTimeEdit(Me.FormParent, Files, TimeTags, _
+        RenraRia.Dialog.Routinen.TimeBasics.TimeEdit.RunTimeEdit(Me.FormParent, Files, TimeTags, _
                              dtpNewExifDateTimeOriginal.Value, _DiffTime, chkWriteRelativ.Checked, _FileSource)
 
 

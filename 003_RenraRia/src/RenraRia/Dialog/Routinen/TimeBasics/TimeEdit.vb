@@ -1,6 +1,6 @@
 Imports RenraRia
 
-Namespace c.g.i
+Namespace RenraRia.Dialog.Routinen.TimeBasics
 Partial Friend Module TimeEdit
     Private _TimeResources As New TimeStrings()
 

@@ -1,4 +1,4 @@
-Namespace c.g.i
+Namespace RenraRia.Dialog.Routinen.TimeBasics
 Partial Friend Module TimeEdit
     ''' <summary>
     ''' The progress parameter of a time correction: a thread on RunTimeEdit and the position of the dialog below the parent form.
