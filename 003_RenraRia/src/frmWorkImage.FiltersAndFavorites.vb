@@ -49,12 +49,12 @@ Partial Public Class frmWorkImage
             cBmpData.Stride = clonedBild.Stride
 
             ' 4. now call the PictureBox image-filter
-            Dim FilterMatrix As c.g.j.gl.FilterMatrix
+            Dim FilterMatrix As RenraRia.Picture.Manipulate.MatrixFilters.FilterMatrix
             Dim FilterMatrixOffset() As Integer
 
             Try
-                Dim y As Tuple(Of c.g.j.gl.FilterMatrix, Integer())
-                y = c.g.j.gl.FilterMatrizen(DirectCast(System.Enum.Parse(GetType(c.g.j.gl.FilterMatrixType), MatrixType), c.g.j.gl.FilterMatrixType))
+                Dim y As Tuple(Of RenraRia.Picture.Manipulate.MatrixFilters.FilterMatrix, Integer())
+                y = RenraRia.Picture.Manipulate.MatrixFilters.FilterMatrizen(DirectCast(System.Enum.Parse(GetType(RenraRia.Picture.Manipulate.MatrixFilters.FilterMatrixType), MatrixType), RenraRia.Picture.Manipulate.MatrixFilters.FilterMatrixType))
                 FilterMatrix = y.Item1
                 FilterMatrixOffset = y.Item2
             Catch ex As Exception
@@ -64,7 +64,7 @@ Partial Public Class frmWorkImage
 
             ' now filter-gods do the work... has to be done within un/locking
             Try
-                c.g.j.gl.MatrixFilter(BmpData, cBmpData, FilterMatrixOffset, FilterMatrix)
+                RenraRia.Picture.Manipulate.MatrixFilters.MatrixFilter(BmpData, cBmpData, FilterMatrixOffset, FilterMatrix)
             Catch ex As Exception
                 AppFunctions.ProtokollAppendText(Internationalization.Translate("Matrix konnte nicht angewendet werden: ") & MatrixType & Internationalization.Translate("#įȡ") & ex.Message)
             End Try
@@ -380,19 +380,19 @@ Partial Public Class frmWorkImage
                 cBmpData.ImageBuffer = clonedImage.Scan0
                 cBmpData.Stride = clonedImage.Stride
 
-                _WorkListBoxAppend(WorkType.FilterMatrix, CType(.Tag, c.g.j.gl.FilterMatrixType).ToString())
+                _WorkListBoxAppend(WorkType.FilterMatrix, CType(.Tag, RenraRia.Picture.Manipulate.MatrixFilters.FilterMatrixType).ToString())
 
                 ' 4. now call the PictureBox image-filter
-                Dim FilterMatrix As c.g.j.gl.FilterMatrix
+                Dim FilterMatrix As RenraRia.Picture.Manipulate.MatrixFilters.FilterMatrix
                 Dim FilterMatrixOffset() As Integer
 
-                With c.g.j.gl.FilterMatrizen(CType(.Tag, c.g.j.gl.FilterMatrixType))
+                With RenraRia.Picture.Manipulate.MatrixFilters.FilterMatrizen(CType(.Tag, RenraRia.Picture.Manipulate.MatrixFilters.FilterMatrixType))
                     FilterMatrix = .Item1
                     FilterMatrixOffset = .Item2
                 End With
 
                 ' now filter-gods do the work... has to be done within un/locking
-                c.g.j.gl.MatrixFilter(BmpData, cBmpData, FilterMatrixOffset, FilterMatrix)
+                RenraRia.Picture.Manipulate.MatrixFilters.MatrixFilter(BmpData, cBmpData, FilterMatrixOffset, FilterMatrix)
             Finally
                 ' unlock
                 _WorkImage.Unlock(cBmpDataLock)
@@ -454,8 +454,8 @@ Partial Public Class frmWorkImage
     End Sub
     Private Sub tsbFilter_DropDownOpening(sender As Object, e As EventArgs) Handles tsbFilter.DropDownOpening
         tsbFilter.DropDownItems.Clear()
-        Dim Names() As String = [Enum].GetNames(GetType(c.g.j.gl.FilterMatrixType))
-        Dim Values() As c.g.j.gl.FilterMatrixType = CType([Enum].GetValues(GetType(c.g.j.gl.FilterMatrixType)), c.g.j.gl.FilterMatrixType())
+        Dim Names() As String = [Enum].GetNames(GetType(RenraRia.Picture.Manipulate.MatrixFilters.FilterMatrixType))
+        Dim Values() As RenraRia.Picture.Manipulate.MatrixFilters.FilterMatrixType = CType([Enum].GetValues(GetType(RenraRia.Picture.Manipulate.MatrixFilters.FilterMatrixType)), RenraRia.Picture.Manipulate.MatrixFilters.FilterMatrixType())
 
         For I As Integer = 0 To Names.Length - 1
             With tsbFilter.DropDownItems.Add(ConvertCamlCase(Names(I)))

@@ -3,8 +3,8 @@ Imports System.Runtime.InteropServices
 Imports RenraRia.InteropServices
 Imports System.Threading
 
-Namespace c.g.j
-    Module gl
+Namespace RenraRia.Picture.Manipulate
+    Module MatrixFilters
 
         Function MatrixFilter(src As ValteVel.BMPData, dst As ValteVel.BMPData, matrix As Integer(), mtx As FilterMatrix) As Boolean
             Dim membuf As IntPtr
