@@ -203,7 +203,7 @@ Partial Class dlgListworks
         Me.HelpProvider.SetHelpKeyword(Me.cmdDelete, resources.GetString("cmdDelete.HelpKeyword"))
         Me.HelpProvider.SetHelpNavigator(Me.cmdDelete, CType(resources.GetObject("cmdDelete.HelpNavigator"), System.Windows.Forms.HelpNavigator))
         Me.HelpProvider.SetHelpString(Me.cmdDelete, resources.GetString("cmdDelete.HelpString"))
-        Me.cmdDelete.Image = Global.My.Resources.gf.KreuzRot
+        Me.cmdDelete.Image = Global.My.Resources.ListworksImages.KreuzRot
         Me.cmdDelete.Name = "cmdDelete"
         Me.HelpProvider.SetShowHelp(Me.cmdDelete, CType(resources.GetObject("cmdDelete.ShowHelp"), Boolean))
         Me.ToolTip.SetToolTip(Me.cmdDelete, resources.GetString("cmdDelete.ToolTip"))
@@ -215,7 +215,7 @@ Partial Class dlgListworks
         Me.HelpProvider.SetHelpKeyword(Me.cmdUp, resources.GetString("cmdUp.HelpKeyword"))
         Me.HelpProvider.SetHelpNavigator(Me.cmdUp, CType(resources.GetObject("cmdUp.HelpNavigator"), System.Windows.Forms.HelpNavigator))
         Me.HelpProvider.SetHelpString(Me.cmdUp, resources.GetString("cmdUp.HelpString"))
-        Me.cmdUp.Image = Global.My.Resources.gf.BlackUp
+        Me.cmdUp.Image = Global.My.Resources.ListworksImages.BlackUp
         Me.cmdUp.Name = "cmdUp"
         Me.HelpProvider.SetShowHelp(Me.cmdUp, CType(resources.GetObject("cmdUp.ShowHelp"), Boolean))
         Me.ToolTip.SetToolTip(Me.cmdUp, resources.GetString("cmdUp.ToolTip"))
@@ -227,7 +227,7 @@ Partial Class dlgListworks
         Me.HelpProvider.SetHelpKeyword(Me.cmdDown, resources.GetString("cmdDown.HelpKeyword"))
         Me.HelpProvider.SetHelpNavigator(Me.cmdDown, CType(resources.GetObject("cmdDown.HelpNavigator"), System.Windows.Forms.HelpNavigator))
         Me.HelpProvider.SetHelpString(Me.cmdDown, resources.GetString("cmdDown.HelpString"))
-        Me.cmdDown.Image = Global.My.Resources.gf.BlackDn
+        Me.cmdDown.Image = Global.My.Resources.ListworksImages.BlackDn
         Me.cmdDown.Name = "cmdDown"
         Me.HelpProvider.SetShowHelp(Me.cmdDown, CType(resources.GetObject("cmdDown.ShowHelp"), Boolean))
         Me.ToolTip.SetToolTip(Me.cmdDown, resources.GetString("cmdDown.ToolTip"))
@@ -259,7 +259,7 @@ Partial Class dlgListworks
         Me.HelpProvider.SetHelpKeyword(Me.cmdAdd, resources.GetString("cmdAdd.HelpKeyword"))
         Me.HelpProvider.SetHelpNavigator(Me.cmdAdd, CType(resources.GetObject("cmdAdd.HelpNavigator"), System.Windows.Forms.HelpNavigator))
         Me.HelpProvider.SetHelpString(Me.cmdAdd, resources.GetString("cmdAdd.HelpString"))
-        Me.cmdAdd.Image = Global.My.Resources.gf.GreenUp
+        Me.cmdAdd.Image = Global.My.Resources.ListworksImages.GreenUp
         Me.cmdAdd.Name = "cmdAdd"
         Me.HelpProvider.SetShowHelp(Me.cmdAdd, CType(resources.GetObject("cmdAdd.ShowHelp"), Boolean))
         Me.ToolTip.SetToolTip(Me.cmdAdd, resources.GetString("cmdAdd.ToolTip"))
@@ -282,7 +282,7 @@ Partial Class dlgListworks
         Me.HelpProvider.SetHelpKeyword(Me.btnItemEnter, resources.GetString("btnItemEnter.HelpKeyword"))
         Me.HelpProvider.SetHelpNavigator(Me.btnItemEnter, CType(resources.GetObject("btnItemEnter.HelpNavigator"), System.Windows.Forms.HelpNavigator))
         Me.HelpProvider.SetHelpString(Me.btnItemEnter, resources.GetString("btnItemEnter.HelpString"))
-        Me.btnItemEnter.Image = Global.My.Resources.gf.Add
+        Me.btnItemEnter.Image = Global.My.Resources.ListworksImages.Add
         Me.btnItemEnter.Name = "btnItemEnter"
         Me.HelpProvider.SetShowHelp(Me.btnItemEnter, CType(resources.GetObject("btnItemEnter.ShowHelp"), Boolean))
         Me.ToolTip.SetToolTip(Me.btnItemEnter, resources.GetString("btnItemEnter.ToolTip"))

@@ -327,7 +327,7 @@ Namespace My.Resources
     End Class
 
     <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>
-    Friend NotInheritable Class gf
+    Friend NotInheritable Class ListworksImages
         Friend Shared ReadOnly Property Add() As System.Drawing.Bitmap
             Get
                 Return Global.My.Resources.Resources.Add
