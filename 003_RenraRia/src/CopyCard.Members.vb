@@ -87,7 +87,7 @@ Partial Public Class CopyCard
     End Class
 
     ''' <summary>Laufwerk und Meldungsempfänger für das Auswerfen im eigenen Thread</summary>
-    Private NotInheritable Class dw
+    Private NotInheritable Class EjectParam
         Public Drive As String
         Public State As RenraRia.Hardware.DriveController.ActiveMessage
     End Class

@@ -279,7 +279,7 @@ Partial Public Class CopyCard
 	Private Sub EjectSelfHandled(ByVal Drive As String, ByVal State As RenraRia.Hardware.DriveController.ActiveMessage)
 		If _DoEject = False Then Exit Sub
 
-		Dim p As New dw With {
+		Dim p As New EjectParam With {
 						.Drive = Drive,
 						.State = State
 							 }
@@ -299,7 +299,7 @@ Partial Public Class CopyCard
 	End Sub
 
 	Private Sub EjectSelfHandledDo(ByVal Param As Object)
-		Dim p As dw = DirectCast(Param, dw)
+		Dim p As EjectParam = DirectCast(Param, EjectParam)
 		Do Until DriveController.Eject(p.Drive, p.State)
 			Dim defres As eButton = Message.ShowPopup(20F, String.Format(_Resources(11), p.Drive), String.Format(_Resources(10), p.Drive), eIcon.Question, eButton.RetryCancel, eButton.Cancel, _Resources(12))
 			Select Case defres
