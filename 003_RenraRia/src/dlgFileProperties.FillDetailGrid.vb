@@ -15,11 +15,11 @@ Partial Public Class dlgFileProperties
   Inherits System.Windows.Forms.Form
   Implements ILocalizationResource
 
-  Partial Private Class em
+  Partial Private Class DetailReader
 
 #Region " Private Methods "
 
-    Private Sub brq()
+    Private Sub FillDetailGrid()
 
       Try
 

@@ -8,7 +8,7 @@ Partial Public Class dlgFileProperties
     Inherits System.Windows.Forms.Form
     Implements ILocalizationResource
 
-    Partial Private Class em
+    Partial Private Class DetailReader
         Private _DetailProperties As New _ManagedProperties
         Private WithEvents _Form As Form
         Private _Items As List(Of _ItemInfo)
@@ -52,9 +52,9 @@ Partial Public Class dlgFileProperties
 
                             If E_P0 = True Then
                                 ' Titel, Thema, Bewertung, Zusammenfassung
-                                _DetailProperties.Title.Add(brr(Exif_Page_0.TagValue(ExifTag.ImageDescription)))
-                                _DetailProperties.Theme.Add(brr(Exif_Page_0.TagValue(ExifTag.ImageDescription)))
-                                _DetailProperties.Rating.Add(brs(Exif_Page_0.TagValue(ExifTag.Rating)))
+                                _DetailProperties.Title.Add(TagValueText(Exif_Page_0.TagValue(ExifTag.ImageDescription)))
+                                _DetailProperties.Theme.Add(TagValueText(Exif_Page_0.TagValue(ExifTag.ImageDescription)))
+                                _DetailProperties.Rating.Add(TagValueInteger(Exif_Page_0.TagValue(ExifTag.Rating)))
                             End If
 
                             If I_P = True Then
@@ -70,16 +70,16 @@ Partial Public Class dlgFileProperties
                             _DetailProperties.Comment.Add(p(CommentType.UserComment))
                             If E_P = True Then
                                 ' Autorenname
-                                _DetailProperties.Author.Add(brr(Exif_Page_0.TagValue(ExifTag.Artist)))
+                                _DetailProperties.Author.Add(TagValueText(Exif_Page_0.TagValue(ExifTag.Artist)))
                                 ' Erstellungsdatum des Objekts abrufen
                                 Try
-                                    _DetailProperties.CreationDate.Add(Picture.ConvertExifDateTimeToDate(brr(Exif_Exif_Page.TagValue(ExifTag.DateTimeOriginal))))
+                                    _DetailProperties.CreationDate.Add(Picture.ConvertExifDateTimeToDate(TagValueText(Exif_Exif_Page.TagValue(ExifTag.DateTimeOriginal))))
                                 Catch
                                 End Try
                             End If
                             If E_P0 = True Then
                                 ' Name der Erstellungssoftware / OS
-                                _DetailProperties.Software.Add(brr(Exif_Page_0.TagValue(ExifTag.Software)))
+                                _DetailProperties.Software.Add(TagValueText(Exif_Page_0.TagValue(ExifTag.Software)))
                                 ' Objekt Copyright
                                 Dim cp As String = Exif_Page_0.TagValue(ExifTag.Copyright)
                                 If String.IsNullOrEmpty(cp) = True Then
@@ -90,7 +90,7 @@ Partial Public Class dlgFileProperties
                             End If
                             If E_P = True Then
                                 ' ID / GUID
-                                _DetailProperties.ID.Add(brr(Exif_Exif_Page.TagValue(ExifTag.ImageUniqueID)))
+                                _DetailProperties.ID.Add(TagValueText(Exif_Exif_Page.TagValue(ExifTag.ImageUniqueID)))
                             End If
                             ' Größe abrufen
                             _DetailProperties.Dimension.Add(p.Width.ToString & qi.gdo("#źȡ") & p.Height.ToString)
@@ -272,13 +272,13 @@ Partial Public Class dlgFileProperties
 
                             If E_P0 = True Then
                                 ' Hersteller & Kameramodell
-                                _DetailProperties.Manufactor.Add(brr(Exif_Page_0.TagValue(ExifTag.Make)))
-                                _DetailProperties.Model.Add(brr(Exif_Page_0.TagValue(ExifTag.Model)))
+                                _DetailProperties.Manufactor.Add(TagValueText(Exif_Page_0.TagValue(ExifTag.Make)))
+                                _DetailProperties.Model.Add(TagValueText(Exif_Page_0.TagValue(ExifTag.Model)))
                             End If
 
                             If E_P = True Then
                                 ' f-Nummer
-                                _DetailProperties.FNumber.Add(brt(Exif_Exif_Page.TagValue(ExifTag.FNumber)))
+                                _DetailProperties.FNumber.Add(TagValueDouble(Exif_Exif_Page.TagValue(ExifTag.FNumber)))
 
                                 ' Belichtungszeit
                                 _DetailProperties.ExposureTime.Add(CType(Exif_Exif_Page.TagValue(ExifTag.ExposureTime), Bruch))
@@ -292,29 +292,29 @@ Partial Public Class dlgFileProperties
                                         If ISO Is Nothing Then
                                             _DetailProperties.ISORange.Add(Nothing)
                                         Else
-                                            _DetailProperties.ISO.Add(brs(ISO))
+                                            _DetailProperties.ISO.Add(TagValueInteger(ISO))
                                             _DetailProperties.ISORange.Add(qi.gdo("QŇɈ"))
                                         End If
                                     Else
-                                        _DetailProperties.ISO.Add(brs(ISO))
+                                        _DetailProperties.ISO.Add(TagValueInteger(ISO))
                                         _DetailProperties.ISORange.Add(qi.gdo("JőɎ"))
                                     End If
                                 Else
-                                    _DetailProperties.ISO.Add(brs(ISO))
+                                    _DetailProperties.ISO.Add(TagValueInteger(ISO))
                                     _DetailProperties.ISORange.Add(qi.gdo("JőɎ"))
                                 End If
 
                                 ' Belichtungskorrektur
-                                _DetailProperties.ExposureBiasValue.Add(brt(Exif_Exif_Page.TagValue(ExifTag.ExposureBiasValue)))
+                                _DetailProperties.ExposureBiasValue.Add(TagValueDouble(Exif_Exif_Page.TagValue(ExifTag.ExposureBiasValue)))
 
                                 ' Brennweite
-                                _DetailProperties.FocalLength.Add(brt(Exif_Exif_Page.TagValue(ExifTag.FocalLength)))
+                                _DetailProperties.FocalLength.Add(TagValueDouble(Exif_Exif_Page.TagValue(ExifTag.FocalLength)))
 
                                 ' max. Blende
-                                _DetailProperties.MaxApertureValue.Add(brt(Exif_Exif_Page.TagValue(ExifTag.MaxApertureValue)))
+                                _DetailProperties.MaxApertureValue.Add(TagValueDouble(Exif_Exif_Page.TagValue(ExifTag.MaxApertureValue)))
 
                                 ' Belichtungsmesser
-                                Dim i As Integer = brs(Exif_Exif_Page.TagValue(ExifTag.MeteringMode))
+                                Dim i As Integer = TagValueInteger(Exif_Exif_Page.TagValue(ExifTag.MeteringMode))
                                 Select Case i
                                     Case 0
                                         _DetailProperties.MeteringMode.Add(Picture.ResourceString(Picture.ResourceIndex.MeteringModeUnknown))
@@ -349,47 +349,47 @@ Partial Public Class dlgFileProperties
 
                                 ' Blitztechnik
                                 If Exif_Exif_Page.TagExists(ExifTag.Flash) Then
-                                    _DetailProperties.FlashMode.Add(Picture.ConvertFlashToString(brs(Exif_Exif_Page.TagValue(ExifTag.Flash))))
+                                    _DetailProperties.FlashMode.Add(Picture.ConvertFlashToString(TagValueInteger(Exif_Exif_Page.TagValue(ExifTag.Flash))))
                                 Else
                                     _DetailProperties.FlashMode.Add(qi.gdo(""))
                                 End If
 
                                 ' Blitzenergie
                                 If Exif_Exif_Page.TagExists(ExifTag.FlashEnergy) Then
-                                    _DetailProperties.FlashEnergie.Add(CStr(brt(Exif_Exif_Page.TagValue(ExifTag.FlashEnergy))))
+                                    _DetailProperties.FlashEnergie.Add(CStr(TagValueDouble(Exif_Exif_Page.TagValue(ExifTag.FlashEnergy))))
                                 Else
                                     _DetailProperties.FlashEnergie.Add(qi.gdo(""))
                                 End If
 
                                 ' Brennweite umgerechnet
-                                _DetailProperties.FocalLengthAt35mmFilm.Add(brs(Exif_Exif_Page.TagValue(ExifTag.FocalLengthIn35mmFilm)))
+                                _DetailProperties.FocalLengthAt35mmFilm.Add(TagValueInteger(Exif_Exif_Page.TagValue(ExifTag.FocalLengthIn35mmFilm)))
                             End If
 
                             If E_P = True Then
                                 ' Objektiv Hersteller, Model
-                                _DetailProperties.LensManufactor.Add(brr(Exif_Exif_Page.TagValue(ExifTag.LensMake)))
-                                _DetailProperties.LensModel.Add(brr(Exif_Exif_Page.TagValue(ExifTag.LensModel)))
+                                _DetailProperties.LensManufactor.Add(TagValueText(Exif_Exif_Page.TagValue(ExifTag.LensMake)))
+                                _DetailProperties.LensModel.Add(TagValueText(Exif_Exif_Page.TagValue(ExifTag.LensModel)))
                             End If
 
                             If E_P = True Then
                                 ' Kameraseriennummer
-                                _DetailProperties.CameraSerialNumber.Add(brr(Exif_Exif_Page.TagValue(ExifTag.BodySerialNumber)))
+                                _DetailProperties.CameraSerialNumber.Add(TagValueText(Exif_Exif_Page.TagValue(ExifTag.BodySerialNumber)))
                                 ' Kontrast
-                                _DetailProperties.Contrast.Add(brs(Exif_Exif_Page.TagValue(ExifTag.Contrast)))
+                                _DetailProperties.Contrast.Add(TagValueInteger(Exif_Exif_Page.TagValue(ExifTag.Contrast)))
                                 ' Helligkeit
-                                _DetailProperties.Light.Add(brs(Exif_Exif_Page.TagValue(ExifTag.BrightnessValue)))
+                                _DetailProperties.Light.Add(TagValueInteger(Exif_Exif_Page.TagValue(ExifTag.BrightnessValue)))
                                 ' Lichtquelle
-                                _DetailProperties.LightSource.Add(brs(Exif_Exif_Page.TagValue(ExifTag.LightSource)))
+                                _DetailProperties.LightSource.Add(TagValueInteger(Exif_Exif_Page.TagValue(ExifTag.LightSource)))
                                 ' Belichtungssystem
-                                _DetailProperties.ExposureProgramm.Add(brs(Exif_Exif_Page.TagValue(ExifTag.ExposureProgram)))
+                                _DetailProperties.ExposureProgramm.Add(TagValueInteger(Exif_Exif_Page.TagValue(ExifTag.ExposureProgram)))
                                 ' Farbsättigung
-                                _DetailProperties.Saturation.Add(brs(Exif_Exif_Page.TagValue(ExifTag.Saturation)))
+                                _DetailProperties.Saturation.Add(TagValueInteger(Exif_Exif_Page.TagValue(ExifTag.Saturation)))
                                 ' Scharfzeichnung
-                                _DetailProperties.Sharpness.Add(brs(Exif_Exif_Page.TagValue(ExifTag.Sharpness)))
+                                _DetailProperties.Sharpness.Add(TagValueInteger(Exif_Exif_Page.TagValue(ExifTag.Sharpness)))
                                 ' Weißabgleich
-                                _DetailProperties.WhiteBalance.Add(brr(Exif_Exif_Page.TagValue(ExifTag.WhiteBalance)))
+                                _DetailProperties.WhiteBalance.Add(TagValueText(Exif_Exif_Page.TagValue(ExifTag.WhiteBalance)))
                                 ' Digitaler Zoom
-                                _DetailProperties.DigitalZoom.Add(brt(Exif_Exif_Page.TagValue(ExifTag.DigitalZoomRatio)))
+                                _DetailProperties.DigitalZoom.Add(TagValueDouble(Exif_Exif_Page.TagValue(ExifTag.DigitalZoomRatio)))
                                 ' Exifverssion
                                 _DetailProperties.ExifVersion.Add(Picture.Version(Exif_Exif_Page.TagValue(ExifTag.ExifVersion)))
 
@@ -428,7 +428,7 @@ Partial Public Class dlgFileProperties
             Next
 
             ' Aufruf der Funktion, welches die Werte in die Liste eintragen wird
-            _Form.Invoke(New MethodInvoker(AddressOf brq))
+            _Form.Invoke(New MethodInvoker(AddressOf FillDetailGrid))
         End Sub
     End Class
 End Class

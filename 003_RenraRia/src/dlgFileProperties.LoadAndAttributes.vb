@@ -298,7 +298,7 @@ Partial Public Class dlgFileProperties
                 If LoadingGrid = True Then Exit Sub
                 LoadingGrid = True
                 Me.UseWaitCursor = True
-                Dim o As New em(Me, grdDetails, _Items)
+                Dim o As New DetailReader(Me, grdDetails, _Items)
                 Dim thrd As New System.Threading.Thread(AddressOf o.Start)
                 thrd.CurrentCulture = My.Application.Culture
                 thrd.Priority = System.Threading.ThreadPriority.AboveNormal
