@@ -63,83 +63,79 @@ Public Class Graphics
     ''' Integer division truncates, so (10, 7) divided by 2 is (5, 3). A divisor of 0 throws
     ''' DivideByZeroException.
     ''' </summary>
-    Public Shared Function SizeDivision(ByVal h As Size, ByVal m As Integer) As Size
-        Dim q As New Size(h.Width \ m, h.Height \ m)
-        Return q
+    Public Shared Function SizeDivision(ByVal Value As Size, ByVal Divisor As Integer) As Size
+        Return New Size(Value.Width \ Divisor, Value.Height \ Divisor)
     End Function
 
     ''' <summary>
     ''' CInt rounds half to even, so 7 / 2 gives 4 and 5 / 2 gives 2. A divisor of 0 gives Infinity,
     ''' which CInt cannot convert and throws.
     ''' </summary>
-    Public Shared Function SizeDivision(ByVal h As Size, ByVal m As Double) As Size
-        Dim q As New Size(CInt(h.Width / m), CInt(h.Height / m))
-        Return q
+    Public Shared Function SizeDivision(ByVal Value As Size, ByVal Divisor As Double) As Size
+        Return New Size(CInt(Value.Width / Divisor), CInt(Value.Height / Divisor))
     End Function
 
     ''' <summary>
     ''' A divisor of 0 yields infinite sizes rather than an exception.
     ''' </summary>
-    Public Shared Function SizeDivision(ByVal h As SizeF, ByVal m As Integer) As SizeF
-        Dim q As New SizeF(h.Width / m, h.Height / m)
-        Return q
+    Public Shared Function SizeDivision(ByVal Value As SizeF, ByVal Divisor As Integer) As SizeF
+        Return New SizeF(Value.Width / Divisor, Value.Height / Divisor)
     End Function
 
-    Public Shared Function SizeDivision(ByVal h As SizeF, ByVal m As Double) As SizeF
-        Dim q As New SizeF(CSng(h.Width / m), CSng(h.Height / m))
-        Return q
+    Public Shared Function SizeDivision(ByVal Value As SizeF, ByVal Divisor As Double) As SizeF
+        Return New SizeF(CSng(Value.Width / Divisor), CSng(Value.Height / Divisor))
     End Function
 
     ''' <summary>
     ''' Konvertiert das 'Bild' anschließend in Grayscale
     ''' </summary>
-    ''' <param name="h">Bild, welches konvertiert wird</param>
+    ''' <param name="Source">Bild, welches konvertiert wird</param>
     ''' <returns>Bitmap</returns>
-    Public Shared Function ConvertBitmapColorToGray(ByVal h As System.Drawing.Bitmap) As System.Drawing.Bitmap
+    Public Shared Function ConvertBitmapColorToGray(ByVal Source As System.Drawing.Bitmap) As System.Drawing.Bitmap
         ' A null input returns Nothing. The input is left unchanged, and the caller owns the
         ' returned bitmap.
-        If h Is Nothing Then Return Nothing
+        If Source Is Nothing Then Return Nothing
         ' In GDI+ each row is the share of one input channel, so every output channel becomes 0.3
         ' R + 0.59 G + 0.11 B. The weights sum to 1, so white stays white and alpha passes
         ' unchanged. Pure red (255, 0, 0) becomes a gray of about 76.
-        Dim m As ColorMatrix = New ColorMatrix(New Single()() {
+        Dim matrix As ColorMatrix = New ColorMatrix(New Single()() {
             New Single() {0.3F, 0.3F, 0.3F, 0, 0},
             New Single() {0.59F, 0.59F, 0.59F, 0, 0},
             New Single() {0.11F, 0.11F, 0.11F, 0, 0},
             New Single() {0, 0, 0, 1, 0},
             New Single() {0, 0, 0, 0, 1}
             })
-        Dim q As New System.Drawing.Bitmap(h.Width, h.Height)  ' Rec.GrY create non-canvas bitmap complete new
+        Dim result As New System.Drawing.Bitmap(Source.Width, Source.Height)  ' Rec.GrY create non-canvas bitmap complete new
         Using ia As New ImageAttributes
-            Using t As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(q)
-                Dim area As New System.Drawing.Rectangle(0, 0, q.Width, q.Height)
-                ia.SetColorMatrix(m)
-                t.DrawImage(h, area, 0, 0, h.Width, h.Height, System.Drawing.GraphicsUnit.Pixel, ia)
+            Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(result)
+                Dim area As New System.Drawing.Rectangle(0, 0, result.Width, result.Height)
+                ia.SetColorMatrix(matrix)
+                g.DrawImage(Source, area, 0, 0, Source.Width, Source.Height, System.Drawing.GraphicsUnit.Pixel, ia)
             End Using
         End Using
-        Return q
+        Return result
     End Function
 
-    Public Shared Function ConvertBitmapInverse(ByVal h As System.Drawing.Bitmap) As System.Drawing.Bitmap
-        If h Is Nothing Then Return Nothing
+    Public Shared Function ConvertBitmapInverse(ByVal Source As System.Drawing.Bitmap) As System.Drawing.Bitmap
+        If Source Is Nothing Then Return Nothing
         ' The last row adds 1 to each colour channel after it is negated, so each channel becomes
         ' 255 minus itself and alpha is kept. (200, 100, 0) becomes (55, 155, 255).
-        Dim m As ColorMatrix = New ColorMatrix(New Single()() {
+        Dim matrix As ColorMatrix = New ColorMatrix(New Single()() {
             New Single() {-1, 0, 0, 0, 0},
             New Single() {0, -1, 0, 0, 0},
             New Single() {0, 0, -1, 0, 0},
             New Single() {0, 0, 0, 1, 0},
             New Single() {1, 1, 1, 0, 1}
             })
-        Dim q As New System.Drawing.Bitmap(h.Width, h.Height)   ' Invert create non-canvas bitmap complete new
+        Dim result As New System.Drawing.Bitmap(Source.Width, Source.Height)   ' Invert create non-canvas bitmap complete new
         Using ia As New ImageAttributes()
-            Using t As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(q)
-                Dim area As New System.Drawing.Rectangle(0, 0, q.Width, q.Height)
-                ia.SetColorMatrix(m)
-                t.DrawImage(h, area, 0, 0, h.Width, h.Height, System.Drawing.GraphicsUnit.Pixel, ia)
+            Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(result)
+                Dim area As New System.Drawing.Rectangle(0, 0, result.Width, result.Height)
+                ia.SetColorMatrix(matrix)
+                g.DrawImage(Source, area, 0, 0, Source.Width, Source.Height, System.Drawing.GraphicsUnit.Pixel, ia)
             End Using
         End Using
-        Return q
+        Return result
     End Function
 
     Private Shared Sub FillAndDispose(ByVal g As System.Drawing.Graphics, ByVal b As Brush, ByVal x As Integer, ByVal y As Integer, ByVal w As Integer, ByVal hh As Integer)
@@ -153,88 +149,88 @@ Public Class Graphics
     ''' <summary>
     ''' Zeichnet einen Glass Bar in dem größe und die Farbe
     ''' </summary>
-    ''' <param name="h">Farbige Rechteck</param>
-    ''' <param name="m">Die von welche Glass Bar erzeugt wird</param>
-    ''' <param name="q">Graphics: Zeichnet</param>
-    Public Shared Sub DrawGlassBarLight(ByVal h As Rectangle, ByVal m As Color, ByVal q As System.Drawing.Graphics)
+    ''' <param name="Bounds">Farbige Rechteck</param>
+    ''' <param name="BarColor">Die von welche Glass Bar erzeugt wird</param>
+    ''' <param name="Gfx">Graphics: Zeichnet</param>
+    Public Shared Sub DrawGlassBarLight(ByVal Bounds As Rectangle, ByVal BarColor As Color, ByVal Gfx As System.Drawing.Graphics)
         ' The upper part covers rows 0 to hf and the lower part starts at hf + 1. Height 21 gives
         ' rows 0 to 10 and 11 to 20. The translation is undone at the end, so a transform set by
         ' the caller (a tool strip item's origin) survives.
-        Dim hf As Integer = h.Height >> 1
+        Dim hf As Integer = Bounds.Height >> 1
         ' Loading Graphics To Move The Specified Unit
-        q.TranslateTransform(h.X, h.Y)
-        Dim dk As Single = m.GetBrightness ' Zur Feststellung der Helligkeit
+        Gfx.TranslateTransform(Bounds.X, Bounds.Y)
+        Dim dk As Single = BarColor.GetBrightness ' Zur Feststellung der Helligkeit
         Select Case dk
             Case 0
-                FillAndDispose(q, New LinearGradientBrush(New PointF(0, 0), New Point(0, hf), m, RGBHSL.SetBrightness(m, 0.2)), 0, hf + 1, h.Width, hf)
-                FillAndDispose(q, New LinearGradientBrush(New PointF(0, 0), New Point(0, hf + 1), RGBHSL.SetBrightness(m, 0.8), m), 0, 0, h.Width, hf + 1)
+                FillAndDispose(Gfx, New LinearGradientBrush(New PointF(0, 0), New Point(0, hf), BarColor, RGBHSL.SetBrightness(BarColor, 0.2)), 0, hf + 1, Bounds.Width, hf)
+                FillAndDispose(Gfx, New LinearGradientBrush(New PointF(0, 0), New Point(0, hf + 1), RGBHSL.SetBrightness(BarColor, 0.8), BarColor), 0, 0, Bounds.Width, hf + 1)
             Case Is < 0.3F
-                FillAndDispose(q, New LinearGradientBrush(New PointF(0, 0), New Point(0, hf), RGBHSL.ModifyBrightness(m, 0.8), RGBHSL.ModifyBrightness(m, 1.3)), 0, hf + 1, h.Width, hf)
-                FillAndDispose(q, New LinearGradientBrush(New PointF(0, 0), New Point(0, hf + 1), RGBHSL.ModifyBrightness(m, 2.0), m), 0, 0, h.Width, hf + 1)
+                FillAndDispose(Gfx, New LinearGradientBrush(New PointF(0, 0), New Point(0, hf), RGBHSL.ModifyBrightness(BarColor, 0.8), RGBHSL.ModifyBrightness(BarColor, 1.3)), 0, hf + 1, Bounds.Width, hf)
+                FillAndDispose(Gfx, New LinearGradientBrush(New PointF(0, 0), New Point(0, hf + 1), RGBHSL.ModifyBrightness(BarColor, 2.0), BarColor), 0, 0, Bounds.Width, hf + 1)
             Case Else
-                FillAndDispose(q, New LinearGradientBrush(New PointF(0, 0), New Point(0, hf), RGBHSL.ModifyBrightness(m, 0.8), RGBHSL.ModifyBrightness(m, 1.3)), 0, hf + 1, h.Width, hf)
-                FillAndDispose(q, New LinearGradientBrush(New PointF(0, 0), New Point(0, hf + 1), RGBHSL.ModifyBrightness(m, 1.6), m), 0, 0, h.Width, hf + 1)
+                FillAndDispose(Gfx, New LinearGradientBrush(New PointF(0, 0), New Point(0, hf), RGBHSL.ModifyBrightness(BarColor, 0.8), RGBHSL.ModifyBrightness(BarColor, 1.3)), 0, hf + 1, Bounds.Width, hf)
+                FillAndDispose(Gfx, New LinearGradientBrush(New PointF(0, 0), New Point(0, hf + 1), RGBHSL.ModifyBrightness(BarColor, 1.6), BarColor), 0, 0, Bounds.Width, hf + 1)
         End Select
         ' Reset Graphics State
-        q.TranslateTransform(-h.X, -h.Y)
+        Gfx.TranslateTransform(-Bounds.X, -Bounds.Y)
     End Sub
 
     ''' <summary>
-    ''' Zeichnet einen Glass Energy Ball Bar in dem <paramref name="h"/> und die Farbe <paramref name="m"/>
+    ''' Zeichnet einen Glass Energy Ball Bar in dem <paramref name="BarPath"/> und die Farbe <paramref name="BarColor"/>
     ''' </summary>
-    ''' <param name="h">Die von welche Glass Bar erzeugt wird</param>
-    ''' <param name="m">Die Farbe der Bar</param>
-    ''' <param name="q">Graphics: Zeichnet</param>
-    Public Shared Sub DrawGlassBarLight(ByVal h As Drawing2D.GraphicsPath, ByVal m As Color, ByVal q As System.Drawing.Graphics)
+    ''' <param name="BarPath">Die von welche Glass Bar erzeugt wird</param>
+    ''' <param name="BarColor">Die Farbe der Bar</param>
+    ''' <param name="Gfx">Graphics: Zeichnet</param>
+    Public Shared Sub DrawGlassBarLight(ByVal BarPath As Drawing2D.GraphicsPath, ByVal BarColor As Color, ByVal Gfx As System.Drawing.Graphics)
         ' The path's bounds are truncated toward zero, so (2.7, 3.4, 10.9, 20.6) becomes (2, 3,
         ' 10, 20).
-        Dim fs2 As Rectangle = Rectangle.Truncate(h.GetBounds)
+        Dim fs2 As Rectangle = Rectangle.Truncate(BarPath.GetBounds)
         ' The clip is saved here and assigned back at the end, so the caller's clip is the same
         ' after the call.
-        Dim intersects = q.Clip
-        q.SetClip(h, CombineMode.Intersect)
+        Dim intersects = Gfx.Clip
+        Gfx.SetClip(BarPath, CombineMode.Intersect)
         ' The fill mode stays changed on the caller's path.
-        h.FillMode = FillMode.Alternate
+        BarPath.FillMode = FillMode.Alternate
 
         Dim height As Integer = fs2.Height >> 1
         Dim wheight As Integer = height + 1
         Dim sp As New PointF(0, wheight)
         Dim ep As New PointF(0, height)
         ' Loading Graphics To Move The Specified Unit
-        q.TranslateTransform(fs2.X, fs2.Y)
-        Dim dk As Single = m.GetBrightness ' Zur Feststellung der Helligkeit
+        Gfx.TranslateTransform(fs2.X, fs2.Y)
+        Dim dk As Single = BarColor.GetBrightness ' Zur Feststellung der Helligkeit
         Select Case dk
             Case 0
-                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, ep, m, RGBHSL.SetBrightness(m, 0.2)), 0, wheight, fs2.Width, height)
-                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.SetBrightness(m, 0.8), m), 0, 0, fs2.Width, wheight)
+                FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, ep, BarColor, RGBHSL.SetBrightness(BarColor, 0.2)), 0, wheight, fs2.Width, height)
+                FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.SetBrightness(BarColor, 0.8), BarColor), 0, 0, fs2.Width, wheight)
             Case Is < 0.3F
-                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 0.8), RGBHSL.ModifyBrightness(m, 1.3)), 0, wheight, fs2.Width, height)
-                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(m, 2.0), m), 0, 0, fs2.Width, wheight)
+                FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(BarColor, 0.8), RGBHSL.ModifyBrightness(BarColor, 1.3)), 0, wheight, fs2.Width, height)
+                FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(BarColor, 2.0), BarColor), 0, 0, fs2.Width, wheight)
             Case Else
-                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 0.8), RGBHSL.ModifyBrightness(m, 1.3)), 0, wheight, fs2.Width, height)
-                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(m, 1.6), m), 0, 0, fs2.Width, wheight)
+                FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(BarColor, 0.8), RGBHSL.ModifyBrightness(BarColor, 1.3)), 0, wheight, fs2.Width, height)
+                FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(BarColor, 1.6), BarColor), 0, 0, fs2.Width, wheight)
         End Select
         ' Reset Graphics State
-        q.TranslateTransform(-fs2.X, -fs2.Y)
-        q.Clip = intersects
+        Gfx.TranslateTransform(-fs2.X, -fs2.Y)
+        Gfx.Clip = intersects
     End Sub
 
     ''' <summary>
     ''' Erzeugt ein Bitmap mit einem Glass Bar in der größe und die Farbe
     ''' </summary>
-    ''' <param name="h">Default Grösse des Bitmaps</param>
-    ''' <param name="m">Default Farbe wird gezeichnet</param>
-    ''' <param name="q">Ursprüngliche Bild voll Rotiert oder gespiegelt</param>
-    Public Shared Function GetGlassBarLightImage(ByVal h As Size, ByVal m As Color, Optional ByVal q As RotateFlipType = RotateFlipType.RotateNoneFlipNone) As System.Drawing.Bitmap
-        Dim k As New Bitmap(h.Width, h.Height, PixelFormat.Format32bppArgb)
+    ''' <param name="BarSize">Default Grösse des Bitmaps</param>
+    ''' <param name="BarColor">Default Farbe wird gezeichnet</param>
+    ''' <param name="RotateFlip">Ursprüngliche Bild voll Rotiert oder gespiegelt</param>
+    Public Shared Function GetGlassBarLightImage(ByVal BarSize As Size, ByVal BarColor As Color, Optional ByVal RotateFlip As RotateFlipType = RotateFlipType.RotateNoneFlipNone) As System.Drawing.Bitmap
+        Dim k As New Bitmap(BarSize.Width, BarSize.Height, PixelFormat.Format32bppArgb)
         Using dg As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(k)
-            Dim recr As New Rectangle(ZeroPoint, h)
-            DrawGlassBarLight(recr, m, dg)
+            Dim recr As New Rectangle(ZeroPoint, BarSize)
+            DrawGlassBarLight(recr, BarColor, dg)
         End Using
 
         ' The bar is drawn at the given size before rotating, so a 90 or 270 degree rotation
         ' returns a bitmap with width and height swapped.
-        k.RotateFlip(q)
+        k.RotateFlip(RotateFlip)
 
         Return k
     End Function
@@ -242,17 +238,17 @@ Public Class Graphics
     ''' <summary>
     ''' Each call returns a new tiled brush, which the caller disposes.
     ''' </summary>
-    Public Shared Function GetGlassBarLightBrush(ByVal h As Size, ByVal m As Color, Optional ByVal q As RotateFlipType = RotateFlipType.RotateNoneFlipNone) As Brush
+    Public Shared Function GetGlassBarLightBrush(ByVal BarSize As Size, ByVal BarColor As Color, Optional ByVal RotateFlip As RotateFlipType = RotateFlipType.RotateNoneFlipNone) As Brush
         ' The gradient only changes down the bar, so every column is the same. A tile at most 32
         ' pixels wide repeats without seams and keeps the bitmap small.
-        If h.Width > 32 Then h.Width = 32
-        Dim k As New Bitmap(h.Width, h.Height, PixelFormat.Format32bppArgb)
+        If BarSize.Width > 32 Then BarSize.Width = 32
+        Dim k As New Bitmap(BarSize.Width, BarSize.Height, PixelFormat.Format32bppArgb)
         Using dg As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(k)
-            Dim recr As New Rectangle(ZeroPoint, h)
-            DrawGlassBarLight(recr, m, dg)
+            Dim recr As New Rectangle(ZeroPoint, BarSize)
+            DrawGlassBarLight(recr, BarColor, dg)
         End Using
 
-        k.RotateFlip(q)
+        k.RotateFlip(RotateFlip)
         Dim tBrush As New TextureBrush(k)
         k.Dispose()
         tBrush.WrapMode = WrapMode.Tile
@@ -265,14 +261,14 @@ Public Class Graphics
     'Windows 8 Bar (Linear gradient with only two stops!)
     '-------------------------------------------------------------------------------------
 
-    Public Shared Sub DrawWin8Bar(ByVal h As Rectangle, ByVal m As System.Drawing.Graphics, ByVal q As BarType, Optional ByVal t As Color = Nothing)
+    Public Shared Sub DrawWin8Bar(ByVal Bounds As Rectangle, ByVal Gfx As System.Drawing.Graphics, ByVal Style As BarType, Optional ByVal UserColor As Color = Nothing)
         Dim tr, tr2 As System.Drawing.Color
-        Select Case q
+        Select Case Style
             Case BarType.Standard
                 ' The top colour lightens with height up to a cap of 250, and the bottom colour
                 ' darkens by the same amount. Height 20 gives 244 to 224; from height 32 on it
                 ' stays at 250 to 218.
-                Dim tr3 As Integer = Math.Min(234 + (h.Height >> 1), 250) ' Standard
+                Dim tr3 As Integer = Math.Min(234 + (Bounds.Height >> 1), 250) ' Standard
                 Dim tr4 As Integer = tr3 - 234
                 Dim tr5 As Integer = 234 - tr4
 
@@ -281,7 +277,7 @@ Public Class Graphics
             Case BarType.Hover
                 ' The caps keep every channel within 255: top blue is at most 238 + 17 and bottom
                 ' blue at most 223 + 32. Height 20 gives (237, 246, 254) to (217, 233, 249).
-                Dim tr3 As Integer = Math.Min(227 + (h.Height >> 1), 238) ' Hover
+                Dim tr3 As Integer = Math.Min(227 + (Bounds.Height >> 1), 238) ' Hover
                 Dim tr4 As Integer = tr3 - 227
                 Dim tr5 As Integer = Math.Min(227 - tr4, 223)
 
@@ -290,7 +286,7 @@ Public Class Graphics
             Case BarType.Pressed
                 ' This uses the same scheme, with top blue at most 220 + 34 and bottom blue at
                 ' most 199 + 56. Height 20 gives (217, 235, 251) to (197, 225, 253).
-                Dim tr3 As Integer = Math.Min(207 + (h.Height >> 1), 220) ' Pressed
+                Dim tr3 As Integer = Math.Min(207 + (Bounds.Height >> 1), 220) ' Pressed
                 Dim tr4 As Integer = tr3 - 207
                 Dim tr5 As Integer = Math.Min(207 - tr4, 199)
                 tr = Color.FromArgb(tr3, tr3 + 18, tr3 + 34)
@@ -303,7 +299,7 @@ BlackBar:
                 tr = Color.FromArgb(15, 15, 15)
                 tr2 = Color.FromArgb(0)
             Case BarType.UserDefined
-                Dim brightness As Single = t.GetBrightness
+                Dim brightness As Single = UserColor.GetBrightness
                 ' GetBrightness is the HSL lightness from 0 to 1. The cases are tested in order,
                 ' so a brightness of 0 never reaches the < 0.3 branch.
                 Select Case brightness
@@ -312,60 +308,60 @@ BlackBar:
                         ' the named Color.Black takes the Black palette. A black made by FromArgb,
                         ' the Color.Empty of an omitted argument, or an unknown colour name
                         ' instead gets the 0.6 brightness colour fading to transparent black.
-                        If t = Color.Black Then
+                        If UserColor = Color.Black Then
                             GoTo BlackBar
                         Else
-                            tr = RGBHSL.SetBrightness(t, 0.6)
+                            tr = RGBHSL.SetBrightness(UserColor, 0.6)
                             tr2 = Color.FromArgb(0)
                         End If
                     Case Is < 0.3F
-                        tr = RGBHSL.ModifyBrightness(t, 1.7)
-                        tr2 = RGBHSL.ModifyBrightness(t, 0.8)
+                        tr = RGBHSL.ModifyBrightness(UserColor, 1.7)
+                        tr2 = RGBHSL.ModifyBrightness(UserColor, 0.8)
                     Case Is > 0.8F
-                        tr = RGBHSL.ModifyBrightness(t, 1.2)
-                        tr2 = RGBHSL.ModifyBrightness(t, 0.9)
+                        tr = RGBHSL.ModifyBrightness(UserColor, 1.2)
+                        tr2 = RGBHSL.ModifyBrightness(UserColor, 0.9)
                     Case Else
-                        tr = RGBHSL.ModifyBrightness(t, 1.25)
-                        tr2 = RGBHSL.ModifyBrightness(t, 0.75)
+                        tr = RGBHSL.ModifyBrightness(UserColor, 1.25)
+                        tr2 = RGBHSL.ModifyBrightness(UserColor, 0.75)
                 End Select
             Case Else
                 ' A value outside BarType draws nothing.
                 Exit Sub
         End Select
-        Dim ep = New Point(0, h.Height)
+        Dim ep = New Point(0, Bounds.Height)
 
         ' The rectangle is moved to the origin and the transform places it, so the gradient always
         ' starts at the top of the bar wherever the bar sits.
-        Dim r = h
+        Dim r = Bounds
         r.Location = Point.Empty
 
         Using b As Brush = New Drawing2D.LinearGradientBrush(MinusPoint, ep, tr, tr2)
             Try
-                m.TranslateTransform(h.X, h.Y)
-                m.FillRectangle(b, r)
+                Gfx.TranslateTransform(Bounds.X, Bounds.Y)
+                Gfx.FillRectangle(b, r)
             Finally
                 ' This leaves the identity transform even if the fill throws; any transform the
                 ' caller set beforehand does not survive.
-                m.ResetTransform()
+                Gfx.ResetTransform()
             End Try
         End Using
     End Sub
 
-    Public Shared Sub DrawWin8Bar(ByVal h As Drawing2D.GraphicsPath, ByVal m As System.Drawing.Graphics, ByVal q As BarType, Optional ByVal t As Color = Nothing)
+    Public Shared Sub DrawWin8Bar(ByVal BarPath As Drawing2D.GraphicsPath, ByVal Gfx As System.Drawing.Graphics, ByVal Style As BarType, Optional ByVal UserColor As Color = Nothing)
         ' Rectangle.Truncate cuts the fractions, and the two lines below shift the area up one row
         ' and narrow it by one. Bounds (2.7, 3.4, 10.9, 20.6) become (2, 2, 9, 20).
-        Dim fs2 As Rectangle = Rectangle.Truncate(h.GetBounds)
+        Dim fs2 As Rectangle = Rectangle.Truncate(BarPath.GetBounds)
         fs2.Width -= 1
         fs2.Y -= 1
-        Dim intersects = m.Clip
-        Dim state = m.Save
+        Dim intersects = Gfx.Clip
+        Dim state = Gfx.Save
         Try
-            m.SetClip(h, CombineMode.Intersect)
+            Gfx.SetClip(BarPath, CombineMode.Intersect)
             ' The fill mode stays changed on the caller's path after the call.
-            h.FillMode = Drawing2D.FillMode.Alternate
+            BarPath.FillMode = Drawing2D.FillMode.Alternate
 
             Dim tr, tr2 As System.Drawing.Color
-            Select Case q
+            Select Case Style
                 Case BarType.Standard ' Selected (Standard)
                     ' These are fixed colours; unlike the rectangle overload, they do not depend
                     ' on the height.
@@ -385,24 +381,24 @@ BlackBar:
                     tr = Color.FromArgb(15, 15, 15)
                     tr2 = Color.FromArgb(0)
                 Case BarType.UserDefined
-                    Dim brightness As Single = t.GetBrightness
+                    Dim brightness As Single = UserColor.GetBrightness
                     Select Case brightness
                         Case 0
-                            If t = Color.Black Then
+                            If UserColor = Color.Black Then
                                 GoTo BlackBar
                             Else
-                                tr = RGBHSL.SetBrightness(t, 0.6)
+                                tr = RGBHSL.SetBrightness(UserColor, 0.6)
                                 tr2 = Color.FromArgb(0)
                             End If
                         Case Is < 0.3F
-                            tr = RGBHSL.ModifyBrightness(t, 1.7)
-                            tr2 = RGBHSL.ModifyBrightness(t, 0.8)
+                            tr = RGBHSL.ModifyBrightness(UserColor, 1.7)
+                            tr2 = RGBHSL.ModifyBrightness(UserColor, 0.8)
                         Case Is > 0.8F
-                            tr = RGBHSL.ModifyBrightness(t, 1.2)
-                            tr2 = RGBHSL.ModifyBrightness(t, 0.9)
+                            tr = RGBHSL.ModifyBrightness(UserColor, 1.2)
+                            tr2 = RGBHSL.ModifyBrightness(UserColor, 0.9)
                         Case Else
-                            tr = RGBHSL.ModifyBrightness(t, 1.25)
-                            tr2 = RGBHSL.ModifyBrightness(t, 0.75)
+                            tr = RGBHSL.ModifyBrightness(UserColor, 1.25)
+                            tr2 = RGBHSL.ModifyBrightness(UserColor, 0.75)
                     End Select
                 Case Else
                     ' Exit Sub inside Try still runs the Finally, so the clip and state are put
@@ -415,36 +411,36 @@ BlackBar:
             r.Location = Point.Empty
             Using b As Brush = New Drawing2D.LinearGradientBrush(MinusPoint, ep, tr, tr2)
                 Try
-                    m.TranslateTransform(fs2.X, fs2.Y)
-                    m.FillRectangle(b, r)
+                    Gfx.TranslateTransform(fs2.X, fs2.Y)
+                    Gfx.FillRectangle(b, r)
                 Finally
-                    m.ResetTransform()
+                    Gfx.ResetTransform()
                 End Try
             End Using
         Finally
             ' The saved clip is assigned back, so the caller keeps its clip after the call.
-            m.Clip = intersects
-            m.Restore(state)
+            Gfx.Clip = intersects
+            Gfx.Restore(state)
         End Try
     End Sub
 
-    Public Shared Sub DrawVistaBar(ByVal h As Rectangle, ByVal m As System.Drawing.Graphics, ByVal q As BarType, Optional ByVal t As Color = Nothing)
+    Public Shared Sub DrawVistaBar(ByVal Bounds As Rectangle, ByVal Gfx As System.Drawing.Graphics, ByVal Style As BarType, Optional ByVal UserColor As Color = Nothing)
         ' 3 % für Highlight oben
-        Dim xadd As System.Int32 = CInt(-3 * h.Height / 100) - 1
+        Dim xadd As System.Int32 = CInt(-3 * Bounds.Height / 100) - 1
         Dim tr, tr2, tr3, tr4 As Color
-        Select Case q
+        Select Case Style
             Case BarType.Standard
                 tr = Color.FromArgb(250, 250, 250)
                 tr2 = Color.FromArgb(230, 230, 230)
                 tr3 = Color.FromArgb(219, 219, 219)
                 tr4 = Color.FromArgb(207, 207, 207)
-                xadd = CInt(3 * h.Height / 100) - 1
+                xadd = CInt(3 * Bounds.Height / 100) - 1
             Case BarType.Hover
                 tr = Color.FromArgb(234, 246, 253)
                 tr2 = Color.FromArgb(194, 234, 255)
                 tr3 = Color.FromArgb(186, 224, 249)
                 tr4 = Color.FromArgb(167, 217, 245)
-                xadd = CInt(3 * h.Height / 100) - 1
+                xadd = CInt(3 * Bounds.Height / 100) - 1
             Case BarType.Pressed
                 tr = Color.FromArgb(229, 244, 252)
                 tr2 = Color.FromArgb(196, 229, 246)
@@ -456,55 +452,55 @@ BlackBar:
                 tr2 = Color.FromArgb(73, 73, 73)
                 tr3 = Color.FromArgb(1, 1, 1)
                 tr4 = Color.FromArgb(2, 2, 2)
-                xadd = CInt(3 * h.Height / 100) - 1
+                xadd = CInt(3 * Bounds.Height / 100) - 1
             Case BarType.BlackPressed
                 tr = Color.FromArgb(64, 64, 64)
                 tr2 = Color.FromArgb(41, 41, 41)
                 tr3 = Color.FromArgb(2, 2, 2)
                 tr4 = Color.FromArgb(0)
             Case BarType.UserDefined
-                xadd = CInt(3 * h.Height / 100) - 1
-                Dim brightness As Single = t.GetBrightness
+                xadd = CInt(3 * Bounds.Height / 100) - 1
+                Dim brightness As Single = UserColor.GetBrightness
                 Select Case brightness
                     Case 0
-                        If t = Color.Black Then
+                        If UserColor = Color.Black Then
                             GoTo BlackBar
                         Else
-                            tr = RGBHSL.SetBrightness(t, 0.6)
-                            tr2 = t
+                            tr = RGBHSL.SetBrightness(UserColor, 0.6)
+                            tr2 = UserColor
                             tr3 = Color.FromArgb(0)
                             tr4 = Color.FromArgb(0)
                         End If
                     Case Is < 0.3F
-                        tr = RGBHSL.ModifyBrightness(t, 2.0)
-                        tr2 = t
-                        tr3 = RGBHSL.ModifyBrightness(t, 0.9)
-                        tr4 = RGBHSL.ModifyBrightness(t, 0.8)
+                        tr = RGBHSL.ModifyBrightness(UserColor, 2.0)
+                        tr2 = UserColor
+                        tr3 = RGBHSL.ModifyBrightness(UserColor, 0.9)
+                        tr4 = RGBHSL.ModifyBrightness(UserColor, 0.8)
                     Case Is > 0.8F
-                        tr = RGBHSL.ModifyBrightness(t, 1.6)
-                        tr2 = t
-                        tr3 = RGBHSL.ModifyBrightness(t, 0.8)
-                        tr4 = RGBHSL.ModifyBrightness(t, 1.3)
+                        tr = RGBHSL.ModifyBrightness(UserColor, 1.6)
+                        tr2 = UserColor
+                        tr3 = RGBHSL.ModifyBrightness(UserColor, 0.8)
+                        tr4 = RGBHSL.ModifyBrightness(UserColor, 1.3)
                     Case Else
-                        tr = RGBHSL.ModifyBrightness(t, 1.025)
-                        tr2 = RGBHSL.ModifyBrightness(t, 0.935)
-                        tr3 = RGBHSL.ModifyBrightness(t, 0.85)
-                        tr4 = RGBHSL.ModifyBrightness(t, 0.75)
+                        tr = RGBHSL.ModifyBrightness(UserColor, 1.025)
+                        tr2 = RGBHSL.ModifyBrightness(UserColor, 0.935)
+                        tr3 = RGBHSL.ModifyBrightness(UserColor, 0.85)
+                        tr4 = RGBHSL.ModifyBrightness(UserColor, 0.75)
                 End Select
             Case Else
                 Exit Sub
         End Select
         ' area1 keeps the rectangle's X, so the horizontal position comes from X and the vertical
         ' position only from the transforms below.
-        Dim area1 As Rectangle = h
-        area1.Height = h.Height >> 1
+        Dim area1 As Rectangle = Bounds
+        area1.Height = Bounds.Height >> 1
         area1.Y = 0
         Dim area2 As Rectangle = area1
         area1.Height -= xadd
         ' Together the two parts cover Height + 1 rows, starting one row above the bar. For
         ' example, height 40 with Pressed gives xadd -2, an upper part of 22 rows and a lower part
         ' of 19; with Standard xadd is 0, giving 20 and 21.
-        area2.Height = h.Height - area1.Height + 1
+        area2.Height = Bounds.Height - area1.Height + 1
         area2.Y = 0
         Dim ep = New Point(0, area1.Height + 1)
         Using br1 As Brush = New Drawing2D.LinearGradientBrush(MinusPoint, ep, tr, tr2)
@@ -512,42 +508,42 @@ BlackBar:
             Using br2 As Brush = New Drawing2D.LinearGradientBrush(MinusPoint, ep2, tr3, tr4)
                 Try
                     ' This translation is vertical only, and the bar is drawn from one row above
-                    ' h.Y. With h.Y 10 and Pressed at height 40, the upper part fills rows 9 to 30
+                    ' Bounds.Y. With Bounds.Y 10 and Pressed at height 40, the upper part fills rows 9 to 30
                     ' and the lower part rows 31 to 49.
-                    m.TranslateTransform(0, h.Y - 1)
-                    m.FillRectangle(br1, area1)
+                    Gfx.TranslateTransform(0, Bounds.Y - 1)
+                    Gfx.FillRectangle(br1, area1)
 
                     ' Only the user colour gets the white overlay on the upper part; the fixed
                     ' palettes are drawn as they are.
-                    If q = BarType.UserDefined Then
+                    If Style = BarType.UserDefined Then
                         Using br3 As New Drawing2D.LinearGradientBrush(MinusPoint, ep, UpperWhiteColor, UnderWhiteColor)
-                            m.FillRectangle(br3, area1)
+                            Gfx.FillRectangle(br3, area1)
                         End Using
                     End If
 
                     ' This adds to the earlier translation, so the lower part starts directly
                     ' under the upper part.
-                    m.TranslateTransform(0, area1.Height)
-                    m.FillRectangle(br2, area2)
+                    Gfx.TranslateTransform(0, area1.Height)
+                    Gfx.FillRectangle(br2, area2)
                 Finally
-                    m.ResetTransform()
+                    Gfx.ResetTransform()
                 End Try
             End Using
         End Using
     End Sub
 
-    Public Shared Sub DrawVistaBar(ByVal h As Drawing2D.GraphicsPath, ByVal m As System.Drawing.Graphics, ByVal q As BarType, Optional ByVal t As Color = Nothing)
-        Dim fs2 As Rectangle = Rectangle.Truncate(h.GetBounds)
-        Dim intersects = m.Clip
-        Dim state = m.Save
+    Public Shared Sub DrawVistaBar(ByVal BarPath As Drawing2D.GraphicsPath, ByVal Gfx As System.Drawing.Graphics, ByVal Style As BarType, Optional ByVal UserColor As Color = Nothing)
+        Dim fs2 As Rectangle = Rectangle.Truncate(BarPath.GetBounds)
+        Dim intersects = Gfx.Clip
+        Dim state = Gfx.Save
         Try
-            m.SetClip(h, CombineMode.Intersect)
-            h.FillMode = Drawing2D.FillMode.Alternate
+            Gfx.SetClip(BarPath, CombineMode.Intersect)
+            BarPath.FillMode = Drawing2D.FillMode.Alternate
 
             ' 3 % für Highlight oben
             Dim xadd As System.Int32 = CInt(-3 * fs2.Height / 100) - 1
             Dim tr, tr2, tr3, tr4 As Color
-            Select Case q
+            Select Case Style
                 Case BarType.Standard
                     tr = Color.FromArgb(250, 250, 250)
                     tr2 = Color.FromArgb(230, 230, 230)
@@ -578,30 +574,30 @@ BlackBar:
                     tr4 = Color.FromArgb(0)
                 Case BarType.UserDefined
                     xadd = CInt(3 * fs2.Height / 100) - 1
-                    Dim brightness As Single = t.GetBrightness
+                    Dim brightness As Single = UserColor.GetBrightness
                     Select Case brightness
                         ' Unlike the rectangle overload, pure Color.Black is not sent to the Black
                         ' palette here.
                         Case 0
-                            tr = RGBHSL.SetBrightness(t, 0.6)
-                            tr2 = t
+                            tr = RGBHSL.SetBrightness(UserColor, 0.6)
+                            tr2 = UserColor
                             tr3 = Color.FromArgb(0)
                             tr4 = Color.FromArgb(0)
                         Case Is < 0.3F
-                            tr = RGBHSL.ModifyBrightness(t, 2.0)
-                            tr2 = t
-                            tr3 = RGBHSL.ModifyBrightness(t, 0.9)
-                            tr4 = RGBHSL.ModifyBrightness(t, 0.8)
+                            tr = RGBHSL.ModifyBrightness(UserColor, 2.0)
+                            tr2 = UserColor
+                            tr3 = RGBHSL.ModifyBrightness(UserColor, 0.9)
+                            tr4 = RGBHSL.ModifyBrightness(UserColor, 0.8)
                         Case Is > 0.8F
-                            tr = RGBHSL.ModifyBrightness(t, 1.6)
-                            tr2 = t
-                            tr3 = RGBHSL.ModifyBrightness(t, 0.8)
-                            tr4 = RGBHSL.ModifyBrightness(t, 1.3)
+                            tr = RGBHSL.ModifyBrightness(UserColor, 1.6)
+                            tr2 = UserColor
+                            tr3 = RGBHSL.ModifyBrightness(UserColor, 0.8)
+                            tr4 = RGBHSL.ModifyBrightness(UserColor, 1.3)
                         Case Else
-                            tr = RGBHSL.ModifyBrightness(t, 1.025)
-                            tr2 = RGBHSL.ModifyBrightness(t, 0.935)
-                            tr3 = RGBHSL.ModifyBrightness(t, 0.85)
-                            tr4 = RGBHSL.ModifyBrightness(t, 0.75)
+                            tr = RGBHSL.ModifyBrightness(UserColor, 1.025)
+                            tr2 = RGBHSL.ModifyBrightness(UserColor, 0.935)
+                            tr3 = RGBHSL.ModifyBrightness(UserColor, 0.85)
+                            tr4 = RGBHSL.ModifyBrightness(UserColor, 0.75)
                     End Select
                 Case Else
                     Exit Sub
@@ -618,49 +614,49 @@ BlackBar:
                 Dim ep2 As New Point(0, area2.Height + 1)
                 Using br2 As Brush = New Drawing2D.LinearGradientBrush(MinusPoint, ep2, tr3, tr4)
                     Try
-                        m.TranslateTransform(0, fs2.Y - 1)
-                        m.FillRectangle(br1, area1)
+                        Gfx.TranslateTransform(0, fs2.Y - 1)
+                        Gfx.FillRectangle(br1, area1)
 
-                        If q = BarType.UserDefined Then
+                        If Style = BarType.UserDefined Then
                             Using br3 As New Drawing2D.LinearGradientBrush(MinusPoint, ep, UpperWhiteColor, UnderWhiteColor)
-                                m.FillRectangle(br3, area1)
+                                Gfx.FillRectangle(br3, area1)
                             End Using
                         End If
 
-                        m.TranslateTransform(0, area1.Height)
-                        m.FillRectangle(br2, area2)
+                        Gfx.TranslateTransform(0, area1.Height)
+                        Gfx.FillRectangle(br2, area2)
                     Finally
-                        m.ResetTransform()
+                        Gfx.ResetTransform()
                     End Try
                 End Using
             End Using
         Finally
-            m.Clip = intersects
-            m.Restore(state)
+            Gfx.Clip = intersects
+            Gfx.Restore(state)
         End Try
     End Sub
 
-    Public Shared Function GetWin8BarImage(ByVal h As Size, ByVal m As BarType, Optional ByVal q As Color = Nothing, Optional ByVal t As RotateFlipType = RotateFlipType.RotateNoneFlipNone) As System.Drawing.Bitmap
-        Dim tr As New Bitmap(h.Width, h.Height, PixelFormat.Format32bppArgb)
+    Public Shared Function GetWin8BarImage(ByVal BarSize As Size, ByVal Style As BarType, Optional ByVal UserColor As Color = Nothing, Optional ByVal RotateFlip As RotateFlipType = RotateFlipType.RotateNoneFlipNone) As System.Drawing.Bitmap
+        Dim tr As New Bitmap(BarSize.Width, BarSize.Height, PixelFormat.Format32bppArgb)
         Using gfx As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(tr)
-            Dim area As New Rectangle(ZeroPoint, h)
-            DrawWin8Bar(area, gfx, m, q)
+            Dim area As New Rectangle(ZeroPoint, BarSize)
+            DrawWin8Bar(area, gfx, Style, UserColor)
         End Using
-        tr.RotateFlip(t)
+        tr.RotateFlip(RotateFlip)
 
         Return tr
     End Function
 
-    Public Shared Function GetWin8BarBrush(ByVal h As Size, ByVal m As BarType, Optional ByVal q As Color = Nothing, Optional ByVal t As RotateFlipType = RotateFlipType.RotateNoneFlipNone) As Brush
+    Public Shared Function GetWin8BarBrush(ByVal BarSize As Size, ByVal Style As BarType, Optional ByVal UserColor As Color = Nothing, Optional ByVal RotateFlip As RotateFlipType = RotateFlipType.RotateNoneFlipNone) As Brush
         ' This caps the width for the same reason as the glass brush: identical columns tile
         ' without seams.
-        If h.Width > 32 Then h.Width = 32
-        Dim tr As New Bitmap(h.Width, h.Height, PixelFormat.Format32bppArgb)
+        If BarSize.Width > 32 Then BarSize.Width = 32
+        Dim tr As New Bitmap(BarSize.Width, BarSize.Height, PixelFormat.Format32bppArgb)
         Using gfx As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(tr)
-            Dim area As New Rectangle(ZeroPoint, h)
-            DrawWin8Bar(area, gfx, m, q)
+            Dim area As New Rectangle(ZeroPoint, BarSize)
+            DrawWin8Bar(area, gfx, Style, UserColor)
         End Using
-        tr.RotateFlip(t)
+        tr.RotateFlip(RotateFlip)
         Dim tBrush As New TextureBrush(tr)
         tr.Dispose()
         tBrush.WrapMode = WrapMode.Tile
@@ -668,25 +664,25 @@ BlackBar:
         Return tBrush
     End Function
 
-    Public Shared Function GetVistaBarImage(ByVal h As Size, ByVal m As BarType, Optional ByVal q As Color = Nothing, Optional ByVal t As RotateFlipType = RotateFlipType.RotateNoneFlipNone) As System.Drawing.Bitmap
-        Dim tr As New Bitmap(h.Width, h.Height, PixelFormat.Format32bppArgb)
+    Public Shared Function GetVistaBarImage(ByVal BarSize As Size, ByVal Style As BarType, Optional ByVal UserColor As Color = Nothing, Optional ByVal RotateFlip As RotateFlipType = RotateFlipType.RotateNoneFlipNone) As System.Drawing.Bitmap
+        Dim tr As New Bitmap(BarSize.Width, BarSize.Height, PixelFormat.Format32bppArgb)
         Using gfx As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(tr)
-            Dim area As New Rectangle(ZeroPoint, h)
-            DrawVistaBar(area, gfx, m, q)
+            Dim area As New Rectangle(ZeroPoint, BarSize)
+            DrawVistaBar(area, gfx, Style, UserColor)
         End Using
-        tr.RotateFlip(t)
+        tr.RotateFlip(RotateFlip)
 
         Return tr
     End Function
 
-    Public Shared Function GetVistaBarBrush(ByVal h As Size, ByVal m As BarType, Optional ByVal q As Color = Nothing, Optional ByVal t As RotateFlipType = RotateFlipType.RotateNoneFlipNone) As Brush
-        If h.Width > 32 Then h.Width = 32
-        Dim tr As New Bitmap(h.Width, h.Height, PixelFormat.Format32bppArgb)
+    Public Shared Function GetVistaBarBrush(ByVal BarSize As Size, ByVal Style As BarType, Optional ByVal UserColor As Color = Nothing, Optional ByVal RotateFlip As RotateFlipType = RotateFlipType.RotateNoneFlipNone) As Brush
+        If BarSize.Width > 32 Then BarSize.Width = 32
+        Dim tr As New Bitmap(BarSize.Width, BarSize.Height, PixelFormat.Format32bppArgb)
         Using gfx As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(tr)
-            Dim area As New Rectangle(ZeroPoint, h)
-            DrawVistaBar(area, gfx, m, q)
+            Dim area As New Rectangle(ZeroPoint, BarSize)
+            DrawVistaBar(area, gfx, Style, UserColor)
         End Using
-        tr.RotateFlip(t)
+        tr.RotateFlip(RotateFlip)
         Dim tBrush As New TextureBrush(tr)
         tr.Dispose()
         tBrush.WrapMode = WrapMode.Tile
@@ -694,137 +690,137 @@ BlackBar:
         Return tBrush
     End Function
 
-    Public Shared Sub DrawBarOS(ByVal h As Rectangle, ByVal m As Color, ByVal q As System.Drawing.Graphics)
-        If h.IsEmpty Then Exit Sub
+    Public Shared Sub DrawBarOS(ByVal Bounds As Rectangle, ByVal BarColor As Color, ByVal Gfx As System.Drawing.Graphics)
+        If Bounds.IsEmpty Then Exit Sub
         ' IsEmpty is only true for a zero-size rectangle at the origin. Anything at least two
         ' pixels in either direction gets a gradient, so a 1-pixel-high but wide bar still gets
         ' one; smaller areas get a solid fill.
-        If h.Width >= 2 OrElse h.Height >= 2 Then
+        If Bounds.Width >= 2 OrElse Bounds.Height >= 2 Then
             ' The Windows10 skin style draws the flat bar, and every other style draws the Vista
             ' bar.
             Select Case skin.Skin.SkinStyle
                 Case skin.Skin.SkinStyleMember.Windows10
-                    DrawWin8Bar(h, q, BarType.UserDefined, m)
+                    DrawWin8Bar(Bounds, Gfx, BarType.UserDefined, BarColor)
                 Case Else
-                    DrawVistaBar(h, q, BarType.UserDefined, m)
+                    DrawVistaBar(Bounds, Gfx, BarType.UserDefined, BarColor)
             End Select
         Else
-            FillAndDispose(q, New SolidBrush(m), h.X, h.Y, h.Width, h.Height)
+            FillAndDispose(Gfx, New SolidBrush(BarColor), Bounds.X, Bounds.Y, Bounds.Width, Bounds.Height)
         End If
     End Sub
 
-    Public Shared Sub DrawGlassBar(ByVal h As Rectangle, ByVal m As Color, ByVal q As System.Drawing.Graphics)
-        If h.IsEmpty Then Exit Sub
+    Public Shared Sub DrawGlassBar(ByVal Bounds As Rectangle, ByVal BarColor As Color, ByVal Gfx As System.Drawing.Graphics)
+        If Bounds.IsEmpty Then Exit Sub
 
-        If h.Width >= 2 OrElse h.Height >= 2 Then
+        If Bounds.Width >= 2 OrElse Bounds.Height >= 2 Then
             ' The upper part covers hf + 1 rows and the lower part hf rows; height 21 gives rows 0
             ' to 10 and 11 to 20.
-            Dim hf As Integer = h.Height >> 1
+            Dim hf As Integer = Bounds.Height >> 1
             Dim wihf As Integer = hf + 1
             ' Loading Graphics To Move The Specified Unit 
-            q.TranslateTransform(h.X, h.Y)
+            Gfx.TranslateTransform(Bounds.X, Bounds.Y)
             Dim sp As New System.Drawing.PointF(0, wihf)
             Dim ep As New System.Drawing.PointF(0, hf)
-            Select Case m.GetBrightness
+            Select Case BarColor.GetBrightness
                 ' Brightness 0 only occurs for pure black; the lower part stays solid and only the
                 ' upper part lightens.
                 Case 0      ' Selected (Standard)
-                    FillAndDispose(q, New SolidBrush(m), 0, wihf, h.Width, hf)    ' Lower gradient
-                    FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.SetBrightness(m, 0.6), m), 0, 0, h.Width, wihf) ' Upper gradient
+                    FillAndDispose(Gfx, New SolidBrush(BarColor), 0, wihf, Bounds.Width, hf)    ' Lower gradient
+                    FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.SetBrightness(BarColor, 0.6), BarColor), 0, 0, Bounds.Width, wihf) ' Upper gradient
                 Case Is < 0.3F
                     ' Lower gradient
-                    FillAndDispose(q, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 0.9), RGBHSL.ModifyBrightness(m, 0.8)), 0, wihf, h.Width, hf)
+                    FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(BarColor, 0.9), RGBHSL.ModifyBrightness(BarColor, 0.8)), 0, wihf, Bounds.Width, hf)
                     ' Upper gradient
-                    FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(m, 2.0), m), 0, 0, h.Width, wihf)
+                    FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(BarColor, 2.0), BarColor), 0, 0, Bounds.Width, wihf)
                 Case Is > 0.8F
                     ' Lower gradient
-                    FillAndDispose(q, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 0.8), RGBHSL.ModifyBrightness(m, 1.3)), 0, wihf, h.Width, hf)
+                    FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(BarColor, 0.8), RGBHSL.ModifyBrightness(BarColor, 1.3)), 0, wihf, Bounds.Width, hf)
                     ' Upper gradient
-                    FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(m, 1.6), m), 0, 0, h.Width, wihf)
+                    FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(BarColor, 1.6), BarColor), 0, 0, Bounds.Width, wihf)
                 Case Else
                     ' Lower gradient
-                    FillAndDispose(q, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 0.85), RGBHSL.ModifyBrightness(m, 0.75)), 0, wihf, h.Width, hf)
+                    FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(BarColor, 0.85), RGBHSL.ModifyBrightness(BarColor, 0.75)), 0, wihf, Bounds.Width, hf)
                     ' Upper gradient
-                    FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(m, 1.025), RGBHSL.ModifyBrightness(m, 0.935)), 0, 0, h.Width, wihf)
+                    FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(BarColor, 1.025), RGBHSL.ModifyBrightness(BarColor, 0.935)), 0, 0, Bounds.Width, wihf)
             End Select
             ' White Glass Union
-            FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, UpperWhiteColor, UnderWhiteColor), 0, 0, h.Width, wihf)
+            FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, sp, UpperWhiteColor, UnderWhiteColor), 0, 0, Bounds.Width, wihf)
             ' Reset Graphics State
-            q.ResetTransform()
+            Gfx.ResetTransform()
         Else
-            FillAndDispose(q, New SolidBrush(m), h.X, h.Y, h.Width, h.Height)
+            FillAndDispose(Gfx, New SolidBrush(BarColor), Bounds.X, Bounds.Y, Bounds.Width, Bounds.Height)
         End If
     End Sub
 
     ''' <summary>
-    ''' Zeichnet einen Glass bar in dem <paramref name="h"/> und die Farbe <paramref name="m"/>
+    ''' Zeichnet einen Glass bar in dem <paramref name="BarPath"/> und die Farbe <paramref name="BarColor"/>
     ''' </summary>
-    ''' <param name="h">Die von welche Glass bar erzeugt wird</param>
-    ''' <param name="m">Die Farbe der Bar</param>
-    ''' <param name="q">Graphics: Zeichnet</param>
-    Public Shared Sub DrawGlassBar(ByVal h As Drawing2D.GraphicsPath, ByVal m As Color, ByVal q As System.Drawing.Graphics)
+    ''' <param name="BarPath">Die von welche Glass bar erzeugt wird</param>
+    ''' <param name="BarColor">Die Farbe der Bar</param>
+    ''' <param name="Gfx">Graphics: Zeichnet</param>
+    Public Shared Sub DrawGlassBar(ByVal BarPath As Drawing2D.GraphicsPath, ByVal BarColor As Color, ByVal Gfx As System.Drawing.Graphics)
         ' This is the path form of DrawGlassBar and fills the truncated bounds with the same
         ' bands. Bounds (2.7, 3.4, 10.9, 20.6) become (2, 3, 10, 20).
-        Dim fs2 As Rectangle = Rectangle.Truncate(h.GetBounds)
-        Dim intersects = q.Clip
-        q.SetClip(h, CombineMode.Intersect)
-        h.FillMode = Drawing2D.FillMode.Alternate
+        Dim fs2 As Rectangle = Rectangle.Truncate(BarPath.GetBounds)
+        Dim intersects = Gfx.Clip
+        Gfx.SetClip(BarPath, CombineMode.Intersect)
+        BarPath.FillMode = Drawing2D.FillMode.Alternate
 
         Dim height As Integer = fs2.Height >> 1
         Dim wheight As Integer = height + 1
         Dim sp As New System.Drawing.PointF(0, wheight)
         Dim ep As New System.Drawing.PointF(0, height)
         ' Loading Graphics To Move The Specified Unit 
-        q.TranslateTransform(fs2.X, fs2.Y)
-        Select Case m.GetBrightness
+        Gfx.TranslateTransform(fs2.X, fs2.Y)
+        Select Case BarColor.GetBrightness
             Case 0      ' Selected (Standard)
-                FillAndDispose(q, New SolidBrush(m), 0, wheight, fs2.Width, height)    ' Lower gradient
-                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.SetBrightness(m, 0.6), m), 0, 0, fs2.Width, wheight) ' Upper gradient
+                FillAndDispose(Gfx, New SolidBrush(BarColor), 0, wheight, fs2.Width, height)    ' Lower gradient
+                FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.SetBrightness(BarColor, 0.6), BarColor), 0, 0, fs2.Width, wheight) ' Upper gradient
             Case Is < 0.3F
                 ' Lower gradient
-                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 0.9), RGBHSL.ModifyBrightness(m, 0.8)), 0, wheight, fs2.Width, height)
+                FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(BarColor, 0.9), RGBHSL.ModifyBrightness(BarColor, 0.8)), 0, wheight, fs2.Width, height)
                 ' Upper gradient
-                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(m, 2.0), m), 0, 0, fs2.Width, wheight)
+                FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(BarColor, 2.0), BarColor), 0, 0, fs2.Width, wheight)
             Case Is > 0.8F
                 ' Lower gradient
-                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 0.8), RGBHSL.ModifyBrightness(m, 1.3)), 0, wheight, fs2.Width, height)
+                FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(BarColor, 0.8), RGBHSL.ModifyBrightness(BarColor, 1.3)), 0, wheight, fs2.Width, height)
                 ' Upper gradient
-                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(m, 1.6), m), 0, 0, fs2.Width, wheight)
+                FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(BarColor, 1.6), BarColor), 0, 0, fs2.Width, wheight)
             Case Else
                 ' Lower gradient
-                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 0.85), RGBHSL.ModifyBrightness(m, 0.75)), 0, wheight, fs2.Width, height)
+                FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(BarColor, 0.85), RGBHSL.ModifyBrightness(BarColor, 0.75)), 0, wheight, fs2.Width, height)
                 ' Upper gradient
-                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(m, 1.025), RGBHSL.ModifyBrightness(m, 0.935)), 0, 0, fs2.Width, wheight)
+                FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.ModifyBrightness(BarColor, 1.025), RGBHSL.ModifyBrightness(BarColor, 0.935)), 0, 0, fs2.Width, wheight)
         End Select
         ' White Glass Union
-        FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, UpperWhiteColor, UnderWhiteColor), 0, 0, fs2.Width, wheight)
+        FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, sp, UpperWhiteColor, UnderWhiteColor), 0, 0, fs2.Width, wheight)
         ' Reset Graphics State
-        q.ResetTransform()
+        Gfx.ResetTransform()
         ' The saved clip is assigned back, so the caller keeps its clip.
-        q.Clip = intersects
+        Gfx.Clip = intersects
     End Sub
 
-    Public Shared Function GetGlassBarImage(ByVal h As Size, ByVal m As Color, Optional ByVal q As RotateFlipType = RotateFlipType.RotateNoneFlipNone) As System.Drawing.Bitmap
-        Dim k As New Bitmap(h.Width, h.Height, PixelFormat.Format32bppArgb)
+    Public Shared Function GetGlassBarImage(ByVal BarSize As Size, ByVal BarColor As Color, Optional ByVal RotateFlip As RotateFlipType = RotateFlipType.RotateNoneFlipNone) As System.Drawing.Bitmap
+        Dim k As New Bitmap(BarSize.Width, BarSize.Height, PixelFormat.Format32bppArgb)
 
         Using dg As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(k)
-            Dim recr As New Rectangle(ZeroPoint, h)
-            DrawGlassBar(recr, m, dg)
+            Dim recr As New Rectangle(ZeroPoint, BarSize)
+            DrawGlassBar(recr, BarColor, dg)
         End Using
 
-        k.RotateFlip(q)
+        k.RotateFlip(RotateFlip)
 
         Return k
     End Function
 
-    Public Shared Function GetGlassBarBrush(ByVal h As Size, ByVal m As Color, Optional ByVal q As RotateFlipType = RotateFlipType.RotateNoneFlipNone) As Brush
-        If h.Width > 32 Then h.Width = 32
-        Dim k As New Bitmap(h.Width, h.Height, PixelFormat.Format32bppArgb)
+    Public Shared Function GetGlassBarBrush(ByVal BarSize As Size, ByVal BarColor As Color, Optional ByVal RotateFlip As RotateFlipType = RotateFlipType.RotateNoneFlipNone) As Brush
+        If BarSize.Width > 32 Then BarSize.Width = 32
+        Dim k As New Bitmap(BarSize.Width, BarSize.Height, PixelFormat.Format32bppArgb)
         Using dg As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(k)
-            Dim recr As New Rectangle(ZeroPoint, h)
-            DrawGlassBar(recr, m, dg)
+            Dim recr As New Rectangle(ZeroPoint, BarSize)
+            DrawGlassBar(recr, BarColor, dg)
         End Using
-        k.RotateFlip(q)
+        k.RotateFlip(RotateFlip)
         Dim tBrush As New TextureBrush(k)
         k.Dispose()
         tBrush.WrapMode = WrapMode.Tile
@@ -840,103 +836,103 @@ BlackBar:
     ' - Windows 7
     '-------------------------------------------------------------------------------------
 
-    Public Shared Sub DrawWin8BarPressed(ByVal h As Rectangle, ByVal m As System.Drawing.Graphics, ByVal q As Color)
+    Public Shared Sub DrawWin8BarPressed(ByVal Bounds As Rectangle, ByVal Gfx As System.Drawing.Graphics, ByVal BarColor As Color)
         ' This uses the same brightness bands and factors as the UserDefined case of DrawWin8Bar,
         ' but the gradient runs from the darker colour at the top to the lighter one at the
         ' bottom. Black is not sent to a fixed palette.
         Dim tr, tr2 As System.Drawing.Color
-        Select Case q.GetBrightness
+        Select Case BarColor.GetBrightness
             Case 0
                 tr2 = Color.FromArgb(0)
-                tr = RGBHSL.SetBrightness(q, 0.6)
+                tr = RGBHSL.SetBrightness(BarColor, 0.6)
             Case Is < 0.3F
-                tr2 = RGBHSL.ModifyBrightness(q, 0.8)
-                tr = RGBHSL.ModifyBrightness(q, 1.7)
+                tr2 = RGBHSL.ModifyBrightness(BarColor, 0.8)
+                tr = RGBHSL.ModifyBrightness(BarColor, 1.7)
             Case Is > 0.8F
-                tr2 = RGBHSL.ModifyBrightness(q, 0.9)
-                tr = RGBHSL.ModifyBrightness(q, 1.2)
+                tr2 = RGBHSL.ModifyBrightness(BarColor, 0.9)
+                tr = RGBHSL.ModifyBrightness(BarColor, 1.2)
             Case Else
-                tr2 = RGBHSL.ModifyBrightness(q, 0.75)
-                tr = RGBHSL.ModifyBrightness(q, 1.25)
+                tr2 = RGBHSL.ModifyBrightness(BarColor, 0.75)
+                tr = RGBHSL.ModifyBrightness(BarColor, 1.25)
         End Select
-        Dim ep As New Point(0, h.Height)
-        Dim r = h
+        Dim ep As New Point(0, Bounds.Height)
+        Dim r = Bounds
         r.Location = Point.Empty
 
         Using b As Brush = New Drawing2D.LinearGradientBrush(MinusPoint, ep, tr2, tr)
             Try
-                m.TranslateTransform(h.X, h.Y)
-                m.FillRectangle(b, r)
+                Gfx.TranslateTransform(Bounds.X, Bounds.Y)
+                Gfx.FillRectangle(b, r)
             Finally
-                m.ResetTransform()
+                Gfx.ResetTransform()
             End Try
         End Using
     End Sub
 
-    Public Shared Sub DrawBarPressedOS(ByVal h As Rectangle, ByVal m As Color, ByVal q As System.Drawing.Graphics)
-        If h.IsEmpty Then Exit Sub
-        If h.Width >= 2 OrElse h.Height >= 2 Then
+    Public Shared Sub DrawBarPressedOS(ByVal Bounds As Rectangle, ByVal BarColor As Color, ByVal Gfx As System.Drawing.Graphics)
+        If Bounds.IsEmpty Then Exit Sub
+        If Bounds.Width >= 2 OrElse Bounds.Height >= 2 Then
             ' The Windows10 skin style draws the flat pressed bar; every other style draws the
             ' glass pressed bar, not a Vista one.
             Select Case skin.Skin.SkinStyle
                 Case skin.Skin.SkinStyleMember.Windows10
-                    DrawWin8BarPressed(h, q, m)
+                    DrawWin8BarPressed(Bounds, Gfx, BarColor)
                 Case Else
-                    DrawGlassBarPressed(h, m, q)
+                    DrawGlassBarPressed(Bounds, BarColor, Gfx)
             End Select
         Else
-            FillAndDispose(q, New SolidBrush(m), h.X, h.Y, h.Width, h.Height)
+            FillAndDispose(Gfx, New SolidBrush(BarColor), Bounds.X, Bounds.Y, Bounds.Width, Bounds.Height)
         End If
     End Sub
 
-    Public Shared Sub DrawGlassBarPressed(ByVal h As Rectangle, ByVal m As Color, ByVal q As System.Drawing.Graphics)
-        Dim hf As Integer = h.Height >> 1
+    Public Shared Sub DrawGlassBarPressed(ByVal Bounds As Rectangle, ByVal BarColor As Color, ByVal Gfx As System.Drawing.Graphics)
+        Dim hf As Integer = Bounds.Height >> 1
         Dim wihf As Integer = hf + 1
         Dim sp As New PointF(0, wihf)
         Dim ep As New PointF(0, hf)
         ' Loading Graphics To Move The Specified Unit
-        q.TranslateTransform(h.X, h.Y)
+        Gfx.TranslateTransform(Bounds.X, Bounds.Y)
         ' Brightness 1 only occurs for pure white. These cases are tested in order, so 0 and 1
         ' never reach the range cases.
-        Select Case m.GetBrightness
+        Select Case BarColor.GetBrightness
             Case 0
-                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.SetBrightness(m, 0.7), m), 0, wihf, h.Width, hf)
-                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, m, RGBHSL.SetBrightness(m, 0.5)), 0, 0, h.Width, wihf)
+                FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.SetBrightness(BarColor, 0.7), BarColor), 0, wihf, Bounds.Width, hf)
+                FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, sp, BarColor, RGBHSL.SetBrightness(BarColor, 0.5)), 0, 0, Bounds.Width, wihf)
             Case 1
-                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, ep, m, RGBHSL.SetBrightness(m, 0.95)), 0, wihf, h.Width, hf)
-                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.SetBrightness(m, 0.8), m), 0, 0, h.Width, wihf)
+                FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, ep, BarColor, RGBHSL.SetBrightness(BarColor, 0.95)), 0, wihf, Bounds.Width, hf)
+                FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, sp, RGBHSL.SetBrightness(BarColor, 0.8), BarColor), 0, 0, Bounds.Width, wihf)
             Case Is < 0.3F
-                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 1.75), RGBHSL.ModifyBrightness(m, 1.2)), 0, wihf, h.Width, hf)
-                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, m, RGBHSL.ModifyBrightness(m, 1.6)), 0, 0, h.Width, wihf)
+                FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(BarColor, 1.75), RGBHSL.ModifyBrightness(BarColor, 1.2)), 0, wihf, Bounds.Width, hf)
+                FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, sp, BarColor, RGBHSL.ModifyBrightness(BarColor, 1.6)), 0, 0, Bounds.Width, wihf)
             Case Else
-                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(m, 1.4), RGBHSL.ModifyBrightness(m, 1.1)), 0, wihf, h.Width, hf)
-                FillAndDispose(q, New LinearGradientBrush(ZeroPoint, sp, m, RGBHSL.ModifyBrightness(m, 1.3)), 0, 0, h.Width, wihf)
+                FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, ep, RGBHSL.ModifyBrightness(BarColor, 1.4), RGBHSL.ModifyBrightness(BarColor, 1.1)), 0, wihf, Bounds.Width, hf)
+                FillAndDispose(Gfx, New LinearGradientBrush(ZeroPoint, sp, BarColor, RGBHSL.ModifyBrightness(BarColor, 1.3)), 0, 0, Bounds.Width, wihf)
         End Select
 
         ' Reset Graphics State
-        q.ResetTransform()
+        Gfx.ResetTransform()
     End Sub
 
-    Public Shared Function GetGlassBarPressedImage(ByVal h As Size, ByVal m As Color, Optional ByVal q As RotateFlipType = RotateFlipType.RotateNoneFlipNone) As System.Drawing.Bitmap
-        Dim k As New Bitmap(h.Width, h.Height, PixelFormat.Format32bppArgb)
+    Public Shared Function GetGlassBarPressedImage(ByVal BarSize As Size, ByVal BarColor As Color, Optional ByVal RotateFlip As RotateFlipType = RotateFlipType.RotateNoneFlipNone) As System.Drawing.Bitmap
+        Dim k As New Bitmap(BarSize.Width, BarSize.Height, PixelFormat.Format32bppArgb)
         Using dg As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(k)
-            Dim recr As New Rectangle(ZeroPoint, h)
-            DrawGlassBarPressed(recr, m, dg)
+            Dim recr As New Rectangle(ZeroPoint, BarSize)
+            DrawGlassBarPressed(recr, BarColor, dg)
         End Using
 
-        k.RotateFlip(q)
+        k.RotateFlip(RotateFlip)
 
         Return k
     End Function
 
-    Public Shared Function GetGlassBarPressedBrush(ByVal h As Size, ByVal m As Color, Optional ByVal q As RotateFlipType = RotateFlipType.RotateNoneFlipNone) As Brush
-        If h.Width > 32 Then h.Width = 32
-        Dim k As New Bitmap(h.Width, h.Height, PixelFormat.Format32bppArgb)
+    Public Shared Function GetGlassBarPressedBrush(ByVal BarSize As Size, ByVal BarColor As Color, Optional ByVal RotateFlip As RotateFlipType = RotateFlipType.RotateNoneFlipNone) As Brush
+        If BarSize.Width > 32 Then BarSize.Width = 32
+        Dim k As New Bitmap(BarSize.Width, BarSize.Height, PixelFormat.Format32bppArgb)
         Using dg As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(k)
-            Dim recr As New Rectangle(ZeroPoint, h)
-            DrawGlassBarPressed(recr, m, dg)
+            Dim recr As New Rectangle(ZeroPoint, BarSize)
+            DrawGlassBarPressed(recr, BarColor, dg)
         End Using
-        k.RotateFlip(q)
+        k.RotateFlip(RotateFlip)
         Dim tBrush As New TextureBrush(k)
         k.Dispose()
         tBrush.WrapMode = WrapMode.Tile
@@ -946,60 +942,60 @@ BlackBar:
 
 
     'Besondere Funktion
-    Public Shared Function GenerateBackgroundImageGlassBar(ByVal h As Color, ByVal m As Size) As System.Drawing.Bitmap
+    Public Shared Function GenerateBackgroundImageGlassBar(ByVal BarColor As Color, ByVal BarSize As Size) As System.Drawing.Bitmap
         ' The result is 24 bpp, so it has no alpha channel. The caller owns the bitmap.
-        Dim q As New Bitmap(m.Width, m.Height, PixelFormat.Format24bppRgb)
-        Using t As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(q)
-            Dim w As New Rectangle(System.Drawing.Point.Empty, q.Size)
-            DrawGlassBar(w, h, t)
+        Dim bitmap As New Bitmap(BarSize.Width, BarSize.Height, PixelFormat.Format24bppRgb)
+        Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bitmap)
+            Dim area As New Rectangle(System.Drawing.Point.Empty, bitmap.Size)
+            DrawGlassBar(area, BarColor, g)
         End Using
-        Return q
+        Return bitmap
     End Function
 
-    Public Shared Function GenerateBackgroundImagePressedGlassBar(ByVal h As Color, ByVal m As Size) As System.Drawing.Bitmap
-        Dim q As New Bitmap(m.Width, m.Height, PixelFormat.Format24bppRgb)
-        Using t As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(q)
-            Dim w As New Rectangle(System.Drawing.Point.Empty, q.Size)
-            DrawGlassBarPressed(w, h, t)
+    Public Shared Function GenerateBackgroundImagePressedGlassBar(ByVal BarColor As Color, ByVal BarSize As Size) As System.Drawing.Bitmap
+        Dim bitmap As New Bitmap(BarSize.Width, BarSize.Height, PixelFormat.Format24bppRgb)
+        Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bitmap)
+            Dim area As New Rectangle(System.Drawing.Point.Empty, bitmap.Size)
+            DrawGlassBarPressed(area, BarColor, g)
         End Using
-        Return q
+        Return bitmap
     End Function
 
     ''' <summary>
-    ''' This reads entry m, counted from zero, of the control's Tag after splitting it on
+    ''' This reads entry Index, counted from zero, of the control's Tag after splitting it on
     ''' qi.gdo(":"). The bar is drawn from that colour and set as a stretched background.
     ''' </summary>
-    Public Shared Sub GenerateBackgroundImageVistaBar(ByVal h As Windows.Forms.Control, Optional ByVal m As Int32 = 0)
-        With h
-            Dim t As String = TryCast(.Tag, String)
-            If Not t Is Nothing Then
-                Dim q() As String = Split(CStr(.Tag), qi.gdo(":"))
-                ' A Tag that is not a string, or that has fewer than m + 1 entries, leaves the
+    Public Shared Sub GenerateBackgroundImageVistaBar(ByVal Ctrl As Windows.Forms.Control, Optional ByVal Index As Int32 = 0)
+        With Ctrl
+            Dim tag As String = TryCast(.Tag, String)
+            If Not tag Is Nothing Then
+                Dim entries() As String = Split(CStr(.Tag), qi.gdo(":"))
+                ' A Tag that is not a string, or that has fewer than Index + 1 entries, leaves the
                 ' control unchanged.
-                If q.Length > m Then
+                If entries.Length > Index Then
                     ' A 10-pixel strip is enough because the gradient only changes down the
                     ' height; Stretch widens it to the control.
-                    Dim h2 As New Bitmap(10, .Height, PixelFormat.Format24bppRgb)
+                    Dim bitmap As New Bitmap(10, .Height, PixelFormat.Format24bppRgb)
                     Try
-                        Using t2 As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(h2)
+                        Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bitmap)
                             ' An entry holding the qi.gdo("-") marker is read as red, green and
                             ' blue integers with full alpha; any other entry is taken as a colour
                             ' name.
-                            If InStr(q(m), qi.gdo("-")) > 0 Then
-                                Dim tr4() As String = Split(q(m), qi.gdo("-"))
-                                Dim w As New Rectangle(System.Drawing.Point.Empty, h2.Size)
-                                DrawVistaBar(w, t2, BarType.UserDefined, System.Drawing.Color.FromArgb(255, CInt(tr4(0)), CInt(tr4(1)), CInt(tr4(2))))
+                            If InStr(entries(Index), qi.gdo("-")) > 0 Then
+                                Dim rgb() As String = Split(entries(Index), qi.gdo("-"))
+                                Dim area As New Rectangle(System.Drawing.Point.Empty, bitmap.Size)
+                                DrawVistaBar(area, g, BarType.UserDefined, System.Drawing.Color.FromArgb(255, CInt(rgb(0)), CInt(rgb(1)), CInt(rgb(2))))
                             Else
-                                Dim w As New Rectangle(System.Drawing.Point.Empty, h2.Size)
-                                DrawVistaBar(w, t2, BarType.UserDefined, System.Drawing.Color.FromName(q(m)))
+                                Dim area As New Rectangle(System.Drawing.Point.Empty, bitmap.Size)
+                                DrawVistaBar(area, g, BarType.UserDefined, System.Drawing.Color.FromName(entries(Index)))
                             End If
                         End Using
                         ' On success the control holds the bitmap, and it is not disposed here.
-                        .BackgroundImage = h2
+                        .BackgroundImage = bitmap
                         .BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
                     Catch
-                        h2.Dispose()
-                        h2 = Nothing
+                        bitmap.Dispose()
+                        bitmap = Nothing
                     End Try
                 End If
             End If
@@ -1010,198 +1006,198 @@ BlackBar:
     ''' Any failure disposes the bitmap and keeps the old background; on success the control holds
     ''' the bitmap.
     ''' </summary>
-    Public Shared Sub GenerateBackgroundImageVistaBar(ByVal h As Windows.Forms.Control, ByVal m As System.Drawing.Color)
-        With h
-            Dim q As New Bitmap(10, .Height, PixelFormat.Format24bppRgb)
+    Public Shared Sub GenerateBackgroundImageVistaBar(ByVal Ctrl As Windows.Forms.Control, ByVal BarColor As System.Drawing.Color)
+        With Ctrl
+            Dim bitmap As New Bitmap(10, .Height, PixelFormat.Format24bppRgb)
             Try
-                Using t As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(q)
-                    Dim w As New Rectangle(System.Drawing.Point.Empty, q.Size)
-                    DrawVistaBar(w, t, BarType.UserDefined, m)
+                Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bitmap)
+                    Dim area As New Rectangle(System.Drawing.Point.Empty, bitmap.Size)
+                    DrawVistaBar(area, g, BarType.UserDefined, BarColor)
                 End Using
-                .BackgroundImage = q
+                .BackgroundImage = bitmap
                 .BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
             Catch
-                q.Dispose()
-                q = Nothing
+                bitmap.Dispose()
+                bitmap = Nothing
             End Try
         End With
     End Sub
 
-    Public Shared Sub GenerateBackgroundImageWin8Bar(ByVal h As Windows.Forms.Control, Optional ByVal m As Int32 = 0)
-        With h
-            Dim t As String = TryCast(.Tag, String)
-            If Not t Is Nothing Then
+    Public Shared Sub GenerateBackgroundImageWin8Bar(ByVal Ctrl As Windows.Forms.Control, Optional ByVal Index As Int32 = 0)
+        With Ctrl
+            Dim tag As String = TryCast(.Tag, String)
+            If Not tag Is Nothing Then
                 ' Entries in this Tag are separated by semicolons.
-                Dim q() As String = CType(.Tag, String).Split(CType(";", Char))
-                If q.Length > m Then
-                    Dim h2 As New Bitmap(10, .Height, PixelFormat.Format24bppRgb)
+                Dim entries() As String = CType(.Tag, String).Split(";"c)
+                If entries.Length > Index Then
+                    Dim bitmap As New Bitmap(10, .Height, PixelFormat.Format24bppRgb)
                     Try
-                        Using t2 As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(h2)
-                            If InStr(q(m), qi.gdo("-")) > 0 Then
-                                Dim tr4() As String = Split(q(m), qi.gdo("-"))
-                                Dim w As New Rectangle(System.Drawing.Point.Empty, h2.Size)
-                                DrawWin8Bar(w, t2, BarType.UserDefined, System.Drawing.Color.FromArgb(255, CInt(tr4(0)), CInt(tr4(1)), CInt(tr4(2))))
+                        Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bitmap)
+                            If InStr(entries(Index), qi.gdo("-")) > 0 Then
+                                Dim rgb() As String = Split(entries(Index), qi.gdo("-"))
+                                Dim area As New Rectangle(System.Drawing.Point.Empty, bitmap.Size)
+                                DrawWin8Bar(area, g, BarType.UserDefined, System.Drawing.Color.FromArgb(255, CInt(rgb(0)), CInt(rgb(1)), CInt(rgb(2))))
                             Else
-                                Dim w As New Rectangle(System.Drawing.Point.Empty, h2.Size)
-                                DrawWin8Bar(w, t2, BarType.UserDefined, System.Drawing.Color.FromName(q(m)))
+                                Dim area As New Rectangle(System.Drawing.Point.Empty, bitmap.Size)
+                                DrawWin8Bar(area, g, BarType.UserDefined, System.Drawing.Color.FromName(entries(Index)))
                             End If
                         End Using
-                        .BackgroundImage = h2
+                        .BackgroundImage = bitmap
                         .BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
                     Catch
-                        h2.Dispose()
-                        h2 = Nothing
+                        bitmap.Dispose()
+                        bitmap = Nothing
                     End Try
                 End If
             End If
         End With
     End Sub
 
-    Public Shared Sub GenerateBackgroundImageWin8Bar(ByVal h As Windows.Forms.Control, ByVal m As System.Drawing.Color)
-        With h
-            Dim q As New Bitmap(10, .Height, PixelFormat.Format24bppRgb)
+    Public Shared Sub GenerateBackgroundImageWin8Bar(ByVal Ctrl As Windows.Forms.Control, ByVal BarColor As System.Drawing.Color)
+        With Ctrl
+            Dim bitmap As New Bitmap(10, .Height, PixelFormat.Format24bppRgb)
             Try
-                Using t As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(q)
-                    Dim w As New Rectangle(System.Drawing.Point.Empty, q.Size)
-                    DrawWin8Bar(w, t, BarType.UserDefined, m)
+                Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bitmap)
+                    Dim area As New Rectangle(System.Drawing.Point.Empty, bitmap.Size)
+                    DrawWin8Bar(area, g, BarType.UserDefined, BarColor)
                 End Using
-                .BackgroundImage = q
+                .BackgroundImage = bitmap
                 .BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
             Catch
-                q.Dispose()
-                q = Nothing
+                bitmap.Dispose()
+                bitmap = Nothing
             End Try
         End With
     End Sub
 
-    Public Shared Sub GenerateBackgroundImageGlassBar(ByVal h As Windows.Forms.Control, Optional ByVal m As Int32 = 0)
-        With h
-            Dim t As String = TryCast(.Tag, String)
-            If Not t Is Nothing Then
-                Dim q() As String = CType(.Tag, String).Split(CType(";", Char))
-                If q.Length > m Then
+    Public Shared Sub GenerateBackgroundImageGlassBar(ByVal Ctrl As Windows.Forms.Control, Optional ByVal Index As Int32 = 0)
+        With Ctrl
+            Dim tag As String = TryCast(.Tag, String)
+            If Not tag Is Nothing Then
+                Dim entries() As String = CType(.Tag, String).Split(";"c)
+                If entries.Length > Index Then
                     ' The glass strip is 16 pixels wide and is stretched like the others.
-                    Dim h2 As New Bitmap(16, .Height, PixelFormat.Format24bppRgb)
+                    Dim bitmap As New Bitmap(16, .Height, PixelFormat.Format24bppRgb)
                     Try
-                        Using t2 As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(h2)
-                            If q(m).Contains(qi.gdo("-")) Then
+                        Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bitmap)
+                            If entries(Index).Contains(qi.gdo("-")) Then
                                 ' Selected (Standard)
-                                Dim tr4() As String = q(m).Split(","c)
-                                Dim w As New Rectangle(System.Drawing.Point.Empty, h2.Size)
-                                DrawGlassBar(w, System.Drawing.Color.FromArgb(255, CInt(tr4(0)), CInt(tr4(1)), CInt(tr4(2))), t2)
+                                Dim rgb() As String = entries(Index).Split(","c)
+                                Dim area As New Rectangle(System.Drawing.Point.Empty, bitmap.Size)
+                                DrawGlassBar(area, System.Drawing.Color.FromArgb(255, CInt(rgb(0)), CInt(rgb(1)), CInt(rgb(2))), g)
                             Else
-                                Dim w As New Rectangle(System.Drawing.Point.Empty, h2.Size)
-                                DrawGlassBar(w, System.Drawing.Color.FromName(q(m)), t2)
+                                Dim area As New Rectangle(System.Drawing.Point.Empty, bitmap.Size)
+                                DrawGlassBar(area, System.Drawing.Color.FromName(entries(Index)), g)
                             End If
                         End Using
-                        .BackgroundImage = h2
+                        .BackgroundImage = bitmap
                         .BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
                     Catch
-                        h2.Dispose()
-                        h2 = Nothing
+                        bitmap.Dispose()
+                        bitmap = Nothing
                     End Try
                 End If
             End If
         End With
     End Sub
 
-    Public Shared Sub GenerateBackgroundImageGlassBar(ByVal h As Windows.Forms.Control, ByVal m As System.Drawing.Color)
-        With h
-            Dim q As New Bitmap(16, .Height, PixelFormat.Format24bppRgb)
+    Public Shared Sub GenerateBackgroundImageGlassBar(ByVal Ctrl As Windows.Forms.Control, ByVal BarColor As System.Drawing.Color)
+        With Ctrl
+            Dim bitmap As New Bitmap(16, .Height, PixelFormat.Format24bppRgb)
             Try
-                Using t As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(q)
-                    Dim w As New Rectangle(System.Drawing.Point.Empty, q.Size)
-                    DrawGlassBar(w, m, t)
+                Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bitmap)
+                    Dim area As New Rectangle(System.Drawing.Point.Empty, bitmap.Size)
+                    DrawGlassBar(area, BarColor, g)
                 End Using
-                .BackgroundImage = q
+                .BackgroundImage = bitmap
                 .BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
             Catch
-                q.Dispose()
-                q = Nothing
+                bitmap.Dispose()
+                bitmap = Nothing
             End Try
         End With
     End Sub
 
-    Public Shared Sub GenerateBackgroundImagePressedGlassBar(ByVal h As Windows.Forms.Control, ByVal m As System.Drawing.Color)
-        With h
-            Dim q As New Bitmap(16, .Height, PixelFormat.Format24bppRgb)
+    Public Shared Sub GenerateBackgroundImagePressedGlassBar(ByVal Ctrl As Windows.Forms.Control, ByVal BarColor As System.Drawing.Color)
+        With Ctrl
+            Dim bitmap As New Bitmap(16, .Height, PixelFormat.Format24bppRgb)
             Try
-                Using t As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(q)
-                    Dim w As New Rectangle(System.Drawing.Point.Empty, q.Size)
-                    DrawGlassBarPressed(w, m, t)
+                Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bitmap)
+                    Dim area As New Rectangle(System.Drawing.Point.Empty, bitmap.Size)
+                    DrawGlassBarPressed(area, BarColor, g)
                 End Using
-                .BackgroundImage = q
+                .BackgroundImage = bitmap
                 .BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
             Catch
-                q.Dispose()
-                q = Nothing
+                bitmap.Dispose()
+                bitmap = Nothing
             End Try
         End With
     End Sub
 
-    Public Shared Sub GenerateBackgroundImageBarOS(ByVal h As Windows.Forms.Control, Optional ByVal m As Int32 = 0)
-        With h
-            Dim t As String = TryCast(.Tag, String)
-            If Not t Is Nothing Then
-                Dim q() As String = CType(.Tag, String).Split(CType(";", Char))
-                If q.Length > m Then
-                    Dim h2 As New Bitmap(16, .Height, PixelFormat.Format24bppRgb)
+    Public Shared Sub GenerateBackgroundImageBarOS(ByVal Ctrl As Windows.Forms.Control, Optional ByVal Index As Int32 = 0)
+        With Ctrl
+            Dim tag As String = TryCast(.Tag, String)
+            If Not tag Is Nothing Then
+                Dim entries() As String = CType(.Tag, String).Split(";"c)
+                If entries.Length > Index Then
+                    Dim bitmap As New Bitmap(16, .Height, PixelFormat.Format24bppRgb)
                     Try
-                        Using t2 As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(h2)
-                            If q(m).Contains(qi.gdo("-")) Then
-                                Dim tr4() As String = q(m).Split(","c)
+                        Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bitmap)
+                            If entries(Index).Contains(qi.gdo("-")) Then
+                                Dim rgb() As String = entries(Index).Split(","c)
                                 ' The skin style chooses the flat bar for Windows10 and the Vista
                                 ' bar otherwise, for both colour forms.
                                 Select Case skin.Skin.SkinStyle
                                     Case skin.Skin.SkinStyleMember.Windows10
-                                        Dim w As New Rectangle(System.Drawing.Point.Empty, h2.Size)
-                                        DrawWin8Bar(w, t2, BarType.UserDefined, System.Drawing.Color.FromArgb(255, CInt(tr4(0)), CInt(tr4(1)), CInt(tr4(2))))
+                                        Dim area As New Rectangle(System.Drawing.Point.Empty, bitmap.Size)
+                                        DrawWin8Bar(area, g, BarType.UserDefined, System.Drawing.Color.FromArgb(255, CInt(rgb(0)), CInt(rgb(1)), CInt(rgb(2))))
                                     Case Else
-                                        Dim w As New Rectangle(System.Drawing.Point.Empty, h2.Size)
-                                        DrawVistaBar(w, t2, BarType.UserDefined, System.Drawing.Color.FromArgb(255, CInt(tr4(0)), CInt(tr4(1)), CInt(tr4(2))))
+                                        Dim area As New Rectangle(System.Drawing.Point.Empty, bitmap.Size)
+                                        DrawVistaBar(area, g, BarType.UserDefined, System.Drawing.Color.FromArgb(255, CInt(rgb(0)), CInt(rgb(1)), CInt(rgb(2))))
                                 End Select
                             Else
                                 Select Case skin.Skin.SkinStyle
                                     Case skin.Skin.SkinStyleMember.Windows10
-                                        Dim w As New Rectangle(System.Drawing.Point.Empty, h2.Size)
-                                        DrawWin8Bar(w, t2, BarType.UserDefined, System.Drawing.Color.FromName(q(m)))
+                                        Dim area As New Rectangle(System.Drawing.Point.Empty, bitmap.Size)
+                                        DrawWin8Bar(area, g, BarType.UserDefined, System.Drawing.Color.FromName(entries(Index)))
                                     Case Else
-                                        Dim w As New Rectangle(System.Drawing.Point.Empty, h2.Size)
-                                        DrawVistaBar(w, t2, BarType.UserDefined, System.Drawing.Color.FromName(q(m)))
+                                        Dim area As New Rectangle(System.Drawing.Point.Empty, bitmap.Size)
+                                        DrawVistaBar(area, g, BarType.UserDefined, System.Drawing.Color.FromName(entries(Index)))
                                 End Select
 
                             End If
                         End Using
-                        .BackgroundImage = h2
+                        .BackgroundImage = bitmap
                         .BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
                     Catch
-                        h2.Dispose()
-                        h2 = Nothing
+                        bitmap.Dispose()
+                        bitmap = Nothing
                     End Try
                 End If
             End If
         End With
     End Sub
 
-    Public Shared Sub GenerateBackgroundImageBarOS(ByVal h As Windows.Forms.Control, ByVal m As System.Drawing.Color)
-        With h
-            Dim q As New Bitmap(16, .Height, PixelFormat.Format24bppRgb)
+    Public Shared Sub GenerateBackgroundImageBarOS(ByVal Ctrl As Windows.Forms.Control, ByVal BarColor As System.Drawing.Color)
+        With Ctrl
+            Dim bitmap As New Bitmap(16, .Height, PixelFormat.Format24bppRgb)
             Try
-                Using t As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(q)
+                Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bitmap)
                     Select Case skin.Skin.SkinStyle
                         Case skin.Skin.SkinStyleMember.Windows10
-                            Dim w As New Rectangle(System.Drawing.Point.Empty, q.Size)
-                            DrawWin8Bar(w, t, BarType.UserDefined, m)
+                            Dim area As New Rectangle(System.Drawing.Point.Empty, bitmap.Size)
+                            DrawWin8Bar(area, g, BarType.UserDefined, BarColor)
                         Case Else
-                            Dim w As New Rectangle(System.Drawing.Point.Empty, q.Size)
-                            DrawVistaBar(w, t, BarType.UserDefined, m)
+                            Dim area As New Rectangle(System.Drawing.Point.Empty, bitmap.Size)
+                            DrawVistaBar(area, g, BarType.UserDefined, BarColor)
                     End Select
                 End Using
-                .BackgroundImage = q
+                .BackgroundImage = bitmap
                 .BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
             Catch
-                q.Dispose()
-                q = Nothing
+                bitmap.Dispose()
+                bitmap = Nothing
             End Try
         End With
     End Sub
@@ -1209,19 +1205,19 @@ BlackBar:
     ''' <summary>
     ''' This always draws the glass pressed bar, whatever the skin style.
     ''' </summary>
-    Public Shared Sub GenerateBackgroundImagePressedBarOS(ByVal h As Windows.Forms.Control, ByVal m As System.Drawing.Color)
-        With h
-            Dim q As New Bitmap(10, .Height, PixelFormat.Format24bppRgb)
+    Public Shared Sub GenerateBackgroundImagePressedBarOS(ByVal Ctrl As Windows.Forms.Control, ByVal BarColor As System.Drawing.Color)
+        With Ctrl
+            Dim bitmap As New Bitmap(10, .Height, PixelFormat.Format24bppRgb)
             Try
-                Using t As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(q)
-                    Dim w As New Rectangle(System.Drawing.Point.Empty, q.Size)
-                    DrawGlassBarPressed(w, m, t)
+                Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bitmap)
+                    Dim area As New Rectangle(System.Drawing.Point.Empty, bitmap.Size)
+                    DrawGlassBarPressed(area, BarColor, g)
                 End Using
-                .BackgroundImage = q
+                .BackgroundImage = bitmap
                 .BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
             Catch
-                q.Dispose()
-                q = Nothing
+                bitmap.Dispose()
+                bitmap = Nothing
             End Try
         End With
     End Sub
