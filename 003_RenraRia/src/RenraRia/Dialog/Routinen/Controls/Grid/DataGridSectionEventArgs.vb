@@ -16,24 +16,24 @@ Public Class DataGridSectionEventArgs
 	Protected _Type As DataType = DataType.None
 
 
-	Public Sub New(h As Section, m As Action)
-		_Section = h
-		_Action = m
+	Public Sub New(Section As Section, Action As Action)
+		_Section = Section
+		_Action = Action
 	End Sub
 
 
-	Public Sub New(h As Section, m As DataGridViewRow, q As Action)
-		_Section = h
-		_Action = q
-		_Row = m
+	Public Sub New(Section As Section, Row As DataGridViewRow, Action As Action)
+		_Section = Section
+		_Action = Action
+		_Row = Row
 		_Type = DataType.Row
 	End Sub
 
 
-	Public Sub New(h As Section, m As Action, ParamArray q() As Object)
-		_Section = h
-		_Action = m
-		_Param = q
+	Public Sub New(Section As Section, Action As Action, ParamArray Values() As Object)
+		_Section = Section
+		_Action = Action
+		_Param = Values
 		_Type = DataType.Parameter
 	End Sub
 

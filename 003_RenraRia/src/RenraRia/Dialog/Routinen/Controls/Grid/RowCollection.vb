@@ -18,16 +18,16 @@ Public Class RowCollection
 	End Property
 
 
-	Public Sub New(h As Section)
+	Public Sub New(Section As Section)
 		_Rows = New List(Of DataGridViewRow)()
-		_Section = h
+		_Section = Section
 	End Sub
 
 
 #Region "Listenelemente"
-	Default Public ReadOnly Property Item(h As Integer) As DataGridViewRow
+	Default Public ReadOnly Property Item(index As Integer) As DataGridViewRow
 		Get
-			Return _Rows(h)
+			Return _Rows(index)
 		End Get
 	End Property
 #End Region ' Listenelemente
@@ -37,13 +37,13 @@ Public Class RowCollection
 	''' <summary>
 	''' The adding event runs first. A cancelled row reaches neither the list nor the grid.
 	''' </summary>
-	Public Sub Add(h As DataGridViewRow) Implements ICollection(Of DataGridViewRow).Add
-		Dim e As DataGridSectionEventArgs = New DataGridSectionEventArgs(_Section, h, Action.AddItem)
+	Public Sub Add(item As DataGridViewRow) Implements ICollection(Of DataGridViewRow).Add
+		Dim e As DataGridSectionEventArgs = New DataGridSectionEventArgs(_Section, item, Action.AddItem)
 		_Section.OnAddingItem(e)
 
 		If e.Cancel Then Return
 
-		_Rows.Add(h)
+		_Rows.Add(item)
 		Dim hidx As SectionRow = _Section.HeaderRow
 
 		If hidx IsNot Nothing Then
@@ -54,11 +54,11 @@ Public Class RowCollection
 			' A collapsed virtual section leaves the row out of the grid, so the row stays
 			' Visible.
 			If _Section.UseVirtualMode Then
-				If _Section.IsExpanded Then _Section.Grid.Rows.Insert(idx, h)
-				h.Visible = True
+				If _Section.IsExpanded Then _Section.Grid.Rows.Insert(idx, item)
+				item.Visible = True
 			Else
-				_Section.Grid.Rows.Insert(idx, h)
-				h.Visible = _Section.IsExpanded
+				_Section.Grid.Rows.Insert(idx, item)
+				item.Visible = _Section.IsExpanded
 			End If
 		End If
 
@@ -115,25 +115,25 @@ Public Class RowCollection
 	End Function
 
 
-	Public Sub Insert(h As Integer, m As DataGridViewRow)
-		Dim e As DataGridSectionEventArgs = New DataGridSectionEventArgs(_Section, m, Action.AddItem)
+	Public Sub Insert(index As Integer, row As DataGridViewRow)
+		Dim e As DataGridSectionEventArgs = New DataGridSectionEventArgs(_Section, row, Action.AddItem)
 		_Section.OnAddingItem(e)
 
 		If e.Cancel Then Return
 
-		_Rows.Insert(h, m)
+		_Rows.Insert(index, row)
 		Dim hidx As SectionRow = _Section.HeaderRow
 
 		If hidx IsNot Nothing Then
-			' h counts from the first row below the header: h = 0 inserts directly under it.
-			Dim idx As Integer = _Section.HeaderRow.Index + h + 1
+			' index counts from the first row below the header: index = 0 inserts directly under it.
+			Dim idx As Integer = _Section.HeaderRow.Index + index + 1
 
 			If _Section.UseVirtualMode Then
-				If _Section.IsExpanded Then _Section.Grid.Rows.Insert(idx, m)
-				m.Visible = True
+				If _Section.IsExpanded Then _Section.Grid.Rows.Insert(idx, row)
+				row.Visible = True
 			Else
-				_Section.Grid.Rows.Insert(idx, m)
-				m.Visible = _Section.IsExpanded
+				_Section.Grid.Rows.Insert(idx, row)
+				row.Visible = _Section.IsExpanded
 			End If
 		End If
 
@@ -141,33 +141,33 @@ Public Class RowCollection
 	End Sub
 
 
-	Public Sub Insert(h As Integer, ParamArray m() As Object)
+	Public Sub Insert(index As Integer, ParamArray values() As Object)
 		Dim hidx As SectionRow = _Section.HeaderRow
 
 		If hidx IsNot Nothing Then
-			Dim e As DataGridSectionEventArgs = New DataGridSectionEventArgs(_Section, Action.AddItem, m)
+			Dim e As DataGridSectionEventArgs = New DataGridSectionEventArgs(_Section, Action.AddItem, values)
 			_Section.OnAddingItem(e)
 
 			If e.Cancel Then Exit Sub
 
-			Dim idx As Integer = _Section.HeaderRow.Index + h + 1
+			Dim idx As Integer = _Section.HeaderRow.Index + index + 1
 
 			If (_Section.UseVirtualMode AndAlso Not _Section.IsExpanded) Then
 				Dim r As DataGridViewRow = New DataGridViewRow() : Dim cell As DataGridViewCell
 
-				For i As Integer = 0 To m.GetUpperBound(0)
+				For i As Integer = 0 To values.GetUpperBound(0)
 					cell = _Section.Grid.Columns(i).CellTemplate.Clone()
-					cell.Value = m.GetValue(i)
+					cell.Value = values.GetValue(i)
 
 					r.Cells.Add(cell)
 				Next
 
 				r.Visible = True
-				_Rows.Insert(h, r)
+				_Rows.Insert(index, r)
 			Else
 				Dim flw As DataGridViewRowCollection = _Section.Grid.Rows
-				flw.Insert(idx, m)
-				_Rows.Insert(h, flw(idx))
+				flw.Insert(idx, values)
+				_Rows.Insert(index, flw(idx))
 				flw(idx).Visible = _Section.IsExpanded
 				flw = Nothing
 			End If
@@ -177,8 +177,8 @@ Public Class RowCollection
 	End Sub
 
 
-	Public Function IndexOf(h As DataGridViewRow) As Integer
-		Return _Rows.IndexOf(h)
+	Public Function IndexOf(item As DataGridViewRow) As Integer
+		Return _Rows.IndexOf(item)
 	End Function
 
 
@@ -197,13 +197,13 @@ Public Class RowCollection
 	End Sub
 
 
-	Public Function Contains(h As DataGridViewRow) As Boolean Implements ICollection(Of DataGridViewRow).Contains
-		Return _Rows.Contains(h)
+	Public Function Contains(item As DataGridViewRow) As Boolean Implements ICollection(Of DataGridViewRow).Contains
+		Return _Rows.Contains(item)
 	End Function
 
 
-	Public Sub CopyTo(h() As DataGridViewRow, m As Integer) Implements ICollection(Of DataGridViewRow).CopyTo
-		_Rows.CopyTo(h, m)
+	Public Sub CopyTo(array() As DataGridViewRow, arrayIndex As Integer) Implements ICollection(Of DataGridViewRow).CopyTo
+		_Rows.CopyTo(array, arrayIndex)
 	End Sub
 
 
@@ -221,12 +221,12 @@ Public Class RowCollection
 	End Property
 
 
-	Public Function Remove(h As DataGridViewRow) As Boolean Implements ICollection(Of DataGridViewRow).Remove
+	Public Function Remove(item As DataGridViewRow) As Boolean Implements ICollection(Of DataGridViewRow).Remove
 		' The grid is touched only where section rows live in it; the result reports the list
 		' removal.
-		If (Not _Section.UseVirtualMode OrElse _Section.IsExpanded) AndAlso h.DataGridView Is _Section.Grid AndAlso h.Index > -1 Then _Section.Grid.Rows.Remove(h)
+		If (Not _Section.UseVirtualMode OrElse _Section.IsExpanded) AndAlso item.DataGridView Is _Section.Grid AndAlso item.Index > -1 Then _Section.Grid.Rows.Remove(item)
 
-		Return _Rows.Remove(h)
+		Return _Rows.Remove(item)
 	End Function
 
 

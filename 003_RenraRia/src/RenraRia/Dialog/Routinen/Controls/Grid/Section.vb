@@ -28,19 +28,19 @@ Namespace RenraRia.Dialog.Routinen.Controls.Grid
 
         Protected _IsLoaded As Boolean = True
 
-        Public Event BeforeAddItem(ByVal p0 As Object, ByVal p1 As DataGridSectionEventArgs)
-        Public Event AfterAddItem(ByVal p0 As Object, ByVal p1 As DataGridSectionEventArgs)
+        Public Event BeforeAddItem(ByVal sender As Object, ByVal e As DataGridSectionEventArgs)
+        Public Event AfterAddItem(ByVal sender As Object, ByVal e As DataGridSectionEventArgs)
 
-        Public Sub New(ByVal h As WPSectionGrid)
+        Public Sub New(ByVal Grid As WPSectionGrid)
             MyBase.New()
-            _Grid = h
+            _Grid = Grid
             _Rows = New RowCollection(Me)
             _Section = New SectionCollection(Me)
         End Sub
 
-        Public Sub New(ByVal h As WPSectionGrid, ByVal Name As String, Optional ByVal DisplayText As String = Nothing)
+        Public Sub New(ByVal Grid As WPSectionGrid, ByVal Name As String, Optional ByVal DisplayText As String = Nothing)
             MyBase.New()
-            _Grid = h
+            _Grid = Grid
             _Header = New SectionRow(Name)
             _Header.Section = Me
             _Grid.Rows.Add(_Header)
@@ -53,42 +53,42 @@ Namespace RenraRia.Dialog.Routinen.Controls.Grid
             _Section = New SectionCollection(Me)
         End Sub
 
-        Public Sub New(ByVal h As WPSectionGrid, ByVal m As SectionRow)
+        Public Sub New(ByVal Grid As WPSectionGrid, ByVal Header As SectionRow)
             MyBase.New()
-            _Grid = h
+            _Grid = Grid
             _Rows = New RowCollection(Me)
-            With m
+            With Header
                 ' A row can belong to only one DataGridView at a time, so it is detached from its
                 ' current grid before being added here.
                 If Not .DataGridView Is Nothing Then
-                    m.DataGridView.Rows.Remove(m)
+                    Header.DataGridView.Rows.Remove(Header)
                 End If
-                _Grid.Rows.Add(m)
+                _Grid.Rows.Add(Header)
                 .Section = Me
-                _Header = m
+                _Header = Header
             End With
             _Section = New SectionCollection(Me)
         End Sub
 
-        Public Sub New(ByVal h As Section)
+        Public Sub New(ByVal Parent As Section)
             MyBase.New()
-            _Parent = h
+            _Parent = Parent
             _Grid = _Parent.Grid
             _Rows = New RowCollection(Me)
             _Section = New SectionCollection(Me)
         End Sub
 
-        Public Sub New(ByVal h As Section, ByVal Name As String, Optional ByVal DisplayText As String = Nothing)
+        Public Sub New(ByVal Parent As Section, ByVal Name As String, Optional ByVal DisplayText As String = Nothing)
             MyBase.New()
-            _Parent = h
+            _Parent = Parent
             ' The index is taken before the header is inserted, so the new header lands after the
             ' parent's whole subtree, including earlier child sections.
             Dim RowIndex As Integer = _Parent.LastRowIndex + 1
-            _Grid = h.Grid
+            _Grid = Parent.Grid
             _Header = New SectionRow(Name)
             _Header.Section = Me
             _Grid.Rows.Insert(RowIndex, _Header)
-            _Header.Level = h.Level + 1
+            _Header.Level = Parent.Level + 1
             With _Parent
                 ' A child of a collapsed or hidden parent starts hidden.
                 If .IsExpanded AndAlso .Visible Then
@@ -105,19 +105,19 @@ Namespace RenraRia.Dialog.Routinen.Controls.Grid
             _Section = New SectionCollection(Me)
         End Sub
 
-        Public Sub New(ByVal h As Section, ByVal m As SectionRow)
+        Public Sub New(ByVal Parent As Section, ByVal Header As SectionRow)
             MyBase.New()
-            _Parent = h
+            _Parent = Parent
             Dim RowIndex As Integer = _Parent.LastRowIndex + 1
-            _Grid = h.Grid
+            _Grid = Parent.Grid
             _Rows = New RowCollection(Me)
-            With m
+            With Header
                 If Not .DataGridView Is Nothing Then
-                    m.DataGridView.Rows.Remove(m)
+                    Header.DataGridView.Rows.Remove(Header)
                 End If
-                _Grid.Rows.Insert(RowIndex, m)
+                _Grid.Rows.Insert(RowIndex, Header)
                 .Section = Me
-                _Header = m
+                _Header = Header
             End With
             With _Parent
                 If .IsExpanded AndAlso .Visible Then
@@ -710,9 +710,9 @@ Namespace RenraRia.Dialog.Routinen.Controls.Grid
             End Select
         End Sub
 
-        Friend Sub RemoveSection(ByVal h As Section)
-            If _Section.Contains(h) Then
-                _Section.Remove(h)
+        Friend Sub RemoveSection(ByVal Child As Section)
+            If _Section.Contains(Child) Then
+                _Section.Remove(Child)
             End If
         End Sub
 

@@ -17,18 +17,18 @@ Public Class SectionCollection
     Protected _Parent As Section = Nothing
     Private disposedValue As Boolean
 
-    Public Sub New(ByVal h As WPSectionGrid)
-        _Grid = h
+    Public Sub New(ByVal Grid As WPSectionGrid)
+        _Grid = Grid
     End Sub
 
     ''' <summary>
-    ''' If h is Nothing, _Grid stays Nothing, and Add(Name, DisplayText) then fails when it reads
+    ''' If Parent is Nothing, _Grid stays Nothing, and Add(Name, DisplayText) then fails when it reads
     ''' _Grid.ColumnCount.
     ''' </summary>
-    Public Sub New(ByVal h As Section)
-        _Parent = h
-        If h IsNot Nothing Then
-            _Grid = h.Grid
+    Public Sub New(ByVal Parent As Section)
+        _Parent = Parent
+        If Parent IsNot Nothing Then
+            _Grid = Parent.Grid
         End If
     End Sub
 
@@ -60,13 +60,13 @@ Public Class SectionCollection
     ''' <summary>
     ''' Adds a section to the End of the collection.
     ''' </summary>
-    Public Sub Add(ByVal h As Section) Implements ICollection(Of Section).Add
+    Public Sub Add(ByVal item As Section) Implements ICollection(Of Section).Add
         ' A Nothing section throws here, before the list is changed. No duplicate check is made.
-        h.Grid = _Grid
-        _Sections.Add(h)
+        item.Grid = _Grid
+        _Sections.Add(item)
         If _Parent IsNot Nothing Then
-            h.Level = _Parent.Level + 1
-            h.Parent = _Parent
+            item.Level = _Parent.Level + 1
+            item.Parent = _Parent
         End If
     End Sub
 
@@ -120,8 +120,8 @@ Public Class SectionCollection
     ''' <summary>
     ''' Determines whether this collection contains a specific section.
     ''' </summary>
-    Public Function Contains(ByVal h As Section) As Boolean Implements ICollection(Of Section).Contains
-        Return _Sections.Contains(h)
+    Public Function Contains(ByVal item As Section) As Boolean Implements ICollection(Of Section).Contains
+        Return _Sections.Contains(item)
     End Function
 
     ''' <summary>
@@ -135,8 +135,8 @@ Public Class SectionCollection
     ''' <summary>
     ''' Copies the entire collection to a compatible one-dimensional array, starting at the specified index of the target array.
     ''' </summary>
-    Public Sub CopyTo(ByVal h() As Section, ByVal a As Integer) Implements ICollection(Of Section).CopyTo
-        _Sections.CopyTo(h, a)
+    Public Sub CopyTo(ByVal array() As Section, ByVal arrayIndex As Integer) Implements ICollection(Of Section).CopyTo
+        _Sections.CopyTo(array, arrayIndex)
     End Sub
 
     ''' <summary>
@@ -160,13 +160,13 @@ Public Class SectionCollection
     ''' <summary>
     ''' Removes a specific item.
     ''' </summary>
-    Public Function Remove(ByVal h As Section) As Boolean Implements ICollection(Of Section).Remove
+    Public Function Remove(ByVal item As Section) As Boolean Implements ICollection(Of Section).Remove
         ' The body always returns on its first pass. A Nothing section returns False without
-        ' touching the list. h.Remove() runs even if h is not in this collection, and then False
+        ' touching the list. item.Remove() runs even if item is not in this collection, and then False
         ' is returned.
-        While h IsNot Nothing
-            h.Remove()
-            Return _Sections.Remove(h)
+        While item IsNot Nothing
+            item.Remove()
+            Return _Sections.Remove(item)
         End While
         Return False
     End Function
@@ -174,19 +174,19 @@ Public Class SectionCollection
     ''' <summary>
     ''' Removes the Section at the specified index.
     ''' </summary>
-    Public Sub RemoveAt(ByVal h As Integer)
+    Public Sub RemoveAt(ByVal index As Integer)
         ' An out-of-range index throws on this read, before any section is removed.
-        _Sections(h).Remove()
-        _Sections.RemoveAt(h)
+        _Sections(index).Remove()
+        _Sections.RemoveAt(index)
     End Sub
 
     ''' <summary>
     ''' Removes all the sections that match the conditions defined by the specified predicate.
     ''' </summary>
-    Public Function RemoveAll(ByVal h As Predicate(Of Section)) As Integer
+    Public Function RemoveAll(ByVal match As Predicate(Of Section)) As Integer
         ' FindAll returns a separate list, so removing from _Sections inside the loop does not
         ' disturb this enumeration.
-        Dim x As List(Of Section) = _Sections.FindAll(h)
+        Dim x As List(Of Section) = _Sections.FindAll(match)
         Try
             For Each R As Section In x
                 R.Remove()
@@ -220,16 +220,16 @@ Public Class SectionCollection
     ''' <summary>
     ''' Removes the specified range of sections.
     ''' </summary>
-    ''' <param name="h">The zero-based starting index of the range of sections to remove.</param>
-    ''' <param name="a">The number of sections to remove.</param>
-    Public Sub RemoveRange(ByVal h As Integer, ByVal a As Integer)
-        ' Covers indices h to h+a-1; for example h=2, a=3 gives 2, 3 and 4. With a=0 nothing
+    ''' <param name="index">The zero-based starting index of the range of sections to remove.</param>
+    ''' <param name="count">The number of sections to remove.</param>
+    Public Sub RemoveRange(ByVal index As Integer, ByVal count As Integer)
+        ' Covers indices index to index+count-1; for example index=2, count=3 gives 2, 3 and 4. With count=0 nothing
         ' happens. If the range runs past the end, the earlier items' Remove() has already run
         ' before the exception, and the list is left unchanged.
-        For c As Integer = h To h + a - 1
+        For c As Integer = index To index + count - 1
             _Sections(c).Remove()
         Next
-        _Sections.RemoveRange(h, a)
+        _Sections.RemoveRange(index, count)
     End Sub
 
     ''' <summary>
@@ -249,33 +249,33 @@ Public Class SectionCollection
     ''' <summary>
     ''' Searches for the specified Section and returns the zero-based index of the first occurrence.
     ''' </summary>
-    Public Overridable Function IndexOf(ByVal h As Section) As Integer
-        Return _Sections.IndexOf(h)
+    Public Overridable Function IndexOf(ByVal item As Section) As Integer
+        Return _Sections.IndexOf(item)
     End Function
 
     ''' <summary>
     ''' Searches for the specified Section and returns the zero-based index of the first occurrence within the range of elements.
     ''' </summary>
-    ''' <param name="a">The zero-based starting index of the search.</param>
-    Public Overridable Function IndexOf(ByVal h As Section, ByVal a As Integer) As Integer
-        Return _Sections.IndexOf(h, a)
+    ''' <param name="index">The zero-based starting index of the search.</param>
+    Public Overridable Function IndexOf(ByVal item As Section, ByVal index As Integer) As Integer
+        Return _Sections.IndexOf(item, index)
     End Function
 
     ''' <summary>
     ''' Searches for the specified Section and returns the zero-based index of the first occurrence within the range of elements.
     ''' </summary>
-    ''' <param name="a">The zero-based starting index of the search.</param>
-    ''' <param name="b">The number of elements in the section range to search.</param>
-    Public Overridable Function IndexOf(ByVal h As Section, ByVal a As Integer, ByVal b As Integer) As Integer
-        Return _Sections.IndexOf(h, a, b)
+    ''' <param name="index">The zero-based starting index of the search.</param>
+    ''' <param name="count">The number of elements in the section range to search.</param>
+    Public Overridable Function IndexOf(ByVal item As Section, ByVal index As Integer, ByVal count As Integer) As Integer
+        Return _Sections.IndexOf(item, index, count)
     End Function
 
     ''' <summary>
     ''' Searches for a Section that matches the conditions defined by the specified Name.
     ''' </summary>
-    Public Overridable Function FindIndex(ByVal h As String, Optional ByVal Compare As StringComparison = StringComparison.Ordinal) As Integer
+    Public Overridable Function FindIndex(ByVal Name As String, Optional ByVal Compare As StringComparison = StringComparison.Ordinal) As Integer
         ' Returns -1 when no name matches.
-        Dim x As New ByName(h, Compare)
+        Dim x As New ByName(Name, Compare)
         Try
             Return _Sections.FindIndex(AddressOf x.CompareByName)
         Finally
@@ -286,8 +286,8 @@ Public Class SectionCollection
     ''' <summary>
     ''' Searches for a section that matches the conditions defined by the specified Name.
     ''' </summary>
-    Public Overridable Function FindLastIndex(ByVal h As String, Optional ByVal Compare As StringComparison = StringComparison.Ordinal) As Integer
-        Dim x As New ByName(h, Compare)
+    Public Overridable Function FindLastIndex(ByVal Name As String, Optional ByVal Compare As StringComparison = StringComparison.Ordinal) As Integer
+        Dim x As New ByName(Name, Compare)
         Try
             Return _Sections.FindLastIndex(AddressOf x.CompareByName)
         Finally
@@ -298,9 +298,9 @@ Public Class SectionCollection
     ''' <summary>
     ''' Searches for a Section that matches the conditions defined by the specified Name.
     ''' </summary>
-    Public Overridable Function Find(ByVal h As String, Optional ByVal Compare As StringComparison = StringComparison.Ordinal) As Section
+    Public Overridable Function Find(ByVal Name As String, Optional ByVal Compare As StringComparison = StringComparison.Ordinal) As Section
         ' Returns the first match in insertion order, or Nothing.
-        Dim x As New ByName(h, Compare)
+        Dim x As New ByName(Name, Compare)
         Try
             Return _Sections.Find(AddressOf x.CompareByName)
         Finally
@@ -311,8 +311,8 @@ Public Class SectionCollection
     ''' <summary>
     ''' Searches for a Section that matches the conditions defined by the specified Name.
     ''' </summary>
-    Public Overridable Function FindLast(ByVal h As String, Optional ByVal Compare As StringComparison = StringComparison.Ordinal) As Section
-        Dim x As New ByName(h, Compare)
+    Public Overridable Function FindLast(ByVal Name As String, Optional ByVal Compare As StringComparison = StringComparison.Ordinal) As Section
+        Dim x As New ByName(Name, Compare)
         Try
             Return _Sections.FindLast(AddressOf x.CompareByName)
         Finally
@@ -323,8 +323,8 @@ Public Class SectionCollection
     ''' <summary>
     ''' Retrieves all the Sections that match the conditions defined by the specified Name.
     ''' </summary>
-    Public Overridable Function FindAll(ByVal h As String, Optional ByVal Compare As StringComparison = StringComparison.Ordinal) As List(Of Section)
-        Dim x As New ByName(h, Compare)
+    Public Overridable Function FindAll(ByVal Name As String, Optional ByVal Compare As StringComparison = StringComparison.Ordinal) As List(Of Section)
+        Dim x As New ByName(Name, Compare)
         Try
             Return _Sections.FindAll(AddressOf x.CompareByName)
         Finally
@@ -378,13 +378,13 @@ Public Class SectionCollection
         Private _Name As String
         Private _Compare As StringComparison = StringComparison.Ordinal
 
-        Public Sub New(ByVal h As String, Optional ByVal Compare As StringComparison = StringComparison.Ordinal)
+        Public Sub New(ByVal Name As String, Optional ByVal Compare As StringComparison = StringComparison.Ordinal)
             _Compare = Compare
-            _Name = h
+            _Name = Name
         End Sub
 
-        Public Function CompareByName(ByVal h As Section) As Boolean
-            Return _Name.Equals(h.Name, _Compare)
+        Public Function CompareByName(ByVal item As Section) As Boolean
+            Return _Name.Equals(item.Name, _Compare)
         End Function
     End Class
 
