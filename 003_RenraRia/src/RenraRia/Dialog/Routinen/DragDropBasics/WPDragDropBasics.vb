@@ -15,10 +15,10 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
 #Enable Warning IDE1006 ' Benennungsstile
 #Region "API"
         <DllImport("user32.dll", EntryPoint:="SendMessage")>
-        Public Shared Function SendMessage(p0 As IntPtr, p1 As Integer, p2 As IntPtr, p3 As IntPtr) As IntPtr
+        Public Shared Function SendMessage(hWnd As IntPtr, msg As Integer, wParam As IntPtr, lParam As IntPtr) As IntPtr
         End Function
         <DllImport("user32.dll", EntryPoint:="SendMessage", CharSet:=CharSet.Auto, SetLastError:=True)>
-        Public Shared Function SendMessage(p0 As HandleRef, p1 As Integer, p2 As Integer, p3 As Integer) As IntPtr
+        Public Shared Function SendMessage(hWnd As HandleRef, msg As Integer, wParam As Integer, lParam As Integer) As IntPtr
         End Function
 #End Region
         Public MustOverride Function GetPositionFromCharIndex(index As Integer) As Point
@@ -71,37 +71,37 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
         Protected _SelectionStart As Integer = -1
         Protected _SelectionLength As Integer = 0
 
-        Protected Sub New(h As Control)
-            If h Is Nothing Then Throw New ArgumentException("", "")
-            _Control = h
+        Protected Sub New(Ctrl As Control)
+            If Ctrl Is Nothing Then Throw New ArgumentException("", "")
+            _Control = Ctrl
             'WM auf WndProc lemken für die Win-Kontroll Messages
             Me._Control.AllowDrop = True
             Me.AssignHandle(Me._Control.Handle)
             Me._Init = True
         End Sub
 
-        Protected Overrides Sub WndProc(ByRef h As Message)
+        Protected Overrides Sub WndProc(ByRef m As Message)
             'Wenn sich der Text bewegt, existiert der Bereich, der per Mouse-Down gesucht wird nicht mehr
 
-            Select Case h.Msg
+            Select Case m.Msg
                 Case WindowsMessages.WM_LBUTTONDOWN
-                    Dim handeld As Boolean = Me.HandleMouseButtonDown(h)
+                    Dim handeld As Boolean = Me.HandleMouseButtonDown(m)
                     If handeld Then Exit Sub
                 Case WindowsMessages.WM_LBUTTONUP
-                    Dim handeld As Boolean = Me.HandleMouseButtonUp(h)
+                    Dim handeld As Boolean = Me.HandleMouseButtonUp(m)
                     If handeld Then Exit Sub
                 Case WindowsMessages.WM_LBUTTONDBLCLK
-                    Dim handeld As Boolean = Me.HandleMouseDoubleClick(h)
+                    Dim handeld As Boolean = Me.HandleMouseDoubleClick(m)
                     If handeld Then Exit Sub
             End Select
-            MyBase.WndProc(h)
+            MyBase.WndProc(m)
 
             If Not Me._In Then Exit Sub
-            Select Case CType(h.Msg, WindowsMessages)
+            Select Case CType(m.Msg, WindowsMessages)
                 Case WindowsMessages.WM_PAINT
                     '*** 0x0FH -> kommt erst am Schluß!
                     '***https://msdn.microsoft.com/de-de/library/windows/desktop/ms632621(v=vs.85).aspx
-                    Me.PaintDragCursor(h.HWnd)
+                    Me.PaintDragCursor(m.HWnd)
             End Select
 
         End Sub
@@ -117,7 +117,7 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
         ''' wird der Bereich angeklickt, wird ein Doppelklick mit diesen Bereich ausgeführt
         ''' (wird bei DragStart ausgewertet)
         ''' </summary>
-        Protected Overridable Function HandleMouseDoubleClick(ByRef h As Message) As Boolean
+        Protected Overridable Function HandleMouseDoubleClick(ByRef m As Message) As Boolean
 
 
             Me._dragBoxFromMouseDown = Rectangle.Empty
@@ -130,10 +130,10 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
         ''' <summary>
         ''' Aufheben der Click-Bereiche
         ''' </summary>
-        Protected Overridable Function HandleMouseButtonUp(ByRef h As Message) As Boolean
+        Protected Overridable Function HandleMouseButtonUp(ByRef m As Message) As Boolean
             If Me._ClickRectangle = Rectangle.Empty Then Exit Function
             Dim pt As LParamMap
-            pt = New LParamMap(h.LParam)
+            pt = New LParamMap(m.LParam)
             Dim _point As Point = pt
             If Me._ClickRectangle.Contains(_point) Then
                 Dim charIndex As Integer = Me.GetCharIndexFromPosition(_point)

@@ -5,27 +5,27 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
     <DebuggerStepThrough()>
     Public Class WPDragDropComboBox : Inherits WPDragDropBasics
 
-        Public Sub New(h As System.Windows.Forms.ComboBox)
-            MyBase.New(h)
+        Public Sub New(Ctrl As System.Windows.Forms.ComboBox)
+            MyBase.New(Ctrl)
         End Sub
 
 
-        Protected Overrides Sub OnDragDrop(h As System.Windows.Forms.DragEventArgs) '#####
-            Dim isFileDrop As Boolean = h.Data.GetDataPresent(DataFormats.FileDrop)
+        Protected Overrides Sub OnDragDrop(e As System.Windows.Forms.DragEventArgs) '#####
+            Dim isFileDrop As Boolean = e.Data.GetDataPresent(DataFormats.FileDrop)
 
             If Not isFileDrop Then
-                If h.Data.GetDataPresent(DataFormats.UnicodeText) Then
-                    _Control.Text = h.Data.GetData(DataFormats.UnicodeText)
+                If e.Data.GetDataPresent(DataFormats.UnicodeText) Then
+                    _Control.Text = e.Data.GetData(DataFormats.UnicodeText)
                     CType(_Control, System.Windows.Forms.ComboBox).SelectAll()
                 End If
             Else
-                Dim dropFiles() As String = DragDrop.DragFiles(h)
-                Select Case h.Effect
+                Dim dropFiles() As String = DragDrop.DragFiles(e)
+                Select Case e.Effect
                     Case DragDropEffects.Copy
                         _Control.Text = String.Join("", dropFiles)
                         CType(_Control, System.Windows.Forms.ComboBox).SelectAll()
                     Case DragDropEffects.Move
-                        h.Effect = DragDropEffects.None
+                        e.Effect = DragDropEffects.None
                     Case DragDropEffects.Link
                         For x As Integer = 0 To dropFiles.GetUpperBound(0)
                             dropFiles(x) = System.IO.Path.GetFileName(dropFiles(x))
@@ -41,24 +41,24 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
         End Sub
 
 
-        Protected Overrides Function DragAction(h As Control, m As DragEventArgs) As Boolean
-            If Not m.Data.GetDataPresent(DataFormats.UnicodeText) AndAlso
-               Not m.Data.GetDataPresent(DataFormats.FileDrop) Then
-                m.Effect = DragDropEffects.None
+        Protected Overrides Function DragAction(target As Control, e As DragEventArgs) As Boolean
+            If Not e.Data.GetDataPresent(DataFormats.UnicodeText) AndAlso
+               Not e.Data.GetDataPresent(DataFormats.FileDrop) Then
+                e.Effect = DragDropEffects.None
                 Return False
             End If
 
-            Dim p As Point = _Control.PointToClient(New Point(m.X, m.Y))
+            Dim p As Point = _Control.PointToClient(New Point(e.X, e.Y))
             If Not _Control.DisplayRectangle.Contains(p) Then
-                m.Effect = DragDropEffects.None
+                e.Effect = DragDropEffects.None
                 Return False
-            ElseIf (m.KeyState And 8) <> 0 Then '  CTRL KEY
-                m.Effect = DragDropEffects.Copy
+            ElseIf (e.KeyState And 8) <> 0 Then '  CTRL KEY
+                e.Effect = DragDropEffects.Copy
             Else
-                If m.Data.GetDataPresent(DataFormats.FileDrop) Then
-                    m.Effect = DragDropEffects.Link
+                If e.Data.GetDataPresent(DataFormats.FileDrop) Then
+                    e.Effect = DragDropEffects.Link
                 Else
-                    m.Effect = DragDropEffects.Move
+                    e.Effect = DragDropEffects.Move
                 End If
             End If
 
@@ -66,26 +66,26 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
         End Function
 
 
-        Protected Overrides Sub DragStart(h As MouseEventArgs)
+        Protected Overrides Sub DragStart(e As MouseEventArgs)
             _dragBoxFromMouseDown = _Control.DisplayRectangle
         End Sub
 
 
-        Protected Overrides Sub OnMouseEnter(h As Boolean, m As EventArgs)
-            MyBase.OnMouseEnter(False, m)
+        Protected Overrides Sub OnMouseEnter(r As Boolean, e As EventArgs)
+            MyBase.OnMouseEnter(False, e)
         End Sub
-        Protected Overrides Sub OnMouseLeave(h As Boolean, m As EventArgs)
+        Protected Overrides Sub OnMouseLeave(r As Boolean, e As EventArgs)
             _In = False
-            MyBase.OnMouseLeave(False, m)
+            MyBase.OnMouseLeave(False, e)
         End Sub
         '   ##############################################################../
-        Protected Overrides Sub OnMouseDown(h As MouseEventArgs)
-            DragStart(h)
+        Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
+            DragStart(e)
         End Sub
         '   ##############################################################../
-        Protected Overrides Sub OnMouseMove(h As MouseEventArgs)
+        Protected Overrides Sub OnMouseMove(e As MouseEventArgs)
             If _dragBoxFromMouseDown <> Nothing AndAlso
-               Not _dragBoxFromMouseDown.Contains(h.X, h.Y) Then '  Remember to disable AllowDrop at the combobox!
+               Not _dragBoxFromMouseDown.Contains(e.X, e.Y) Then '  Remember to disable AllowDrop at the combobox!
                 With CType(_Control, System.Windows.Forms.ComboBox)
                     Dim dragData As New List(Of Rectangle)
                     Dim tmpRect As Rectangle
@@ -130,16 +130,16 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
         End Sub
 
 #Region "Drag Support Methods"
-        Public Overrides Function GetPositionFromCharIndex(h As Integer) As Point '    Used for the Drag&Drop Insert Positioning -> Manage the Left/Right Halves
-            Dim tmpSiz As Size = TextRenderer.MeasureText(_Control.Text.Substring(0, h + 1), _Control.Font, Nothing, TextFormatFlags.TextBoxControl)
+        Public Overrides Function GetPositionFromCharIndex(index As Integer) As Point '    Used for the Drag&Drop Insert Positioning -> Manage the Left/Right Halves
+            Dim tmpSiz As Size = TextRenderer.MeasureText(_Control.Text.Substring(0, index + 1), _Control.Font, Nothing, TextFormatFlags.TextBoxControl)
             Return New Point(tmpSiz.Width, _Control.DisplayRectangle.Height - tmpSiz.Height >> 1)
         End Function
 
-        Public Overrides Function GetCharIndexFromPosition(h As Point) As Integer
+        Public Overrides Function GetCharIndexFromPosition(position As Point) As Integer
             Dim _valText As String = _Control.Text
             For x As Integer = 1 To _valText.Length - 1
                 Dim tmpSiz As Size = TextRenderer.MeasureText(_valText.Substring(0, x), _Control.Font, Nothing, TextFormatFlags.TextBoxControl)
-                If tmpSiz.Width > h.X Then
+                If tmpSiz.Width > position.X Then
                     Return x
                 End If
             Next
@@ -167,8 +167,8 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
             End Set
         End Property
 
-        Public Overloads Overrides Sub [Select](h As Integer, m As Integer) '       A part of the .Net Framework Control
-            CType(_Control, System.Windows.Forms.ComboBox).Select(h, m)
+        Public Overloads Overrides Sub [Select](start As Integer, length As Integer) '       A part of the .Net Framework Control
+            CType(_Control, System.Windows.Forms.ComboBox).Select(start, length)
         End Sub
 
         Public Overrides ReadOnly Property TextLength As Integer

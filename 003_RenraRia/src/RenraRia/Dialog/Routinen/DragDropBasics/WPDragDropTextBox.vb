@@ -123,9 +123,9 @@ Finish:
 
         End Sub
 
-        Protected Overrides Function DragAction(Obj As Control, e As System.Windows.Forms.DragEventArgs) As Boolean
+        Protected Overrides Function DragAction(target As Control, e As System.Windows.Forms.DragEventArgs) As Boolean
 
-            Dim m As Integer
+            Dim charIndex As Integer
             Dim Scroll As Boolean
             Dim s As Size, p As Point
             Dim c As Point, r As Size
@@ -188,23 +188,23 @@ Finish:
 
             If _DragActive AndAlso InsideClientRect(p) Then GoTo NoInsertionMark
 
-            m = GetCharIndexFromPosition(p)
+            charIndex = GetCharIndexFromPosition(p)
             s = TextRenderer.MeasureText(CStr(GetCharFromPosition(p)), _Control.Font)
-            c = GetPositionFromCharIndex(m)
+            c = GetPositionFromCharIndex(charIndex)
 
             ' Determine whether the insertion mark is before or after the character positionned under the mouse.
-            If Math.Max(p.X - c.X, 0) > (s.Width >> 1) Then m += 1
+            If Math.Max(p.X - c.X, 0) > (s.Width >> 1) Then charIndex += 1
 
             If Not _DragCursorRectangle.IsEmpty Then _Control.Invalidate(_DragCursorRectangle)
 
-            If (m >= TextLength) AndAlso (TextLength > 0) Then
+            If (charIndex >= TextLength) AndAlso (TextLength > 0) Then
                 ' Insertion mark behind the last character.
-                _DragCursorRectangle.Location = GetPositionFromCharIndex(m - 1)
-                r = TextRenderer.MeasureText(CStr(_Control.Text(m - 1)), _Control.Font, Size.Empty, TextFormatFlags.TextBoxControl)
+                _DragCursorRectangle.Location = GetPositionFromCharIndex(charIndex - 1)
+                r = TextRenderer.MeasureText(CStr(_Control.Text(charIndex - 1)), _Control.Font, Size.Empty, TextFormatFlags.TextBoxControl)
                 r.Width = r.Width - 7
                 _DragCursorRectangle.X = _DragCursorRectangle.X + r.Width
             Else
-                _DragCursorRectangle.Location = GetPositionFromCharIndex(m)
+                _DragCursorRectangle.Location = GetPositionFromCharIndex(charIndex)
             End If
 
             _DragCursorRectangle.Y = c.Y
@@ -213,7 +213,7 @@ Finish:
             _Control.Invalidate(_DragCursorRectangle)
 
             ' Paint the control at once.
-            WndProc(New Message With {.HWnd = _Control.Handle, .Msg = &HF})
+            WndProc(New Message With {.HWnd = _Control.Handle, .Msg = WindowsMessages.WM_PAINT})
 
             If _Control.DisplayRectangle.Contains(p) Then
 

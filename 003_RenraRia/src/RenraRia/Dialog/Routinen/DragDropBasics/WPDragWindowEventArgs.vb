@@ -32,15 +32,15 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
         ''' <para>Die Klasse <see cref="Form"/> ist mit Standardwerten initialisiert.</para>
         ''' 
         ''' </summary>
-        ''' <param name="h">Das <see cref="Control"/> von dem die <see cref="WPDragWindowEventArgs"/> Klasse aufgerufen wird.</param>
+        ''' <param name="Source">Das <see cref="Control"/> von dem die <see cref="WPDragWindowEventArgs"/> Klasse aufgerufen wird.</param>
         ''' <param name="Form">Das <see cref="Form"/> Element das als Ziehfenster fungieren soll.</param>
-        ''' <param name="m">Ein <see cref="Panel"/> Element das als <c>InfoPanel</c>-Fenster angezeigt / verwendet wird.</param>
-        ''' <param name="q">Eine <see cref="List(Of Region)"/> von <see cref="Region"/>-Variablen die auf das Ziehfenster angewendet werden sollen.<br/>
+        ''' <param name="InfoPanel">Ein <see cref="Panel"/> Element das als <c>InfoPanel</c>-Fenster angezeigt / verwendet wird.</param>
+        ''' <param name="Regions">Eine <see cref="List(Of Region)"/> von <see cref="Region"/>-Variablen die auf das Ziehfenster angewendet werden sollen.<br/>
         ''' Es ist das erste <see cref="Region"/>-Variable in der Liste, die auf das Ziehfenster angewendet wird.</param>
-        Public Sub New(h As Control, Form As Form, m As Panel, q As List(Of Region))
+        Public Sub New(Source As Control, Form As Form, InfoPanel As Panel, Regions As List(Of Region))
 
             ' Steuerelement als Ziehfenster für das Ziehen von Daten festlegen.
-            _Control = h
+            _Control = Source
             ' The source control keeps a reference to this object through this handler until
             ' Dispose removes it.
             AddHandler _Control.QueryContinueDrag, AddressOf QueryContinue
@@ -52,15 +52,15 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
             _Form.StartPosition = FormStartPosition.Manual
 
             ' Optionales <see cref="InfoPanel"/>-Fenster bereitstellen.
-            _Panel = m
+            _Panel = InfoPanel
 
             ' <see cref="Region"/>-Fenster für das Ziehfenster bereitstellen.
-            _Regions = q
+            _Regions = Regions
 
             ' Form-Fenster an die aktuelle Position des Maus-Zeigers setzen.
             Dim positionMouse As Point = Control.MousePosition
             ' This offsets the window by half the cursor width, e.g. a 32-pixel cursor puts it 16
-            ' pixels right of the pointer. Unlike the other constructor, no region from q is
+            ' pixels right of the pointer. Unlike the other constructor, no region from Regions is
             ' applied here; the form keeps its own Region until InfoPanelVisible changes.
             _Form.Location = New Point(positionMouse.X + (_Control.Cursor.Size.Width >> 1), positionMouse.Y)
 
@@ -88,27 +88,27 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
         ''' <para>Die Klasse <see cref="Form"/> ist mit Standardwerten initialisiert.</para>
         ''' 
         ''' </summary>
-        ''' <param name="h">Das <see cref="Control"/> von dem die <see cref="WPDragWindowEventArgs"/> Klasse aufgerufen wird.</param>
-        ''' <param name="m">Der Boolsche Wert, um zu entscheiden ob ein Statuspanel angezeigt werden soll.</param>
-        ''' <param name="q">Ein <see cref="Image"/> das als Hintergrund für das Ziehfenster verwendet wird.</param>
-        ''' <param name="t">Eine <see cref="List(Of Region)"/> von <see cref="Region"/>-Variablen die auf das Ziehfenster angewendet werden sollen.<br/>
+        ''' <param name="Source">Das <see cref="Control"/> von dem die <see cref="WPDragWindowEventArgs"/> Klasse aufgerufen wird.</param>
+        ''' <param name="ShowInfoPanel">Der Boolsche Wert, um zu entscheiden ob ein Statuspanel angezeigt werden soll.</param>
+        ''' <param name="DragImage">Ein <see cref="Image"/> das als Hintergrund für das Ziehfenster verwendet wird.</param>
+        ''' <param name="Regions">Eine <see cref="List(Of Region)"/> von <see cref="Region"/>-Variablen die auf das Ziehfenster angewendet werden sollen.<br/>
         ''' Es ist das erste <see cref="Region"/>-Variable in der Liste, die auf das Ziehfenster angewendet wird.</param>
-        Public Sub New(ByVal h As Control, ByVal m As Boolean, ByVal q As Image, ByVal t As List(Of Region))
+        Public Sub New(ByVal Source As Control, ByVal ShowInfoPanel As Boolean, ByVal DragImage As Image, ByVal Regions As List(Of Region))
 
             ' Steuerelement als Ziehfenster für das Ziehen von Daten festlegen.
-            _Control = h
+            _Control = Source
             ' Same registration as in the first constructor; Dispose removes it.
             AddHandler _Control.QueryContinueDrag, AddressOf QueryContinue
 
             ' Ein <c>Form</c>-Fenster wird benötigt, das als Hintergrund
             ' für das Ziehen des Formularouln dienen soll.
-            Me._Form = New Form With {.BackgroundImage = q}
+            Me._Form = New Form With {.BackgroundImage = DragImage}
 
             ' Dieser Vorgang dient dem Initialisieren der Variablen:
             With _Form
                 ' Ein <c>Panel</c> wird zum Anzeigen in den <c>Form</c> eingebunden
                 ' und initialisiert.
-                If m Then
+                If ShowInfoPanel Then
                     ' The panel is a 16 x 16 square in the top-left corner. Dispose removes it
                     ' from Controls before disposing it.
                     Me._Panel = New Panel() With {
@@ -138,7 +138,7 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
                 ' Die Eigenschaft <c>Region</c> festlegen, um das
                 ' Window-Rechteck des Fensters zu bestimmen.
                 ' Diese wird automatisch dem Bild <c>Size</c> angepasst.
-                _Regions = t
+                _Regions = Regions
 
                 ' Region des Control-Cursor-Bild:
                 If _Regions IsNot Nothing Then
@@ -151,7 +151,7 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
                     ' The fallback rectangle uses the same 100-pixel cap as the form size, so it
                     ' matches the window exactly.
                     Dim RCu As New Rectangle
-                    RCu.Size = q.Size
+                    RCu.Size = DragImage.Size
                     If RCu.Width > 100 Then RCu.Width = 100
                     If RCu.Height > 100 Then RCu.Height = 100
                     .Region = New Region(RCu)
@@ -332,11 +332,11 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
         ''' <summary>
         ''' Führt anwendungsspezifische Aufgaben aus, die mit dem Freigeben, Freigeben oder Zurücksetzen von nicht verwalteten Ressourcen zusammenhängen.
         ''' </summary>
-        ''' <param name="h">Die Option ob ein verwaltete Ressourcen freigegeben werden sollen.</param>
-        Protected Overridable Sub Dispose(h As Boolean)
+        ''' <param name="disposing">Die Option ob ein verwaltete Ressourcen freigegeben werden sollen.</param>
+        Protected Overridable Sub Dispose(disposing As Boolean)
             If Not Me._IsDisposed Then
-                ' With h = False only the disposed flag is set below.
-                If h Then
+                ' With disposing = False only the disposed flag is set below.
+                If disposing Then
                     ' <see cref="Control.QueryContinueDrag"></see> Ereignis entfernen.
                     RemoveHandler _Control.QueryContinueDrag, AddressOf QueryContinue
                     _Control = Nothing

@@ -19,22 +19,22 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
         ''' <para>Return : <see cref="WPTestConditionDragDropEventArgs"/> Klasse</para>
         ''' </summary>
         ''' <param name="Data"><see cref="IDataObject"/>, das die abgelegten Daten enthält.</param>
-        ''' <param name="h">Die Bildschirmkoordinate <see cref="Control.MousePosition"/> x des Mauszeigers.</param>
-        ''' <param name="m">Die Bildschirmkoordinate <see cref="Control.MousePosition"/> y des Mauszeigers.</param>
-        ''' <param name="q">
+        ''' <param name="X">Die Bildschirmkoordinate <see cref="Control.MousePosition"/> x des Mauszeigers.</param>
+        ''' <param name="Y">Die Bildschirmkoordinate <see cref="Control.MousePosition"/> y des Mauszeigers.</param>
+        ''' <param name="KeyState">
         ''' Die Status der ziehenden Tastenkombination.<br/>
         ''' Enthält Informationen darüber, ob einschränkende Tasten wie <c>Keys.Control</c> gedrückt wurden.
         ''' </param>
-        ''' <param name="t">
+        ''' <param name="AllowedEffect">
         ''' Zeigt den durch den Aufrufer <c>ItemDrag</c> festgelegten Effekt an.<br/>
         ''' Mögliche Werte sind : alle Elemente, die durch den Aufzählungen erlaubt sind
         ''' <c>DragDropEffects.All</c> , <c>DragDropEffects.Copy</c> , <c>DragDropEffects.Link</c> , <c>DragDropEffects.Move</c> oder <c>DragDropEffects.None</c>
         ''' </param>
-        ''' <param name="w">Gibt den Effekt an, der beim abschließenden Ablegen der <c>DragDrop</c>-Operation verwendet werden soll.</param>
-        Public Sub New(Data As IDataObject, h As Integer, m As Integer, q As Integer, t As DragDropEffects, w As DragDropEffects)
+        ''' <param name="Effect">Gibt den Effekt an, der beim abschließenden Ablegen der <c>DragDrop</c>-Operation verwendet werden soll.</param>
+        Public Sub New(Data As IDataObject, X As Integer, Y As Integer, KeyState As Integer, AllowedEffect As DragDropEffects, Effect As DragDropEffects)
             ' Every member reads and writes this wrapped instance. The EventArgs base carries no
             ' drag state of its own.
-            _DragEventArgs = New DragEventArgs(Data, q, h, m, t, w)
+            _DragEventArgs = New DragEventArgs(Data, KeyState, X, Y, AllowedEffect, Effect)
         End Sub
 
         ''' <summary>
@@ -42,23 +42,23 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
         ''' und mit der Klasse <see cref="DragEventArgs"/> initialisieren.
         ''' <para>Return : <see cref="WPTestConditionDragDropEventArgs"/> Klasse</para>
         ''' </summary>
-        ''' <param name="h"></param>
-        Public Sub New(h As DragEventArgs)
+        ''' <param name="e"></param>
+        Public Sub New(e As DragEventArgs)
             ' This stores the caller's DragEventArgs itself, not a copy. Setting Effect or Cancel
             ' here therefore changes the Effect that the Windows Forms drag handler sees.
-            _DragEventArgs = h
+            _DragEventArgs = e
         End Sub
 
-        Public Shared Narrowing Operator CType(h As WPTestConditionDragDropEventArgs) As DragEventArgs
+        Public Shared Narrowing Operator CType(Args As WPTestConditionDragDropEventArgs) As DragEventArgs
             ' This returns the wrapped instance, so Effect changes made through the wrapper stay
             ' visible. Passing Nothing throws a NullReferenceException.
-            Return h._DragEventArgs
+            Return Args._DragEventArgs
         End Operator
 
-        Public Shared Widening Operator CType(h As DragEventArgs) As WPTestConditionDragDropEventArgs
+        Public Shared Widening Operator CType(e As DragEventArgs) As WPTestConditionDragDropEventArgs
             ' Each conversion builds a new wrapper with Cancel = False. Two wrappers of the same
             ' DragEventArgs share one Effect but keep separate Cancel flags.
-            Return New WPTestConditionDragDropEventArgs(h)
+            Return New WPTestConditionDragDropEventArgs(e)
         End Operator
 
 #End Region '/ Create the base DragEventArgs class
