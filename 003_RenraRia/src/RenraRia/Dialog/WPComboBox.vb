@@ -667,9 +667,7 @@ Namespace RenraRia.Dialog
         ''' typed into the field.
         ''' </summary>
         Protected Overrides Function IsInputKey(ByVal keyData As Keys) As Boolean
-            Dim m As Keys = keyData
-
-            Select Case m
+            Select Case keyData
                 Case Keys.Space
                     If DropDownStyle = ComboBoxStyle.DropDown Then
                         Return True
@@ -1620,65 +1618,65 @@ Namespace RenraRia.Dialog
         ''' which looks like a rounded corner at this scale.
         ''' </summary>
         Private Function GetTextBoundRegionRounded(rect As Rectangle) As GraphicsPath
-            Dim t(8) As Point
+            Dim points(8) As Point
 
-            t(0).X = rect.X + 1
-            t(0).Y = rect.Y
-            t(1).X = rect.Right - 1
-            t(1).Y = t(0).Y
-            t(2).X = t(1).X
-            t(2).Y = rect.Bottom - 1
-            t(3).X = t(0).X
-            t(3).Y = t(2).Y
-            t(4).X = t(3).X
-            t(4).Y = t(2).Y - 1
-            t(5).X = t(0).X - 1
-            t(5).Y = t(4).Y
-            t(6).X = t(0).X - 1
-            t(6).Y = t(0).Y + 1
-            t(7).X = t(0).X
-            t(7).Y = t(6).Y
-            t(8).X = t(0).X
-            t(8).Y = t(0).Y
+            points(0).X = rect.X + 1
+            points(0).Y = rect.Y
+            points(1).X = rect.Right - 1
+            points(1).Y = points(0).Y
+            points(2).X = points(1).X
+            points(2).Y = rect.Bottom - 1
+            points(3).X = points(0).X
+            points(3).Y = points(2).Y
+            points(4).X = points(3).X
+            points(4).Y = points(2).Y - 1
+            points(5).X = points(0).X - 1
+            points(5).Y = points(4).Y
+            points(6).X = points(0).X - 1
+            points(6).Y = points(0).Y + 1
+            points(7).X = points(0).X
+            points(7).Y = points(6).Y
+            points(8).X = points(0).X
+            points(8).Y = points(0).Y
 
-            Dim u(t.GetUpperBound(0)) As Byte
+            Dim types(points.GetUpperBound(0)) As Byte
 
-            For index As Integer = 0 To u.GetUpperBound(0)
-                u(index) = CByte(PathPointType.Line)
+            For index As Integer = 0 To types.GetUpperBound(0)
+                types(index) = CByte(PathPointType.Line)
             Next
 
-            Return New GraphicsPath(t, u)
+            Return New GraphicsPath(points, types)
         End Function
 
         Private Function GetTextAreaRegionRounded(rect As Rectangle) As GraphicsPath
-            Dim t(8) As Point
+            Dim points(8) As Point
 
-            t(0).X = rect.X
-            t(0).Y = rect.Y
-            t(1).X = rect.Right - 1
-            t(1).Y = t(0).Y
-            t(2).X = t(1).X
-            t(2).Y = t(1).Y + 1
-            t(3).X = t(2).X + 1
-            t(3).Y = t(2).Y
-            t(4).X = t(3).X
-            t(4).Y = rect.Bottom - 1
-            t(5).X = t(1).X
-            t(5).Y = t(4).Y
-            t(6).X = t(5).X
-            t(6).Y = t(5).Y + 1
-            t(7).X = t(0).X
-            t(7).Y = t(6).Y
-            t(8).X = t(0).X
-            t(8).Y = t(0).Y
+            points(0).X = rect.X
+            points(0).Y = rect.Y
+            points(1).X = rect.Right - 1
+            points(1).Y = points(0).Y
+            points(2).X = points(1).X
+            points(2).Y = points(1).Y + 1
+            points(3).X = points(2).X + 1
+            points(3).Y = points(2).Y
+            points(4).X = points(3).X
+            points(4).Y = rect.Bottom - 1
+            points(5).X = points(1).X
+            points(5).Y = points(4).Y
+            points(6).X = points(5).X
+            points(6).Y = points(5).Y + 1
+            points(7).X = points(0).X
+            points(7).Y = points(6).Y
+            points(8).X = points(0).X
+            points(8).Y = points(0).Y
 
-            Dim u(t.GetUpperBound(0)) As Byte
+            Dim types(points.GetUpperBound(0)) As Byte
 
-            For index As Integer = 0 To u.GetUpperBound(0)
-                u(index) = CByte(PathPointType.Line)
+            For index As Integer = 0 To types.GetUpperBound(0)
+                types(index) = CByte(PathPointType.Line)
             Next
 
-            Return New GraphicsPath(t, u)
+            Return New GraphicsPath(points, types)
         End Function
 
         ''' <summary>
@@ -1686,40 +1684,40 @@ Namespace RenraRia.Dialog
         ''' path has no curves.
         ''' </summary>
         Private Function GetBoundRegionRounded(rect As Rectangle) As GraphicsPath
-            Dim t(11) As Point
+            Dim points(11) As Point
 
-            t(0).X = rect.X + 1
-            t(0).Y = rect.Y
-            t(1).X = rect.Right - 1
-            t(1).Y = t(0).Y
-            t(2).X = t(1).X
-            t(2).Y = t(1).Y + 1
-            t(3).X = t(2).X + 1
-            t(3).Y = t(2).Y
-            t(4).X = t(3).X
-            t(4).Y = rect.Bottom - 1
-            t(5).X = t(1).X
-            t(5).Y = t(4).Y
-            t(6).X = t(5).X
-            t(6).Y = t(5).Y + 1
-            t(7).X = t(0).X
-            t(7).Y = t(6).Y
-            t(8).X = t(7).X
-            t(8).Y = t(4).Y
-            t(9).X = t(0).X - 1
-            t(9).Y = t(8).Y
-            t(10).X = t(9).X
-            t(10).Y = t(3).Y
-            t(11).X = t(8).X
-            t(11).Y = t(2).Y
+            points(0).X = rect.X + 1
+            points(0).Y = rect.Y
+            points(1).X = rect.Right - 1
+            points(1).Y = points(0).Y
+            points(2).X = points(1).X
+            points(2).Y = points(1).Y + 1
+            points(3).X = points(2).X + 1
+            points(3).Y = points(2).Y
+            points(4).X = points(3).X
+            points(4).Y = rect.Bottom - 1
+            points(5).X = points(1).X
+            points(5).Y = points(4).Y
+            points(6).X = points(5).X
+            points(6).Y = points(5).Y + 1
+            points(7).X = points(0).X
+            points(7).Y = points(6).Y
+            points(8).X = points(7).X
+            points(8).Y = points(4).Y
+            points(9).X = points(0).X - 1
+            points(9).Y = points(8).Y
+            points(10).X = points(9).X
+            points(10).Y = points(3).Y
+            points(11).X = points(8).X
+            points(11).Y = points(2).Y
 
-            Dim u(t.GetUpperBound(0)) As Byte
+            Dim types(points.GetUpperBound(0)) As Byte
 
-            For index As Integer = 0 To u.GetUpperBound(0)
-                u(index) = CByte(PathPointType.Line)
+            For index As Integer = 0 To types.GetUpperBound(0)
+                types(index) = CByte(PathPointType.Line)
             Next
 
-            Return New GraphicsPath(t, u)
+            Return New GraphicsPath(points, types)
         End Function
 
         Private Sub SetModernDropDownSize()

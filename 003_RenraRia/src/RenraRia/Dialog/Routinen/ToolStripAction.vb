@@ -6,10 +6,10 @@ Namespace RenraRia.Dialog.Routinen
         Private Const WM_LBUTTONUP As Integer = 514
 
         <Runtime.InteropServices.DllImport("user32.dll", EntryPoint:="SendMessage")>
-        Private Shared Function SendMessage(ByVal p0 As IntPtr,
-                                    ByVal p1 As Integer,
-                                    ByVal p2 As IntPtr,
-                                    ByVal p3 As IntPtr) As IntPtr
+        Private Shared Function SendMessage(ByVal hWnd As IntPtr,
+                                    ByVal msg As Integer,
+                                    ByVal wParam As IntPtr,
+                                    ByVal lParam As IntPtr) As IntPtr
 
         End Function
 

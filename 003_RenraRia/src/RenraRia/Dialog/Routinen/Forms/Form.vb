@@ -24,10 +24,10 @@ Namespace RenraRia.Dialog.Routinen.Forms
 
         End Enum
         <Runtime.InteropServices.DllImportAttribute("user32.dll")>
-        Private Function SetWindowPlacement(ByVal p0 As System.IntPtr, ByRef p1 As WINDOWPLACEMENT) As Boolean
+        Private Function SetWindowPlacement(ByVal hWnd As System.IntPtr, ByRef lpwndpl As WINDOWPLACEMENT) As Boolean
         End Function
         <Runtime.InteropServices.DllImportAttribute("user32.dll")>
-        Private Function GetWindowPlacement(ByVal p0 As System.IntPtr, ByRef p1 As WINDOWPLACEMENT) As Boolean
+        Private Function GetWindowPlacement(ByVal hWnd As System.IntPtr, ByRef lpwndpl As WINDOWPLACEMENT) As Boolean
         End Function
         Public Sub ShowForm(Form As System.Windows.Forms.Form, ShowParam As ShowParams)
             Dim wp As New WINDOWPLACEMENT

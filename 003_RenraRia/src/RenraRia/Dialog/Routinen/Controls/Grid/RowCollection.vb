@@ -165,11 +165,11 @@ Public Class RowCollection
 				r.Visible = True
 				_Rows.Insert(index, r)
 			Else
-				Dim flw As DataGridViewRowCollection = _Section.Grid.Rows
-				flw.Insert(idx, values)
-				_Rows.Insert(index, flw(idx))
-				flw(idx).Visible = _Section.IsExpanded
-				flw = Nothing
+				Dim gridRows As DataGridViewRowCollection = _Section.Grid.Rows
+				gridRows.Insert(idx, values)
+				_Rows.Insert(index, gridRows(idx))
+				gridRows(idx).Visible = _Section.IsExpanded
+				gridRows = Nothing
 			End If
 
 			_Section.OnAddedItem(e)

@@ -5,7 +5,7 @@ Namespace RenraRia.Dialog.Routinen.Controls.Hack
             SetItemHeight = &H153
         End Enum
         <Runtime.InteropServices.DllImport("user32.dll", CharSet:=Runtime.InteropServices.CharSet.Auto, SetLastError:=True)>
-        Public Shared Function SendMessage(ByVal p0 As System.IntPtr, ByVal p1 As Messages, ByVal p2 As System.IntPtr, ByVal p3 As System.IntPtr) As System.IntPtr
+        Public Shared Function SendMessage(ByVal hWnd As System.IntPtr, ByVal msg As Messages, ByVal wParam As System.IntPtr, ByVal lParam As System.IntPtr) As System.IntPtr
         End Function
 
         Private _Control As Control
@@ -48,32 +48,32 @@ Namespace RenraRia.Dialog.Routinen.Controls.Hack
     End Class
     Public Class ExecutePrivateSub
         Protected _Class As Object
-        Public Sub New(h As Object)
-            _Class = h
+        Public Sub New(Target As Object)
+            _Class = Target
         End Sub
-        Public Function Invoke(h As String, ParamArray m() As Object) As Object
+        Public Function Invoke(Name As String, ParamArray Arguments() As Object) As Object
             Dim meth As MethodInfo
-            meth = _Class.GetType.GetMethod(h, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.InvokeMethod)
-            Return meth.Invoke(_Class, m)
+            meth = _Class.GetType.GetMethod(Name, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.InvokeMethod)
+            Return meth.Invoke(_Class, Arguments)
         End Function
     End Class
     Public Class ExecutePrivateProperty
         Protected _Class As Object
-        Public Sub New(h As Object)
-            _Class = h
+        Public Sub New(Target As Object)
+            _Class = Target
         End Sub
-        Public Default Property Invoke(h As String) As Object
+        Public Default Property Invoke(Name As String) As Object
             Get
                 Dim PropertyInfo As PropertyInfo
                 Dim MethodInfo As MethodInfo
-                PropertyInfo = _Class.GetType.GetProperty(h, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.GetProperty)
+                PropertyInfo = _Class.GetType.GetProperty(Name, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.GetProperty)
                 MethodInfo = PropertyInfo.GetGetMethod(True)
                 Return MethodInfo.Invoke(_Class, New Object() {})
             End Get
             Set(value As Object)
                 Dim PropertyInfo As PropertyInfo
                 Dim MethodInfo As MethodInfo
-                PropertyInfo = _Class.GetType.GetProperty(h, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.SetProperty)
+                PropertyInfo = _Class.GetType.GetProperty(Name, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.SetProperty)
                 MethodInfo = PropertyInfo.GetSetMethod(True)
                 MethodInfo.Invoke(_Class, New Object() {value})
             End Set

@@ -2,8 +2,8 @@ Namespace RenraRia.Dialog.Routinen.Controls.Hack
     Public Class FullObjectWork
         Protected _Class As Object
 
-        Sub New(ByVal h As Object)
-            Me._Class = h
+        Sub New(ByVal Target As Object)
+            Me._Class = Target
         End Sub
 
         Public Function Fields(Optional ByVal PrivateField As Boolean = False) As String()
@@ -135,56 +135,56 @@ Namespace RenraRia.Dialog.Routinen.Controls.Hack
         End Function
 
         'Fields
-        Default Public Property Field(ByVal h As String, Optional ByVal Type As Type = Nothing) As Object
+        Default Public Property Field(ByVal Name As String, Optional ByVal Type As Type = Nothing) As Object
             Get
                 Dim t As Type
                 If Type Is Nothing Then t = Me._Class.GetType Else t = Type
-                Return t.GetField(h, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.GetField).GetValue(Me._Class)
+                Return t.GetField(Name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.GetField).GetValue(Me._Class)
             End Get
             Set(value As Object)
                 Dim t As Type
                 If Type Is Nothing Then t = Me._Class.GetType Else t = Type
-                t.GetField(h, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.SetField).SetValue(Me._Class, value)
+                t.GetField(Name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.SetField).SetValue(Me._Class, value)
             End Set
         End Property
 
         'Properties
-        Public Property [Property](h As String) As Object
+        Public Property [Property](Name As String) As Object
             Get
                 Dim t As Type = Me._Class.GetType
-                Return t.GetProperty(h, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.GetProperty).GetGetMethod(True).Invoke(Me._Class, {})
+                Return t.GetProperty(Name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.GetProperty).GetGetMethod(True).Invoke(Me._Class, {})
             End Get
             Set(value As Object)
                 Dim t As Type = Me._Class.GetType
                 Dim Params(0) As Object
                 Params(0) = value
-                t.GetProperty(h, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.SetProperty).GetSetMethod(True).Invoke(Me._Class, Params)
+                t.GetProperty(Name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.SetProperty).GetSetMethod(True).Invoke(Me._Class, Params)
             End Set
 
         End Property
-        Public Property [Property](h As String, ByVal Type As Type, ParamArray m() As Object) As Object
+        Public Property [Property](Name As String, ByVal Type As Type, ParamArray Arguments() As Object) As Object
             Get
                 Dim t As Type
                 If Type Is Nothing Then t = Me._Class.GetType Else t = Type
-                Return t.GetProperty(h, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.GetProperty).GetGetMethod(True).Invoke(Me._Class, m)
+                Return t.GetProperty(Name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.GetProperty).GetGetMethod(True).Invoke(Me._Class, Arguments)
             End Get
             Set(value As Object)
                 Dim t As Type
                 If Type Is Nothing Then t = Me._Class.GetType Else t = Type
-                t.GetProperty(h, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.SetProperty).GetSetMethod(True).Invoke(Me._Class, m)
+                t.GetProperty(Name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.SetProperty).GetSetMethod(True).Invoke(Me._Class, Arguments)
             End Set
         End Property
 
 
         'Methods
-        Public Function Method(ByVal h As String, ParamArray m As Object()) As Object
-            Return Me._Class.GetType.GetMethod(h, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.InvokeMethod).Invoke(Me._Class, m)
+        Public Function Method(ByVal Name As String, ParamArray Arguments As Object()) As Object
+            Return Me._Class.GetType.GetMethod(Name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.InvokeMethod).Invoke(Me._Class, Arguments)
         End Function
-        Public Function Method(ByVal h As String, ByVal Type As Type, ParamArray m() As Object) As Object
+        Public Function Method(ByVal Name As String, ByVal Type As Type, ParamArray Arguments() As Object) As Object
             Dim t As Type
             If Type Is Nothing Then t = Me._Class.GetType Else t = Type
 
-            Return t.GetMethod(h, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.InvokeMethod).Invoke(Me._Class, m)
+            Return t.GetMethod(Name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.InvokeMethod).Invoke(Me._Class, Arguments)
         End Function
     End Class
 
