@@ -8,12 +8,12 @@ Public Class FileActionDialog
 #Region "Event"
 
 #Region "Action"
-    Public Delegate Sub ActionEventHandler(ByVal p0 As FileActionDialog, ByRef p1 As WPProgress.ProgressAction)
+    Public Delegate Sub ActionEventHandler(ByVal Dialog As FileActionDialog, ByRef CurrentAction As WPProgress.ProgressAction)
     Public Event Action As ActionEventHandler
 #End Region
 
 #Region "StopAction"
-    Public Delegate Sub StopActionEventHandler(ByVal p0 As FileActionDialog, ByRef p1 As WPProgress.ProgressAction, ByVal p2 As Windows.Forms.CloseReason)
+    Public Delegate Sub StopActionEventHandler(ByVal Dialog As FileActionDialog, ByRef CurrentAction As WPProgress.ProgressAction, ByVal Reason As Windows.Forms.CloseReason)
     Public Event StopAction As StopActionEventHandler
 #End Region
 
@@ -23,7 +23,7 @@ Public Class FileActionDialog
         Ignore
         Choice
     End Enum
-    Public Delegate Sub FileHandlingEventHandler(ByVal p0 As FileActionDialog, ByVal p1 As FileAction, ByRef Abort As Boolean)
+    Public Delegate Sub FileHandlingEventHandler(ByVal Dialog As FileActionDialog, ByVal Action As FileAction, ByRef Abort As Boolean)
     Public Event FileHandling As FileHandlingEventHandler
 #End Region
 
@@ -433,22 +433,22 @@ Public Class FileActionDialog
         RaiseEvent Action(Me, _CurrentAction)
     End Sub
 #Region "Driver"
-    Public Sub StartNewElement(ByVal p0 As RenraRia.File.FileInfo, ByVal NewPath As String)
+    Public Sub StartNewElement(ByVal Source As RenraRia.File.FileInfo, ByVal NewPath As String)
         If (_CurrentAction = WPProgress.ProgressAction.Stop) Then
             Return
         End If
         Try
             If Me.IsHandleCreated Then
-                Me.Invoke(New Action(Of RenraRia.File.FileInfo, String)(AddressOf _StartNewElement), {p0, NewPath})
+                Me.Invoke(New Action(Of RenraRia.File.FileInfo, String)(AddressOf _StartNewElement), {Source, NewPath})
             End If
         Catch
-            StartNewElement(p0, NewPath)
+            StartNewElement(Source, NewPath)
         End Try
     End Sub
-    Protected Overridable Sub _StartNewElement(ByVal p0 As RenraRia.File.FileInfo, ByVal NewPath As String)
-        txtName.Text = String.Format(_FormatFileName, p0.DisplayName)
+    Protected Overridable Sub _StartNewElement(ByVal Source As RenraRia.File.FileInfo, ByVal NewPath As String)
+        txtName.Text = String.Format(_FormatFileName, Source.DisplayName)
         txtName.Update()
-        staSourceDir.Text = p0.Directory.DisplayName
+        staSourceDir.Text = Source.Directory.DisplayName
         staSourceDir.Update()
         staDestDir.Text = NewPath
         staDestDir.Update()

@@ -7,7 +7,7 @@ Namespace RenraRia.DragAndDrop
     Function DropTestType(ByVal Type As String) As Boolean
 
     ReadOnly Property DropType As String
-    Function DropUseData(ByVal p0 As String, ByVal p1 As String) As DragDropEffects
-    Function DropTestData(ByVal p0 As String, ByVal p1 As Boolean, ByVal p2 As Boolean, Optional ByVal p3 As String() = Nothing) As Boolean
+    Function DropUseData(ByVal Data As String, ByVal TargetPath As String) As DragDropEffects
+    Function DropTestData(ByVal Data As String, ByVal AddFolders As Boolean, ByVal AddFiles As Boolean, Optional ByVal ExtensionFilter As String() = Nothing) As Boolean
   End Interface
 End Namespace

@@ -3,8 +3,8 @@ Imports INI
 Namespace RenraRia.Initialization
 Public Interface Initable
   Sub InitDefaults()
-  Sub SaveProperties(s As Section)
-  Sub LoadProperties(s As Section)
+  Sub SaveProperties(section As Section)
+  Sub LoadProperties(section As Section)
   Sub ResetProperties()
 
   ReadOnly Property SourceType As Type

@@ -3,9 +3,9 @@ Public Interface ILocalizationResource
   Function GetResourceClassName() As String
   Function GetLocalCultureNames() As String()
   Function GetCurrentCultureName() As String
-  Sub SetCurrentCultureName(ByVal p0 As String)
-  Function GetCultureData(ByVal p0 As String, ByRef p1 As String(), ByRef Values As String()) As Boolean
-  Function SetCultureData(ByVal p0 As String, ByVal p1 As String(), ByVal Values As String()) As Boolean
+  Sub SetCurrentCultureName(ByVal CultureName As String)
+  Function GetCultureData(ByVal CultureName As String, ByRef Names As String(), ByRef Values As String()) As Boolean
+  Function SetCultureData(ByVal CultureName As String, ByVal Names As String(), ByVal Values As String()) As Boolean
 
 End Interface
 End Namespace

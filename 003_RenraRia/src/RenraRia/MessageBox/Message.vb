@@ -17,13 +17,13 @@ Public Module Message
   ''' </summary>
   Public Event MessageShow As EventMessage
 
-  Sub OnEventMessage(ByVal h As dlgMessage, ByVal m As MessageEventArgs)
+  Sub OnEventMessage(ByVal Dialog As dlgMessage, ByVal e As MessageEventArgs)
     ' With no handlers attached, RaiseEvent does nothing and the visibility step still runs.
-    RaiseEvent MessageShow(h, m)
+    RaiseEvent MessageShow(Dialog, e)
     ' Handlers see the dialog before this step. Only a visible message makes the dialog top-level
     ' and pumps pending window messages so it can react before the caller continues.
-    If (m.Visible) Then
-      h.TopLevel = True
+    If (e.Visible) Then
+      Dialog.TopLevel = True
       Application.DoEvents()
     End If
   End Sub
@@ -69,18 +69,18 @@ Public Module Message
   ''' </summary>
   ''' <param name="Message">A System.String that specifies the text to display.</param>
   ''' <param name="Title">Text to display in the title bar of the message dialog.</param>
-  Public Function Show(ByVal h As System.Windows.Forms.IWin32Window, ByVal Message As String, Optional ByVal Title As String = "", _
+  Public Function Show(ByVal Owner As System.Windows.Forms.IWin32Window, ByVal Message As String, Optional ByVal Title As String = "", _
             Optional ByVal eIcon As eIcon = RenraRia.MessageBox.eIcon.None, _
             Optional ByVal Buttons As eButton = RenraRia.MessageBox.eButton.Ok, _
             Optional ByVal DefaultButton As eButton = RenraRia.MessageBox.eButton.None, _
             Optional ByVal FormTitle As String = "") As eButton
 
-    Using Dialog As New dlgMessage(Message, Title, eIcon, Buttons, DefaultButton, FormTitle, h)
-      If (Not h Is Nothing) Then
+    Using Dialog As New dlgMessage(Message, Title, eIcon, Buttons, DefaultButton, FormTitle, Owner)
+      If (Not Owner Is Nothing) Then
         ' If ShowDialog with this owner throws InvalidOperationException, the dialog is shown
         ' again without an owner, so the caller still gets a result.
         Try
-          Dialog.ShowDialog(h)
+          Dialog.ShowDialog(Owner)
         Catch ex As InvalidOperationException
           Dialog.ShowDialog()
         End Try
@@ -96,21 +96,21 @@ Public Module Message
   ''' </summary>
   ''' <param name="Message">A System.String that specifies the text to display.</param>
   ''' <param name="Title">Text to display in the title bar of the message dialog.</param>
-  Public Function ShowPopup(ByVal h As System.Windows.Forms.IWin32Window, ByVal Opacity As Single,
+  Public Function ShowPopup(ByVal Owner As System.Windows.Forms.IWin32Window, ByVal Opacity As Single,
                             ByVal Message As String, Optional ByVal Title As String = "", _
             Optional ByVal eIcon As eIcon = RenraRia.MessageBox.eIcon.None, _
             Optional ByVal Buttons As eButton = RenraRia.MessageBox.eButton.Ok, _
             Optional ByVal DefaultButton As eButton = RenraRia.MessageBox.eButton.None, _
             Optional ByVal FormTitle As String = "") As eButton
 
-    Using Dialog As New dlgMessage(Message, Title, eIcon, Buttons, DefaultButton, FormTitle, h, Opacity)
-      If (Not h Is Nothing) Then
+    Using Dialog As New dlgMessage(Message, Title, eIcon, Buttons, DefaultButton, FormTitle, Owner, Opacity)
+      If (Not Owner Is Nothing) Then
         ' ViewParent is set only when an owner is given. Without one, the popup is shown unowned.
-        Dialog.ViewParent = h
+        Dialog.ViewParent = Owner
         Try
           ' Same fallback as Show: an InvalidOperationException from the owned call leads to an
           ' unowned retry.
-          Dialog.ShowDialog(h)
+          Dialog.ShowDialog(Owner)
         Catch ex As InvalidOperationException
           Dialog.ShowDialog()
         End Try
@@ -213,7 +213,7 @@ Public Module Message
   ''' <summary>
   ''' Handlers receive the dialog itself, so they can change it before it is shown.
   ''' </summary>
-  Public Delegate Sub EventMessage(ByVal h As dlgMessage, ByVal m As MessageEventArgs)
+  Public Delegate Sub EventMessage(ByVal Dialog As dlgMessage, ByVal e As MessageEventArgs)
 
 End Module
 End Namespace

@@ -5,8 +5,8 @@ Namespace RenraRia.ToolStripRenderer
         ''' <summary>
         ''' Settings are persisted through the INI.Section that the caller passes in.
         ''' </summary>
-        Sub SaveProperties(p0 As INI.Section)
-        Sub LoadProperties(p0 As INI.Section)
+        Sub SaveProperties(ThemeStylesSection As INI.Section)
+        Sub LoadProperties(ThemeStylesSection As INI.Section)
         Sub ResetProperties()
     End Interface
 End Namespace

@@ -14,15 +14,15 @@ Namespace RenraRia.Initialization.ControlItems
             End Get
         End Property
 
-        Public Sub New(ByVal h As Form)
-            mv_oForm = h
-            mv_SrcSize = h.Size
-            mv_WindowState = h.WindowState
+        Public Sub New(ByVal form As Form)
+            mv_oForm = form
+            mv_SrcSize = form.Size
+            mv_WindowState = form.WindowState
         End Sub
 
-        Public Overrides Sub Load(ByVal h As INI.Section)
-            If h.KeyExists("Location") Then
-                With CType(h.Key("Location"), INI.Key)
+        Public Overrides Sub Load(ByVal section As INI.Section)
+            If section.KeyExists("Location") Then
+                With CType(section.Key("Location"), INI.Key)
                     Dim a As String() = (.Value & ";").Split(";")
                     Dim iX As Integer
                     If IsNumeric(a(0)) Then
@@ -42,8 +42,8 @@ Namespace RenraRia.Initialization.ControlItems
                 mv_oForm.StartPosition = FormStartPosition.WindowsDefaultLocation
             End If
             If mv_oForm.FormBorderStyle = FormBorderStyle.Sizable OrElse mv_oForm.FormBorderStyle = FormBorderStyle.SizableToolWindow Then
-                If h.KeyExists("Size") Then
-                    Dim a As String() = (CType(h.Key("Size"), INI.Key).Value & ";").Split(";")
+                If section.KeyExists("Size") Then
+                    Dim a As String() = (CType(section.Key("Size"), INI.Key).Value & ";").Split(";")
                     Dim iW As Integer
                     If IsNumeric(a(0)) Then
                         iW = CInt(a(0))
@@ -60,21 +60,21 @@ Namespace RenraRia.Initialization.ControlItems
                 End If
             End If
 
-            If h.KeyExists("WindowState") Then
+            If section.KeyExists("WindowState") Then
                 AppFunctions.ProtokollAppendText("" & mv_oForm.Name)
-                AppFunctions.ProtokollAppendText(CType(CInt(CType(h.Key("WindowState"), INI.Key).Value), FormWindowState).ToString)
-                mv_oForm.WindowState = CType(CInt(CType(h.Key("WindowState"), INI.Key).Value), FormWindowState)
+                AppFunctions.ProtokollAppendText(CType(CInt(CType(section.Key("WindowState"), INI.Key).Value), FormWindowState).ToString)
+                mv_oForm.WindowState = CType(CInt(CType(section.Key("WindowState"), INI.Key).Value), FormWindowState)
                 AppFunctions.ProtokollAppendText(mv_oForm.WindowState.ToString)
             End If
         End Sub
 
-        Public Overrides Sub Save(ByVal h As INI.Section)
+        Public Overrides Sub Save(ByVal section As INI.Section)
             Dim fwsWindowState As FormWindowState = mv_oForm.WindowState
-            h.Key("WindowState") = CStr(CInt(fwsWindowState))
+            section.Key("WindowState") = CStr(CInt(fwsWindowState))
             mv_oForm.WindowState = FormWindowState.Normal
-            h.Key("Location") = mv_oForm.Location.X & ";" & mv_oForm.Location.Y
+            section.Key("Location") = mv_oForm.Location.X & ";" & mv_oForm.Location.Y
             With mv_oForm.Size
-                h.Key("Size") = .Width & ";" & .Height
+                section.Key("Size") = .Width & ";" & .Height
             End With
         End Sub
 
@@ -93,24 +93,24 @@ Namespace RenraRia.Initialization.ControlItems
         Inherits ControlItem
         Private _ToolStripRenderer As ToolStripRenderer.RenderProperties
 
-        Public Sub New(h As ToolStripRenderer.RenderProperties)
-            _ToolStripRenderer = h
+        Public Sub New(renderer As ToolStripRenderer.RenderProperties)
+            _ToolStripRenderer = renderer
         End Sub
 
-        Public Overrides Sub Load(ByVal h As INI.Section)
+        Public Overrides Sub Load(ByVal section As INI.Section)
             With _ToolStripRenderer
                 Try
-                    .LoadProperties(h)
+                    .LoadProperties(section)
                 Catch ex As Exception
 
                 End Try
             End With
         End Sub
 
-        Public Overrides Sub Save(h As INI.Section)
+        Public Overrides Sub Save(section As INI.Section)
             With _ToolStripRenderer
                 Try
-                    .SaveProperties(h)
+                    .SaveProperties(section)
                 Catch ex As Exception
 
                 End Try
@@ -141,25 +141,25 @@ Namespace RenraRia.Initialization.ControlItems
             End Get
         End Property
 
-        Public Sub New(h As Initable)
-            _InitableClass = h
-            h.InitDefaults()
+        Public Sub New(initableClass As Initable)
+            _InitableClass = initableClass
+            initableClass.InitDefaults()
         End Sub
 
-        Public Overrides Sub Load(h As INI.Section)
+        Public Overrides Sub Load(section As INI.Section)
             With _InitableClass
                 Try
-                    .LoadProperties(h)
+                    .LoadProperties(section)
                 Catch ex As Exception
 
                 End Try
             End With
         End Sub
 
-        Public Overrides Sub Save(h As INI.Section)
+        Public Overrides Sub Save(section As INI.Section)
             With _InitableClass
                 Try
-                    .SaveProperties(h)
+                    .SaveProperties(section)
                 Catch ex As Exception
 
                 End Try

@@ -8,14 +8,14 @@ Namespace RenraRia.Initialization.ControlItems
         Protected mv_ItemsVisible As New List(Of Boolean)
         Protected _ItemWidth As New List(Of Integer)
 
-        Public Sub New(ByVal h As ToolStrip)
-            MyBase.New(h)
+        Public Sub New(ByVal strip As ToolStrip)
+            MyBase.New(strip)
             Init()
         End Sub
 
-        Public Sub New(ByVal h As ToolStrip, ByVal m As MyToolStripManager)
-            MyBase.New(h)
-            mv_oContainer = m
+        Public Sub New(ByVal strip As ToolStrip, ByVal manager As MyToolStripManager)
+            MyBase.New(strip)
+            mv_oContainer = manager
             Init()
         End Sub
 
@@ -37,28 +37,28 @@ Namespace RenraRia.Initialization.ControlItems
             End With
         End Sub
 
-        Public Overrides Sub Load(ByVal h As INI.Section)
+        Public Overrides Sub Load(ByVal section As INI.Section)
             Try
                 With DirectCast(mv_oControl, ToolStrip)
-                    If h.KeyExists(.Name & GetToolStripLocationSuffix) Then
-                        Dim loc As String = DirectCast(h.Key(.Name & GetToolStripLocationSuffix), INI.Key).Value
+                    If section.KeyExists(.Name & GetToolStripLocationSuffix) Then
+                        Dim loc As String = DirectCast(section.Key(.Name & GetToolStripLocationSuffix), INI.Key).Value
                         If String.IsNullOrEmpty(loc) OrElse Not loc.Contains(ControlAttributes.AttributeSeparator) Then
                             Return
                         End If
                         Dim pt As Point
-                        Dim s() As String = Split(DirectCast(h.Key(.Name & GetToolStripLocationSuffix), INI.Key).Value, ControlAttributes.AttributeSeparator)
+                        Dim s() As String = Split(DirectCast(section.Key(.Name & GetToolStripLocationSuffix), INI.Key).Value, ControlAttributes.AttributeSeparator)
                         If s IsNot Nothing AndAlso s.Length >= 2 AndAlso IsNumeric(s(0)) AndAlso IsNumeric(s(1)) Then
                             pt = New Point(CInt(s(0)), CInt(s(1)))
                         Else
                             pt = mv_oControl.Location
                         End If
                         s = Nothing
-                        Dim tmp2 As String = DirectCast(h.Key(.Name & GetToolStripVisibleSuffix), INI.Key).Value
+                        Dim tmp2 As String = DirectCast(section.Key(.Name & GetToolStripVisibleSuffix), INI.Key).Value
                         If Not String.IsNullOrEmpty(tmp2) Then
                             .Visible = CInt(tmp2)
                         End If
-                        Dim TexteItem As String = h.KeyExt(.Name & GetToolStripTexteItemSuffix, ControlAttributes.AttributeSeparator)
-                        Dim WidthItem As String = h.KeyExt(.Name & GetToolStripWidthItemSuffix, ControlAttributes.AttributeSeparator)
+                        Dim TexteItem As String = section.KeyExt(.Name & GetToolStripTexteItemSuffix, ControlAttributes.AttributeSeparator)
+                        Dim WidthItem As String = section.KeyExt(.Name & GetToolStripWidthItemSuffix, ControlAttributes.AttributeSeparator)
                         Try
                             Dim arr() As String = TexteItem.Split(","c)
                             Dim arrw() As String = WidthItem.Split(","c)
@@ -73,7 +73,7 @@ Namespace RenraRia.Initialization.ControlItems
                             Next
                         Catch
                         End Try
-                        mv_oContainer.InsertToolStrip(h.KeyExt(.Name & GetToolStripPanelSuffix, mv_SrcParent.Name), DirectCast(mv_oControl, ToolStrip), pt)
+                        mv_oContainer.InsertToolStrip(section.KeyExt(.Name & GetToolStripPanelSuffix, mv_SrcParent.Name), DirectCast(mv_oControl, ToolStrip), pt)
                     Else
                         Dim attributes As String() = TryCast(DirectCast(mv_oControl, ToolStrip).Tag, String)?.Split(";"c)
                         If attributes IsNot Nothing AndAlso IsNumeric(attributes(0)) AndAlso IsNumeric(attributes(1)) Then
@@ -87,7 +87,7 @@ Namespace RenraRia.Initialization.ControlItems
             End Try
         End Sub
 
-        Public Overrides Sub Save(ByVal h As INI.Section)
+        Public Overrides Sub Save(ByVal section As INI.Section)
             With DirectCast(mv_oControl, ToolStrip)
                 Dim tmp As Integer
                 If .Location.X >= 10 Then
@@ -95,14 +95,14 @@ Namespace RenraRia.Initialization.ControlItems
                 Else
                     tmp = 0
                 End If
-                h.Key(.Name & GetToolStripLocationSuffix) = tmp & ControlAttributes.AttributeSeparator & .Location.Y
-                h.Key(.Name & GetToolStripSizeSuffix) = .Size.Width & ControlAttributes.AttributeSeparator & .Size.Height
+                section.Key(.Name & GetToolStripLocationSuffix) = tmp & ControlAttributes.AttributeSeparator & .Location.Y
+                section.Key(.Name & GetToolStripSizeSuffix) = .Size.Width & ControlAttributes.AttributeSeparator & .Size.Height
                 Try
-                    h.Key(.Name & GetToolStripPanelSuffix) = .Parent.Name
+                    section.Key(.Name & GetToolStripPanelSuffix) = .Parent.Name
                 Catch
-                    h.Key(.Name & GetToolStripPanelSuffix) = mv_SrcParent.Name
+                    section.Key(.Name & GetToolStripPanelSuffix) = mv_SrcParent.Name
                 End Try
-                h.Key(.Name & GetToolStripVisibleSuffix) = CStr(CInt(.Visible))
+                section.Key(.Name & GetToolStripVisibleSuffix) = CStr(CInt(.Visible))
                 Dim TexteItems As New List(Of String)
                 Dim WidthItems As New List(Of String)
                 For Each ti As ToolStripItem In DirectCast(.Items, System.Collections.IEnumerable)
@@ -113,8 +113,8 @@ Namespace RenraRia.Initialization.ControlItems
                         WidthItems.Add("")
                     End If
                 Next
-                h.Key(.Name & GetToolStripTexteItemSuffix) = Join(TexteItems.ToArray, ControlAttributes.AttributeSeparator)
-                h.Key(.Name & GetToolStripWidthItemSuffix) = Join(WidthItems.ToArray, ControlAttributes.AttributeSeparator)
+                section.Key(.Name & GetToolStripTexteItemSuffix) = Join(TexteItems.ToArray, ControlAttributes.AttributeSeparator)
+                section.Key(.Name & GetToolStripWidthItemSuffix) = Join(WidthItems.ToArray, ControlAttributes.AttributeSeparator)
                 TexteItems.Clear()
                 WidthItems.Clear()
                 TexteItems = Nothing
@@ -164,8 +164,8 @@ Namespace RenraRia.Initialization.ControlItems
         Private mv_SrcSplitterWidth As Integer
         Private mv_SrcOrientation As Orientation
 
-        Public Sub New(ByVal h As SplitContainer)
-            MyBase.New(h)
+        Public Sub New(ByVal container As SplitContainer)
+            MyBase.New(container)
             With DirectCast(mv_oControl, SplitContainer)
                 mv_SplitterDistance = .SplitterDistance
                 mv_SrcPanel1Collapsed = .Panel1Collapsed
@@ -177,45 +177,45 @@ Namespace RenraRia.Initialization.ControlItems
             End With
         End Sub
 
-        Public Overrides Sub Load(ByVal h As INI.Section)
+        Public Overrides Sub Load(ByVal section As INI.Section)
             With DirectCast(mv_oControl, SplitContainer)
                 Try
-                    If h.KeyExists(.Name & GetSplitContainerSplitterWidthSuffix) Then
-                        .SplitterWidth = CInt(DirectCast(h.Key(.Name & GetSplitContainerSplitterWidthSuffix), INI.Key).Value)
+                    If section.KeyExists(.Name & GetSplitContainerSplitterWidthSuffix) Then
+                        .SplitterWidth = CInt(DirectCast(section.Key(.Name & GetSplitContainerSplitterWidthSuffix), INI.Key).Value)
                     End If
-                    If h.KeyExists(.Name & GetSplitContainerOrientationSuffix) Then
-                        .Orientation = CInt(DirectCast(h.Key(.Name & GetSplitContainerOrientationSuffix), INI.Key).Value)
+                    If section.KeyExists(.Name & GetSplitContainerOrientationSuffix) Then
+                        .Orientation = CInt(DirectCast(section.Key(.Name & GetSplitContainerOrientationSuffix), INI.Key).Value)
                     End If
-                    If h.KeyExists(.Name & GetSplitContainerIsSplitterFixedSuffix) Then
-                        .IsSplitterFixed = CBool(DirectCast(h.Key(.Name & GetSplitContainerIsSplitterFixedSuffix), INI.Key).Value)
+                    If section.KeyExists(.Name & GetSplitContainerIsSplitterFixedSuffix) Then
+                        .IsSplitterFixed = CBool(DirectCast(section.Key(.Name & GetSplitContainerIsSplitterFixedSuffix), INI.Key).Value)
                     End If
-                    If h.KeyExists(.Name & GetSplitContainerFixedPanelSuffix) Then
-                        .FixedPanel = CInt(DirectCast(h.Key(.Name & GetSplitContainerFixedPanelSuffix), INI.Key).Value)
+                    If section.KeyExists(.Name & GetSplitContainerFixedPanelSuffix) Then
+                        .FixedPanel = CInt(DirectCast(section.Key(.Name & GetSplitContainerFixedPanelSuffix), INI.Key).Value)
                     End If
-                    If h.KeyExists(.Name & GetSplitContainerPanel1CollapsedSuffix) Then
-                        .Panel1Collapsed = CBool(DirectCast(h.Key(.Name & GetSplitContainerPanel1CollapsedSuffix), INI.Key).Value)
+                    If section.KeyExists(.Name & GetSplitContainerPanel1CollapsedSuffix) Then
+                        .Panel1Collapsed = CBool(DirectCast(section.Key(.Name & GetSplitContainerPanel1CollapsedSuffix), INI.Key).Value)
                     End If
-                    If h.KeyExists(.Name & GetSplitContainerPanel2CollapsedSuffix) Then
-                        .Panel2Collapsed = CBool(DirectCast(h.Key(.Name & GetSplitContainerPanel2CollapsedSuffix), INI.Key).Value)
+                    If section.KeyExists(.Name & GetSplitContainerPanel2CollapsedSuffix) Then
+                        .Panel2Collapsed = CBool(DirectCast(section.Key(.Name & GetSplitContainerPanel2CollapsedSuffix), INI.Key).Value)
                     End If
                     Select Case .FixedPanel
                         Case FixedPanel.None
-                            If h.KeyExists(.Name & GetSplitContainerSplitterDistanceSuffix) Then
+                            If section.KeyExists(.Name & GetSplitContainerSplitterDistanceSuffix) Then
                                 Select Case .Orientation
                                     Case Orientation.Horizontal
-                                        .SplitterDistance = CInt((CDbl(DirectCast(h.Key(.Name & GetSplitContainerSplitterDistanceSuffix), INI.Key).Value) / 1000000) * .Height)
+                                        .SplitterDistance = CInt((CDbl(DirectCast(section.Key(.Name & GetSplitContainerSplitterDistanceSuffix), INI.Key).Value) / 1000000) * .Height)
                                     Case Else
-                                        .SplitterDistance = CInt((CDbl(DirectCast(h.Key(.Name & GetSplitContainerSplitterDistanceSuffix), INI.Key).Value) / 1000000) * .Width)
+                                        .SplitterDistance = CInt((CDbl(DirectCast(section.Key(.Name & GetSplitContainerSplitterDistanceSuffix), INI.Key).Value) / 1000000) * .Width)
                                 End Select
                             End If
                         Case FixedPanel.Panel1
                             If Not .IsSplitterFixed Then
-                                .SplitterDistance = CInt(DirectCast(h.Key(.Name & GetSplitContainerSplitterDistanceSuffix), INI.Key).Value)
+                                .SplitterDistance = CInt(DirectCast(section.Key(.Name & GetSplitContainerSplitterDistanceSuffix), INI.Key).Value)
                             End If
                         Case FixedPanel.Panel2
                             Try
                                 If Not .IsSplitterFixed Then
-                                    .SplitterDistance = .Width - CInt(DirectCast(h.Key(.Name & GetSplitContainerSplitterDistanceSuffix), INI.Key).Value)
+                                    .SplitterDistance = .Width - CInt(DirectCast(section.Key(.Name & GetSplitContainerSplitterDistanceSuffix), INI.Key).Value)
                                 End If
                             Catch
                             End Try
@@ -225,28 +225,28 @@ Namespace RenraRia.Initialization.ControlItems
             End With
         End Sub
 
-        Public Overrides Sub Save(ByVal h As INI.Section)
-            MyBase.Save(h)
+        Public Overrides Sub Save(ByVal section As INI.Section)
+            MyBase.Save(section)
             With DirectCast(mv_oControl, SplitContainer)
                 Select Case .FixedPanel
                     Case FixedPanel.None
                         Select Case .Orientation
                             Case Orientation.Horizontal
-                                h.Key(.Name & GetSplitContainerSplitterDistanceSuffix) = CStr(((.SplitterDistance / .Height) * 1000000))
+                                section.Key(.Name & GetSplitContainerSplitterDistanceSuffix) = CStr(((.SplitterDistance / .Height) * 1000000))
                             Case Else
-                                h.Key(.Name & GetSplitContainerSplitterDistanceSuffix) = CStr(((.SplitterDistance / .Width) * 1000000))
+                                section.Key(.Name & GetSplitContainerSplitterDistanceSuffix) = CStr(((.SplitterDistance / .Width) * 1000000))
                         End Select
                     Case FixedPanel.Panel1
-                        h.Key(.Name & GetSplitContainerSplitterDistanceSuffix) = CStr(.SplitterDistance)
+                        section.Key(.Name & GetSplitContainerSplitterDistanceSuffix) = CStr(.SplitterDistance)
                     Case FixedPanel.Panel2
-                        h.Key(.Name & GetSplitContainerSplitterDistanceSuffix) = CStr(.Width - .SplitterDistance)
+                        section.Key(.Name & GetSplitContainerSplitterDistanceSuffix) = CStr(.Width - .SplitterDistance)
                 End Select
-                h.Key(.Name & GetSplitContainerPanel1CollapsedSuffix) = CStr(CInt(.Panel1Collapsed))
-                h.Key(.Name & GetSplitContainerPanel2CollapsedSuffix) = CStr(CInt(.Panel2Collapsed))
-                h.Key(.Name & GetSplitContainerIsSplitterFixedSuffix) = CStr(CInt(.IsSplitterFixed))
-                h.Key(.Name & GetSplitContainerFixedPanelSuffix) = CStr(.FixedPanel)
-                h.Key(.Name & GetSplitContainerSplitterWidthSuffix) = CStr(.SplitterWidth)
-                h.Key(.Name & GetSplitContainerOrientationSuffix) = CStr(.Orientation)
+                section.Key(.Name & GetSplitContainerPanel1CollapsedSuffix) = CStr(CInt(.Panel1Collapsed))
+                section.Key(.Name & GetSplitContainerPanel2CollapsedSuffix) = CStr(CInt(.Panel2Collapsed))
+                section.Key(.Name & GetSplitContainerIsSplitterFixedSuffix) = CStr(CInt(.IsSplitterFixed))
+                section.Key(.Name & GetSplitContainerFixedPanelSuffix) = CStr(.FixedPanel)
+                section.Key(.Name & GetSplitContainerSplitterWidthSuffix) = CStr(.SplitterWidth)
+                section.Key(.Name & GetSplitContainerOrientationSuffix) = CStr(.Orientation)
             End With
         End Sub
 
