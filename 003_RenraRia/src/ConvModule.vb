@@ -1,8 +1,8 @@
 Public Module ConvModule
     ''' <summary>exchanges integer to string type, with little endian</summary>
-    Public Function MKL(h As Long) As String
+    Public Function MKL(Value As Long) As String
         Dim o(7) As Char : For i As Integer = 0 To 7
-            o(i) = ChrW(h And 255) : h = h >> 8 : Next
+            o(i) = ChrW(Value And 255) : Value = Value >> 8 : Next
         Return New String(o)
     End Function
 

@@ -354,22 +354,22 @@ Public Class EditWorks
     End With
   End Sub
 
-  Private Sub _mv_DlgEdit_AppendText(t As String) Handles mv_DlgEdit.AppendText
-    mv_TextBox.SelectedText = t
+  Private Sub _mv_DlgEdit_AppendText(strText As String) Handles mv_DlgEdit.AppendText
+    mv_TextBox.SelectedText = strText
   End Sub
   Private Sub _mv_DlgEdit_ChangeInsert(val As Boolean) Handles mv_DlgEdit.ChangeInsert
     mv_bInsertValue = val
     mv_INI(cv, True)(cs_InsertValue) = CStr(CInt(mv_bInsertValue))
   End Sub
-  Private Sub _mv_DlgEdit_ReplaceText(t As String) Handles mv_DlgEdit.ReplaceText
-    mv_TextBox.Text = t
+  Private Sub _mv_DlgEdit_ReplaceText(strText As String) Handles mv_DlgEdit.ReplaceText
+    mv_TextBox.Text = strText
   End Sub
-  Private Sub _mv_DlgEdit_SetCombobox_Text(t As String) Handles mv_DlgEdit.SetCombobox_Text
+  Private Sub _mv_DlgEdit_SetCombobox_Text(strText As String) Handles mv_DlgEdit.SetCombobox_Text
     If Not mv_bInternWorks Then
       mv_bInternWorks = True
-      mv_Combo.Text = t : mv_bInternWorks = False
+      mv_Combo.Text = strText : mv_bInternWorks = False
     Else
-      mv_Combo.Text = t
+      mv_Combo.Text = strText
     End If
   End Sub
 End Class

@@ -18,9 +18,9 @@ Partial Public Class GeoField
     Private Shared _Resources() As String = LoadResources()
 
 #Region " Eigenschaften "
-    Public Event ValueChanged(ByVal p0 As Object)
+    Public Event ValueChanged(ByVal sender As Object)
 
-    Public Event AbortEdit(ByVal p0 As Object)
+    Public Event AbortEdit(ByVal sender As Object)
 
     Protected _Spheres() As String = {"N", "S"}
     Protected _InitValue As GeoCoordinate = Nothing

@@ -15,8 +15,8 @@ Public Class RationalField
         GPS
     End Enum
 
-    Public Event ValueChanged(ByVal p0 As Object)
-    Public Event AbortEdit(ByVal p0 As Object)
+    Public Event ValueChanged(ByVal sender As Object)
+    Public Event AbortEdit(ByVal sender As Object)
 
     Private _InitValue As Types.Bruch = Nothing
     Private _Type As FractionType = FractionType.Empty

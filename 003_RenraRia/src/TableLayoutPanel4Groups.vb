@@ -9,7 +9,7 @@ Imports RenraRia.Dialog
 Public Class TableLayoutPanel4Groups : Inherits TableLayoutPanel
     Implements Initable
 
-    Protected Overrides Sub Dispose(ByVal h As Boolean)
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         Try
             If Not _Disposed Then
                 _Disposed = True
@@ -19,14 +19,14 @@ Public Class TableLayoutPanel4Groups : Inherits TableLayoutPanel
             End If
         Catch
         End Try
-        MyBase.Dispose(h)
+        MyBase.Dispose(disposing)
     End Sub
 
 #Region "Code"
     Protected _Disposed As Boolean
     Protected Shared _OpenDropArea As Boolean = False
     Protected Shared _GroupPanels As New List(Of TableLayoutPanel4Groups)
-    Public Shared Event DropAreaOpening(ByVal p As Boolean)
+    Public Shared Event DropAreaOpening(ByVal Open As Boolean)
     ''' <summary>
     ''' Signalisiert, das ein Objekt eingefügt werden kann.
     ''' </summary>
@@ -35,21 +35,21 @@ Public Class TableLayoutPanel4Groups : Inherits TableLayoutPanel
         Get
             Return _OpenDropArea
         End Get
-        Set(ByVal h As Boolean)
-            If h = _OpenDropArea Then Return
-            _OpenDropArea = h
-            RaiseEvent DropAreaOpening(h)
+        Set(ByVal value As Boolean)
+            If value = _OpenDropArea Then Return
+            _OpenDropArea = value
+            RaiseEvent DropAreaOpening(value)
         End Set
     End Property
 
     ''' <summary>
     ''' Liefert die Gruppe zurück dass das Steuerelement enthält.
     ''' </summary>
-    ''' <param name="h">Das Steuerelement</param>
+    ''' <param name="Ctrl">Das Steuerelement</param>
     ''' <returns>Die Gruppe.</returns>
-    Public Shared Function GetTableFromControl(ByVal h As Control) As TableLayoutPanel4Groups
+    Public Shared Function GetTableFromControl(ByVal Ctrl As Control) As TableLayoutPanel4Groups
         For i = 0 To _GroupPanels.Count - 1
-            If _GroupPanels(i).Contains(h) Then Return _GroupPanels(i)
+            If _GroupPanels(i).Contains(Ctrl) Then Return _GroupPanels(i)
         Next
         Return Nothing
     End Function
@@ -57,12 +57,12 @@ Public Class TableLayoutPanel4Groups : Inherits TableLayoutPanel
     ''' <summary>
     ''' Liefert das Steuerelement zurück das, sofern existiert, den genauen Namen hat.
     ''' </summary>
-    ''' <param name="h">genauer Name</param>
+    ''' <param name="ControlName">genauer Name</param>
     ''' <returns>Steuerelement wenn gefunden, ansonsten nichts</returns>
-    Public Shared Function GetControlByName(ByVal h As String) As Control
+    Public Shared Function GetControlByName(ByVal ControlName As String) As Control
         For i = 0 To _GroupPanels.Count - 1
             Dim scc As TableLayoutControlCollection = _GroupPanels(i).Controls
-            If scc.ContainsKey(h) Then Return scc.Item(h)
+            If scc.ContainsKey(ControlName) Then Return scc.Item(ControlName)
         Next
         Return Nothing
     End Function
@@ -76,10 +76,10 @@ Public Class TableLayoutPanel4Groups : Inherits TableLayoutPanel
         End Set
     End Property
 
-    Protected Sub OnDropAreaOpening(ByVal h As Boolean)
+    Protected Sub OnDropAreaOpening(ByVal Open As Boolean)
         If Me.IsDisposed Then Return
         If Not _CanDragDrop Then Return
-        FormatDropArea(h)
+        FormatDropArea(Open)
     End Sub
 
 #Region "Controls Insert/Remove Column"
@@ -124,21 +124,21 @@ Public Class TableLayoutPanel4Groups : Inherits TableLayoutPanel
     ''' <summary>
     ''' Setzt alle Steuerelemente in der Liste entsprechend ein.
     ''' </summary>
-    Public Function SetControlList(ByVal h As List(Of Control)) As List(Of Control)
+    Public Function SetControlList(ByVal ControlList As List(Of Control)) As List(Of Control)
         Dim rc As New List(Of Control)
 
         For Each co As Control In Me.Controls
-            If h.Contains(co) Then Continue For
+            If ControlList.Contains(co) Then Continue For
             rc.Add(co)
         Next
         For i = 0 To rc.Count - 1
             Me.Controls.Remove(rc.Item(i))
         Next
-        For i = Me.RowStyles.Count To h.Count - 1
+        For i = Me.RowStyles.Count To ControlList.Count - 1
             Me.RowStyles.Add(New RowStyle(SizeType.AutoSize))
         Next
-        For i = 0 To h.Count - 1
-            Dim co As Control = h.Item(i)
+        For i = 0 To ControlList.Count - 1
+            Dim co As Control = ControlList.Item(i)
             If Not Me.Controls.Contains(co) Then Me.Controls.Add(co)
             Me.SetCellPosition(co, New TableLayoutPanelCellPosition(0, i))
         Next
@@ -146,11 +146,11 @@ Public Class TableLayoutPanel4Groups : Inherits TableLayoutPanel
         Return rc
     End Function
 
-    Public Function SetControlList(ByVal h As IEnumerable(Of String)) As List(Of Control)
+    Public Function SetControlList(ByVal ControlNames As IEnumerable(Of String)) As List(Of Control)
         Dim rc As New List(Of Control)
         Dim c As Control
         Dim cl As New List(Of String)
-        cl.AddRange(h)
+        cl.AddRange(ControlNames)
 
         For Each c In Me.Controls
             If cl.Contains(c.Name) Then Continue For
@@ -190,7 +190,7 @@ Public Class TableLayoutPanel4Groups : Inherits TableLayoutPanel
     ''' <summary>
     ''' Liefert die Liste der Steuerelemente.
     ''' </summary>
-    Public Function GetControlList(ByVal t As Type)
+    Public Function GetControlList(ByVal ResultType As Type)
         Dim c As Control
         Dim rc As New List(Of Control)
         Dim a(Me.Controls.Count - 1) As Control
@@ -199,7 +199,7 @@ Public Class TableLayoutPanel4Groups : Inherits TableLayoutPanel
         rc.AddRange(a)
         rc.Sort(AddressOf CompareForNames)
 
-        Select Case t
+        Select Case ResultType
             Case GetType(String)
                 Dim str As New Text.StringBuilder
                 For j = 0 To rc.Count - 1
@@ -255,8 +255,8 @@ Public Class TableLayoutPanel4Groups : Inherits TableLayoutPanel
 
 #Region "Design Time Format"
 
-    Protected Sub FormatDropArea(ByVal h As Boolean)
-        If h Then
+    Protected Sub FormatDropArea(ByVal Open As Boolean)
+        If Open Then
             For Each c As Control In Controls
                 c.Margin = New Padding(0, 4, 0, 0)
             Next
@@ -335,7 +335,7 @@ Public Class TableLayoutPanel4Groups : Inherits TableLayoutPanel
     End Sub
 
     Protected WithEvents [_Parent] As Control
-    Private Sub Parent_SizeChanged(ByVal h As Object, ByVal m As EventArgs) Handles _Parent.SizeChanged
+    Private Sub Parent_SizeChanged(ByVal sender As Object, ByVal e As EventArgs) Handles _Parent.SizeChanged
         Dim s As Size = _Parent.ClientSize
         If _DoInit Then Return
         If _OldSize.Height <> s.Height Then
@@ -344,8 +344,8 @@ Public Class TableLayoutPanel4Groups : Inherits TableLayoutPanel
         _OldSize = s
     End Sub
 
-    Public Sub ManageGroupsMakeFreeSpace(ByVal h As WPGroupControl)
-        With h
+    Public Sub ManageGroupsMakeFreeSpace(ByVal Group As WPGroupControl)
+        With Group
             If .DoInitNow Then Return
             Dim Parent As Control = Me.Parent
             Dim max As Size = Parent.ClientSize
@@ -357,7 +357,7 @@ Public Class TableLayoutPanel4Groups : Inherits TableLayoutPanel
             c = 0
             more = 0
             If free > 0 Then
-                ManageGroupsFreeSpace(h)
+                ManageGroupsFreeSpace(Group)
                 Return
             End If
             If free < 0 Then
@@ -415,9 +415,9 @@ Public Class TableLayoutPanel4Groups : Inherits TableLayoutPanel
         Return rc
     End Function
 
-    Public Sub ManageGroupsFreeSpace(ByVal h As WPGroupControl)
-        If h IsNot Nothing Then
-            If h.DoInitNow Then Return
+    Public Sub ManageGroupsFreeSpace(ByVal Group As WPGroupControl)
+        If Group IsNot Nothing Then
+            If Group.DoInitNow Then Return
         End If
 
         Dim Parent As Control = Me.Parent
@@ -430,7 +430,7 @@ Public Class TableLayoutPanel4Groups : Inherits TableLayoutPanel
 
         space = 0
         c = 0
-        If free >= 0 OrElse h Is Nothing Then
+        If free >= 0 OrElse Group Is Nothing Then
             Try
                 Me.SuspendLayout()
                 all = GetControlList()
@@ -472,8 +472,8 @@ Public Class TableLayoutPanel4Groups : Inherits TableLayoutPanel
             End Try
             If free >= 0 Then Return
         End If
-        If h Is Nothing Then Return
-        With h
+        If Group Is Nothing Then Return
+        With Group
             Dim tg As Int32 = .Height - .ManagerMinimumSize.Height
             If tg > 0 Then
                 Try
@@ -512,10 +512,10 @@ Public Class TableLayoutPanel4Groups : Inherits TableLayoutPanel
 
 #Region "Implements Initable.Property"
 
-    Public Sub LoadProperties(ByVal h As INI.Section) Implements Initable.LoadProperties
-        Dim s As String = h.KeyExt(MyBase.Name & "Controls", "")
+    Public Sub LoadProperties(ByVal section As INI.Section) Implements Initable.LoadProperties
+        Dim s As String = section.KeyExt(MyBase.Name & "Controls", "")
         If Not String.IsNullOrEmpty(s) Then SetControlList(s.Split(","c))
-        _CanDragDrop = h.KeyExt(MyBase.Name & "CanDragDrop", True)
+        _CanDragDrop = section.KeyExt(MyBase.Name & "CanDragDrop", True)
     End Sub
 
     Public Shadows ReadOnly Property Name() As String
@@ -528,9 +528,9 @@ Public Class TableLayoutPanel4Groups : Inherits TableLayoutPanel
         SetControlList(_InitDefaultControls)
     End Sub
 
-    Public Sub SaveProperties(ByVal h As INI.Section) Implements Initable.SaveProperties
-        h.Key(MyBase.Name & "Controls") = GetControlList(GetType(String))
-        h.Key(MyBase.Name & "CanDragDrop") = _CanDragDrop
+    Public Sub SaveProperties(ByVal section As INI.Section) Implements Initable.SaveProperties
+        section.Key(MyBase.Name & "Controls") = GetControlList(GetType(String))
+        section.Key(MyBase.Name & "CanDragDrop") = _CanDragDrop
     End Sub
 
     Public ReadOnly Property SourceType() As Type Implements Initable.SourceType

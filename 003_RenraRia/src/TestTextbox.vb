@@ -22,12 +22,12 @@ Public Class TestTextbox
             Return True
         End Get
     End Property
-    Protected Overrides Sub OnMouseDown(ByVal h As MouseEventArgs)
+    Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
         Dim rvalue As Boolean = Focus()
-        MyBase.OnMouseDown(h)
+        MyBase.OnMouseDown(e)
     End Sub
-    Protected Overrides Function IsInputKey(ByVal h As Keys) As Boolean
-        Select Case h
+    Protected Overrides Function IsInputKey(ByVal keyData As Keys) As Boolean
+        Select Case keyData
             Case Keys.Right, Keys.Left
                 Return True
             ' Ranges match only unmodified keys, because a modifier is part of the value; Shift+A
@@ -47,32 +47,32 @@ Public Class TestTextbox
             Case Keys.Enter
                 Return False
         End Select
-        Return (MyBase.IsInputKey(h))
+        Return (MyBase.IsInputKey(keyData))
     End Function
-    Protected Overrides Sub OnEnter(ByVal h As EventArgs)
+    Protected Overrides Sub OnEnter(ByVal e As EventArgs)
         Dim rvalue As Boolean = Focus()
-        MyBase.OnEnter(h)
+        MyBase.OnEnter(e)
     End Sub
-    Protected Overrides Sub OnGotFocus(ByVal h As EventArgs)
-        MyBase.OnGotFocus(h)
+    Protected Overrides Sub OnGotFocus(ByVal e As EventArgs)
+        MyBase.OnGotFocus(e)
     End Sub
-    Protected Overrides Sub OnKeyPress(ByVal h As KeyPressEventArgs)
-        MyBase.OnKeyPress(h)
+    Protected Overrides Sub OnKeyPress(ByVal e As KeyPressEventArgs)
+        MyBase.OnKeyPress(e)
 
     End Sub
-    Protected Overrides Sub OnKeyDown(ByVal h As KeyEventArgs)
-        MyBase.OnKeyDown(h)
+    Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
+        MyBase.OnKeyDown(e)
     End Sub
-    Protected Overrides Sub OnPaint(ByVal h As PaintEventArgs)
-        MyBase.OnPaint(h)
+    Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
+        MyBase.OnPaint(e)
 
     End Sub
 
-    Protected Overrides Sub OnSizeChanged(ByVal h As EventArgs)
+    Protected Overrides Sub OnSizeChanged(ByVal e As EventArgs)
         oTextEdit.ClientRectangle = Me.ClientRectangle
         ' Setting Height here raises SizeChanged again only when the value differs.
         Height = oTextEdit.ClientRectangle.Height
-        MyBase.OnSizeChanged(h)
+        MyBase.OnSizeChanged(e)
     End Sub
 
     Overrides Property Text As String

@@ -77,23 +77,23 @@ Public Class ToolstripRating
         SetFocusColors()
     End Sub
 
-    Private Delegate Sub SetVisibleCallback(ByVal h As Boolean)
+    Private Delegate Sub SetVisibleCallback(ByVal Visible As Boolean)
 
-    Sub ThreadSaveVisible(ByVal v As Boolean)
+    Sub ThreadSaveVisible(ByVal Visible As Boolean)
 
         If _RatingControl.IsHandleCreated Then
             Dim d As New SetVisibleCallback(AddressOf SetVisible)
-            _RatingControl.Invoke(d, v)
+            _RatingControl.Invoke(d, Visible)
         Else
-            MyBase.Visible = v
+            MyBase.Visible = Visible
 
         End If
 
 
     End Sub
 
-    Private Sub SetVisible(ByVal v As Boolean)
-        MyBase.Visible = v
+    Private Sub SetVisible(ByVal Visible As Boolean)
+        MyBase.Visible = Visible
     End Sub
 
 
@@ -132,11 +132,11 @@ Public Class ToolstripRating
         SetFocusColors()
     End Sub
 
-    Private Sub _MyControl_DataChanged(d As Control) Handles _RatingControl.DataChanged
+    Private Sub _MyControl_DataChanged(sender As Control) Handles _RatingControl.DataChanged
         RaiseEvent DataChanged(Me)
     End Sub
 
-    Private Sub _MyControl_ValueChanged(d As Control) Handles _RatingControl.ValueChanged
+    Private Sub _MyControl_ValueChanged(sender As Control) Handles _RatingControl.ValueChanged
         RaiseEvent ValueChanged(Me)
     End Sub
 

@@ -11,10 +11,10 @@ Partial Public Class WPColorComboBox
    ''' Returns True only when the component is sited and the site reports design mode; an unsited
    ''' control counts as runtime.
    ''' </summary>
-   Public Shared Function IsComponentInDesignMode(ByVal h As IComponent) As Boolean
-      Dim m As ISite = h.Site
+   Public Shared Function IsComponentInDesignMode(ByVal Component As IComponent) As Boolean
+      Dim Site As ISite = Component.Site
 
-      If (Not m Is Nothing AndAlso h.Site.DesignMode) Then
+      If (Not Site Is Nothing AndAlso Component.Site.DesignMode) Then
          Return True
       End If
       Return False
@@ -232,7 +232,7 @@ Partial Public Class WPColorComboBox
       End Set
    End Property
 
-   Public Event ColorChanged(p0 As System.Drawing.Color)
+   Public Event ColorChanged(NewColor As System.Drawing.Color)
 
    ' Meldet die neu gewählte Farbe (im Konstruktor an SelectedIndexChanged gehängt)
    Private Sub ComboSelectedIndexChanged(sender As Object, e As EventArgs)

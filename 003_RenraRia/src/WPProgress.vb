@@ -1,9 +1,9 @@
 Public Class WPProgress
 	Inherits ProgressBar
 
-	Public Event FilePercentChange(p0 As WPProgress, p1 As Double)
-	Public Event FileSpeedChange(p0 As WPProgress, p1 As SpeedValueEventArgs)
-	Public Event ActionChanged(p0 As WPProgress, p1 As WPProgress.ProgressAction)
+	Public Event FilePercentChange(sender As WPProgress, Percent As Double)
+	Public Event FileSpeedChange(sender As WPProgress, e As SpeedValueEventArgs)
+	Public Event ActionChanged(sender As WPProgress, NewAction As WPProgress.ProgressAction)
 
 
 	Public Shared DefaultRunBrush As Brush = New SolidBrush(Color.FromArgb(6, 176, 37))

@@ -70,8 +70,8 @@ Public Class dlgProgress
     End Property
 #Region "Thread-safe methods"
     Private Delegate Sub NoParameterDelegate()
-    Private Delegate Sub IntegerDelegate(p0 As Integer)
-    Private Delegate Sub StringDelegate(p0 As String)
+    Private Delegate Sub IntegerDelegate(Value As Integer)
+    Private Delegate Sub StringDelegate(Value As String)
     ''' <summary>
     ''' Closes and disposes the dialog.
     ''' </summary>

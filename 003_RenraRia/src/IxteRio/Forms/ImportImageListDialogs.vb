@@ -71,9 +71,9 @@ Namespace IxteRio.Forms
 
         End Class
 
-        Public Function Load(h As Thumbnail.View,
-                             Optional ByRef m As String = Nothing,
-                             Optional ByRef q As String = Nothing,
+        Public Function Load(View As Thumbnail.View,
+                             Optional ByRef ListFile As String = Nothing,
+                             Optional ByRef ListSection As String = Nothing,
                              Optional ByRef Sections() As String = Nothing,
                              Optional RestoreOnly As Boolean = False
                              ) As Boolean
@@ -98,12 +98,12 @@ Namespace IxteRio.Forms
 
                     Using OpenDialog As New OpenFileDialog
                         With OpenDialog
-                            If Not String.IsNullOrEmpty(m) Then
+                            If Not String.IsNullOrEmpty(ListFile) Then
                                 If Not RestoreOnly Then GoTo NoImageList
-                                If Directory.Exists(IO.Path.GetDirectoryName(m)) Then
-                                    FileDir = IO.Path.GetDirectoryName(m)
-                                    FileName = m
-                                    Section = q
+                                If Directory.Exists(IO.Path.GetDirectoryName(ListFile)) Then
+                                    FileDir = IO.Path.GetDirectoryName(ListFile)
+                                    FileName = ListFile
+                                    Section = ListSection
                                 End If
                             End If
 
@@ -142,7 +142,7 @@ Namespace IxteRio.Forms
                             .SupportMultiDottedExtensions = True
                             .ValidateNames = True
 
-                            Select Case CType(.ShowDialog(h.Form), Int32)
+                            Select Case CType(.ShowDialog(View.Form), Int32)
                                 Case Windows.Forms.DialogResult.OK
                                 Case Windows.Forms.DialogResult.Cancel : Exit Function
                                 Case Else : Return False
@@ -151,13 +151,13 @@ Namespace IxteRio.Forms
                             Select Case .FilterIndex
 
                                 Case 1 'INI
-                                    m = .FileName
+                                    ListFile = .FileName
 Import_IniFile:
-                                    Dim cIni As New INI.FileBase(m)
+                                    Dim cIni As New INI.FileBase(ListFile)
 
                                     If cIni.CodeType = INI.CodeType.UnCoded Then
-                                        If String.IsNullOrEmpty(q) OrElse Not cIni.SectionExists(q) Then
-                                            If Not String.IsNullOrEmpty(q) Then Section = q
+                                        If String.IsNullOrEmpty(ListSection) OrElse Not cIni.SectionExists(ListSection) Then
+                                            If Not String.IsNullOrEmpty(ListSection) Then Section = ListSection
 
                                             Dim cSecs() As INI.Section = DirectCast(cIni.Sections(VariantType.Array Or VariantType.Object), INI.Section())
                                             Dim DialogItems As New List(Of ColorizeDialogItem)
@@ -183,11 +183,11 @@ Import_IniFile:
                                                         DialogItems.Add(cItem) : cItem = Nothing
                                                 End Select
                                             Next
-                                            q = RenraRia.Dialog.Listen.ListenAuswahl(h.Form, DialogItems.ToArray, ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.TitleSelectImageList), False, Section, Nothing)
+                                            ListSection = RenraRia.Dialog.Listen.ListenAuswahl(View.Form, DialogItems.ToArray, ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.TitleSelectImageList), False, Section, Nothing)
                                         End If
 
-                                        If String.IsNullOrEmpty(q) Then Return False
-                                        With cIni(q, True)
+                                        If String.IsNullOrEmpty(ListSection) Then Return False
+                                        With cIni(ListSection, True)
                                             Sections = DirectCast(cIni.Sections(VariantType.Array Or VariantType.String), String())
                                             cIni.INIType = INI.Typ.FixFoto
                                             Dim Files As New List(Of RenraRia.File.FileInfo)
@@ -205,36 +205,36 @@ Import_IniFile:
                                                         End If
                                                         Destination = Files(0).DirectoryName
                                                     End If
-                                                    h.ViewPath(Destination)
+                                                    View.ViewPath(Destination)
                                                     If Files.Count > 0 Then
-                                                        h.SetFileFocus(Files(0).FullName, False, False)
-                                                        h.RestoreSelect(Files.ToArray,
+                                                        View.SetFileFocus(Files(0).FullName, False, False)
+                                                        View.RestoreSelect(Files.ToArray,
                                                                         Files(0), -1,
                                                                         True)
                                                     End If
 
-                                                Case 2 : h.CreateItems(Files.ToArray, q)
+                                                Case 2 : View.CreateItems(Files.ToArray, ListSection)
                                                 Case Else
                                                     RenraRia.MessageBox.Message.Show(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.TypeNotSupported), ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.TitleLoadImageList), RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, String.Empty)
                                                     Return False
                                             End Select
                                         End With
 
-                                        DialogSection.Key(ptDialogLoadImageListPath) = IO.Path.GetDirectoryName(m)
-                                        DialogSection.Key(ptDialogLoadImageListSection) = q
-                                        DialogSection.Key(ptDialogLoadImageList) = m
+                                        DialogSection.Key(ptDialogLoadImageListPath) = IO.Path.GetDirectoryName(ListFile)
+                                        DialogSection.Key(ptDialogLoadImageListSection) = ListSection
+                                        DialogSection.Key(ptDialogLoadImageList) = ListFile
                                         Sci.IsChanged = True
                                         Return True
 
                                     Else
-                                        RenraRia.MessageBox.Message.Show(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.FileEncrypted), String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.TitleLoadImageList), " : ", IO.Path.GetFileName(m)), RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, String.Empty)
+                                        RenraRia.MessageBox.Message.Show(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.FileEncrypted), String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.TitleLoadImageList), " : ", IO.Path.GetFileName(ListFile)), RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, String.Empty)
                                         Return False
                                     End If
 
                                 Case 2, 3
-                                    m = .FileName
+                                    ListFile = .FileName
                                     Dim Files() As String
-Import_TextFile_ReadTextFile:       Files = IO.File.ReadAllLines(m)
+Import_TextFile_ReadTextFile:       Files = IO.File.ReadAllLines(ListFile)
 
                                     Dim NewFiles As New List(Of String)
                                     Try
@@ -242,25 +242,25 @@ Import_TextFile_ReadTextFile:       Files = IO.File.ReadAllLines(m)
                                             If IO.File.Exists(Str) Then NewFiles.Add(Str)
                                         Next
                                     Catch ex As Exception
-                                        RenraRia.MessageBox.Message.Show(String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.ReadError), Environment.NewLine, ex.Message), String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.TitleLoadImageList), " : ", IO.Path.GetFileName(m)), RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, String.Empty)
+                                        RenraRia.MessageBox.Message.Show(String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.ReadError), Environment.NewLine, ex.Message), String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.TitleLoadImageList), " : ", IO.Path.GetFileName(ListFile)), RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, String.Empty)
                                         Return False
                                     End Try
-                                    DialogSection.Key(ptDialogLoadImageListPath) = IO.Path.GetDirectoryName(m)
+                                    DialogSection.Key(ptDialogLoadImageListPath) = IO.Path.GetDirectoryName(ListFile)
                                     DialogSection.KeyDelete(ptDialogLoadImageListSection)
-                                    DialogSection.Key(ptDialogLoadImageList) = m
-                                    h.CreateItems(NewFiles.ToArray, IO.Path.GetFileName(m))
-                                    q = Nothing : Return True
+                                    DialogSection.Key(ptDialogLoadImageList) = ListFile
+                                    View.CreateItems(NewFiles.ToArray, IO.Path.GetFileName(ListFile))
+                                    ListSection = Nothing : Return True
 
                                 Case 4
-                                    m = .FileName
+                                    ListFile = .FileName
 NoImageList:
-                                    Select Case System.IO.Path.GetExtension(m).ToLower
+                                    Select Case System.IO.Path.GetExtension(ListFile).ToLower
                                         Case ".ini"
                                             GoTo Import_IniFile
                                         Case ".dia", ".txt"
                                             GoTo Import_TextFile_ReadTextFile
                                         Case Else
-                                            Select Case RenraRia.Dialog.Listen.ListenAuswahlToIndex(h.Form, {String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.DlgImageLists), " (*.ini,*.meta)"), String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.DlgDiaFiles), " (*.dia)"), String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.DlgTextLists), " (*.txt,*.list)")}, ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.SelectFormat))
+                                            Select Case RenraRia.Dialog.Listen.ListenAuswahlToIndex(View.Form, {String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.DlgImageLists), " (*.ini,*.meta)"), String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.DlgDiaFiles), " (*.dia)"), String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.DlgTextLists), " (*.txt,*.list)")}, ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.SelectFormat))
                                                 Case 0 : GoTo Import_IniFile
                                                 Case 1 : GoTo Import_TextFile_ReadTextFile
                                                 Case 2 : GoTo Import_TextFile_ReadTextFile
@@ -281,9 +281,9 @@ NoImageList:
 
         End Function
 
-        Public Function Save(h As Thumbnail.View,
-                             Optional ByRef m As String = Nothing,
-                             Optional ByRef q As String = Nothing,
+        Public Function Save(View As Thumbnail.View,
+                             Optional ByRef ListFile As String = Nothing,
+                             Optional ByRef ListSection As String = Nothing,
                              Optional ByRef Sections() As String = Nothing,
                              Optional RestoreOnly As Boolean = False,
                              Optional ReplaceList As Boolean = False,
@@ -293,9 +293,9 @@ NoImageList:
             Dim Sci As INI.FileBase = AppFunctions.PropertyFile()
 
             If FilesFromContextMenu Then
-                Files = h.Files
+                Files = View.Files
             Else
-                Files = h.SelectedFiles
+                Files = View.SelectedFiles
             End If
 
             If Not Files.Length > 0 Then
@@ -323,13 +323,13 @@ NoImageList:
 
                     Using SaveDialog As New SaveFileDialog
                         With SaveDialog
-                            If Not String.IsNullOrEmpty(m) Then
+                            If Not String.IsNullOrEmpty(ListFile) Then
                                 If Not RestoreOnly Then GoTo NoImageList
-                                If Directory.Exists(IO.Path.GetDirectoryName(m)) Then
-                                    FileDir = IO.Path.GetDirectoryName(m)
-                                    FileName = m
-                                    If Not String.IsNullOrEmpty(q) Then
-                                        Section = q
+                                If Directory.Exists(IO.Path.GetDirectoryName(ListFile)) Then
+                                    FileDir = IO.Path.GetDirectoryName(ListFile)
+                                    FileName = ListFile
+                                    If Not String.IsNullOrEmpty(ListSection) Then
+                                        Section = ListSection
                                     End If
                                 End If
                             End If
@@ -368,22 +368,22 @@ NoImageList:
                             .OverwritePrompt = False
                             .ValidateNames = True
 0:
-                            Select Case CType(.ShowDialog(h.Form), Int32)
+                            Select Case CType(.ShowDialog(View.Form), Int32)
                                 Case Windows.Forms.DialogResult.OK
                                 Case Windows.Forms.DialogResult.Cancel : Return False
                                 Case Else : Return False
                             End Select
 
-                            m = .FileName
+                            ListFile = .FileName
                             Select Case .FilterIndex
                                 Case 1 'INI
 Export_IniFile:
                                     Dim ImageList As New INI.FileBase()
-                                    If Not File.Exists(m) Then
-                                        ImageList.Create(m)
+                                    If Not File.Exists(ListFile) Then
+                                        ImageList.Create(ListFile)
                                         ImageList.Save(False)
                                     End If
-                                    ImageList = New INI.FileBase(m)
+                                    ImageList = New INI.FileBase(ListFile)
                                     If ImageList.CodeType = INI.CodeType.UnCoded Then
 
                                         Dim SectionNames() As String = DirectCast(ImageList.Sections(VariantType.Array Or VariantType.String), String())
@@ -391,42 +391,42 @@ Export_IniFile:
                                         ReDim Preserve SectionNames(SectionNames.GetUpperBound(0) - 1)
                                         Array.Reverse(SectionNames)
 
-                                        If h.Mode = Thumbnail.View.ViewMode.DirectoryList Then Section = Files(0).DirectoryName
+                                        If View.Mode = Thumbnail.View.ViewMode.DirectoryList Then Section = Files(0).DirectoryName
 
-                                        If String.IsNullOrEmpty(q) Then
+                                        If String.IsNullOrEmpty(ListSection) Then
 Export_IniFile_AddNewSection:
-                                            q = RenraRia.Dialog.Listen.ListenAuswahl(h.Form, SectionNames, ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.TitleSelectImageList), True, Section, Nothing)
+                                            ListSection = RenraRia.Dialog.Listen.ListenAuswahl(View.Form, SectionNames, ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.TitleSelectImageList), True, Section, Nothing)
 
-                                            If String.IsNullOrEmpty(q) Then Return False
-                                            If Not INI.FileBase.TestSectionName(q) Then
+                                            If String.IsNullOrEmpty(ListSection) Then Return False
+                                            If Not INI.FileBase.TestSectionName(ListSection) Then
                                                 RenraRia.MessageBox.Message.Show(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.SectionNameNotValid), ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.TitleSelectImageList), RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, String.Empty)
                                                 GoTo Export_IniFile_AddNewSection
                                             End If
                                         End If
 
-                                        If Not ImageList.SectionExists(q) Then
-                                            ImageList.SectionAdd(q, True)
-                                            With ImageList(q, True)
+                                        If Not ImageList.SectionExists(ListSection) Then
+                                            ImageList.SectionAdd(ListSection, True)
+                                            With ImageList(ListSection, True)
                                                 .INIType = INI.Typ.FixFoto
 
-                                                .KeyAdd(ptKeyFixViewType, (CInt(h.Mode) + 1).ToString(), String.Empty)
-                                                If h.Mode = Thumbnail.View.ViewMode.DirectoryList Then .KeyAdd(ptKeyFixDestinationPath, Files(0).DirectoryName, String.Empty)
+                                                .KeyAdd(ptKeyFixViewType, (CInt(View.Mode) + 1).ToString(), String.Empty)
+                                                If View.Mode = Thumbnail.View.ViewMode.DirectoryList Then .KeyAdd(ptKeyFixDestinationPath, Files(0).DirectoryName, String.Empty)
                                             End With
 
                                         End If
 
-                                        With ImageList(q, True)
+                                        With ImageList(ListSection, True)
 
                                             Dim ListType As Int32 = .KeyExt(ptKeyFixViewType, -1)
-                                            If CInt(h.Mode) + 1 <> ListType Then
-                                                Select Case RenraRia.MessageBox.Message.Show(String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.ImageListTypeNotCompatible), Environment.NewLine, ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.List), ": ", CStr(IIf(ListType = 1, ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.DirectoryList), IIf(ListType = 2, ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.ImageList), ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.FTPList)))), Environment.NewLine, ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.Display), ": ", CStr(IIf(h.Mode = Thumbnail.View.ViewMode.DirectoryList, ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.DirectoryList), ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.ImageList))), Environment.NewLine, ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.SelectOtherList)), ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.TitleSaveImageList), RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.RetryCancel, RenraRia.MessageBox.eButton.None, String.Empty)
+                                            If CInt(View.Mode) + 1 <> ListType Then
+                                                Select Case RenraRia.MessageBox.Message.Show(String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.ImageListTypeNotCompatible), Environment.NewLine, ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.List), ": ", CStr(IIf(ListType = 1, ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.DirectoryList), IIf(ListType = 2, ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.ImageList), ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.FTPList)))), Environment.NewLine, ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.Display), ": ", CStr(IIf(View.Mode = Thumbnail.View.ViewMode.DirectoryList, ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.DirectoryList), ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.ImageList))), Environment.NewLine, ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.SelectOtherList)), ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.TitleSaveImageList), RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.RetryCancel, RenraRia.MessageBox.eButton.None, String.Empty)
                                                     Case RenraRia.MessageBox.eButton.Retry : GoTo Export_IniFile_AddNewSection
                                                     Case RenraRia.MessageBox.eButton.Cancel : Return False
                                                 End Select
                                             End If
 
                                             'Pfad prüfen?
-                                            Select Case h.Mode
+                                            Select Case View.Mode
                                                 Case Thumbnail.View.ViewMode.DirectoryList
                                                     Dim Destination As String = .KeyExt(ptKeyFixDestinationPath, String.Empty)
                                                     If Not Destination.Equals(Files(0).DirectoryName) Then
@@ -437,9 +437,9 @@ Export_IniFile_AddNewSection:
                                                     End If
                                             End Select
 
-                                            DialogSection.Key(ptDialogSaveImageListPath) = IO.Path.GetDirectoryName(m)
-                                            DialogSection.Key(ptDialogSaveImageListSection) = q
-                                            DialogSection.Key(ptDialogSaveImageList) = m
+                                            DialogSection.Key(ptDialogSaveImageListPath) = IO.Path.GetDirectoryName(ListFile)
+                                            DialogSection.Key(ptDialogSaveImageListSection) = ListSection
+                                            DialogSection.Key(ptDialogSaveImageList) = ListFile
                                             Sci.IsChanged = True
 
                                             ImageList.INIType = INI.Typ.FixFoto
@@ -469,14 +469,14 @@ Export_IniFile_AddNewSection:
                                         Return True
 
                                     Else
-                                        RenraRia.MessageBox.Message.Show(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.FileEncrypted), String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.TitleSaveImageList), " : ", IO.Path.GetFileName(m)), RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, String.Empty)
+                                        RenraRia.MessageBox.Message.Show(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.FileEncrypted), String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.TitleSaveImageList), " : ", IO.Path.GetFileName(ListFile)), RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, String.Empty)
                                         Return False
                                     End If
 
                                 Case 2, 3
 Export_TextFile:
-                                    If IO.File.Exists(m) Then
-                                        Select Case RenraRia.MessageBox.Message.Show(String.Format(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.ListExistsAskRetry), m, Environment.NewLine), ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.TitleSaveImageList), RenraRia.MessageBox.eIcon.Question, RenraRia.MessageBox.eButton.YesNoCancel, RenraRia.MessageBox.eButton.None, String.Empty)
+                                    If IO.File.Exists(ListFile) Then
+                                        Select Case RenraRia.MessageBox.Message.Show(String.Format(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.ListExistsAskRetry), ListFile, Environment.NewLine), ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.TitleSaveImageList), RenraRia.MessageBox.eIcon.Question, RenraRia.MessageBox.eButton.YesNoCancel, RenraRia.MessageBox.eButton.None, String.Empty)
                                             Case RenraRia.MessageBox.eButton.Yes
                                             Case RenraRia.MessageBox.eButton.No : GoTo 0
                                             Case RenraRia.MessageBox.eButton.Cancel : Return False
@@ -484,26 +484,26 @@ Export_TextFile:
                                     End If
 
                                     Try
-                                        IO.File.WriteAllLines(m, RenraRia.File.FileSystemInfo.toStringArray(Files))
+                                        IO.File.WriteAllLines(ListFile, RenraRia.File.FileSystemInfo.toStringArray(Files))
                                     Catch ex As Exception
-                                        RenraRia.MessageBox.Message.Show(String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.WriteError), Environment.NewLine, ex.Message), String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.TitleSaveImageList), " : ", IO.Path.GetFileName(m)), RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, String.Empty)
+                                        RenraRia.MessageBox.Message.Show(String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.WriteError), Environment.NewLine, ex.Message), String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.TitleSaveImageList), " : ", IO.Path.GetFileName(ListFile)), RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, String.Empty)
                                         Return False
                                     End Try
 
-                                    DialogSection.Key(ptDialogSaveImageListPath) = IO.Path.GetDirectoryName(m)
+                                    DialogSection.Key(ptDialogSaveImageListPath) = IO.Path.GetDirectoryName(ListFile)
                                     DialogSection.KeyDelete(ptDialogSaveImageListSection)
-                                    DialogSection.Key(ptDialogSaveImageList) = m
+                                    DialogSection.Key(ptDialogSaveImageList) = ListFile
                                     Return True
 
                                 Case 4
 NoImageList:
-                                    Select Case System.IO.Path.GetExtension(m).ToLower
+                                    Select Case System.IO.Path.GetExtension(ListFile).ToLower
                                         Case ".ini"
                                             GoTo Export_IniFile
                                         Case ".dia", ".txt"
                                             GoTo Export_TextFile
                                         Case Else
-                                            Select Case RenraRia.Dialog.Listen.ListenAuswahlToIndex(h.Form, {String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.DlgImageLists), " (*.ini,*.meta)"), String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.DlgDiaFiles), " (*.dia)"), String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.DlgTextLists), " (*.txt,*.list)")}, ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.SelectFormat))
+                                            Select Case RenraRia.Dialog.Listen.ListenAuswahlToIndex(View.Form, {String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.DlgImageLists), " (*.ini,*.meta)"), String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.DlgDiaFiles), " (*.dia)"), String.Concat(ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.DlgTextLists), " (*.txt,*.list)")}, ImportImageListDialogsLanguageResource.ResourceString(ImportImageListDialogsLanguageResource.ResourceIndex.SelectFormat))
                                                 Case 0 : GoTo Export_IniFile
                                                 Case 1 : GoTo Export_TextFile
                                                 Case 2 : GoTo Export_TextFile

@@ -17,8 +17,8 @@ Public Class ColorButtonColumn : Inherits DataGridViewColumn
         MyBase.New(New ColorButtonCell())
     End Sub
 
-    Public Sub New(ByVal h As ColorButton.ColorButtonStyle)
-        MyBase.New(New ColorButtonCell(h))
+    Public Sub New(ByVal Style As ColorButton.ColorButtonStyle)
+        MyBase.New(New ColorButtonCell(Style))
     End Sub
 
     Public Overrides Property CellTemplate() As DataGridViewCell

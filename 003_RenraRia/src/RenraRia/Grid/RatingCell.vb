@@ -23,8 +23,8 @@ Namespace RenraRia.Grid
 
         Private WithEvents _Panel As Panel
 
-        Public Event DataChanged(ByVal d As Control)
-        Public Event ValueChanged(ByVal d As Control)
+        Public Event DataChanged(ByVal sender As Control)
+        Public Event ValueChanged(ByVal sender As Control)
 
         <Category("Appearance"),
         Description("Farbe der Bewertungssterne"),
@@ -368,14 +368,14 @@ Namespace RenraRia.Grid
 
         End Sub
 
-        Private Sub _Rating_DataChanged(ByVal d As Control) Handles _Rating.DataChanged
+        Private Sub _Rating_DataChanged(ByVal sender As Control) Handles _Rating.DataChanged
 
-            RaiseEvent DataChanged(d)
+            RaiseEvent DataChanged(sender)
 
         End Sub
 
-        Private Sub _Rating_ValueChanged(ByVal d As Control) Handles _Rating.ValueChanged
-            RaiseEvent ValueChanged(d)
+        Private Sub _Rating_ValueChanged(ByVal sender As Control) Handles _Rating.ValueChanged
+            RaiseEvent ValueChanged(sender)
         End Sub
 
     End Class

@@ -12,12 +12,12 @@ Namespace RenraRia.Grid
 			End Try
 		End Sub
 
-		Public Sub New(ByVal h As DateTimeType)
+		Public Sub New(ByVal Format As DateTimeType)
 			Try
 				Me.BorderStyle = Windows.Forms.BorderStyle.None
 			Catch
 			End Try
-			_Format = h
+			_Format = Format
 		End Sub
 
 		Private _Format As DateTimeType = DateTimeType.Standard

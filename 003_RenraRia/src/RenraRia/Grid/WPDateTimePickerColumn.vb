@@ -16,8 +16,8 @@ Namespace RenraRia.Grid
 		End Property
 
 		'Constructor for the Column class.
-		Public Sub New(ByVal h As DateTimeType)
-			MyBase.New(New WPDateTimePickerCell(h))
+		Public Sub New(ByVal Format As DateTimeType)
+			MyBase.New(New WPDateTimePickerCell(Format))
 		End Sub
 
 		Public Overrides Property CellTemplate() As System.Windows.Forms.DataGridViewCell
@@ -50,8 +50,8 @@ Namespace RenraRia.Grid
 		Public Sub New()
 		End Sub
 
-		Public Sub New(ByVal h As DateTimeType)
-			_Format = h
+		Public Sub New(ByVal Format As DateTimeType)
+			_Format = Format
 		End Sub
 
 		Public Overrides Sub InitializeEditingControl(
