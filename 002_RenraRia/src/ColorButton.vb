@@ -58,7 +58,7 @@ Public Class ColorButton
     ''' </summary>
     <ComponentModel.Category("Behavior"), _
     System.ComponentModel.Description("Tritt ein, wenn die Eigenschaft ""Checked"" geändert wird.")> _
-    Event CheckedChanged(p0 As Object, p1 As CheckedEventArgs)
+    Event CheckedChanged(sender As Object, e As CheckedEventArgs)
 
     Private _HotColor As Color
     ''' <summary>
