@@ -402,9 +402,7 @@ Public Class RationalField
     End Sub
 
     Private Sub Field_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Denominator.KeyDown
-        Dim t = e.KeyData
-
-        Select Case t
+        Select Case e.KeyData
             Case Keys.Control Or Keys.V
                 _KeyAction = True
 
@@ -460,9 +458,7 @@ Public Class RationalField
         txt = Nothing
     End Sub
     Private Sub Denominator_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Denominator.KeyDown, Numerator.KeyDown, DoubleValue.KeyDown, btnUmschalten.KeyDown, _txtNumerator.KeyDown, _txtDenominator.KeyDown, _txtDouble.KeyDown
-        Dim t = e.KeyData
-
-        Select Case t
+        Select Case e.KeyData
             Case Keys.Enter
 
                 e.Handled = True

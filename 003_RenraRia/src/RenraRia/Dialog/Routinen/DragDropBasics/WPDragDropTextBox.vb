@@ -17,32 +17,32 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
 
         Protected Overrides Sub OnDragDrop(e As System.Windows.Forms.DragEventArgs)
 
-            Dim m As Integer
+            Dim charIndex As Integer
             Dim p As Point
             Dim Text As String
             Dim File As String()
 
             ' Get the mouse position
             p = _Control.PointToClient(New Point(e.X, e.Y))
-            m = GetCharIndexFromPosition(p)
+            charIndex = GetCharIndexFromPosition(p)
 
-            Dim d As Integer = Math.Max(p.X - GetPositionFromCharIndex(m).X, 0)
+            Dim d As Integer = Math.Max(p.X - GetPositionFromCharIndex(charIndex).X, 0)
             Dim w As Integer = TextRenderer.MeasureText(CStr(GetCharFromPosition(p)), _Control.Font).Width >> 1
 
             ' Determine whether the caret is before or after the character positionned under the mouse.
-            If d > w Then m += 1
+            If d > w Then charIndex += 1
 
             If _SelectionStart > -1 Then
 
                 Dim SelectionBegin As Boolean = True
 
-                If SelectionBegin = ((m >= _SelectionStart) AndAlso (m <= _SelectionStart + _SelectionLength)) Then
+                If SelectionBegin = ((charIndex >= _SelectionStart) AndAlso (charIndex <= _SelectionStart + _SelectionLength)) Then
                     ' Dropping onto the dragged text itself is not allowed.
                     e.Effect = DragDropEffects.None
                     Exit Sub
                 End If
 
-                If SelectionBegin = ((e.Effect = DragDropEffects.Move) AndAlso (m < _SelectionStart)) Then
+                If SelectionBegin = ((e.Effect = DragDropEffects.Move) AndAlso (charIndex < _SelectionStart)) Then
                     ' Text inserted before the dragged text shifts it by its length.
                     _SelectionStart += _SelectionLength
                 End If
@@ -91,14 +91,14 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
                 _Control.Text = Text
                 [Select](0, Text.Length)
 
-            ElseIf b = (m = 0) Then
+            ElseIf b = (charIndex = 0) Then
 
                 ' Case: Move text from this and another control at the start of the text.
 
                 _Control.Text = Text & _Control.Text
                 [Select](0, Text.Length)
 
-            ElseIf b = (m = TextLength) Then
+            ElseIf b = (charIndex = TextLength) Then
 
                 ' Case: Move text from this and another control at the end of the text.
 
@@ -106,8 +106,8 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
                 [Select](TextLength, Text.Length)
 
             Else
-                _Control.Text = _Control.Text.Substring(0, m) & Text & _Control.Text.Substring(m)
-                [Select](m, Text.Length)
+                _Control.Text = _Control.Text.Substring(0, charIndex) & Text & _Control.Text.Substring(charIndex)
+                [Select](charIndex, Text.Length)
             End If
 
 Finish:

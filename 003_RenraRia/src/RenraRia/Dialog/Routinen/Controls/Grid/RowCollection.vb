@@ -69,11 +69,11 @@ Public Class RowCollection
 	''' <summary>
 	''' Without a header row nothing is added and Nothing is returned.
 	''' </summary>
-	Public Function Add(ParamArray h() As Object) As DataGridViewRow
+	Public Function Add(ParamArray values() As Object) As DataGridViewRow
 		Dim hidx As SectionRow = _Section.HeaderRow
 
 		If hidx IsNot Nothing Then
-			Dim e As DataGridSectionEventArgs = New DataGridSectionEventArgs(_Section, Action.AddItem, h)
+			Dim e As DataGridSectionEventArgs = New DataGridSectionEventArgs(_Section, Action.AddItem, values)
 			_Section.OnAddingItem(e)
 
 			If e.Cancel Then Return Nothing
@@ -85,9 +85,9 @@ Public Class RowCollection
 				Dim r As DataGridViewRow = New DataGridViewRow() : Dim cell As DataGridViewCell
 
 				' Cell i is cloned from column i's template, so more values than columns throws.
-				For i As Integer = 0 To h.GetUpperBound(0)
+				For i As Integer = 0 To values.GetUpperBound(0)
 					cell = _Section.Grid.Columns(i).CellTemplate.Clone()
-					cell.Value = h.GetValue(i)
+					cell.Value = values.GetValue(i)
 
 					r.Cells.Add(cell)
 				Next
@@ -100,7 +100,7 @@ Public Class RowCollection
 				Return r
 			Else
 				With _Section.Grid.Rows
-					.Insert(idx, h)
+					.Insert(idx, values)
 					_Rows.Add(.Item(idx))
 					.Item(idx).Visible = _Section.IsExpanded
 				End With

@@ -64,8 +64,8 @@ Namespace RenraRia.Dialog.Routinen.Controls.Hack
 
                 Else
                     For Each Methodinfo As System.Reflection.MethodInfo In Typ.GetMethods(Flags)
-                        Dim m As New System.Text.StringBuilder
-                        With m
+                        Dim Description As New System.Text.StringBuilder
+                        With Description
                             If Methodinfo.IsPrivate Then
                                 .Append("")
                             ElseIf Methodinfo.IsFamily Then
@@ -111,17 +111,17 @@ Namespace RenraRia.Dialog.Routinen.Controls.Hack
                         End If
                         If Type = "" Then Type = ""
                         If Type.Length > 0 Then
-                            m.Append("" & Methodinfo.Name & ")")
+                            Description.Append("" & Methodinfo.Name & ")")
                         Else
-                            m.Append("WŶɠ̡" & Methodinfo.Name & ")")
+                            Description.Append("WŶɠ̡" & Methodinfo.Name & ")")
                         End If
                         If Signatur.Length > 0 Then
-                            m.Append(String.Join(".ġ", Signatur))
+                            Description.Append(String.Join(".ġ", Signatur))
                         End If
-                        m.Append("(")
-                        m.Append(Type)
+                        Description.Append("(")
+                        Description.Append(Type)
 
-                        Liste.Add(m.ToString)
+                        Liste.Add(Description.ToString)
                     Next
                 End If
                 Typ = Typ.BaseType
