@@ -25,10 +25,10 @@ Public Class PCD : Implements IDisposable, ILocalizationResource, MetaPicture
 	Public Shared Sub Test()
 	End Sub
 
-	Public Shared Function GetLocalResources(h As String, ByRef m As String) As String()
+	Public Shared Function GetLocalResources(CultureName As String, ByRef ResultCultureName As String) As String()
 
-		If h.Substring(0, 2) = "e" Then
-			m = "e"
+		If CultureName.Substring(0, 2) = "e" Then
+			ResultCultureName = "e"
 			Return New String(19) {
 				"Bild Identifikation (IID)", 'ResourceIndex.SpecificationVersion
 				"Software Einrichten (SA, Rev, UB, Digit INFO)", 'ResourceIndex.AuthoringSoftwareRelease
@@ -51,7 +51,7 @@ Public Class PCD : Implements IDisposable, ILocalizationResource, MetaPicture
 				"Copyrightmeldung (COP)", 'ResourceIndex.CopyrightFile
 				"Kompressionsklasse (ICR)"} 'ResourceIndex.CompressionClass
 		Else
-			m = ""
+			ResultCultureName = ""
 			Return New String(19) {
 				"", 'ResourceIndex.SpecificationVersion
 				"", 'ResourceIndex.AuthoringSoftwareRelease
@@ -262,15 +262,15 @@ Public Class PCD : Implements IDisposable, ILocalizationResource, MetaPicture
 		Public MustOverride WriteOnly Property Monochrom As Boolean
 
 		Protected MustOverride Function StringBufferLen() As Integer
-		Public MustOverride Function Info(ByRef p0 As PCDInfo, Page As UInt32, p2 As IntPtr, p3 As Integer, p4 As IntPtr, p5 As Integer) As PCDResult
-		Public MustOverride Function Info(ByRef p0 As PCDInfo, Page As UInt32, p2 As String, p3 As String) As PCDResult
+		Public MustOverride Function Info(ByRef PictureInfo As PCDInfo, Page As UInt32, Buffer As IntPtr, BufferLength As Integer, IPEBuffer As IntPtr, IPELength As Integer) As PCDResult
+		Public MustOverride Function Info(ByRef PictureInfo As PCDInfo, Page As UInt32, File As String, IPEFile As String) As PCDResult
 
 		Public MustOverride Function MetaCount() As Integer
-		Public MustOverride Function Meta(p0 As Integer, ByRef Description As String, ByRef Value As String) As PCDResult
+		Public MustOverride Function Meta(Index As Integer, ByRef Description As String, ByRef Value As String) As PCDResult
 		Public MustOverride Function Bitmap() As Bitmap
 		Public MustOverride Function BitmapSourceBPP16() As BitmapSource
-		Public MustOverride Function DLLRenderBitmap(p0 As IntPtr, p1 As IntPtr, p2 As IntPtr, p3 As IntPtr) As PCDResult
-		Public MustOverride Function DLLRenderBitmap16(p0 As IntPtr, p1 As IntPtr, p2 As IntPtr, p3 As IntPtr) As PCDResult
+		Public MustOverride Function DLLRenderBitmap(Red As IntPtr, Green As IntPtr, Blue As IntPtr, Alpha As IntPtr) As PCDResult
+		Public MustOverride Function DLLRenderBitmap16(Red As IntPtr, Green As IntPtr, Blue As IntPtr, Alpha As IntPtr) As PCDResult
 
 #Region " IDisposable Support "
 
@@ -299,37 +299,37 @@ Public Class PCD : Implements IDisposable, ILocalizationResource, MetaPicture
 		<DllImport("libpcd64.dll", EntryPoint:="PCDHandle", CallingConvention:=CallingConvention.StdCall)> Private Shared Function PCDHandle() As IntPtr
 		End Function
 
-		<DllImport("libpcd64.dll", EntryPoint:="FreeHandle", CallingConvention:=CallingConvention.StdCall)> Private Shared Function FreeHandle(p0 As IntPtr) As PCDResult
+		<DllImport("libpcd64.dll", EntryPoint:="FreeHandle", CallingConvention:=CallingConvention.StdCall)> Private Shared Function FreeHandle(Handle As IntPtr) As PCDResult
 		End Function
 
-		<DllImport("libpcd64.dll", EntryPoint:="ErrorMessage", CallingConvention:=CallingConvention.StdCall)> Private Shared Overloads Function ErrorMessage(p0 As IntPtr, p1 As StringBuilder) As PCDResult
+		<DllImport("libpcd64.dll", EntryPoint:="ErrorMessage", CallingConvention:=CallingConvention.StdCall)> Private Shared Overloads Function ErrorMessage(Handle As IntPtr, Message As StringBuilder) As PCDResult
 		End Function
 
-		<DllImport("libpcd64.dll", EntryPoint:="SetWhiteBalance", CallingConvention:=CallingConvention.StdCall)> Private Shared Function SetWhiteBalance(p0 As IntPtr, p1 As WhiteBalance) As PCDResult
+		<DllImport("libpcd64.dll", EntryPoint:="SetWhiteBalance", CallingConvention:=CallingConvention.StdCall)> Private Shared Function SetWhiteBalance(Handle As IntPtr, Value As WhiteBalance) As PCDResult
 		End Function
 
-		<DllImport("libpcd64.dll", EntryPoint:="SetMonochrom", CallingConvention:=CallingConvention.StdCall)> Private Shared Function SetMonochrom(p0 As IntPtr, <MarshalAs(UnmanagedType.Bool)> p1 As Boolean) As PCDResult
+		<DllImport("libpcd64.dll", EntryPoint:="SetMonochrom", CallingConvention:=CallingConvention.StdCall)> Private Shared Function SetMonochrom(Handle As IntPtr, <MarshalAs(UnmanagedType.Bool)> Value As Boolean) As PCDResult
 		End Function
 
 		<DllImport("libpcd64.dll", EntryPoint:="StringBufferLength", CallingConvention:=CallingConvention.StdCall)> Private Shared Function StringBufferLength() As Integer
 		End Function
 
-		<DllImport("libpcd64.dll", EntryPoint:="PCDInfoBuffer", CallingConvention:=CallingConvention.StdCall)> Private Shared Function PCDInfoBuffer(p0 As IntPtr, ByRef Info As PCDInfo, Page As UInt32, p3 As IntPtr, p4 As Integer, p5 As IntPtr, p6 As Integer) As PCDResult
+		<DllImport("libpcd64.dll", EntryPoint:="PCDInfoBuffer", CallingConvention:=CallingConvention.StdCall)> Private Shared Function PCDInfoBuffer(Handle As IntPtr, ByRef Info As PCDInfo, Page As UInt32, Buffer As IntPtr, BufferLength As Integer, IPEBuffer As IntPtr, IPELength As Integer) As PCDResult
 		End Function
 
-		<DllImport("libpcd64.dll", EntryPoint:="PCDInfoFile", CallingConvention:=CallingConvention.Cdecl)> Private Shared Function PCDInfoFile(p0 As IntPtr, <MarshalAs(UnmanagedType.LPWStr)> p1 As String, <MarshalAs(UnmanagedType.LPWStr)> p2 As String, Page As UInt32, <MarshalAs(UnmanagedType.Struct)> ByRef Info As PCDInfo) As PCDResult
+		<DllImport("libpcd64.dll", EntryPoint:="PCDInfoFile", CallingConvention:=CallingConvention.Cdecl)> Private Shared Function PCDInfoFile(Handle As IntPtr, <MarshalAs(UnmanagedType.LPWStr)> File As String, <MarshalAs(UnmanagedType.LPWStr)> IPEFile As String, Page As UInt32, <MarshalAs(UnmanagedType.Struct)> ByRef Info As PCDInfo) As PCDResult
 		End Function
 
 		<DllImport("libpcd64.dll", EntryPoint:="MetaDataCount", CallingConvention:=CallingConvention.StdCall)> Private Shared Function MetaDataCount() As UInt32
 		End Function
 
-		<DllImport("libpcd64.dll", EntryPoint:="MetaData", CallingConvention:=CallingConvention.StdCall)> Private Shared Function MetaData(p0 As IntPtr, p1 As Integer, Description As StringBuilder, Value As StringBuilder) As PCDResult
+		<DllImport("libpcd64.dll", EntryPoint:="MetaData", CallingConvention:=CallingConvention.StdCall)> Private Shared Function MetaData(Handle As IntPtr, Index As Integer, Description As StringBuilder, Value As StringBuilder) As PCDResult
 		End Function
 
-		<DllImport("libpcd64.dll", EntryPoint:="RenderBitmap", CallingConvention:=CallingConvention.StdCall)> Private Shared Function RenderBitmap(p0 As IntPtr, p1 As IntPtr, p2 As IntPtr, p3 As IntPtr, p4 As IntPtr) As PCDResult
+		<DllImport("libpcd64.dll", EntryPoint:="RenderBitmap", CallingConvention:=CallingConvention.StdCall)> Private Shared Function RenderBitmap(Handle As IntPtr, Red As IntPtr, Green As IntPtr, Blue As IntPtr, Alpha As IntPtr) As PCDResult
 		End Function
 
-		<DllImport("libpcd64.dll", EntryPoint:="RenderBitmap16", CallingConvention:=CallingConvention.StdCall)> Private Shared Function RenderBitmap16(p0 As IntPtr, p1 As IntPtr, p2 As IntPtr, p3 As IntPtr, p4 As IntPtr) As PCDResult
+		<DllImport("libpcd64.dll", EntryPoint:="RenderBitmap16", CallingConvention:=CallingConvention.StdCall)> Private Shared Function RenderBitmap16(Handle As IntPtr, Red As IntPtr, Green As IntPtr, Blue As IntPtr, Alpha As IntPtr) As PCDResult
 		End Function
 
 		Public Sub New()
@@ -363,40 +363,40 @@ Public Class PCD : Implements IDisposable, ILocalizationResource, MetaPicture
 			End Set
 		End Property
 
-		Public Overrides Function Info(ByRef p0 As PCDInfo, Page As UInt32, p2 As String, p3 As String) As PCDResult
+		Public Overrides Function Info(ByRef PictureInfo As PCDInfo, Page As UInt32, File As String, IPEFile As String) As PCDResult
 			If _Handle = IntPtr.Zero Then
 				Return PCDResult.Decoder_NotInitialized
 			End If
 			Try
 				If Page > 4 Then
-					If p3 Is Nothing Then
+					If IPEFile Is Nothing Then
 						Page = 4UI
 					End If
 				End If
-				If p2 Is Nothing Then
+				If File Is Nothing Then
 					Return PCDResult.NullString
 				End If
-				If p3 Is Nothing Then
-					p3 = ""
+				If IPEFile Is Nothing Then
+					IPEFile = ""
 				End If
-				Return PCDInfoFile(_Handle, p2, p3, Page, p0)
+				Return PCDInfoFile(_Handle, File, IPEFile, Page, PictureInfo)
 			Finally
-				_PCDInfo = p0
+				_PCDInfo = PictureInfo
 			End Try
 		End Function
 
-		Public Overrides Function Info(ByRef p0 As PCDInfo, Page As UInt32, p2 As IntPtr, p3 As Integer, p4 As IntPtr, p5 As Integer) As PCDResult
+		Public Overrides Function Info(ByRef PictureInfo As PCDInfo, Page As UInt32, Buffer As IntPtr, BufferLength As Integer, IPEBuffer As IntPtr, IPELength As Integer) As PCDResult
 			If _Handle = IntPtr.Zero Then
 				Return PCDResult.Decoder_NotInitialized
 			End If
 			Try
-				Return PCDInfoBuffer(_Handle, p0, Page, p2, p3, p4, p5)
+				Return PCDInfoBuffer(_Handle, PictureInfo, Page, Buffer, BufferLength, IPEBuffer, IPELength)
 			Catch ex As AccessViolationException
 				Message.Show(ex.Message, "Exception", eIcon.Exclamation, eButton.Ok, eButton.None, "")
 			Catch ex As Exception
 				Message.Show(ex.Message, "Exception", eIcon.Exclamation, eButton.Ok, eButton.None, "")
 			Finally
-				_PCDInfo = p0
+				_PCDInfo = PictureInfo
 			End Try
 			Return PCDResult.Decoder_Error
 		End Function
@@ -412,11 +412,11 @@ Public Class PCD : Implements IDisposable, ILocalizationResource, MetaPicture
 			End Set
 		End Property
 
-		Public Overrides Function Meta(p0 As Integer, ByRef Description As String, ByRef Value As String) As PCDResult
+		Public Overrides Function Meta(Index As Integer, ByRef Description As String, ByRef Value As String) As PCDResult
 			If _Handle = IntPtr.Zero Then Return PCDResult.Decoder_NotInitialized
 			Dim d As New StringBuilder(_DLLStringLen * 2)
 			Dim v As New StringBuilder(_DLLStringLen * 2)
-			Dim r As PCDResult = MetaData(_Handle, p0, d, v)
+			Dim r As PCDResult = MetaData(_Handle, Index, d, v)
 			Description = d.ToString
 			Value = v.ToString
 			Return PCDResult.OK
@@ -473,14 +473,14 @@ Public Class PCD : Implements IDisposable, ILocalizationResource, MetaPicture
 			Return res
 		End Function
 
-		Public Overrides Function DLLRenderBitmap(p0 As IntPtr, p1 As IntPtr, p2 As IntPtr, p3 As IntPtr) As PCDResult
+		Public Overrides Function DLLRenderBitmap(Red As IntPtr, Green As IntPtr, Blue As IntPtr, Alpha As IntPtr) As PCDResult
 			If _Handle = IntPtr.Zero Then Return PCDResult.Decoder_NotInitialized
-			Return RenderBitmap(_Handle, p0, p1, p2, p3)
+			Return RenderBitmap(_Handle, Red, Green, Blue, Alpha)
 		End Function
 
-		Public Overrides Function DLLRenderBitmap16(p0 As IntPtr, p1 As IntPtr, p2 As IntPtr, p3 As IntPtr) As PCDResult
+		Public Overrides Function DLLRenderBitmap16(Red As IntPtr, Green As IntPtr, Blue As IntPtr, Alpha As IntPtr) As PCDResult
 			If _Handle = IntPtr.Zero Then Return PCDResult.Decoder_NotInitialized
-			Return RenderBitmap16(_Handle, p0, p1, p2, p3)
+			Return RenderBitmap16(_Handle, Red, Green, Blue, Alpha)
 		End Function
 	End Class
 
@@ -490,40 +490,40 @@ Public Class PCD : Implements IDisposable, ILocalizationResource, MetaPicture
 		<DllImport("libpcd32.dll", EntryPoint:="PCDHandle", CallingConvention:=CallingConvention.Cdecl)> Private Shared Function PCDHandle() As IntPtr
 		End Function
 
-		<DllImport("libpcd32.dll", EntryPoint:="FreeHandle", CallingConvention:=CallingConvention.Cdecl)> Private Shared Function FreeHandle(p0 As IntPtr) As PCDResult
+		<DllImport("libpcd32.dll", EntryPoint:="FreeHandle", CallingConvention:=CallingConvention.Cdecl)> Private Shared Function FreeHandle(Handle As IntPtr) As PCDResult
 		End Function
 
-		<DllImport("libpcd32.dll", EntryPoint:="ErrorMessage", CallingConvention:=CallingConvention.Cdecl)> Private Shared Overloads Function ErrorMessage(p0 As IntPtr, p1 As StringBuilder) As PCDResult
+		<DllImport("libpcd32.dll", EntryPoint:="ErrorMessage", CallingConvention:=CallingConvention.Cdecl)> Private Shared Overloads Function ErrorMessage(Handle As IntPtr, Message As StringBuilder) As PCDResult
 		End Function
 
-		<DllImport("libpcd32.dll", EntryPoint:="SetWhiteBalance", CallingConvention:=CallingConvention.Cdecl)> Private Shared Function SetWhiteBalance(p0 As IntPtr, p1 As WhiteBalance) As PCDResult
+		<DllImport("libpcd32.dll", EntryPoint:="SetWhiteBalance", CallingConvention:=CallingConvention.Cdecl)> Private Shared Function SetWhiteBalance(Handle As IntPtr, Value As WhiteBalance) As PCDResult
 		End Function
 
-		<DllImport("libpcd32.dll", EntryPoint:="SetMonochrom", CallingConvention:=CallingConvention.Cdecl)> Private Shared Function SetMonochrom(p0 As IntPtr, <MarshalAs(UnmanagedType.Bool)> p1 As Boolean) As PCDResult
+		<DllImport("libpcd32.dll", EntryPoint:="SetMonochrom", CallingConvention:=CallingConvention.Cdecl)> Private Shared Function SetMonochrom(Handle As IntPtr, <MarshalAs(UnmanagedType.Bool)> Value As Boolean) As PCDResult
 		End Function
 
 		<DllImport("libpcd32.dll", EntryPoint:="StringBufferLength", CallingConvention:=CallingConvention.Cdecl)> Private Shared Function StringBufferLength() As Integer
 		End Function
 
-		<DllImport("libpcd32.dll", EntryPoint:="PCDInfoBuffer", CallingConvention:=CallingConvention.Cdecl)> Private Shared Function PCDInfoBuffer(p0 As IntPtr, ByRef Info As PCDInfo, Page As UInt32, p3 As IntPtr, p4 As Integer, p5 As IntPtr, p6 As Integer) As PCDResult
+		<DllImport("libpcd32.dll", EntryPoint:="PCDInfoBuffer", CallingConvention:=CallingConvention.Cdecl)> Private Shared Function PCDInfoBuffer(Handle As IntPtr, ByRef Info As PCDInfo, Page As UInt32, Buffer As IntPtr, BufferLength As Integer, IPEBuffer As IntPtr, IPELength As Integer) As PCDResult
 		End Function
 
-		<DllImport("libpcd32.dll", EntryPoint:="PCDInfoFile", CallingConvention:=CallingConvention.Cdecl)> Private Shared Function PCDInfoFile(p0 As IntPtr, <MarshalAs(UnmanagedType.LPWStr)> p1 As String, <MarshalAs(UnmanagedType.LPWStr)> p2 As String, Page As UInt32, <MarshalAs(UnmanagedType.Struct)> ByRef Info As PCDInfo) As PCDResult
+		<DllImport("libpcd32.dll", EntryPoint:="PCDInfoFile", CallingConvention:=CallingConvention.Cdecl)> Private Shared Function PCDInfoFile(Handle As IntPtr, <MarshalAs(UnmanagedType.LPWStr)> File As String, <MarshalAs(UnmanagedType.LPWStr)> IPEFile As String, Page As UInt32, <MarshalAs(UnmanagedType.Struct)> ByRef Info As PCDInfo) As PCDResult
 		End Function
 
-		<DllImport("libpcd32.dll", EntryPoint:="Test", CallingConvention:=CallingConvention.Cdecl)> Private Shared Function Test(p0 As IntPtr) As Integer
+		<DllImport("libpcd32.dll", EntryPoint:="Test", CallingConvention:=CallingConvention.Cdecl)> Private Shared Function Test(Handle As IntPtr) As Integer
 		End Function
 
 		<DllImport("libpcd32.dll", EntryPoint:="MetaDataCount", CallingConvention:=CallingConvention.Cdecl)> Private Shared Function MetaDataCount() As UInt32
 		End Function
 
-		<DllImport("libpcd32.dll", EntryPoint:="MetaData", CallingConvention:=CallingConvention.Cdecl)> Private Shared Function MetaData(p0 As IntPtr, p1 As Integer, Description As StringBuilder, Value As StringBuilder) As PCDResult
+		<DllImport("libpcd32.dll", EntryPoint:="MetaData", CallingConvention:=CallingConvention.Cdecl)> Private Shared Function MetaData(Handle As IntPtr, Index As Integer, Description As StringBuilder, Value As StringBuilder) As PCDResult
 		End Function
 
-		<DllImport("libpcd32.dll", EntryPoint:="RenderBitmap", CallingConvention:=CallingConvention.Cdecl)> Private Shared Function RenderBitmap(p0 As IntPtr, p1 As IntPtr, p2 As IntPtr, p3 As IntPtr, p4 As IntPtr) As PCDResult
+		<DllImport("libpcd32.dll", EntryPoint:="RenderBitmap", CallingConvention:=CallingConvention.Cdecl)> Private Shared Function RenderBitmap(Handle As IntPtr, Red As IntPtr, Green As IntPtr, Blue As IntPtr, Alpha As IntPtr) As PCDResult
 		End Function
 
-		<DllImport("libpcd32.dll", EntryPoint:="RenderBitmap16", CallingConvention:=CallingConvention.Cdecl)> Private Shared Function RenderBitmap16(p0 As IntPtr, p1 As IntPtr, p2 As IntPtr, p3 As IntPtr, p4 As IntPtr) As PCDResult
+		<DllImport("libpcd32.dll", EntryPoint:="RenderBitmap16", CallingConvention:=CallingConvention.Cdecl)> Private Shared Function RenderBitmap16(Handle As IntPtr, Red As IntPtr, Green As IntPtr, Blue As IntPtr, Alpha As IntPtr) As PCDResult
 		End Function
 
 		Public Sub New()
@@ -557,36 +557,36 @@ Public Class PCD : Implements IDisposable, ILocalizationResource, MetaPicture
 			End Set
 		End Property
 
-		Public Overrides Function Info(ByRef p0 As PCDInfo, Page As UInt32, p2 As String, p3 As String) As PCDResult
+		Public Overrides Function Info(ByRef PictureInfo As PCDInfo, Page As UInt32, File As String, IPEFile As String) As PCDResult
 			If _Handle = IntPtr.Zero Then
 				Return PCDResult.Decoder_NotInitialized
 			End If
 			Try
 				If Page > 4 Then
-					If p3 Is Nothing Then
+					If IPEFile Is Nothing Then
 						Page = 4UI
 					End If
 				End If
-				If p2 Is Nothing Then
+				If File Is Nothing Then
 					Return PCDResult.NullPointerString
 				End If
-				If p3 Is Nothing Then
-					p3 = ""
+				If IPEFile Is Nothing Then
+					IPEFile = ""
 				End If
-				Return PCDInfoFile(_Handle, p2, p3, Page, p0)
+				Return PCDInfoFile(_Handle, File, IPEFile, Page, PictureInfo)
 			Finally
-				_PCDInfo = p0
+				_PCDInfo = PictureInfo
 			End Try
 		End Function
 
-		Public Overrides Function Info(ByRef p0 As PCDInfo, Page As UInt32, p2 As IntPtr, p3 As Integer, p4 As IntPtr, p5 As Integer) As PCDResult
+		Public Overrides Function Info(ByRef PictureInfo As PCDInfo, Page As UInt32, Buffer As IntPtr, BufferLength As Integer, IPEBuffer As IntPtr, IPELength As Integer) As PCDResult
 			If _Handle = IntPtr.Zero Then
 				Return PCDResult.Decoder_NotInitialized
 			End If
 			Try
-				Return PCDInfoBuffer(_Handle, p0, Page, p2, p3, p4, p5)
+				Return PCDInfoBuffer(_Handle, PictureInfo, Page, Buffer, BufferLength, IPEBuffer, IPELength)
 			Finally
-				_PCDInfo = p0
+				_PCDInfo = PictureInfo
 			End Try
 		End Function
 
@@ -601,11 +601,11 @@ Public Class PCD : Implements IDisposable, ILocalizationResource, MetaPicture
 			End Set
 		End Property
 
-		Public Overrides Function Meta(p0 As Integer, ByRef Description As String, ByRef Value As String) As PCDResult
+		Public Overrides Function Meta(Index As Integer, ByRef Description As String, ByRef Value As String) As PCDResult
 			If _Handle = IntPtr.Zero Then Return PCDResult.Decoder_NotInitialized
 			Dim d As New StringBuilder(_DLLStringLen * 2)
 			Dim v As New StringBuilder(_DLLStringLen * 2)
-			Dim r As PCDResult = MetaData(_Handle, p0, d, v)
+			Dim r As PCDResult = MetaData(_Handle, Index, d, v)
 			Description = d.ToString
 			Value = v.ToString
 			Return PCDResult.OK
@@ -662,14 +662,14 @@ Public Class PCD : Implements IDisposable, ILocalizationResource, MetaPicture
 			Return res
 		End Function
 
-		Public Overrides Function DLLRenderBitmap(p0 As IntPtr, p1 As IntPtr, p2 As IntPtr, p3 As IntPtr) As PCDResult
+		Public Overrides Function DLLRenderBitmap(Red As IntPtr, Green As IntPtr, Blue As IntPtr, Alpha As IntPtr) As PCDResult
 			If _Handle = IntPtr.Zero Then Return PCDResult.Decoder_NotInitialized
-			Return RenderBitmap(_Handle, p0, p1, p2, p3)
+			Return RenderBitmap(_Handle, Red, Green, Blue, Alpha)
 		End Function
 
-		Public Overrides Function DLLRenderBitmap16(p0 As IntPtr, p1 As IntPtr, p2 As IntPtr, p3 As IntPtr) As PCDResult
+		Public Overrides Function DLLRenderBitmap16(Red As IntPtr, Green As IntPtr, Blue As IntPtr, Alpha As IntPtr) As PCDResult
 			If _Handle = IntPtr.Zero Then Return PCDResult.Decoder_NotInitialized
-			Return RenderBitmap16(_Handle, p0, p1, p2, p3)
+			Return RenderBitmap16(_Handle, Red, Green, Blue, Alpha)
 		End Function
 	End Class
 
@@ -881,9 +881,9 @@ Public Class PCD : Implements IDisposable, ILocalizationResource, MetaPicture
 	''' <returns></returns>
 	Public Function MetaData(Pos As MetaDataPosition) As String
 		If _PCDLIB IsNot Nothing Then
-			Dim m As String = ""
+			Dim Description As String = ""
 			Dim v As String = ""
-			Dim er As PCDResult = _PCDLIB.Meta(CInt(Pos), m, v)
+			Dim er As PCDResult = _PCDLIB.Meta(CInt(Pos), Description, v)
 			If er = PCDResult.OK Then Return v
 		End If
 		Return Nothing
@@ -947,9 +947,9 @@ Public Class PCD : Implements IDisposable, ILocalizationResource, MetaPicture
 	''' <returns></returns>
 	Public Function Bitmap(Gain As Double, Optional Gamma As Double = 1.2, Optional MinC As Double = 0.0R, Optional MaxC As Double = 4.0R, Optional ColorTemperature As Integer = 5000) As Bitmap
 		If _PCDLIB Is Nothing Then Return Nothing
-		Dim [Is] As Bitmap = _PCDLIB.Bitmap
-		CMS.AdjustBitmap([Is], Gain, Gamma, MinC, MaxC, _ColorTemperature, ColorTemperature)
-		Return [Is]
+		Dim res As Bitmap = _PCDLIB.Bitmap
+		CMS.AdjustBitmap(res, Gain, Gamma, MinC, MaxC, _ColorTemperature, ColorTemperature)
+		Return res
 	End Function
 
 	''' <summary>
