@@ -28,36 +28,36 @@ Namespace RenraRia.Picture.ColorProfile
 #End Region
 
 
-            Sub New(h As Drawing.Bitmap)
-                If h Is Nothing OrElse h.PixelFormat = Imaging.PixelFormat.Undefined Then
+            Sub New(SourceBitmap As Drawing.Bitmap)
+                If SourceBitmap Is Nothing OrElse SourceBitmap.PixelFormat = Imaging.PixelFormat.Undefined Then
                     _PixelArray = {}
                     Exit Sub
                 End If
 
-                _Width = h.Width
-                _Height = h.Height
+                _Width = SourceBitmap.Width
+                _Height = SourceBitmap.Height
                 Dim bmpdata As Drawing.Imaging.BitmapData = Nothing
                 Dim disposetemp As Boolean = False
 
-                Dim w As New Drawing.Rectangle(Drawing.Point.Empty, h.Size)
+                Dim w As New Drawing.Rectangle(Drawing.Point.Empty, SourceBitmap.Size)
 
-                Select Case h.PixelFormat
+                Select Case SourceBitmap.PixelFormat
                     Case Imaging.PixelFormat.Format16bppGrayScale
                         _Pixelformat = CMSEnum.LCMSPixelFormat.GRAY_16
                         _BitsPerPixel = 16
                     Case Imaging.PixelFormat.Format16bppArgb1555
-                        Dim bmpcopy As New Drawing.Bitmap(h.Width, h.Height, Drawing.Imaging.PixelFormat.Format32bppArgb)
-                        bmpcopy.SetResolution(h.HorizontalResolution, h.VerticalResolution)
+                        Dim bmpcopy As New Drawing.Bitmap(SourceBitmap.Width, SourceBitmap.Height, Drawing.Imaging.PixelFormat.Format32bppArgb)
+                        bmpcopy.SetResolution(SourceBitmap.HorizontalResolution, SourceBitmap.VerticalResolution)
                         Using gdest As Drawing.Graphics = Drawing.Graphics.FromImage(bmpcopy)
                             gdest.CompositingMode = Drawing.Drawing2D.CompositingMode.SourceCopy
                             gdest.CompositingQuality = Drawing.Drawing2D.CompositingQuality.HighQuality
                             gdest.PixelOffsetMode = Drawing.Drawing2D.PixelOffsetMode.HighQuality
                             gdest.SmoothingMode = Drawing.Drawing2D.SmoothingMode.HighQuality
                             gdest.InterpolationMode = Drawing.Drawing2D.InterpolationMode.HighQualityBicubic
-                            gdest.DrawImage(h, w, w, Drawing.GraphicsUnit.Pixel)
+                            gdest.DrawImage(SourceBitmap, w, w, Drawing.GraphicsUnit.Pixel)
                         End Using
                         disposetemp = True
-                        h = bmpcopy
+                        SourceBitmap = bmpcopy
                         _Pixelformat = CMSEnum.LCMSPixelFormat.BGRA_8
                         _BitsPerPixel = 32
                     Case Imaging.PixelFormat.Format24bppRgb
@@ -80,20 +80,20 @@ Namespace RenraRia.Picture.ColorProfile
                             Using dstStream As New BitmapReadDataStream(Me)
                                 Using ep As New Imaging.EncoderParameters(1)
                                     ep.Param(0) = New Imaging.EncoderParameter(Imaging.Encoder.Compression, Fix(Imaging.EncoderValue.CompressionNone))
-                                    h.Save(dstStream, Tiff.GetEncoderInfo(), ep)
+                                    SourceBitmap.Save(dstStream, Tiff.GetEncoderInfo(), ep)
                                     dstStream.Close()
                                 End Using
                             End Using
                             Return
                         Catch
-                            Dim bitmap16b48RGBcopy As New Drawing.Bitmap(h.Width, h.Height, Drawing.Imaging.PixelFormat.Format48bppRgb)
-                            bitmap16b48RGBcopy.SetResolution(h.HorizontalResolution, h.VerticalResolution)
+                            Dim bitmap16b48RGBcopy As New Drawing.Bitmap(SourceBitmap.Width, SourceBitmap.Height, Drawing.Imaging.PixelFormat.Format48bppRgb)
+                            bitmap16b48RGBcopy.SetResolution(SourceBitmap.HorizontalResolution, SourceBitmap.VerticalResolution)
                             Using gdest As Drawing.Graphics = Drawing.Graphics.FromImage(bitmap16b48RGBcopy)
                                 gdest.PixelOffsetMode = Drawing.Drawing2D.PixelOffsetMode.HighQuality
                                 gdest.CompositingMode = Drawing.Drawing2D.CompositingMode.SourceCopy
                                 gdest.SmoothingMode = Drawing.Drawing2D.SmoothingMode.HighQuality
                                 gdest.CompositingQuality = Drawing.Drawing2D.CompositingQuality.HighQuality
-                                gdest.DrawImage(h, New Drawing.Rectangle(0, 0, h.Width, h.Height), New Drawing.Rectangle(0, 0, h.Width, h.Height), Drawing.GraphicsUnit.Pixel)
+                                gdest.DrawImage(SourceBitmap, New Drawing.Rectangle(0, 0, SourceBitmap.Width, SourceBitmap.Height), New Drawing.Rectangle(0, 0, SourceBitmap.Width, SourceBitmap.Height), Drawing.GraphicsUnit.Pixel)
                             End Using
                             Using dstStream As New BitmapReadDataStream(Me)
                                 Using ep As New Imaging.EncoderParameters(1)
@@ -106,17 +106,17 @@ Namespace RenraRia.Picture.ColorProfile
                             Exit Sub
                         End Try
                     Case Imaging.PixelFormat.Format16bppRgb565, Imaging.PixelFormat.Format16bppRgb555, Imaging.PixelFormat.Format8bppIndexed, Imaging.PixelFormat.Format1bppIndexed, Imaging.PixelFormat.Format4bppIndexed
-                        Dim bmp24bppRGBcopy As New Drawing.Bitmap(h.Width, h.Height, Drawing.Imaging.PixelFormat.Format24bppRgb)
-                        bmp24bppRGBcopy.SetResolution(h.HorizontalResolution, h.VerticalResolution)
+                        Dim bmp24bppRGBcopy As New Drawing.Bitmap(SourceBitmap.Width, SourceBitmap.Height, Drawing.Imaging.PixelFormat.Format24bppRgb)
+                        bmp24bppRGBcopy.SetResolution(SourceBitmap.HorizontalResolution, SourceBitmap.VerticalResolution)
                         Using gdest As Drawing.Graphics = Drawing.Graphics.FromImage(bmp24bppRGBcopy)
                             gdest.CompositingMode = Drawing.Drawing2D.CompositingMode.SourceCopy
                             gdest.CompositingQuality = Drawing.Drawing2D.CompositingQuality.HighQuality
                             gdest.PixelOffsetMode = Drawing.Drawing2D.PixelOffsetMode.HighQuality
                             gdest.SmoothingMode = Drawing.Drawing2D.SmoothingMode.HighQuality
                             gdest.InterpolationMode = Drawing.Drawing2D.InterpolationMode.HighQualityBicubic
-                            gdest.DrawImage(h, w, w, Drawing.GraphicsUnit.Pixel)
+                            gdest.DrawImage(SourceBitmap, w, w, Drawing.GraphicsUnit.Pixel)
                         End Using
-                        h = bmp24bppRGBcopy
+                        SourceBitmap = bmp24bppRGBcopy
                         _Pixelformat = CMSEnum.LCMSPixelFormat.BGR_8
                         _BitsPerPixel = 24
                         disposetemp = True
@@ -126,7 +126,7 @@ Namespace RenraRia.Picture.ColorProfile
                         Using dstStream As New BitmapReadDataStream(Me)
                             Using ep As New Imaging.EncoderParameters(1)
                                 ep.Param(0) = New Imaging.EncoderParameter(Imaging.Encoder.Compression, Fix(Imaging.EncoderValue.CompressionNone))
-                                h.Save(dstStream, Tiff.GetEncoderInfo(), ep)
+                                SourceBitmap.Save(dstStream, Tiff.GetEncoderInfo(), ep)
                                 dstStream.Close()
                             End Using
                         End Using
@@ -137,7 +137,7 @@ Namespace RenraRia.Picture.ColorProfile
                         Using dstStream As New BitmapReadDataStream(Me)
                             Using ep As New Imaging.EncoderParameters(1)
                                 ep.Param(0) = New Imaging.EncoderParameter(Imaging.Encoder.Compression, Fix(Imaging.EncoderValue.CompressionNone))
-                                h.Save(dstStream, Tiff.GetEncoderInfo(), ep)
+                                SourceBitmap.Save(dstStream, Tiff.GetEncoderInfo(), ep)
                                 dstStream.Close()
                             End Using
                         End Using
@@ -155,7 +155,7 @@ Namespace RenraRia.Picture.ColorProfile
                 ReDim Me._PixelArray(_Stride * _Height + CalcPadding(_BitsPerPixel, _StrideType) - 1)
                 Dim tmpOffset As Int32 = 0
                 Try
-                    bmpdata = h.LockBits(w, Imaging.ImageLockMode.ReadWrite, h.PixelFormat)
+                    bmpdata = SourceBitmap.LockBits(w, Imaging.ImageLockMode.ReadWrite, SourceBitmap.PixelFormat)
                     Dim tmpScan0 As IntPtr = bmpdata.Scan0
                     Dim Stride As Int32 = Math.Min(Math.Abs(bmpdata.Stride), _Stride)
                     For l As Int32 = 0 To _Height - 1
@@ -164,22 +164,22 @@ Namespace RenraRia.Picture.ColorProfile
                         tmpOffset += _Stride
                     Next
                 Finally
-                    If Not bmpdata Is Nothing Then h.UnlockBits(bmpdata)
+                    If Not bmpdata Is Nothing Then SourceBitmap.UnlockBits(bmpdata)
                 End Try
-                If disposetemp = True Then h.Dispose()
+                If disposetemp = True Then SourceBitmap.Dispose()
                 _Init = True
             End Sub
 
-            Sub New(h As Windows.Media.Imaging.BitmapSource)
-                If h Is Nothing Then
+            Sub New(Source As Windows.Media.Imaging.BitmapSource)
+                If Source Is Nothing Then
                     _PixelArray = {}
                     Exit Sub
                 End If
 
-                _Width = h.PixelWidth
-                _Height = h.PixelHeight
+                _Width = Source.PixelWidth
+                _Height = Source.PixelHeight
 
-                Select Case h.Format
+                Select Case Source.Format
                     Case Windows.Media.PixelFormats.Gray16
                         _Pixelformat = CMSEnum.LCMSPixelFormat.GRAY_16
                         _BitsPerPixel = 16
@@ -213,7 +213,7 @@ Namespace RenraRia.Picture.ColorProfile
                         _BitsPerPixel = 48
                         _StrideType = StrideType.TIFF
                     Case Windows.Media.PixelFormats.Indexed1, Windows.Media.PixelFormats.Indexed4, Windows.Media.PixelFormats.Indexed8, Windows.Media.PixelFormats.Bgr555, Windows.Media.PixelFormats.Bgr565, Windows.Media.PixelFormats.BlackWhite
-                        h = New Windows.Media.Imaging.FormatConvertedBitmap(h, Windows.Media.PixelFormats.Bgr24, Nothing, 0)
+                        Source = New Windows.Media.Imaging.FormatConvertedBitmap(Source, Windows.Media.PixelFormats.Bgr24, Nothing, 0)
                         _Pixelformat = CMSEnum.LCMSPixelFormat.BGR_8
                         _BitsPerPixel = 24
                         _StrideType = StrideType.BMP
@@ -236,11 +236,11 @@ Namespace RenraRia.Picture.ColorProfile
 
                 _Stride = CalcStride()
                 ReDim Me._PixelArray(_Stride * _Height + CalcPadding(_BitsPerPixel, _StrideType) - 1)
-                h.CopyPixels(_PixelArray, _Stride, 0)
+                Source.CopyPixels(_PixelArray, _Stride, 0)
                 _Init = True
             End Sub
 
-            Sub New(Width As Int32, Height As Int32, h As Int32, PixelFormat As CMSEnum.LCMSPixelFormat)
+            Sub New(Width As Int32, Height As Int32, Stride As Int32, PixelFormat As CMSEnum.LCMSPixelFormat)
                 _Width = Width
                 _Height = Height
                 _Pixelformat = PixelFormat
@@ -289,19 +289,19 @@ Namespace RenraRia.Picture.ColorProfile
                         Throw New NotSupportedException("")
                 End Select
 
-                If h < 0 Then
+                If Stride < 0 Then
                     _Stride = CalcStride()
                 Else
-                    _Stride = h
+                    _Stride = Stride
                 End If
 
                 ReDim _PixelArray(_Stride * _Height + CalcPadding(_BitsPerPixel, _StrideType) - 1)
                 _Init = True
             End Sub
 
-            Private Function CalcPadding(BitsPerPixel As Int32, h As StrideType) As Int32
-                If h = StrideType.BMP Then Return 0
-                Return (CalcStride(BitsPerPixel, StrideType.BMP) - CalcStride(BitsPerPixel, h)) * _Height
+            Private Function CalcPadding(BitsPerPixel As Int32, TargetType As StrideType) As Int32
+                If TargetType = StrideType.BMP Then Return 0
+                Return (CalcStride(BitsPerPixel, StrideType.BMP) - CalcStride(BitsPerPixel, TargetType)) * _Height
             End Function
 
             ''' <summary>

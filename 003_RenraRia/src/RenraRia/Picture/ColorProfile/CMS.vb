@@ -239,8 +239,8 @@ Partial Public Class CMS
 
 #Region "Adjustment ICC Profile"
 
-    Public Shared Function CalcStride(ByVal h As Integer, ByVal m As System.Windows.Media.PixelFormat) As Integer
-        Return ((h * m.BitsPerPixel + 31) >> 5) << 2
+    Public Shared Function CalcStride(ByVal Width As Integer, ByVal Format As System.Windows.Media.PixelFormat) As Integer
+        Return ((Width * Format.BitsPerPixel + 31) >> 5) << 2
     End Function
 
     ''' <summary>

@@ -3,8 +3,8 @@ Imports System.Text
 Namespace RenraRia.Picture.ColorProfile
 Public Class Device
     Private _Device As String
-    Public Sub New(h As String)
-        _Device = h
+    Public Sub New(Device As String)
+        _Device = Device
     End Sub
     Public Property Device() As String
         Get
@@ -29,8 +29,8 @@ Public Class ProfileClass
     Private _Class As String = ""
     Public Sub New()
     End Sub
-    Public Sub New(h As String)
-        _Class = h
+    Public Sub New([Class] As String)
+        _Class = [Class]
     End Sub
     Public Property [Class]() As String
         Get
@@ -70,8 +70,8 @@ Public Class PlatformSignature
     Private _Platform As String = ""
     Public Sub New()
     End Sub
-    Public Sub New(h As String)
-        _Platform = h
+    Public Sub New(Platform As String)
+        _Platform = Platform
     End Sub
     Public Property Platform() As String
         Get
@@ -106,8 +106,8 @@ Public Class FileSignature
     Private _Signature As String = ""
     Public Sub New()
     End Sub
-    Public Sub New(h As String)
-        _Signature = h
+    Public Sub New(Signature As String)
+        _Signature = Signature
     End Sub
     Public Property Signature() As String
         Get
@@ -135,8 +135,8 @@ Public Class ColorSpace
     Private _Space As String = ""
     Public Sub New()
     End Sub
-    Public Sub New(h As String)
-        _Space = h
+    Public Sub New(Space As String)
+        _Space = Space
     End Sub
     Public Property Space() As String
         Get
@@ -210,8 +210,8 @@ Public Class ColorSpace
 End Class
 Public Class ProfileFlags
     Private _Flags As UInt32
-    Public Sub New(h As UInt32)
-        _Flags = h
+    Public Sub New(Flags As UInt32)
+        _Flags = Flags
     End Sub
     Public Property Flags() As UInt32
         Get
@@ -240,8 +240,8 @@ Public Class ProfileFlags
 End Class
 Public Class DeviceAttributes
     Private _Attributes As UInt32
-    Public Sub New(h As UInt32)
-        _Attributes = h
+    Public Sub New(Attributes As UInt32)
+        _Attributes = Attributes
     End Sub
     Public Property Attributes() As UInt32
         Get
@@ -280,8 +280,8 @@ Public Class DeviceAttributes
 End Class
 Public Class RenderIntent
     Private _RenderType As UInt32
-    Public Sub New(h As UInt32)
-        _RenderType = h
+    Public Sub New(RenderType As UInt32)
+        _RenderType = RenderType
     End Sub
     Public Property RenderType() As UInt32
         Get

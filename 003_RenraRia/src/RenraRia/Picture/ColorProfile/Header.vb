@@ -54,44 +54,44 @@ Public Class Header
     ''' <summary>
     ''' Constructor
     ''' </summary>
-    ''' <param name="h">Header data</param>
-    Public Sub New(ByVal h As Binary)
-        If h IsNot Nothing Then
-            If h.Count >= 128 Then
-                If h.ByteOrder <> ByteOrder.BigEndian Then h.ByteOrder = ByteOrder.BigEndian
+    ''' <param name="Data">Header data</param>
+    Public Sub New(ByVal Data As Binary)
+        If Data IsNot Nothing Then
+            If Data.Count >= 128 Then
+                If Data.ByteOrder <> ByteOrder.BigEndian Then Data.ByteOrder = ByteOrder.BigEndian
 
-                _Size = h.getInteger(0)
+                _Size = Data.getInteger(0)
 
-                _ColorManagementEngine = New ColorManagementEngine(h.getASCIIZ(4, 4))
+                _ColorManagementEngine = New ColorManagementEngine(Data.getASCIIZ(4, 4))
 
-                _Version = New Version(CInt(h.getByte(8)), CInt(h.getByte(9)), CInt(h.getByte(10)), CInt(h.getByte(11)))
+                _Version = New Version(CInt(Data.getByte(8)), CInt(Data.getByte(9)), CInt(Data.getByte(10)), CInt(Data.getByte(11)))
 
-                _ProfileClass = New ProfileClass(h.getASCIIZ(12, 4))
+                _ProfileClass = New ProfileClass(Data.getASCIIZ(12, 4))
 
-                _SourceColorSpace = New ColorSpace(h.getASCIIZ(16, 4))
-                _DestColorSpace = New ColorSpace(h.getASCIIZ(20, 4))
+                _SourceColorSpace = New ColorSpace(Data.getASCIIZ(16, 4))
+                _DestColorSpace = New ColorSpace(Data.getASCIIZ(20, 4))
 
-                _CreationTime = GetDateTimeFromICCDate(h, 24)
+                _CreationTime = GetDateTimeFromICCDate(Data, 24)
 
-                _Signatur = New FileSignature(h.getASCIIZ(36, 4))
+                _Signatur = New FileSignature(Data.getASCIIZ(36, 4))
 
-                _PrimaryPlattformSignature = New PlatformSignature(h.getASCIIZ(40, 4))
+                _PrimaryPlattformSignature = New PlatformSignature(Data.getASCIIZ(40, 4))
 
-                _Flags = New ProfileFlags(h.getUInteger(44))
+                _Flags = New ProfileFlags(Data.getUInteger(44))
 
-                _DeviceManufacturer = New Manufacturer(h.getASCIIZ(48, 4))
-                _DeviceModel = New Device(h.getASCIIZ(52, 4))
+                _DeviceManufacturer = New Manufacturer(Data.getASCIIZ(48, 4))
+                _DeviceModel = New Device(Data.getASCIIZ(52, 4))
 
-                _DeviceAttributes = New DeviceAttributes(h.getUInteger(56))
-                _VenderAttributes = CULng(h.getUInteger(60)) << 4
+                _DeviceAttributes = New DeviceAttributes(Data.getUInteger(56))
+                _VenderAttributes = CULng(Data.getUInteger(60)) << 4
 
-                _RenderIntent = New RenderIntent(h.getUInteger(64))
+                _RenderIntent = New RenderIntent(Data.getUInteger(64))
 
-                _DestWhitePoint = GetXYZNumber(h, 68)
+                _DestWhitePoint = GetXYZNumber(Data, 68)
 
-                _ProfileCreator = New Manufacturer(h.getASCIIZ(80, 4))
+                _ProfileCreator = New Manufacturer(Data.getASCIIZ(80, 4))
 
-                _ProfileID = New ProfileID(h.getASCIIZ(84, 4))
+                _ProfileID = New ProfileID(Data.getASCIIZ(84, 4))
 
                 _Init = True
             End If

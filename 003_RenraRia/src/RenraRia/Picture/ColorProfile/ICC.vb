@@ -13,44 +13,44 @@ Namespace RenraRia.Picture.ColorProfile
         Protected _Header As Header
         Protected _Tags As New List(Of TagStructure)
 
-        Public Sub New(h As Binary)
+        Public Sub New(Data As Binary)
             ' Header
             Dim BO As String
 
-            If h Is Nothing Then
+            If Data Is Nothing Then
                 Exit Sub
             End If
 
-            BO = h.ByteOrder
+            BO = Data.ByteOrder
 
             ' An ICC profile is big-endian throughout.
             If BO <> "MM" Then
-                h.ByteOrder = "MM"
+                Data.ByteOrder = "MM"
             End If
 
-            _Header = New Header(h.getSubBinary(0, 128, "", ""))
+            _Header = New Header(Data.getSubBinary(0, 128, "", ""))
 
-            ReadTags(h)
+            ReadTags(Data)
 
             If BO <> "MM" Then
-                h.ByteOrder = BO
+                Data.ByteOrder = BO
             End If
 
             _Init = True
 
         End Sub
 
-        Public Sub ReadTags(h As Binary)
+        Public Sub ReadTags(Data As Binary)
 
-            If h Is Nothing Then
+            If Data Is Nothing Then
                 Exit Sub
             End If
 
-            If h.Count < 132 Then
+            If Data.Count < 132 Then
                 Exit Sub
             End If
 
-            Dim Count As Integer = h.getInteger(128)
+            Dim Count As Integer = Data.getInteger(128)
             Dim Tag As TagStructure
             Dim i As Integer, o As Integer = 132
 
@@ -60,21 +60,21 @@ Namespace RenraRia.Picture.ColorProfile
                 _Tags.Add(Tag)
 
                 With Tag
-                    .Name = New ICCTag(h.getASCIIZ(o, 4))
-                    .DataOffset = h.getInteger(o + 4)
-                    .DataLength = h.getInteger(o + 8)
+                    .Name = New ICCTag(Data.getASCIIZ(o, 4))
+                    .DataOffset = Data.getInteger(o + 4)
+                    .DataLength = Data.getInteger(o + 8)
                     o += 12
                 End With
 
                 Try
-                    InterPretICCTagData(Tag, h)
+                    InterPretICCTagData(Tag, Data)
 
                 Catch ex As Exception
 
                 End Try
 
                 ' Find end of Tag
-                If o > h.Count Then
+                If o > Data.Count Then
                     Exit For
                 End If
 
@@ -82,74 +82,74 @@ Namespace RenraRia.Picture.ColorProfile
 
         End Sub
 
-        Public Sub InterPretICCTagData(h As TagStructure, m As Binary)
+        Public Sub InterPretICCTagData(Tag As TagStructure, Data As Binary)
             Dim c As Integer
-            Dim DataEnd As Integer = CInt(Math.Min(CLng(h.DataOffset) + h.DataLength, CLng(m.Count)))
+            Dim DataEnd As Integer = CInt(Math.Min(CLng(Tag.DataOffset) + Tag.DataLength, CLng(Data.Count)))
 
-            h.Type = New ICCTagType(m.getASCIIZ(h.DataOffset, 4))
+            Tag.Type = New ICCTagType(Data.getASCIIZ(Tag.DataOffset, 4))
 
-            Select Case h.Type.Name
+            Select Case Tag.Type.Name
                 Case ICCTagType.chrm
                     ' Number of channels, colorant type and the x,y coordinates of each channel
-                    c = m.getUShort(h.DataOffset + 8)
-                    h.Value.Add(New ICCData With {.Description = "Value Count", .Value = c})
+                    c = Data.getUShort(Tag.DataOffset + 8)
+                    Tag.Value.Add(New ICCData With {.Description = "Value Count", .Value = c})
 
                     Dim ColorantTypes() As String = {"", "", "", "", "Intel order i386"}
-                    h.Value.Add(New ICCData With {.Description = "Byte Order", .Value = ColorantTypes(m.getUShort(h.DataOffset + 10))})
+                    Tag.Value.Add(New ICCData With {.Description = "Byte Order", .Value = ColorantTypes(Data.getUShort(Tag.DataOffset + 10))})
 
-                    Dim o As Integer = h.DataOffset + 12
+                    Dim o As Integer = Tag.DataOffset + 12
                     For i = 0 To c - 1
-                        h.Value.Add(New ICCData With {.Description = $"X Position ({i + 1})", .Value = $"{Getu16Fixed16Number(m, o)},{Getu16Fixed16Number(m, o + 4)}"})
+                        Tag.Value.Add(New ICCData With {.Description = $"X Position ({i + 1})", .Value = $"{Getu16Fixed16Number(Data, o)},{Getu16Fixed16Number(Data, o + 4)}"})
                         o += 8
                     Next
 
                 Case ICCTagType.clro
                     ' Colorant order
-                    c = m.getUShort(h.DataOffset + 8)
-                    h.Value.Add(New ICCData With {.Description = "Value Count", .Value = c})
+                    c = Data.getUShort(Tag.DataOffset + 8)
+                    Tag.Value.Add(New ICCData With {.Description = "Value Count", .Value = c})
 
-                    Dim o As Integer = h.DataOffset + 12
+                    Dim o As Integer = Tag.DataOffset + 12
                     For i = 0 To c - 1
-                        h.Value.Add(New ICCData With {.Description = $"Value {i + 1}", .Value = m.getByte(o)})
+                        Tag.Value.Add(New ICCData With {.Description = $"Value {i + 1}", .Value = Data.getByte(o)})
                         o += 1
                     Next
 
                 Case ICCTagType.clrt
                     ' Colorant table: name and PCS values of each colorant
-                    c = m.getUShort(h.DataOffset + 8)
-                    h.Value.Add(New ICCData With {.Description = "", .Value = c})
+                    c = Data.getUShort(Tag.DataOffset + 8)
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = c})
 
-                    Dim o As Integer = h.DataOffset + 12
+                    Dim o As Integer = Tag.DataOffset + 12
                     For i = 0 To c - 1
-                        h.Value.Add(New ICCData With {.Description = $"{i + 1}", .Value = m.getASCIIZ(o, 32)})
+                        Tag.Value.Add(New ICCData With {.Description = $"{i + 1}", .Value = Data.getASCIIZ(o, 32)})
                         o += 32
-                        h.Value.Add(New ICCData With {.Description = $"{i + 1}", .Value = $"{m.getUShort(o)},{m.getUShort(o + 2)},{m.getUShort(o + 4)}"})
+                        Tag.Value.Add(New ICCData With {.Description = $"{i + 1}", .Value = $"{Data.getUShort(o)},{Data.getUShort(o + 2)},{Data.getUShort(o + 4)}"})
                         o += 6
                     Next
 
                 Case ICCTagType.curv
                     ' Curve: identity, gamma or a table of points drawn as a small graph
-                    Dim Count As Integer = m.getInteger(h.DataOffset + 8)
-                    h.Value.Add(New ICCData With {.Description = "", .Value = Count.ToString})
+                    Dim Count As Integer = Data.getInteger(Tag.DataOffset + 8)
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = Count.ToString})
 
-                    Dim o As Integer = h.DataOffset + 12
+                    Dim o As Integer = Tag.DataOffset + 12
 
                     Select Case Count
                         Case 0
-                            h.Value.Add(New ICCData With {.Description = "", .Value = ""})
+                            Tag.Value.Add(New ICCData With {.Description = "", .Value = ""})
                             Exit Sub
                         Case 1
-                            h.Value.Add(New ICCData With {.Description = "", .Value = Getu8Fixed8Number(m, o).ToString()})
+                            Tag.Value.Add(New ICCData With {.Description = "", .Value = Getu8Fixed8Number(Data, o).ToString()})
                             Exit Sub
                     End Select
 
-                    If Count > MaxEntries(m, o, 2) Then
+                    If Count > MaxEntries(Data, o, 2) Then
                         Exit Sub
                     End If
 
                     Dim Points(Count - 1) As Single
                     For i = 0 To Count - 1
-                        Points(i) = m.getUShort(o)
+                        Points(i) = Data.getUShort(o)
                         o += 2
                     Next
 
@@ -184,23 +184,23 @@ Namespace RenraRia.Picture.ColorProfile
                         g.DrawRectangle(Pens.Black, New Rectangle(1, 1, 99, 99))
                     End Using
 
-                    h.Value.Add(New ICCData With {.Description = "", .Image = Graph})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Image = Graph})
 
                 Case ICCTagType.data
                     ' 0 = ASCII text, 1 = binary data shown as hex dump
-                    Dim ColorTable As Integer = m.getInteger(h.DataOffset + 8)
+                    Dim ColorTable As Integer = Data.getInteger(Tag.DataOffset + 8)
 
                     Select Case ColorTable
                         Case 0
-                            h.Value.Add(New ICCData With {.Description = "Value", .Value = m.getASCIIZ(h.DataOffset + 12, h.DataLength - 12)})
+                            Tag.Value.Add(New ICCData With {.Description = "Value", .Value = Data.getASCIIZ(Tag.DataOffset + 12, Tag.DataLength - 12)})
                             Exit Sub
 
                         Case 1
                             Dim Lines As New StringBuilder
                             Dim ASCIIHex, Byten As New StringBuilder, CountByte As Integer = 0
 
-                            For i = h.DataOffset + 12 To DataEnd - 13
-                                c = m.getByte(i)
+                            For i = Tag.DataOffset + 12 To DataEnd - 13
+                                c = Data.getByte(i)
                                 Byten.Append(c.ToString("0x") & "!")
 
                                 Select Case c
@@ -227,194 +227,194 @@ Namespace RenraRia.Picture.ColorProfile
                                 ASCIIHex.Length = 0
                             End If
 
-                            h.Value.Add(New ICCData With {.Description = "", .Value = Lines.ToString})
+                            Tag.Value.Add(New ICCData With {.Description = "", .Value = Lines.ToString})
                     End Select
 
                 Case ICCTagType.dtim
-                    h.Value.Add(New ICCData With {.Description = "Ticks", .Value = GetDateTimeFromICCDate(m, h.DataOffset + 8).ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "Ticks", .Value = GetDateTimeFromICCDate(Data, Tag.DataOffset + 8).ToString})
 
                 Case ICCTagType.mft2
-                    Dim o As Integer = h.DataOffset
+                    Dim o As Integer = Tag.DataOffset
 
                     Dim dH, mH As Integer
-                    dH = m.getByte(o + 8)
-                    mH = m.getByte(o + 9)
-                    h.Value.Add(New ICCData With {.Description = "Day", .Value = dH.ToString})
-                    h.Value.Add(New ICCData With {.Description = "Mon", .Value = mH.ToString})
+                    dH = Data.getByte(o + 8)
+                    mH = Data.getByte(o + 9)
+                    Tag.Value.Add(New ICCData With {.Description = "Day", .Value = dH.ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "Mon", .Value = mH.ToString})
 
-                    c = m.getByte(o + 10)
-                    h.Value.Add(New ICCData With {.Description = "Year", .Value = c.ToString})
-                    h.Value.Add(New ICCData With {.Description = "Date Time Number", .Value = $"{Gets15Fixed16Number(m, o + 12)},{Gets15Fixed16Number(m, o + 16)},{Gets15Fixed16Number(m, o + 20)}"})
-                    h.Value.Add(New ICCData With {.Description = "Date Time Number", .Value = $"{Gets15Fixed16Number(m, o + 24)},{Gets15Fixed16Number(m, o + 28)},{Gets15Fixed16Number(m, o + 32)}"})
-                    h.Value.Add(New ICCData With {.Description = "Date Time Number", .Value = $"{Gets15Fixed16Number(m, o + 36)},{Gets15Fixed16Number(m, o + 40)},{Gets15Fixed16Number(m, o + 44)}"})
+                    c = Data.getByte(o + 10)
+                    Tag.Value.Add(New ICCData With {.Description = "Year", .Value = c.ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "Date Time Number", .Value = $"{Gets15Fixed16Number(Data, o + 12)},{Gets15Fixed16Number(Data, o + 16)},{Gets15Fixed16Number(Data, o + 20)}"})
+                    Tag.Value.Add(New ICCData With {.Description = "Date Time Number", .Value = $"{Gets15Fixed16Number(Data, o + 24)},{Gets15Fixed16Number(Data, o + 28)},{Gets15Fixed16Number(Data, o + 32)}"})
+                    Tag.Value.Add(New ICCData With {.Description = "Date Time Number", .Value = $"{Gets15Fixed16Number(Data, o + 36)},{Gets15Fixed16Number(Data, o + 40)},{Gets15Fixed16Number(Data, o + 44)}"})
 
-                    Dim wC As Integer = m.getUShort(o + 48)
-                    Dim bC As Integer = m.getUShort(o + 50)
+                    Dim wC As Integer = Data.getUShort(o + 48)
+                    Dim bC As Integer = Data.getUShort(o + 50)
 
-                    h.Value.Add(New ICCData With {.Description = "Background Color", .Value = wC.ToString})
-                    h.Value.Add(New ICCData With {.Description = "Black Color", .Value = bC.ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "Background Color", .Value = wC.ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "Black Color", .Value = bC.ToString})
 
-                    h.Value.Add(New ICCData With {.Description = "ASCII 7-bit comment ", .Value = ""})
-                    h.Value.Add(New ICCData With {.Description = "Method of measurement", .Value = ""})
-                    h.Value.Add(New ICCData With {.Description = "Measured color data ", .Value = ""})
+                    Tag.Value.Add(New ICCData With {.Description = "ASCII 7-bit comment ", .Value = ""})
+                    Tag.Value.Add(New ICCData With {.Description = "Method of measurement", .Value = ""})
+                    Tag.Value.Add(New ICCData With {.Description = "Measured color data ", .Value = ""})
 
                 Case ICCTagType.mft1
-                    Dim o As Integer = h.DataOffset
+                    Dim o As Integer = Tag.DataOffset
 
                     Dim dH, mH As Integer
-                    dH = m.getByte(o + 8)
-                    mH = m.getByte(o + 9)
-                    h.Value.Add(New ICCData With {.Description = "Day", .Value = dH.ToString})
-                    h.Value.Add(New ICCData With {.Description = "Mon", .Value = mH.ToString})
+                    dH = Data.getByte(o + 8)
+                    mH = Data.getByte(o + 9)
+                    Tag.Value.Add(New ICCData With {.Description = "Day", .Value = dH.ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "Mon", .Value = mH.ToString})
 
-                    c = m.getByte(o + 10)
-                    h.Value.Add(New ICCData With {.Description = "Year", .Value = c.ToString})
-                    h.Value.Add(New ICCData With {.Description = "Date Time Number", .Value = $"{Gets15Fixed16Number(m, o + 12)},{Gets15Fixed16Number(m, o + 16)},{Gets15Fixed16Number(m, o + 20)}"})
-                    h.Value.Add(New ICCData With {.Description = "Date Time Number", .Value = $"{Gets15Fixed16Number(m, o + 24)},{Gets15Fixed16Number(m, o + 28)},{Gets15Fixed16Number(m, o + 32)}"})
-                    h.Value.Add(New ICCData With {.Description = "Date Time Number", .Value = $"{Gets15Fixed16Number(m, o + 36)},{Gets15Fixed16Number(m, o + 40)},{Gets15Fixed16Number(m, o + 44)}"})
+                    c = Data.getByte(o + 10)
+                    Tag.Value.Add(New ICCData With {.Description = "Year", .Value = c.ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "Date Time Number", .Value = $"{Gets15Fixed16Number(Data, o + 12)},{Gets15Fixed16Number(Data, o + 16)},{Gets15Fixed16Number(Data, o + 20)}"})
+                    Tag.Value.Add(New ICCData With {.Description = "Date Time Number", .Value = $"{Gets15Fixed16Number(Data, o + 24)},{Gets15Fixed16Number(Data, o + 28)},{Gets15Fixed16Number(Data, o + 32)}"})
+                    Tag.Value.Add(New ICCData With {.Description = "Date Time Number", .Value = $"{Gets15Fixed16Number(Data, o + 36)},{Gets15Fixed16Number(Data, o + 40)},{Gets15Fixed16Number(Data, o + 44)}"})
 
-                    h.Value.Add(New ICCData With {.Description = "ASCII 7-bit comment ", .Value = ""})
-                    h.Value.Add(New ICCData With {.Description = "Method of measurement", .Value = ""})
-                    h.Value.Add(New ICCData With {.Description = "Measured color data ", .Value = ""})
+                    Tag.Value.Add(New ICCData With {.Description = "ASCII 7-bit comment ", .Value = ""})
+                    Tag.Value.Add(New ICCData With {.Description = "Method of measurement", .Value = ""})
+                    Tag.Value.Add(New ICCData With {.Description = "Measured color data ", .Value = ""})
 
                 Case ICCTagType.mAB
-                    Dim o As Integer = h.DataOffset
+                    Dim o As Integer = Tag.DataOffset
 
                     Dim dH, mH As Integer
-                    dH = m.getByte(o + 8)
-                    mH = m.getByte(o + 9)
-                    h.Value.Add(New ICCData With {.Description = "", .Value = dH.ToString})
-                    h.Value.Add(New ICCData With {.Description = "", .Value = mH.ToString})
+                    dH = Data.getByte(o + 8)
+                    mH = Data.getByte(o + 9)
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = dH.ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = mH.ToString})
 
-                    h.Value.Add(New ICCData With {.Description = "", .Value = m.getUInteger(o + 12).ToString})
-                    h.Value.Add(New ICCData With {.Description = "", .Value = m.getUInteger(o + 16).ToString})
-                    h.Value.Add(New ICCData With {.Description = "", .Value = m.getUInteger(o + 20).ToString})
-                    h.Value.Add(New ICCData With {.Description = "", .Value = m.getUInteger(o + 24).ToString})
-                    h.Value.Add(New ICCData With {.Description = "", .Value = m.getUInteger(o + 28).ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = Data.getUInteger(o + 12).ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = Data.getUInteger(o + 16).ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = Data.getUInteger(o + 20).ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = Data.getUInteger(o + 24).ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = Data.getUInteger(o + 28).ToString})
 
                 Case ICCTagType.mBA
-                    Dim o As Integer = h.DataOffset
+                    Dim o As Integer = Tag.DataOffset
 
                     Dim dH, mH As Integer
-                    dH = m.getByte(o + 8)
-                    mH = m.getByte(o + 9)
-                    h.Value.Add(New ICCData With {.Description = "", .Value = dH.ToString})
-                    h.Value.Add(New ICCData With {.Description = "", .Value = mH.ToString})
+                    dH = Data.getByte(o + 8)
+                    mH = Data.getByte(o + 9)
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = dH.ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = mH.ToString})
 
-                    h.Value.Add(New ICCData With {.Description = "", .Value = m.getUInteger(o + 12).ToString})
-                    h.Value.Add(New ICCData With {.Description = "", .Value = m.getUInteger(o + 16).ToString})
-                    h.Value.Add(New ICCData With {.Description = "", .Value = m.getUInteger(o + 20).ToString})
-                    h.Value.Add(New ICCData With {.Description = "", .Value = m.getUInteger(o + 24).ToString})
-                    h.Value.Add(New ICCData With {.Description = "", .Value = m.getUInteger(o + 28).ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = Data.getUInteger(o + 12).ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = Data.getUInteger(o + 16).ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = Data.getUInteger(o + 20).ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = Data.getUInteger(o + 24).ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = Data.getUInteger(o + 28).ToString})
 
                 Case ICCTagType.meas
-                    Dim o As Integer = h.DataOffset
+                    Dim o As Integer = Tag.DataOffset
 
                     Dim dH, mH As Integer
-                    dH = m.getByte(o + 8)
-                    mH = m.getByte(o + 9)
-                    h.Value.Add(New ICCData With {.Description = "", .Value = dH.ToString})
-                    h.Value.Add(New ICCData With {.Description = "", .Value = mH.ToString})
+                    dH = Data.getByte(o + 8)
+                    mH = Data.getByte(o + 9)
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = dH.ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = mH.ToString})
 
                     Dim Observer() As String = {"", "", ""}
-                    h.Value.Add(New ICCData With {.Description = "", .Value = Observer(m.getInteger(o + 8))})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = Observer(Data.getInteger(o + 8))})
 
-                    Dim Values() As Double = GetXYZNumber(m, o + 12)
-                    h.Value.Add(New ICCData With {.Description = "", .Value = $"{Values(0)},{Values(1)},{Values(2)}"})
+                    Dim Values() As Double = GetXYZNumber(Data, o + 12)
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = $"{Values(0)},{Values(1)},{Values(2)}"})
 
                     Dim Geometry() As String = {"", "", ""}
-                    h.Value.Add(New ICCData With {.Description = "", .Value = Geometry(m.getInteger(o + 24))})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = Geometry(Data.getInteger(o + 24))})
 
-                    h.Value.Add(New ICCData With {.Description = "", .Value = $"{Getu16Fixed16Number(m, o + 28)}"})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = $"{Getu16Fixed16Number(Data, o + 28)}"})
 
                     Dim MStandard() As String = {"", "Unknown", "ISO Status T Densitometry", "ISO Status E Densitometry", "ISO Status I Densitometry", "DIN (German) Densitometry", "Low-Density Status A", "Low-Density Status M", ""}
-                    h.Value.Add(New ICCData With {.Description = "", .Value = MStandard(m.getInteger(o + 32))})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = MStandard(Data.getInteger(o + 32))})
 
                 Case ICCTagType.mluc
                     Dim Unicode, Records As Integer
                     Dim i, o As Integer
 
-                    Unicode = m.getInteger(h.DataOffset + 8)
-                    Records = m.getInteger(h.DataOffset + 12)
-                    h.Value.Add(New ICCData With {.Description = "Unicode", .Value = Unicode.ToString})
-                    h.Value.Add(New ICCData With {.Description = "Records", .Value = Records.ToString})
+                    Unicode = Data.getInteger(Tag.DataOffset + 8)
+                    Records = Data.getInteger(Tag.DataOffset + 12)
+                    Tag.Value.Add(New ICCData With {.Description = "Unicode", .Value = Unicode.ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "Records", .Value = Records.ToString})
 
-                    o = h.DataOffset + 16
-                    For i = 0 To Math.Min(Unicode, MaxEntries(m, o, 12)) - 1
-                        Dim Record = New MultiLocalizedUnicodeEntry(m, o, h.DataOffset)
-                        h.Value.Add(New ICCData With {.Description = Record.Language & "," & Record.Country, .Value = Record.Value})
+                    o = Tag.DataOffset + 16
+                    For i = 0 To Math.Min(Unicode, MaxEntries(Data, o, 12)) - 1
+                        Dim Record = New MultiLocalizedUnicodeEntry(Data, o, Tag.DataOffset)
+                        Tag.Value.Add(New ICCData With {.Description = Record.Language & "," & Record.Country, .Value = Record.Value})
                         o += 12
                     Next
 
                 Case ICCTagType.mpet
                     ' Multi process elements
-                    Dim o As Integer = h.DataOffset
-                    Dim InputChannels As Integer = m.getUShort(o + 8)
-                    Dim OutputChannels As Integer = m.getUShort(o + 10)
-                    Dim Elements As Integer = m.getInteger(o + 12)
+                    Dim o As Integer = Tag.DataOffset
+                    Dim InputChannels As Integer = Data.getUShort(o + 8)
+                    Dim OutputChannels As Integer = Data.getUShort(o + 10)
+                    Dim Elements As Integer = Data.getInteger(o + 12)
 
-                    h.Value.Add(New ICCData With {.Description = "", .Value = InputChannels.ToString})
-                    h.Value.Add(New ICCData With {.Description = "", .Value = OutputChannels.ToString})
-                    h.Value.Add(New ICCData With {.Description = "", .Value = Elements.ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = InputChannels.ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = OutputChannels.ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = Elements.ToString})
 
-                    Elements = Math.Min(Elements, MaxEntries(m, o + 16, 8))
+                    Elements = Math.Min(Elements, MaxEntries(Data, o + 16, 8))
                     Dim Positions(Elements) As PositionNumber
                     o += 16
 
                     For i = 0 To Elements - 1
-                        Positions(i).Position = m.getInteger(o)
+                        Positions(i).Position = Data.getInteger(o)
                         o += 4
-                        Positions(i).Position = m.getInteger(o)
+                        Positions(i).Position = Data.getInteger(o)
                         o += 4
 
-                        Dim Signature As String = m.getASCIIZ(Positions(i).Position, 4)
-                        h.Value.Add(New ICCData With {.Description = "", .Value = Signature & ")" & GetMultiProcessElementName(Signature) & "("})
+                        Dim Signature As String = Data.getASCIIZ(Positions(i).Position, 4)
+                        Tag.Value.Add(New ICCData With {.Description = "", .Value = Signature & ")" & GetMultiProcessElementName(Signature) & "("})
                     Next
 
-                    o = h.DataOffset
+                    o = Tag.DataOffset
 
                 Case ICCTagType.ncl2
                     ' Named colors with PCS and device coordinates
-                    Dim o As Integer = h.DataOffset
-                    Dim Count As Integer = m.getInteger(o + 12)
-                    Dim Flags As UInteger = m.getUInteger(o + 8)
+                    Dim o As Integer = Tag.DataOffset
+                    Dim Count As Integer = Data.getInteger(o + 12)
+                    Dim Flags As UInteger = Data.getUInteger(o + 8)
 
-                    h.Value.Add(New ICCData With {.Description = "", .Value = (Flags And &HFFFFUI).ToString})
-                    h.Value.Add(New ICCData With {.Description = "", .Value = (Flags And &HFFFF0000UI).ToString})
-                    h.Value.Add(New ICCData With {.Description = "", .Value = Count.ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = (Flags And &HFFFFUI).ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = (Flags And &HFFFF0000UI).ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = Count.ToString})
 
-                    Dim Coordinates As Integer = m.getInteger(o + 16)
-                    h.Value.Add(New ICCData With {.Description = "", .Value = Coordinates.ToString})
-                    h.Value.Add(New ICCData With {.Description = "", .Value = m.getASCIIZ(o + 20, 32)})
-                    h.Value.Add(New ICCData With {.Description = "", .Value = m.getASCIIZ(o + 52, 32)})
+                    Dim Coordinates As Integer = Data.getInteger(o + 16)
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = Coordinates.ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = Data.getASCIIZ(o + 20, 32)})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = Data.getASCIIZ(o + 52, 32)})
 
-                    o = h.DataOffset + 84
-                    Coordinates = Math.Min(Coordinates, MaxEntries(m, o, 2))
+                    o = Tag.DataOffset + 84
+                    Coordinates = Math.Min(Coordinates, MaxEntries(Data, o, 2))
                     Dim Device(Coordinates - 1) As String
                     Dim PCS(2) As Double
-                    Count = Math.Min(Count, MaxEntries(m, o, 38 + 2 * Coordinates))
+                    Count = Math.Min(Count, MaxEntries(Data, o, 38 + 2 * Coordinates))
 
                     For i = 0 To Count - 1
-                        Dim ColorName As String = m.getASCIIZ(o, 32)
+                        Dim ColorName As String = Data.getASCIIZ(o, 32)
                         o += 32
 
                         For n = 0 To 2
-                            PCS(n) = GetPCSLAB(m, o)
+                            PCS(n) = GetPCSLAB(Data, o)
                             o += 2
                         Next
 
                         For n = 0 To Coordinates - 1
-                            Device(n) = m.getUShort(o).ToString
+                            Device(n) = Data.getUShort(o).ToString
                             o += 2
                         Next
 
-                        h.Value.Add(New ICCData With {.Description = ColorName, .Value = $"{PCS(0)},{PCS(1)},{PCS(2)}" & String.Join("", Device)})
+                        Tag.Value.Add(New ICCData With {.Description = ColorName, .Value = $"{PCS(0)},{PCS(1)},{PCS(2)}" & String.Join("", Device)})
                     Next
 
                 Case ICCTagType.para
                     ' Parametric curve
-                    Dim o As Integer = h.DataOffset
-                    Dim FunctionType As Integer = m.getUShort(o + 8)
+                    Dim o As Integer = Tag.DataOffset
+                    Dim FunctionType As Integer = Data.getUShort(o + 8)
                     Dim ParameterNames() As String = {"", "", "", "", "", "", ""}
                     Dim Parameters() As Double
                     Dim FunctionText As String
@@ -441,178 +441,178 @@ Namespace RenraRia.Picture.ColorProfile
                     End Select
 
                     o += 12
-                    h.Value.Add(New ICCData With {.Description = "", .Value = FunctionText})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = FunctionText})
 
                     For i = 0 To Parameters.GetUpperBound(0)
-                        h.Value.Add(New ICCData With {.Description = $"{ParameterNames(i)}", .Value = Gets15Fixed16Number(m, o).ToString()})
+                        Tag.Value.Add(New ICCData With {.Description = $"{ParameterNames(i)}", .Value = Gets15Fixed16Number(Data, o).ToString()})
                         o += 4
                     Next
 
                 Case ICCTagType.pseq
                     ' Profile sequence description
-                    Dim o As Integer = h.DataOffset
-                    c = m.getInteger(o + 8)
-                    h.Value.Add(New ICCData With {.Description = "", .Value = c.ToString})
+                    Dim o As Integer = Tag.DataOffset
+                    c = Data.getInteger(o + 8)
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = c.ToString})
                     o += 12
 
-                    For i = 0 To Math.Min(c, MaxEntries(m, o, 20)) - 1
-                        Dim Maker As New Manufacturer(m.getASCIIZ(o, 4))
+                    For i = 0 To Math.Min(c, MaxEntries(Data, o, 20)) - 1
+                        Dim Maker As New Manufacturer(Data.getASCIIZ(o, 4))
                         o += 4
-                        Dim Model As String = m.getASCIIZ(o, 4)
+                        Dim Model As String = Data.getASCIIZ(o, 4)
                         o += 4
-                        Dim Attributes As New DeviceAttributes(m.getUInteger(o))
+                        Dim Attributes As New DeviceAttributes(Data.getUInteger(o))
                         o += 4
-                        Dim Technology As ULong = CULng(m.getUInteger(o)) << 4
+                        Dim Technology As ULong = CULng(Data.getUInteger(o)) << 4
                         o += 4
-                        Dim ClassOfProfile As New ProfileClass(m.getASCIIZ(o, 4))
+                        Dim ClassOfProfile As New ProfileClass(Data.getASCIIZ(o, 4))
 
-                        h.Value.Add(New ICCData With {.Description = $"{i + 1}", .Value = Maker.Description})
-                        h.Value.Add(New ICCData With {.Description = $"{i + 1}", .Value = Model})
-                        h.Value.Add(New ICCData With {.Description = $"{i + 1}", .Value = Attributes.Description})
-                        h.Value.Add(New ICCData With {.Description = $"{i + 1}", .Value = Technology.ToString})
-                        h.Value.Add(New ICCData With {.Description = $"{i + 1}", .Value = ClassOfProfile.Description})
+                        Tag.Value.Add(New ICCData With {.Description = $"{i + 1}", .Value = Maker.Description})
+                        Tag.Value.Add(New ICCData With {.Description = $"{i + 1}", .Value = Model})
+                        Tag.Value.Add(New ICCData With {.Description = $"{i + 1}", .Value = Attributes.Description})
+                        Tag.Value.Add(New ICCData With {.Description = $"{i + 1}", .Value = Technology.ToString})
+                        Tag.Value.Add(New ICCData With {.Description = $"{i + 1}", .Value = ClassOfProfile.Description})
 
                         Dim Description As New MultiLocalizedUnicodeType
-                        o = Description.ReadEntries(m, o)
-                        h.Value.Add(New ICCData With {.Description = $"{i + 1}", .Value = Description.DefaultDescription()})
+                        o = Description.ReadEntries(Data, o)
+                        Tag.Value.Add(New ICCData With {.Description = $"{i + 1}", .Value = Description.DefaultDescription()})
 
                         Description = New MultiLocalizedUnicodeType
-                        o = Description.ReadEntries(m, o)
-                        h.Value.Add(New ICCData With {.Description = $"{i + 1}", .Value = Description.DefaultDescription()})
+                        o = Description.ReadEntries(Data, o)
+                        Tag.Value.Add(New ICCData With {.Description = $"{i + 1}", .Value = Description.DefaultDescription()})
                     Next
 
                 Case ICCTagType.psid
-                    Dim o As Integer = h.DataOffset
-                    c = m.getInteger(o + 8)
-                    h.Value.Add(New ICCData With {.Description = "", .Value = c.ToString})
+                    Dim o As Integer = Tag.DataOffset
+                    c = Data.getInteger(o + 8)
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = c.ToString})
                     o += 12
 
                 Case ICCTagType.rcs2
-                    Dim o As Integer = h.DataOffset
-                    Dim First As Integer = m.getUShort(o + 8)
-                    Dim Second As Integer = m.getUShort(o + 10)
-                    h.Value.Add(New ICCData With {.Description = "", .Value = First.ToString})
-                    h.Value.Add(New ICCData With {.Description = "", .Value = Second.ToString})
+                    Dim o As Integer = Tag.DataOffset
+                    Dim First As Integer = Data.getUShort(o + 8)
+                    Dim Second As Integer = Data.getUShort(o + 10)
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = First.ToString})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = Second.ToString})
 
                 Case ICCTagType.sf32
-                    c = h.DataOffset + 8
+                    c = Tag.DataOffset + 8
                     Dim n As Integer = 0
                     For i = c To DataEnd - 1 Step 4
-                        h.Value.Add(New ICCData With {.Description = "X Position" & n.ToString, .Value = $"{Gets15Fixed16Number(m, i)}"})
+                        Tag.Value.Add(New ICCData With {.Description = "X Position" & n.ToString, .Value = $"{Gets15Fixed16Number(Data, i)}"})
                         n += 1
                     Next
 
                 Case ICCTagType.sig
                     ' Technology Tag
-                    h.Value.Add(New ICCData With {.Description = "Technology Signature", .Value = TechSignature(m.getASCIIZ(h.DataOffset + 8, 4))})
+                    Tag.Value.Add(New ICCData With {.Description = "Technology Signature", .Value = TechSignature(Data.getASCIIZ(Tag.DataOffset + 8, 4))})
 
                 Case ICCTagType.ASCIIZText
                     Dim ASCIILines() As String = {vbNullChar, vbLf, vbCr}
-                    Dim Codes As String() = m.getASCIIZ(h.DataOffset + 8, h.DataLength - 8).TrimEnd({ControlChars.Cr, ControlChars.Lf}).Split(ASCIILines, StringSplitOptions.None)
+                    Dim Codes As String() = Data.getASCIIZ(Tag.DataOffset + 8, Tag.DataLength - 8).TrimEnd({ControlChars.Cr, ControlChars.Lf}).Split(ASCIILines, StringSplitOptions.None)
 
-                    h.Value.Add(New ICCData With {.Description = "ASCIZ-Text", .Value = Codes(0)})
+                    Tag.Value.Add(New ICCData With {.Description = "ASCIZ-Text", .Value = Codes(0)})
 
                     For i = 1 To Codes.GetUpperBound(0)
-                        h.Value.Add(New ICCData With {.Description = "", .Value = Codes(i)})
+                        Tag.Value.Add(New ICCData With {.Description = "", .Value = Codes(i)})
                     Next
 
                 Case ICCTagType.uf32
-                    Dim EntryOffset As Integer = h.DataOffset + 8
+                    Dim EntryOffset As Integer = Tag.DataOffset + 8
                     Dim n As Integer = 0
 
                     For i = EntryOffset To DataEnd - 1 Step 4
-                        h.Value.Add(New ICCData With {.Description = "Value " & n.ToString, .Value = $"{Getu16Fixed16Number(m, i)}"})
+                        Tag.Value.Add(New ICCData With {.Description = "Value " & n.ToString, .Value = $"{Getu16Fixed16Number(Data, i)}"})
                         n += 1
                     Next
 
                 Case ICCTagType.ui16
-                    Dim EntryOffset As Integer = h.DataOffset + 8
+                    Dim EntryOffset As Integer = Tag.DataOffset + 8
                     Dim n As Integer = 0
 
                     For i = EntryOffset To DataEnd - 1 Step 2
-                        h.Value.Add(New ICCData With {.Description = "Value " & n.ToString, .Value = m.getUShort(i).ToString})
+                        Tag.Value.Add(New ICCData With {.Description = "Value " & n.ToString, .Value = Data.getUShort(i).ToString})
                         n += 1
                     Next
 
                 Case ICCTagType.ui32
-                    Dim EntryOffset As Integer = h.DataOffset + 8
+                    Dim EntryOffset As Integer = Tag.DataOffset + 8
                     Dim n As Integer = 0
 
                     For i = EntryOffset To DataEnd - 1 Step 4
-                        h.Value.Add(New ICCData With {.Description = "Value " & n.ToString, .Value = m.getUInteger(i).ToString})
+                        Tag.Value.Add(New ICCData With {.Description = "Value " & n.ToString, .Value = Data.getUInteger(i).ToString})
                         n += 1
                     Next
 
                 Case ICCTagType.ui64
 
                 Case ICCTagType.ui08
-                    Dim o As Integer = h.DataOffset + 8
+                    Dim o As Integer = Tag.DataOffset + 8
                     Dim Dics As New StringBuilder
                     Dim n As Integer = 0
 
                     For i = o To DataEnd - 1
-                        Dics.Append("!" & m.getByte(i).ToString("00"))
+                        Dics.Append("!" & Data.getByte(i).ToString("00"))
                         n += 1
                         If n = 8 Then
                             n = 0
-                            h.Value.Add(New ICCData With {.Description = "", .Value = Dics.ToString(1, Dics.Length - 1)})
+                            Tag.Value.Add(New ICCData With {.Description = "", .Value = Dics.ToString(1, Dics.Length - 1)})
                             Dics.Length = 0
                         End If
                     Next
 
                     If n > 0 Then
-                        h.Value.Add(New ICCData With {.Description = "", .Value = Dics.ToString(1, Dics.Length - 1)})
+                        Tag.Value.Add(New ICCData With {.Description = "", .Value = Dics.ToString(1, Dics.Length - 1)})
                     End If
 
                 Case ICCTagType.view
                     ' Illuminant, surround and illuminant type
-                    Dim o As Integer = h.DataOffset + 8
+                    Dim o As Integer = Tag.DataOffset + 8
 
-                    h.Value.Add(New ICCData With {.Description = "", .Value = $"{GetXYZNumber(m, o)(1)},,,Metamerism details îņࡦ"})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = $"{GetXYZNumber(Data, o)(1)},,,Metamerism details îņࡦ"})
                     o += 12
-                    h.Value.Add(New ICCData With {.Description = "", .Value = $"{GetXYZNumber(m, o)(1)},,,Metamerism details îņࡦ"})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = $"{GetXYZNumber(Data, o)(1)},,,Metamerism details îņࡦ"})
                     o += 12
 
                     Dim MStandard() As String = {"", "Unknown", "ISO Status T Densitometry", "ISO Status E Densitometry", "ISO Status I Densitometry", "DIN (German) Densitometry", "Low-Density Status A", "Low-Density Status M", ""}
-                    h.Value.Add(New ICCData With {.Description = "", .Value = MStandard(m.getInteger(o))})
+                    Tag.Value.Add(New ICCData With {.Description = "", .Value = MStandard(Data.getInteger(o))})
 
                 Case ICCTagType.XYZ
-                    Dim o As Integer = h.DataOffset + 8
+                    Dim o As Integer = Tag.DataOffset + 8
                     Dim n As Integer = 0
 
                     For i = o To DataEnd - 1 Step 12
-                        Dim Values() As Double = GetXYZNumber(m, i)
-                        h.Value.Add(New ICCData With {.Description = "Value " & n.ToString, .Value = $"{Values(0)},{Values(1)},{Values(2)}"})
+                        Dim Values() As Double = GetXYZNumber(Data, i)
+                        Tag.Value.Add(New ICCData With {.Description = "Value " & n.ToString, .Value = $"{Values(0)},{Values(1)},{Values(2)}"})
                         n += 1
                     Next
 
                 Case ICCTagType.dict
                     ' Dictionary records with name, value and optional display name and display value
-                    Dim o As Integer = h.DataOffset
-                    Dim Count As Integer = m.getInteger(o + 8)
-                    Dim RecordLength As Integer = m.getInteger(o + 12)
+                    Dim o As Integer = Tag.DataOffset
+                    Dim Count As Integer = Data.getInteger(o + 8)
+                    Dim RecordLength As Integer = Data.getInteger(o + 12)
                     o += 16
-                    Dim Start As Integer = h.DataOffset
+                    Dim Start As Integer = Tag.DataOffset
 
-                    For i = 0 To Math.Min(Count, MaxEntries(m, o, 16)) - 1
+                    For i = 0 To Math.Min(Count, MaxEntries(Data, o, 16)) - 1
                         Try
-                            Dim KeyName As String = m.getASCIIZ(Start + m.getInteger(o), m.getInteger(o + 4))
-                            Dim KeyValue As String = m.getASCIIZ(Start + m.getInteger(o + 8), m.getInteger(o + 12))
+                            Dim KeyName As String = Data.getASCIIZ(Start + Data.getInteger(o), Data.getInteger(o + 4))
+                            Dim KeyValue As String = Data.getASCIIZ(Start + Data.getInteger(o + 8), Data.getInteger(o + 12))
                             Dim DisplayName, DisplayValue As String
 
                             Select Case RecordLength
                                 Case 16
                                     DisplayName = ""
                                     DisplayValue = ""
-                                    h.Value.Add(New ICCData With {.Description = KeyName, .Value = KeyValue})
+                                    Tag.Value.Add(New ICCData With {.Description = KeyName, .Value = KeyValue})
                                 Case 24
-                                    DisplayName = m.getASCIIZ(Start + m.getInteger(o + 16), m.getInteger(o + 20))
+                                    DisplayName = Data.getASCIIZ(Start + Data.getInteger(o + 16), Data.getInteger(o + 20))
                                     DisplayValue = ""
-                                    h.Value.Add(New ICCData With {.Description = DisplayName & ")" & KeyName & "(", .Value = KeyValue})
+                                    Tag.Value.Add(New ICCData With {.Description = DisplayName & ")" & KeyName & "(", .Value = KeyValue})
                                 Case 32
-                                    DisplayName = m.getASCIIZ(Start + m.getInteger(o + 16), m.getInteger(o + 20))
-                                    DisplayValue = m.getASCIIZ(Start + m.getInteger(o + 24), m.getInteger(o + 28))
-                                    h.Value.Add(New ICCData With {.Description = DisplayName & ")" & KeyName & "(", .Value = DisplayValue & ")" & KeyValue & "("})
+                                    DisplayName = Data.getASCIIZ(Start + Data.getInteger(o + 16), Data.getInteger(o + 20))
+                                    DisplayValue = Data.getASCIIZ(Start + Data.getInteger(o + 24), Data.getInteger(o + 28))
+                                    Tag.Value.Add(New ICCData With {.Description = DisplayName & ")" & KeyName & "(", .Value = DisplayValue & ")" & KeyValue & "("})
                             End Select
 
                         Catch
@@ -623,17 +623,17 @@ Namespace RenraRia.Picture.ColorProfile
                     Next
 
                 Case ICCTagType.desc
-                    Dim o As Integer = h.DataOffset
+                    Dim o As Integer = Tag.DataOffset
                     o += 8
 
                     Do While o <= DataEnd - 5
-                        Dim s = m.getInteger(o)
+                        Dim s = Data.getInteger(o)
                         Select Case s
                             Case Is <= 0
                                 Exit Sub
                             Case Else
                                 o += 4
-                                h.Value.Add(New ICCData With {.Value = m.getASCIIZ(o, s).Replace(ControlChars.NullChar, ChrW(176))})
+                                Tag.Value.Add(New ICCData With {.Value = Data.getASCIIZ(o, s).Replace(ControlChars.NullChar, ChrW(176))})
                                 o += s + 7
                         End Select
                     Loop
@@ -643,13 +643,13 @@ Namespace RenraRia.Picture.ColorProfile
         End Sub
 
 
-        Private Shared Function MaxEntries(m As Binary, Offset As Integer, Size As Integer) As Integer
-            Return CInt(Math.Max(0L, (CLng(m.Count) - Offset) \ Size))
+        Private Shared Function MaxEntries(Data As Binary, Offset As Integer, Size As Integer) As Integer
+            Return CInt(Math.Max(0L, (CLng(Data.Count) - Offset) \ Size))
         End Function
 
-        Public Function GetMultiProcessElementName(h As String) As String
+        Public Function GetMultiProcessElementName(ElementName As String) As String
 
-            Select Case h
+            Select Case ElementName
 
                 Case MultiProcessElements.bACS
                     Return "B curves"
@@ -668,7 +668,7 @@ Namespace RenraRia.Picture.ColorProfile
                 Case MultiProcessElements.OEnt
                     Return "Output entries"
                 Case Else
-                    Return h
+                    Return ElementName
             End Select
 
         End Function
@@ -692,24 +692,24 @@ Namespace RenraRia.Picture.ColorProfile
             End Get
         End Property
 
-        Public Shared Function GetDateTimeFromICCDate(h As Binary) As Date
-            If h Is Nothing OrElse h.Count < 12 Then
+        Public Shared Function GetDateTimeFromICCDate(Data As Binary) As Date
+            If Data Is Nothing OrElse Data.Count < 12 Then
                 Return Nothing
             End If
 
-            Dim D As New Date(h.getUShort(0), h.getUShort(2), h.getUShort(4), h.getUShort(6), h.getUShort(8), h.getUShort(10))
+            Dim D As New Date(Data.getUShort(0), Data.getUShort(2), Data.getUShort(4), Data.getUShort(6), Data.getUShort(8), Data.getUShort(10))
 
             Return D
 
         End Function
 
-        Public Shared Function GetDateTimeFromICCDate(h As Binary, m As Integer) As Date
-            If h Is Nothing OrElse h.Count < m + 12 Then
+        Public Shared Function GetDateTimeFromICCDate(Data As Binary, Offset As Integer) As Date
+            If Data Is Nothing OrElse Data.Count < Offset + 12 Then
                 Return Nothing
             End If
 
             Try
-                Dim D As New Date(h.getUShort(m), h.getUShort(m + 2), h.getUShort(m + 4), h.getUShort(m + 6), h.getUShort(m + 8), h.getUShort(m + 10))
+                Dim D As New Date(Data.getUShort(Offset), Data.getUShort(Offset + 2), Data.getUShort(Offset + 4), Data.getUShort(Offset + 6), Data.getUShort(Offset + 8), Data.getUShort(Offset + 10))
                 Return D
 
             Catch
@@ -718,134 +718,134 @@ Namespace RenraRia.Picture.ColorProfile
 
         End Function
 
-        Public Shared Function Gets15Fixed16Number(h As Binary) As Double
+        Public Shared Function Gets15Fixed16Number(Data As Binary) As Double
 
-            If h Is Nothing OrElse h.Count < 4 Then
+            If Data Is Nothing OrElse Data.Count < 4 Then
                 Return 0
             End If
 
-            Return h.getShort(0) + h.getUShort(2) / 65536
+            Return Data.getShort(0) + Data.getUShort(2) / 65536
 
         End Function
 
-        Public Shared Function Gets15Fixed16Number(h As Binary, m As Integer) As Double
+        Public Shared Function Gets15Fixed16Number(Data As Binary, Offset As Integer) As Double
 
-            If h Is Nothing OrElse h.Count < m + 4 Then
+            If Data Is Nothing OrElse Data.Count < Offset + 4 Then
                 Return 0
             End If
 
-            Return h.getShort(m) + h.getUShort(m + 2) / 65536
+            Return Data.getShort(Offset) + Data.getUShort(Offset + 2) / 65536
 
         End Function
 
-        Public Shared Function Getu16Fixed16Number(h As Binary) As Double
+        Public Shared Function Getu16Fixed16Number(Data As Binary) As Double
 
-            If h Is Nothing OrElse h.Count < 4 Then
+            If Data Is Nothing OrElse Data.Count < 4 Then
                 Return 0
             End If
 
-            Return h.getUShort(0) + h.getUShort(2) / 65536
+            Return Data.getUShort(0) + Data.getUShort(2) / 65536
 
         End Function
 
-        Public Shared Function Getu16Fixed16Number(h As Binary, m As Integer) As Double
+        Public Shared Function Getu16Fixed16Number(Data As Binary, Offset As Integer) As Double
 
-            If h Is Nothing OrElse h.Count < m + 4 Then
+            If Data Is Nothing OrElse Data.Count < Offset + 4 Then
                 Return 0
             End If
 
-            Return h.getUShort(m) + h.getUShort(m + 2) / 65536
+            Return Data.getUShort(Offset) + Data.getUShort(Offset + 2) / 65536
 
         End Function
 
-        Public Shared Function Getu1Fixed15Number(h As Binary) As Double
+        Public Shared Function Getu1Fixed15Number(Data As Binary) As Double
 
-            If h Is Nothing OrElse h.Count < 2 Then
+            If Data Is Nothing OrElse Data.Count < 2 Then
                 Return 0
             End If
 
-            Dim i As Integer = h.getUShort(0)
+            Dim i As Integer = Data.getUShort(0)
 
             Return ((i And 32768) >> 15) + (i And 32767) / 32768
 
         End Function
 
-        Public Shared Function Getu1Fixed15Number(h As Binary, m As Integer) As Double
+        Public Shared Function Getu1Fixed15Number(Data As Binary, Offset As Integer) As Double
 
-            If h Is Nothing OrElse h.Count < m + 2 Then
+            If Data Is Nothing OrElse Data.Count < Offset + 2 Then
                 Return 0
             End If
 
-            Dim i As Integer = h.getUShort(m)
+            Dim i As Integer = Data.getUShort(Offset)
 
             Return ((i And 32768) >> 15) + (i And 32767) / 32768
 
         End Function
 
-        Public Shared Function Getu8Fixed8Number(h As Binary) As Double
+        Public Shared Function Getu8Fixed8Number(Data As Binary) As Double
 
-            If h Is Nothing OrElse h.Count < 2 Then
+            If Data Is Nothing OrElse Data.Count < 2 Then
                 Return 0
             End If
 
-            Return h.getByte(0) + h.getByte(1) / 256
+            Return Data.getByte(0) + Data.getByte(1) / 256
 
         End Function
 
-        Public Shared Function Getu8Fixed8Number(h As Binary, m As Integer) As Double
+        Public Shared Function Getu8Fixed8Number(Data As Binary, Offset As Integer) As Double
 
-            If h Is Nothing OrElse h.Count < m + 2 Then
+            If Data Is Nothing OrElse Data.Count < Offset + 2 Then
                 Return 0
             End If
 
-            Return h.getByte(m) + h.getByte(m + 1) / 256
+            Return Data.getByte(Offset) + Data.getByte(Offset + 1) / 256
 
         End Function
 
-        Public Shared Function GetXYZNumber(h As Binary) As Double()
+        Public Shared Function GetXYZNumber(Data As Binary) As Double()
 
-            If h Is Nothing OrElse h.Count < 12 Then
+            If Data Is Nothing OrElse Data.Count < 12 Then
                 Return {}
             End If
 
             Dim d(2) As Double
 
-            d(0) = Gets15Fixed16Number(h, 0)
-            d(1) = Gets15Fixed16Number(h, 4)
-            d(2) = Gets15Fixed16Number(h, 8)
+            d(0) = Gets15Fixed16Number(Data, 0)
+            d(1) = Gets15Fixed16Number(Data, 4)
+            d(2) = Gets15Fixed16Number(Data, 8)
 
             Return d
 
         End Function
 
-        Public Shared Function GetXYZNumber(h As Binary, m As Integer) As Double()
+        Public Shared Function GetXYZNumber(Data As Binary, Offset As Integer) As Double()
 
-            If h Is Nothing OrElse h.Count < m + 12 Then
+            If Data Is Nothing OrElse Data.Count < Offset + 12 Then
                 Return {}
             End If
 
             Dim d(2) As Double
 
-            d(0) = Gets15Fixed16Number(h, m)
-            d(1) = Gets15Fixed16Number(h, m + 4)
-            d(2) = Gets15Fixed16Number(h, m + 8)
+            d(0) = Gets15Fixed16Number(Data, Offset)
+            d(1) = Gets15Fixed16Number(Data, Offset + 4)
+            d(2) = Gets15Fixed16Number(Data, Offset + 8)
 
             Return d
 
         End Function
 
-        Public Shared Function GetPCSLABab(h As Binary, m As Integer) As Double
-            Return h.getByte(m) - 128 + (h.getByte(m + 1) / 256)
+        Public Shared Function GetPCSLABab(Data As Binary, Offset As Integer) As Double
+            Return Data.getByte(Offset) - 128 + (Data.getByte(Offset + 1) / 256)
         End Function
 
 
-        Public Shared Function GetPCSLAB(h As Binary, m As Integer) As Double
-            Return (h.getByte(m) - 128 + (h.getByte(m + 1) / 256)) / 65280 * 65535
+        Public Shared Function GetPCSLAB(Data As Binary, Offset As Integer) As Double
+            Return (Data.getByte(Offset) - 128 + (Data.getByte(Offset + 1) / 256)) / 65280 * 65535
         End Function
 
-        Public Shared Function TechSignature(h As String) As String
+        Public Shared Function TechSignature(Signature As String) As String
 
-            Select Case h
+            Select Case Signature
                 Case "fscn"
                     Return "Film scanner"
                 Case "dcam"
@@ -899,7 +899,7 @@ Namespace RenraRia.Picture.ColorProfile
                 Case "dcpj"
                     Return "Digital cinema projector"
                 Case Else
-                    Return h
+                    Return Signature
             End Select
 
         End Function

@@ -4,8 +4,8 @@ Namespace RenraRia.Picture.ColorProfile
 ''' </summary>
 Public Class Manufacturer
     Private _Manufacturer As String = ""
-    Public Sub New(h As String)
-        _Manufacturer = h
+    Public Sub New(Manufacturer As String)
+        _Manufacturer = Manufacturer
     End Sub
     Public Property Manufacturer() As String
         Get
@@ -31,8 +31,8 @@ End Class
 ''' </summary>
 Public Class ColorManagementEngine
     Private _CMM As String = ""
-    Public Sub New(h As String)
-        _CMM = h
+    Public Sub New(CMM As String)
+        _CMM = CMM
     End Sub
     Public Property CMM() As String
         Get

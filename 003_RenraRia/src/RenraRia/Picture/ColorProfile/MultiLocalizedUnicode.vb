@@ -12,13 +12,13 @@ Namespace RenraRia.Picture.ColorProfile
         Public Sub New()
         End Sub
 
-        Public Sub New(m As Binary, RecordOffset As Integer, TagOffset As Integer)
-            Language = m.getASCIIZ(RecordOffset, 2)
-            Country = m.getASCIIZ(RecordOffset + 2, 2)
-            Dim Length As Integer = m.getInteger(RecordOffset + 4)
-            Dim Offset As Integer = TagOffset + m.getInteger(RecordOffset + 8)
-            If Length > 0 AndAlso Offset >= 0 AndAlso CLng(Offset) + Length <= m.Count Then
-                Value = System.Text.Encoding.BigEndianUnicode.GetString(m.getByteArray(Offset, Length)).TrimEnd(ControlChars.NullChar)
+        Public Sub New(Data As Binary, RecordOffset As Integer, TagOffset As Integer)
+            Language = Data.getASCIIZ(RecordOffset, 2)
+            Country = Data.getASCIIZ(RecordOffset + 2, 2)
+            Dim Length As Integer = Data.getInteger(RecordOffset + 4)
+            Dim Offset As Integer = TagOffset + Data.getInteger(RecordOffset + 8)
+            If Length > 0 AndAlso Offset >= 0 AndAlso CLng(Offset) + Length <= Data.Count Then
+                Value = System.Text.Encoding.BigEndianUnicode.GetString(Data.getByteArray(Offset, Length)).TrimEnd(ControlChars.NullChar)
             End If
         End Sub
     End Class
@@ -33,30 +33,30 @@ Namespace RenraRia.Picture.ColorProfile
         ''' <summary>
         ''' Reads the embedded tag at Offset and returns the offset behind it.
         ''' </summary>
-        Public Function ReadEntries(m As Binary, Offset As Integer) As Integer
-            If Offset + 12 > m.Count Then Return m.Count
-            Select Case m.getASCIIZ(Offset, 4)
+        Public Function ReadEntries(Data As Binary, Offset As Integer) As Integer
+            If Offset + 12 > Data.Count Then Return Data.Count
+            Select Case Data.getASCIIZ(Offset, 4)
                 Case ICCTagType.mluc
-                    Dim Count As Integer = m.getInteger(Offset + 8)
-                    Dim Size As Integer = m.getInteger(Offset + 12)
+                    Dim Count As Integer = Data.getInteger(Offset + 8)
+                    Dim Size As Integer = Data.getInteger(Offset + 12)
                     Dim EndPos As Long = Offset + 16L + CLng(Count) * Size
                     For i As Integer = 0 To Count - 1
                         Dim r As Integer = Offset + 16 + i * Size
-                        If r + 12 > m.Count Then Exit For
-                        Entries.Add(New MultiLocalizedUnicodeEntry(m, r, Offset))
-                        EndPos = Math.Max(EndPos, CLng(Offset) + m.getInteger(r + 8) + m.getInteger(r + 4))
+                        If r + 12 > Data.Count Then Exit For
+                        Entries.Add(New MultiLocalizedUnicodeEntry(Data, r, Offset))
+                        EndPos = Math.Max(EndPos, CLng(Offset) + Data.getInteger(r + 8) + Data.getInteger(r + 4))
                     Next
-                    Return CInt(Math.Min(EndPos, m.Count))
+                    Return CInt(Math.Min(EndPos, Data.Count))
                 Case ICCTagType.desc
-                    Dim n As Integer = m.getInteger(Offset + 8)
-                    Dim Entry As New MultiLocalizedUnicodeEntry With {.Value = m.getASCIIZ(Offset + 12, n)}
+                    Dim n As Integer = Data.getInteger(Offset + 8)
+                    Dim Entry As New MultiLocalizedUnicodeEntry With {.Value = Data.getASCIIZ(Offset + 12, n)}
                     Entries.Add(Entry)
                     Dim o As Long = Offset + 12L + n + 4
-                    If o + 4 > m.Count Then Return m.Count
-                    Dim u As Integer = m.getInteger(CInt(o))
-                    Return CInt(Math.Min(o + 4 + 2L * u + 3 + 67, m.Count))
+                    If o + 4 > Data.Count Then Return Data.Count
+                    Dim u As Integer = Data.getInteger(CInt(o))
+                    Return CInt(Math.Min(o + 4 + 2L * u + 3 + 67, Data.Count))
                 Case Else
-                    Return m.Count
+                    Return Data.Count
             End Select
         End Function
 
