@@ -6,8 +6,8 @@ Public Class BoxSampleDescription
   Protected _Flags As Integer
   Protected _Count As UInt32 '32 bits
   '
-  Public Sub New(ByVal h As BMFF, ByVal m As BoxContainer, ByVal Stream As IO.Stream, ByVal q As UInt32)
-    MyBase.New(h, m, "stsd", q)
+  Public Sub New(ByVal Root As BMFF, ByVal Parent As BoxContainer, ByVal Stream As IO.Stream, ByVal Length As UInt32)
+    MyBase.New(Root, Parent, "stsd", Length)
     '
     Dim i As Integer
     i = 0
@@ -15,18 +15,18 @@ Public Class BoxSampleDescription
     i = Stream.Read(_Buffer, 0, 4)
     _Version = _Buffer(0)
     _Flags = (_Buffer(1) << 0) Or _Buffer(2) << 0 Or _Buffer(3)
-    q = q - i
+    Length = Length - i
     '
     i = Stream.Read(_Buffer, 0, 4)
     _Count = _Convert.getUInteger(_Buffer, 0)
-    q = q - i
+    Length = Length - i
     '
-    While q > 0
+    While Length > 0
       Dim tmpBox As Box = ReadSampleEntry(_Root, Me._Parent, Stream)
       If tmpBox Is Nothing Then Exit While
       _NestedBoxes.Add(tmpBox)
-      If tmpBox.Length >= q Then Exit While
-      q = q - tmpBox.Length
+      If tmpBox.Length >= Length Then Exit While
+      Length = Length - tmpBox.Length
     End While
     _NestedBoxes.TrimExcess()
   End Sub
@@ -37,7 +37,7 @@ Public Class BoxSampleDescription
     End If
   End Sub
   '
-  Public Shared Function ReadSampleEntry(ByVal h As BMFF, ByVal m As BoxContainer, ByVal Stream As IO.Stream) As Box
+  Public Shared Function ReadSampleEntry(ByVal Root As BMFF, ByVal Parent As BoxContainer, ByVal Stream As IO.Stream) As Box
     Dim x(7) As Byte
     Dim i As Integer
     i = Stream.Read(x, 0, 8)
@@ -45,49 +45,49 @@ Public Class BoxSampleDescription
       Dim siz As UInteger = _Convert.getUInteger(x, 0)
       Dim typ As String = System.Text.Encoding.ASCII.GetString(x, 4, 4)
       '
-      Dim handleType As String = CType(CType(m.FindNearestBoxUpper("hdlr"), BoxContainer).FindNearestBoxDown("mdhd"), BoxHandler).HandlerType
+      Dim handleType As String = CType(CType(Parent.FindNearestBoxUpper("hdlr"), BoxContainer).FindNearestBoxDown("mdhd"), BoxHandler).HandlerType
       Select Case typ
         Case "btrt"
-          Return New BoxBitRate(h, m, Stream, siz)
+          Return New BoxBitRate(Root, Parent, Stream, siz)
         Case "mett"
-          Return New BoxSampleEntryMetaDataText(h, m, Stream, siz)
+          Return New BoxSampleEntryMetaDataText(Root, Parent, Stream, siz)
         Case "metx"
-          Return New BoxSampleEntryMetaDataXML(h, m, Stream, siz)
+          Return New BoxSampleEntryMetaDataXML(Root, Parent, Stream, siz)
       End Select
       Select Case handleType
         Case "vide"
-          Return New BoxSampleEntryVisual(h, m, Stream, typ, siz)
+          Return New BoxSampleEntryVisual(Root, Parent, Stream, typ, siz)
         Case "soun"
-          Return New BoxSampleEntryAudio(h, m, Stream, typ, siz)
+          Return New BoxSampleEntryAudio(Root, Parent, Stream, typ, siz)
         Case "meta"
-          Return New BoxSampleEntryMeta(h, m, Stream, typ, siz)
+          Return New BoxSampleEntryMeta(Root, Parent, Stream, typ, siz)
       End Select
 
       If siz > 0 Then
-        Return New BoxSampleEntry(h, m, Stream, typ, siz)
+        Return New BoxSampleEntry(Root, Parent, Stream, typ, siz)
       End If
       '
-      Return New BoxSampleEntry(h, m, Stream, typ, siz)
+      Return New BoxSampleEntry(Root, Parent, Stream, typ, siz)
     End While
     Return Nothing
   End Function
   '
-  Public Overrides Function Debug(Optional h As Integer = 0, Optional m As String = vbTab, Optional q As Char = " "c) As String
+  Public Overrides Function Debug(Optional Indent As Integer = 0, Optional IndentString As String = vbTab, Optional PaddChar As Char = " "c) As String
     Dim s As New Text.StringBuilder
-    s.Append(JPEG.Indent(h, m) & _BoxType & ")" & LargeLength.ToString & "(")
-    s.AppendLine(vbTab & "- Entries: " & q & Count)
-    h = h + 1
-    s.AppendLine(JPEG.Indent(h, m) & "-Version: " & q & _Version)
-    s.AppendLine(JPEG.Indent(h, m) & "-Flags: " & q & _Flags)
+    s.Append(JPEG.Indent(Indent, IndentString) & _BoxType & ")" & LargeLength.ToString & "(")
+    s.AppendLine(vbTab & "- Entries: " & PaddChar & Count)
+    Indent = Indent + 1
+    s.AppendLine(JPEG.Indent(Indent, IndentString) & "-Version: " & PaddChar & _Version)
+    s.AppendLine(JPEG.Indent(Indent, IndentString) & "-Flags: " & PaddChar & _Flags)
     If _Count <> _NestedBoxes.Count Then
-      s.AppendLine(JPEG.Indent(h, m) & "-Count: " & q & _Count)
+      s.AppendLine(JPEG.Indent(Indent, IndentString) & "-Count: " & PaddChar & _Count)
     End If
     For j As Integer = 0 To _NestedBoxes.Count - 1
       '
-      s.AppendLine(_NestedBoxes(j).Debug(h, m, q))
+      s.AppendLine(_NestedBoxes(j).Debug(Indent, IndentString, PaddChar))
       '
     Next
-    h=h-1
+    Indent=Indent-1
     Return s.ToString(0, s.Length - 2)
   End Function
   '
@@ -106,21 +106,21 @@ Public Class BoxSampleDescription
     Protected _Reserved(5) As Byte
     Protected _DataReferenceIndex As UInt16 '16 bits
     '
-    Protected Sub New(ByVal h As BMFF, ByVal m As BoxContainer, ByVal q As String, ByRef t As UInt32)
-      _Root = h : _Parent = m
-      _BoxType = q
-      _Length = t
-      t = t - 8
+    Protected Sub New(ByVal Root As BMFF, ByVal Parent As BoxContainer, ByVal BoxType As String, ByRef Length As UInt32)
+      _Root = Root : _Parent = Parent
+      _BoxType = BoxType
+      _Length = Length
+      Length = Length - 8
     End Sub
-    Public Sub New(ByVal h As BMFF, ByVal m As BoxContainer, ByVal Stream As IO.Stream, ByVal q As String, ByRef t As UInt32)
-      _Root = h : _Parent = m
-      _BoxType = q
-      _Length = t
-      t = t - 8
+    Public Sub New(ByVal Root As BMFF, ByVal Parent As BoxContainer, ByVal Stream As IO.Stream, ByVal BoxType As String, ByRef Length As UInt32)
+      _Root = Root : _Parent = Parent
+      _BoxType = BoxType
+      _Length = Length
+      Length = Length - 8
       '
       _Buffer = New Byte(7) {}
       Dim i As Integer = Stream.Read(_Buffer, 0, 8)
-      t = t - i
+      Length = Length - i
       '
       Array.Copy(_Buffer, _Reserved, 6)
       _DataReferenceIndex = _Convert.getUShort(_Buffer, 6)
@@ -144,13 +144,13 @@ Public Class BoxSampleDescription
       End Get
     End Property
     '
-    Public Overrides Function Debug(Optional h As Integer = 0, Optional m As String = vbTab, Optional q As Char = " "c) As String
+    Public Overrides Function Debug(Optional Indent As Integer = 0, Optional IndentString As String = vbTab, Optional PaddChar As Char = " "c) As String
       Dim s As New Text.StringBuilder
-      s.AppendLine(MyBase.Debug(h, m, q))
-      h = h + 1
-      s.AppendLine(JPEG.Indent(h, m) & "- Data reference index: " & q & _DataReferenceIndex)
-      s.AppendLine(JPEG.Indent(h, m) & "- Handler type: " & q & _HandlerType)
-      h = h - 1
+      s.AppendLine(MyBase.Debug(Indent, IndentString, PaddChar))
+      Indent = Indent + 1
+      s.AppendLine(JPEG.Indent(Indent, IndentString) & "- Data reference index: " & PaddChar & _DataReferenceIndex)
+      s.AppendLine(JPEG.Indent(Indent, IndentString) & "- Handler type: " & PaddChar & _HandlerType)
+      Indent = Indent - 1
       Return s.ToString(0, s.Length - 2)
     End Function
     '
@@ -179,21 +179,21 @@ Public Class BoxSampleDescription
     '
     Protected _Data() As Byte
     '
-    Public Sub New(ByVal h As BMFF, ByVal m As BoxContainer, ByVal Stream As IO.Stream, ByVal q As String, ByVal t As UInt32)
-      MyBase.New(h, m, Stream, q, t)
+    Public Sub New(ByVal Root As BMFF, ByVal Parent As BoxContainer, ByVal Stream As IO.Stream, ByVal BoxType As String, ByVal Length As UInt32)
+      MyBase.New(Root, Parent, Stream, BoxType, Length)
       '
-      EnsureAvailable(Stream, t)
-      ReDim _Data(t - 1)
+      EnsureAvailable(Stream, Length)
+      ReDim _Data(Length - 1)
       Stream.Read(_Data, 0, _Data.Length)
     End Sub
-    Public Sub New(ByVal h As BMFF, ByVal m As BoxContainer, ByVal q() As Byte, ByVal Offset As Integer, ByVal t As String, ByVal w As UInt32)
-      MyBase.New(h, m, t, w)
+    Public Sub New(ByVal Root As BMFF, ByVal Parent As BoxContainer, ByVal Data() As Byte, ByVal Offset As Integer, ByVal BoxType As String, ByVal Length As UInt32)
+      MyBase.New(Root, Parent, BoxType, Length)
       '
-      If Offset < 0 OrElse w > q.Length - Offset Then
+      If Offset < 0 OrElse Length > Data.Length - Offset Then
         Throw New ArgumentOutOfRangeException("w")
       End If
-      ReDim _Data(w - 1)
-      Array.Copy(q, Offset, _Data, 0, w)
+      ReDim _Data(Length - 1)
+      Array.Copy(Data, Offset, _Data, 0, Length)
     End Sub
     '
   End Class
@@ -222,8 +222,8 @@ Public Class BoxSampleDescription
       Return 12
     End Function
     '
-    Public Function Debug(Optional h As Integer = 0, Optional m As String = vbTab, Optional q As Char = " "c) As String
-      Return JPEG.Indent(h, m) & "-" & q & bufferSizeDB.ToString & q & maxBitrate.ToString & q & avgBitrate.ToString
+    Public Function Debug(Optional Indent As Integer = 0, Optional IndentString As String = vbTab, Optional PaddChar As Char = " "c) As String
+      Return JPEG.Indent(Indent, IndentString) & "-" & PaddChar & bufferSizeDB.ToString & PaddChar & maxBitrate.ToString & PaddChar & avgBitrate.ToString
     End Function
   End Class
   '
@@ -232,19 +232,19 @@ Public Class BoxSampleDescription
     '
     Protected _BitRate As New BitRate
     '
-    Public Sub New(ByVal h As BMFF, ByVal m As BoxContainer, ByVal Stream As IO.Stream, ByVal q As UInt32)
-      _Root = h : _Parent = m
+    Public Sub New(ByVal Root As BMFF, ByVal Parent As BoxContainer, ByVal Stream As IO.Stream, ByVal Length As UInt32)
+      _Root = Root : _Parent = Parent
       _BoxType = "btrt"
-      _Length = q
+      _Length = Length
       '
-      q = q - 8
-      q = q - _BitRate.Read(Stream)
+      Length = Length - 8
+      Length = Length - _BitRate.Read(Stream)
     End Sub
     '
-    Public Overrides Function Debug(Optional h As Integer = 0, Optional m As String = vbTab, Optional q As Char = " "c) As String
+    Public Overrides Function Debug(Optional Indent As Integer = 0, Optional IndentString As String = vbTab, Optional PaddChar As Char = " "c) As String
       Dim s As New Text.StringBuilder
-      s.AppendLine(MyBase.Debug(h, m, q))
-      s.AppendLine(_BitRate.Debug(h, m, q))
+      s.AppendLine(MyBase.Debug(Indent, IndentString, PaddChar))
+      s.AppendLine(_BitRate.Debug(Indent, IndentString, PaddChar))
       Return s.ToString(0, s.Length - 2)
     End Function
     Public Overrides ReadOnly Property IsContainer() As Boolean
@@ -257,8 +257,8 @@ Public Class BoxSampleDescription
   Public MustInherit Class BoxSampleEntryMetaData
     Inherits _BoxSampleEntry
     '
-    Protected Sub New(ByVal h As BMFF, ByVal m As BoxContainer, ByVal Stream As IO.Stream, ByVal q As String, ByRef t As UInt32)
-      MyBase.New(h, m, Stream, q, t)
+    Protected Sub New(ByVal Root As BMFF, ByVal Parent As BoxContainer, ByVal Stream As IO.Stream, ByVal BoxType As String, ByRef Length As UInt32)
+      MyBase.New(Root, Parent, Stream, BoxType, Length)
     End Sub
     '
   End Class
@@ -273,13 +273,13 @@ Public Class BoxSampleDescription
     '(zero or one instance of this box as defined below)
     Protected _Bitrate As BitRate '(JPEG 2000 only, zero or one instance of this box)
     '
-    Public Sub New(ByVal h As BMFF, ByVal m As BoxContainer, ByVal Stream As IO.Stream, ByRef q As UInteger)
-      MyBase.New(h, m, Stream, "metx", q)
+    Public Sub New(ByVal Root As BMFF, ByVal Parent As BoxContainer, ByVal Stream As IO.Stream, ByRef Length As UInteger)
+      MyBase.New(Root, Parent, Stream, "metx", Length)
       '
-      While q > 0
+      While Length > 0
         'unlikely to be greater than the current size for this file, though sure it's not greater than 2Gb!
-        EnsureAvailable(Stream, q)
-        Dim buffer(q - 1) As Byte
+        EnsureAvailable(Stream, Length)
+        Dim buffer(Length - 1) As Byte
         Dim i As Integer = Stream.Read(buffer, 0, buffer.Length)
         Dim counter As Integer = 0
         '
@@ -288,10 +288,10 @@ Public Class BoxSampleDescription
         _NameSpace = _Convert.getASCIIZ(buffer, counter)
         counter = counter + _NameSpace.Length + 1
         '
-        If counter >= q Then Exit While
+        If counter >= Length Then Exit While
         _SchemaLocation = _Convert.getASCIIZ(buffer, counter)
         counter = counter + _SchemaLocation.Length + 1
-        If counter >= q Then Exit While
+        If counter >= Length Then Exit While
         '
         Try
           _Bitrate = New BitRate
@@ -304,23 +304,23 @@ Public Class BoxSampleDescription
       End While
     End Sub
     '
-    Public Overrides Function Debug(Optional h As Integer = 0, Optional m As String = vbTab, Optional q As Char = " "c) As String
+    Public Overrides Function Debug(Optional Indent As Integer = 0, Optional IndentString As String = vbTab, Optional PaddChar As Char = " "c) As String
       Dim s As New Text.StringBuilder
-      s.AppendLine(MyBase.Debug(h, m, q))
-      h = h + 1
+      s.AppendLine(MyBase.Debug(Indent, IndentString, PaddChar))
+      Indent = Indent + 1
       If Not String.IsNullOrEmpty(_ContentEncoding) Then
-        s.AppendLine(JPEG.Indent(h, m) & "-Content encoding: " & q & _ContentEncoding)
+        s.AppendLine(JPEG.Indent(Indent, IndentString) & "-Content encoding: " & PaddChar & _ContentEncoding)
       End If
       If Not String.IsNullOrEmpty(_NameSpace) Then
-        s.AppendLine(JPEG.Indent(h, m) & "- NameSpace: " & q & _NameSpace)
+        s.AppendLine(JPEG.Indent(Indent, IndentString) & "- NameSpace: " & PaddChar & _NameSpace)
       End If
       If Not String.IsNullOrEmpty(_SchemaLocation) Then
-        s.AppendLine(JPEG.Indent(h, m) & "- Schema Location: " & q & _SchemaLocation)
+        s.AppendLine(JPEG.Indent(Indent, IndentString) & "- Schema Location: " & PaddChar & _SchemaLocation)
       End If
       If _Bitrate IsNot Nothing Then
-        s.AppendLine(_Bitrate.Debug(h, m, q))
+        s.AppendLine(_Bitrate.Debug(Indent, IndentString, PaddChar))
       End If
-      h = h - 1
+      Indent = Indent - 1
       Return s.ToString(0, s.Length - 2)
     End Function
     '
@@ -349,13 +349,13 @@ Public Class BoxSampleDescription
     Protected _MimeFormat As String 'The Mime type of the media metadata, represented in UTF-8 characters, terminated with a zero. Should follow the IETF standard RFC 6381. And This will allow more mime type...
     Protected _Bitrate As BitRate '(JPEG 2000 only, zero or one instance of this box)
     '
-    Public Sub New(ByVal h As BMFF, ByVal m As BoxContainer, ByVal Stream As IO.Stream, ByRef q As UInteger)
-      MyBase.New(h, m, Stream, "mett", q)
+    Public Sub New(ByVal Root As BMFF, ByVal Parent As BoxContainer, ByVal Stream As IO.Stream, ByRef Length As UInteger)
+      MyBase.New(Root, Parent, Stream, "mett", Length)
       '
-      While q > 0
+      While Length > 0
         'unlikely to be greater than the current size for this file, though sure it's not greater than 2Gb!
-        EnsureAvailable(Stream, q)
-        Dim buffer(q - 1) As Byte
+        EnsureAvailable(Stream, Length)
+        Dim buffer(Length - 1) As Byte
         Dim i As Integer = Stream.Read(buffer, 0, buffer.Length)
         Dim counter As Integer = 0
         '
@@ -364,7 +364,7 @@ Public Class BoxSampleDescription
         _MimeFormat = _Convert.getASCIIZ(buffer, counter)
         counter = counter + _MimeFormat.Length + 1
         '
-        If counter >= q Then Exit While
+        If counter >= Length Then Exit While
         Try
           _Bitrate = New BitRate
           _Bitrate.Read(buffer, counter)
@@ -376,20 +376,20 @@ Public Class BoxSampleDescription
       End While
     End Sub
     '
-    Public Overrides Function Debug(Optional h As Integer = 0, Optional m As String = vbTab, Optional q As Char = " "c) As String
+    Public Overrides Function Debug(Optional Indent As Integer = 0, Optional IndentString As String = vbTab, Optional PaddChar As Char = " "c) As String
       Dim s As New Text.StringBuilder
-      s.AppendLine(MyBase.Debug(h, m, q))
-      h = h + 1
+      s.AppendLine(MyBase.Debug(Indent, IndentString, PaddChar))
+      Indent = Indent + 1
       If Not String.IsNullOrEmpty(_ContentEncoding) Then
-        s.AppendLine(JPEG.Indent(h, m) & "-Content encoding: " & q & _ContentEncoding)
+        s.AppendLine(JPEG.Indent(Indent, IndentString) & "-Content encoding: " & PaddChar & _ContentEncoding)
       End If
       If Not String.IsNullOrEmpty(_MimeFormat) Then
-        s.AppendLine(JPEG.Indent(h, m) & "- Mime: " & q & _MimeFormat)
+        s.AppendLine(JPEG.Indent(Indent, IndentString) & "- Mime: " & PaddChar & _MimeFormat)
       End If
       If _Bitrate IsNot Nothing Then
-        s.AppendLine(_Bitrate.Debug(h, m, q))
+        s.AppendLine(_Bitrate.Debug(Indent, IndentString, PaddChar))
       End If
-      h = h - 1
+      Indent = Indent - 1
       Return s.ToString(0, s.Length - 2)
     End Function
     '
@@ -412,12 +412,12 @@ Public Class BoxSampleDescription
     Protected _TheLabel As BoxURI
     Protected _init As BoxURIInit
     '
-    Public Sub New(ByVal h As BMFF, ByVal m As BoxContainer, ByVal Stream As IO.Stream, ByVal q As UInt32)
-      MyBase.New(h, m, Stream, "ctts", q)
-      While q > 0
+    Public Sub New(ByVal Root As BMFF, ByVal Parent As BoxContainer, ByVal Stream As IO.Stream, ByVal Length As UInt32)
+      MyBase.New(Root, Parent, Stream, "ctts", Length)
+      While Length > 0
         'unlikely to be greater than the current size for this file, though sure it's not greater than 2Gb!
-        EnsureAvailable(Stream, q)
-        Dim buffer(q - 1) As Byte
+        EnsureAvailable(Stream, Length)
+        Dim buffer(Length - 1) As Byte
         Dim i As Integer = Stream.Read(buffer, 0, buffer.Length)
         Dim counter As Integer = 0
         Dim counterValue As UInteger
@@ -427,7 +427,7 @@ Public Class BoxSampleDescription
         counter = counter + 4
         sig = _Convert.getString(buffer, counter, 4) : counter = counter + 4
         If counterValue < 8 OrElse counterValue - 8 > buffer.Length - counter Then Exit While
-        _TheLabel = New BoxURI(h, Nothing, buffer, counter, counterValue)
+        _TheLabel = New BoxURI(Root, Nothing, buffer, counter, counterValue)
         counter = counter + CInt(counterValue) - 8
         '
         If counter >= buffer.Length Then Exit While
@@ -435,7 +435,7 @@ Public Class BoxSampleDescription
         counter = counter + 4
         sig = _Convert.getString(buffer, counter, 4) : counter = counter + 4
         If counterValue < 8 OrElse counterValue - 8 > buffer.Length - counter Then Exit While
-        _init = New BoxURIInit(h, Nothing, buffer, counter, counterValue)
+        _init = New BoxURIInit(Root, Nothing, buffer, counter, counterValue)
         counter = counter + CInt(counterValue) - 8
         If counter >= buffer.Length Then Exit While
         '
@@ -445,18 +445,18 @@ Public Class BoxSampleDescription
       '
     End Sub
     '
-    Public Overrides Function Debug(Optional h As Integer = 0, Optional m As String = vbTab, Optional q As Char = " "c) As String
+    Public Overrides Function Debug(Optional Indent As Integer = 0, Optional IndentString As String = vbTab, Optional PaddChar As Char = " "c) As String
       Dim s As New Text.StringBuilder
-      s.AppendLine(MyBase.Debug(h, m, q))
-      h = h + 1
+      s.AppendLine(MyBase.Debug(Indent, IndentString, PaddChar))
+      Indent = Indent + 1
       If _TheLabel IsNot Nothing Then
-        s.AppendLine(_TheLabel.Debug(h, m, q))
+        s.AppendLine(_TheLabel.Debug(Indent, IndentString, PaddChar))
       End If
       If _init IsNot Nothing Then
-        s.AppendLine(_init.Debug(h, m, q))
+        s.AppendLine(_init.Debug(Indent, IndentString, PaddChar))
       End If
       '
-      h = h - 1
+      Indent = Indent - 1
       Return s.ToString(0, s.Length - 2)
     End Function
     '
@@ -489,8 +489,8 @@ Public Class BoxSampleDescription
     '
     Protected _NestedBoxes As New List(Of Box)
     '
-    Public Sub New(ByVal h As BMFF, ByVal m As BoxContainer, ByVal Stream As IO.Stream, ByVal q As String, ByVal t As UInt32)
-      MyBase.New(h, m, Stream, q, t)
+    Public Sub New(ByVal Root As BMFF, ByVal Parent As BoxContainer, ByVal Stream As IO.Stream, ByVal BoxType As String, ByVal Length As UInt32)
+      MyBase.New(Root, Parent, Stream, BoxType, Length)
       '
       _Width = _Convert.getUShort(_Data, 16)
       _Height = _Convert.getUShort(_Data, 18)
@@ -529,7 +529,7 @@ Public Class BoxSampleDescription
         Dim [ctype] As String = System.Text.Encoding.ASCII.GetString(_Data, counter, 4)
         counter = counter + 4
         If csize < 8 OrElse csize - 8 > _Data.Length - counter Then Exit While
-        Dim newBox As BoxSampleEntry = New BoxSampleEntry(h, Nothing, _Data, counter, [ctype], csize)
+        Dim newBox As BoxSampleEntry = New BoxSampleEntry(Root, Nothing, _Data, counter, [ctype], csize)
         counter = counter + CInt(csize - 8)
         If newBox IsNot Nothing Then
           _NestedBoxes.Add(newBox)
@@ -538,20 +538,20 @@ Public Class BoxSampleDescription
       '
     End Sub
     '
-    Public Overrides Function FindBox(ByVal h As String, ByVal FindIndex As Integer, ByVal m As Integer, Optional ByRef q As Integer = -1, Optional ByVal t As Integer = 0) As Box
+    Public Overrides Function FindBox(ByVal BoxID As String, ByVal FindIndex As Integer, ByVal ToDepth As Integer, Optional ByRef _BoxIndex As Integer = -1, Optional ByVal _CurrentDepth As Integer = 0) As Box
       For w As Integer = 0 To _NestedBoxes.Count - 1
-        If _NestedBoxes(w).BoxType = h Then
-          q = q + 1
-          If q = FindIndex Then Return _NestedBoxes(w)
+        If _NestedBoxes(w).BoxType = BoxID Then
+          _BoxIndex = _BoxIndex + 1
+          If _BoxIndex = FindIndex Then Return _NestedBoxes(w)
         End If
       Next
       '
-      If m < 0 OrElse m > t Then
+      If ToDepth < 0 OrElse ToDepth > _CurrentDepth Then
         Dim tmpBox As Box
         For w As Integer = 0 To _NestedBoxes.Count - 1
           tmpBox = _NestedBoxes(w)
           If tmpBox.IsContainer Then
-            tmpBox = CType(tmpBox, BoxContainer).FindBox(h, FindIndex, m, q, t + 1)
+            tmpBox = CType(tmpBox, BoxContainer).FindBox(BoxID, FindIndex, ToDepth, _BoxIndex, _CurrentDepth + 1)
             If tmpBox IsNot Nothing Then
               Return tmpBox
             End If
@@ -561,25 +561,25 @@ Public Class BoxSampleDescription
       Return Nothing
     End Function
     '
-    Public Overrides Function Debug(Optional h As Integer = 0, Optional m As String = vbTab, Optional q As Char = " "c) As String
+    Public Overrides Function Debug(Optional Indent As Integer = 0, Optional IndentString As String = vbTab, Optional PaddChar As Char = " "c) As String
       Dim s As New Text.StringBuilder
-      s.AppendLine(MyBase.Debug(h, m, q))
-      h = h + 1
-      s.AppendLine(JPEG.Indent(h, m) & "- Width: " & q & CUInt(_Width))
-      s.AppendLine(JPEG.Indent(h, m) & "- Height: " & q & CUInt(_Height))
-      s.AppendLine(JPEG.Indent(h, m) & "- Horizontal Res.: " & q & _HorizontalResolution)
-      s.AppendLine(JPEG.Indent(h, m) & "- Vertical Res.: " & q & _VerticalResolution)
-      s.AppendLine(JPEG.Indent(h, m) & "- Frame count: " & q & CUInt(_FrameCount))
-      s.AppendLine(JPEG.Indent(h, m) & "- Compressor: " & q & _CompressorName)
-      s.AppendLine(JPEG.Indent(h, m) & "- Depth: " & q & CUInt(_Depth))
-      s.AppendLine(JPEG.Indent(h, m) & "- Data bytes: " & _NestedBoxes.Count)
-      h = h + 1
+      s.AppendLine(MyBase.Debug(Indent, IndentString, PaddChar))
+      Indent = Indent + 1
+      s.AppendLine(JPEG.Indent(Indent, IndentString) & "- Width: " & PaddChar & CUInt(_Width))
+      s.AppendLine(JPEG.Indent(Indent, IndentString) & "- Height: " & PaddChar & CUInt(_Height))
+      s.AppendLine(JPEG.Indent(Indent, IndentString) & "- Horizontal Res.: " & PaddChar & _HorizontalResolution)
+      s.AppendLine(JPEG.Indent(Indent, IndentString) & "- Vertical Res.: " & PaddChar & _VerticalResolution)
+      s.AppendLine(JPEG.Indent(Indent, IndentString) & "- Frame count: " & PaddChar & CUInt(_FrameCount))
+      s.AppendLine(JPEG.Indent(Indent, IndentString) & "- Compressor: " & PaddChar & _CompressorName)
+      s.AppendLine(JPEG.Indent(Indent, IndentString) & "- Depth: " & PaddChar & CUInt(_Depth))
+      s.AppendLine(JPEG.Indent(Indent, IndentString) & "- Data bytes: " & _NestedBoxes.Count)
+      Indent = Indent + 1
       For i As Integer = 0 To _NestedBoxes.Count - 1
         Dim tmpBox As Box = _NestedBoxes(i)
-        s.AppendLine(JPEG.Indent(h, m) & tmpBox.BoxType & ")" & tmpBox.Length & "(")
+        s.AppendLine(JPEG.Indent(Indent, IndentString) & tmpBox.BoxType & ")" & tmpBox.Length & "(")
         tmpBox = Nothing
       Next
-      h = h - 2
+      Indent = Indent - 2
       Return s.ToString(0, s.Length - 2)
     End Function
     '
@@ -628,21 +628,21 @@ Public Class BoxSampleDescription
     Protected _SampleSize As UInt16
     'depends on the codec, The Codec Specific Box (for example the Elementary Stream Descriptor, 'esds') is mandatory.. 
     'In the future, audio samples may represent more than one frame, in the same way as may video samples. 
-    Public Sub New(ByVal h As BMFF, ByVal m As BoxContainer, ByVal Stream As IO.Stream, ByVal q As String, ByVal t As UInt32)
-      MyBase.New(h, m, Stream, q, t)
+    Public Sub New(ByVal Root As BMFF, ByVal Parent As BoxContainer, ByVal Stream As IO.Stream, ByVal BoxType As String, ByVal Length As UInt32)
+      MyBase.New(Root, Parent, Stream, BoxType, Length)
       '
       _ChannelCount = _Convert.getUShort(_Data, 8)
       _SampleSize = _Convert.getUShort(_Data, 10)
       '
     End Sub
     '
-    Public Overrides Function Debug(Optional h As Integer = 0, Optional m As String = vbTab, Optional q As Char = " "c) As String
+    Public Overrides Function Debug(Optional Indent As Integer = 0, Optional IndentString As String = vbTab, Optional PaddChar As Char = " "c) As String
       Dim s As New Text.StringBuilder
-      s.AppendLine(MyBase.Debug(h, m, q))
-      h = h + 1
-      s.AppendLine(JPEG.Indent(h, m) & "- ChannelCount: " & q & CUInt(_ChannelCount))
-      s.AppendLine(JPEG.Indent(h, m) & "- SampleSize: " & q & CUInt(_SampleSize))
-      h = h - 1
+      s.AppendLine(MyBase.Debug(Indent, IndentString, PaddChar))
+      Indent = Indent + 1
+      s.AppendLine(JPEG.Indent(Indent, IndentString) & "- ChannelCount: " & PaddChar & CUInt(_ChannelCount))
+      s.AppendLine(JPEG.Indent(Indent, IndentString) & "- SampleSize: " & PaddChar & CUInt(_SampleSize))
+      Indent = Indent - 1
       Return s.ToString(0, s.Length - 2)
     End Function
     '
@@ -662,17 +662,17 @@ Public Class BoxSampleDescription
   Public Class BoxSampleEntryMeta
     Inherits BoxSampleEntry
     '
-    Public Sub New(ByVal h As BMFF, ByVal m As BoxContainer, ByVal Stream As IO.Stream, ByVal q As String, ByVal t As UInt32)
-      MyBase.New(h, m, Stream, q, t)
+    Public Sub New(ByVal Root As BMFF, ByVal Parent As BoxContainer, ByVal Stream As IO.Stream, ByVal BoxType As String, ByVal Length As UInt32)
+      MyBase.New(Root, Parent, Stream, BoxType, Length)
       '
     End Sub
     '
-    Public Overrides Function Debug(Optional h As Integer = 0, Optional m As String = vbTab, Optional q As Char = " "c) As String
+    Public Overrides Function Debug(Optional Indent As Integer = 0, Optional IndentString As String = vbTab, Optional PaddChar As Char = " "c) As String
       Dim s As New Text.StringBuilder
-      s.AppendLine(MyBase.Debug(h, m, q))
-      h = h + 1
+      s.AppendLine(MyBase.Debug(Indent, IndentString, PaddChar))
+      Indent = Indent + 1
       '
-      h = h - 1
+      Indent = Indent - 1
       Return s.ToString(0, s.Length - 2)
     End Function
     '
