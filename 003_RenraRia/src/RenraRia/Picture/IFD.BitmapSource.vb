@@ -168,7 +168,7 @@ DecodeStrips:
                         ' NewSubFileType 0 marks the page as a primary full-resolution image.
                         ' SubIFDs is removed so the written page carries no child directory
                         ' pointers.
-                        tempTiff.Page(0).TagAdd(ExifTag.NewSubFileType, 0, CType(0, TIFF_IFDType))
+                        tempTiff.Page(0).TagAdd(ExifTag.NewSubFileType, 0, TIFF_IFDType.Unknown)
                         tempTiff.Page(0).TagDelete(ExifTag.SubIFDs)
                         Using TempStream As System.IO.Stream = tempTiff.Data().Stream()
                             Try

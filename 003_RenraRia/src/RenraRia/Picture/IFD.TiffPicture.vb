@@ -338,7 +338,7 @@ DecodeAsTiff:
                     Try
                         Dim x As Tiff = New Tiff()
                         x.ReplaceRootIFD(Me, If(String.IsNullOrEmpty(Me.mv_LocalByteOrder), Me.ByteOrder, Me.mv_LocalByteOrder))
-                        x.Page(0).TagAdd(ExifTag.NewSubFileType, 0, CType(0, TIFF_IFDType))
+                        x.Page(0).TagAdd(ExifTag.NewSubFileType, 0, TIFF_IFDType.Unknown)
                         Using memStream As Stream = x.Data().Stream
                             Try
                                 Using newImage As Image = Image.FromStream(memStream, Me.Root.UseICCProfile)

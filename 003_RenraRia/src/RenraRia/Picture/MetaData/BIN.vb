@@ -57,9 +57,9 @@ Namespace RenraRia.Picture.MetaData
             Return True
         End Function
 
-        Public Sub SetData(h As Binary)
-            If h IsNot Nothing Then
-                _aData = h
+        Public Sub SetData(Data As Binary)
+            If Data IsNot Nothing Then
+                _aData = Data
                 If Not String.IsNullOrEmpty(_ByteOrder) Then _aData.ByteOrder = _ByteOrder
             End If
         End Sub
@@ -87,85 +87,85 @@ Namespace RenraRia.Picture.MetaData
 
         ''' <summary> Get the specific Tag Number at the given index. </summary>
         ''' <returns>ExifTag</returns>
-        Default Public ReadOnly Property Tag(h As Integer) As ExifTag
+        Default Public ReadOnly Property Tag(Index As Integer) As ExifTag
             Get
-                If h > -1 AndAlso h < _aTags.Count Then Return _aTags(h).Tag
+                If Index > -1 AndAlso Index < _aTags.Count Then Return _aTags(Index).Tag
                 Return ExifTag.VersionID
             End Get
         End Property
 
         ''' <summary> Get the specific Tag Type at the given index. </summary>
         ''' <returns>TIFF_IFDType</returns>
-        Public ReadOnly Property ValueType(h As Integer) As TIFF_IFDType
+        Public ReadOnly Property ValueType(Index As Integer) As TIFF_IFDType
             Get
-                If h > -1 AndAlso h < _aTags.Count Then Return _aTags(h).ValueType
+                If Index > -1 AndAlso Index < _aTags.Count Then Return _aTags(Index).ValueType
                 Return TIFF_IFDType.Unknown
             End Get
         End Property
         ''' <summary> Get the specific Tag Type at the given index. </summary>
         ''' <returns>String</returns>
-        Public ReadOnly Property ValueTypeStr(h As Integer) As String
+        Public ReadOnly Property ValueTypeStr(Index As Integer) As String
             Get
-                If h > -1 AndAlso h < _aTags.Count Then Return _aTags(h).ValueType.ToString
-                Return CType(CUShort(0), TIFF_IFDType).ToString
+                If Index > -1 AndAlso Index < _aTags.Count Then Return _aTags(Index).ValueType.ToString
+                Return TIFF_IFDType.Unknown.ToString
             End Get
         End Property
         ''' <summary> Get offset of Tag within source file at the given index. </summary>
         ''' <returns>Integer</returns>
-        Public ReadOnly Property DataOffset(h As Integer) As Integer
+        Public ReadOnly Property DataOffset(Index As Integer) As Integer
             Get
-                If h > -1 AndAlso h < _aTags.Count Then Return _aTags(h).Tag + _lOffset
+                If Index > -1 AndAlso Index < _aTags.Count Then Return _aTags(Index).Tag + _lOffset
                 Return 0
             End Get
         End Property
         ''' <summary> Get the number of Values of specific Tag at the given index. </summary>
         ''' <remarks>Some Types can have more than one values.</remarks>
         ''' <returns>Uinteger</returns>
-        Public ReadOnly Property Length(h As Integer) As UInteger
+        Public ReadOnly Property Length(Index As Integer) As UInteger
             Get
-                If h > -1 AndAlso h < _aTags.Count Then Return _aTags(h).Length
+                If Index > -1 AndAlso Index < _aTags.Count Then Return _aTags(Index).Length
                 Return 0
             End Get
         End Property
         ''' <summary> Get offset of Value of specific Tag at the given index within source file. </summary>
         ''' <returns>Integer</returns>
-        Public ReadOnly Property ValueOffset(h As Integer) As Integer
+        Public ReadOnly Property ValueOffset(Index As Integer) As Integer
             Get
-                If h > -1 And h < _aTags.Count Then Return _aTags(h).Tag + _lOffset
+                If Index > -1 And Index < _aTags.Count Then Return _aTags(Index).Tag + _lOffset
                 Return 0
             End Get
         End Property
         ''' <summary> Get the Value of specific Tag at the given index. </summary>
-        Public ReadOnly Property Value(h As Integer) As Object
+        Public ReadOnly Property Value(Index As Integer) As Object
             Get
-                If h > -1 And h < _aTags.Count Then Return ValueSpecial(h, _aTags(h).ValueType)
+                If Index > -1 And Index < _aTags.Count Then Return ValueSpecial(Index, _aTags(Index).ValueType)
                 Return Nothing
             End Get
         End Property
         ''' <summary> Get the Special Value </summary>
-        ''' <param name="h">Given TagIndex</param>
-        ''' <param name="t">Returntype</param>
-        Public ReadOnly Property ValueSpecial(h As Integer, t As TIFF_IFDType) As Object
+        ''' <param name="Index">Given TagIndex</param>
+        ''' <param name="ReturnType">Returntype</param>
+        Public ReadOnly Property ValueSpecial(Index As Integer, ReturnType As TIFF_IFDType) As Object
             Get
-                If h > -1 And h < _aTags.Count Then
-                    Dim y As Integer = _aTags(h).Tag + _lOffset
-                    Select Case t
-                        Case CType(0, TIFF_IFDType), CType(7, TIFF_IFDType)
-                            If y + CInt(_aTags(h).Length) >= _aData.Count Then
+                If Index > -1 And Index < _aTags.Count Then
+                    Dim y As Integer = _aTags(Index).Tag + _lOffset
+                    Select Case ReturnType
+                        Case TIFF_IFDType.Unknown, TIFF_IFDType.UNDEFINED
+                            If y + CInt(_aTags(Index).Length) >= _aData.Count Then
                                 Return _aData.getByteArray(y, -1)
                             Else
-                                Return _aData.getByteArray(y, CInt(_aTags(h).Length))
+                                Return _aData.getByteArray(y, CInt(_aTags(Index).Length))
                             End If
 
-                        Case CType(2, TIFF_IFDType), CType(1, TIFF_IFDType)
-                            If y + CInt(_aTags(h).Length) >= _aData.Count Then
+                        Case TIFF_IFDType.ASCIIZ, TIFF_IFDType.BYTE
+                            If y + CInt(_aTags(Index).Length) >= _aData.Count Then
                                 Return Split(_aData.getString(y, -1), vbNullChar, 2)(0)
                             Else
-                                Return Split(_aData.getString(y, CInt(_aTags(h).Length)), vbNullChar, 2)(0)
+                                Return Split(_aData.getString(y, CInt(_aTags(Index).Length)), vbNullChar, 2)(0)
                             End If
 
-                        Case CType(3, TIFF_IFDType)
-                            Dim re(_aTags(h).Length - 1) As UShort
+                        Case TIFF_IFDType.SHORT
+                            Dim re(_aTags(Index).Length - 1) As UShort
                             For i = 0 To re.GetUpperBound(0)
                                 If y > _aData.Count - 2 Then Exit For
                                 re(i) = _aData.getUShort(y)
@@ -173,59 +173,59 @@ Namespace RenraRia.Picture.MetaData
                             Next
                             Return re
 
-                        Case CType(4, TIFF_IFDType)
-                            Dim re(_aTags(h).Length - 1) As UInteger
+                        Case TIFF_IFDType.LONG
+                            Dim re(_aTags(Index).Length - 1) As UInteger
                             For i = 0 To re.GetUpperBound(0)
                                 If y > _aData.Count - 4 Then Exit For
                                 re(i) = _aData.getUInteger(y) : y += 4
                             Next
                             Return re
 
-                        Case CType(5, TIFF_IFDType)
-                            Dim re(_aTags(h).Length - 1) As Bruch_UINT
+                        Case TIFF_IFDType.RATIONAL
+                            Dim re(_aTags(Index).Length - 1) As Bruch_UINT
                             For i = 0 To re.GetUpperBound(0)
                                 If y > _aData.Count - 8 Then Exit For
                                 re(i) = New Bruch_UINT(_aData.getUInteger(y), _aData.getUInteger(y + 4)) : y += 8
                             Next
                             Return re
 
-                        Case CType(6, TIFF_IFDType)
-                            Dim re(_aTags(h).Length - 1) As SByte
+                        Case TIFF_IFDType.SBYTE
+                            Dim re(_aTags(Index).Length - 1) As SByte
                             For i = 0 To re.GetUpperBound(0)
                                 If y > _aData.Count - 1 Then Exit For
                                 re(i) = _aData.getSByte(y) : y += 1
                             Next
                             Return re
 
-                        Case CType(9, TIFF_IFDType)
-                            Dim re(_aTags(h).Length - 1) As Short
+                        Case TIFF_IFDType.SLONG
+                            Dim re(_aTags(Index).Length - 1) As Short
                             For i = 0 To re.GetUpperBound(0)
                                 If y > _aData.Count - 2 Then Exit For
                                 re(i) = _aData.getShort(y) : y += 2
                             Next
                             Return re
 
-                        Case CType(8, TIFF_IFDType)
-                            Dim re(_aTags(h).Length - 1) As Integer
+                        Case TIFF_IFDType.SSHORT
+                            Dim re(_aTags(Index).Length - 1) As Integer
                             For i = 0 To re.GetUpperBound(0)
                                 If y > _aData.Count - 4 Then Exit For
                                 re(i) = _aData.getInteger(y) : y += 4
                             Next
                             Return re
 
-                        Case CType(10, TIFF_IFDType)
-                            Dim re(_aTags(h).Length - 1) As Bruch_INT
+                        Case TIFF_IFDType.SRATIONAL
+                            Dim re(_aTags(Index).Length - 1) As Bruch_INT
                             For i = 0 To re.GetUpperBound(0)
                                 If y > _aData.Count - 8 Then Exit For
                                 re(i) = New Bruch_INT(_aData.getInteger(y), _aData.getInteger(y + 4)) : y += 8
                             Next
                             Return re
 
-                        Case CType(11, TIFF_IFDType)
-                            If y + CInt(_aTags(h).Length) >= _aData.Count Then
+                        Case TIFF_IFDType.FLOAT
+                            If y + CInt(_aTags(Index).Length) >= _aData.Count Then
                                 Return _aData.getString(y, -1)
                             Else
-                                Return _aData.getString(y, CInt(_aTags(h).Length))
+                                Return _aData.getString(y, CInt(_aTags(Index).Length))
                             End If
                     End Select
                 End If
@@ -286,16 +286,16 @@ Namespace RenraRia.Picture.MetaData
         ''' <summary> Get the number of values of specific Tag. </summary>
         ''' <remarks>Some Types can have more than one values.</remarks>
         ''' <returns>Integer</returns>
-        Public Function TagLength(h As ExifTag) As Integer Implements UNI_IFD.TagLength
-            Dim p As Integer = _aTags.FindIndex(Function(tt As FastTag) tt.Tag = h)
+        Public Function TagLength(TagNr As ExifTag) As Integer Implements UNI_IFD.TagLength
+            Dim p As Integer = _aTags.FindIndex(Function(tt As FastTag) tt.Tag = TagNr)
             If p <> -1 Then Return CType(_aTags(p).Length, Integer)
             Return 0
         End Function
         ''' <summary> Get the number of values of specific Tag. </summary>
         ''' <remarks>Some Types can have more than one values.</remarks>
         ''' <returns>Integer</returns>
-        Public Function TagLength(h As Integer) As Integer Implements UNI_IFD.TagLength
-            Dim p As Integer = _aTags.FindIndex(Function(tt As FastTag) CInt(tt.Tag) = h)
+        Public Function TagLength(TagNr As Integer) As Integer Implements UNI_IFD.TagLength
+            Dim p As Integer = _aTags.FindIndex(Function(tt As FastTag) CInt(tt.Tag) = TagNr)
             If p <> -1 Then Return CType(_aTags(p).Length, Integer)
             Return 0
         End Function
