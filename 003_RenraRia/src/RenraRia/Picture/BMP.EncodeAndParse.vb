@@ -9,14 +9,14 @@ Namespace RenraRia.Picture
     Partial Public Class BMP
         Implements MetaPicture
 
-        Function EncodeUncompressedFull(h As Bitmap) As Binary
+        Function EncodeUncompressedFull(Source As Bitmap) As Binary
 
             Dim FH As New FileHeader
             Dim IH As BitmapInfoHeader = Nothing
             Dim Palette() As Byte
             Dim PIdx As Integer
             Dim nb As Binary
-            Dim R As New Rectangle(0, 0, h.Width, h.Height)
+            Dim R As New Rectangle(0, 0, Source.Width, Source.Height)
             Dim Data As Imaging.BitmapData = Nothing
             Dim BMi As Bitmap
             Dim GR As Graphics
@@ -32,7 +32,7 @@ Namespace RenraRia.Picture
             If _ICCData IsNot Nothing Then
                 IH = New BitmapInfoHeaderV5
             End If
-            Select Case h.PixelFormat
+            Select Case Source.PixelFormat
                 Case PixelFormat.Format24bppRgb
                     If IH Is Nothing Then IH = New BitmapInfoHeader
                     IH.BitsPerPixel = 24
@@ -47,16 +47,16 @@ Namespace RenraRia.Picture
                         .BlueChannelBitMask = &HFFUI
                     End With
                 Case PixelFormat.Format32bppRgb
-                    BMi = New Bitmap(h.Width, h.Height, PixelFormat.Format24bppRgb)
-                    BMi.SetResolution(h.HorizontalResolution, h.VerticalResolution)
+                    BMi = New Bitmap(Source.Width, Source.Height, PixelFormat.Format24bppRgb)
+                    BMi.SetResolution(Source.HorizontalResolution, Source.VerticalResolution)
                     GR = Graphics.FromImage(BMi)
                     Try
-                        GR.DrawImage(h, R, R, GraphicsUnit.Pixel)
+                        GR.DrawImage(Source, R, R, GraphicsUnit.Pixel)
                     Finally
                         If GR IsNot Nothing Then GR.Dispose()
                     End Try
                     If IH Is Nothing Then IH = New BitmapInfoHeader
-                    h = BMi
+                    Source = BMi
                     IH.BitsPerPixel = 24
                     E = True
                 Case PixelFormat.Format16bppRgb555
@@ -100,22 +100,22 @@ Namespace RenraRia.Picture
                     Return Nothing
             End Select
 
-            IH.Width = h.Width
-            IH.Height = h.Height
+            IH.Width = Source.Width
+            IH.Height = Source.Height
             If _DPI IsNot Nothing Then
                 _DPI.ConvertTo(DPIUnit.DPCM)
                 IH.XPixelPerMeter = CInt(_DPI.XResolution.ToDouble * 100)
                 IH.YPixelPerMeter = CInt(_DPI.YResolution.ToDouble * 100)
             Else
-                IH.XPixelPerMeter = CInt(h.HorizontalResolution / 0.0254)
-                IH.YPixelPerMeter = CInt(h.VerticalResolution / 0.0254)
+                IH.XPixelPerMeter = CInt(Source.HorizontalResolution / 0.0254)
+                IH.YPixelPerMeter = CInt(Source.VerticalResolution / 0.0254)
             End If
             IH.Planes = 1
 
             ReDim Palette((IH.PaletteColorCount << 2) - 1)
             PIdx = 0
-            If h.Palette IsNot Nothing Then
-                With h.Palette
+            If Source.Palette IsNot Nothing Then
+                With Source.Palette
                     For I = 0 To IH.PaletteColorCount - 1
                         Array.Copy(BitConverter.GetBytes(.Entries(I).ToArgb), 0, Palette, PIdx, 3)
                         PIdx += 4
@@ -130,8 +130,8 @@ Namespace RenraRia.Picture
             nb = New Binary(Nothing)
             Try
                 System.Threading.Thread.BeginCriticalRegion()
-                Data = h.LockBits(R, ImageLockMode.ReadOnly, h.PixelFormat)
-                ST = Data.Stride * Math.Abs(h.Height)
+                Data = Source.LockBits(R, ImageLockMode.ReadOnly, Source.PixelFormat)
+                ST = Data.Stride * Math.Abs(Source.Height)
                 IH.ImageSize = ST
                 S += ST
 
@@ -173,7 +173,7 @@ Namespace RenraRia.Picture
                 IP = Data.Scan0
                 S = Data.Stride
                 LinePos = dPos + ST - S
-                For PIdx = 0 To h.Height - 1
+                For PIdx = 0 To Source.Height - 1
                     Marshal.Copy(IP, F, LinePos, S)
                     LinePos -= S
                     IP += S
@@ -185,10 +185,10 @@ Namespace RenraRia.Picture
                     _ICCData.WriteToByteArray(F, dPos, 0, _ICCData.Count)
                 End If
             Finally
-                h.UnlockBits(Data)
+                Source.UnlockBits(Data)
                 System.Threading.Thread.EndCriticalRegion()
                 If E Then
-                    h.Dispose()
+                    Source.Dispose()
                 End If
             End Try
 
@@ -199,7 +199,7 @@ Namespace RenraRia.Picture
             Return nb
         End Function
 
-        Public Function Parse(h As Binary) As Boolean
+        Public Function Parse(Data As Binary) As Boolean
 
             Dim w As Integer = 0
             Dim P As Integer = 0
@@ -210,12 +210,12 @@ Namespace RenraRia.Picture
             Dim PinHandle As GCHandle
 
             Val = 0
-            If h.getString(0, 2) = "BM" Then
+            If Data.getString(0, 2) = "BM" Then
                 Val = 14
             End If
 
             ' The file header is the first 14 bytes; the info header follows it.
-            Ar = h.getByteArray(0, 14)
+            Ar = Data.getByteArray(0, 14)
 
             Try
                 PinHandle = GCHandle.Alloc(Ar, GCHandleType.Pinned)
@@ -230,7 +230,7 @@ Namespace RenraRia.Picture
             End Try
 
             _InfoHeader = New BitmapInfoHeaderCore
-            _InfoHeader.InfoHeaderSize = h.getUInteger(Val)
+            _InfoHeader.InfoHeaderSize = Data.getUInteger(Val)
 
             Select Case _InfoHeader.Type
                 Case BitmapInfoHeaderCore.InfoType.Windows2
@@ -249,16 +249,16 @@ Namespace RenraRia.Picture
                     _InfoHeader = New BitmapInfoHeaderV5
             End Select
 
-            _InfoHeader.Read(h, Val)
+            _InfoHeader.Read(Data, Val)
 
             If _InfoHeader.Type = BitmapInfoHeaderCore.InfoType.Windows3 Then
                 Select Case CType(_InfoHeader, BitmapInfoHeader).Compression
                     Case BitmapCompressionMode.BitFields
                         _InfoHeader = New BitmapInfoHeaderAdobe2
-                        _InfoHeader.Read(h, Val)
+                        _InfoHeader.Read(Data, Val)
                     Case BitmapCompressionMode.AlphaBitFields
                         _InfoHeader = New BitmapInfoHeaderAdobe3
-                        _InfoHeader.Read(h, Val)
+                        _InfoHeader.Read(Data, Val)
                 End Select
             End If
 
@@ -290,7 +290,7 @@ Namespace RenraRia.Picture
             End Select
 
             Dim PaletteEntrySize As Integer = If(_InfoHeader.Type = BitmapInfoHeaderCore.InfoType.Windows2, 3, 4)
-            Dim PaletteEntriesAvailable As Long = Math.Max(0L, (CLng(h.Count) - (CLng(Val) + CLng(_InfoHeader.DefaultSize))) \ PaletteEntrySize)
+            Dim PaletteEntriesAvailable As Long = Math.Max(0L, (CLng(Data.Count) - (CLng(Val) + CLng(_InfoHeader.DefaultSize))) \ PaletteEntrySize)
             If P < 0 Then
                 P = 0
             ElseIf P > PaletteEntriesAvailable Then
@@ -303,12 +303,12 @@ Namespace RenraRia.Picture
                 Dim offset As Integer = Val + CInt(_InfoHeader.DefaultSize)
                 Dim A As Integer
                 For A = 0 To P - 1
-                    h.WriteToByteArray(Buff, 0, offset, 3)
+                    Data.WriteToByteArray(Buff, 0, offset, 3)
                     offset += 3
                     _Palette(A) = BitConverter.ToInt32(Buff, 0)
                 Next
             Else
-                _Palette = h.getIntegerArray(Val + CInt(_InfoHeader.DefaultSize), P)
+                _Palette = Data.getIntegerArray(Val + CInt(_InfoHeader.DefaultSize), P)
             End If
 
             V = 0
@@ -317,20 +317,20 @@ Namespace RenraRia.Picture
                 With CType(_InfoHeader, BitmapInfoHeaderV5)
                     If .ICCProfileSize > 0 Then
                         Dim ICCStart As Long = CLng(.ICCProfileOffset) + Val
-                        If ICCStart >= 0 AndAlso ICCStart + CLng(.ICCProfileSize) <= CLng(h.Count) Then
+                        If ICCStart >= 0 AndAlso ICCStart + CLng(.ICCProfileSize) <= CLng(Data.Count) Then
                             V = CInt(ICCStart)
-                            _ICCData = h.getSubBinary(V, .ICCProfileSize)
+                            _ICCData = Data.getSubBinary(V, .ICCProfileSize)
                         End If
                     End If
                 End With
             End If
 
-            If CLng(_FileHeader.Offset) < 0 OrElse CLng(_FileHeader.Offset) > CLng(h.Count) Then
+            If CLng(_FileHeader.Offset) < 0 OrElse CLng(_FileHeader.Offset) > CLng(Data.Count) Then
                 _ImageData = New Binary(Nothing)
             ElseIf V > _FileHeader.Offset Then
-                _ImageData = h.getSubBinary(_FileHeader.Offset, V - _FileHeader.Offset)
+                _ImageData = Data.getSubBinary(_FileHeader.Offset, V - _FileHeader.Offset)
             Else
-                _ImageData = h.getSubBinary(_FileHeader.Offset)
+                _ImageData = Data.getSubBinary(_FileHeader.Offset)
             End If
 
             V = _InfoHeader.Stride * _InfoHeader.Height

@@ -17,17 +17,17 @@ Partial Public Class BMP
         Public Offset As Int32
 
         ''' <summary>
-        ''' Writes the header at the start of 'h' (little endian).
+        ''' Writes the header at the start of 'Data' (little endian).
         ''' </summary>
-        Public Sub Write(h As Binary)
+        Public Sub Write(Data As Binary)
             Dim b(13) As Byte
             Array.Copy(BitConverter.GetBytes(Signature), 0, b, 0, 2)
             Array.Copy(BitConverter.GetBytes(FileSize), 0, b, 2, 4)
             Array.Copy(BitConverter.GetBytes(Reserved1), 0, b, 6, 2)
             Array.Copy(BitConverter.GetBytes(Reserved2), 0, b, 8, 2)
             Array.Copy(BitConverter.GetBytes(Offset), 0, b, 10, 4)
-            If h.Count < 14 Then h.Resize(14)
-            h.setByteArray(0, b, 14)
+            If Data.Count < 14 Then Data.Resize(14)
+            Data.setByteArray(0, b, 14)
         End Sub
     End Class
 
@@ -173,30 +173,30 @@ Partial Public Class BMP
         End Property
 
         ''' <summary>
-        ''' Reads the header at 'Offset' of 'h' (little endian).
+        ''' Reads the header at 'Offset' of 'Data' (little endian).
         ''' </summary>
-        Public Overridable Sub Read(h As Binary, Offset As Integer)
-            InfoHeaderSize = BitConverter.ToUInt32(h.getByteArray(Offset, 4), 0)
+        Public Overridable Sub Read(Data As Binary, Offset As Integer)
+            InfoHeaderSize = BitConverter.ToUInt32(Data.getByteArray(Offset, 4), 0)
             If InfoHeaderSize = 12UI Then
-                Width = BitConverter.ToInt16(h.getByteArray(Offset + 4, 2), 0)
-                Height = BitConverter.ToInt16(h.getByteArray(Offset + 6, 2), 0)
-                Planes = BitConverter.ToInt16(h.getByteArray(Offset + 8, 2), 0)
-                BitsPerPixel = BitConverter.ToInt16(h.getByteArray(Offset + 10, 2), 0)
+                Width = BitConverter.ToInt16(Data.getByteArray(Offset + 4, 2), 0)
+                Height = BitConverter.ToInt16(Data.getByteArray(Offset + 6, 2), 0)
+                Planes = BitConverter.ToInt16(Data.getByteArray(Offset + 8, 2), 0)
+                BitsPerPixel = BitConverter.ToInt16(Data.getByteArray(Offset + 10, 2), 0)
             Else
-                Width = BitConverter.ToInt32(h.getByteArray(Offset + 4, 4), 0)
-                Height = BitConverter.ToInt32(h.getByteArray(Offset + 8, 4), 0)
-                Planes = BitConverter.ToInt16(h.getByteArray(Offset + 12, 2), 0)
-                BitsPerPixel = BitConverter.ToInt16(h.getByteArray(Offset + 14, 2), 0)
+                Width = BitConverter.ToInt32(Data.getByteArray(Offset + 4, 4), 0)
+                Height = BitConverter.ToInt32(Data.getByteArray(Offset + 8, 4), 0)
+                Planes = BitConverter.ToInt16(Data.getByteArray(Offset + 12, 2), 0)
+                BitsPerPixel = BitConverter.ToInt16(Data.getByteArray(Offset + 14, 2), 0)
             End If
         End Sub
 
         ''' <summary>
-        ''' Writes the header at 'Offset' of 'h' (little endian).
+        ''' Writes the header at 'Offset' of 'Data' (little endian).
         ''' </summary>
-        Public Sub Write(h As Binary, Offset As Integer)
+        Public Sub Write(Data As Binary, Offset As Integer)
             Dim b() As Byte = ToBytes()
-            If h.Count < Offset + b.Length Then h.Resize(Offset + b.Length)
-            h.setByteArray(Offset, b, b.Length)
+            If Data.Count < Offset + b.Length Then Data.Resize(Offset + b.Length)
+            Data.setByteArray(Offset, b, b.Length)
         End Sub
 
         Protected Overridable Function ToBytes() As Byte()
@@ -287,19 +287,19 @@ Partial Public Class BMP
             End Get
         End Property
 
-        Protected Function I32(h As Binary, Offset As Integer, Pos As Integer) As Int32
-            If Pos + 4 > InfoHeaderSize OrElse Offset + Pos + 4 > h.Count Then Return 0
-            Return BitConverter.ToInt32(h.getByteArray(Offset + Pos, 4), 0)
+        Protected Function I32(Data As Binary, Offset As Integer, Pos As Integer) As Int32
+            If Pos + 4 > InfoHeaderSize OrElse Offset + Pos + 4 > Data.Count Then Return 0
+            Return BitConverter.ToInt32(Data.getByteArray(Offset + Pos, 4), 0)
         End Function
 
-        Public Overrides Sub Read(h As Binary, Offset As Integer)
-            MyBase.Read(h, Offset)
-            Compression = CType(I32(h, Offset, 16), BitmapCompressionMode)
-            ImageSize = I32(h, Offset, 20)
-            XPixelPerMeter = I32(h, Offset, 24)
-            YPixelPerMeter = I32(h, Offset, 28)
-            PaletteColorCount = I32(h, Offset, 32)
-            PaletteColorImportant = I32(h, Offset, 36)
+        Public Overrides Sub Read(Data As Binary, Offset As Integer)
+            MyBase.Read(Data, Offset)
+            Compression = CType(I32(Data, Offset, 16), BitmapCompressionMode)
+            ImageSize = I32(Data, Offset, 20)
+            XPixelPerMeter = I32(Data, Offset, 24)
+            YPixelPerMeter = I32(Data, Offset, 28)
+            PaletteColorCount = I32(Data, Offset, 32)
+            PaletteColorImportant = I32(Data, Offset, 36)
         End Sub
 
         Protected Overrides Function ToBytes() As Byte()
@@ -331,9 +331,9 @@ Partial Public Class BMP
             End Get
         End Property
 
-        Public Overrides Sub Read(h As Binary, Offset As Integer)
-            MyBase.Read(h, Offset)
-            If Offset + 64 <= h.Count Then OS2Data = h.getByteArray(Offset + 40, 24)
+        Public Overrides Sub Read(Data As Binary, Offset As Integer)
+            MyBase.Read(Data, Offset)
+            If Offset + 64 <= Data.Count Then OS2Data = Data.getByteArray(Offset + 40, 24)
         End Sub
 
         Protected Overrides Function ToBytes() As Byte()
@@ -359,20 +359,20 @@ Partial Public Class BMP
             End Get
         End Property
 
-        Public Overrides Sub Read(h As Binary, Offset As Integer)
-            MyBase.Read(h, Offset)
+        Public Overrides Sub Read(Data As Binary, Offset As Integer)
+            MyBase.Read(Data, Offset)
             ' A 40-byte header with bit fields has its masks right after it.
             Dim s As UInteger = InfoHeaderSize
             If s = 40UI Then InfoHeaderSize = 56UI
-            RedChannelBitMask = CUInt(I32(h, Offset, 40) And &HFFFFFFFFL)
-            GreenChannelBitMask = CUInt(I32(h, Offset, 44) And &HFFFFFFFFL)
-            BlueChannelBitMask = CUInt(I32(h, Offset, 48) And &HFFFFFFFFL)
-            ReadMore(h, Offset)
+            RedChannelBitMask = CUInt(I32(Data, Offset, 40) And &HFFFFFFFFL)
+            GreenChannelBitMask = CUInt(I32(Data, Offset, 44) And &HFFFFFFFFL)
+            BlueChannelBitMask = CUInt(I32(Data, Offset, 48) And &HFFFFFFFFL)
+            ReadMore(Data, Offset)
             InfoHeaderSize = s
             CompatibilityMode = (s = 40UI)
         End Sub
 
-        Protected Overridable Sub ReadMore(h As Binary, Offset As Integer)
+        Protected Overridable Sub ReadMore(Data As Binary, Offset As Integer)
         End Sub
 
         Protected Overrides Function ToBytes() As Byte()
@@ -397,8 +397,8 @@ Partial Public Class BMP
             End Get
         End Property
 
-        Protected Overrides Sub ReadMore(h As Binary, Offset As Integer)
-            AlphaChannelBitMask = CUInt(I32(h, Offset, 52) And &HFFFFFFFFL)
+        Protected Overrides Sub ReadMore(Data As Binary, Offset As Integer)
+            AlphaChannelBitMask = CUInt(I32(Data, Offset, 52) And &HFFFFFFFFL)
         End Sub
 
         Protected Overrides Function ToBytes() As Byte()
@@ -442,13 +442,13 @@ Partial Public Class BMP
             End Set
         End Property
 
-        Protected Overrides Sub ReadMore(h As Binary, Offset As Integer)
-            MyBase.ReadMore(h, Offset)
-            ColorSpaceType = CType(I32(h, Offset, 56), eColorSpaceType)
-            If Offset + 96 <= h.Count AndAlso InfoHeaderSize >= 96UI Then ColorSpaceEndPoints = h.getByteArray(Offset + 60, 36)
-            GammaForRedChannel = I32(h, Offset, 96)
-            GammaForGreenChannel = I32(h, Offset, 100)
-            GammaForBlueChannel = I32(h, Offset, 104)
+        Protected Overrides Sub ReadMore(Data As Binary, Offset As Integer)
+            MyBase.ReadMore(Data, Offset)
+            ColorSpaceType = CType(I32(Data, Offset, 56), eColorSpaceType)
+            If Offset + 96 <= Data.Count AndAlso InfoHeaderSize >= 96UI Then ColorSpaceEndPoints = Data.getByteArray(Offset + 60, 36)
+            GammaForRedChannel = I32(Data, Offset, 96)
+            GammaForGreenChannel = I32(Data, Offset, 100)
+            GammaForBlueChannel = I32(Data, Offset, 104)
         End Sub
 
         Protected Overrides Function ToBytes() As Byte()
@@ -477,12 +477,12 @@ Partial Public Class BMP
             End Get
         End Property
 
-        Protected Overrides Sub ReadMore(h As Binary, Offset As Integer)
-            MyBase.ReadMore(h, Offset)
-            Intent = I32(h, Offset, 108)
-            ICCProfileOffset = I32(h, Offset, 112)
-            ICCProfileSize = I32(h, Offset, 116)
-            Reserved = I32(h, Offset, 120)
+        Protected Overrides Sub ReadMore(Data As Binary, Offset As Integer)
+            MyBase.ReadMore(Data, Offset)
+            Intent = I32(Data, Offset, 108)
+            ICCProfileOffset = I32(Data, Offset, 112)
+            ICCProfileSize = I32(Data, Offset, 116)
+            Reserved = I32(Data, Offset, 120)
         End Sub
 
         Protected Overrides Function ToBytes() As Byte()
