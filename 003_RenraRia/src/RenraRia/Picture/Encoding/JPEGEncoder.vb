@@ -98,19 +98,19 @@ Namespace RenraRia.Picture.Encoding
 #End Region
 
         ''' <summary>
-        ''' This overload and the matching BitmapSource one pass q straight through as the
+        ''' This overload and the matching BitmapSource one pass Scale straight through as the
         ''' percentage scale of the standard tables, where 100 keeps them unchanged. The overloads
-        ''' taking q before the writer treat q as a 1..100 quality.
+        ''' taking Quality before the writer treat it as a 1..100 quality.
         ''' </summary>
-        Public Shared Sub EncodeImage(ByVal Image As Drawing.Image, ByVal Writer As BinaryWriter, ByVal q As Single, Optional ByVal IsThumbnail As Boolean = False)
+        Public Shared Sub EncodeImage(ByVal Image As Drawing.Image, ByVal Writer As BinaryWriter, ByVal Scale As Single, Optional ByVal IsThumbnail As Boolean = False)
             Using JPEGData As New JPEGCodingData(Image)
-                JPEGData.Encode(q, Writer, IsThumbnail)
+                JPEGData.Encode(Scale, Writer, IsThumbnail)
             End Using
         End Sub
 
-        Public Shared Sub EncodeImage(ByVal Image As Drawing.Image, ByVal q As Single, ByVal Writer As BinaryWriter, Optional ByVal IsThumbnail As Boolean = False)
+        Public Shared Sub EncodeImage(ByVal Image As Drawing.Image, ByVal Quality As Single, ByVal Writer As BinaryWriter, Optional ByVal IsThumbnail As Boolean = False)
             Using JPEGData As New JPEGCodingData(Image)
-                JPEGData.Encode(GetRealQuality(q), Writer, IsThumbnail)
+                JPEGData.Encode(GetRealQuality(Quality), Writer, IsThumbnail)
             End Using
         End Sub
 
@@ -118,29 +118,29 @@ Namespace RenraRia.Picture.Encoding
         ''' Returns False without touching Container when Image is Nothing; otherwise returns the
         ''' result of Encode, which is always True.
         ''' </summary>
-        Public Shared Function EncodeImage(ByVal Image As Drawing.Image, ByVal q As Integer, ByVal Container As JPEG, Optional ByVal IsThumbnail As Boolean = False) As Boolean
+        Public Shared Function EncodeImage(ByVal Image As Drawing.Image, ByVal Quality As Integer, ByVal Container As JPEG, Optional ByVal IsThumbnail As Boolean = False) As Boolean
             If Image Is Nothing Then Return False
             Using JPEGData As New JPEGCodingData(Image)
-                Return JPEGData.Encode(GetRealQuality(q), Container, IsThumbnail)
+                Return JPEGData.Encode(GetRealQuality(Quality), Container, IsThumbnail)
             End Using
         End Function
 
-        Public Shared Sub EncodeImage(ByVal Image As BitmapSource, ByVal Writer As BinaryWriter, ByVal q As Single, Optional ByVal IsThumbnail As Boolean = False)
+        Public Shared Sub EncodeImage(ByVal Image As BitmapSource, ByVal Writer As BinaryWriter, ByVal Scale As Single, Optional ByVal IsThumbnail As Boolean = False)
             Using JPEGData As New JPEGCodingData(Image)
-                JPEGData.Encode(q, Writer, IsThumbnail)
+                JPEGData.Encode(Scale, Writer, IsThumbnail)
             End Using
         End Sub
 
-        Public Shared Sub EncodeImage(ByVal Image As BitmapSource, ByVal q As Single, ByVal Writer As BinaryWriter, Optional ByVal IsThumbnail As Boolean = False)
+        Public Shared Sub EncodeImage(ByVal Image As BitmapSource, ByVal Quality As Single, ByVal Writer As BinaryWriter, Optional ByVal IsThumbnail As Boolean = False)
             Using JPEGData As New JPEGCodingData(Image)
-                JPEGData.Encode(GetRealQuality(q), Writer, IsThumbnail)
+                JPEGData.Encode(GetRealQuality(Quality), Writer, IsThumbnail)
             End Using
         End Sub
 
-        Public Shared Function EncodeImage(ByVal Image As BitmapSource, ByVal q As Integer, ByVal Container As JPEG, Optional ByVal IsThumbnail As Boolean = False) As Boolean
+        Public Shared Function EncodeImage(ByVal Image As BitmapSource, ByVal Quality As Integer, ByVal Container As JPEG, Optional ByVal IsThumbnail As Boolean = False) As Boolean
             If Image Is Nothing Then Return False
             Using JPEGData As New JPEGCodingData(Image)
-                Return JPEGData.Encode(GetRealQuality(q), Container, IsThumbnail)
+                Return JPEGData.Encode(GetRealQuality(Quality), Container, IsThumbnail)
             End Using
         End Function
 
@@ -149,15 +149,15 @@ Namespace RenraRia.Picture.Encoding
         ''' out-of-range input first. Examples: 10 gives 500, 50 gives 100 (tables unchanged), 75
         ''' gives 50, and 100 gives 0.
         ''' </summary>
-        Private Shared Function GetRealQuality(ByVal q As Single) As Single
-            If q <= 0 Then q = 1
-            If q > 100 Then q = 100
-            If q < 50 Then
-                q = 5000 / q
+        Private Shared Function GetRealQuality(ByVal Quality As Single) As Single
+            If Quality <= 0 Then Quality = 1
+            If Quality > 100 Then Quality = 100
+            If Quality < 50 Then
+                Quality = 5000 / Quality
             Else
-                q = 200 - (q * 2)
+                Quality = 200 - (Quality * 2)
             End If
-            Return q
+            Return Quality
         End Function
 
         ''' <summary>
@@ -222,14 +222,14 @@ Namespace RenraRia.Picture.Encoding
             Return tmp
         End Function
 
-        Private Shared Function CreateQuantizationTable(ByVal sf() As Byte, ByVal q As Single) As Byte()
+        Private Shared Function CreateQuantizationTable(ByVal sf() As Byte, ByVal Scale As Single) As Byte()
             Dim res(63) As Byte : Dim ts As Integer
             Dim p As Byte = 0
             Do
-                ' Scales the entry by q percent, rounding half up, then clamps to 1..255. A
+                ' Scales the entry by Scale percent, rounding half up, then clamps to 1..255. A
                 ' baseline DQT holds 8-bit values, and the FDCT tables divide by each entry.
-                ' Example: 16 at q=50 gives (800+50)\100 = 8; at q=0 every entry becomes 1.
-                ts = CInt(Math.Truncate(sf(p) * q + 50.0F)) \ 100
+                ' Example: 16 at Scale=50 gives (800+50)\100 = 8; at Scale=0 every entry becomes 1.
+                ts = CInt(Math.Truncate(sf(p) * Scale + 50.0F)) \ 100
                 If ts > 0 AndAlso ts < 256 Then
                     res(CInt(ZigZag(p))) = CByte(ts)
                 Else
@@ -528,12 +528,12 @@ Namespace RenraRia.Picture.Encoding
 
 #Region "Public Functions"
 
-            Public Sub Encode(ByVal q As Single, ByVal Writer As BinaryWriter, Optional ByVal IsThumbnail As Boolean = False)
+            Public Sub Encode(ByVal Scale As Single, ByVal Writer As BinaryWriter, Optional ByVal IsThumbnail As Boolean = False)
                 Dim CurPos As Drawing.Point = Drawing.Point.Empty
 
                 ' Quantization tables must be set before the header is written, because DQT writes
                 ' Y_Table and CbCr_Table.
-                Set_Quantization_Tables(q)
+                Set_Quantization_Tables(Scale)
 
                 Call JPEGEncoder.Writer.WriteJpegHeader(Writer, Me, IsThumbnail)
 
@@ -558,10 +558,10 @@ Namespace RenraRia.Picture.Encoding
                 Writer.Write(CType(&HD9, Byte))
             End Sub
 
-            Public Function Encode(ByVal q As Single, ByVal Container As JPEG, Optional ByVal IsThumbnail As Boolean = False) As Boolean
+            Public Function Encode(ByVal Scale As Single, ByVal Container As JPEG, Optional ByVal IsThumbnail As Boolean = False) As Boolean
                 Dim CurPos As Drawing.Point = Drawing.Point.Empty
 
-                Set_Quantization_Tables(q)
+                Set_Quantization_Tables(Scale)
 
                 Call JPEGEncoder.Marker.WriteJpegMarker(Container, Me, False)
 
