@@ -2,38 +2,38 @@ Public Class SoftScaling
 
     Protected _Form As Form
     Protected _ControlData As New List(Of ControlData)
-    Public Sub New(h As System.Windows.Forms.Form)
-        _Form = h
-        AddControlsData(h)
+    Public Sub New(Form As System.Windows.Forms.Form)
+        _Form = Form
+        AddControlsData(Form)
     End Sub
 
-    Protected Sub AddControlsData(h As Control)
+    Protected Sub AddControlsData(Target As Control)
 
-        _ControlData.Add(ControlData.Create(h))
+        _ControlData.Add(ControlData.Create(Target))
 
-        For Each r As Control In h.Controls
+        For Each Child As Control In Target.Controls
 
-            AddControlsData(r)
+            AddControlsData(Child)
 
         Next
 
     End Sub
 
-    Public Sub Scale(p As Integer)
+    Public Sub Scale(Percent As Integer)
 
-        For v As Integer = 0 To _ControlData.Count - 1
+        For i As Integer = 0 To _ControlData.Count - 1
 
-            _ControlData(v).Scale(p)
+            _ControlData(i).Scale(Percent)
 
         Next
 
     End Sub
 
-    Public Sub Restore(p As Integer)
+    Public Sub Restore(Percent As Integer)
 
-        For v As Integer = 0 To _ControlData.Count - 1
+        For i As Integer = 0 To _ControlData.Count - 1
 
-            _ControlData(v).Restore()
+            _ControlData(i).Restore()
 
         Next
 
@@ -47,25 +47,25 @@ Public MustInherit Class ControlData
     Protected _Height As Integer
     Protected _FontSize As Single
     '-----------------------------------------------------------------------------------
-    Public MustOverride Sub Scale(h As Integer)
+    Public MustOverride Sub Scale(Percent As Integer)
     '-----------------------------------------------------------------------------------
     Public MustOverride Sub Restore()
     '-----------------------------------------------------------------------------------
-    Public Shared Function Create(h As Control) As ControlData
+    Public Shared Function Create(Target As Control) As ControlData
 
         Select Case True
 
-            Case TypeOf h Is Form
+            Case TypeOf Target Is Form
 
-                Return New ControlDataForm(CType(h, Form))
+                Return New ControlDataForm(CType(Target, Form))
 
-            Case TypeOf h Is Button
+            Case TypeOf Target Is Button
 
-                Return New ControlDataButton(CType(h, Button))
+                Return New ControlDataButton(CType(Target, Button))
 
             Case Else
 
-                Return New ControlDataControl(h)
+                Return New ControlDataControl(Target)
 
         End Select
 
@@ -73,16 +73,16 @@ Public MustInherit Class ControlData
     '-----------------------------------------------------------------------------------
 
 End Class
-Public MustInherit Class ControlData(Of t)
+Public MustInherit Class ControlData(Of TControl)
     Inherits ControlData
 
-    Protected _Control As t
+    Protected _Control As TControl
 
-    Public Sub New(h As t)
-        _Control = h
+    Public Sub New(Target As TControl)
+        _Control = Target
     End Sub
 
-    Public MustOverride Overrides Sub Scale(p As Integer)
+    Public MustOverride Overrides Sub Scale(Percent As Integer)
     '-----------------------------------------------------------------------------------
     Public MustOverride Overrides Sub Restore()
     '-----------------------------------------------------------------------------------
@@ -91,11 +91,11 @@ End Class
 Public Class ControlDataForm
     Inherits ControlData(Of Form)
 
-    Public Sub New(h As Form)
+    Public Sub New(Target As Form)
 
-        MyBase.New(h)
+        MyBase.New(Target)
 
-        With h
+        With Target
 
             _Width = .Width
             _Height = .Height
@@ -112,10 +112,10 @@ Public Class ControlDataForm
 
     End Sub
     '-----------------------------------------------------------------------------------
-    Public Overrides Sub Scale(p As Integer)
+    Public Overrides Sub Scale(Percent As Integer)
 
-        _Control.Size = New Size(_Width * p \ 100, _Height * p \ 100)
-        _Control.Font = New Font(_Control.Font.FontFamily.Name, CSng(_FontSize * p / 100.0!), _Control.Font.Style, _Control.Font.Unit)
+        _Control.Size = New Size(_Width * Percent \ 100, _Height * Percent \ 100)
+        _Control.Font = New Font(_Control.Font.FontFamily.Name, CSng(_FontSize * Percent / 100.0!), _Control.Font.Style, _Control.Font.Unit)
 
     End Sub
     '-----------------------------------------------------------------------------------
@@ -125,13 +125,13 @@ End Class
 Public Class ControlDataButton
     Inherits ControlData(Of Button)
 
-    Public Sub New(h As Button)
+    Public Sub New(Target As Button)
 
-        MyBase.New(h)
+        MyBase.New(Target)
 
-        _Width = h.Width
-        _Height = h.Height
-        _FontSize = h.Font.Size
+        _Width = Target.Width
+        _Height = Target.Height
+        _FontSize = Target.Font.Size
 
     End Sub
     '-----------------------------------------------------------------------------------
@@ -142,10 +142,10 @@ Public Class ControlDataButton
 
     End Sub
     '-----------------------------------------------------------------------------------
-    Public Overrides Sub Scale(p As Integer)
+    Public Overrides Sub Scale(Percent As Integer)
 
-        _Control.Size = New Size(_Width * p \ 100, _Height * p \ 100)
-        _Control.Font = New Font(_Control.Font.FontFamily.Name, CSng(_FontSize * p / 100.0!), _Control.Font.Style, _Control.Font.Unit)
+        _Control.Size = New Size(_Width * Percent \ 100, _Height * Percent \ 100)
+        _Control.Font = New Font(_Control.Font.FontFamily.Name, CSng(_FontSize * Percent / 100.0!), _Control.Font.Style, _Control.Font.Unit)
 
     End Sub
     '-----------------------------------------------------------------------------------
@@ -155,13 +155,13 @@ End Class
 Public Class ControlDataControl
     Inherits ControlData(Of Control)
 
-    Public Sub New(h As Control)
+    Public Sub New(Target As Control)
 
-        MyBase.New(h)
+        MyBase.New(Target)
 
-        _Width = h.Width
-        _Height = h.Height
-        _FontSize = h.Font.Size
+        _Width = Target.Width
+        _Height = Target.Height
+        _FontSize = Target.Font.Size
 
     End Sub
     '-----------------------------------------------------------------------------------
@@ -172,10 +172,10 @@ Public Class ControlDataControl
 
     End Sub
     '-----------------------------------------------------------------------------------
-    Public Overrides Sub Scale(p As Integer)
+    Public Overrides Sub Scale(Percent As Integer)
 
-        _Control.Size = New Size(_Width * p \ 100, _Height * p \ 100)
-        _Control.Font = New Font(_Control.Font.FontFamily.Name, CSng(_FontSize * p / 100.0!), _Control.Font.Style, _Control.Font.Unit)
+        _Control.Size = New Size(_Width * Percent \ 100, _Height * Percent \ 100)
+        _Control.Font = New Font(_Control.Font.FontFamily.Name, CSng(_FontSize * Percent / 100.0!), _Control.Font.Style, _Control.Font.Unit)
 
     End Sub
     '-----------------------------------------------------------------------------------
