@@ -44,27 +44,27 @@ Partial Public Class WPImage
         ''' Wraps an angle into 0 to 359, so -90 becomes 270 and 720 becomes 0. Each loop pass moves
         ''' by one full turn, so the work grows with the size of the value.
         ''' </summary>
-        Protected Shared Function NormalizeAngle(ByVal x As Integer) As Integer
-            While x < 0
-                x += 360
+        Protected Shared Function NormalizeAngle(ByVal Angle As Integer) As Integer
+            While Angle < 0
+                Angle += 360
             End While
-            While x >= 360
-                x -= 360
+            While Angle >= 360
+                Angle -= 360
             End While
-            Return x
+            Return Angle
         End Function 'NormalizeAngle
 
         ''' <summary>
         ''' Single version of NormalizeAngle, with the result in [0, 360).
         ''' </summary>
-        Protected Shared Function NormalizeAngle(ByVal x As Single) As Single
-            While x < 0
-                x += 360
+        Protected Shared Function NormalizeAngle(ByVal Angle As Single) As Single
+            While Angle < 0
+                Angle += 360
             End While
-            While x >= 360
-                x -= 360
+            While Angle >= 360
+                Angle -= 360
             End While
-            Return x
+            Return Angle
         End Function 'NormalizeAngle
 
         Public Overridable Property OriginPosition() As ContentAlignment
@@ -78,12 +78,12 @@ Partial Public Class WPImage
 
         ''' <summary>
         ''' A hidden figure draws nothing. A selected one is drawn by DrawSelectedFigure with the
-        ''' erase brush and w, any other by DrawFigure.
+        ''' erase brush and Width, any other by DrawFigure.
         ''' </summary>
-        Public Overridable Sub DrawAutoSelectFigure(ByVal wp As WPImage, ByVal g As Graphics, ByVal [erase] As Brush, ByVal w As Integer)
+        Public Overridable Sub DrawAutoSelectFigure(ByVal wp As WPImage, ByVal g As Graphics, ByVal [erase] As Brush, ByVal Width As Integer)
             If _Visible Then
                 If _Selected Then
-                    DrawSelectedFigure(wp, g, [erase], w)
+                    DrawSelectedFigure(wp, g, [erase], Width)
                 Else
                     DrawFigure(wp, g)
                 End If
@@ -217,9 +217,9 @@ Partial Public Class WPImage
             Get
                 Return New RectangleF(_Origin, _Dimensions)
             End Get
-            Set(ByVal v As RectangleF)
-                _Origin = v.Location
-                _Dimensions = v.Size
+            Set(ByVal value As RectangleF)
+                _Origin = value.Location
+                _Dimensions = value.Size
             End Set
         End Property 'Bounds
 
@@ -252,8 +252,8 @@ Partial Public Class WPImage
             End Get
         End Property 'PenProperties
 
-        Public Sub SetName(ByVal v As String)
-            _Name = v
+        Public Sub SetName(ByVal Name As String)
+            _Name = Name
         End Sub 'SetName
 
         Public Function Type() As System.Type
@@ -343,7 +343,7 @@ Partial Public Class WPImage
             Return ChangeFigureMode.None
         End Function 'WorkMouseDown
 
-        Public Overridable Function WorkMouseCursor(ByVal v As Point, ByVal r As Rectangle, ByVal e As MouseEventArgs) As Cursor
+        Public Overridable Function WorkMouseCursor(ByVal MouseLocation As Point, ByVal FigureBounds As Rectangle, ByVal e As MouseEventArgs) As Cursor
             Return Cursors.Default
         End Function 'WorkMouseCursor
 
@@ -351,12 +351,12 @@ Partial Public Class WPImage
         ''' In scale mode this moves the scale origin, otherwise the figure itself. True tells the
         ''' caller that only the scale origin moved.
         ''' </summary>
-        Public Overridable Function WorkMouseMove(ByVal v As Size, ByVal wp As WPImage) As Boolean
+        Public Overridable Function WorkMouseMove(ByVal Offset As Size, ByVal wp As WPImage) As Boolean
             If _ScaleWork Then
-                _ScaleOrigin += v
+                _ScaleOrigin += Offset
                 Return True
             Else
-                _Origin += v
+                _Origin += Offset
                 Return False
             End If
         End Function 'WorkMouseMove
