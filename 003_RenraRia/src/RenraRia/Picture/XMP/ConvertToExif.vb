@@ -13,9 +13,9 @@ Namespace RenraRia.Picture.XMP
         Protected _Count As Integer = 0
 
 
-        Public Sub New(h As Document)
+        Public Sub New(Source As Document)
             MyBase.New
-            _INI = h.XMPItems
+            _INI = Source.XMPItems
         End Sub
 
         Public ReadOnly Property Count As Integer
@@ -52,8 +52,8 @@ Namespace RenraRia.Picture.XMP
             End If
         End Function
 
-        Protected Sub GetTitle(h As INI.Section)
-            Dim tKeys() As INI.Key = h.Keys
+        Protected Sub GetTitle(Section As INI.Section)
+            Dim tKeys() As INI.Key = Section.Keys
             Dim tPage As IFD = _Tiff.Page(0)
             For iKey As Integer = 0 To tKeys.GetUpperBound(0)
                 Dim tKey As INI.Key = tKeys(iKey)
@@ -76,8 +76,8 @@ Namespace RenraRia.Picture.XMP
 
         End Sub
 
-        Protected Sub GetKopfdata(h As INI.Section)
-            Dim tKeys() As INI.Key = h.Keys
+        Protected Sub GetKopfdata(Section As INI.Section)
+            Dim tKeys() As INI.Key = Section.Keys
             Dim tPage As IFD = _Tiff.Page(0)
             For iKey As Integer = 0 To tKeys.GetUpperBound(0)
                 Dim tKey As INI.Key = tKeys(iKey)
@@ -129,7 +129,7 @@ Namespace RenraRia.Picture.XMP
                         tPage.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.Compression, tKey.Value, Nothing, Nothing, Nothing))
                     Case "exif:componentsconfiguration"
                         _Count += 1
-                        Dim tSAr() As String = h.KeyArray("exif:componentsconfiguration")
+                        Dim tSAr() As String = Section.KeyArray("exif:componentsconfiguration")
                         tPage.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.ComponentsConfiguration, tSAr, Nothing, Nothing, Nothing))
                     Case "exif:componentsconfiguration_"
                         ' weitere Werte als Zahlen-Werte
@@ -137,35 +137,35 @@ Namespace RenraRia.Picture.XMP
                         tPage.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.ComponentsConfiguration, tKey.Value.Split(" "c), Nothing, Nothing, Nothing))
                     Case "tiff:primarychromaticities"
                         _Count += 1
-                        Dim tSAr() As String = h.KeyArray("tiff:primarychromaticities")
+                        Dim tSAr() As String = Section.KeyArray("tiff:primarychromaticities")
                         tPage.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.PrimaryChromaticities, tSAr, Nothing, Nothing, Nothing))
                     Case "tiff:primarychromaticities_"
                         _Count += 1
                         tPage.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.PrimaryChromaticities, tKey.Value.Split(" "c), Nothing, Nothing, Nothing))
                     Case "tiff:referenceblackwhite"
                         _Count += 1
-                        Dim tSAr() As String = h.KeyArray("tiff:referenceblackwhite")
+                        Dim tSAr() As String = Section.KeyArray("tiff:referenceblackwhite")
                         tPage.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.ReferenceBlackWhite, tSAr, Nothing, Nothing, Nothing))
                         _Count += 1
                     Case "tiff:referenceblackwhite_"
                         tPage.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.ReferenceBlackWhite, tKey.Value.Split(" "c), Nothing, Nothing, Nothing))
                     Case "tiff:whitepoint"
                         _Count += 1
-                        Dim tSAr() As String = h.KeyArray("tiff:whitepoint")
+                        Dim tSAr() As String = Section.KeyArray("tiff:whitepoint")
                         tPage.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.WhitePoint, tSAr, Nothing, Nothing, Nothing))
                     Case "tiff:whitepoint_"
                         _Count += 1
                         tPage.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.WhitePoint, tKey.Value.Split(" "c), Nothing, Nothing, Nothing))
                     Case "exif:whitepoint"
                         _Count += 1
-                        Dim tSAr() As String = h.KeyArray("exif:whitepoint")
+                        Dim tSAr() As String = Section.KeyArray("exif:whitepoint")
                         tPage.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.WhitePoint, tSAr, Nothing, Nothing, Nothing))
                         _Count += 1
                     Case "exif:whitepoint_"
                         tPage.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.WhitePoint, tKey.Value.Split(" "c), Nothing, Nothing, Nothing))
                         _Count += 1
                     Case "crs:whitepoint"
-                        Dim tSAr() As String = h.KeyArray("crs:whitepoint")
+                        Dim tSAr() As String = Section.KeyArray("crs:whitepoint")
                         _Count += 1
                         tPage.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.WhitePoint, tSAr, Nothing, Nothing, Nothing))
                     Case "crs:whitepoint_"
@@ -176,8 +176,8 @@ Namespace RenraRia.Picture.XMP
 
         End Sub
 
-        Protected Sub GetExifForward(h As INI.Section)
-            Dim tKeys() As INI.Key = h.Keys
+        Protected Sub GetExifForward(Section As INI.Section)
+            Dim tKeys() As INI.Key = Section.Keys
             Dim tPage As IFD = _Tiff.Page(0)
             Dim tSet(1) As String
             For iKey As Integer = 0 To tKeys.GetUpperBound(0)
@@ -198,7 +198,7 @@ Namespace RenraRia.Picture.XMP
                     Case "dc:subject", "xmp:keywords"
                         ' Stichwörter
                         _Count += 1
-                        Dim tValues() As String = Sort(h.KeyArray("dc:subject"), True)
+                        Dim tValues() As String = Sort(Section.KeyArray("dc:subject"), True)
                         tPage.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.XPKeyWord, System.Text.Encoding.Unicode.GetBytes(String.Join(";", tValues) & vbNullChar), Nothing, Nothing, Nothing))
                     Case "photoshop:headline", "xmp:headline"
                         _Count += 1
@@ -213,8 +213,8 @@ Namespace RenraRia.Picture.XMP
         End Sub
 
 
-        Protected Sub GetExif(h As INI.Section)
-            Dim tKeys() As INI.Key = h.Keys
+        Protected Sub GetExif(Section As INI.Section)
+            Dim tKeys() As INI.Key = Section.Keys
             If Not _Tiff.ExifExists Then _Tiff.ExifCreate()
             Dim tExif As IFD = _Tiff.GetIFDByDef(IFDPos.ExifIFD)
             Dim tGPS As IFD = _Tiff.GetIFDByDef(IFDPos.GPSIFD)
@@ -249,7 +249,7 @@ Namespace RenraRia.Picture.XMP
                         tExif.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.DateTimeDigitized, Picture.ConvertDateToExifDateTime(Types.UTCDateTime.FromString(tKey.Value, Dialog.Routinen.TimeBasics.DateTimeType.XMPFull).DateTime), Nothing, Nothing, Nothing))
                     Case "exif:componentsconfiguration"
                         _Count += 1
-                        Dim tSAr() As String = h.KeyArray("exif:componentsconfiguration")
+                        Dim tSAr() As String = Section.KeyArray("exif:componentsconfiguration")
                         tExif.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.ComponentsConfiguration, tSAr, Nothing, Nothing, Nothing))
                     Case "exif:componentsconfiguration_"
                         _Count += 1
@@ -270,7 +270,7 @@ Namespace RenraRia.Picture.XMP
                     Case "exif:flash"
                         ' Flash-Werte
                         _Count += 1
-                        tExif.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.Flash, Picture.CreateFlash(h.KeyExt("exif:fired", False), h.KeyExt("exif:mode", 0), h.KeyExt("exif:function", 0), h.KeyExt("exif:redeyemode", False), h.KeyExt("exif:return", False)), Nothing, Nothing, Nothing))
+                        tExif.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.Flash, Picture.CreateFlash(Section.KeyExt("exif:fired", False), Section.KeyExt("exif:mode", 0), Section.KeyExt("exif:function", 0), Section.KeyExt("exif:redeyemode", False), Section.KeyExt("exif:return", False)), Nothing, Nothing, Nothing))
                     Case "exif:focallength"
                         _Count += 1
                         tExif.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.FocalLength, tKey.Value, Nothing, Nothing, Nothing))
@@ -418,7 +418,7 @@ Namespace RenraRia.Picture.XMP
                         Select Case True
                             Case tKey.Name.EndsWith(")")
                                 Dim tName As String = tKey.Name.Split("("c)(0)
-                                Dim tArray() As String = h.KeyArray(tName)
+                                Dim tArray() As String = Section.KeyArray(tName)
                                 Dim tTag As ExifTag
                                 If [Enum].TryParse(tName, True, tTag) Then
                                     Try
@@ -464,8 +464,8 @@ Namespace RenraRia.Picture.XMP
         End Sub
 
 
-        Protected Sub GetExifAux(h As INI.Section)
-            Dim tKeys() As INI.Key = h.Keys
+        Protected Sub GetExifAux(Section As INI.Section)
+            Dim tKeys() As INI.Key = Section.Keys
             If Not _Tiff.ExifExists Then _Tiff.ExifCreate()
             Dim tExif As IFD = _Tiff.GetIFDByDef(IFDPos.ExifIFD)
             For iKey As Integer = 0 To tKeys.GetUpperBound(0)
@@ -476,7 +476,7 @@ Namespace RenraRia.Picture.XMP
                         tExif.TagAdd(New ConvertTo.ImportIFDTag(ExifTag.CameraSerialNumber, tKey.Value, Nothing, Nothing, Nothing))
 
                     Case "aux:lens"
-                        Dim tS() As String = h.KeyArray("aux:lens")
+                        Dim tS() As String = Section.KeyArray("aux:lens")
                         Dim tValue(3) As Types.Bruch_UINT
                         For i As Integer = 0 To 3
                             If Not Types.Bruch.TryParse(tS(i), tValue(i)) Then
@@ -533,8 +533,8 @@ Namespace RenraRia.Picture.XMP
         End Sub
 
 
-        Protected Sub GetExifExif(h As INI.Section)
-            Dim tKeys() As INI.Key = h.Keys
+        Protected Sub GetExifExif(Section As INI.Section)
+            Dim tKeys() As INI.Key = Section.Keys
             If Not _Tiff.ExifExists Then _Tiff.ExifCreate()
             Dim tExif As IFD = _Tiff.GetIFDByDef(IFDPos.ExifIFD)
             For iKey As Integer = 0 To tKeys.GetUpperBound(0)

@@ -9,10 +9,10 @@ Namespace RenraRia.Picture.XMP
         Private _Intern As Boolean = False
         Private WithEvents _XMP As XmlDocument
         Public Event Changed()
-        Public Event NodeChanged(ByVal p0 As Object, ByVal p1 As XmlNodeChangedEventArgs)
-        Public Event NodeInserted(ByVal p0 As Object, ByVal p1 As XmlNodeChangedEventArgs)
-        Public Event NodeRemoved(ByVal p0 As Object, ByVal p1 As XmlNodeChangedEventArgs)
-        Public Event DataRefresh(ByVal p0 As Object, ByVal p1 As XMPRefreshEventArgs)
+        Public Event NodeChanged(ByVal sender As Object, ByVal e As XmlNodeChangedEventArgs)
+        Public Event NodeInserted(ByVal sender As Object, ByVal e As XmlNodeChangedEventArgs)
+        Public Event NodeRemoved(ByVal sender As Object, ByVal e As XmlNodeChangedEventArgs)
+        Public Event DataRefresh(ByVal sender As Object, ByVal e As XMPRefreshEventArgs)
         Private Shared ReadOnly _XMPPrefix As String = _
             ChrW(60) & ChrW(63) & ChrW(120) & ChrW(112) & ChrW(97) & ChrW(99) & ChrW(107) & _
             ChrW(101) & ChrW(116) & ChrW(32) & ChrW(98) & ChrW(101) & ChrW(103) & ChrW(105) & _

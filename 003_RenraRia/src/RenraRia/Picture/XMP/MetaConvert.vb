@@ -81,23 +81,23 @@ Namespace RenraRia.Picture.XMP
         ''' Sorting uses the default comparer of oType, so a type without one makes Sort throw on
         ''' the first add.
         ''' </summary>
-        Public Sub Item2ConvertAdd(ByVal v As oType)
-            If Not _Items.Contains(v) Then
-                _Items.Add(v)
+        Public Sub Item2ConvertAdd(ByVal Item As oType)
+            If Not _Items.Contains(Item) Then
+                _Items.Add(Item)
                 _Items.Sort()
             End If
         End Sub
         ''' <summary>
         ''' Checks each value for a repeat, then sorts once after all of them are added.
         ''' </summary>
-        Public Sub Item2ConvertAdd(ByVal v() As oType)
-            For Each t As oType In v
-                If Not _Items.Contains(t) Then _Items.Add(t)
+        Public Sub Item2ConvertAdd(ByVal Items() As oType)
+            For Each Item As oType In Items
+                If Not _Items.Contains(Item) Then _Items.Add(Item)
             Next
             _Items.Sort()
         End Sub
-        Public Function Contains(ByVal v As oType) As Boolean
-            Return _Items.Contains(v)
+        Public Function Contains(ByVal Item As oType) As Boolean
+            Return _Items.Contains(Item)
         End Function
         Public Function Count() As Integer
             Return _Items.Count
@@ -115,25 +115,25 @@ Namespace RenraRia.Picture.XMP
         ''' Replaces the whole list, keeping the order and any repeats of the text; an empty or
         ''' Nothing string leaves the list empty.
         ''' </summary>
-        Public Sub LoadConvertListFromString(ByVal v As String)
+        Public Sub LoadConvertListFromString(ByVal ListText As String)
             _Items.Clear()
-            _Items.AddRange(Split(v, "-"))
+            _Items.AddRange(Split(ListText, "-"))
         End Sub
-        Private Shared Function Join(ByVal e() As oType, Optional ByVal nDelim As String = " ") As String
+        Private Shared Function Join(ByVal Values() As oType, Optional ByVal nDelim As String = " ") As String
             Dim sb As New Text.StringBuilder()
             ' A Nothing or empty array gives an empty string, so an empty list saves as "".
-            If e Is Nothing Then
+            If Values Is Nothing Then
                 Return sb.ToString
             End If
-            Dim m As Integer
-            Dim v As Integer = e.Length
-            If v = 0 Then
+            Dim i As Integer
+            Dim Length As Integer = Values.Length
+            If Length = 0 Then
                 Return sb.ToString
             End If
             ' The delimiter goes only between items, so three items give two "-" marks.
-            sb.Append(CStr(e.GetValue(0)))
-            For m = 1 To e.GetUpperBound(0)
-                sb.Append(nDelim & CStr(e.GetValue(m)))
+            sb.Append(CStr(Values.GetValue(0)))
+            For i = 1 To Values.GetUpperBound(0)
+                sb.Append(nDelim & CStr(Values.GetValue(i)))
             Next
             Return sb.ToString
         End Function
