@@ -37,19 +37,19 @@ Namespace RenraRia.Picture
         End Enum
 
         Protected _Bitmap As Bitmap
-        Sub New(h As Bitmap)
-            _Bitmap = h
+        Sub New(Source As Bitmap)
+            _Bitmap = Source
         End Sub
 
         ''' <summary>
-        ''' Returns a new 8 bpp indexed image with h's size and resolution, in which each byte is
-        ''' the red value of the source pixel. Returns Nothing when h is Nothing. h is locked
+        ''' Returns a new 8 bpp indexed image with Source's size and resolution, in which each byte is
+        ''' the red value of the source pixel. Returns Nothing when Source is Nothing. Source is locked
         ''' ReadOnly, and formats other than 32 bpp are read as 24 bpp RGB. The caller owns the returned bitmap.
         ''' </summary>
-        Public Shared Function RedLayer(h As Bitmap) As Bitmap
-            If h Is Nothing Then Return Nothing
+        Public Shared Function RedLayer(Source As Bitmap) As Bitmap
+            If Source Is Nothing Then Return Nothing
 
-            Dim temp As New Bitmap(h.Width, h.Height, PixelFormat.Format8bppIndexed)
+            Dim temp As New Bitmap(Source.Width, Source.Height, PixelFormat.Format8bppIndexed)
             Dim pal As ColorPalette = temp.Palette
             ' Palette entry i is pure red of intensity i, so the raw index written below equals
             ' the red value. For example, source red 200 shows as (200, 0, 0).
@@ -57,14 +57,14 @@ Namespace RenraRia.Picture
                 pal.Entries(i) = Color.FromArgb(i, 0, 0)
             Next
             temp.Palette = pal
-            temp.SetResolution(h.HorizontalResolution, h.VerticalResolution)
+            temp.SetResolution(Source.HorizontalResolution, Source.VerticalResolution)
 
             Dim hData As BitmapData = Nothing
             Dim tempData As BitmapData = Nothing
             Try
-                ' A 32 bpp h is locked in its own format, so its bytes are read as stored; any
+                ' A 32 bpp Source is locked in its own format, so its bytes are read as stored; any
                 ' other format is converted to 24 bpp RGB.
-                hData = h.LockBits(New Rectangle(Point.Empty, h.Size), ImageLockMode.[ReadOnly], If(Image.GetPixelFormatSize(h.PixelFormat) = 32, h.PixelFormat, PixelFormat.Format24bppRgb))
+                hData = Source.LockBits(New Rectangle(Point.Empty, Source.Size), ImageLockMode.[ReadOnly], If(Image.GetPixelFormatSize(Source.PixelFormat) = 32, Source.PixelFormat, PixelFormat.Format24bppRgb))
                 tempData = temp.LockBits(New Rectangle(Point.Empty, temp.Size), ImageLockMode.ReadWrite, temp.PixelFormat)
 
                 ' Stride is negative for a bottom-up bitmap. The buffers therefore take its
@@ -81,10 +81,10 @@ Namespace RenraRia.Picture
                 ' Bytes per source pixel: 4 for the listed 32 bpp formats and 3 for every other
                 ' format.
                 Dim colorsPerPixels As Integer = 3
-                If h.PixelFormat = PixelFormat.Format32bppArgb OrElse
-                        h.PixelFormat = PixelFormat.Format32bppPArgb OrElse
-                        h.PixelFormat = PixelFormat.Format32bppRgb OrElse
-                        h.PixelFormat = PixelFormat.Canonical Then colorsPerPixels = 4
+                If Source.PixelFormat = PixelFormat.Format32bppArgb OrElse
+                        Source.PixelFormat = PixelFormat.Format32bppPArgb OrElse
+                        Source.PixelFormat = PixelFormat.Format32bppRgb OrElse
+                        Source.PixelFormat = PixelFormat.Canonical Then colorsPerPixels = 4
 
                 For y As Integer = 0 To hData.Height - 1
                     ' The whole stride is copied, including the row padding after the last pixel.
@@ -109,7 +109,7 @@ Namespace RenraRia.Picture
             Finally
                 ' Only what was locked is unlocked, so if the second LockBits throws, the first
                 ' lock is still released.
-                If hData IsNot Nothing Then h.UnlockBits(hData)
+                If hData IsNot Nothing Then Source.UnlockBits(hData)
                 If tempData IsNot Nothing Then temp.UnlockBits(tempData)
             End Try
 
@@ -119,21 +119,21 @@ Namespace RenraRia.Picture
         ''' <summary>
         ''' Same as RedLayer, but takes the green byte at offset 1 and uses a pure green palette.
         ''' </summary>
-        Public Shared Function GreenLayer(h As Bitmap) As Bitmap
-            If h Is Nothing Then Return Nothing
+        Public Shared Function GreenLayer(Source As Bitmap) As Bitmap
+            If Source Is Nothing Then Return Nothing
 
-            Dim temp As New Bitmap(h.Width, h.Height, PixelFormat.Format8bppIndexed)
+            Dim temp As New Bitmap(Source.Width, Source.Height, PixelFormat.Format8bppIndexed)
             Dim pal As ColorPalette = temp.Palette
             For i As Integer = 0 To pal.Entries.Count - 1
                 pal.Entries(i) = Color.FromArgb(0, i, 0)
             Next
             temp.Palette = pal
-            temp.SetResolution(h.HorizontalResolution, h.VerticalResolution)
+            temp.SetResolution(Source.HorizontalResolution, Source.VerticalResolution)
 
             Dim hData As BitmapData = Nothing
             Dim tempData As BitmapData = Nothing
             Try
-                hData = h.LockBits(New Rectangle(Point.Empty, h.Size), ImageLockMode.[ReadOnly], If(Image.GetPixelFormatSize(h.PixelFormat) = 32, h.PixelFormat, PixelFormat.Format24bppRgb))
+                hData = Source.LockBits(New Rectangle(Point.Empty, Source.Size), ImageLockMode.[ReadOnly], If(Image.GetPixelFormatSize(Source.PixelFormat) = 32, Source.PixelFormat, PixelFormat.Format24bppRgb))
                 tempData = temp.LockBits(New Rectangle(Point.Empty, temp.Size), ImageLockMode.ReadWrite, temp.PixelFormat)
 
                 Dim bytesi(Math.Abs(hData.Stride) - 1) As Byte
@@ -145,10 +145,10 @@ Namespace RenraRia.Picture
                 Dim stridej As Integer = tempData.Stride
 
                 Dim colorsPerPixels As Integer = 3
-                If h.PixelFormat = PixelFormat.Format32bppArgb OrElse
-                        h.PixelFormat = PixelFormat.Format32bppPArgb OrElse
-                        h.PixelFormat = PixelFormat.Format32bppRgb OrElse
-                        h.PixelFormat = PixelFormat.Canonical Then colorsPerPixels = 4
+                If Source.PixelFormat = PixelFormat.Format32bppArgb OrElse
+                        Source.PixelFormat = PixelFormat.Format32bppPArgb OrElse
+                        Source.PixelFormat = PixelFormat.Format32bppRgb OrElse
+                        Source.PixelFormat = PixelFormat.Canonical Then colorsPerPixels = 4
 
                 For y As Integer = 0 To hData.Height - 1
                     Marshal.Copy(scani, bytesi, 0, bytesi.Length)
@@ -166,7 +166,7 @@ Namespace RenraRia.Picture
                 Next
 
             Finally
-                If hData IsNot Nothing Then h.UnlockBits(hData)
+                If hData IsNot Nothing Then Source.UnlockBits(hData)
                 If tempData IsNot Nothing Then temp.UnlockBits(tempData)
             End Try
 
@@ -176,21 +176,21 @@ Namespace RenraRia.Picture
         ''' <summary>
         ''' Same as RedLayer, but takes the blue byte at offset 0 and uses a pure blue palette.
         ''' </summary>
-        Public Shared Function BlueLayer(h As Bitmap) As Bitmap
-            If h Is Nothing Then Return Nothing
+        Public Shared Function BlueLayer(Source As Bitmap) As Bitmap
+            If Source Is Nothing Then Return Nothing
 
-            Dim temp As New Bitmap(h.Width, h.Height, PixelFormat.Format8bppIndexed)
+            Dim temp As New Bitmap(Source.Width, Source.Height, PixelFormat.Format8bppIndexed)
             Dim pal As ColorPalette = temp.Palette
             For i As Integer = 0 To pal.Entries.Count - 1
                 pal.Entries(i) = Color.FromArgb(0, 0, i)
             Next
             temp.Palette = pal
-            temp.SetResolution(h.HorizontalResolution, h.VerticalResolution)
+            temp.SetResolution(Source.HorizontalResolution, Source.VerticalResolution)
 
             Dim hData As BitmapData = Nothing
             Dim tempData As BitmapData = Nothing
             Try
-                hData = h.LockBits(New Rectangle(Point.Empty, h.Size), ImageLockMode.[ReadOnly], If(Image.GetPixelFormatSize(h.PixelFormat) = 32, h.PixelFormat, PixelFormat.Format24bppRgb))
+                hData = Source.LockBits(New Rectangle(Point.Empty, Source.Size), ImageLockMode.[ReadOnly], If(Image.GetPixelFormatSize(Source.PixelFormat) = 32, Source.PixelFormat, PixelFormat.Format24bppRgb))
                 tempData = temp.LockBits(New Rectangle(Point.Empty, temp.Size), ImageLockMode.ReadWrite, temp.PixelFormat)
 
                 Dim bytesi(Math.Abs(hData.Stride) - 1) As Byte
@@ -202,10 +202,10 @@ Namespace RenraRia.Picture
                 Dim stridej As Integer = tempData.Stride
 
                 Dim colorsPerPixels As Integer = 3
-                If h.PixelFormat = PixelFormat.Format32bppArgb OrElse
-                        h.PixelFormat = PixelFormat.Format32bppPArgb OrElse
-                        h.PixelFormat = PixelFormat.Format32bppRgb OrElse
-                        h.PixelFormat = PixelFormat.Canonical Then colorsPerPixels = 4
+                If Source.PixelFormat = PixelFormat.Format32bppArgb OrElse
+                        Source.PixelFormat = PixelFormat.Format32bppPArgb OrElse
+                        Source.PixelFormat = PixelFormat.Format32bppRgb OrElse
+                        Source.PixelFormat = PixelFormat.Canonical Then colorsPerPixels = 4
 
                 For y As Integer = 0 To hData.Height - 1
                     Marshal.Copy(scani, bytesi, 0, bytesi.Length)
@@ -223,7 +223,7 @@ Namespace RenraRia.Picture
                 Next
 
             Finally
-                If hData IsNot Nothing Then h.UnlockBits(hData)
+                If hData IsNot Nothing Then Source.UnlockBits(hData)
                 If tempData IsNot Nothing Then temp.UnlockBits(tempData)
             End Try
 
@@ -231,27 +231,27 @@ Namespace RenraRia.Picture
         End Function
 
         ''' <summary>
-        ''' Returns the alpha of h as an 8 bpp grey image. Palette entry i is (i, i, i), so opaque
+        ''' Returns the alpha of Source as an 8 bpp grey image. Palette entry i is (i, i, i), so opaque
         ''' shows white and clear shows black. Only 16 bpp ARGB 1555 and 32 bpp ARGB or PARGB are
         ''' handled. Any other format, a PixelFormat of 0, or Nothing returns Nothing.
         ''' </summary>
-        Public Shared Function TransparencyLayer(h As Bitmap) As Bitmap
-            If h Is Nothing OrElse h.PixelFormat = 0 Then Return Nothing
+        Public Shared Function TransparencyLayer(Source As Bitmap) As Bitmap
+            If Source Is Nothing OrElse Source.PixelFormat = 0 Then Return Nothing
 
-            Select Case h.PixelFormat
+            Select Case Source.PixelFormat
                 Case PixelFormat.Format16bppArgb1555
-                    Dim temp As New Bitmap(h.Width, h.Height, PixelFormat.Format8bppIndexed)
+                    Dim temp As New Bitmap(Source.Width, Source.Height, PixelFormat.Format8bppIndexed)
                     Dim pal As ColorPalette = temp.Palette
                     For i As Integer = 0 To pal.Entries.Count - 1
                         pal.Entries(i) = Color.FromArgb(i, i, i)
                     Next
                     temp.Palette = pal
-                    temp.SetResolution(h.HorizontalResolution, h.VerticalResolution)
+                    temp.SetResolution(Source.HorizontalResolution, Source.VerticalResolution)
 
                     Dim hData As BitmapData = Nothing
                     Dim tempData As BitmapData = Nothing
                     Try
-                        hData = h.LockBits(New Rectangle(Point.Empty, h.Size), ImageLockMode.ReadWrite, h.PixelFormat)
+                        hData = Source.LockBits(New Rectangle(Point.Empty, Source.Size), ImageLockMode.ReadWrite, Source.PixelFormat)
                         tempData = temp.LockBits(New Rectangle(Point.Empty, temp.Size), ImageLockMode.ReadWrite, temp.PixelFormat)
 
                         Dim bytesi(Math.Abs(hData.Stride) - 1) As Byte
@@ -282,25 +282,25 @@ Namespace RenraRia.Picture
                         Next
 
                     Finally
-                        If hData IsNot Nothing Then h.UnlockBits(hData)
+                        If hData IsNot Nothing Then Source.UnlockBits(hData)
                         If tempData IsNot Nothing Then temp.UnlockBits(tempData)
                     End Try
 
                     Return temp
 
                 Case PixelFormat.Format32bppArgb, PixelFormat.Format32bppPArgb
-                    Dim temp As New Bitmap(h.Width, h.Height, PixelFormat.Format8bppIndexed)
+                    Dim temp As New Bitmap(Source.Width, Source.Height, PixelFormat.Format8bppIndexed)
                     Dim pal As ColorPalette = temp.Palette
                     For i As Integer = 0 To pal.Entries.Count - 1
                         pal.Entries(i) = Color.FromArgb(i, i, i)
                     Next
                     temp.Palette = pal
-                    temp.SetResolution(h.HorizontalResolution, h.VerticalResolution)
+                    temp.SetResolution(Source.HorizontalResolution, Source.VerticalResolution)
 
                     Dim hData As BitmapData = Nothing
                     Dim tempData As BitmapData = Nothing
                     Try
-                        hData = h.LockBits(New Rectangle(Point.Empty, h.Size), ImageLockMode.ReadWrite, h.PixelFormat)
+                        hData = Source.LockBits(New Rectangle(Point.Empty, Source.Size), ImageLockMode.ReadWrite, Source.PixelFormat)
                         tempData = temp.LockBits(New Rectangle(Point.Empty, temp.Size), ImageLockMode.ReadWrite, temp.PixelFormat)
 
                         Dim bytesi(Math.Abs(hData.Stride) - 1) As Byte
@@ -330,7 +330,7 @@ Namespace RenraRia.Picture
                         Next
 
                     Finally
-                        If hData IsNot Nothing Then h.UnlockBits(hData)
+                        If hData IsNot Nothing Then Source.UnlockBits(hData)
                         If tempData IsNot Nothing Then temp.UnlockBits(tempData)
                     End Try
 
@@ -951,15 +951,15 @@ Namespace RenraRia.Picture
 
         ''' <summary>
         ''' Splits a 24 or 32 bpp image into three new 8 bpp images, one per channel, returned
-        ''' through red, green and blue. Each has a single-colour palette and h's resolution. For
+        ''' through red, green and blue. Each has a single-colour palette and Source's resolution. For
         ''' Nothing, a PixelFormat of 0 or any other format, it returns False and does not assign
         ''' them. The caller owns the three new bitmaps.
         ''' </summary>
-        Public Shared Function Split(h As Bitmap, ByRef red As Bitmap, ByRef green As Bitmap, ByRef blue As Bitmap) As Boolean
-            If h Is Nothing OrElse h.PixelFormat = 0 OrElse h.PixelFormat = CType(8207, PixelFormat) Then Return False
+        Public Shared Function Split(Source As Bitmap, ByRef red As Bitmap, ByRef green As Bitmap, ByRef blue As Bitmap) As Boolean
+            If Source Is Nothing OrElse Source.PixelFormat = 0 OrElse Source.PixelFormat = CType(8207, PixelFormat) Then Return False
 
             Dim blockSize As Integer = 3
-            Select Case h.PixelFormat
+            Select Case Source.PixelFormat
                 ' This empty case keeps 24 bpp at 3 bytes per pixel, so it is not rejected by Case
                 ' Else.
                 Case PixelFormat.Format24bppRgb
@@ -970,8 +970,8 @@ Namespace RenraRia.Picture
                     Return False
             End Select
 
-            red = New Bitmap(h.Width, h.Height, PixelFormat.Format8bppIndexed)
-            red.SetResolution(h.HorizontalResolution, h.VerticalResolution)
+            red = New Bitmap(Source.Width, Source.Height, PixelFormat.Format8bppIndexed)
+            red.SetResolution(Source.HorizontalResolution, Source.VerticalResolution)
             Dim pal As ColorPalette = red.Palette
             ' An 8 bpp indexed palette has 256 entries, so index i also serves as the channel
             ' value.
@@ -980,16 +980,16 @@ Namespace RenraRia.Picture
             Next
             red.Palette = pal
 
-            green = New Bitmap(h.Width, h.Height, PixelFormat.Format8bppIndexed)
-            green.SetResolution(h.HorizontalResolution, h.VerticalResolution)
+            green = New Bitmap(Source.Width, Source.Height, PixelFormat.Format8bppIndexed)
+            green.SetResolution(Source.HorizontalResolution, Source.VerticalResolution)
             pal = green.Palette
             For i As Integer = 0 To 255
                 pal.Entries(i) = Color.FromArgb(0, i, 0)
             Next
             green.Palette = pal
 
-            blue = New Bitmap(h.Width, h.Height, PixelFormat.Format8bppIndexed)
-            blue.SetResolution(h.HorizontalResolution, h.VerticalResolution)
+            blue = New Bitmap(Source.Width, Source.Height, PixelFormat.Format8bppIndexed)
+            blue.SetResolution(Source.HorizontalResolution, Source.VerticalResolution)
             pal = blue.Palette
             For i As Integer = 0 To 255
                 pal.Entries(i) = Color.FromArgb(0, 0, i)
@@ -1001,9 +1001,9 @@ Namespace RenraRia.Picture
             Dim greenData As BitmapData = Nothing
             Dim blueData As BitmapData = Nothing
             ' Each lock covers a single row, and rect.Y moves it down one row per pass.
-            Dim rect As New Rectangle(0, 0, h.Width, 1)
+            Dim rect As New Rectangle(0, 0, Source.Width, 1)
             Try
-                hData = h.LockBits(rect, ImageLockMode.ReadWrite, h.PixelFormat)
+                hData = Source.LockBits(rect, ImageLockMode.ReadWrite, Source.PixelFormat)
                 redData = red.LockBits(rect, ImageLockMode.ReadWrite, red.PixelFormat)
                 greenData = green.LockBits(rect, ImageLockMode.ReadWrite, green.PixelFormat)
                 blueData = blue.LockBits(rect, ImageLockMode.ReadWrite, blue.PixelFormat)
@@ -1016,12 +1016,12 @@ Namespace RenraRia.Picture
                 Dim bytesb(Math.Abs(blueData.Stride) - 1) As Byte
 
                 Dim ii As Integer = 0
-                For y As Integer = 0 To h.Height - 1
+                For y As Integer = 0 To Source.Height - 1
                     ii = 0
                     rect.Y = y
-                    h.UnlockBits(hData)
+                    Source.UnlockBits(hData)
                     hData = Nothing
-                    hData = h.LockBits(rect, ImageLockMode.ReadWrite, h.PixelFormat)
+                    hData = Source.LockBits(rect, ImageLockMode.ReadWrite, Source.PixelFormat)
                     red.UnlockBits(redData)
                     redData = Nothing
                     redData = red.LockBits(rect, ImageLockMode.ReadWrite, red.PixelFormat)
@@ -1034,7 +1034,7 @@ Namespace RenraRia.Picture
                     Marshal.Copy(hData.Scan0, bytesi, 0, bytesi.Length)
                     ' Source bytes per pixel are blue, green and red, followed by alpha in 4-byte
                     ' formats. The alpha byte is skipped.
-                    For x As Integer = 0 To h.Width - 1
+                    For x As Integer = 0 To Source.Width - 1
                         bytesb(x) = bytesi(ii)
                         bytesg(x) = bytesi(ii + 1)
                         bytesr(x) = bytesi(ii + 2)
@@ -1048,7 +1048,7 @@ Namespace RenraRia.Picture
                 Next
 
             Finally
-                If hData IsNot Nothing Then h.UnlockBits(hData)
+                If hData IsNot Nothing Then Source.UnlockBits(hData)
                 If redData IsNot Nothing Then red.UnlockBits(redData)
                 If greenData IsNot Nothing Then green.UnlockBits(greenData)
                 If blueData IsNot Nothing Then blue.UnlockBits(blueData)
