@@ -19,10 +19,10 @@ Namespace RenraRia.Picture
 
             Protected _ColorType As ChunkHeader.eColorType = ChunkHeader.eColorType.Palette
 
-            Public Sub New(ByVal h As Binary, ByVal m As ChunkHeader.eColorType)
-                _ColorType = m
+            Public Sub New(ByVal Data As Binary, ByVal ColorType As ChunkHeader.eColorType)
+                _ColorType = ColorType
 
-                _Palette = h.toArray()
+                _Palette = Data.toArray()
 
                 Select Case _ColorType
                     Case ChunkHeader.eColorType.GrayScale
@@ -382,8 +382,8 @@ Namespace RenraRia.Picture
 
             Public Sub New()
             End Sub
-            Public Sub New(ByVal m As Binary)
-                _RenderingIntent = CType(m.getByte(0), eRenderingIntent)
+            Public Sub New(ByVal Data As Binary)
+                _RenderingIntent = CType(Data.getByte(0), eRenderingIntent)
             End Sub
 
 #Region "PUBLIC properties"
@@ -430,16 +430,16 @@ Namespace RenraRia.Picture
 
             Public Sub New()
             End Sub
-            Public Sub New(ByVal m As Binary)
+            Public Sub New(ByVal Data As Binary)
                 Dim i As Integer
 
-                m.CodePageNumber = Latin1
-                _Name = m.getASCIIZ(0, 0)
+                Data.CodePageNumber = Latin1
+                _Name = Data.getASCIIZ(0, 0)
                 i = Name.Length + 1
 
-                CompressionMethod = m.getByte(i)
+                CompressionMethod = Data.getByte(i)
 
-                Using b As New System.IO.MemoryStream(m.getByteArray(i + 1, -1))
+                Using b As New System.IO.MemoryStream(Data.getByteArray(i + 1, -1))
                     Using a As New System.IO.MemoryStream
                         Using s As New ZLibNet.ZLibStream(b, ZLibNet.CompressionMode.Decompress)
                             Dim q As Integer
@@ -559,21 +559,21 @@ Namespace RenraRia.Picture
             Public Sub New()
                 _Name = ""
             End Sub
-            Public Sub New(ByVal Type As String, ByVal h As Binary)
+            Public Sub New(ByVal Type As String, ByVal Data As Binary)
                 _Name = Type
-                _MetaData = h
+                _MetaData = Data
             End Sub
-            Public Sub New(ByVal m As Binary)
+            Public Sub New(ByVal Data As Binary)
                 Dim i As Integer
 
-                m.CodePageNumber = Latin1
-                _Name = m.getASCIIZ(0, 0)
+                Data.CodePageNumber = Latin1
+                _Name = Data.getASCIIZ(0, 0)
                 i = Name.Length + 1
 
-                CompressionMethod = m.getByte(i)
+                CompressionMethod = Data.getByte(i)
 
                 Try
-                    Using b As New System.IO.MemoryStream(m.getByteArray(i + 1, -1))
+                    Using b As New System.IO.MemoryStream(Data.getByteArray(i + 1, -1))
                         Using a As New System.IO.MemoryStream
                             Using s As New ZLibNet.ZLibStream(b, ZLibNet.CompressionMode.Decompress)
                                 Dim q As Integer
