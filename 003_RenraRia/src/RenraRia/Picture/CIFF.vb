@@ -373,16 +373,16 @@ Namespace RenraRia.Picture
             End Function
         End Class
 
-        Public Sub New(ByVal h As Binary)
+        Public Sub New(ByVal Data As Binary)
             Dim lPos As Integer
-            lPos = ReadHeader(h)
+            lPos = ReadHeader(Data)
             If lPos = -1 Then
                 mv_Init = False
             Else
-                Directory = New CiffDir(h.getSubBinary(lPos, -1, "", Nothing))
+                Directory = New CiffDir(Data.getSubBinary(lPos, -1, "", Nothing))
                 mv_Init = True
                 mv_ImageProps = FindImageProps()
-                mv_ByteOrder = h.ByteOrder
+                mv_ByteOrder = Data.ByteOrder
             End If
         End Sub
         Public Sub New(ByVal Data() As Byte)
@@ -434,44 +434,44 @@ Namespace RenraRia.Picture
             Next
             Return Mid(struk, 3)
         End Function
-        Private Function Type2Text(ByVal h As Object) As String
-            If IsArray(h) Then
-                Return TypeName(h) & ")" & CType(h, Array).Length & "("
+        Private Function Type2Text(ByVal Value As Object) As String
+            If IsArray(Value) Then
+                Return TypeName(Value) & ")" & CType(Value, Array).Length & "("
             Else
-                Return TypeName(h) & ")" & Len(CStr(h)) & "("
+                Return TypeName(Value) & ")" & Len(CStr(Value)) & "("
             End If
         End Function
-        Public Shared Function Ausgabe(ByVal h As Object, ByVal join As String, ByVal MaxLen As Integer) As String
+        Public Shared Function Ausgabe(ByVal Value As Object, ByVal join As String, ByVal MaxLen As Integer) As String
             Dim strOut As String
-            If IsArray(h) Then
+            If IsArray(Value) Then
                 Select Case True
-                    Case TypeOf h Is Byte()
+                    Case TypeOf Value Is Byte()
                         Dim b As Byte()
-                        b = h
+                        b = Value
                         Dim bytes(b.GetUpperBound(0)) As String
                         For i As Integer = 0 To bytes.GetUpperBound(0)
                             bytes(i) = CStr(b(i))
                         Next
                         strOut = String.Join(join, bytes)
-                    Case TypeOf h Is UShort()
-                        Dim ushorts() As UShort = h
+                    Case TypeOf Value Is UShort()
+                        Dim ushorts() As UShort = Value
                         Dim strings(ushorts.GetUpperBound(0)) As String
                         For i As Integer = 0 To strings.GetUpperBound(0)
                             strings(i) = CStr(ushorts(i))
                         Next
                         strOut = String.Join(join, strings)
-                    Case TypeOf h Is UInteger()
-                        Dim uintegers() As UInteger = h
+                    Case TypeOf Value Is UInteger()
+                        Dim uintegers() As UInteger = Value
                         Dim strings(uintegers.GetUpperBound(0)) As String
                         For i As Integer = 0 To strings.GetUpperBound(0)
                             strings(i) = CStr(uintegers(i))
                         Next
                         strOut = String.Join(join, strings)
                     Case Else
-                        strOut = TypeName(h)
+                        strOut = TypeName(Value)
                 End Select
-            ElseIf TypeOf h Is Binary Then
-                With CType(h, Binary)
+            ElseIf TypeOf Value Is Binary Then
+                With CType(Value, Binary)
                     Dim strings(.Count - 1) As String
                     For i As Integer = 0 To strings.GetUpperBound(0)
                         strings(i) = CStr(.getByte(i))
@@ -479,7 +479,7 @@ Namespace RenraRia.Picture
                     strOut = String.Join(join, strings)
                 End With
             Else
-                strOut = CStr(h)
+                strOut = CStr(Value)
             End If
             If strOut.Length > MaxLen Then
                 strOut = strOut.Substring(0, MaxLen - 4) & ""
@@ -918,39 +918,39 @@ Namespace RenraRia.Picture
             Return mv_uiSearch = uiValue
         End Function
 
-        Private Sub AddTagFromRecord(ByVal h As IFD, ByVal m As UShort, ByVal q As UShort, Optional ByRef s As Integer = -1)
+        Private Sub AddTagFromRecord(ByVal Page As IFD, ByVal ExifTagNr As UShort, ByVal RecordTagNr As UShort, Optional ByRef Index As Integer = -1)
             Dim lType As TIFF_IFDType
-            Dim lObj As Object = RecordValue(q)
+            Dim lObj As Object = RecordValue(RecordTagNr)
             If lObj Is Nothing Then Exit Sub
             Select Case True
                 Case TypeOf lObj Is UShort
                     lType = TIFF_IFDType.SHORT
                 Case TypeOf lObj Is UShort()
                     lType = TIFF_IFDType.SHORT
-                    If s > -1 Then
+                    If Index > -1 Then
                         With CType(lObj, UShort())
-                            If s >= .Length Then Exit Sub
-                            lObj = .GetValue(s)
+                            If Index >= .Length Then Exit Sub
+                            lObj = .GetValue(Index)
                         End With
                     End If
                 Case TypeOf lObj Is UInteger
                     lType = TIFF_IFDType.LONG
                 Case TypeOf lObj Is UInteger()
                     lType = TIFF_IFDType.LONG
-                    If s > -1 Then
+                    If Index > -1 Then
                         With CType(lObj, UInteger())
-                            If s >= .Length Then Exit Sub
-                            lObj = .GetValue(s)
+                            If Index >= .Length Then Exit Sub
+                            lObj = .GetValue(Index)
                         End With
                     End If
                 Case TypeOf lObj Is Byte
                     lType = TIFF_IFDType.BYTE
                 Case TypeOf lObj Is Byte()
                     lType = TIFF_IFDType.BYTE
-                    If s > -1 Then
+                    If Index > -1 Then
                         With CType(lObj, Byte())
-                            If s >= .Length Then Exit Sub
-                            lObj = .GetValue(s)
+                            If Index >= .Length Then Exit Sub
+                            lObj = .GetValue(Index)
                         End With
                     End If
                 Case TypeOf lObj Is String
@@ -958,7 +958,7 @@ Namespace RenraRia.Picture
                 Case Else
                     lType = TIFF_IFDType.UNDEFINED
             End Select
-            h.TagAdd(CType(m, ExifTag), lObj, lType)
+            Page.TagAdd(CType(ExifTagNr, ExifTag), lObj, lType)
         End Sub
 
         Private Function RecordValue(ByVal TagNr As UShort) As Object
@@ -1018,9 +1018,9 @@ Namespace RenraRia.Picture
             End Set
         End Property
 
-        Private Function ReadHeader(ByVal h As Binary) As Integer
+        Private Function ReadHeader(ByVal Data As Binary) As Integer
             Dim lPos As Integer = 2
-            mv_ByteOrder = h.getString(0, 2)
+            mv_ByteOrder = Data.getString(0, 2)
             Select Case mv_ByteOrder
                 Case Intel
                 Case Motorola
@@ -1028,20 +1028,20 @@ Namespace RenraRia.Picture
                     [Error].Raise(&H80040001, "", Me.GetType.Name & ": ", "")
                     Return -1
             End Select
-            h.ByteOrder = mv_ByteOrder
+            Data.ByteOrder = mv_ByteOrder
 
-            mv_HeaderLength = h.getInteger(lPos)
+            mv_HeaderLength = Data.getInteger(lPos)
             lPos += 4
-            mv_Type = h.getString(lPos, 4)
+            mv_Type = Data.getString(lPos, 4)
             lPos += 4
-            mv_SubType = h.getString(lPos, 4)
+            mv_SubType = Data.getString(lPos, 4)
             lPos += 4
 
-            Select Case h.ByteOrder
+            Select Case Data.ByteOrder
                 Case Intel
-                    Version = h.getUShort(lPos + 2) & "/" & CStr(h.getUShort(lPos))
+                    Version = Data.getUShort(lPos + 2) & "/" & CStr(Data.getUShort(lPos))
                 Case Else
-                    Version = h.getUShort(lPos) & "/" & CStr(h.getUShort(lPos + 2))
+                    Version = Data.getUShort(lPos) & "/" & CStr(Data.getUShort(lPos + 2))
             End Select
             lPos += 12
             Return lPos
