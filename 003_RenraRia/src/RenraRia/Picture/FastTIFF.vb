@@ -220,8 +220,8 @@ Namespace RenraRia.Picture
         End Function
 
         ' Position der Daten eines Eintrags relativ zum TIFF-Kopf
-        Private Shared Function DataOffset(ByVal t As FastTag) As Long
-            Return If(t.IsOffset, CLng(t.ValueOffset), t.TagOffset)
+        Private Shared Function DataOffset(ByVal Entry As FastTag) As Long
+            Return If(Entry.IsOffset, CLng(Entry.ValueOffset), Entry.TagOffset)
         End Function
 
         ''' <summary>Wert eines Eintrags: Text, Zahl, Bruch oder (bei mehreren) ein Feld davon; Nothing, wenn er fehlt.</summary>

@@ -376,10 +376,10 @@ Namespace RenraRia.Picture
       Get
         Return mv_JPEGThumbnail
       End Get
-      Set(v As Binary)
-        mv_JPEGThumbnail = v
+      Set(value As Binary)
+        mv_JPEGThumbnail = value
         TagAdd(ExifTag.JPEGInterchangeFormat, 0, TIFF_IFDType.NONE)
-        TagAdd(ExifTag.JPEGInterchangeFormatLength, v.Count, TIFF_IFDType.NONE)
+        TagAdd(ExifTag.JPEGInterchangeFormatLength, value.Count, TIFF_IFDType.NONE)
         TagAdd(ExifTag.Compression, 6, TIFF_IFDType.NONE)
         TagAdd(ExifTag.XResolution, New Bruch_UINT(72UI, 1UI), TIFF_IFDType.NONE)
         TagAdd(ExifTag.YResolution, New Bruch_UINT(72UI, 1UI), TIFF_IFDType.NONE)

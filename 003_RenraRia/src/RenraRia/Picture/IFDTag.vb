@@ -40,38 +40,38 @@ Namespace RenraRia.Picture
         Public Sub New()
         End Sub
 
-        Public Sub New(h As ExifTag, Optional m As Object = Nothing, Optional q As TiffContainer = Nothing, Optional t As IFD = Nothing, Optional w As TIFF_IFDType = TIFF_IFDType.Unknown)
-            Tag = h
-            Root = q : Parent = t
-            Dim c = TryCast(m, IFD)
+        Public Sub New(TagNr As ExifTag, Optional NewValue As Object = Nothing, Optional Container As TiffContainer = Nothing, Optional ParentIFD As IFD = Nothing, Optional TagType As TIFF_IFDType = TIFF_IFDType.Unknown)
+            Tag = TagNr
+            Root = Container : Parent = ParentIFD
+            Dim c = TryCast(NewValue, IFD)
             If c IsNot Nothing Then
-                Dim a As IFD = m
-                If TypeOf q Is TiffContainer Then a.Root = q
+                Dim a As IFD = NewValue
+                If TypeOf Container Is TiffContainer Then a.Root = Container
                 a.Parent = Me : a = Nothing
             End If
 
-            If w > 0 And w < 14 Then
-                ValueType = w
-            ElseIf TypeOf t Is IFD Then
+            If TagType > 0 And TagType < 14 Then
+                ValueType = TagType
+            ElseIf TypeOf ParentIFD Is IFD Then
                 ' The GPS IFD is the one a GPSInfo tag points to (IFDs have no names that tell them apart).
-                Select Case If(IsGPSIFD(t), "", t.Name & "-")
-                    Case "" : ValueType = GPSValueType(h)
+                Select Case If(IsGPSIFD(ParentIFD), "", ParentIFD.Name & "-")
+                    Case "" : ValueType = GPSValueType(TagNr)
                         If ValueType = TIFF_IFDType.Unknown Then
                             If Root IsNot Nothing Then Root.Error.Raise(-2147221484, IFD.ResourceString(IFD.ResourceIndex.TagNoNotKnown), 0, "Tag object: " & Tag.ToString())
                         End If
-                    Case Else : ValueType = TiffValueType(h)
+                    Case Else : ValueType = TiffValueType(TagNr)
                         If ValueType = TIFF_IFDType.Unknown Then
                             If Root IsNot Nothing Then Me.Root.Error.Raise(-2147221484, IFD.ResourceString(IFD.ResourceIndex.TagNoNotKnown), 0, "Tag object: " & Tag.ToString())
                         End If
                 End Select
             Else
-                ValueType = TiffValueType(h)
+                ValueType = TiffValueType(TagNr)
                 If ValueType = TIFF_IFDType.Unknown Then
                     If Root IsNot Nothing Then Root.Error.Raise(-2147221484, IFD.ResourceString(IFD.ResourceIndex.TagNoNotKnown), 0, "Tag object: " & Tag.ToString())
                 End If
             End If
 
-            mv_Value = ConvertValue(m)
+            mv_Value = ConvertValue(NewValue)
         End Sub
 
     End Class

@@ -293,7 +293,7 @@ Namespace RenraRia.Picture
 
 			#Region "Inner Classes"
 
-			Protected Delegate Function ConvertHandler(p0 As Picture, p1 As ParamStandard) As Picture
+			Protected Delegate Function ConvertHandler(hPic As Picture, Param As ParamStandard) As Picture
 
 			#End Region
 

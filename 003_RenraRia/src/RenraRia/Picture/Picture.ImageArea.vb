@@ -283,11 +283,11 @@ Namespace RenraRia.Picture
             Return sb.ToString
         End Function
 
-        Private Shared Function TagText(ByVal d As IFD, ByVal t As Integer) As String
+        Private Shared Function TagText(ByVal d As IFD, ByVal TagNr As Integer) As String
             If d Is Nothing Then Return ""
             Try
-                If Not d.TagExists(t) Then Return ""
-                Dim v As Object = d.Tag(t).Value
+                If Not d.TagExists(TagNr) Then Return ""
+                Dim v As Object = d.Tag(TagNr).Value
                 If v Is Nothing Then Return ""
                 If TypeOf v Is Array AndAlso Not TypeOf v Is String Then
                     Dim l As New List(Of String)
@@ -302,11 +302,11 @@ Namespace RenraRia.Picture
             End Try
         End Function
 
-        Private Shared Function GPSText(ByVal d As IFD, ByVal t As Integer, ByVal r As Integer, ByVal LongForm As Boolean) As String
+        Private Shared Function GPSText(ByVal d As IFD, ByVal TagNr As Integer, ByVal RefTagNr As Integer, ByVal LongForm As Boolean) As String
             If d Is Nothing Then Return ""
             Try
-                If Not d.TagExists(t) Then Return ""
-                Dim v As Object = d.Tag(t).Value
+                If Not d.TagExists(TagNr) Then Return ""
+                Dim v As Object = d.Tag(TagNr).Value
                 Dim parts As New List(Of Double)
                 If TypeOf v Is Array Then
                     For Each o As Object In CType(v, Array)
@@ -319,8 +319,8 @@ Namespace RenraRia.Picture
                         End If
                     Next
                 End If
-                If parts.Count < 3 Then Return TagText(d, t)
-                Dim reference As String = TagText(d, r)
+                If parts.Count < 3 Then Return TagText(d, TagNr)
+                Dim reference As String = TagText(d, RefTagNr)
                 If LongForm Then
                     Return String.Format("{0}° {1}' {2:0.##}"" {3}", CInt(Math.Floor(parts(0))), CInt(Math.Floor(parts(1))), parts(2), reference)
                 End If

@@ -155,8 +155,8 @@ Namespace RenraRia.Picture
             End Select
         End Function
 
-        Protected Shared Function IsRawType(ByVal t As Type) As Boolean
-            Select Case t
+        Protected Shared Function IsRawType(ByVal PictureType As Type) As Boolean
+            Select Case PictureType
                 Case Type.ORF, Type.CR2, Type.NEF, Type.PEF, Type.ARW, Type.ERF, Type.DNG, Type.NRW, Type.SR2, Type.KDC, Type.MRW,
                      Type.PANALEICA, Type.SRW, Type.MEF, Type._3FR, Type.FFF, Type.MOS, Type.DCR, Type.SRF, Type.RAW
                     Return True

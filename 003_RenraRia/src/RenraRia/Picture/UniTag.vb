@@ -10,12 +10,12 @@ Namespace RenraRia.Picture
         Function GPSExists() As Boolean
         Function GPSIFD() As UNI_IFD
         Function XMPExists() As Boolean
-        Function Page(p0 As Int32) As UNI_IFD
+        Function Page(Index As Int32) As UNI_IFD
         ''' <summary>
         ''' ByteOrder is a String here rather than eByteOrder, so callers work with text.
         ''' </summary>
         Property ByteOrder As String
-        Function GetIFDByDef(p0 As IFDPos) As UNI_IFD
+        Function GetIFDByDef(Position As IFDPos) As UNI_IFD
         Property UseEXIF3UTFTagTypes As Boolean
         Property Orientation As TiffOrientation
     End Interface

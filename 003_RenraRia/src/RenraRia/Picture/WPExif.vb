@@ -67,9 +67,9 @@ Namespace RenraRia.Picture
         ''' <summary>
         ''' Returns the length in bytes of the bytes used by the given IFD type.
         ''' </summary>
-        ''' <param name="h">The IDF value type.</param>
-        Public Shared Function TypeLength(h As TIFF_IFDType) As Integer
-            Select Case h
+        ''' <param name="ValueType">The IDF value type.</param>
+        Public Shared Function TypeLength(ValueType As TIFF_IFDType) As Integer
+            Select Case ValueType
                 Case TIFF_IFDType.TIFF_BYTE, TIFF_IFDType.TIFF_SBYTE, TIFF_IFDType.TIFF_ASCII, TIFF_IFDType.TIFF_UNDEFINED, TIFF_IFDType.TIFF_UTF8 : Return 1
                 Case TIFF_IFDType.TIFF_SHORT, TIFF_IFDType.TIFF_SSHORT : Return 2
                 Case TIFF_IFDType.TIFF_LONG, TIFF_IFDType.TIFF_SLONG, TIFF_IFDType.TIFF_FLOAT, TIFF_IFDType.TIFF_IFD : Return 4

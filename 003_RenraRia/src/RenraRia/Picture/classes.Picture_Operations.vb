@@ -4,25 +4,25 @@ Imports System.Runtime.InteropServices
 Namespace RenraRia.Picture
     Public Class PictureOperations
 
-        Public Shared Function CountColors(ByVal h As Bitmap) As Integer
+        Public Shared Function CountColors(ByVal Source As Bitmap) As Integer
             ' Returns 0 for no bitmap or an empty rectangle, and -1 for unsupported formats or any
             ' failure while reading. Otherwise it returns the number of distinct pixel values
             ' seen.
-            If h Is Nothing
+            If Source Is Nothing
                 Return 0
             End If
             Dim m As BitmapData = Nothing
-            Dim r As Rectangle = New Rectangle(System.Drawing.Point.Empty, h.Size)
+            Dim r As Rectangle = New Rectangle(System.Drawing.Point.Empty, Source.Size)
             Dim q As Integer
             If r.IsEmpty
                 Return 0
             End If
-            Select Case h.PixelFormat
+            Select Case Source.PixelFormat
                 Case PixelFormat.Format16bppArgb1555
                     ' 15 colour bits give 32768 values, and 32768 / 8 = 4096 bytes of bit flags.
                     Dim b(4096 - 1) As Byte
                     Try
-                        m = h.LockBits(r, ImageLockMode.ReadOnly, h.PixelFormat)
+                        m = Source.LockBits(r, ImageLockMode.ReadOnly, Source.PixelFormat)
                         ' The row buffer covers |Stride| bytes including row padding, but the
                         ' pixel loop stops at the width, so padding is never counted. Advancing by
                         ' the signed Stride walks rows in memory order for both top-down and
@@ -57,13 +57,13 @@ Namespace RenraRia.Picture
                     Finally
                         ' m is set only if LockBits succeeded, so a failed lock is not unlocked.
                         ' This also runs after the Return -1 in the Catch.
-                        If Not m Is Nothing Then h.UnlockBits(m)
+                        If Not m Is Nothing Then Source.UnlockBits(m)
                     End Try
                     Return q
                 Case PixelFormat.Format16bppRgb555
                     Dim b(4096 - 1) As Byte
                     Try
-                        m = h.LockBits(r, ImageLockMode.ReadOnly, h.PixelFormat)
+                        m = Source.LockBits(r, ImageLockMode.ReadOnly, Source.PixelFormat)
                         Dim s = Math.Abs(m.Stride) >> 1
                         Dim a(s - 1) As Short
                         Dim im As IntPtr = m.Scan0
@@ -89,13 +89,13 @@ Namespace RenraRia.Picture
                     Catch ex As Exception
                         Return -1
                     Finally
-                        If Not m Is Nothing Then h.UnlockBits(m)
+                        If Not m Is Nothing Then Source.UnlockBits(m)
                     End Try
                     Return q
                 Case PixelFormat.Format16bppRgb565
                     Dim b(8192 - 1) As Byte
                     Try
-                        m = h.LockBits(r, ImageLockMode.ReadOnly, h.PixelFormat)
+                        m = Source.LockBits(r, ImageLockMode.ReadOnly, Source.PixelFormat)
                         Dim s = Math.Abs(m.Stride) >> 1
                         Dim a(s - 1) As UShort
                         Dim by(Math.Abs(m.Stride) - 1) As Byte
@@ -127,7 +127,7 @@ Namespace RenraRia.Picture
                     Catch ex As Exception
                         Return -1
                     Finally
-                        If Not m Is Nothing Then h.UnlockBits(m)
+                        If Not m Is Nothing Then Source.UnlockBits(m)
                     End Try
                     Return q
                 ' This format is not read, and it returns -1 like other unsupported formats.
@@ -136,7 +136,7 @@ Namespace RenraRia.Picture
                 Case PixelFormat.Format1bppIndexed  ' mono
                     Dim b(2 - 1) As Boolean
                     Try
-                        m = h.LockBits(r, ImageLockMode.ReadOnly, h.PixelFormat)
+                        m = Source.LockBits(r, ImageLockMode.ReadOnly, Source.PixelFormat)
                         Dim stride = Math.Abs(m.Stride)
                         Dim a(stride - 1) As Byte
                         Dim im As IntPtr = m.Scan0
@@ -170,7 +170,7 @@ Namespace RenraRia.Picture
                     Catch ex As Exception
                         Return -1
                     Finally
-                        If Not m Is Nothing Then h.UnlockBits(m)
+                        If Not m Is Nothing Then Source.UnlockBits(m)
                     End Try
                     Return q
                 Case PixelFormat.Format4bppIndexed  ' 16 color
@@ -179,7 +179,7 @@ Namespace RenraRia.Picture
                     ' last column the nibble loop stops after one nibble.
                     Dim [step] = (r.Width And 1) > 0
                     Try
-                        m = h.LockBits(r, ImageLockMode.ReadOnly, h.PixelFormat)
+                        m = Source.LockBits(r, ImageLockMode.ReadOnly, Source.PixelFormat)
                         Dim stride = Math.Abs(m.Stride)
                         Dim a(stride - 1) As Byte
                         Dim im As IntPtr = m.Scan0
@@ -230,13 +230,13 @@ Namespace RenraRia.Picture
                     Catch ex As Exception
                         Return -1
                     Finally
-                        If Not m Is Nothing Then h.UnlockBits(m)
+                        If Not m Is Nothing Then Source.UnlockBits(m)
                     End Try
                     Return q
                 Case PixelFormat.Format8bppIndexed  ' 256 indexed
                     Dim b(256 - 1) As Boolean
                     Try
-                        m = h.LockBits(r, ImageLockMode.ReadOnly, h.PixelFormat)
+                        m = Source.LockBits(r, ImageLockMode.ReadOnly, Source.PixelFormat)
                         Dim stride = Math.Abs(m.Stride)
                         Dim a(stride - 1) As Byte
                         Dim im As IntPtr = m.Scan0
@@ -261,13 +261,13 @@ Namespace RenraRia.Picture
                     Catch ex As Exception
                         Return -1
                     Finally
-                        If Not m Is Nothing Then h.UnlockBits(m)
+                        If Not m Is Nothing Then Source.UnlockBits(m)
                     End Try
                     Return q
                 Case PixelFormat.Format24bppRgb
                     Dim b(2097152 - 1) As Byte
                     Try
-                        m = h.LockBits(r, ImageLockMode.ReadOnly, h.PixelFormat)
+                        m = Source.LockBits(r, ImageLockMode.ReadOnly, Source.PixelFormat)
                         Dim s = Math.Abs(m.Stride)
                         Dim a(s - 1) As Byte
                         Dim im As IntPtr = m.Scan0
@@ -293,13 +293,13 @@ Namespace RenraRia.Picture
                     Catch ex As Exception
                         Return -1
                     Finally
-                        If Not m Is Nothing Then h.UnlockBits(m)
+                        If Not m Is Nothing Then Source.UnlockBits(m)
                     End Try
                     Return q
                 Case PixelFormat.Format32bppRgb
                     Dim b(2097152 - 1) As Byte
                     Try
-                        m = h.LockBits(r, ImageLockMode.ReadOnly, h.PixelFormat)
+                        m = Source.LockBits(r, ImageLockMode.ReadOnly, Source.PixelFormat)
                         Dim s = Math.Abs(m.Stride) >> 2
                         Dim a(s - 1) As Integer
                         Dim im As IntPtr = m.Scan0
@@ -325,13 +325,13 @@ Namespace RenraRia.Picture
                     Catch ex As Exception
                         Return -1
                     Finally
-                        If Not m Is Nothing Then h.UnlockBits(m)
+                        If Not m Is Nothing Then Source.UnlockBits(m)
                     End Try
                     Return q
                 Case PixelFormat.Format32bppArgb, PixelFormat.Format32bppPArgb
                     Dim b(2097152 - 1) As Byte
                     Try
-                        m = h.LockBits(r, ImageLockMode.ReadOnly, h.PixelFormat)
+                        m = Source.LockBits(r, ImageLockMode.ReadOnly, Source.PixelFormat)
                         Dim s = Math.Abs(m.Stride) >> 2
                         Dim a(s - 1) As Integer
                         Dim im As IntPtr = m.Scan0
@@ -360,7 +360,7 @@ Namespace RenraRia.Picture
                     Catch ex As Exception
                         Return -1
                     Finally
-                        If Not m Is Nothing Then h.UnlockBits(m)
+                        If Not m Is Nothing Then Source.UnlockBits(m)
                     End Try
                     Return q
                 Case CType(8207, PixelFormat)
@@ -369,7 +369,7 @@ Namespace RenraRia.Picture
                     ' -1.
                     Dim b(536870912 - 1) As Byte
                     Try
-                        m = h.LockBits(r, ImageLockMode.ReadOnly, h.PixelFormat)
+                        m = Source.LockBits(r, ImageLockMode.ReadOnly, Source.PixelFormat)
                         Dim s = Math.Abs(m.Stride) >> 2
                         Dim n = Math.Abs(m.Stride) - 1
                         Dim by(n) As Byte
@@ -399,7 +399,7 @@ Namespace RenraRia.Picture
                     Catch ex As Exception
                         Return -1
                     Finally
-                        If Not m Is Nothing Then h.UnlockBits(m)
+                        If Not m Is Nothing Then Source.UnlockBits(m)
                     End Try
                     Return q
                 Case Else

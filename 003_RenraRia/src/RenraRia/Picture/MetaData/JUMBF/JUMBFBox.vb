@@ -44,46 +44,46 @@ Namespace RenraRia.Picture.MetaData.JUMBF
     Public MustOverride ReadOnly Property Length As Integer
 
     ''' <summary>
-    ''' Reads the box at 'Offset' of 'h' and sets 'Offset' after its end.
+    ''' Reads the box at 'Offset' of 'Data' and sets 'Offset' after its end.
     ''' </summary>
-    Public Overridable Sub Read(ByVal h As Binary, ByRef Offset As Integer)
+    Public Overridable Sub Read(ByVal Data As Binary, ByRef Offset As Integer)
       Dim s As Integer = Offset
-      _LBox = h.getInteger(Offset)
-      _TBox = h.getString(Offset + 4, 4)
+      _LBox = Data.getInteger(Offset)
+      _TBox = Data.getString(Offset + 4, 4)
       Dim p As Integer = Offset + 8
       Dim e As Integer = s + _LBox
-      If _LBox < 8 OrElse e > h.Count Then e = h.Count
+      If _LBox < 8 OrElse e > Data.Count Then e = Data.Count
 
       Select Case _TBox
         Case "jumd"
-          _Type = New Guid(h.getByteArray(p, 16))
+          _Type = New Guid(Data.getByteArray(p, 16))
           p += 16
-          _Toggles = CType(h.getByte(p), eToggles)
+          _Toggles = CType(Data.getByte(p), eToggles)
           p += 1
           If (_Toggles And eToggles.Label) <> 0 Then
             Dim z As Integer = p
-            While z < e AndAlso h.getByte(z) <> 0
+            While z < e AndAlso Data.getByte(z) <> 0
               z += 1
             End While
-            _Label = If(z > p, System.Text.Encoding.UTF8.GetString(h.getByteArray(p, z - p)), "")
+            _Label = If(z > p, System.Text.Encoding.UTF8.GetString(Data.getByteArray(p, z - p)), "")
             p = z + 1
           End If
           If (_Toggles And eToggles.ID) <> 0 AndAlso p + 4 <= e Then
-            _ID = h.getInteger(p)
+            _ID = Data.getInteger(p)
             p += 4
           End If
           If (_Toggles And eToggles.Signature) <> 0 AndAlso p + 32 <= e Then
-            _Signature = h.getByteArray(p, 32)
+            _Signature = Data.getByteArray(p, 32)
           End If
         Case Else
-          _Data = New Binary(Nothing, h.ByteOrder, "", BinaryCharSet.UTF8, -1)
+          _Data = New Binary(Nothing, Data.ByteOrder, "", BinaryCharSet.UTF8, -1)
           If e > p Then
             _Data.Resize(e - p)
-            _Data.setByteArray(0, h.getByteArray(p, e - p), 0, e - p)
+            _Data.setByteArray(0, Data.getByteArray(p, e - p), 0, e - p)
           End If
       End Select
 
-      Offset = If(_LBox >= 8, s + _LBox, h.Count)
+      Offset = If(_LBox >= 8, s + _LBox, Data.Count)
     End Sub
 
   End Class

@@ -63,9 +63,9 @@ Namespace RenraRia.Picture.MetaData.JUMBF
     ''' <summary>
     ''' Create new <see cref="JUMBFSuperBox"/> instance.
     ''' </summary>
-    ''' <param name="h">Memory containing an jumb at byte 'Offset'.</param>
-    ''' <param name="Offset">Offset into 'h' at which the box data is located. This is updated to after the end of the box.</param>
-    Public Sub New(ByVal h As Binary, ByRef Offset As Integer)
+    ''' <param name="Data">Memory containing an jumb at byte 'Offset'.</param>
+    ''' <param name="Offset">Offset into 'Data' at which the box data is located. This is updated to after the end of the box.</param>
+    Public Sub New(ByVal Data As Binary, ByRef Offset As Integer)
       Dim s As Integer
 
       ' Remember the offset in case an exception occurs.
@@ -73,11 +73,11 @@ Namespace RenraRia.Picture.MetaData.JUMBF
 
       ' Offset will have already been updated to the start of the box contents.
       ' Read the length of this box.
-      _LBox = h.getInteger(Offset)
+      _LBox = Data.getInteger(Offset)
       Offset += 4
 
       ' Read the type of this box.
-      _TBox = h.getString(Offset, 4)
+      _TBox = Data.getString(Offset, 4)
       Offset += 4
 
       Try
@@ -91,8 +91,8 @@ Namespace RenraRia.Picture.MetaData.JUMBF
         ' Loop reading child boxes until the end is reached.
         While Offset < le
           p = Offset
-          o = h.getInteger(Offset)
-          b = h.getString(Offset + 4, 4)
+          o = Data.getInteger(Offset)
+          b = Data.getString(Offset + 4, 4)
           Select Case b
             Case "jumd"
               c = New JUMBFDescriptionBox()
@@ -101,7 +101,7 @@ Namespace RenraRia.Picture.MetaData.JUMBF
             Case "json"
               c = New JUMBFContentBoxJSON()
             Case "jumb"
-              c = New JUMBFSuperBox(h, Offset)
+              c = New JUMBFSuperBox(Data, Offset)
               _Childs.Add(c)
               ' A child box that does not move past its own start ends the scan.
               If Offset <= p Then Exit While
@@ -109,7 +109,7 @@ Namespace RenraRia.Picture.MetaData.JUMBF
             Case Else
               c = New JUMBFContentBox()
           End Select
-          c.Read(h, Offset)
+          c.Read(Data, Offset)
           _Childs.Add(c)
           If Offset <= p Then Exit While
         End While
