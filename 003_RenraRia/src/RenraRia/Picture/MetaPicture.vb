@@ -40,7 +40,7 @@ Namespace RenraRia.Picture
         ''' </summary>
         Function BitsPerPixel(Page As Integer) As Integer
 
-        Function [Structure](Optional p0 As Integer = 0, Optional p1 As String = vbTab, Optional p2 As Char = " "c) As String
+        Function [Structure](Optional Level As Integer = 0, Optional IndentText As String = vbTab, Optional Separator As Char = " "c) As String
 
     End Interface
 End Namespace

@@ -16,18 +16,18 @@ Namespace RenraRia.Picture.FaceDetection
         ''' <summary>
         ''' Defaults are a 256-pixel side, a minimum face of 1/16 of that side and parallel search.
         ''' </summary>
-        Public Sub New(Optional h As Integer = 256, Optional m As Integer = 16, Optional q As Boolean = True)
+        Public Sub New(Optional ImageMaxSideLength As Integer = 256, Optional FaceFactorMinSize As Integer = 16, Optional UseParallelProcessing As Boolean = True)
 
-            _ImageMaxSideLength = h
-            _FaceFactorMinSize = m
+            _ImageMaxSideLength = ImageMaxSideLength
+            _FaceFactorMinSize = FaceFactorMinSize
             ' The minimum window is the side length divided by the factor, so 256 \ 16 gives 16
             ' pixels. A factor of zero throws DivideByZeroException.
-            _Detector = New Accord.Vision.Detection.HaarObjectDetector(_Cascade, h \ m)
+            _Detector = New Accord.Vision.Detection.HaarObjectDetector(_Cascade, ImageMaxSideLength \ FaceFactorMinSize)
             _Detector.ScalingFactor = 1.5F
             ' Suppression scales with the side length: 256 / 86 rounds to 3 and 512 / 86 rounds to
             ' 6. Math.Round rounds halves to even, so 215 / 86 = 2.5 gives 2.
             _Detector.Suppression = system.math.round(_ImageMaxSideLength / 86, 0)
-            _Detector.UseParallelProcessing = q
+            _Detector.UseParallelProcessing = UseParallelProcessing
             _Detector.SearchMode = ObjectDetectorSearchMode.NoOverlap
             _Detector.ScalingMode = ObjectDetectorScalingMode.SmallerToGreater
 
@@ -47,7 +47,7 @@ Namespace RenraRia.Picture.FaceDetection
         ''' Merges overlapping boxes into one box per face and returns boxes that overlap nothing
         ''' unchanged. An empty array gives an empty result.
         ''' </summary>
-        Public Function EleminateDuplettes(ByVal h() As Rectangle) As Rectangle()
+        Public Function EleminateDuplettes(ByVal Boxes() As Rectangle) As Rectangle()
             Static overlapThreshold As Double = 0.5
             Dim sumWidth As Integer, sumHeight As Integer, sumCenterX As Integer, sumCenterY As Integer
             Dim areas As Integer()
@@ -71,26 +71,26 @@ Namespace RenraRia.Picture.FaceDetection
             result = New List(Of Rectangle)
             ' GetUpperBound is -1 for an empty array, so both arrays have length zero and no loop
             ' body runs.
-            ReDim handled(h.GetUpperBound(0)), areas(h.GetUpperBound(0))
-            For areaIndex = 0 To h.GetUpperBound(0)
-                areas(areaIndex) = h(areaIndex).Width * h(areaIndex).Height
+            ReDim handled(Boxes.GetUpperBound(0)), areas(Boxes.GetUpperBound(0))
+            For areaIndex = 0 To Boxes.GetUpperBound(0)
+                areas(areaIndex) = Boxes(areaIndex).Width * Boxes(areaIndex).Height
             Next
-            For outer = 0 To h.GetUpperBound(0)
+            For outer = 0 To Boxes.GetUpperBound(0)
                 If handled(outer) Then Continue For
                 group = New List(Of Rectangle) : groupAreas = New List(Of Integer)
                 ' Only later, unhandled boxes are compared. A box pulled into an earlier group
                 ' never starts or joins another group.
-                For inner = outer + 1 To h.GetUpperBound(0)
+                For inner = outer + 1 To Boxes.GetUpperBound(0)
                     If handled(inner) Then Continue For
-                    If Not h(outer).IntersectsWith(h(inner)) Then Continue For
-                    intersection = Rectangle.Intersect(h(outer), h(inner))
+                    If Not Boxes(outer).IntersectsWith(Boxes(inner)) Then Continue For
+                    intersection = Rectangle.Intersect(Boxes(outer), Boxes(inner))
                     If intersection.IsEmpty Then Continue For
                     ' The outer box lies fully inside the inner one, so the enclosing inner box is
                     ' the one kept.
-                    If intersection = h(outer) Then
-                        group.Add(h(inner)) : groupAreas.Add(areas(inner)) : handled(outer) = True : handled(inner) = True
-                    ElseIf intersection = h(inner) Then
-                        If Not handled(outer) Then : group.Add(h(outer)) : groupAreas.Add(areas(outer)) : End If
+                    If intersection = Boxes(outer) Then
+                        group.Add(Boxes(inner)) : groupAreas.Add(areas(inner)) : handled(outer) = True : handled(inner) = True
+                    ElseIf intersection = Boxes(inner) Then
+                        If Not handled(outer) Then : group.Add(Boxes(outer)) : groupAreas.Add(areas(outer)) : End If
                         handled(outer) = True : handled(inner) = True
                     Else
                         ' For partial overlaps each box's share of the intersection is measured
@@ -100,22 +100,22 @@ Namespace RenraRia.Picture.FaceDetection
                         shareOuter = intersectionArea / areas(outer) : shareInner = intersectionArea / areas(inner)
                         If shareOuter >= overlapThreshold AndAlso shareOuter >= shareInner Then
                             If shareOuter = shareInner Then
-                                If Not handled(outer) Then : group.Add(h(outer)) : groupAreas.Add(areas(outer)) : End If
-                                If Not handled(inner) Then : group.Add(h(inner)) : groupAreas.Add(areas(inner)) : End If
+                                If Not handled(outer) Then : group.Add(Boxes(outer)) : groupAreas.Add(areas(outer)) : End If
+                                If Not handled(inner) Then : group.Add(Boxes(inner)) : groupAreas.Add(areas(inner)) : End If
                                 handled(outer) = True : handled(inner) = True
                             ElseIf shareOuter > shareInner Then
-                                If Not handled(outer) Then : group.Add(h(outer)) : groupAreas.Add(areas(outer)) : End If
+                                If Not handled(outer) Then : group.Add(Boxes(outer)) : groupAreas.Add(areas(outer)) : End If
                                 handled(outer) = True : handled(inner) = True
                             End If
                         ElseIf shareInner >= overlapThreshold AndAlso shareInner >= shareOuter Then
-                            If Not handled(inner) Then : group.Add(h(inner)) : groupAreas.Add(areas(inner)) : End If
+                            If Not handled(inner) Then : group.Add(Boxes(inner)) : groupAreas.Add(areas(inner)) : End If
                             handled(outer) = True : handled(inner) = True
                         End If
                     End If
                 Next
                 Select Case group.Count
                     Case 0
-                        If Not handled(outer) Then : result.Add(h(outer)) : End If
+                        If Not handled(outer) Then : result.Add(Boxes(outer)) : End If
                     Case Else
                         areaCounts = New List(Of Integer())
                         areaSum = 0 : For groupIndex = 0 To group.Count - 1
