@@ -270,12 +270,12 @@ Namespace RenraRia.Picture
             Dim myCallBackptr As New IntPtr
 
             If KeepSideRelation Then
-                Dim p1 As Double = SourceBitmap.Width, p2 As Double = SourceBitmap.Height
-                Dim f1 As Double = p1 / p2
-                If f1 > 1 Then
-                    Return DirectCast(SourceBitmap.GetThumbnailImage(Size.Width, CInt(Size.Width / f1), myCallBack, myCallBackptr), System.Drawing.Bitmap)
+                Dim SourceWidth As Double = SourceBitmap.Width, SourceHeight As Double = SourceBitmap.Height
+                Dim AspectRatio As Double = SourceWidth / SourceHeight
+                If AspectRatio > 1 Then
+                    Return DirectCast(SourceBitmap.GetThumbnailImage(Size.Width, CInt(Size.Width / AspectRatio), myCallBack, myCallBackptr), System.Drawing.Bitmap)
                 End If
-                Return DirectCast(SourceBitmap.GetThumbnailImage(CInt(Size.Height * f1), Size.Height, myCallBack, myCallBackptr), System.Drawing.Bitmap)
+                Return DirectCast(SourceBitmap.GetThumbnailImage(CInt(Size.Height * AspectRatio), Size.Height, myCallBack, myCallBackptr), System.Drawing.Bitmap)
             End If
             Return DirectCast(SourceBitmap.GetThumbnailImage(Size.Width, Size.Height, myCallBack, myCallBackptr), System.Drawing.Bitmap)
         End Function
@@ -296,12 +296,12 @@ Namespace RenraRia.Picture
                 End If
             End If
             If KeepSideRelation Then
-                Dim p1 As Double = CDbl(SourceBitmap.PixelWidth), p2 As Double = SourceBitmap.PixelHeight
-                Dim f1 As Double = p1 / p2
-                If f1 > 1 Then
-                    ScaleTransform = New System.Windows.Media.ScaleTransform(p1 / Size.Width, p2 / (Size.Width / f1))
+                Dim SourceWidth As Double = CDbl(SourceBitmap.PixelWidth), SourceHeight As Double = SourceBitmap.PixelHeight
+                Dim AspectRatio As Double = SourceWidth / SourceHeight
+                If AspectRatio > 1 Then
+                    ScaleTransform = New System.Windows.Media.ScaleTransform(SourceWidth / Size.Width, SourceHeight / (Size.Width / AspectRatio))
                 Else
-                    ScaleTransform = New System.Windows.Media.ScaleTransform(SourceBitmap.PixelWidth / (Size.Height * f1), SourceBitmap.PixelHeight / Size.Height)
+                    ScaleTransform = New System.Windows.Media.ScaleTransform(SourceBitmap.PixelWidth / (Size.Height * AspectRatio), SourceBitmap.PixelHeight / Size.Height)
                 End If
             Else
                 ScaleTransform = New System.Windows.Media.ScaleTransform(CDbl(SourceBitmap.PixelWidth) / CDbl(Size.Width), CDbl(SourceBitmap.PixelHeight) / CDbl(Size.Height))
