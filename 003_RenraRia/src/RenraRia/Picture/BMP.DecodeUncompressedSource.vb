@@ -10,13 +10,11 @@ Namespace RenraRia.Picture
         Implements MetaPicture
 
         Public Function DecodeUncompressedSource() As BitmapSource
-            Dim h As Integer = _InfoHeader.BPP
             Dim rc, rb As Integer, rp As IntPtr
             Dim dst As WriteableBitmap = Nothing
             Dim DPI As DPI = Me.DPI
             Dim rect As System.Windows.Int32Rect
-            Dim r As Integer = h
-            Select Case r
+            Select Case _InfoHeader.BPP
                 Case 1
                     Dim f As BitmapPalette = GetWPFPalette()
                     If f IsNot Nothing Then

@@ -386,17 +386,17 @@ Namespace RenraRia.Picture
             End If
         End Sub
         Public Sub New(ByVal Data() As Byte)
-            Dim h As New Binary(Data, Nothing, "", BinaryCharSet.Default, -1)
+            Dim Source As New Binary(Data, Nothing, "", BinaryCharSet.Default, -1)
             Dim lPos As Integer
-            lPos = ReadHeader(h)
+            lPos = ReadHeader(Source)
 
             If lPos = -1 Then
                 mv_Init = False
             Else
-                Directory = New CiffDir(h.getSubBinary(lPos, -1, "", Nothing))
+                Directory = New CiffDir(Source.getSubBinary(lPos, -1, "", Nothing))
                 mv_Init = True
                 mv_ImageProps = FindImageProps()
-                mv_ByteOrder = h.ByteOrder
+                mv_ByteOrder = Source.ByteOrder
             End If
         End Sub
         Public Function Test() As String

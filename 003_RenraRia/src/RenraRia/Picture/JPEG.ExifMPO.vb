@@ -227,10 +227,10 @@ Namespace RenraRia.Picture
                                 End With
                             End If
 
-                            Dim q As New JPEG(bm, 90L, SubSampling.YCbCr422, True)
-                            _MPOJPEGs.Add(q)
-                            q.CreateMPO(MPOStructureType.Property, z)
-                            With q.MPOPropertyIFD
+                            Dim MPOJPEG As New JPEG(bm, 90L, SubSampling.YCbCr422, True)
+                            _MPOJPEGs.Add(MPOJPEG)
+                            MPOJPEG.CreateMPO(MPOStructureType.Property, z)
+                            With MPOJPEG.MPOPropertyIFD
                                 .TagAdd(CType(&HB101US, ExifTag), z, TIFF_IFDType.ssLONG)
                             End With
                             _MPEntries.Add(b)

@@ -303,16 +303,16 @@ Namespace RenraRia.Picture.MetaData
         Private Function Tag1(TagNr As ExifTag) As UNI_Tag Implements UNI_IFD.Tag
             Dim p As Integer = _aTags.FindIndex(Function(tt As FastTag) tt.Tag = TagNr)
             If p <> -1 Then
-                Dim q As FastTag = _aTags(p)
-                Return New UNI_Tag() With {.Tag = TagNr, .Value = ValueSpecial(p, q.ValueType), .ValueType = q.ValueType}
+                Dim Entry As FastTag = _aTags(p)
+                Return New UNI_Tag() With {.Tag = TagNr, .Value = ValueSpecial(p, Entry.ValueType), .ValueType = Entry.ValueType}
             End If
             Return Nothing
         End Function
         Private Function Tag1(TagNr As Integer) As UNI_Tag Implements UNI_IFD.Tag
             Dim p As Integer = _aTags.FindIndex(Function(tt As FastTag) CInt(tt.Tag) = TagNr)
             If p <> -1 Then
-                Dim q As FastTag = _aTags(p)
-                Return New UNI_Tag() With {.Tag = CType(TagNr, ExifTag), .Value = ValueSpecial(p, q.ValueType), .ValueType = q.ValueType}
+                Dim Entry As FastTag = _aTags(p)
+                Return New UNI_Tag() With {.Tag = CType(TagNr, ExifTag), .Value = ValueSpecial(p, Entry.ValueType), .ValueType = Entry.ValueType}
             End If
             Return Nothing
         End Function
