@@ -374,28 +374,28 @@ Partial Public Class WPImage
         ''' (0,0).
         ''' </summary>
         Public Function CalcViewPositionToOrigin(ByVal pos As PointF) As PointF
-            Dim mod1 = Dimensions
+            Dim FigureSize = Dimensions
             Select Case _OriginPosition
                 Case ContentAlignment.TopLeft
                     Return pos 'Nichts tun
                 Case ContentAlignment.TopCenter
-                    Return New PointF(pos.X - mod1.Width / 2, pos.Y)
+                    Return New PointF(pos.X - FigureSize.Width / 2, pos.Y)
                 Case ContentAlignment.TopRight
-                    Return New PointF(pos.X - mod1.Width, pos.Y)
+                    Return New PointF(pos.X - FigureSize.Width, pos.Y)
 
                 Case ContentAlignment.MiddleLeft
-                    Return New PointF(pos.X, pos.Y - mod1.Height / 2)
+                    Return New PointF(pos.X, pos.Y - FigureSize.Height / 2)
                 Case ContentAlignment.MiddleCenter
-                    Return New PointF(pos.X - mod1.Width / 2, pos.Y - mod1.Height / 2)
+                    Return New PointF(pos.X - FigureSize.Width / 2, pos.Y - FigureSize.Height / 2)
                 Case ContentAlignment.MiddleRight
-                    Return New PointF(pos.X - mod1.Width, pos.Y - mod1.Height / 2)
+                    Return New PointF(pos.X - FigureSize.Width, pos.Y - FigureSize.Height / 2)
 
                 Case ContentAlignment.BottomLeft
-                    Return New PointF(pos.X, pos.Y - mod1.Height)
+                    Return New PointF(pos.X, pos.Y - FigureSize.Height)
                 Case ContentAlignment.BottomCenter
-                    Return New PointF(pos.X - mod1.Width / 2, pos.Y - mod1.Height)
+                    Return New PointF(pos.X - FigureSize.Width / 2, pos.Y - FigureSize.Height)
                 Case ContentAlignment.BottomRight
-                    Return New PointF(pos.X - mod1.Width, pos.Y - mod1.Height)
+                    Return New PointF(pos.X - FigureSize.Width, pos.Y - FigureSize.Height)
             End Select
         End Function 'CalcViewPositionToOrigin
 
@@ -403,28 +403,28 @@ Partial Public Class WPImage
         ''' Same conversion with a size given by the caller, for when the bounds size differs from
         ''' Dimensions.
         ''' </summary>
-        Public Function CalcViewPositionToOrigin(ByVal pos As PointF, ByVal mod1 As SizeF) As PointF
+        Public Function CalcViewPositionToOrigin(ByVal pos As PointF, ByVal FigureSize As SizeF) As PointF
             Select Case _OriginPosition
                 Case ContentAlignment.TopLeft
                     Return pos 'Nichts tun
                 Case ContentAlignment.TopCenter
-                    Return New PointF(pos.X - mod1.Width / 2, pos.Y)
+                    Return New PointF(pos.X - FigureSize.Width / 2, pos.Y)
                 Case ContentAlignment.TopRight
-                    Return New PointF(pos.X - mod1.Width, pos.Y)
+                    Return New PointF(pos.X - FigureSize.Width, pos.Y)
 
                 Case ContentAlignment.MiddleLeft
-                    Return New PointF(pos.X, pos.Y - mod1.Height / 2)
+                    Return New PointF(pos.X, pos.Y - FigureSize.Height / 2)
                 Case ContentAlignment.MiddleCenter
-                    Return New PointF(pos.X - mod1.Width / 2, pos.Y - mod1.Height / 2)
+                    Return New PointF(pos.X - FigureSize.Width / 2, pos.Y - FigureSize.Height / 2)
                 Case ContentAlignment.MiddleRight
-                    Return New PointF(pos.X - mod1.Width, pos.Y - mod1.Height / 2)
+                    Return New PointF(pos.X - FigureSize.Width, pos.Y - FigureSize.Height / 2)
 
                 Case ContentAlignment.BottomLeft
-                    Return New PointF(pos.X, pos.Y - mod1.Height)
+                    Return New PointF(pos.X, pos.Y - FigureSize.Height)
                 Case ContentAlignment.BottomCenter
-                    Return New PointF(pos.X - mod1.Width / 2, pos.Y - mod1.Height)
+                    Return New PointF(pos.X - FigureSize.Width / 2, pos.Y - FigureSize.Height)
                 Case ContentAlignment.BottomRight
-                    Return New PointF(pos.X - mod1.Width, pos.Y - mod1.Height)
+                    Return New PointF(pos.X - FigureSize.Width, pos.Y - FigureSize.Height)
             End Select
         End Function 'CalcViewPositionToOrigin
 
@@ -433,56 +433,56 @@ Partial Public Class WPImage
         ''' OriginPosition.
         ''' </summary>
         Public Function CalcViewPositionToOrigin(ByVal pos As PointF, ByVal alignment As ContentAlignment) As PointF
-            Dim mod1 = Dimensions
+            Dim FigureSize = Dimensions
             Select Case alignment
                 Case ContentAlignment.TopLeft
                     Return pos 'Nichts tun
                 Case ContentAlignment.TopCenter
-                    Return New PointF(pos.X - mod1.Width / 2, pos.Y)
+                    Return New PointF(pos.X - FigureSize.Width / 2, pos.Y)
                 Case ContentAlignment.TopRight
-                    Return New PointF(pos.X - mod1.Width, pos.Y)
+                    Return New PointF(pos.X - FigureSize.Width, pos.Y)
 
                 Case ContentAlignment.MiddleLeft
-                    Return New PointF(pos.X, pos.Y - mod1.Height / 2)
+                    Return New PointF(pos.X, pos.Y - FigureSize.Height / 2)
                 Case ContentAlignment.MiddleCenter
-                    Return New PointF(pos.X - mod1.Width / 2, pos.Y - mod1.Height / 2)
+                    Return New PointF(pos.X - FigureSize.Width / 2, pos.Y - FigureSize.Height / 2)
                 Case ContentAlignment.MiddleRight
-                    Return New PointF(pos.X - mod1.Width, pos.Y - mod1.Height / 2)
+                    Return New PointF(pos.X - FigureSize.Width, pos.Y - FigureSize.Height / 2)
 
                 Case ContentAlignment.BottomLeft
-                    Return New PointF(pos.X, pos.Y - mod1.Height)
+                    Return New PointF(pos.X, pos.Y - FigureSize.Height)
                 Case ContentAlignment.BottomCenter
-                    Return New PointF(pos.X - mod1.Width / 2, pos.Y - mod1.Height)
+                    Return New PointF(pos.X - FigureSize.Width / 2, pos.Y - FigureSize.Height)
                 Case ContentAlignment.BottomRight
-                    Return New PointF(pos.X - mod1.Width, pos.Y - mod1.Height)
+                    Return New PointF(pos.X - FigureSize.Width, pos.Y - FigureSize.Height)
             End Select
         End Function 'CalcViewPositionToOrigin
 
         ''' <summary>
         ''' Both the size and the alignment come from the caller.
         ''' </summary>
-        Public Function CalcViewPositionToOrigin(ByVal pos As PointF, ByVal mod1 As SizeF, ByVal origin As ContentAlignment) As PointF
+        Public Function CalcViewPositionToOrigin(ByVal pos As PointF, ByVal FigureSize As SizeF, ByVal origin As ContentAlignment) As PointF
             Select Case origin
                 Case ContentAlignment.TopLeft
                     Return pos 'Nichts tun
                 Case ContentAlignment.TopCenter
-                    Return New PointF(pos.X - mod1.Width / 2, pos.Y)
+                    Return New PointF(pos.X - FigureSize.Width / 2, pos.Y)
                 Case ContentAlignment.TopRight
-                    Return New PointF(pos.X - mod1.Width, pos.Y)
+                    Return New PointF(pos.X - FigureSize.Width, pos.Y)
 
                 Case ContentAlignment.MiddleLeft
-                    Return New PointF(pos.X, pos.Y - mod1.Height / 2)
+                    Return New PointF(pos.X, pos.Y - FigureSize.Height / 2)
                 Case ContentAlignment.MiddleCenter
-                    Return New PointF(pos.X - mod1.Width / 2, pos.Y - mod1.Height / 2)
+                    Return New PointF(pos.X - FigureSize.Width / 2, pos.Y - FigureSize.Height / 2)
                 Case ContentAlignment.MiddleRight
-                    Return New PointF(pos.X - mod1.Width, pos.Y - mod1.Height / 2)
+                    Return New PointF(pos.X - FigureSize.Width, pos.Y - FigureSize.Height / 2)
 
                 Case ContentAlignment.BottomLeft
-                    Return New PointF(pos.X, pos.Y - mod1.Height)
+                    Return New PointF(pos.X, pos.Y - FigureSize.Height)
                 Case ContentAlignment.BottomCenter
-                    Return New PointF(pos.X - mod1.Width / 2, pos.Y - mod1.Height)
+                    Return New PointF(pos.X - FigureSize.Width / 2, pos.Y - FigureSize.Height)
                 Case ContentAlignment.BottomRight
-                    Return New PointF(pos.X - mod1.Width, pos.Y - mod1.Height)
+                    Return New PointF(pos.X - FigureSize.Width, pos.Y - FigureSize.Height)
             End Select
         End Function 'CalcViewPositionToOrigin
 
@@ -491,28 +491,28 @@ Partial Public Class WPImage
         ''' corner. With MiddleCenter and size 100x40, (150,80) gives (200,100).
         ''' </summary>
         Public Function CalcOriginToViewPosition(ByVal pos As PointF) As PointF
-            Dim mod1 = Dimensions
+            Dim FigureSize = Dimensions
             Select Case _OriginPosition
                 Case ContentAlignment.TopLeft
                     Return pos 'Nichts tun
                 Case ContentAlignment.TopCenter
-                    Return New PointF(pos.X + mod1.Width / 2, pos.Y)
+                    Return New PointF(pos.X + FigureSize.Width / 2, pos.Y)
                 Case ContentAlignment.TopRight
-                    Return New PointF(pos.X + mod1.Width, pos.Y)
+                    Return New PointF(pos.X + FigureSize.Width, pos.Y)
 
                 Case ContentAlignment.MiddleLeft
-                    Return New PointF(pos.X, pos.Y + mod1.Height / 2)
+                    Return New PointF(pos.X, pos.Y + FigureSize.Height / 2)
                 Case ContentAlignment.MiddleCenter
-                    Return New PointF(pos.X + mod1.Width / 2, pos.Y + mod1.Height / 2)
+                    Return New PointF(pos.X + FigureSize.Width / 2, pos.Y + FigureSize.Height / 2)
                 Case ContentAlignment.MiddleRight
-                    Return New PointF(pos.X + mod1.Width, pos.Y + mod1.Height / 2)
+                    Return New PointF(pos.X + FigureSize.Width, pos.Y + FigureSize.Height / 2)
 
                 Case ContentAlignment.BottomLeft
-                    Return New PointF(pos.X, pos.Y + mod1.Height)
+                    Return New PointF(pos.X, pos.Y + FigureSize.Height)
                 Case ContentAlignment.BottomCenter
-                    Return New PointF(pos.X + mod1.Width / 2, pos.Y + mod1.Height)
+                    Return New PointF(pos.X + FigureSize.Width / 2, pos.Y + FigureSize.Height)
                 Case ContentAlignment.BottomRight
-                    Return New PointF(pos.X + mod1.Width, pos.Y + mod1.Height)
+                    Return New PointF(pos.X + FigureSize.Width, pos.Y + FigureSize.Height)
             End Select
         End Function 'CalcOriginToViewPosition
 
@@ -520,28 +520,28 @@ Partial Public Class WPImage
         ''' Inverse with a size given by the caller. ClientOrigin and OriginOfBounds pass the size
         ''' of Bounds.
         ''' </summary>
-        Public Function CalcOriginToViewPosition(ByVal pos As PointF, ByVal mod1 As SizeF) As PointF
+        Public Function CalcOriginToViewPosition(ByVal pos As PointF, ByVal FigureSize As SizeF) As PointF
             Select Case _OriginPosition
                 Case ContentAlignment.TopLeft
                     Return pos 'Nichts tun
                 Case ContentAlignment.TopCenter
-                    Return New PointF(pos.X + mod1.Width / 2, pos.Y)
+                    Return New PointF(pos.X + FigureSize.Width / 2, pos.Y)
                 Case ContentAlignment.TopRight
-                    Return New PointF(pos.X + mod1.Width, pos.Y)
+                    Return New PointF(pos.X + FigureSize.Width, pos.Y)
 
                 Case ContentAlignment.MiddleLeft
-                    Return New PointF(pos.X, pos.Y + mod1.Height / 2)
+                    Return New PointF(pos.X, pos.Y + FigureSize.Height / 2)
                 Case ContentAlignment.MiddleCenter
-                    Return New PointF(pos.X + mod1.Width / 2, pos.Y + mod1.Height / 2)
+                    Return New PointF(pos.X + FigureSize.Width / 2, pos.Y + FigureSize.Height / 2)
                 Case ContentAlignment.MiddleRight
-                    Return New PointF(pos.X + mod1.Width, pos.Y + mod1.Height / 2)
+                    Return New PointF(pos.X + FigureSize.Width, pos.Y + FigureSize.Height / 2)
 
                 Case ContentAlignment.BottomLeft
-                    Return New PointF(pos.X, pos.Y + mod1.Height)
+                    Return New PointF(pos.X, pos.Y + FigureSize.Height)
                 Case ContentAlignment.BottomCenter
-                    Return New PointF(pos.X + mod1.Width / 2, pos.Y + mod1.Height)
+                    Return New PointF(pos.X + FigureSize.Width / 2, pos.Y + FigureSize.Height)
                 Case ContentAlignment.BottomRight
-                    Return New PointF(pos.X + mod1.Width, pos.Y + mod1.Height)
+                    Return New PointF(pos.X + FigureSize.Width, pos.Y + FigureSize.Height)
             End Select
         End Function 'CalcOriginToViewPosition
 
