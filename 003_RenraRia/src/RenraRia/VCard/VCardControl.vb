@@ -698,7 +698,7 @@ Partial Public Class VCardControl
 
     End Class
 
-    Public Delegate Sub DataChangedEventHandler(p0 As Control)
+    Public Delegate Sub DataChangedEventHandler(sender As Control)
 
     Public Enum Pages As Integer
         Summery
