@@ -34,7 +34,7 @@ Partial Public Class frmWPIPTC
     ''' <summary>
     ''' Funktion, die eine Zusatzinformation anzeigt; auch aus einem anderen Thread über Invoke.
     ''' </summary>
-    Private Delegate Sub fn(ByVal Text As String)
+    Private Delegate Sub SubInfoDelegate(ByVal Text As String)
 
     ''' <summary>Zeigt eine Zusatzinformation in der Statuszeile.</summary>
     Private Sub ShowSubInfo(ByVal Text As String)

@@ -116,7 +116,7 @@ Partial Public Class frmWPIPTC
     ''' Zentrale Routine die eine weitere Funktion über einen anderen Thread starten kann lassen.
     ''' </summary>
     ''' <remarks></remarks>
-    Private _SubInfoMessage As fn
+    Private _SubInfoMessage As SubInfoDelegate
     ''' <summary>
     ''' This thread has the same limit as mv_Thread: it must not use the form's controls without
     ''' marshalling back to the UI thread.

@@ -1,6 +1,6 @@
 Imports System.Windows.Forms
 
-' Tests of the main window's command-line switches (frmWPIPTC.5.vb, area 7-APP), each from the program's start.
+' Tests of the main window's command-line switches (frmWPIPTC.Constructor.vb, area 7-APP), each from the program's start.
 ' -4 and -6 end the program with End (Environment.Exit), which would end the test run too: these two start the
 ' program in a process of its own, with its settings in a fresh folder (Mono's application data is XDG_CONFIG_HOME).
 Public Class AppSwitchTests

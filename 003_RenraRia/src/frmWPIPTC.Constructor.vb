@@ -40,7 +40,7 @@ Partial Public Class frmWPIPTC
         _CreditSelLen = 0
         NewStart = False
         _ConvertQuality = 97
-        _SubInfoMessage = New fn(AddressOf ShowSubInfo)
+        _SubInfoMessage = New SubInfoDelegate(AddressOf ShowSubInfo)
         _StartPos = -1
         mv_MoveStarted = False
         _PictureListView = New List(Of PictureListEntry)
