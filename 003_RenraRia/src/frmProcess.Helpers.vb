@@ -36,7 +36,7 @@ Partial Public Class frmProcess
                     For Each Task As Batch.BatchListItem In mv_aBatchTask
                         If mv_Stop Then Exit For
                         If TypeOf Task Is Batch.Misc Then
-                            ckj(Pic, IPTCData, Exif, XMPDoc, DirectCast(Task, Batch.Misc))
+                            RunMiscAction(Pic, IPTCData, Exif, XMPDoc, DirectCast(Task, Batch.Misc))
                         ElseIf TypeOf Task Is Batch.ValueSet Then
                             ProcessValue(IPTCData, Exif, DirectCast(Task, Batch.ValueSet), FileName)
                         ElseIf TypeOf Task Is Batch.ValueReplace Then

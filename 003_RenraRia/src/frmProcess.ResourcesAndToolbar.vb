@@ -72,9 +72,9 @@ Partial Public Class frmProcess
 
 
     Public Delegate Sub InvokeWithNoParam()
-    Public Delegate Sub InvokeProgressValue(p0 As Integer)
-    Public Delegate Sub InvokeEnableControl(p0 As Object, p1 As Boolean)
-    Public Delegate Sub InvokeAusgabe(p0 As String)
+    Public Delegate Sub InvokeProgressValue(value As Integer)
+    Public Delegate Sub InvokeEnableControl(obj As Object, value As Boolean)
+    Public Delegate Sub InvokeAusgabe(Text As String)
     Public Delegate Sub ReadyEventHandler()
 
     Private Sub TSB_Start_Click(sender As Object, e As EventArgs) Handles TSB_Start.Click

@@ -15,15 +15,15 @@ Partial Public Class frmProcess
 	''' <summary>
 	''' Wandelt Daten in einen Exif-Datensatz um.
 	''' </summary>
-	''' <param name="h">Bitmap oder Tiff-Klasse.</param>
+	''' <param name="ExifData">Bitmap oder Tiff-Klasse.</param>
 	''' <param name="Tag">Zu ändernds Tag.</param>
 	''' <param name="Value">Wert des Tags.</param>
 	''' <returns>True wenn erfolgreich, ansonsten False.</returns>
 	''' <remarks></remarks>
-	Public Function TranslateString2Exif(ByVal h As Picture.Tiff, ByVal Tag As Object, ByVal Value As Object) As Boolean
+	Public Function TranslateString2Exif(ByVal ExifData As Picture.Tiff, ByVal Tag As Object, ByVal Value As Object) As Boolean
 		Static ModulName As String = ""
-		If h Is Nothing Then Return False
-		Dim ExifVorhanden As Boolean = h.ExifExists ' Exif-Datensatz vorhanden
+		If ExifData Is Nothing Then Return False
+		Dim ExifVorhanden As Boolean = ExifData.ExifExists ' Exif-Datensatz vorhanden
 		Dim RemoveTag As Boolean = False ' Tag entfernen
 		Dim TechTag As String = "" ' Exif-Bezeichner
 		Dim TagSubPos As Integer = -1 ' Mehrer Tags?
@@ -54,8 +54,8 @@ Partial Public Class frmProcess
 		Select Case TagID
 			Case Picture.ExifTag.DateTimeDigitized, Picture.ExifTag.DateTimeOriginal ' Datum konvertieren
 				If RemoveTag AndAlso Not ExifVorhanden Then Return True
-				If Not ExifVorhanden Then h.ExifCreate()
-				Dim ExifPage As Picture.IFD = CType(h.Page(0).Tag(Picture.ExifTag.ExifIFD).Value, Picture.IFD)
+				If Not ExifVorhanden Then ExifData.ExifCreate()
+				Dim ExifPage As Picture.IFD = CType(ExifData.Page(0).Tag(Picture.ExifTag.ExifIFD).Value, Picture.IFD)
 				If RemoveTag Then
 					If ExifPage.TagExists(TagID) Then ExifPage.TagDelete(TagID)
 					Return True
@@ -99,7 +99,7 @@ Partial Public Class frmProcess
 						Else ' Uhrzeit extrahieren
 							Datum = TimeValue(FromOldFormat(0))
 							If ExifPage.TagExists(TagID) Then
-								Datum = CDate(TranslateExif2String(h, TagID.ToString, -1).ToString.Split("("c)(0)).Date.Add(Datum.TimeOfDay)
+								Datum = CDate(TranslateExif2String(ExifData, TagID.ToString, -1).ToString.Split("("c)(0)).Date.Add(Datum.TimeOfDay)
 								ExifPage.TagAdd(TagID, Datum.ToString(""), Picture.TIFF_IFDType.Auto)
 								If FromOldFormat.Length > 1 Then
 									ExifPage.TagAdd(Picture.ExifTag.TimeZoneOffset, CShort(Split(Replace(FromOldFormat(1), "Dŏɕ", "", 1, -1, vbTextCompare), ";")(0)), Picture.TIFF_IFDType.Auto)
@@ -125,8 +125,8 @@ Partial Public Class frmProcess
 				ExifPage = Nothing
 			Case Picture.ExifTag.SubSecTime, Picture.ExifTag.SubSecTimeDigitized, Picture.ExifTag.SubSecTimeOriginal
 				If RemoveTag AndAlso Not ExifVorhanden Then Return True
-				If Not ExifVorhanden Then h.ExifCreate()
-				Dim ExifPage As Picture.IFD = CType(h.Page(0).Tag(Picture.ExifTag.ExifIFD).Value, Picture.IFD)
+				If Not ExifVorhanden Then ExifData.ExifCreate()
+				Dim ExifPage As Picture.IFD = CType(ExifData.Page(0).Tag(Picture.ExifTag.ExifIFD).Value, Picture.IFD)
 				If RemoveTag Then
 					If ExifPage.TagExists(TagID) Then ExifPage.TagDelete(TagID)
 					Return True
@@ -140,8 +140,8 @@ Partial Public Class frmProcess
 				End Try
 			Case Picture.ExifTag.CameraOwnerName, Picture.ExifTag.LensMake, Picture.ExifTag.LensModel, Picture.ExifTag.LensSerialNumber, Picture.ExifTag.BodySerialNumber
 				If RemoveTag AndAlso Not ExifVorhanden Then Return True
-				If Not ExifVorhanden Then h.ExifCreate()
-				Dim ExifPage As Picture.IFD = CType(h.Page(0).Tag(Picture.ExifTag.ExifIFD).Value, Picture.IFD)
+				If Not ExifVorhanden Then ExifData.ExifCreate()
+				Dim ExifPage As Picture.IFD = CType(ExifData.Page(0).Tag(Picture.ExifTag.ExifIFD).Value, Picture.IFD)
 				If RemoveTag Then
 					If ExifPage.TagExists(TagID) Then ExifPage.TagDelete(TagID)
 					Return True
@@ -155,8 +155,8 @@ Partial Public Class frmProcess
 				End Try
 			Case Picture.ExifTag.DigitalZoomRatio, Picture.ExifTag.FNumber, Picture.ExifTag.FocalLength, Picture.ExifTag.ExposureTime, Picture.ExifTag.MaxApertureValue
 				If RemoveTag AndAlso Not ExifVorhanden Then Return True
-				If Not ExifVorhanden Then h.ExifCreate()
-				Dim ExifPage As Picture.IFD = CType(h.Page(0).Tag(Picture.ExifTag.ExifIFD).Value, Picture.IFD)
+				If Not ExifVorhanden Then ExifData.ExifCreate()
+				Dim ExifPage As Picture.IFD = CType(ExifData.Page(0).Tag(Picture.ExifTag.ExifIFD).Value, Picture.IFD)
 				If RemoveTag Then
 					If ExifPage.TagExists(TagID) Then ExifPage.TagDelete(TagID)
 					Return True
@@ -198,8 +198,8 @@ Partial Public Class frmProcess
 				ExifPage = Nothing
 			Case Picture.ExifTag.ExposureBiasValue
 				If RemoveTag AndAlso Not ExifVorhanden Then Return True
-				If Not ExifVorhanden Then h.ExifCreate()
-				Dim ExifPage As Picture.IFD = CType(h.Page(0).Tag(Picture.ExifTag.ExifIFD).Value, Picture.IFD)
+				If Not ExifVorhanden Then ExifData.ExifCreate()
+				Dim ExifPage As Picture.IFD = CType(ExifData.Page(0).Tag(Picture.ExifTag.ExifIFD).Value, Picture.IFD)
 				If RemoveTag Then
 					If ExifPage.TagExists(TagID) Then ExifPage.TagDelete(TagID)
 					Return True
@@ -244,8 +244,8 @@ Partial Public Class frmProcess
 				ExifPage = Nothing
 			Case Picture.ExifTag.LensSpecification
 				If RemoveTag AndAlso Not ExifVorhanden Then Return True
-				If Not ExifVorhanden Then h.ExifCreate()
-				Dim ExifPage As Picture.IFD = CType(h.Page(0).Tag(Picture.ExifTag.ExifIFD).Value, Picture.IFD)
+				If Not ExifVorhanden Then ExifData.ExifCreate()
+				Dim ExifPage As Picture.IFD = CType(ExifData.Page(0).Tag(Picture.ExifTag.ExifIFD).Value, Picture.IFD)
 				If RemoveTag Then
 					If ExifPage.TagExists(TagID) Then ExifPage.TagDelete(TagID)
 					Return True
@@ -369,8 +369,8 @@ Partial Public Class frmProcess
 			Case Picture.ExifTag.ExposureMode, Picture.ExifTag.FocalLengthIn35mmFilm, Picture.ExifTag.MeteringMode, Picture.ExifTag.ExposureProgram, Picture.ExifTag.ColorSpace,
 				 Picture.ExifTag.Contrast, Picture.ExifTag.LightSource, Picture.ExifTag.Saturation, Picture.ExifTag.Sharpness, Picture.ExifTag.WhiteBalance
 				If RemoveTag AndAlso Not ExifVorhanden Then Return True
-				If Not ExifVorhanden Then h.ExifCreate()
-				Dim ExifPage As Picture.IFD = CType(h.Page(0).Tag(Picture.ExifTag.ExifIFD).Value, Picture.IFD)
+				If Not ExifVorhanden Then ExifData.ExifCreate()
+				Dim ExifPage As Picture.IFD = CType(ExifData.Page(0).Tag(Picture.ExifTag.ExifIFD).Value, Picture.IFD)
 				If RemoveTag Then
 					If ExifPage.TagExists(TagID) Then ExifPage.TagDelete(TagID)
 					Return True
@@ -384,8 +384,8 @@ Partial Public Class frmProcess
 				End Try
 			Case Picture.ExifTag.ISOSpeedRatings
 				If RemoveTag AndAlso Not ExifVorhanden Then Return True
-				If Not ExifVorhanden Then h.ExifCreate()
-				Dim ExifPage As Picture.IFD = CType(h.Page(0).Tag(Picture.ExifTag.ExifIFD).Value, Picture.IFD)
+				If Not ExifVorhanden Then ExifData.ExifCreate()
+				Dim ExifPage As Picture.IFD = CType(ExifData.Page(0).Tag(Picture.ExifTag.ExifIFD).Value, Picture.IFD)
 				If RemoveTag Then
 					ExifPage.TagDelete(TagID)
 					ExifPage.TagDelete(Picture.ExifTag.SensitivityType)
@@ -423,8 +423,8 @@ Partial Public Class frmProcess
 				End Try
 			Case Picture.ExifTag.UserComment
 				If RemoveTag AndAlso Not ExifVorhanden Then Return True
-				If Not ExifVorhanden Then h.ExifCreate()
-				Dim ExifPage As Picture.IFD = CType(h.Page(0).Tag(Picture.ExifTag.ExifIFD).Value, Picture.IFD)
+				If Not ExifVorhanden Then ExifData.ExifCreate()
+				Dim ExifPage As Picture.IFD = CType(ExifData.Page(0).Tag(Picture.ExifTag.ExifIFD).Value, Picture.IFD)
 				If RemoveTag Then
 					If ExifPage.TagExists(TagID) Then ExifPage.TagDelete(TagID)
 					Return True
@@ -448,11 +448,11 @@ Partial Public Class frmProcess
 				 Picture.ExifTag.PageName, Picture.ExifTag.DocumentName, Picture.ExifTag.ImageID, Picture.ExifTag.ImageUniqueID, Picture.ExifTag.RelatedSoundFile
 				Try
 					If RemoveTag Then
-						Dim FirstPage As Picture.IFD = h.Page(0)
+						Dim FirstPage As Picture.IFD = ExifData.Page(0)
 						If FirstPage.TagExists(TagID) Then FirstPage.TagDelete(TagID)
 						Return True
 					End If
-					h.Page(0).TagAdd(TagID, CStr(Value), Picture.TIFF_IFDType.Auto)
+					ExifData.Page(0).TagAdd(TagID, CStr(Value), Picture.TIFF_IFDType.Auto)
 					Return True
 				Catch
 					[Error].Raise(-2147221503, _Resources(10), ModulName, Tag)
@@ -462,8 +462,8 @@ Partial Public Class frmProcess
 				 Picture.ExifTag.RAWDevelopingSoftware, Picture.ExifTag.ImageEditingSoftware, Picture.ExifTag.MetadataEditingSoftware
 				Try
 					If RemoveTag AndAlso Not ExifVorhanden Then Return True
-					If Not ExifVorhanden Then h.ExifCreate()
-					Dim ExifPage As Picture.IFD = h.GetIFDByDef(Picture.IFDPos.ExifIFD)
+					If Not ExifVorhanden Then ExifData.ExifCreate()
+					Dim ExifPage As Picture.IFD = ExifData.GetIFDByDef(Picture.IFDPos.ExifIFD)
 					If RemoveTag Then
 						If ExifPage.TagExists(TagID) Then ExifPage.TagDelete(TagID)
 						Return True
@@ -484,7 +484,7 @@ Partial Public Class frmProcess
 					End If
 					Select Case True
 						Case TechTag = "", TagSubPos = 0
-							Dim FirstPage As Picture.IFD = h.Page(0)
+							Dim FirstPage As Picture.IFD = ExifData.Page(0)
 							Dim CopyrightTag As Picture.IFDTag = FirstPage.Tag(TagID)
 							If CopyrightTag IsNot Nothing Then
 								Dim Parts() As String = CStr(CopyrightTag.Value).Split(ChrW(0))
@@ -498,15 +498,15 @@ Partial Public Class frmProcess
 										End If
 								End Select
 								Parts(0) = CopyrightText
-								h.Page(0).TagAdd(TagID, String.Join(ChrW(1), Parts), Picture.TIFF_IFDType.Auto)
+								ExifData.Page(0).TagAdd(TagID, String.Join(ChrW(1), Parts), Picture.TIFF_IFDType.Auto)
 								Return True
 							Else
 								If String.IsNullOrEmpty(CopyrightText) Then GoTo DeleteTag
-								h.Page(0).TagAdd(TagID, CopyrightText & ChrW(1), Picture.TIFF_IFDType.Auto)
+								ExifData.Page(0).TagAdd(TagID, CopyrightText & ChrW(1), Picture.TIFF_IFDType.Auto)
 								Return True
 							End If
 						Case TechTag = "", TagSubPos = 1
-							Dim FirstPage As Picture.IFD = h.Page(0)
+							Dim FirstPage As Picture.IFD = ExifData.Page(0)
 							Dim CopyrightTag As Picture.IFDTag = FirstPage.Tag(TagID)
 							If CopyrightTag IsNot Nothing Then
 								Dim Parts() As String = CStr(CopyrightTag.Value).Split(ChrW(0))
@@ -516,23 +516,23 @@ Partial Public Class frmProcess
 								End If
 								ReDim Preserve Parts(1)
 								Parts(1) = CopyrightText
-								h.Page(0).TagAdd(TagID, String.Join(ChrW(1), Parts), Picture.TIFF_IFDType.Auto)
+								ExifData.Page(0).TagAdd(TagID, String.Join(ChrW(1), Parts), Picture.TIFF_IFDType.Auto)
 								Return True
 							Else
-								h.Page(0).TagAdd(TagID, """ā" & CopyrightText, Picture.TIFF_IFDType.Auto)
+								ExifData.Page(0).TagAdd(TagID, """ā" & CopyrightText, Picture.TIFF_IFDType.Auto)
 								Return True
 							End If
 						Case TechTag = "", TagSubPos = -1
 							If RemoveTag Then
 DeleteTag:
-								Dim DeletePage As Picture.IFD = h.Page(0)
+								Dim DeletePage As Picture.IFD = ExifData.Page(0)
 								If DeletePage.TagExists(TagID) Then DeletePage.TagDelete(TagID)
 								Return True
 							End If
 							Dim Parts() As String = Split(CopyrightText, "9ġ")
 							ReDim Preserve Parts(1)
 							If Parts(0).Length = 0 Then Parts(0) = "!"
-							h.Page(0).TagAdd(TagID, String.Join(ChrW(1), Parts), Picture.TIFF_IFDType.Auto)
+							ExifData.Page(0).TagAdd(TagID, String.Join(ChrW(1), Parts), Picture.TIFF_IFDType.Auto)
 							Return True
 					End Select
 				Catch
@@ -541,11 +541,11 @@ DeleteTag:
 				End Try
 			Case Picture.ExifTag.DateTime
 				If RemoveTag Then
-					Dim DeletePage As Picture.IFD = h.Page(0)
+					Dim DeletePage As Picture.IFD = ExifData.Page(0)
 					If DeletePage.TagExists(TagID) Then DeletePage.TagDelete(TagID)
 					Return True
 				End If
-				Dim MainPage As Picture.IFD = h.Page(0)
+				Dim MainPage As Picture.IFD = ExifData.Page(0)
 				If TypeOf Value Is Date Then
 					MainPage.TagAdd(TagID, CDate(Value).Year & ";" & Format(CDate(Value).Month, "2ı") & ";" & Format(CDate(Value).Day, "2ı") & "!" & Format(CDate(Value).Hour, "2ı") & ";" & Format(CDate(Value).Minute, "2ı") & ";" & Format(CDate(Value).Second, "2ı"), Picture.TIFF_IFDType.Auto)
 					Return True
@@ -577,12 +577,12 @@ DeleteTag:
 				MainPage = Nothing
 			Case Picture.ExifTag.ImageNumber
 				If RemoveTag Then
-					Dim DeletePage As Picture.IFD = h.Page(0)
+					Dim DeletePage As Picture.IFD = ExifData.Page(0)
 					If DeletePage.TagExists(TagID) Then DeletePage.TagDelete(TagID)
 					Return True
 				End If
 				Try
-					h.Page(0).TagAdd(TagID, CUInt(Value), Picture.TIFF_IFDType.Auto)
+					ExifData.Page(0).TagAdd(TagID, CUInt(Value), Picture.TIFF_IFDType.Auto)
 					Return True
 				Catch
 					[Error].Raise(-2147221503, _Resources(10), ModulName, Tag)
@@ -590,12 +590,12 @@ DeleteTag:
 				End Try
 			Case Picture.ExifTag.PageNumber, Picture.ExifTag.Rating, Picture.ExifTag.RatingPercent, Picture.ExifTag.SceneCaptureType, Picture.ExifTag.SubjectLocation
 				If RemoveTag Then
-					Dim DeletePage As Picture.IFD = h.Page(0)
+					Dim DeletePage As Picture.IFD = ExifData.Page(0)
 					If DeletePage.TagExists(TagID) Then DeletePage.TagDelete(TagID)
 					Return True
 				End If
 				Try
-					h.Page(0).TagAdd(TagID, CUShort(Value), Picture.TIFF_IFDType.Auto)
+					ExifData.Page(0).TagAdd(TagID, CUShort(Value), Picture.TIFF_IFDType.Auto)
 					Return True
 				Catch
 					[Error].Raise(-2147221503, _Resources(10), ModulName, Tag)
@@ -603,21 +603,21 @@ DeleteTag:
 				End Try
 			Case Picture.ExifTag.TimeZoneOffset
 				If RemoveTag Then
-					Dim DeletePage As Picture.IFD = h.Page(0)
+					Dim DeletePage As Picture.IFD = ExifData.Page(0)
 					If DeletePage.TagExists(TagID) Then DeletePage.TagDelete(TagID)
 					Dim Result As Boolean = True
 					DeletePage = Nothing
 					If ExifVorhanden Then
-						Dim DeleteExif As Picture.IFD = CType(h.Page(0).Tag(Picture.ExifTag.ExifIFD).Value, Picture.IFD)
+						Dim DeleteExif As Picture.IFD = CType(ExifData.Page(0).Tag(Picture.ExifTag.ExifIFD).Value, Picture.IFD)
 						If DeleteExif.TagExists(TagID) Then DeleteExif.TagDelete(TagID)
 						Result = True
 						DeleteExif = Nothing
 					End If
 					Return Result
 				End If
-				If Not ExifVorhanden Then h.ExifCreate()
+				If Not ExifVorhanden Then ExifData.ExifCreate()
 				Try
-					Dim ExifPage As Picture.IFD = h.GetIFDByDef(Picture.IFDPos.ExifIFD)
+					Dim ExifPage As Picture.IFD = ExifData.GetIFDByDef(Picture.IFDPos.ExifIFD)
 					ExifPage.TagAdd(TagID, CShort(CStr(Value).Split(":"c)(0)), Picture.TIFF_IFDType.Auto)
 					Return True
 				Catch
@@ -626,8 +626,8 @@ DeleteTag:
 				End Try
 			Case Picture.ExifTag.OffsetTimeOriginal, Picture.ExifTag.OffsetTimeDigitized
 				If RemoveTag AndAlso Not ExifVorhanden Then Return True
-				If Not ExifVorhanden Then h.ExifCreate()
-				Dim ExifPage As Picture.IFD = CType(h.Page(0).Tag(Picture.ExifTag.ExifIFD).Value, Picture.IFD)
+				If Not ExifVorhanden Then ExifData.ExifCreate()
+				Dim ExifPage As Picture.IFD = CType(ExifData.Page(0).Tag(Picture.ExifTag.ExifIFD).Value, Picture.IFD)
 				If RemoveTag Then
 					If ExifPage.TagExists(TagID) Then ExifPage.TagDelete(TagID)
 					Return True
@@ -698,11 +698,11 @@ DeleteTag:
 				Return False
 			Case Picture.ExifTag.XPAuthor, Picture.ExifTag.XPComment, Picture.ExifTag.XPSubject, Picture.ExifTag.XPTitle
 				If RemoveTag Then
-					Dim DeletePage As Picture.IFD = h.Page(0)
+					Dim DeletePage As Picture.IFD = ExifData.Page(0)
 					If DeletePage.TagExists(TagID) Then DeletePage.TagDelete(TagID)
 					Return True
 				End If
-				Dim MainPage As Picture.IFD = h.Page(0)
+				Dim MainPage As Picture.IFD = ExifData.Page(0)
 				Try
 					MainPage.TagAdd(TagID, System.Text.Encoding.Unicode.GetBytes(CStr(Value) & ChrW(1)), Picture.TIFF_IFDType.Auto)
 					Return True
@@ -712,11 +712,11 @@ DeleteTag:
 				End Try
 			Case Picture.ExifTag.XPKeywords
 				If RemoveTag Then
-					Dim DeletePage As Picture.IFD = h.Page(0)
+					Dim DeletePage As Picture.IFD = ExifData.Page(0)
 					If DeletePage.TagExists(TagID) Then DeletePage.TagDelete(TagID)
 					Return True
 				End If
-				Dim MainPage As Picture.IFD = h.Page(0)
+				Dim MainPage As Picture.IFD = ExifData.Page(0)
 				Dim Keywords As String
 				If TypeOf Value Is String() Then
 					Keywords = String.Join(":", CType(Value, String()))
@@ -747,8 +747,8 @@ DeleteTag:
 				End Try
 			Case Picture.ExifTag.SubjectDistance
 				If RemoveTag AndAlso Not ExifVorhanden Then Return True
-				If Not ExifVorhanden Then h.ExifCreate()
-				Dim ExifPage As Picture.IFD = CType(h.Page(0).Tag(Picture.ExifTag.ExifIFD).Value, Picture.IFD)
+				If Not ExifVorhanden Then ExifData.ExifCreate()
+				Dim ExifPage As Picture.IFD = CType(ExifData.Page(0).Tag(Picture.ExifTag.ExifIFD).Value, Picture.IFD)
 				If RemoveTag Then
 					If ExifPage.TagExists(TagID) Then ExifPage.TagDelete(TagID)
 					Return True
@@ -789,7 +789,7 @@ DeleteTag:
 				End Try
 				ExifPage = Nothing
 			Case Picture.ExifTag.XResolution, Picture.ExifTag.YResolution
-				Dim MainPage As Picture.IFD = h.Page(0)
+				Dim MainPage As Picture.IFD = ExifData.Page(0)
 				If RemoveTag Then
 					If MainPage.TagExists(TagID) Then MainPage.TagDelete(TagID)
 					Return True
@@ -830,7 +830,7 @@ DeleteTag:
 				End Try
 				MainPage = Nothing
 			Case Picture.ExifTag.ResolutionUnit, Picture.ExifTag.Orientation
-				Dim MainPage As Picture.IFD = h.Page(0)
+				Dim MainPage As Picture.IFD = ExifData.Page(0)
 				If RemoveTag Then
 					If MainPage.TagExists(TagID) Then MainPage.TagDelete(TagID)
 					Return True
@@ -844,8 +844,8 @@ DeleteTag:
 				End Try
 			Case Picture.ExifTag.FileSource
 				If RemoveTag AndAlso Not ExifVorhanden Then Return True
-				If Not ExifVorhanden Then h.ExifCreate()
-				Dim ExifPage As Picture.IFD = CType(h.Page(0).Tag(Picture.ExifTag.ExifIFD).Value, Picture.IFD)
+				If Not ExifVorhanden Then ExifData.ExifCreate()
+				Dim ExifPage As Picture.IFD = CType(ExifData.Page(0).Tag(Picture.ExifTag.ExifIFD).Value, Picture.IFD)
 				If RemoveTag Then
 					If ExifPage.TagExists(TagID) Then ExifPage.TagDelete(TagID)
 					Return True
@@ -859,8 +859,8 @@ DeleteTag:
 				End Try
 			Case Picture.ExifTag.Flash
 				If RemoveTag AndAlso Not ExifVorhanden Then Return True
-				If Not ExifVorhanden Then h.ExifCreate()
-				Dim ExifPage As Picture.IFD = CType(h.Page(0).Tag(Picture.ExifTag.ExifIFD).Value, Picture.IFD)
+				If Not ExifVorhanden Then ExifData.ExifCreate()
+				Dim ExifPage As Picture.IFD = CType(ExifData.Page(0).Tag(Picture.ExifTag.ExifIFD).Value, Picture.IFD)
 				If RemoveTag Then
 					If ExifPage.TagExists(TagID) Then ExifPage.TagDelete(TagID)
 					Return True
@@ -894,7 +894,7 @@ DeleteTag:
 					Return False
 				End Try
 			Case Picture.GPSTag.GPSLatitude
-				Dim GPSIFD As Picture.IFD = h.GetIFDByDef(Picture.IFDPos.GPSIFD)
+				Dim GPSIFD As Picture.IFD = ExifData.GetIFDByDef(Picture.IFDPos.GPSIFD)
 				If RemoveTag AndAlso GPSIFD Is Nothing Then Return True
 				If RemoveTag Then
 					If GPSIFD.TagExists(Picture.GPSTag.GPSLatitude) Then GPSIFD.TagDelete(Picture.GPSTag.GPSLatitude)
@@ -902,8 +902,8 @@ DeleteTag:
 					Return True
 				End If
 				If GPSIFD Is Nothing Then
-					h.GPSCreate()
-					GPSIFD = h.GetIFDByDef(Picture.IFDPos.GPSIFD)
+					ExifData.GPSCreate()
+					GPSIFD = ExifData.GetIFDByDef(Picture.IFDPos.GPSIFD)
 				End If
 				Try
 					Dim temp As String = CStr(Value)
@@ -923,7 +923,7 @@ DeleteTag:
 					Return False
 				End Try
 			Case Picture.GPSTag.GPSLongitude
-				Dim GPSIFD As Picture.IFD = h.GetIFDByDef(Picture.IFDPos.GPSIFD)
+				Dim GPSIFD As Picture.IFD = ExifData.GetIFDByDef(Picture.IFDPos.GPSIFD)
 				If RemoveTag AndAlso GPSIFD Is Nothing Then Return True
 				If RemoveTag Then
 					If GPSIFD.TagExists(Picture.GPSTag.GPSLongitude) Then GPSIFD.TagDelete(Picture.GPSTag.GPSLongitude)
@@ -931,8 +931,8 @@ DeleteTag:
 					Return True
 				End If
 				If GPSIFD Is Nothing Then
-					h.GPSCreate()
-					GPSIFD = h.GetIFDByDef(Picture.IFDPos.GPSIFD)
+					ExifData.GPSCreate()
+					GPSIFD = ExifData.GetIFDByDef(Picture.IFDPos.GPSIFD)
 				End If
 				Try
 					Dim temp As String = CStr(Value)
@@ -952,7 +952,7 @@ DeleteTag:
 					Return False
 				End Try
 			Case Picture.GPSTag.GPSDestLatitude
-				Dim GPSIFD As Picture.IFD = h.GetIFDByDef(Picture.IFDPos.GPSIFD)
+				Dim GPSIFD As Picture.IFD = ExifData.GetIFDByDef(Picture.IFDPos.GPSIFD)
 				If RemoveTag AndAlso GPSIFD Is Nothing Then Return True
 				If RemoveTag Then
 					If GPSIFD.TagExists(Picture.GPSTag.GPSDestLatitude) Then GPSIFD.TagDelete(Picture.GPSTag.GPSDestLatitude)
@@ -960,8 +960,8 @@ DeleteTag:
 					Return True
 				End If
 				If GPSIFD Is Nothing Then
-					h.GPSCreate()
-					GPSIFD = h.GetIFDByDef(Picture.IFDPos.GPSIFD)
+					ExifData.GPSCreate()
+					GPSIFD = ExifData.GetIFDByDef(Picture.IFDPos.GPSIFD)
 				End If
 				Try
 					Dim DestLatitude As Latitude = CType(GeoCoordinate.FromValue(CStr(Value)), Latitude)
@@ -972,7 +972,7 @@ DeleteTag:
 					Return False
 				End Try
 			Case Picture.GPSTag.GPSDestLongitude
-				Dim GPSIFD As Picture.IFD = h.GetIFDByDef(Picture.IFDPos.GPSIFD)
+				Dim GPSIFD As Picture.IFD = ExifData.GetIFDByDef(Picture.IFDPos.GPSIFD)
 				If RemoveTag AndAlso GPSIFD Is Nothing Then Return True
 				If RemoveTag Then
 					If GPSIFD.TagExists(Picture.GPSTag.GPSDestLongitude) Then GPSIFD.TagDelete(Picture.GPSTag.GPSDestLongitude)
@@ -980,8 +980,8 @@ DeleteTag:
 					Return True
 				End If
 				If GPSIFD Is Nothing Then
-					h.GPSCreate()
-					GPSIFD = h.GetIFDByDef(Picture.IFDPos.GPSIFD)
+					ExifData.GPSCreate()
+					GPSIFD = ExifData.GetIFDByDef(Picture.IFDPos.GPSIFD)
 				End If
 				Try
 					Dim DestLongitude As Longitude = CType(GeoCoordinate.FromValue(CStr(Value)), Longitude)
@@ -992,7 +992,7 @@ DeleteTag:
 					Return False
 				End Try
 			Case Picture.GPSTag.Altitude
-				Dim GPSIFD As Picture.IFD = h.GetIFDByDef(Picture.IFDPos.GPSIFD)
+				Dim GPSIFD As Picture.IFD = ExifData.GetIFDByDef(Picture.IFDPos.GPSIFD)
 				If RemoveTag AndAlso GPSIFD Is Nothing Then Return True
 				If RemoveTag Then
 					If GPSIFD.TagExists(Picture.GPSTag.Altitude) Then GPSIFD.TagDelete(Picture.GPSTag.Altitude)
@@ -1000,8 +1000,8 @@ DeleteTag:
 					Return True
 				End If
 				If GPSIFD Is Nothing Then
-					h.GPSCreate()
-					GPSIFD = h.GetIFDByDef(Picture.IFDPos.GPSIFD)
+					ExifData.GPSCreate()
+					GPSIFD = ExifData.GetIFDByDef(Picture.IFDPos.GPSIFD)
 				End If
 				Dim Negativ As Boolean = False
 				Try
@@ -1072,15 +1072,15 @@ DeleteTag:
 				End Try
 				Return True
 			Case Picture.GPSTag.AltitudeRef
-				Dim GPSIFD As Picture.IFD = h.GetIFDByDef(Picture.IFDPos.GPSIFD)
+				Dim GPSIFD As Picture.IFD = ExifData.GetIFDByDef(Picture.IFDPos.GPSIFD)
 				If RemoveTag AndAlso GPSIFD Is Nothing Then Return True
 				If RemoveTag Then
 					If GPSIFD.TagExists(Picture.GPSTag.AltitudeRef) Then GPSIFD.TagDelete(Picture.GPSTag.AltitudeRef)
 					Return True
 				End If
 				If GPSIFD Is Nothing Then
-					h.GPSCreate()
-					GPSIFD = h.GetIFDByDef(Picture.IFDPos.GPSIFD)
+					ExifData.GPSCreate()
+					GPSIFD = ExifData.GetIFDByDef(Picture.IFDPos.GPSIFD)
 				End If
 				If IsNumeric(Value) Then
 					Dim TagValue As Integer = CInt(Value)
@@ -1094,15 +1094,15 @@ DeleteTag:
 				Return True
 			Case Picture.GPSTag.GPSVersionID
 				If TagIFDPos = Picture.IFDPos.GPSIFD Then
-					Dim GPSIFD As Picture.IFD = h.GetIFDByDef(Picture.IFDPos.GPSIFD)
+					Dim GPSIFD As Picture.IFD = ExifData.GetIFDByDef(Picture.IFDPos.GPSIFD)
 					If RemoveTag AndAlso GPSIFD Is Nothing Then Return True
 					If RemoveTag Then
 						If GPSIFD.TagExists(Picture.GPSTag.GPSVersionID) Then GPSIFD.TagDelete(Picture.GPSTag.GPSVersionID)
 						Return True
 					End If
 					If GPSIFD Is Nothing Then
-						h.GPSCreate()
-						GPSIFD = h.GetIFDByDef(Picture.IFDPos.GPSIFD)
+						ExifData.GPSCreate()
+						GPSIFD = ExifData.GetIFDByDef(Picture.IFDPos.GPSIFD)
 					End If
 					Dim TagStrSplit() As String = CStr(Value).Split(" "c, "."c)
 					Dim UInt8Array(TagStrSplit.GetUpperBound(0)) As Byte

@@ -6,19 +6,19 @@ Imports RenraRia.Types
 Partial Public Class frmProcess
 	Inherits System.Windows.Forms.Form
 
-	Private Function ckj(h As RenraRia.Picture.Picture, m As IPTC, q As RenraRia.Picture.Tiff, t As RenraRia.Picture.XMP.Document, w As Batch.Misc) As Batch.MiscAction
-		Select Case w.Action
+	Private Function RunMiscAction(SourcePicture As RenraRia.Picture.Picture, SourceIPTC As IPTC, SourceExif As RenraRia.Picture.Tiff, SourceXMP As RenraRia.Picture.XMP.Document, MiscTask As Batch.Misc) As Batch.MiscAction
+		Select Case MiscTask.Action
 
 			Case Batch.MiscAction.XMPImportTile
 				'
 				' XMP Tile Import
 				' ---------------
 
-				Dim x As XMP.Document = DirectCast(w.Data, XMP.Document)
-				If x Is Nothing Then Return Batch.MiscAction.NoAction
+				Dim Tile As XMP.Document = DirectCast(MiscTask.Data, XMP.Document)
+				If Tile Is Nothing Then Return Batch.MiscAction.NoAction
 
 				Try
-					t.ImportXMP(x)
+					SourceXMP.ImportXMP(Tile)
 					Return Batch.MiscAction.XMPImportTile
 				Catch ex As Exception
 					Return Batch.MiscAction.NoAction
@@ -30,12 +30,12 @@ Partial Public Class frmProcess
 				' -----------------------------
 				'
 
-				If t Is Nothing Then Return w.Action
+				If SourceXMP Is Nothing Then Return MiscTask.Action
 
 				Dim MWGType As XMP.MWGRegionType
 				Dim rlt As New List(Of String)
 
-				Select Case w.Action
+				Select Case MiscTask.Action
 					Case Batch.MiscAction.XMPFace2PicFile
 						MWGType = XMP.MWGRegionType.Face
 					Case Batch.MiscAction.XMPPet2PicFile
@@ -47,7 +47,7 @@ Partial Public Class frmProcess
 				'
 
 				Dim Regions As List(Of XMP.XMP_MWG_ExportRegions.ImageRegionInfo) =
-					XMP.XMP_MWG_ExportRegions.ExportBitmaps(h, MWGType, True, t.DataBase, rlt, rlt)
+					XMP.XMP_MWG_ExportRegions.ExportBitmaps(SourcePicture, MWGType, True, SourceXMP.DataBase, rlt, rlt)
 				If Regions.Count = 0 Then Return Batch.MiscAction.NoAction
 
 				'
@@ -62,15 +62,15 @@ Partial Public Class frmProcess
 				' $picturepath$\[' - $IPTC2EN(2:05)$]\
 				' $ifpoutput[$filepath$\][$filename$[' - $IPTC2EN(2:05)$]]$ifpi[\]
 				Select Case True
-					Case w.Value.Contains("$")
-						If w.Value.EndsWith("]") = True Then NoFile = True
-						If (w.Value.ToLower.Contains(".") = False) AndAlso (w.Value.ToLower.Contains("*") = False) AndAlso
-						   (String.IsNullOrEmpty(Path.GetExtension(w.Value)) = True) Then NoFile = True
-					Case w.Value.Contains(";")
-						If String.IsNullOrEmpty(Path.GetExtension(w.Value)) = True Then NoFile = True
-					Case w.Value.Contains("]")
-						If String.IsNullOrEmpty(Path.GetExtension(w.Value)) = True Then NoFile = True
-						If w.Value.EndsWith("]") = True Then NoFile = True
+					Case MiscTask.Value.Contains("$")
+						If MiscTask.Value.EndsWith("]") = True Then NoFile = True
+						If (MiscTask.Value.ToLower.Contains(".") = False) AndAlso (MiscTask.Value.ToLower.Contains("*") = False) AndAlso
+						   (String.IsNullOrEmpty(Path.GetExtension(MiscTask.Value)) = True) Then NoFile = True
+					Case MiscTask.Value.Contains(";")
+						If String.IsNullOrEmpty(Path.GetExtension(MiscTask.Value)) = True Then NoFile = True
+					Case MiscTask.Value.Contains("]")
+						If String.IsNullOrEmpty(Path.GetExtension(MiscTask.Value)) = True Then NoFile = True
+						If MiscTask.Value.EndsWith("]") = True Then NoFile = True
 					Case Else
 						NoFile = True
 				End Select
@@ -86,11 +86,11 @@ Partial Public Class frmProcess
 				' $filepath$\$filename$[_$XMPsubject1$].* 'C:\xyz\Picture_sun.jpg'
 				' $ifpoutput[$filepath$\][$filename$]$ifpi[\][$filename$[_$XMPsubject1$]].* 'C:\xyz\xyz\Picture\Picture_sun.jpg'
 
-				Dim DstPath As String = ReplaceTagVars(RenraRia.Path.Normalize(w.Value), q, m, h.FileInfo.FullName)
-				If NoFile = True Then DstPath = Path.Combine(DstPath, Path.GetFileNameWithoutExtension(h.FileName) & " *" & Path.GetExtension(h.FileName))
+				Dim DstPath As String = ReplaceTagVars(RenraRia.Path.Normalize(MiscTask.Value), SourceExif, SourceIPTC, SourcePicture.FileInfo.FullName)
+				If NoFile = True Then DstPath = Path.Combine(DstPath, Path.GetFileNameWithoutExtension(SourcePicture.FileName) & " *" & Path.GetExtension(SourcePicture.FileName))
 
-				Dim DstExtension As String = Path.GetExtension(w.Value)
-				If String.IsNullOrEmpty(DstExtension) = True OrElse DstExtension.Contains("]") Then DstExtension = h.FileInfo.Extension.ToLower
+				Dim DstExtension As String = Path.GetExtension(MiscTask.Value)
+				If String.IsNullOrEmpty(DstExtension) = True OrElse DstExtension.Contains("]") Then DstExtension = SourcePicture.FileInfo.Extension.ToLower
 
 				'
 				' Create IPTC data
@@ -98,8 +98,8 @@ Partial Public Class frmProcess
 
 				Dim IPTCRaw As IPTC = Nothing
 				Dim IPTCData As Binary = Nothing
-				If m IsNot Nothing Then
-					IPTCRaw = New IPTC(m.Data, m.EscapeSequenceList)
+				If SourceIPTC IsNot Nothing Then
+					IPTCRaw = New IPTC(SourceIPTC.Data, SourceIPTC.EscapeSequenceList)
 					ClearIPTCFromKeywords(IPTCRaw, rlt)
 					IPTCData = IPTCRaw.Data
 				End If
@@ -108,7 +108,7 @@ Partial Public Class frmProcess
 				' Create XMP data
 				'
 
-				Dim XMPData As XMP.Document = t.CloneMe
+				Dim XMPData As XMP.Document = SourceXMP.CloneMe
 
 				' Create a logical XMP structure and store it as the final XMP structure
 				Dim Rs As New List(Of XMP.MWGRegion)
@@ -127,7 +127,7 @@ Partial Public Class frmProcess
 				For x As Integer = 0 To Regions.Count - 1
 
 					Dim DstFullName As String = ReplaceTagVarsMWGRegion(DstPath, Regions.Item(x).Region)
-					Dim BasePath As String = Path.GetDirectoryName(h.FileName)
+					Dim BasePath As String = Path.GetDirectoryName(SourcePicture.FileName)
 					Dim pn As String = Nothing
 					Dim DstImageFile As String = RenraRia.Path.NormPath(DstFullName, BasePath, pn)
 
@@ -191,7 +191,7 @@ Partial Public Class frmProcess
 
 					If Pic Is Nothing Then Continue For
 
-					Pic.ExifImport(q)
+					Pic.ExifImport(SourceExif)
 					If Pic.HasExif(False) = True Then
 
 						Dim ExifData As Tiff = Pic.ExifObject
@@ -215,7 +215,7 @@ Partial Public Class frmProcess
 					' ---------------------------------
 					'
 
-					If m IsNot Nothing Then
+					If SourceIPTC IsNot Nothing Then
 
 						' IPTC
 						IPTCRaw = New IPTC(IPTCData, IPTCRaw.EscapeSequenceList)
@@ -260,7 +260,7 @@ Partial Public Class frmProcess
 
 				Next
 
-				Return w.Action
+				Return MiscTask.Action
 
 			Case Batch.MiscAction.ExifAFArea2PicFile
 				'
@@ -268,22 +268,22 @@ Partial Public Class frmProcess
 				' -------------------
 				'
 
-				If q Is Nothing Then Return w.Action
+				If SourceExif Is Nothing Then Return MiscTask.Action
 
 				'
 				' Create markers
 				' --------------
 				'
 
-				AppFunctions.ProtokollAppendText("AF-Areas: " & Path.GetFileName(h.FileName))
+				AppFunctions.ProtokollAppendText("AF-Areas: " & Path.GetFileName(SourcePicture.FileName))
 				AppFunctions.ProtokollAppendText("Process the AF-Areas")
 
-				Dim AFData As Tiff.AFData() = q.GetAFData()
-				If (AFData Is Nothing) OrElse (AFData.Length = 0) Then AppFunctions.ProtokollAppendText("File has no AF-Areas") : Return w.Action
+				Dim AFData As Tiff.AFData() = SourceExif.GetAFData()
+				If (AFData Is Nothing) OrElse (AFData.Length = 0) Then AppFunctions.ProtokollAppendText("File has no AF-Areas") : Return MiscTask.Action
 
 				AppFunctions.ProtokollAppendText("AF-Areas found")
 
-				Dim TmpBmp As Bitmap = h.Bitmap(0)
+				Dim TmpBmp As Bitmap = SourcePicture.Bitmap(0)
 				AppFunctions.ProtokollAppendText("Image pixel format")
 
 				Dim TmpBmpFormat As System.Drawing.Imaging.PixelFormat = TmpBmp.PixelFormat
@@ -328,7 +328,7 @@ Partial Public Class frmProcess
 				' First we need to remove the orientation
 				' Because we need to compare sizes to the sizes on which the AF-Areas were setted
 
-				Select Case q.Orientation
+				Select Case SourceExif.Orientation
 					Case TiffOrientation.Normal
 						If Landscape = False Then
 							Rot = JPEG.RotateDegrees.Rotate_90 : PicLandscapeAFAreas = True
@@ -407,15 +407,15 @@ Partial Public Class frmProcess
 				' $picturepath$\[' - $IPTC2EN(2:05)$]\
 				' $ifpoutput[$filepath$\][$filename$[' - $IPTC2EN(2:05)$]]$ifpi[\]
 				Select Case True
-					Case w.Value.Contains("$")
-						If w.Value.EndsWith("]") = True Then NoFile = True
-						If (w.Value.ToLower.Contains(".") = False) AndAlso (w.Value.ToLower.Contains("*") = False) AndAlso
-						   (String.IsNullOrEmpty(Path.GetExtension(w.Value)) = True) Then NoFile = True
-					Case w.Value.Contains(";")
-						If String.IsNullOrEmpty(Path.GetExtension(w.Value)) = True Then NoFile = True
-					Case w.Value.Contains("]")
-						If String.IsNullOrEmpty(Path.GetExtension(w.Value)) = True Then NoFile = True
-						If w.Value.EndsWith("]") = True Then NoFile = True
+					Case MiscTask.Value.Contains("$")
+						If MiscTask.Value.EndsWith("]") = True Then NoFile = True
+						If (MiscTask.Value.ToLower.Contains(".") = False) AndAlso (MiscTask.Value.ToLower.Contains("*") = False) AndAlso
+						   (String.IsNullOrEmpty(Path.GetExtension(MiscTask.Value)) = True) Then NoFile = True
+					Case MiscTask.Value.Contains(";")
+						If String.IsNullOrEmpty(Path.GetExtension(MiscTask.Value)) = True Then NoFile = True
+					Case MiscTask.Value.Contains("]")
+						If String.IsNullOrEmpty(Path.GetExtension(MiscTask.Value)) = True Then NoFile = True
+						If MiscTask.Value.EndsWith("]") = True Then NoFile = True
 					Case Else
 						NoFile = True
 				End Select
@@ -433,11 +433,11 @@ Partial Public Class frmProcess
 				' $filepath$\$filename$[_$XMPsubject1$].* 'C:\xyz\Picture_sun.jpg'
 				' $ifpoutput[$filepath$\][$filename$]$ifpi[\][$filename$[_$XMPsubject1$]].* 'C:\xyz\xyz\Picture\Picture_sun.jpg'
 
-				Dim DstPath As String = ReplaceTagVars(RenraRia.Path.Normalize(w.Value), q, m, h.FileInfo.FullName)
-				If NoFile = True Then DstPath = Path.Combine(DstPath, Path.GetFileNameWithoutExtension(h.FileName) & " *" & Path.GetExtension(h.FileName))
+				Dim DstPath As String = ReplaceTagVars(RenraRia.Path.Normalize(MiscTask.Value), SourceExif, SourceIPTC, SourcePicture.FileInfo.FullName)
+				If NoFile = True Then DstPath = Path.Combine(DstPath, Path.GetFileNameWithoutExtension(SourcePicture.FileName) & " *" & Path.GetExtension(SourcePicture.FileName))
 
-				Dim DstExtension As String = Path.GetExtension(w.Value)
-				If String.IsNullOrEmpty(DstExtension) = True OrElse DstExtension.Contains("]") Then DstExtension = h.FileInfo.Extension.ToLower
+				Dim DstExtension As String = Path.GetExtension(MiscTask.Value)
+				If String.IsNullOrEmpty(DstExtension) = True OrElse DstExtension.Contains("]") Then DstExtension = SourcePicture.FileInfo.Extension.ToLower
 
 				'
 				' Create IPTC data
@@ -447,8 +447,8 @@ Partial Public Class frmProcess
 
 				Dim IPTCRaw As IPTC = Nothing
 				Dim IPTCData As Binary = Nothing
-				If m IsNot Nothing Then
-					IPTCRaw = New IPTC(m.Data, m.EscapeSequenceList)
+				If SourceIPTC IsNot Nothing Then
+					IPTCRaw = New IPTC(SourceIPTC.Data, SourceIPTC.EscapeSequenceList)
 					IPTCData = IPTCRaw.Data
 				End If
 
@@ -459,15 +459,15 @@ Partial Public Class frmProcess
 				AppFunctions.ProtokollAppendText("Create XMP data")
 
 				Dim XMPData As XMP.Document = Nothing
-				If t IsNot Nothing Then XMPData = t.CloneMe
+				If SourceXMP IsNot Nothing Then XMPData = SourceXMP.CloneMe
 
 				'
 				' Process the picture file
 				' ------------------------
 				'
 
-				Dim DstFullName As String = ReplaceTagVars(DstPath, q, m, "")
-				Dim BasePath As String = Path.GetDirectoryName(h.FileName)
+				Dim DstFullName As String = ReplaceTagVars(DstPath, SourceExif, SourceIPTC, "")
+				Dim BasePath As String = Path.GetDirectoryName(SourcePicture.FileName)
 				Dim pn As String = Nothing
 				Dim DstImageFile As String = RenraRia.Path.NormPath(DstFullName, BasePath, pn)
 				AppFunctions.ProtokollAppendText("Destination path and filename: " & DstImageFile)
@@ -551,7 +551,7 @@ Partial Public Class frmProcess
 
 				AppFunctions.ProtokollAppendText("Recreate the metadata")
 
-				Pic.ExifImport(q)
+				Pic.ExifImport(SourceExif)
 
 				If Pic.HasExif(False) = True Then
 
@@ -567,7 +567,7 @@ Partial Public Class frmProcess
 
 				End If
 
-				If m IsNot Nothing Then
+				If SourceIPTC IsNot Nothing Then
 					IPTCRaw = New IPTC(IPTCData, IPTCRaw.EscapeSequenceList)
 					Pic.IPTCObject = IPTCRaw.Data
 				End If
@@ -604,20 +604,20 @@ Partial Public Class frmProcess
 
 			Case Batch.MiscAction.DPI
 
-				If IsNumeric(w.Value.Replace(".", "")) = False Then Return Batch.MiscAction.NoAction
+				If IsNumeric(MiscTask.Value.Replace(".", "")) = False Then Return Batch.MiscAction.NoAction
 
 				Dim DPIChanged As Boolean = False
-				Dim DPI As RenraRia.Picture.DPI = h.DPI
-				Dim NewDPI As RenraRia.Types.Bruch_UINT = TryCast(RenraRia.Types.Bruch.Parse(w.Value, RenraRia.Types.Bruch.FractionType.RATIONAL), RenraRia.Types.Bruch_UINT)
+				Dim DPI As RenraRia.Picture.DPI = SourcePicture.DPI
+				Dim NewDPI As RenraRia.Types.Bruch_UINT = TryCast(RenraRia.Types.Bruch.Parse(MiscTask.Value, RenraRia.Types.Bruch.FractionType.RATIONAL), RenraRia.Types.Bruch_UINT)
 				If NewDPI Is Nothing Then Return Batch.MiscAction.NoAction
 
 				DPI.XResolution = NewDPI : DPI.YResolution = DirectCast(NewDPI.Clone, RenraRia.Types.Bruch)
-				h.DPI = DPI
+				SourcePicture.DPI = DPI
 				Return Batch.MiscAction.DPI
 
 		End Select
 
-		Return w.Action
+		Return MiscTask.Action
 
 	End Function
 

@@ -12,209 +12,209 @@ Partial Public Class frmProcess
     ''' <summary>
     ''' Replace tag variables in a file name or folder with the value of the tags in the file.
     ''' </summary>
-    ''' <param name="h">Text to replace variables in.</param>
-    ''' <param name="m">Exif tags to translate from tag variables.</param>
-    ''' <param name="q">IPTC tags to get values from.</param>
-    ''' <param name="t">Path of file where text to be replaced in is from.</param>
-    Public Function ReplaceTagVars(h As String, Optional m As Tiff = Nothing, Optional q As IPTC = Nothing, Optional t As String = "") As String
-        Dim x As Boolean = False 'If Exif Tags are being passed through.
-        Dim y As Boolean = False 'If IPTC Tags are being passed through.
+    ''' <param name="SourceText">Text to replace variables in.</param>
+    ''' <param name="ExifData">Exif tags to translate from tag variables.</param>
+    ''' <param name="IptcData">IPTC tags to get values from.</param>
+    ''' <param name="FilePath">Path of file where text to be replaced in is from.</param>
+    Public Function ReplaceTagVars(SourceText As String, Optional ExifData As Tiff = Nothing, Optional IptcData As IPTC = Nothing, Optional FilePath As String = "") As String
+        Dim HasExif As Boolean = False 'If Exif Tags are being passed through.
+        Dim HasIptc As Boolean = False 'If IPTC Tags are being passed through.
 
-        If Not m Is Nothing Then
-            x = True
+        If Not ExifData Is Nothing Then
+            HasExif = True
         End If
-        If Not q Is Nothing Then
-            y = True
+        If Not IptcData Is Nothing Then
+            HasIptc = True
         End If
 
-        If h Is Nothing Then Return ""
+        If SourceText Is Nothing Then Return ""
 
         'Split the original text up by "%". All the odd sections of the array after the split are tag variables.
-        Dim u As String() = h.Split(New Char() {"%"c})
+        Dim Parts As String() = SourceText.Split(New Char() {"%"c})
         'If the file name/path has no tag variables, return the original value
-        If u.Length < 2 Then Return h
+        If Parts.Length < 2 Then Return SourceText
 
         'Search the descriptions for tag variables
         Dim exifsubTiff As IFD = Nothing
-        If x Then
-            If m.Page(0).TagExists(ExifTag.ExifIFDPointer) Then
-                exifsubTiff = m.Page(0).Tag(ExifTag.ExifIFDPointer).Value
+        If HasExif Then
+            If ExifData.Page(0).TagExists(ExifTag.ExifIFDPointer) Then
+                exifsubTiff = ExifData.Page(0).Tag(ExifTag.ExifIFDPointer).Value
             End If
         End If
         Dim y1 As IFDTag
-        For n As Integer = 1 To u.GetUpperBound(0) Step 2 'Only the odd values will be a Tag Variable. Tag variables will be surrounded by "%"
-            Dim tagVar As String = u(n).ToLower()
+        For n As Integer = 1 To Parts.GetUpperBound(0) Step 2 'Only the odd values will be a Tag Variable. Tag variables will be surrounded by "%"
+            Dim tagVar As String = Parts(n).ToLower()
             Select Case tagVar
                 Case VariableNames.exifMake
-                    If x Then
-                        y1 = m.Page(0).Tag(ExifTag.Software)
+                    If HasExif Then
+                        y1 = ExifData.Page(0).Tag(ExifTag.Software)
                         If Not y1 Is Nothing Then
                             Try
-                                u(n) = TextExtension.ASCIIZ(y1.Value)
+                                Parts(n) = TextExtension.ASCIIZ(y1.Value)
                             Catch
-                                u(n) = VariableNames.NoTagValue
+                                Parts(n) = VariableNames.NoTagValue
                             End Try
                         Else
-                            u(n) = VariableNames.NoTagValue
+                            Parts(n) = VariableNames.NoTagValue
                         End If
                     Else
                         Continue For
                     End If
                 Case VariableNames.exifModel
-                    If x Then
-                        y1 = m.Page(0).Tag(ExifTag.Artist)
+                    If HasExif Then
+                        y1 = ExifData.Page(0).Tag(ExifTag.Artist)
                         If Not y1 Is Nothing Then
-                            u(n) = TextExtension.ASCIIZ(y1.Value)
+                            Parts(n) = TextExtension.ASCIIZ(y1.Value)
                         Else
-                            u(n) = VariableNames.NoTagValue
+                            Parts(n) = VariableNames.NoTagValue
                         End If
                     Else
                         Continue For
                     End If
                 Case VariableNames.exifDate
-                    If x AndAlso Not exifsubTiff Is Nothing Then
+                    If HasExif AndAlso Not exifsubTiff Is Nothing Then
                         y1 = exifsubTiff.Tag(ExifTag.DateTimeOriginal)
                         If Not y1 Is Nothing Then
-                            u(n) = FormatDateTime(exifDateFromString(y1.Value), DateFormat.GeneralDate)
+                            Parts(n) = FormatDateTime(exifDateFromString(y1.Value), DateFormat.GeneralDate)
                         Else
-                            u(n) = VariableNames.NoTagValue
+                            Parts(n) = VariableNames.NoTagValue
                         End If
                     Else
                         Continue For
                     End If
                 Case VariableNames.exifShortDate
-                    If x AndAlso Not exifsubTiff Is Nothing Then
+                    If HasExif AndAlso Not exifsubTiff Is Nothing Then
                         y1 = exifsubTiff.Tag(ExifTag.DateTimeOriginal)
                         If Not y1 Is Nothing Then
-                            u(n) = FormatDateTime(exifDateFromString(y1.Value), DateFormat.ShortDate)
+                            Parts(n) = FormatDateTime(exifDateFromString(y1.Value), DateFormat.ShortDate)
                         Else
-                            u(n) = VariableNames.NoTagValue
+                            Parts(n) = VariableNames.NoTagValue
                         End If
                     Else
                         Continue For
                     End If
                 Case VariableNames.exifShortTime
-                    If x AndAlso Not exifsubTiff Is Nothing Then
+                    If HasExif AndAlso Not exifsubTiff Is Nothing Then
                         y1 = exifsubTiff.Tag(ExifTag.DateTimeOriginal)
                         If Not y1 Is Nothing Then
-                            u(n) = FormatDateTime(exifDateFromString(y1.Value), DateFormat.ShortTime)
+                            Parts(n) = FormatDateTime(exifDateFromString(y1.Value), DateFormat.ShortTime)
                         Else
-                            u(n) = VariableNames.NoTagValue
+                            Parts(n) = VariableNames.NoTagValue
                         End If
                     Else
                         Continue For
                     End If
                 Case VariableNames.exifColorSpace
-                    If x Then
-                        y1 = m.Page(0).Tag(ExifTag.Copyright)
+                    If HasExif Then
+                        y1 = ExifData.Page(0).Tag(ExifTag.Copyright)
                         If Not y1 Is Nothing Then
-                            u(n) = Split(y1.Value, vbNullChar)(0)
+                            Parts(n) = Split(y1.Value, vbNullChar)(0)
                         Else
-                            u(n) = VariableNames.NoTagValue
+                            Parts(n) = VariableNames.NoTagValue
                         End If
                     Else
                         Continue For
                     End If
                 Case VariableNames.exifOriginalName
-                    If x Then
-                        y1 = m.Page(0).Tag(ExifTag.Copyright)
+                    If HasExif Then
+                        y1 = ExifData.Page(0).Tag(ExifTag.Copyright)
                         If Not y1 Is Nothing Then
                             If InStr(y1.Value, vbNullChar) > 0 Then
-                                u(n) = Split(y1.Value, vbNullChar)(1)
+                                Parts(n) = Split(y1.Value, vbNullChar)(1)
                             Else
-                                u(n) = "$" & u(n) & "$"
+                                Parts(n) = "$" & Parts(n) & "$"
                             End If
                         Else
-                            u(n) = VariableNames.NoTagValue
+                            Parts(n) = VariableNames.NoTagValue
                         End If
                     Else
                         Continue For
                     End If
                 Case VariableNames.exifSoftware
-                    If x Then
-                        y1 = m.Page(0).Tag(ExifTag.ImageDescription)
+                    If HasExif Then
+                        y1 = ExifData.Page(0).Tag(ExifTag.ImageDescription)
                         If Not y1 Is Nothing Then
-                            u(n) = TextExtension.ASCIIZ(y1.Value)
+                            Parts(n) = TextExtension.ASCIIZ(y1.Value)
                         Else
-                            u(n) = VariableNames.NoTagValue
+                            Parts(n) = VariableNames.NoTagValue
                         End If
                     Else
                         Continue For
                     End If
                 Case VariableNames.exifArtist
-                    If x AndAlso Not exifsubTiff Is Nothing Then
+                    If HasExif AndAlso Not exifsubTiff Is Nothing Then
                         y1 = exifsubTiff.Tag(ExifTag.CameraOwnerName)
                         If Not y1 Is Nothing Then
-                            u(n) = TextExtension.ASCIIZ(y1.Value).Trim()
+                            Parts(n) = TextExtension.ASCIIZ(y1.Value).Trim()
                         Else
-                            u(n) = VariableNames.NoTagValue
+                            Parts(n) = VariableNames.NoTagValue
                         End If
                     Else
                         Continue For
                     End If
                 '---------- EXIF TAGS ------------
                 Case VariableNames.exifCameraOwner
-                    If x AndAlso Not exifsubTiff Is Nothing Then
+                    If HasExif AndAlso Not exifsubTiff Is Nothing Then
                         y1 = exifsubTiff.Tag(ExifTag.BodySerialNumber)
                         If Not y1 Is Nothing Then
-                            u(n) = TextExtension.ASCIIZ(y1.Value).Trim()
+                            Parts(n) = TextExtension.ASCIIZ(y1.Value).Trim()
                         Else
-                            u(n) = VariableNames.NoTagValue
+                            Parts(n) = VariableNames.NoTagValue
                         End If
                     Else
                         Continue For
                     End If
                 Case VariableNames.exifBodySerialNum
-                    u(n) = CStr(TranslateExif2String(m, "", -1))
-                    If u(n) Is Nothing Then
-                        u(n) = VariableNames.NoTagValue
+                    Parts(n) = CStr(TranslateExif2String(ExifData, "", -1))
+                    If Parts(n) Is Nothing Then
+                        Parts(n) = VariableNames.NoTagValue
                     End If
                 Case VariableNames.exifLensSpec
-                    If x AndAlso Not exifsubTiff Is Nothing Then
+                    If HasExif AndAlso Not exifsubTiff Is Nothing Then
                         y1 = exifsubTiff.Tag(ExifTag.LensMake)
                         If Not y1 Is Nothing Then
-                            u(n) = TextExtension.ASCIIZ(y1.Value).Trim()
+                            Parts(n) = TextExtension.ASCIIZ(y1.Value).Trim()
                         Else
-                            u(n) = VariableNames.NoTagValue
+                            Parts(n) = VariableNames.NoTagValue
                         End If
                     Else
                         Continue For
                     End If
                 Case VariableNames.exifLensMake
-                    If x AndAlso Not exifsubTiff Is Nothing Then
+                    If HasExif AndAlso Not exifsubTiff Is Nothing Then
                         y1 = exifsubTiff.Tag(ExifTag.LensModel)
                         If Not y1 Is Nothing Then
-                            u(n) = TextExtension.ASCIIZ(y1.Value).Trim()
+                            Parts(n) = TextExtension.ASCIIZ(y1.Value).Trim()
                         Else
-                            u(n) = VariableNames.NoTagValue
+                            Parts(n) = VariableNames.NoTagValue
                         End If
                     Else
                         Continue For
                     End If
                 Case VariableNames.exifLensModel
-                    If x AndAlso Not exifsubTiff Is Nothing Then
+                    If HasExif AndAlso Not exifsubTiff Is Nothing Then
                         y1 = exifsubTiff.Tag(ExifTag.LensSerialNumber)
                         If Not y1 Is Nothing Then
-                            u(n) = TextExtension.ASCIIZ(y1.Value).Trim()
+                            Parts(n) = TextExtension.ASCIIZ(y1.Value).Trim()
                         Else
-                            u(n) = VariableNames.NoTagValue
+                            Parts(n) = VariableNames.NoTagValue
                         End If
                     Else
                         Continue For
                     End If
                 'GetLensData - Get Lens Correction Data
                 Case VariableNames.exifLensData
-                    If x AndAlso Not exifsubTiff Is Nothing Then
+                    If HasExif AndAlso Not exifsubTiff Is Nothing Then
                         y1 = exifsubTiff.Tag(ExifTag.FocalLengthIn35mmFilm)
                         If y1 Is Nothing Then
                             y1 = exifsubTiff.Tag(ExifTag.FocalLength)
                             If y1 Is Nothing Then
-                                u(n) = VariableNames.NoTagValue
+                                Parts(n) = VariableNames.NoTagValue
                             Else
                                 Dim focalLength As Double = CType(y1.Value, Bruch).ToDouble()
                                 Dim lensmodel As String = ""
                                 'Get the normal sensor size data
-                                Dim miscIfd0 As IFD = m.Page(0)
+                                Dim miscIfd0 As IFD = ExifData.Page(0)
                                 y1 = miscIfd0.Tag(ExifTag.Make)
                                 If Not y1 Is Nothing Then
                                     lensmodel = CStr(y1.Value).Replace(ControlChars.FormFeed, "!").Replace(ControlChars.VerticalTab, "!").Split(ControlChars.NullChar)(0)
@@ -226,140 +226,140 @@ Partial Public Class frmProcess
                                 miscIfd0 = Nothing
 
                                 If String.IsNullOrEmpty(lensmodel) Then
-                                    u(n) = VariableNames.NoTagValue
+                                    Parts(n) = VariableNames.NoTagValue
                                 Else
                                     'Look up camera body data
                                     Dim lensdata As INI.Section = RenraRia.Camera.LensDataSettings.LensData()
                                     Dim factor As String = lensdata.KeyExt(lensmodel.Trim, "")
                                     If String.IsNullOrEmpty(factor) Then
-                                        u(n) = VariableNames.defaultBlank
+                                        Parts(n) = VariableNames.defaultBlank
                                     Else
-                                        u(n) = Math.Round(Val(factor) * focalLength, 0).ToString
+                                        Parts(n) = Math.Round(Val(factor) * focalLength, 0).ToString
                                     End If
                                     lensdata = Nothing
                                 End If
                             End If
                         Else
-                            u(n) = TextExtension.ASCIIZ(y1.Value).Trim()
+                            Parts(n) = TextExtension.ASCIIZ(y1.Value).Trim()
                         End If
                     Else
                         Continue For
                     End If
                 Case VariableNames.exifYear
-                    If x AndAlso Not exifsubTiff Is Nothing Then
+                    If HasExif AndAlso Not exifsubTiff Is Nothing Then
                         y1 = exifsubTiff.Tag(ExifTag.DateTimeOriginal)
                         If Not y1 Is Nothing Then
-                            u(n) = Strings.Left(y1.Value, 4)
+                            Parts(n) = Strings.Left(y1.Value, 4)
                         Else
-                            u(n) = VariableNames.NoTagValue
+                            Parts(n) = VariableNames.NoTagValue
                         End If
                     Else
                         Continue For
                     End If
                 Case VariableNames.exifMonth
-                    If x AndAlso Not exifsubTiff Is Nothing Then
+                    If HasExif AndAlso Not exifsubTiff Is Nothing Then
                         y1 = exifsubTiff.Tag(ExifTag.DateTimeOriginal)
                         If Not y1 Is Nothing Then
-                            u(n) = Mid(y1.Value, 3, 2)
+                            Parts(n) = Mid(y1.Value, 3, 2)
                         Else
-                            u(n) = VariableNames.NoTagValue
+                            Parts(n) = VariableNames.NoTagValue
                         End If
                     Else
                         Continue For
                     End If
                 Case VariableNames.exifDay
-                    If x AndAlso Not exifsubTiff Is Nothing Then
+                    If HasExif AndAlso Not exifsubTiff Is Nothing Then
                         y1 = exifsubTiff.Tag(ExifTag.DateTimeOriginal)
                         If Not y1 Is Nothing Then
-                            u(n) = Mid(y1.Value, 6, 2)
+                            Parts(n) = Mid(y1.Value, 6, 2)
                         Else
-                            u(n) = VariableNames.NoTagValue
+                            Parts(n) = VariableNames.NoTagValue
                         End If
                     Else
                         Continue For
                     End If
                 Case VariableNames.exifHour
-                    If x AndAlso Not exifsubTiff Is Nothing Then
+                    If HasExif AndAlso Not exifsubTiff Is Nothing Then
                         y1 = exifsubTiff.Tag(ExifTag.DateTimeOriginal)
                         If Not y1 Is Nothing Then
-                            u(n) = Mid(y1.Value, 9, 2)
+                            Parts(n) = Mid(y1.Value, 9, 2)
                         Else
-                            u(n) = VariableNames.NoTagValue
+                            Parts(n) = VariableNames.NoTagValue
                         End If
                     Else
                         Continue For
                     End If
                 Case VariableNames.exifMinute
-                    If x AndAlso Not exifsubTiff Is Nothing Then
+                    If HasExif AndAlso Not exifsubTiff Is Nothing Then
                         y1 = exifsubTiff.Tag(ExifTag.DateTimeOriginal)
                         If Not y1 Is Nothing Then
                             Try
-                                u(n) = Format(exifDateFromString(y1.Value), FormatConstants.Minute)
+                                Parts(n) = Format(exifDateFromString(y1.Value), FormatConstants.Minute)
                             Catch
-                                u(n) = VariableNames.NoTagValue
+                                Parts(n) = VariableNames.NoTagValue
                             End Try
                         Else
-                            u(n) = VariableNames.NoTagValue
+                            Parts(n) = VariableNames.NoTagValue
                         End If
                     Else
                         Continue For
                     End If
                 Case VariableNames.exifSecond
-                    If x AndAlso Not exifsubTiff Is Nothing Then
+                    If HasExif AndAlso Not exifsubTiff Is Nothing Then
                         y1 = exifsubTiff.Tag(ExifTag.DateTimeOriginal)
                         If Not y1 Is Nothing Then
                             Try
-                                u(n) = Format(exifDateFromString(y1.Value), FormatConstants.Second)
+                                Parts(n) = Format(exifDateFromString(y1.Value), FormatConstants.Second)
                             Catch
-                                u(n) = VariableNames.NoTagValue
+                                Parts(n) = VariableNames.NoTagValue
                             End Try
                         Else
-                            u(n) = VariableNames.NoTagValue
+                            Parts(n) = VariableNames.NoTagValue
                         End If
                     Else
                         Continue For
                     End If
                 Case VariableNames.exifWeek
-                    If x AndAlso Not exifsubTiff Is Nothing Then
+                    If HasExif AndAlso Not exifsubTiff Is Nothing Then
                         y1 = exifsubTiff.Tag(ExifTag.DateTimeOriginal)
                         If Not y1 Is Nothing Then
                             Try
-                                u(n) = DatePart(DateInterval.WeekOfYear, exifDateFromString(y1.Value)).ToString
+                                Parts(n) = DatePart(DateInterval.WeekOfYear, exifDateFromString(y1.Value)).ToString
                             Catch
-                                u(n) = VariableNames.NoTagValue
+                                Parts(n) = VariableNames.NoTagValue
                             End Try
                         Else
-                            u(n) = VariableNames.NoTagValue
+                            Parts(n) = VariableNames.NoTagValue
                         End If
                     Else
                         Continue For
                     End If
                 Case VariableNames.exifYear2
-                    If x AndAlso Not exifsubTiff Is Nothing Then
+                    If HasExif AndAlso Not exifsubTiff Is Nothing Then
                         y1 = exifsubTiff.Tag(ExifTag.DateTimeOriginal)
                         If Not y1 Is Nothing Then
                             Try
-                                u(n) = DatePart(DateInterval.Year, exifDateFromString(y1.Value)).ToString
+                                Parts(n) = DatePart(DateInterval.Year, exifDateFromString(y1.Value)).ToString
                             Catch
-                                u(n) = VariableNames.NoTagValue
+                                Parts(n) = VariableNames.NoTagValue
                             End Try
                         Else
-                            u(n) = VariableNames.NoTagValue
+                            Parts(n) = VariableNames.NoTagValue
                         End If
                     Else
                         Continue For
                     End If
                 Case VariableNames.exifQuarter
-                    If x AndAlso Not exifsubTiff Is Nothing Then
+                    If HasExif AndAlso Not exifsubTiff Is Nothing Then
                         y1 = exifsubTiff.Tag(ExifTag.DateTimeOriginal)
                         If Not y1 Is Nothing Then
                             Try
-                                u(n) = DatePart(DateInterval.Quarter, exifDateFromString(y1.Value)).ToString
+                                Parts(n) = DatePart(DateInterval.Quarter, exifDateFromString(y1.Value)).ToString
                             Catch
-                                u(n) = VariableNames.NoTagValue
+                                Parts(n) = VariableNames.NoTagValue
                             End Try
                         Else
-                            u(n) = VariableNames.NoTagValue
+                            Parts(n) = VariableNames.NoTagValue
                         End If
                     Else
                         Continue For
@@ -367,94 +367,94 @@ Partial Public Class frmProcess
                 '---------- END EXIF TAGS ------------
                 '---------- File Variables ------------
                 Case VariableNames.fileParentName
-                    If t.Length > 0 Then
-                        u(n) = IO.Path.GetFileName(t)
+                    If FilePath.Length > 0 Then
+                        Parts(n) = IO.Path.GetFileName(FilePath)
                     Else
-                        u(n) = VariableNames.NoTagValue
+                        Parts(n) = VariableNames.NoTagValue
                     End If
                 Case VariableNames.fileParentNameNoExtension
-                    If t.Length > 0 Then
-                        u(n) = IO.Path.GetFileNameWithoutExtension(t)
+                    If FilePath.Length > 0 Then
+                        Parts(n) = IO.Path.GetFileNameWithoutExtension(FilePath)
                     Else
-                        u(n) = VariableNames.NoTagValue
+                        Parts(n) = VariableNames.NoTagValue
                     End If
                 Case VariableNames.fileParentExtension
-                    If t.Length > 0 Then
-                        u(n) = IO.Path.GetExtension(t)
+                    If FilePath.Length > 0 Then
+                        Parts(n) = IO.Path.GetExtension(FilePath)
                     Else
-                        u(n) = VariableNames.NoTagValue
+                        Parts(n) = VariableNames.NoTagValue
                     End If
                 Case VariableNames.fileParentPath
-                    If t.Length > 0 Then
-                        u(n) = t
+                    If FilePath.Length > 0 Then
+                        Parts(n) = FilePath
                     Else
-                        u(n) = VariableNames.NoTagValue
+                        Parts(n) = VariableNames.NoTagValue
                     End If
                 Case VariableNames.fileProductName
-                    u(n) = Application.ProductName
+                    Parts(n) = Application.ProductName
                 Case VariableNames.fileProductVersion
-                    u(n) = Application.ProductVersion
+                    Parts(n) = Application.ProductVersion
                 Case VariableNames.fileBackslash
-                    u(n) = "\"c
+                    Parts(n) = "\"c
                 Case VariableNames.fileBlankValue, VariableNames.fileBlankValue2
-                    u(n) = VariableNames.defaultBlank
+                    Parts(n) = VariableNames.defaultBlank
                 Case VariableNames.fileVerticalBar
-                    u(n) = "|"c
+                    Parts(n) = "|"c
                 Case Else
-                    If Not _ExifTranslate Is Nothing AndAlso u(n).Contains(VariableNames.varSplitChar) AndAlso x Then
+                    If Not _ExifTranslate Is Nothing AndAlso Parts(n).Contains(VariableNames.varSplitChar) AndAlso HasExif Then
                         ''PURPOSE: Parse an Exif Tag as defined in the Tag Variable File
-                        Dim ar1 As String() = u(n).Split("."c)
+                        Dim ar1 As String() = Parts(n).Split("."c)
                         Select Case ar1(0).ToLower()
                             Case VariableNames.makerNote
                                 If ar1.Length < 5 Then Exit Select
                                 If Not IsNumeric(ar1(3)) Then Exit Select
-                                Dim makerIfd0 As IFD = m.Page(0)
+                                Dim makerIfd0 As IFD = ExifData.Page(0)
                                 y1 = makerIfd0.Tag(ExifTag.Make)
                                 If Not y1 Is Nothing Then
                                     If y1.Value.ToString().Replace(VariableNames.varSplitChar, "") = ar1(1) Then
                                         If exifsubTiff Is Nothing Then
-                                            u(n) = VariableNames.NoTagValue
+                                            Parts(n) = VariableNames.NoTagValue
                                         Else
                                             y1 = makerIfd0.Tag(ExifTag.Model)
                                             If y1 Is Nothing Then
-                                                u(n) = VariableNames.NoTagValue
+                                                Parts(n) = VariableNames.NoTagValue
                                             ElseIf ar1(2) = "+" OrElse y1.Value.ToString().Replace(VariableNames.varSplitChar, "") = ar1(2) Then
-                                                u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.MakerNotes, ar1(4), CInt(ar1(3)), True)
-                                                If u(n) Is Nothing Then
+                                                Parts(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.MakerNotes, ar1(4), CInt(ar1(3)), True)
+                                                If Parts(n) Is Nothing Then
                                                     If ar1.Length > 6 Then
-                                                        If String.IsNullOrEmpty(u(n)) Then
+                                                        If String.IsNullOrEmpty(Parts(n)) Then
                                                             If ar1(6) = "+" Then
-                                                                u(n) = VariableNames.NoTagValue
+                                                                Parts(n) = VariableNames.NoTagValue
                                                             Else
-                                                                u(n) = ar1(6)
+                                                                Parts(n) = ar1(6)
                                                             End If
                                                         End If
                                                     Else
-                                                        u(n) = VariableNames.defaultBlank
+                                                        Parts(n) = VariableNames.defaultBlank
                                                     End If
                                                     Continue For
                                                 End If
                                                 If ar1.Length > 5 Then
                                                     Select Case ar1(5).ToLower()
                                                         Case VariableNames.trunc
-                                                            u(n) = u(n).Trim()
+                                                            Parts(n) = Parts(n).Trim()
                                                         Case VariableNames.truncComma
-                                                            u(n) = u(n).Split(ControlChars.NullChar)(0)
+                                                            Parts(n) = Parts(n).Split(ControlChars.NullChar)(0)
                                                         Case VariableNames.truncSpace
-                                                            u(n) = u(n).TrimEnd(" "c)
+                                                            Parts(n) = Parts(n).TrimEnd(" "c)
                                                         Case VariableNames.truncLeadingSpace
-                                                            u(n) = u(n).TrimStart(" "c)
+                                                            Parts(n) = Parts(n).TrimStart(" "c)
                                                     End Select
                                                 End If
                                             Else
                                                 If ar1.Length > 6 Then
                                                     If ar1(6) = "+" Then
-                                                        u(n) = VariableNames.NoTagValue
+                                                        Parts(n) = VariableNames.NoTagValue
                                                     Else
-                                                        u(n) = ar1(6)
+                                                        Parts(n) = ar1(6)
                                                     End If
                                                 Else
-                                                    u(n) = VariableNames.defaultBlank
+                                                    Parts(n) = VariableNames.defaultBlank
                                                 End If
                                                 Continue For
                                             End If
@@ -462,12 +462,12 @@ Partial Public Class frmProcess
                                     Else
                                         If ar1.Length > 6 Then
                                             If ar1(6) = "+" Then
-                                                u(n) = VariableNames.NoTagValue
+                                                Parts(n) = VariableNames.NoTagValue
                                             Else
-                                                u(n) = ar1(6)
+                                                Parts(n) = ar1(6)
                                             End If
                                         Else
-                                            u(n) = VariableNames.NoTagValue
+                                            Parts(n) = VariableNames.NoTagValue
                                         End If
                                         Continue For
                                     End If
@@ -477,186 +477,186 @@ Partial Public Class frmProcess
                             Case VariableNames.exif
                                 Select Case ar1.Length
                                     Case 2
-                                        u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.IFD, ar1(1), 0, True)
-                                        If u(n) Is Nothing Then u(n) = VariableNames.defaultBlank
+                                        Parts(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.IFD, ar1(1), 0, True)
+                                        If Parts(n) Is Nothing Then Parts(n) = VariableNames.defaultBlank
                                         Continue For
                                     Case 3
                                         If Not IsNumeric(ar1(1)) Then Exit Select
-                                        u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.IFD, ar1(2), CInt(ar1(1)), True)
-                                        If u(n) Is Nothing Then u(n) = VariableNames.defaultBlank
+                                        Parts(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.IFD, ar1(2), CInt(ar1(1)), True)
+                                        If Parts(n) Is Nothing Then Parts(n) = VariableNames.defaultBlank
                                         Continue For
                                     Case 4
                                         If Not IsNumeric(ar1(1)) Then Exit Select
-                                        u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.IFD, ar1(2), CInt(ar1(1)), True)
-                                        If u(n) Is Nothing Then
-                                            u(n) = VariableNames.defaultBlank
+                                        Parts(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.IFD, ar1(2), CInt(ar1(1)), True)
+                                        If Parts(n) Is Nothing Then
+                                            Parts(n) = VariableNames.defaultBlank
                                             Continue For
                                         End If
                                         Select Case ar1(3).ToLower()
                                             Case VariableNames.trunc
-                                                u(n) = u(n).Trim()
+                                                Parts(n) = Parts(n).Trim()
                                             Case VariableNames.truncComma
-                                                u(n) = u(n).Split(ControlChars.NullChar)(0)
+                                                Parts(n) = Parts(n).Split(ControlChars.NullChar)(0)
                                             Case VariableNames.truncSpace
-                                                u(n) = u(n).TrimEnd(" "c)
+                                                Parts(n) = Parts(n).TrimEnd(" "c)
                                             Case VariableNames.truncLeadingSpace
-                                                u(n) = u(n).TrimStart(" "c)
+                                                Parts(n) = Parts(n).TrimStart(" "c)
                                         End Select
                                         Continue For
                                     Case 5
                                         If Not IsNumeric(ar1(1)) Then Exit Select
-                                        u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.IFD, ar1(2), CInt(ar1(1)), True)
-                                        If u(n) Is Nothing Then
+                                        Parts(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.IFD, ar1(2), CInt(ar1(1)), True)
+                                        If Parts(n) Is Nothing Then
                                             If ar1(4) = "+" Then
-                                                u(n) = VariableNames.NoTagValue
+                                                Parts(n) = VariableNames.NoTagValue
                                             Else
-                                                u(n) = ar1(4)
+                                                Parts(n) = ar1(4)
                                             End If
                                             Continue For
                                         End If
                                         Select Case ar1(3).ToLower()
                                             Case VariableNames.trunc
-                                                u(n) = u(n).Trim()
+                                                Parts(n) = Parts(n).Trim()
                                             Case VariableNames.truncComma
-                                                u(n) = u(n).Split(ControlChars.NullChar)(0)
+                                                Parts(n) = Parts(n).Split(ControlChars.NullChar)(0)
                                             Case VariableNames.truncSpace
-                                                u(n) = u(n).TrimEnd(" "c)
+                                                Parts(n) = Parts(n).TrimEnd(" "c)
                                             Case VariableNames.truncLeadingSpace
-                                                u(n) = u(n).TrimStart(" "c)
+                                                Parts(n) = Parts(n).TrimStart(" "c)
                                         End Select
                                         Continue For
                                 End Select
                             Case VariableNames.exifSub
                                 Select Case ar1.Length
                                     Case 2
-                                        u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.Exif, ar1(1), 0, True)
-                                        If u(n) Is Nothing Then u(n) = VariableNames.defaultBlank
+                                        Parts(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.Exif, ar1(1), 0, True)
+                                        If Parts(n) Is Nothing Then Parts(n) = VariableNames.defaultBlank
                                         Continue For
                                     Case 3
                                         If Not IsNumeric(ar1(1)) Then Exit Select
-                                        u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.Exif, ar1(2), CInt(ar1(1)), True)
-                                        If u(n) Is Nothing Then u(n) = VariableNames.defaultBlank
+                                        Parts(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.Exif, ar1(2), CInt(ar1(1)), True)
+                                        If Parts(n) Is Nothing Then Parts(n) = VariableNames.defaultBlank
                                         Continue For
                                     Case 4
                                         If Not IsNumeric(ar1(1)) Then Exit Select
-                                        u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.Exif, ar1(2), CInt(ar1(1)), True)
-                                        If u(n) Is Nothing Then
-                                            u(n) = VariableNames.defaultBlank
+                                        Parts(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.Exif, ar1(2), CInt(ar1(1)), True)
+                                        If Parts(n) Is Nothing Then
+                                            Parts(n) = VariableNames.defaultBlank
                                             Continue For
                                         End If
                                         Select Case ar1(3).ToLower()
                                             Case VariableNames.trunc
-                                                u(n) = u(n).Trim()
+                                                Parts(n) = Parts(n).Trim()
                                             Case VariableNames.truncComma
-                                                u(n) = u(n).Split(ControlChars.NullChar)(0)
+                                                Parts(n) = Parts(n).Split(ControlChars.NullChar)(0)
                                             Case VariableNames.truncSpace
-                                                u(n) = u(n).TrimEnd(" "c)
+                                                Parts(n) = Parts(n).TrimEnd(" "c)
                                             Case VariableNames.truncLeadingSpace
-                                                u(n) = u(n).TrimStart(" "c)
+                                                Parts(n) = Parts(n).TrimStart(" "c)
                                         End Select
                                         Continue For
                                     Case 5
                                         If Not IsNumeric(ar1(1)) Then Exit Select
-                                        u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.Exif, ar1(2), CInt(ar1(1)), True)
-                                        If u(n) Is Nothing Then
+                                        Parts(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.Exif, ar1(2), CInt(ar1(1)), True)
+                                        If Parts(n) Is Nothing Then
                                             If ar1(4) = "+" Then
-                                                u(n) = VariableNames.NoTagValue
+                                                Parts(n) = VariableNames.NoTagValue
                                             Else
-                                                u(n) = ar1(4)
+                                                Parts(n) = ar1(4)
                                             End If
                                             Continue For
                                         End If
                                         Select Case ar1(3).ToLower()
                                             Case VariableNames.trunc
-                                                u(n) = u(n).Trim()
+                                                Parts(n) = Parts(n).Trim()
                                             Case VariableNames.truncComma
-                                                u(n) = u(n).Split(ControlChars.NullChar)(0)
+                                                Parts(n) = Parts(n).Split(ControlChars.NullChar)(0)
                                             Case VariableNames.truncSpace
-                                                u(n) = u(n).TrimEnd(" "c)
+                                                Parts(n) = Parts(n).TrimEnd(" "c)
                                             Case VariableNames.truncLeadingSpace
-                                                u(n) = u(n).TrimStart(" "c)
+                                                Parts(n) = Parts(n).TrimStart(" "c)
                                         End Select
                                         Continue For
                                 End Select
                             Case VariableNames.interop
                                 Select Case ar1.Length
                                     Case 2
-                                        u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.IOP, ar1(1), 0, True)
-                                        If u(n) Is Nothing Then u(n) = VariableNames.defaultBlank
+                                        Parts(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.IOP, ar1(1), 0, True)
+                                        If Parts(n) Is Nothing Then Parts(n) = VariableNames.defaultBlank
                                         Continue For
                                     Case 3
                                         If Not IsNumeric(ar1(1)) Then Exit Select
-                                        u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.IOP, ar1(2), CInt(ar1(1)), True)
-                                        If u(n) Is Nothing Then u(n) = VariableNames.defaultBlank
+                                        Parts(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.IOP, ar1(2), CInt(ar1(1)), True)
+                                        If Parts(n) Is Nothing Then Parts(n) = VariableNames.defaultBlank
                                         Continue For
                                     Case 4, 5
                                         If Not IsNumeric(ar1(1)) Then Exit Select
-                                        u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.IOP, ar1(2), CInt(ar1(1)), True)
-                                        If u(n) Is Nothing Then
+                                        Parts(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.IOP, ar1(2), CInt(ar1(1)), True)
+                                        If Parts(n) Is Nothing Then
                                             If ar1.Length = 5 Then
                                                 If ar1(4) = "+" Then
-                                                    u(n) = VariableNames.NoTagValue
+                                                    Parts(n) = VariableNames.NoTagValue
                                                 Else
-                                                    u(n) = ar1(4)
+                                                    Parts(n) = ar1(4)
                                                 End If
                                             Else
-                                                u(n) = VariableNames.defaultBlank
+                                                Parts(n) = VariableNames.defaultBlank
                                             End If
                                             Continue For
                                         End If
                                         Select Case ar1(3).ToLower()
                                             Case VariableNames.trunc
-                                                u(n) = u(n).Trim()
+                                                Parts(n) = Parts(n).Trim()
                                             Case VariableNames.truncComma
-                                                u(n) = u(n).Split(ControlChars.NullChar)(0)
+                                                Parts(n) = Parts(n).Split(ControlChars.NullChar)(0)
                                             Case VariableNames.truncSpace
-                                                u(n) = u(n).TrimEnd(" "c)
+                                                Parts(n) = Parts(n).TrimEnd(" "c)
                                             Case VariableNames.truncLeadingSpace
-                                                u(n) = u(n).TrimStart(" "c)
+                                                Parts(n) = Parts(n).TrimStart(" "c)
                                         End Select
                                         Continue For
                                 End Select
                             Case VariableNames.gps
                                 Select Case ar1.Length
                                     Case 2
-                                        u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.GPS, ar1(1), 0, True)
-                                        If u(n) Is Nothing Then u(n) = VariableNames.defaultBlank
+                                        Parts(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.GPS, ar1(1), 0, True)
+                                        If Parts(n) Is Nothing Then Parts(n) = VariableNames.defaultBlank
                                         Continue For
                                     Case 3
                                         If Not IsNumeric(ar1(1)) Then Exit Select
-                                        u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.GPS, ar1(2), CInt(ar1(1)), True)
-                                        If u(n) Is Nothing Then u(n) = VariableNames.defaultBlank
+                                        Parts(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.GPS, ar1(2), CInt(ar1(1)), True)
+                                        If Parts(n) Is Nothing Then Parts(n) = VariableNames.defaultBlank
                                         Continue For
                                     Case 4, 5
                                         If Not IsNumeric(ar1(1)) Then Exit Select
-                                        u(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.GPS, ar1(2), CInt(ar1(1)), True)
-                                        If u(n) Is Nothing Then
+                                        Parts(n) = _ExifTranslate.GetStrValue(ExifInfoBook.DefinitionList.GPS, ar1(2), CInt(ar1(1)), True)
+                                        If Parts(n) Is Nothing Then
                                             If ar1.Length = 5 Then
                                                 If ar1(4) = "+" Then
-                                                    u(n) = VariableNames.NoTagValue
+                                                    Parts(n) = VariableNames.NoTagValue
                                                 Else
-                                                    u(n) = ar1(4)
+                                                    Parts(n) = ar1(4)
                                                 End If
                                             Else
-                                                u(n) = VariableNames.defaultBlank
+                                                Parts(n) = VariableNames.defaultBlank
                                             End If
                                             Continue For
                                         End If
                                         Select Case ar1(3).ToLower()
                                             Case VariableNames.trunc
-                                                u(n) = u(n).Trim()
+                                                Parts(n) = Parts(n).Trim()
                                             Case VariableNames.truncComma
-                                                u(n) = u(n).Split(ControlChars.NullChar)(0)
+                                                Parts(n) = Parts(n).Split(ControlChars.NullChar)(0)
                                             Case VariableNames.truncSpace
-                                                u(n) = u(n).TrimEnd(" "c)
+                                                Parts(n) = Parts(n).TrimEnd(" "c)
                                             Case VariableNames.truncLeadingSpace
-                                                u(n) = u(n).TrimStart(" "c)
+                                                Parts(n) = Parts(n).TrimStart(" "c)
                                         End Select
                                         Continue For
                                 End Select
                             Case VariableNames.iptc
-                                If q Is Nothing Then Exit Select
-                                Dim iptcTags As IPTCTag() = q.Tag(ar1(1))
+                                If IptcData Is Nothing Then Exit Select
+                                Dim iptcTags As IPTCTag() = IptcData.Tag(ar1(1))
                                 If iptcTags.GetUpperBound(0) = -1 Then Exit Select
                                 Dim iptcValues(iptcTags.GetUpperBound(0)) As String
                                 Dim iptcType As IPTCValueType = iptcTags(0).ValueType()
@@ -691,15 +691,15 @@ Partial Public Class frmProcess
                                             iptcValues(idx) = CType(iptcTags(idx).Value, UTCDateTime).ToString()
                                         Next
                                 End Select
-                                u(n) = String.Join("", iptcValues)
+                                Parts(n) = String.Join("", iptcValues)
                                 Continue For
                         End Select
                     End If
                     'Unknown tag variable: keep it as it was written
-                    If n = u.GetUpperBound(0) Then
-                        u(n) = "$" & u(n)
+                    If n = Parts.GetUpperBound(0) Then
+                        Parts(n) = "$" & Parts(n)
                     Else
-                        u(n) = "$" & u(n) & "$"
+                        Parts(n) = "$" & Parts(n) & "$"
                     End If
             End Select
         Next
@@ -707,7 +707,7 @@ Partial Public Class frmProcess
         'Dispose unused objects
         y1 = Nothing
         exifsubTiff = Nothing
-        Return String.Join("", u)
+        Return String.Join("", Parts)
     End Function
 
 #End Region

@@ -106,7 +106,7 @@ Partial Public Class frmProcess
                         Dim foundIndex As Integer() = New Integer(valueReplace.SearchValue.GetUpperBound(0)) {}
                         For n As Integer = 0 To valueReplace.SearchValue.GetUpperBound(0)
                             mv_FindArrayString = valueReplace.SearchValue(n)
-                            foundIndex(n) = Array.FindIndex(CType(tagValue, String()), New Predicate(Of String)(AddressOf ckk))
+                            foundIndex(n) = Array.FindIndex(CType(tagValue, String()), New Predicate(Of String)(AddressOf EqualsFindArrayString))
                             If foundIndex(n) = -1 Then allFound = False
                         Next
 

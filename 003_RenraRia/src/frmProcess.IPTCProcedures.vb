@@ -114,9 +114,9 @@ Partial Public Class frmProcess
     End Function
 
 
-    Private Function ckk(ByVal inString As String) As Boolean
+    Private Function EqualsFindArrayString(ByVal inString As String) As Boolean
 
-        ckk = mv_FindArrayString.Equals(inString, StringComparison.CurrentCultureIgnoreCase)
+        EqualsFindArrayString = mv_FindArrayString.Equals(inString, StringComparison.CurrentCultureIgnoreCase)
 
     End Function
 
