@@ -29,12 +29,12 @@ Partial Public Class dlgPictureSaveFormat
     Protected _ScaleValues() As Integer
     Private _NoScaleChange As Boolean
 
-    Public Function SavePCX(Optional ByVal h As Picture = Nothing, Optional ByVal m As RenraRia.File.FileInfo = Nothing, Optional ByVal Scale As Boolean = True) As Boolean
-        If h Is Nothing Then h = _Picture
-        If h Is Nothing AndAlso _BitmapData Is Nothing Then Return False
-        If m Is Nothing Then
+    Public Function SavePCX(Optional ByVal SourcePicture As Picture = Nothing, Optional ByVal TargetFile As RenraRia.File.FileInfo = Nothing, Optional ByVal Scale As Boolean = True) As Boolean
+        If SourcePicture Is Nothing Then SourcePicture = _Picture
+        If SourcePicture Is Nothing AndAlso _BitmapData Is Nothing Then Return False
+        If TargetFile Is Nothing Then
             If String.IsNullOrWhiteSpace(_FileName) Then Return False
-            m = New RenraRia.File.IOFileInfo(_FileName)
+            TargetFile = New RenraRia.File.IOFileInfo(_FileName)
         End If
         If cmbPCXCompression.SelectedIndex = 0 Then
             Select Case RenraRia.MessageBox.Message.Show(String.Format(Resource(ResourceIndex.MsgPCXNoCompressionWarning), vbCrLf & vbCrLf), Resource(ResourceIndex.MsgTitleNoCompressionWarning), RenraRia.MessageBox.eIcon.Question, RenraRia.MessageBox.eButton.YesNoCancel, RenraRia.MessageBox.eButton.No, vbCrLf)
@@ -73,9 +73,9 @@ Partial Public Class dlgPictureSaveFormat
             '--------------------------------------------------------------------------------------------------------------------
             Dim bmpScaled As Bitmap = Nothing
             If Scale Then
-                If Not ScaleBitmap(h, bmpTemp, bmpScaled, chkPCXTransparency.Checked) Then Return False
+                If Not ScaleBitmap(SourcePicture, bmpTemp, bmpScaled, chkPCXTransparency.Checked) Then Return False
             Else
-                If Not SplitImage(h, bmpTemp, bmpScaled) Then Return False
+                If Not SplitImage(SourcePicture, bmpTemp, bmpScaled) Then Return False
             End If
         End If
         If bmpTemp Is Nothing Then Return False
@@ -93,12 +93,12 @@ Partial Public Class dlgPictureSaveFormat
         '--------------------------------------------------------------------------------------------------------------------
         ' Set the image resolution...
         '--------------------------------------------------------------------------------------------------------------------
-        If h IsNot Nothing Then PCXObject.DPI = h.DPI
+        If SourcePicture IsNot Nothing Then PCXObject.DPI = SourcePicture.DPI
         '--------------------------------------------------------------------------------------------------------------------
         ' Save the image...
         '--------------------------------------------------------------------------------------------------------------------
         Using NewPicture As New Picture(PCXObject, RenraRia.Picture.Type.PCX)
-            Return NewPicture.Save(m)
+            Return NewPicture.Save(TargetFile)
         End Using
     End Function
 

@@ -12,12 +12,12 @@ Partial Public Class dlgPictureSaveFormat
 
 #Region "WB.BMP"
 
-    Public Function SaveBMP(Optional ByVal h As Picture = Nothing, Optional ByVal m As FileInfo = Nothing, Optional ByVal Scale As Boolean = True) As Boolean
-        If h Is Nothing Then h = _Picture
-        If h Is Nothing AndAlso _BitmapData Is Nothing Then Return False
-        If m Is Nothing Then
+    Public Function SaveBMP(Optional ByVal SourcePicture As Picture = Nothing, Optional ByVal TargetFile As FileInfo = Nothing, Optional ByVal Scale As Boolean = True) As Boolean
+        If SourcePicture Is Nothing Then SourcePicture = _Picture
+        If SourcePicture Is Nothing AndAlso _BitmapData Is Nothing Then Return False
+        If TargetFile Is Nothing Then
             If String.IsNullOrWhiteSpace(_FileName) Then Return False
-            m = New IOFileInfo(_FileName)
+            TargetFile = New IOFileInfo(_FileName)
         End If
 
         Dim BMPImage As BMP, Bitmap As Bitmap = Nothing
@@ -78,12 +78,12 @@ Partial Public Class dlgPictureSaveFormat
             BMPImage = New BMP(BitmapSource, BMPMode, CInt(numBMPQuality.Value), Subsampling4)
 
         Else
-            If h.CanBitmapSource Then
+            If SourcePicture.CanBitmapSource Then
                 Dim BitmapSource As BitmapSource = Nothing, ColorBitmapSource As BitmapSource = Nothing
                 If Scale Then
-                    If ScaleBitmap(h, BitmapSource, ColorBitmapSource, chkBMPTransparency.Checked) = False Then Return False
+                    If ScaleBitmap(SourcePicture, BitmapSource, ColorBitmapSource, chkBMPTransparency.Checked) = False Then Return False
                 Else
-                    If SplitImage(h, BitmapSource, ColorBitmapSource) = False Then Return False
+                    If SplitImage(SourcePicture, BitmapSource, ColorBitmapSource) = False Then Return False
                 End If
 
                 If BitmapSource Is Nothing Then Return False
@@ -120,9 +120,9 @@ Partial Public Class dlgPictureSaveFormat
             Else
                 Dim ColorBitmap As Bitmap = Nothing
                 If Scale Then
-                    If ScaleBitmap(h, Bitmap, ColorBitmap, chkBMPTransparency.Checked) = False Then Return False
+                    If ScaleBitmap(SourcePicture, Bitmap, ColorBitmap, chkBMPTransparency.Checked) = False Then Return False
                 Else
-                    If SplitImage(h, Bitmap, ColorBitmap) = False Then Return False
+                    If SplitImage(SourcePicture, Bitmap, ColorBitmap) = False Then Return False
                 End If
 
 SaveBitmap:
@@ -159,12 +159,12 @@ SaveBitmap:
                 BMPImage = New BMP(Bitmap, BMPMode, CInt(numBMPQuality.Value), Subsampling4)
             End If
         End If
-        If h IsNot Nothing Then
-            If h.HasICC AndAlso chkICCCopy.Checked Then BMPImage.ICCData = h.ICCObject
-            BMPImage.DPI = h.DPI
+        If SourcePicture IsNot Nothing Then
+            If SourcePicture.HasICC AndAlso chkICCCopy.Checked Then BMPImage.ICCData = SourcePicture.ICCObject
+            BMPImage.DPI = SourcePicture.DPI
         End If
         Using p As New Picture(BMPImage, RenraRia.Picture.Type.BMP)
-            Return p.Save(m)
+            Return p.Save(TargetFile)
         End Using
     End Function
 

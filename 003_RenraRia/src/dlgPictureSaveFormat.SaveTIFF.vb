@@ -12,17 +12,17 @@ Partial Public Class dlgPictureSaveFormat
   Inherits System.Windows.Forms.Form
   Implements ILocalizationResource
 
-  Public Function SaveTIFF(Optional ByVal h As Picture = Nothing,
-                           Optional ByVal m As RenraRia.File.FileInfo = Nothing, Optional ByVal Scale As Boolean = True) As Boolean
+  Public Function SaveTIFF(Optional ByVal SourcePicture As Picture = Nothing,
+                           Optional ByVal TargetFile As RenraRia.File.FileInfo = Nothing, Optional ByVal Scale As Boolean = True) As Boolean
 
-    If (h Is Nothing) Then
-      h = _Picture
+    If (SourcePicture Is Nothing) Then
+      SourcePicture = _Picture
     End If
 
-    If (h Is Nothing) AndAlso (_BitmapData Is Nothing) Then Return False
-    If (m Is Nothing) Then
+    If (SourcePicture Is Nothing) AndAlso (_BitmapData Is Nothing) Then Return False
+    If (TargetFile Is Nothing) Then
       If String.IsNullOrWhiteSpace(_FileName) Then Return False
-      m = New IOFileInfo(_FileName)
+      TargetFile = New IOFileInfo(_FileName)
     End If
 
     '#########################################################
@@ -128,14 +128,14 @@ Partial Public Class dlgPictureSaveFormat
         End Select
       End If
     Else
-      If (h.CanBitmapSource) Then
+      If (SourcePicture.CanBitmapSource) Then
         Dim mSource As BitmapSource = Nothing
         Dim mThumbSource As BitmapSource = Nothing
 
         If (Scale) Then
-          If (ScaleBitmap(h, mSource, mThumbSource, Me.chkTIFFTransparency.Checked) = False) Then Return False
+          If (ScaleBitmap(SourcePicture, mSource, mThumbSource, Me.chkTIFFTransparency.Checked) = False) Then Return False
         Else
-          If (SplitImage(h, mSource, mThumbSource) = False) Then Return False
+          If (SplitImage(SourcePicture, mSource, mThumbSource) = False) Then Return False
         End If
 
         If mSource Is Nothing Then Return False
@@ -195,13 +195,13 @@ Partial Public Class dlgPictureSaveFormat
 
         End Select
       Else
-        mOrgWidth = h.Width
-        mOrgHeight = h.Height
+        mOrgWidth = SourcePicture.Width
+        mOrgHeight = SourcePicture.Height
 
         If (Scale) Then
-          If (ScaleBitmap(h, mBmp, mBmpRes, Me.chkTIFFTransparency.Checked) = False) Then Return False
+          If (ScaleBitmap(SourcePicture, mBmp, mBmpRes, Me.chkTIFFTransparency.Checked) = False) Then Return False
         Else
-          If (SplitImage(h, mBmp, mBmpRes) = False) Then Return False
+          If (SplitImage(SourcePicture, mBmp, mBmpRes) = False) Then Return False
         End If
 
         If mBmp Is Nothing Then Return False
@@ -387,8 +387,8 @@ Partial Public Class dlgPictureSaveFormat
     End If
 
     '-- Import EXIF Data here
-    If (h IsNot Nothing) AndAlso (chkTIFFExif.Checked) Then
-      TIFER.ExifImport(h.ExifObject, 42, String.Empty, True)
+    If (SourcePicture IsNot Nothing) AndAlso (chkTIFFExif.Checked) Then
+      TIFER.ExifImport(SourcePicture.ExifObject, 42, String.Empty, True)
 
       If (_CropRectangles.Count > 0) Then
         Select Case TIFER.Orientation
@@ -444,21 +444,21 @@ Partial Public Class dlgPictureSaveFormat
       End If
     End If
 
-    If (h IsNot Nothing) AndAlso (chkTIFFIPTC.Checked) Then
-      TIFER.IPTCData = h.IPTCObject
+    If (SourcePicture IsNot Nothing) AndAlso (chkTIFFIPTC.Checked) Then
+      TIFER.IPTCData = SourcePicture.IPTCObject
     End If
 
-    If (h IsNot Nothing) AndAlso (chkTIFFXMP.Checked) Then
+    If (SourcePicture IsNot Nothing) AndAlso (chkTIFFXMP.Checked) Then
       Dim mXMP As RenraRia.Picture.XMP.Document = Nothing
       Dim mChanged As Boolean = False
       Dim mXml As System.Xml.XmlDocument
 
-      If (h.Orientation > 1) Then
-        mXMP = h.XMPDocument
+      If (SourcePicture.Orientation > 1) Then
+        mXMP = SourcePicture.XMPDocument
         If (mXMP IsNot Nothing) Then
           mXml = mXMP.DataBase()
 
-          Select Case h.Orientation
+          Select Case SourcePicture.Orientation
             Case TiffOrientation.Rotate90
               mChanged = Picture.RotateXMPInfo(mXml, TiffOrientation.Rotate90)
 
@@ -473,11 +473,11 @@ Partial Public Class dlgPictureSaveFormat
           End Select
         End If
       Else
-        TIFER.XMPData = h.XMPDataEx
+        TIFER.XMPData = SourcePicture.XMPDataEx
       End If
 
       If (_CropRectangles.Count > 0) Then
-        If (mXMP Is Nothing) Then mXMP = h.XMPDocument
+        If (mXMP Is Nothing) Then mXMP = SourcePicture.XMPDocument
 
         If (mXMP IsNot Nothing) Then
           mXml = mXMP.DataBase()
@@ -492,14 +492,14 @@ Partial Public Class dlgPictureSaveFormat
       If (mChanged) Then
         TIFER.XMPData = New Binary(mXMP.BuildXMP(RenraRia.Picture.XMP.Optimize.Default, String.Empty), Nothing, String.Empty, BinaryCharSet.Default, -1)
       Else
-        TIFER.XMPData = h.XMPDataEx
+        TIFER.XMPData = SourcePicture.XMPDataEx
       End If
     Else
       TIFER.XMPData = Nothing
     End If
 
-    If (h IsNot Nothing) AndAlso (h.HasICC) AndAlso (chkICCCopy.Checked) Then
-      TIFER.ICCData = h.ICCObject
+    If (SourcePicture IsNot Nothing) AndAlso (SourcePicture.HasICC) AndAlso (chkICCCopy.Checked) Then
+      TIFER.ICCData = SourcePicture.ICCObject
     End If
 
     If (chkTIFFEXIFThumb.Checked) Then
@@ -511,12 +511,12 @@ Partial Public Class dlgPictureSaveFormat
     End If
 
     mPict = New Picture(TIFER, RenraRia.Picture.Type.TIFF)
-    If (h IsNot Nothing) Then
-      mPict.DPI = h.DPI
+    If (SourcePicture IsNot Nothing) Then
+      mPict.DPI = SourcePicture.DPI
     End If
 
     Try
-      mDone = mPict.Save(m)
+      mDone = mPict.Save(TargetFile)
     Finally
       mPict.Dispose()
     End Try
