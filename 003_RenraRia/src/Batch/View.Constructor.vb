@@ -12,22 +12,22 @@ Namespace Batch
 
         Public WithEvents [Error] As ErrorContainer = New ErrorContainer("")
 
-        Public Sub New(ByVal h As Thumbnail.View, ByVal m As TabPage, ByVal q As ToolStrip, ByVal t As ToolStripProgressBar, _
-                       ByVal w As ToolStripStatusLabel)
-            Me.mv_FileView = h
-            Me.mv_ToolStrip = q
-            Me.mv_ProgressBar = t
-            Me.mv_Status = w
+        Public Sub New(ByVal ThumbnailView As Thumbnail.View, ByVal BatchTabPage As TabPage, ByVal BatchToolStrip As ToolStrip, ByVal ProgressBar As ToolStripProgressBar, _
+                       ByVal StatusLabel As ToolStripStatusLabel)
+            Me.mv_FileView = ThumbnailView
+            Me.mv_ToolStrip = BatchToolStrip
+            Me.mv_ProgressBar = ProgressBar
+            Me.mv_Status = StatusLabel
             Call Me.GenerateVarLists()
             Me._INIDefinition = AppFunctions.DefinitionFile
 
-            Dim p As Form = m.FindForm
-            If TypeOf p Is frmWPIPTC Then
-                Me.mv_Form = CType(p, frmWPIPTC)
+            Dim HostForm As Form = BatchTabPage.FindForm
+            If TypeOf HostForm Is frmWPIPTC Then
+                Me.mv_Form = CType(HostForm, frmWPIPTC)
             End If
 
             Dim tabview1, tabview2, tabview3 As TableLayoutPanel
-            With m
+            With BatchTabPage
                 With CType(CType(.Controls(cTooltab2), ToolStripContainer).ContentPanel.Controls(cTooltab2), WPSplitContainer)
                     Me.mv_BatchTabView = CType(.Panel1.Controls(cTooltab3), TabControl)
                     With CType(.Panel2.Controls(cTooltab4), TableLayoutPanel)
