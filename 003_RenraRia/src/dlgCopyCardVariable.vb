@@ -812,7 +812,7 @@ Partial Public Class dlgCopyCardVariable
 
                 For index As Integer = 0 To .Items.Count - 1
 
-                    .Items(index) = New dz(CStr(.Items(index)))
+                    .Items(index) = New RenameCommandItem(CStr(.Items(index)))
 
                 Next
 
@@ -932,7 +932,7 @@ Partial Public Class dlgCopyCardVariable
 
         text = ""
 
-        Dim v As String = DirectCast(cmb.SelectedItem, dz).Value
+        Dim v As String = DirectCast(cmb.SelectedItem, RenameCommandItem).Value
 
         Select Case v
 
@@ -968,9 +968,9 @@ Partial Public Class dlgCopyCardVariable
 
             Case Else
 
-                Dim position As Integer = txtRenameString.SelectionStart + DirectCast(cmb.SelectedItem, dz).Value.Length
+                Dim position As Integer = txtRenameString.SelectionStart + DirectCast(cmb.SelectedItem, RenameCommandItem).Value.Length
 
-                txtRenameString.Text = txtRenameString.Text.Substring(0, txtRenameString.SelectionStart) & DirectCast(cmb.SelectedItem, dz).Value & txtRenameString.Text.Substring(txtRenameString.SelectionStart + txtRenameString.SelectionLength, txtRenameString.Text.Length - (txtRenameString.SelectionStart + txtRenameString.SelectionLength))
+                txtRenameString.Text = txtRenameString.Text.Substring(0, txtRenameString.SelectionStart) & DirectCast(cmb.SelectedItem, RenameCommandItem).Value & txtRenameString.Text.Substring(txtRenameString.SelectionStart + txtRenameString.SelectionLength, txtRenameString.Text.Length - (txtRenameString.SelectionStart + txtRenameString.SelectionLength))
                 txtRenameString.SelectionStart = position
 
                 cmb.SelectedIndex = -1
@@ -991,9 +991,9 @@ Partial Public Class dlgCopyCardVariable
 
             Case Else
 
-                Dim position As Integer = txtRenameString.SelectionStart + DirectCast(cmb.SelectedItem, dz).Value.Length
+                Dim position As Integer = txtRenameString.SelectionStart + DirectCast(cmb.SelectedItem, RenameCommandItem).Value.Length
 
-                txtRenameString.Text = txtRenameString.Text.Substring(0, txtRenameString.SelectionStart) & DirectCast(cmb.SelectedItem, dz).Value & txtRenameString.Text.Substring(txtRenameString.SelectionStart + txtRenameString.SelectionLength, txtRenameString.Text.Length - (txtRenameString.SelectionStart + txtRenameString.SelectionLength))
+                txtRenameString.Text = txtRenameString.Text.Substring(0, txtRenameString.SelectionStart) & DirectCast(cmb.SelectedItem, RenameCommandItem).Value & txtRenameString.Text.Substring(txtRenameString.SelectionStart + txtRenameString.SelectionLength, txtRenameString.Text.Length - (txtRenameString.SelectionStart + txtRenameString.SelectionLength))
                 txtRenameString.SelectionStart = position
 
                 cmb.SelectedIndex = -1
@@ -1017,7 +1017,7 @@ Partial Public Class dlgCopyCardVariable
 
             Case Else
 
-                Dim item As dz = DirectCast(cmb.SelectedItem, dz)
+                Dim item As RenameCommandItem = DirectCast(cmb.SelectedItem, RenameCommandItem)
 
                 Param = txtRenameString.Text
 
@@ -1087,9 +1087,9 @@ Partial Public Class dlgCopyCardVariable
         End Select
 
         pos1 = pos2
-        pos2 = pos1 + DirectCast(cmb.SelectedItem, dz).Value.Length + 1
+        pos2 = pos1 + DirectCast(cmb.SelectedItem, RenameCommandItem).Value.Length + 1
 
-        Dim result As String = txtRenameString.Text.Substring(0, pos1) & DirectCast(cmb.SelectedItem, dz).Value & "_" & txtRenameString.Text.Substring(pos1, txtRenameString.Text.Length - pos1)
+        Dim result As String = txtRenameString.Text.Substring(0, pos1) & DirectCast(cmb.SelectedItem, RenameCommandItem).Value & "_" & txtRenameString.Text.Substring(pos1, txtRenameString.Text.Length - pos1)
 
         result = result.Replace("__", "_") ' === solln nich doppelt vorkommen
 
@@ -1119,7 +1119,7 @@ Partial Public Class dlgCopyCardVariable
 
             Case Else
 
-                text = DirectCast(cmb.SelectedItem, dz).Value & txtFileExt.Text & ">"
+                text = DirectCast(cmb.SelectedItem, RenameCommandItem).Value & txtFileExt.Text & ">"
 
                 Select Case txtRenameString.TextLength
 
@@ -1156,10 +1156,10 @@ Partial Public Class dlgCopyCardVariable
     End Sub
 
 
-#Region "dz"
+#Region "RenameCommandItem"
 
 
-    Private Partial Structure dz
+    Private Partial Structure RenameCommandItem
 
         Public Display As String
         Public Value As String
@@ -1208,7 +1208,7 @@ Partial Public Class dlgCopyCardVariable
     End Structure
 
 
-#End Region 'dz
+#End Region 'RenameCommandItem
 
 
 #Region "Directory"
