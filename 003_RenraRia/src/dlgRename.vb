@@ -318,7 +318,7 @@ GetTargetFromINI: LinkFileName = ""
         Me.Close()
     End Sub
 
-    Partial Private Structure ev
+    Partial Private Structure RenameCommandItem
         Public Display As String
         Public Value As String
 
@@ -769,7 +769,7 @@ GetTargetFromINI: LinkFileName = ""
         Try
             cmb.BeginUpdate()
             For i As Integer = 0 To cmb.Items.Count - 1
-                cmb.Items(i) = New ev(CStr(cmb.Items(i)))
+                cmb.Items(i) = New RenameCommandItem(CStr(cmb.Items(i)))
             Next
         Catch
         Finally
@@ -843,8 +843,8 @@ GetTargetFromINI: LinkFileName = ""
     Private Sub cmbExif_SelectionChangeCommitted(sender As Object, e As EventArgs) Handles cmbExif.SelectionChangeCommitted
         Dim cmb As ComboBox = DirectCast(sender, ComboBox)
         If cmb.SelectedIndex = -1 Then Exit Sub
-        Dim lng As Integer = txtRenameString.SelectionStart + (DirectCast(cmb.SelectedItem, ev).Value).Length
-        txtRenameString.Text = txtRenameString.Text.Substring(0, txtRenameString.SelectionStart) & DirectCast(cmb.SelectedItem, ev).Value & txtRenameString.Text.Substring(txtRenameString.SelectionStart + txtRenameString.SelectionLength, txtRenameString.Text.Length - (txtRenameString.SelectionStart + txtRenameString.SelectionLength))
+        Dim lng As Integer = txtRenameString.SelectionStart + (DirectCast(cmb.SelectedItem, RenameCommandItem).Value).Length
+        txtRenameString.Text = txtRenameString.Text.Substring(0, txtRenameString.SelectionStart) & DirectCast(cmb.SelectedItem, RenameCommandItem).Value & txtRenameString.Text.Substring(txtRenameString.SelectionStart + txtRenameString.SelectionLength, txtRenameString.Text.Length - (txtRenameString.SelectionStart + txtRenameString.SelectionLength))
         txtRenameString.SelectionStart = lng
         cmb.SelectedIndex = -1
         cmb = Nothing
@@ -853,10 +853,10 @@ GetTargetFromINI: LinkFileName = ""
     Private Sub cmbNumbers_SelectionChangeCommitted(sender As Object, e As EventArgs) Handles cmbNumbers.SelectionChangeCommitted
         Dim cmb As ComboBox = DirectCast(sender, ComboBox)
         If cmb.SelectedIndex = -1 Then Exit Sub
-        Dim p As Integer = InStr(txtRenameString.Text, DirectCast(cmb.SelectedItem, ev).Value, CompareMethod.Text)
+        Dim p As Integer = InStr(txtRenameString.Text, DirectCast(cmb.SelectedItem, RenameCommandItem).Value, CompareMethod.Text)
         If p > 0 Then Exit Sub
-        Dim lng As Integer = txtRenameString.SelectionStart + (DirectCast(cmb.SelectedItem, ev).Value).Length
-        txtRenameString.Text = txtRenameString.Text.Substring(0, txtRenameString.SelectionStart) & DirectCast(cmb.SelectedItem, ev).Value & txtRenameString.Text.Substring(txtRenameString.SelectionStart + txtRenameString.SelectionLength, txtRenameString.Text.Length - (txtRenameString.SelectionStart + txtRenameString.SelectionLength))
+        Dim lng As Integer = txtRenameString.SelectionStart + (DirectCast(cmb.SelectedItem, RenameCommandItem).Value).Length
+        txtRenameString.Text = txtRenameString.Text.Substring(0, txtRenameString.SelectionStart) & DirectCast(cmb.SelectedItem, RenameCommandItem).Value & txtRenameString.Text.Substring(txtRenameString.SelectionStart + txtRenameString.SelectionLength, txtRenameString.Text.Length - (txtRenameString.SelectionStart + txtRenameString.SelectionLength))
         txtRenameString.SelectionStart = lng
         cmb.SelectedIndex = -1
         cmb = Nothing
@@ -866,7 +866,7 @@ GetTargetFromINI: LinkFileName = ""
         Dim cmb As ComboBox = DirectCast(sender, ComboBox)
 
         If cmb.SelectedIndex = -1 Then Exit Sub
-        Dim oEv As ev = DirectCast(cmb.SelectedItem, ev)
+        Dim oItem As RenameCommandItem = DirectCast(cmb.SelectedItem, RenameCommandItem)
 
         '[1] transforms all chars to lower case ("abcdefghijklmnopqrstuvwxyz")
         '[2] transforms all chars to upper case ("ABCDEFGHIJKLMNOPQRSTUVWXYZ")
@@ -878,15 +878,15 @@ GetTargetFromINI: LinkFileName = ""
             repString = ""
         Else
             Try
-                repString = Replace(repString, oEv.Value, oEv.Value, 1, -1, CompareMethod.Text)
-                repString = Replace(repString, oEv.Value, oEv.Value, 1, -1, CompareMethod.Text)
-                repString = Replace(repString, oEv.Value, oEv.Value, 1, -1, CompareMethod.Text)
-                repString = Replace(repString, oEv.Value, oEv.Value, 1, -1, CompareMethod.Text)
+                repString = Replace(repString, oItem.Value, oItem.Value, 1, -1, CompareMethod.Text)
+                repString = Replace(repString, oItem.Value, oItem.Value, 1, -1, CompareMethod.Text)
+                repString = Replace(repString, oItem.Value, oItem.Value, 1, -1, CompareMethod.Text)
+                repString = Replace(repString, oItem.Value, oItem.Value, 1, -1, CompareMethod.Text)
             Catch
                 repString = ""
             End Try
         End If
-        txtRenameString.Text = repString & oEv.Value
+        txtRenameString.Text = repString & oItem.Value
         txtRenameString.SelectionStart = repString.Length
         cmb.SelectedIndex = -1
         cmb = Nothing
@@ -897,8 +897,8 @@ GetTargetFromINI: LinkFileName = ""
         If cmb.SelectedIndex = -1 Then Exit Sub
         Dim lng As Integer = txtRenameString.SelectionStart
         Dim repString As String
-        Dim oEv As ev = CType(cmb.SelectedItem, ev)
-        Select Case oEv.Value
+        Dim oItem As RenameCommandItem = CType(cmb.SelectedItem, RenameCommandItem)
+        Select Case oItem.Value
             Case Chr(1) & "1" & Chr(1)
                 repString = txtTextSource.SelectedText
             Case Chr(1) & "2" & Chr(1)
