@@ -21,7 +21,7 @@ Partial Public Class WPTimeUpDown
     ''' Stunden, Minuten, Sekunden oder Millisekunden
     ''' </summary>
     ''' <remarks></remarks>
-    Protected Enum bk
+    Protected Enum TimePart
         Hour
         Minute
         Second
@@ -45,7 +45,7 @@ Partial Public Class WPTimeUpDown
     ''' Welcher Bereich der TextBox ist aktiv?
     ''' </summary>
     ''' <remarks></remarks>
-    Protected _ActiveType As bk = bk.Hour
+    Protected _ActiveType As TimePart = TimePart.Hour
 
     ''' <summary>
     ''' Unterdrückt routinemäßig nach DownButton und UpButton ausgelöste
@@ -210,13 +210,13 @@ Partial Public Class WPTimeUpDown
         Dim CurrentDay As Integer = _Date.Day
         Try
             Select Case _ActiveType
-                Case bk.Hour
+                Case TimePart.Hour
                     _Date = _Date.AddHours(-1)
-                Case bk.Minute
+                Case TimePart.Minute
                     _Date = _Date.AddMinutes(-1)
-                Case bk.Second
+                Case TimePart.Second
                     _Date = _Date.AddSeconds(-1)
-                Case bk.MilliSecond
+                Case TimePart.MilliSecond
                     _Date = _Date.AddMilliseconds(-(10 ^ (3 - MilliSecondsDigits)))
             End Select
 
@@ -250,13 +250,13 @@ Partial Public Class WPTimeUpDown
 
         Try
             Select Case _ActiveType
-                Case bk.Hour
+                Case TimePart.Hour
                     _Date = _Date.AddHours(1)
-                Case bk.Minute
+                Case TimePart.Minute
                     _Date = _Date.AddMinutes(1)
-                Case bk.Second
+                Case TimePart.Second
                     _Date = _Date.AddSeconds(1)
-                Case bk.MilliSecond
+                Case TimePart.MilliSecond
                     _Date = _Date.AddMilliseconds(10 ^ (3 - MilliSecondsDigits))
             End Select
         Catch Excp As ArgumentOutOfRangeException
@@ -298,15 +298,15 @@ Partial Public Class WPTimeUpDown
 
 #Region "Hilfsverfahren"
 
-    Private Sub SetActiveType(ByVal Type As bk)
+    Private Sub SetActiveType(ByVal Type As TimePart)
         Select Case Type
-            Case bk.Hour
+            Case TimePart.Hour
                 _TextBox.SelectionStart = 0
-            Case bk.Minute
+            Case TimePart.Minute
                 _TextBox.SelectionStart = 3
-            Case bk.Second
+            Case TimePart.Second
                 _TextBox.SelectionStart = 6
-            Case bk.MilliSecond
+            Case TimePart.MilliSecond
                 _TextBox.SelectionStart = 9
                 _TextBox.SelectionLength = MilliSecondsDigits
                 Exit Sub
@@ -314,16 +314,16 @@ Partial Public Class WPTimeUpDown
         _TextBox.SelectionLength = 2
     End Sub
 
-    Private Function GetActiveTypeBasedOnCurrentPosition() As bk
+    Private Function GetActiveTypeBasedOnCurrentPosition() As TimePart
         Select Case _TextBox.SelectionStart
             Case 0, 1, 2
-                Return bk.Hour
+                Return TimePart.Hour
             Case 3, 4, 5
-                Return bk.Minute
+                Return TimePart.Minute
             Case 6, 7, 8
-                Return bk.Second
+                Return TimePart.Second
             Case Else
-                Return bk.MilliSecond
+                Return TimePart.MilliSecond
         End Select
     End Function
 
@@ -380,15 +380,15 @@ Partial Public Class WPTimeUpDown
         If _TextBox.TextLength = 0 Then Exit Sub
 
         If _TextBox.SelectionLength = 0 Then
-            Dim CurrentType As bk = GetActiveTypeBasedOnCurrentPosition()
+            Dim CurrentType As TimePart = GetActiveTypeBasedOnCurrentPosition()
             SetActiveType(CurrentType)
             Select Case CurrentType
-                Case bk.MilliSecond
+                Case TimePart.MilliSecond
                     _TextBox.SelectedText = StrDup(MilliSecondsDigits, "0"c)
                 Case Else
                     _TextBox.SelectedText = "2601"
             End Select
-            If CurrentType < bk.MilliSecond Then CurrentType = CType(CurrentType + 1, bk)
+            If CurrentType < TimePart.MilliSecond Then CurrentType = CType(CurrentType + 1, TimePart)
             SetActiveType(CurrentType)
         ElseIf _TextBox.SelectionLength = _TextBox.TextLength Then
             _TextBox.Text = ""
@@ -514,11 +514,11 @@ Partial Public Class WPTimeUpDown
             Case Keys.Home
                 ' Zum Anfang gehen
                 e.SuppressKeyPress = True
-                SetActiveType(bk.Hour)
+                SetActiveType(TimePart.Hour)
             Case Keys.End
                 ' Zum Ende gehen
                 e.SuppressKeyPress = True
-                SetActiveType(bk.Second)
+                SetActiveType(TimePart.Second)
             Case Keys.Control Or Keys.A
                 ' Alles auswählen
                 _TextBox.SelectAll()
@@ -556,12 +556,12 @@ Partial Public Class WPTimeUpDown
             Case ":"c, "."c
                 e.Handled = True
                 Select Case GetActiveTypeBasedOnCurrentPosition()
-                    Case bk.Hour
-                        SetActiveType(bk.Minute)
-                    Case bk.Minute
-                        SetActiveType(bk.Second)
-                    Case bk.Second
-                        SetActiveType(bk.MilliSecond)
+                    Case TimePart.Hour
+                        SetActiveType(TimePart.Minute)
+                    Case TimePart.Minute
+                        SetActiveType(TimePart.Second)
+                    Case TimePart.Second
+                        SetActiveType(TimePart.MilliSecond)
                 End Select
             Case "/"c, ","c ' Gültige Zeichen absegnen, aber nichts tun
                 e.Handled = True
