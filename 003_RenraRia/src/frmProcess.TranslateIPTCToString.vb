@@ -73,7 +73,7 @@ Partial Public Class frmProcess
                     End Select
                     Return Nothing
                 Catch
-                    [Error].Raise(&H80040001, _Resources(10), source, Tag)
+                    [Error].Raise(&H80040001, _Resources(ResourceIndex.ErrorDataTranslation), source, Tag)
                     Return ""
                 End Try
             Case IPTCApplicationTag.ObjectName, IPTCApplicationTag.ContentLocationCode, IPTCApplicationTag.ContentLocationName, IPTCApplicationTag.SpecialInstructions, IPTCApplicationTag.OriginatingProgram,
@@ -87,7 +87,7 @@ Partial Public Class frmProcess
                         Return CStr(entries(0).Value)
                     End If
                 Catch
-                    [Error].Raise(&H80040001, _Resources(10), source, Tag)
+                    [Error].Raise(&H80040001, _Resources(ResourceIndex.ErrorDataTranslation), source, Tag)
                     Return ""
                 End Try
             Case IPTCApplicationTag.Category, IPTCApplicationTag.SupplementalCategories, IPTCApplicationTag.Keywords
@@ -110,7 +110,7 @@ Partial Public Class frmProcess
                     End Select
                     Return Nothing
                 Catch
-                    [Error].Raise(&H80040001, _Resources(10), source, Tag)
+                    [Error].Raise(&H80040001, _Resources(ResourceIndex.ErrorDataTranslation), source, Tag)
                     Return ""
                 End Try
             Case IPTCApplicationTag.ReleaseDate, IPTCApplicationTag.ExpirationDate, IPTCApplicationTag.ReferenceDate,
@@ -122,7 +122,7 @@ Partial Public Class frmProcess
                         Return CStr(entries(0).Value)
                     End If
                 Catch
-                    [Error].Raise(&H80040001, _Resources(10), source, Tag)
+                    [Error].Raise(&H80040001, _Resources(ResourceIndex.ErrorDataTranslation), source, Tag)
                     Return ""
                 End Try
             Case IPTCApplicationTag.ReleaseTime, IPTCApplicationTag.ExpirationTime, IPTCApplicationTag.TimeCreated, IPTCApplicationTag.DigitalCreationTime
@@ -133,7 +133,7 @@ Partial Public Class frmProcess
                         Return CType(entries(0).Value, UTCDateTime).ToString
                     End If
                 Catch
-                    [Error].Raise(&H80040001, _Resources(10), source, Tag)
+                    [Error].Raise(&H80040001, _Resources(ResourceIndex.ErrorDataTranslation), source, Tag)
                     Return ""
                 End Try
             Case IPTCApplicationTag.Urgency, IPTCApplicationTag.SubjectReference, IPTCApplicationTag.ReferenceNumber
@@ -144,7 +144,7 @@ Partial Public Class frmProcess
                         Return CStr(entries(0).Value)
                     End If
                 Catch
-                    [Error].Raise(&H80040001, _Resources(10), source, Tag)
+                    [Error].Raise(&H80040001, _Resources(ResourceIndex.ErrorDataTranslation), source, Tag)
                     Return ""
                 End Try
             Case IPTCApplicationTag.EditState
@@ -155,7 +155,7 @@ Partial Public Class frmProcess
             Case IPTCApplicationTag.ObjectCycle
         End Select
 
-        [Error].Raise(&H80040004, _Resources(8), source, Tag)
+        [Error].Raise(&H80040004, _Resources(ResourceIndex.ErrorFieldNotSupported), source, Tag)
         Return ""
     End Function
 End Class

@@ -47,7 +47,7 @@ Partial Public Class frmProcess
 			TagIFDPos = oTag.IFDPos
 			oTag = Nothing
 		Else
-			[Error].Raise(-2147221496, _Resources(12), ModulName, TypeName(Tag))
+			[Error].Raise(-2147221496, _Resources(ResourceIndex.ErrorInvalidTransferType), ModulName, TypeName(Tag))
 			Return False
 		End If
 		If Value Is Nothing OrElse (Not IsArray(Value) AndAlso CStr(Value).Length = 0) Then RemoveTag = True
@@ -71,11 +71,11 @@ Partial Public Class frmProcess
 							Try
 								D = UTCDateTime.FromString(DatumText, RenraRia.Dialog.Routinen.TimeBasics.DateTimeType.XMPStandard)
 							Catch
-								[Error].Raise(-2147221502, _Resources(9), ModulName, Tag)
+								[Error].Raise(-2147221502, _Resources(ResourceIndex.ErrorTimeTranslation), ModulName, Tag)
 								Return False
 							End Try
 							If D Is Nothing Then
-								[Error].Raise(-2147221502, _Resources(9), ModulName, Tag)
+								[Error].Raise(-2147221502, _Resources(ResourceIndex.ErrorTimeTranslation), ModulName, Tag)
 								Return False
 							End If
 							ExifPage.TagAdd(TagID, D.DateTime.ToString(""), Picture.TIFF_IFDType.Auto)
@@ -113,12 +113,12 @@ Partial Public Class frmProcess
 								End If
 								Return True
 							Else
-								[Error].Raise(-2147221502, _Resources(9), ModulName, Tag)
+								[Error].Raise(-2147221502, _Resources(ResourceIndex.ErrorTimeTranslation), ModulName, Tag)
 								Return False
 							End If
 						End If
 					Catch ex As Exception
-						[Error].Raise(-2147221502, _Resources(9), ModulName, Tag)
+						[Error].Raise(-2147221502, _Resources(ResourceIndex.ErrorTimeTranslation), ModulName, Tag)
 						Return False
 					End Try
 				End If
@@ -135,7 +135,7 @@ Partial Public Class frmProcess
 					ExifPage.TagAdd(TagID, Format(CInt(Value), "1"), Picture.TIFF_IFDType.Auto)
 					Return True
 				Catch
-					[Error].Raise(-2147221503, _Resources(10), ModulName, Tag)
+					[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation), ModulName, Tag)
 					Return False
 				End Try
 			Case Picture.ExifTag.CameraOwnerName, Picture.ExifTag.LensMake, Picture.ExifTag.LensModel, Picture.ExifTag.LensSerialNumber, Picture.ExifTag.BodySerialNumber
@@ -150,7 +150,7 @@ Partial Public Class frmProcess
 					ExifPage.TagAdd(TagID, CStr(Value), Picture.TIFF_IFDType.Auto)
 					Return True
 				Catch
-					[Error].Raise(-2147221503, _Resources(10), ModulName, Tag)
+					[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation), ModulName, Tag)
 					Return False
 				End Try
 			Case Picture.ExifTag.DigitalZoomRatio, Picture.ExifTag.FNumber, Picture.ExifTag.FocalLength, Picture.ExifTag.ExposureTime, Picture.ExifTag.MaxApertureValue
@@ -192,7 +192,7 @@ Partial Public Class frmProcess
 						Return False
 					End If
 				Catch
-					[Error].Raise(-2147221503, _Resources(10), ModulName, Tag)
+					[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation), ModulName, Tag)
 					Return False
 				End Try
 				ExifPage = Nothing
@@ -238,7 +238,7 @@ Partial Public Class frmProcess
 						Return False
 					End If
 				Catch
-					[Error].Raise(-2147221503, _Resources(10), ModulName, Tag)
+					[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation), ModulName, Tag)
 					Return False
 				End Try
 				ExifPage = Nothing
@@ -267,20 +267,20 @@ Partial Public Class frmProcess
 									Loop
 									Parts = LensText.Split(" "c)
 									If Parts.Length <> 4 Then
-										[Error].Raise(-2147221503, _Resources(10) & "8ġ" & _Resources(14), ModulName, Tag)
+										[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation) & "8ġ" & _Resources(ResourceIndex.ErrorWrongArgumentCount), ModulName, Tag)
 										Return False
 									End If
 									For i As Integer = 0 To Parts.GetUpperBound(0)
 										If Parts(i).Contains(".") Then
 											Dim Fraction() As String = Parts(i).Split("/"c)
 											If Fraction.Length <> 2 OrElse Not IsNumeric(Fraction(0)) OrElse Not IsNumeric(Fraction(1)) Then
-												[Error].Raise(-2147221503, _Resources(10) & "8ġ" & _Resources(15), ModulName, Tag)
+												[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation) & "8ġ" & _Resources(ResourceIndex.ErrorRational), ModulName, Tag)
 												Return False
 											End If
 											LensInfo(i) = New Bruch_UINT(CUInt(Math.Abs(CInt(Fraction(0)))), CUInt(Math.Abs(CInt(Fraction(1)))), True)
 										Else
 											If Not IsNumeric(Parts(i)) Then
-												[Error].Raise(-2147221503, _Resources(10) & "8ġ" & _Resources(16), ModulName, Tag)
+												[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation) & "8ġ" & _Resources(ResourceIndex.ErrorNoNumber), ModulName, Tag)
 												Return False
 											End If
 											Parts(i) = Parts(i).Replace("-", "/")
@@ -291,7 +291,7 @@ Partial Public Class frmProcess
 									Return True
 							End Select
 							If Parts.Length <> 2 Then
-								[Error].Raise(-2147221503, _Resources(10) & "8ġ" & _Resources(13), ModulName, Tag)
+								[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation) & "8ġ" & _Resources(ResourceIndex.ErrorNoValidLensLabeling), ModulName, Tag)
 								Return False
 							End If
 							Parts(0) = RemoveString(Parts(0), "", CompareMethod.Binary).Trim("-"c, " "c, "."c, ","c).Replace(","c, "."c)
@@ -324,7 +324,7 @@ Partial Public Class frmProcess
 								ExifPage.TagAdd(TagID, LensInfo, Picture.TIFF_IFDType.RATIONAL)
 								Return True
 							Else
-								[Error].Raise(-2147221503, _Resources(10) & "8ġ" & _Resources(14), ModulName, Tag)
+								[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation) & "8ġ" & _Resources(ResourceIndex.ErrorWrongArgumentCount), ModulName, Tag)
 								Return False
 							End If
 						Case TypeOf Value Is Integer()
@@ -337,19 +337,19 @@ Partial Public Class frmProcess
 								ExifPage.TagAdd(TagID, LensInfo, Picture.TIFF_IFDType.RATIONAL)
 								Return True
 							Else
-								[Error].Raise(-2147221503, _Resources(10) & "8ġ" & _Resources(14), ModulName, Tag)
+								[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation) & "8ġ" & _Resources(ResourceIndex.ErrorWrongArgumentCount), ModulName, Tag)
 								Return False
 							End If
 						Case TypeOf Value Is Bruch_UINT()
 							If CType(Value, Bruch_UINT()).Length <> 4 Then
-								[Error].Raise(-2147221503, _Resources(10) & "8ġ" & _Resources(14), ModulName, Tag)
+								[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation) & "8ġ" & _Resources(ResourceIndex.ErrorWrongArgumentCount), ModulName, Tag)
 								Return False
 							End If
 							ExifPage.TagAdd(TagID, CType(Value, Bruch_UINT()), Picture.TIFF_IFDType.Auto)
 							Return True
 						Case TypeOf Value Is Bruch_INT()
 							If CType(Value, Bruch_INT()).Length <> 4 Then
-								[Error].Raise(-2147221503, _Resources(10) & "8ġ" & _Resources(14), ModulName, Tag)
+								[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation) & "8ġ" & _Resources(ResourceIndex.ErrorWrongArgumentCount), ModulName, Tag)
 								Return False
 							End If
 							Dim Index As Integer = 0
@@ -363,7 +363,7 @@ Partial Public Class frmProcess
 							Return False
 					End Select
 				Catch
-					[Error].Raise(-2147221503, _Resources(10), ModulName, Tag)
+					[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation), ModulName, Tag)
 					Return False
 				End Try
 			Case Picture.ExifTag.ExposureMode, Picture.ExifTag.FocalLengthIn35mmFilm, Picture.ExifTag.MeteringMode, Picture.ExifTag.ExposureProgram, Picture.ExifTag.ColorSpace,
@@ -379,7 +379,7 @@ Partial Public Class frmProcess
 					ExifPage.TagAdd(TagID, CUShort(Value), Picture.TIFF_IFDType.Auto)
 					Return True
 				Catch
-					[Error].Raise(-2147221503, _Resources(10), ModulName, Tag)
+					[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation), ModulName, Tag)
 					Return False
 				End Try
 			Case Picture.ExifTag.ISOSpeedRatings
@@ -418,7 +418,7 @@ Partial Public Class frmProcess
 						Return True
 					End If
 				Catch
-					[Error].Raise(-2147221503, _Resources(10), ModulName, Tag)
+					[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation), ModulName, Tag)
 					Return False
 				End Try
 			Case Picture.ExifTag.UserComment
@@ -441,7 +441,7 @@ Partial Public Class frmProcess
 					ExifPage.TagAdd(ExifString)
 					Return True
 				Catch
-					[Error].Raise(-2147221503, _Resources(10), ModulName, Tag)
+					[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation), ModulName, Tag)
 					Return False
 				End Try
 			Case Picture.ExifTag.Artist, Picture.ExifTag.ImageDescription, Picture.ExifTag.Software, Picture.ExifTag.Make, Picture.ExifTag.Model, Picture.ExifTag.ImageHistory,
@@ -455,7 +455,7 @@ Partial Public Class frmProcess
 					ExifData.Page(0).TagAdd(TagID, CStr(Value), Picture.TIFF_IFDType.Auto)
 					Return True
 				Catch
-					[Error].Raise(-2147221503, _Resources(10), ModulName, Tag)
+					[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation), ModulName, Tag)
 					Return False
 				End Try
 			Case Picture.ExifTag.ImageTitle, Picture.ExifTag.Photographer, Picture.ExifTag.ImageEditor, Picture.ExifTag.CameraFirmware,
@@ -471,7 +471,7 @@ Partial Public Class frmProcess
 					ExifPage.TagAdd(TagID, CStr(Value), Picture.TIFF_IFDType.Auto)
 					Return True
 				Catch
-					[Error].Raise(-2147221503, _Resources(10), ModulName, Tag)
+					[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation), ModulName, Tag)
 					Return False
 				End Try
 			Case Picture.ExifTag.Copyright
@@ -536,7 +536,7 @@ DeleteTag:
 							Return True
 					End Select
 				Catch
-					[Error].Raise(-2147221503, _Resources(10), ModulName, Tag)
+					[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation), ModulName, Tag)
 					Return False
 				End Try
 			Case Picture.ExifTag.DateTime
@@ -557,11 +557,11 @@ DeleteTag:
 							Try
 								D = UTCDateTime.FromString(DatumText, RenraRia.Dialog.Routinen.TimeBasics.DateTimeType.XMPStandard)
 							Catch
-								[Error].Raise(-2147221502, _Resources(9), ModulName, Tag)
+								[Error].Raise(-2147221502, _Resources(ResourceIndex.ErrorTimeTranslation), ModulName, Tag)
 								Return False
 							End Try
 							If D Is Nothing Then
-								[Error].Raise(-2147221502, _Resources(9), ModulName, Tag)
+								[Error].Raise(-2147221502, _Resources(ResourceIndex.ErrorTimeTranslation), ModulName, Tag)
 								Return False
 							End If
 							MainPage.TagAdd(TagID, D.DateTime.ToString(""), Picture.TIFF_IFDType.Auto)
@@ -570,7 +570,7 @@ DeleteTag:
 						MainPage.TagAdd(TagID, DateValue(CStr(Value)).ToString(""), Picture.TIFF_IFDType.Auto)
 						Return True
 					Catch
-						[Error].Raise(-2147221502, _Resources(9), ModulName, Tag)
+						[Error].Raise(-2147221502, _Resources(ResourceIndex.ErrorTimeTranslation), ModulName, Tag)
 						Return False
 					End Try
 				End If
@@ -585,7 +585,7 @@ DeleteTag:
 					ExifData.Page(0).TagAdd(TagID, CUInt(Value), Picture.TIFF_IFDType.Auto)
 					Return True
 				Catch
-					[Error].Raise(-2147221503, _Resources(10), ModulName, Tag)
+					[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation), ModulName, Tag)
 					Return False
 				End Try
 			Case Picture.ExifTag.PageNumber, Picture.ExifTag.Rating, Picture.ExifTag.RatingPercent, Picture.ExifTag.SceneCaptureType, Picture.ExifTag.SubjectLocation
@@ -598,7 +598,7 @@ DeleteTag:
 					ExifData.Page(0).TagAdd(TagID, CUShort(Value), Picture.TIFF_IFDType.Auto)
 					Return True
 				Catch
-					[Error].Raise(-2147221503, _Resources(10), ModulName, Tag)
+					[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation), ModulName, Tag)
 					Return False
 				End Try
 			Case Picture.ExifTag.TimeZoneOffset
@@ -621,7 +621,7 @@ DeleteTag:
 					ExifPage.TagAdd(TagID, CShort(CStr(Value).Split(":"c)(0)), Picture.TIFF_IFDType.Auto)
 					Return True
 				Catch
-					[Error].Raise(-2147221503, _Resources(10), ModulName, Tag)
+					[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation), ModulName, Tag)
 					Return False
 				End Try
 			Case Picture.ExifTag.OffsetTimeOriginal, Picture.ExifTag.OffsetTimeDigitized
@@ -694,7 +694,7 @@ DeleteTag:
 					End If
 				Catch
 				End Try
-				[Error].Raise(-2147221503, _Resources(10), ModulName, Tag)
+				[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation), ModulName, Tag)
 				Return False
 			Case Picture.ExifTag.XPAuthor, Picture.ExifTag.XPComment, Picture.ExifTag.XPSubject, Picture.ExifTag.XPTitle
 				If RemoveTag Then
@@ -707,7 +707,7 @@ DeleteTag:
 					MainPage.TagAdd(TagID, System.Text.Encoding.Unicode.GetBytes(CStr(Value) & ChrW(1)), Picture.TIFF_IFDType.Auto)
 					Return True
 				Catch
-					[Error].Raise(-2147221503, _Resources(10), ModulName, Tag)
+					[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation), ModulName, Tag)
 					Return False
 				End Try
 			Case Picture.ExifTag.XPKeywords
@@ -735,14 +735,14 @@ DeleteTag:
 				ElseIf IsNumeric(Value) Then
 					Keywords = CStr(Value)
 				Else
-					[Error].Raise(-2147221503, _Resources(10), ModulName, Tag)
+					[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation), ModulName, Tag)
 					Return False
 				End If
 				Try
 					MainPage.TagAdd(TagID, System.Text.Encoding.Unicode.GetBytes(Keywords & ChrW(1)), Picture.TIFF_IFDType.Auto)
 					Return True
 				Catch
-					[Error].Raise(-2147221503, _Resources(10), ModulName, Tag)
+					[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation), ModulName, Tag)
 					Return False
 				End Try
 			Case Picture.ExifTag.SubjectDistance
@@ -784,7 +784,7 @@ DeleteTag:
 						Return False
 					End If
 				Catch
-					[Error].Raise(-2147221503, _Resources(10), ModulName, Tag)
+					[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation), ModulName, Tag)
 					Return False
 				End Try
 				ExifPage = Nothing
@@ -825,7 +825,7 @@ DeleteTag:
 						Return False
 					End If
 				Catch
-					[Error].Raise(-2147221503, _Resources(10), ModulName, Tag)
+					[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation), ModulName, Tag)
 					Return False
 				End Try
 				MainPage = Nothing
@@ -839,7 +839,7 @@ DeleteTag:
 					MainPage.TagAdd(TagID, CUShort(Value), Picture.TIFF_IFDType.Auto)
 					Return True
 				Catch
-					[Error].Raise(-2147221503, _Resources(10), ModulName, Tag)
+					[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation), ModulName, Tag)
 					Return False
 				End Try
 			Case Picture.ExifTag.FileSource
@@ -854,7 +854,7 @@ DeleteTag:
 					ExifPage.TagAdd(TagID, CByte(Value), Picture.TIFF_IFDType.Auto)
 					Return True
 				Catch
-					[Error].Raise(-2147221503, _Resources(10), ModulName, Tag)
+					[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation), ModulName, Tag)
 					Return False
 				End Try
 			Case Picture.ExifTag.Flash
@@ -884,13 +884,13 @@ DeleteTag:
 							Wert = Wert Or (Math.Abs(CInt(CBool(bb))) << 6)
 							getbSplit = Nothing
 						Case Else
-							[Error].Raise(-2147221503, _Resources(10), ModulName, Tag)
+							[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation), ModulName, Tag)
 							Return False
 					End Select
 					ExifPage.TagAdd(TagID, CUShort(Wert), Picture.TIFF_IFDType.Auto)
 					Return True
 				Catch
-					[Error].Raise(-2147221503, _Resources(10), ModulName, Tag)
+					[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation), ModulName, Tag)
 					Return False
 				End Try
 			Case Picture.GPSTag.GPSLatitude
@@ -1067,7 +1067,7 @@ DeleteTag:
 						Return False
 					End If
 				Catch
-					[Error].Raise(-2147221503, _Resources(10), ModulName, Tag)
+					[Error].Raise(-2147221503, _Resources(ResourceIndex.ErrorDataTranslation), ModulName, Tag)
 					Return False
 				End Try
 				Return True
@@ -1113,7 +1113,7 @@ DeleteTag:
 					Return True
 				End If
 		End Select
-		[Error].Raise(-2147221500, _Resources(8), ModulName, Tag)
+		[Error].Raise(-2147221500, _Resources(ResourceIndex.ErrorFieldNotSupported), ModulName, Tag)
 		Return False
 	End Function
 

@@ -22,7 +22,7 @@ Partial Public Class frmProcess
             Try
                 IptcAppTag = DirectCast([Enum].Parse(GetType(IPTCApplicationTag), strSubject, True), IPTCApplicationTag)
             Catch
-                [Error].Raise(vbObjectError + 4, _Resources(8), procname, strSubject)
+                [Error].Raise(vbObjectError + 4, _Resources(ResourceIndex.ErrorFieldNotSupported), procname, strSubject)
                 Return False
             End Try
         ElseIf TypeOf Tag Is IPTCApplicationTag OrElse TypeOf Tag Is Byte Then
@@ -30,7 +30,7 @@ Partial Public Class frmProcess
         ElseIf TypeOf Tag Is Integer Then
             IptcAppTag = CType(CByte(Tag), IPTCApplicationTag)
         Else
-            [Error].Raise(vbObjectError + 8, _Resources(12), procname, TypeName(Tag))
+            [Error].Raise(vbObjectError + 8, _Resources(ResourceIndex.ErrorInvalidTransferType), procname, TypeName(Tag))
             Return False
         End If
         If Value Is Nothing Then
@@ -57,9 +57,9 @@ Partial Public Class frmProcess
                             Else
                                 IptcData.TagAdd(IPTCRecord.Application, IptcAppTag, str)
                                 If IptcAppTag = IPTCApplicationTag.ByLine Then
-                                    [Error].Raise(vbObjectError + 6, _Resources(29), procname, Tag)
+                                    [Error].Raise(vbObjectError + 6, _Resources(ResourceIndex.ByLineEmptyValue), procname, Tag)
                                 ElseIf IptcAppTag = IPTCApplicationTag.ByLineTitle Then
-                                    [Error].Raise(vbObjectError + 6, _Resources(30), procname, Tag)
+                                    [Error].Raise(vbObjectError + 6, _Resources(ResourceIndex.BylineTitleEmptyValue), procname, Tag)
                                 End If
                             End If
                         Next
@@ -76,19 +76,19 @@ Partial Public Class frmProcess
                             Else
                                 IptcData.TagAdd(IPTCRecord.Application, IptcAppTag, str)
                                 If IptcAppTag = IPTCApplicationTag.ByLine Then
-                                    [Error].Raise(vbObjectError + 6, _Resources(29), procname, Tag)
+                                    [Error].Raise(vbObjectError + 6, _Resources(ResourceIndex.ByLineEmptyValue), procname, Tag)
                                 ElseIf IptcAppTag = IPTCApplicationTag.ByLineTitle Then
-                                    [Error].Raise(vbObjectError + 6, _Resources(30), procname, Tag)
+                                    [Error].Raise(vbObjectError + 6, _Resources(ResourceIndex.BylineTitleEmptyValue), procname, Tag)
                                 End If
                             End If
                         Next
                         Return True
                     Else
-                        [Error].Raise(vbObjectError + 7, _Resources(17), procname, Tag)
+                        [Error].Raise(vbObjectError + 7, _Resources(ResourceIndex.ErrorDataTypIncompatibleToField), procname, Tag)
                         Return False
                     End If
                 Catch
-                    [Error].Raise(vbObjectError + 1, _Resources(10), procname, Tag)
+                    [Error].Raise(vbObjectError + 1, _Resources(ResourceIndex.ErrorDataTranslation), procname, Tag)
                     Return False
                 End Try
             Case IPTCApplicationTag.ObjectName, IPTCApplicationTag.SpecialInstructions,
@@ -104,7 +104,7 @@ Partial Public Class frmProcess
                     IptcData.TagAdd(IPTCRecord.Application, IptcAppTag, CStr(Value))
                     Return True
                 Catch
-                    [Error].Raise(vbObjectError + 1, _Resources(10), procname, Tag)
+                    [Error].Raise(vbObjectError + 1, _Resources(ResourceIndex.ErrorDataTranslation), procname, Tag)
                     Return False
                 End Try
             Case IPTCApplicationTag.Category, IPTCApplicationTag.SupplementalCategories, IPTCApplicationTag.Keywords
@@ -141,11 +141,11 @@ Partial Public Class frmProcess
                         Next
                         Return True
                     Else
-                        [Error].Raise(vbObjectError + 7, _Resources(17), procname, Tag)
+                        [Error].Raise(vbObjectError + 7, _Resources(ResourceIndex.ErrorDataTypIncompatibleToField), procname, Tag)
                         Return False
                     End If
                 Catch
-                    [Error].Raise(vbObjectError + 1, _Resources(10), procname, Tag)
+                    [Error].Raise(vbObjectError + 1, _Resources(ResourceIndex.ErrorDataTranslation), procname, Tag)
                     Return True
                 End Try
             Case IPTCApplicationTag.DigitalCreationDate,
@@ -155,7 +155,7 @@ Partial Public Class frmProcess
                     IptcData.TagAdd(IPTCRecord.Application, IptcAppTag, Value)
                     Return True
                 Catch
-                    [Error].Raise(vbObjectError + 1, _Resources(10), procname, Tag)
+                    [Error].Raise(vbObjectError + 1, _Resources(ResourceIndex.ErrorDataTranslation), procname, Tag)
                     Return False
                 End Try
             Case IPTCApplicationTag.DigitalCreationTime, IPTCApplicationTag.ReleaseTime,
@@ -164,7 +164,7 @@ Partial Public Class frmProcess
                     IptcData.TagAdd(IPTCRecord.Application, IptcAppTag, Value)
                     Return True
                 Catch
-                    [Error].Raise(vbObjectError + 1, _Resources(10), procname, Tag)
+                    [Error].Raise(vbObjectError + 1, _Resources(ResourceIndex.ErrorDataTranslation), procname, Tag)
                     Return False
                 End Try
             Case IPTCApplicationTag.ReferenceNumber, IPTCApplicationTag.Urgency
@@ -172,7 +172,7 @@ Partial Public Class frmProcess
                     IptcData.TagAdd(IPTCRecord.Application, IptcAppTag, Value)
                     Return True
                 Catch
-                    [Error].Raise(vbObjectError + 1, _Resources(10), procname, Tag)
+                    [Error].Raise(vbObjectError + 1, _Resources(ResourceIndex.ErrorDataTranslation), procname, Tag)
                     Return False
                 End Try
             Case IPTCApplicationTag.SubjectReference
@@ -186,7 +186,7 @@ Partial Public Class frmProcess
                             Try
                                 IptcData.TagAdd(IPTCRecord.Application, IptcAppTag, ValidateSubRef(str))
                             Catch
-                                [Error].Raise(vbObjectError + 1, _Resources(10), procname, Tag.ToString & qi.gdo("8ġ") & str)
+                                [Error].Raise(vbObjectError + 1, _Resources(ResourceIndex.ErrorDataTranslation), procname, Tag.ToString & qi.gdo("8ġ") & str)
                             End Try
                             idx += 1
                         Next
@@ -202,10 +202,10 @@ Partial Public Class frmProcess
                         Return False
                     End If
                 Catch
-                    [Error].Raise(vbObjectError + 1, _Resources(10), procname, Tag.ToString & qi.gdo("8ġ") & Value.ToString)
+                    [Error].Raise(vbObjectError + 1, _Resources(ResourceIndex.ErrorDataTranslation), procname, Tag.ToString & qi.gdo("8ġ") & Value.ToString)
                     Return False
                 End Try
-            Case Else : [Error].Raise(vbObjectError + 4, _Resources(8), procname, Tag)
+            Case Else : [Error].Raise(vbObjectError + 4, _Resources(ResourceIndex.ErrorFieldNotSupported), procname, Tag)
         End Select
         Return False
     End Function
@@ -215,7 +215,7 @@ Partial Public Class frmProcess
 
         Select Case True
             Case String.IsNullOrEmpty(ref)
-                Throw New ApplicationException(_Resources(19))
+                Throw New ApplicationException(_Resources(ResourceIndex.SubRefValueNotValidEmpty))
             Case IsNumeric(ref) AndAlso ref.Length = 8
                 Return qi.gdo("LŔɗ́л") & ref
             Case ref.Contains(qi.gdo(";"))
@@ -227,12 +227,12 @@ Partial Public Class frmProcess
                 End If
 
                 If Segments(0).Length < 1 OrElse Segments(0).Length > 32 Then
-                    Throw New ApplicationException(_Resources(20))
+                    Throw New ApplicationException(_Resources(ResourceIndex.SubRefIPRLengthInvalid))
                 End If
 
                 Segments(1) = Segments(1).Trim
-                If Segments(1).Length <> 8 Then Throw New ApplicationException(_Resources(21))
-                If Not IsNumeric(Segments(1)) Then Throw New ApplicationException(_Resources(22))
+                If Segments(1).Length <> 8 Then Throw New ApplicationException(_Resources(ResourceIndex.SubRefWrongDataLengthCode))
+                If Not IsNumeric(Segments(1)) Then Throw New ApplicationException(_Resources(ResourceIndex.SubRefCodeNotNumeric))
 
                 For n As Integer = 2 To Segments.GetUpperBound(0)
                     Segments(n) = Segments(n).Trim
@@ -243,7 +243,7 @@ Partial Public Class frmProcess
 
                 Return String.Join(qi.gdo(";"), Segments)
             Case Else
-                Throw New ApplicationException(_Resources(23))
+                Throw New ApplicationException(_Resources(ResourceIndex.SubRefNoValidValue))
         End Select
     End Function
 

@@ -237,11 +237,11 @@ Partial Public Class frmProcess
                 .BeginUpdate()
                 With .Items
                     .Clear()
-                    .Add(_Resources(24))
-                    .Add(_Resources(25))
-                    .Add(_Resources(26))
-                    .Add(_Resources(27))
-                    .Add(_Resources(28))
+                    .Add(_Resources(ResourceIndex.VeryHigh))
+                    .Add(_Resources(ResourceIndex.High))
+                    .Add(_Resources(ResourceIndex.Normal))
+                    .Add(_Resources(ResourceIndex.Low))
+                    .Add(_Resources(ResourceIndex.VeryLow))
                 End With
             Finally
                 .EndUpdate()
