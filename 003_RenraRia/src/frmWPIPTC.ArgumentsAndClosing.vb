@@ -116,8 +116,8 @@ Partial Public Class frmWPIPTC
                             End If
                         Else
                             Select Case MessageBox.Message.Show( _
-                                Me._Resources(79) & "" & Param, _
-                                Me._Resources(78), _
+                                Me._Resources(ResourceIndex.CommandLineImageListFileNotFound) & "" & Param, _
+                                Me._Resources(ResourceIndex.CommandLineTitle), _
                                 MessageBox.eIcon.Exclamation, _
                                 MessageBox.eButton.OkCancel, _
                                 MessageBox.eButton.None, _
@@ -223,7 +223,7 @@ Partial Public Class frmWPIPTC
             For Each vForm As Form In My.Application.OpenForms
                 If TryCast(vForm, POI) IsNot Nothing Then
                     Call MessageBox.Message.Show( _
-                                                            Me._Resources(24), _
+                                                            Me._Resources(ResourceIndex.MessageClosePOIBeforeQuit), _
                                                             "", _
                                                             MessageBox.eIcon.Information, _
                                                             MessageBox.eButton.Ok, _
@@ -244,7 +244,7 @@ Partial Public Class frmWPIPTC
                         Next
                     ElseIf Not mForm.IsReady Then
                         Call MessageBox.Message.Show( _
-                                                                Me._Resources(25), _
+                                                                Me._Resources(ResourceIndex.MessageCloseProcessWindowBeforeQuit), _
                                                                 "", _
                                                                 MessageBox.eIcon.Information, _
                                                                 MessageBox.eButton.Ok, _
@@ -268,7 +268,7 @@ Partial Public Class frmWPIPTC
                         'Keine Meldung!
                     Case Else
                         MessageBox.Message.Show( _
-                                                    Me._Resources(53) & Environment.NewLine & String.Join(Environment.NewLine, mv_ProgramStart.ProgramNames), _
+                                                    Me._Resources(ResourceIndex.WaitForOpenPrograms) & Environment.NewLine & String.Join(Environment.NewLine, mv_ProgramStart.ProgramNames), _
                                                     "", _
                                                     MessageBox.eIcon.Information, _
                                                     MessageBox.eButton.Ok, _

@@ -150,17 +150,17 @@ Partial Public Class frmWPIPTC
 
             With tscXMPStyle
                 .Items.Clear()
-                .Items.Add(_Resources(46))
-                .Items.Add(_Resources(47))
+                .Items.Add(_Resources(ResourceIndex.XMPStyleItemClassic))
+                .Items.Add(_Resources(ResourceIndex.XMPStyleItemModern))
             End With
 
             With tscXMPOptimize
                 .Items.Clear()
-                .Items.Add(_Resources(48))
-                .Items.Add(_Resources(49))
-                .Items.Add(_Resources(50))
-                .Items.Add(_Resources(51))
-                .Items.Add(_Resources(52))
+                .Items.Add(_Resources(ResourceIndex.XMPOptimizeItemStandard))
+                .Items.Add(_Resources(ResourceIndex.XMPOptimizeItemNoOptimize))
+                .Items.Add(_Resources(ResourceIndex.XMPOptimizeItemCR))
+                .Items.Add(_Resources(ResourceIndex.XMPOptimizeItemLF))
+                .Items.Add(_Resources(ResourceIndex.XMPOptimizeItemSpace))
             End With
 
             sHandle = Me.Handle.ToString
@@ -218,7 +218,7 @@ Partial Public Class frmWPIPTC
                             ini.SectionAdd(Me.Name, True)
                             ini.Item(Me.Name, True).Clear()
                             ini.Save(False)
-                            RenraRia.MessageBox.Message.Show(_Resources(22), "", eIcon.Information, eButton.Ok, eButton.None, "")
+                            RenraRia.MessageBox.Message.Show(_Resources(ResourceIndex.MessageUIReset), "", eIcon.Information, eButton.Ok, eButton.None, "")
                             End
 
                             ' Start mit Kopieren von einer Karte
@@ -248,7 +248,7 @@ Partial Public Class frmWPIPTC
                                 If sSection.Contains(">") OrElse sSection.Contains("+") Then
                                     Dim sIniFile As String = AppFunctions.ExpandPropertyFileName("")
                                     If Not File.Exists(sIniFile) Then
-                                        RenraRia.MessageBox.Message.Show(My.CommandLine.Command() & "" & String.Format(_Resources(77), sIniFile), "", eIcon.Error, eButton.Ok, eButton.None, "")
+                                        RenraRia.MessageBox.Message.Show(My.CommandLine.Command() & "" & String.Format(_Resources(ResourceIndex.MessageFileNotExists), sIniFile), "", eIcon.Error, eButton.Ok, eButton.None, "")
                                         End
                                     End If
 
@@ -319,7 +319,7 @@ Partial Public Class frmWPIPTC
                                                 Next
                                             End If
                                         Else
-                                            RenraRia.MessageBox.Message.ShowPopup(20, _Resources(79) & "" & sArg, _Resources(78), eIcon.Exclamation, eButton.Ok, eButton.None, "")
+                                            RenraRia.MessageBox.Message.ShowPopup(20, _Resources(ResourceIndex.CommandLineImageListFileNotFound) & "" & sArg, _Resources(ResourceIndex.CommandLineTitle), eIcon.Exclamation, eButton.Ok, eButton.None, "")
                                         End If
 
                                     Case Else
@@ -334,7 +334,7 @@ Partial Public Class frmWPIPTC
                             Next
 
                             If aFiles.Count = 0 Then
-                                RenraRia.MessageBox.Message.ShowPopup(20, _Resources(80), _Resources(78), eIcon.Information, eButton.Ok, eButton.None, "")
+                                RenraRia.MessageBox.Message.ShowPopup(20, _Resources(ResourceIndex.CommandLineNoFilesFound), _Resources(ResourceIndex.CommandLineTitle), eIcon.Information, eButton.Ok, eButton.None, "")
                                 End
                             End If
 
@@ -638,7 +638,7 @@ Partial Public Class frmWPIPTC
                                     Uebergabe = False
                             End Select
 
-                            If Uebergabe Then RenraRia.MessageBox.Message.Show(_Resources(23), "", eIcon.Information, eButton.Ok, eButton.None, "")   ' [Es konnten keine Daten erkannt oder geladen werden.]
+                            If Uebergabe Then RenraRia.MessageBox.Message.Show(_Resources(ResourceIndex.MessageNotSupportedFilePassed), "", eIcon.Information, eButton.Ok, eButton.None, "")   ' [Es konnten keine Daten erkannt oder geladen werden.]
                             Try
                                 _NoSave = True
                                 Close()
@@ -756,7 +756,7 @@ Partial Public Class frmWPIPTC
                 Select Case .Checked
                     Case True
                         .BackColor = Color.ForestGreen
-                        .Text = _Resources(75)
+                        .Text = _Resources(ResourceIndex.ExpertModeOn)
 
                         For ActualPagePos As Integer = 2 To TabControl.TabCount - 1
                             TabControl.TabPages(ActualPagePos).Enabled = True
@@ -764,7 +764,7 @@ Partial Public Class frmWPIPTC
 
                     Case Else
                         .BackColor = Color.Maroon
-                        .Text = _Resources(76)
+                        .Text = _Resources(ResourceIndex.ExpertModeOff)
 
                         If TabControl.SelectedIndex > 1 Then TabControl.SelectedIndex = 1
 

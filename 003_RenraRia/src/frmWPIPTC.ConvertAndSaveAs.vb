@@ -28,7 +28,7 @@ Partial Public Class frmWPIPTC
         Using FolderDialog As New FolderBrowserDialog
             With FolderDialog
                 If Directory.Exists(tPfad) Then .SelectedPath = tPfad
-                .Description = String.Format(_Resources(72), MsgTitleMarkChar)
+                .Description = String.Format(_Resources(ResourceIndex.DescriptionBrowserConvertPath), MsgTitleMarkChar)
                 .ShowNewFolderButton = True
                 ResDialog = .ShowDialog(Me)
                 Select Case ResDialog
@@ -118,7 +118,7 @@ Partial Public Class frmWPIPTC
         Dim LeftUpper As Integer
         Dim TopUpper As Integer
 
-        Dim DlgProg As New dlgProgress(ConvertPicture(AddressOf ConvertFilesProc, SaveParameter, selectedFiles, files, LeftUpper, TopUpper), _Resources(67), LeftUpper, TopUpper, ToolIPTC.Renderer)
+        Dim DlgProg As New dlgProgress(ConvertPicture(AddressOf ConvertFilesProc, SaveParameter, selectedFiles, files, LeftUpper, TopUpper), _Resources(ResourceIndex.TitleConvertImages), LeftUpper, TopUpper, ToolIPTC.Renderer)
         DlgProg.Show()
     End Sub
 
@@ -150,7 +150,7 @@ Partial Public Class frmWPIPTC
             For j As Integer = 0 To Math.Min(ThisPath.GetUpperBound(0), PathParts.GetUpperBound(0))
                 If ThisPath(j) <> PathParts(j) Then
                     If j = 0 Then
-                        RenraRia.MessageBox.Message.Show(String.Format(_Resources(73), MsgTitleMarkChar), _Resources(67), RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
+                        RenraRia.MessageBox.Message.Show(String.Format(_Resources(ResourceIndex.MsgConvertNoCommonRootPath), MsgTitleMarkChar), _Resources(ResourceIndex.TitleConvertImages), RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
                         Exit Sub
                     End If
 
@@ -176,7 +176,7 @@ Partial Public Class frmWPIPTC
         Using FolderDialog As New FolderBrowserDialog
             With FolderDialog
                 If Directory.Exists(tPfad) Then .SelectedPath = tPfad
-                .Description = String.Format(_Resources(74), MsgTitleMarkChar)
+                .Description = String.Format(_Resources(ResourceIndex.DescriptionBrowserConvertPathHierarchically), MsgTitleMarkChar)
                 .ShowNewFolderButton = True
                 ResDialog = .ShowDialog(Me)
                 Select Case ResDialog
@@ -252,7 +252,7 @@ Partial Public Class frmWPIPTC
         Dim LeftUpper As Integer
         Dim TopUpper As Integer
 
-        Dim DlgProg As New dlgProgress(ConvertPicture(AddressOf ConvertFilesProc, SaveParameter, selectedFiles, files, LeftUpper, TopUpper), _Resources(67), LeftUpper, TopUpper, ToolIPTC.Renderer)
+        Dim DlgProg As New dlgProgress(ConvertPicture(AddressOf ConvertFilesProc, SaveParameter, selectedFiles, files, LeftUpper, TopUpper), _Resources(ResourceIndex.TitleConvertImages), LeftUpper, TopUpper, ToolIPTC.Renderer)
         DlgProg.Show()
     End Sub
 
@@ -445,7 +445,7 @@ Partial Public Class frmWPIPTC
                                                 File.Delete(Path.ChangeExtension(.FileName, RenraRia.File.Monikers.FileNameAddendTempFile))
                                             Else
                                                 File.Move(Path.ChangeExtension(.FileName, RenraRia.File.Monikers.FileNameAddendTempFile), fDialog.FileName)
-                                                RenraRia.MessageBox.Message.Show(_Resources(66), fDialog.FileName, RenraRia.MessageBox.eIcon.Error, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
+                                                RenraRia.MessageBox.Message.Show(_Resources(ResourceIndex.SaveFailed), fDialog.FileName, RenraRia.MessageBox.eIcon.Error, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
                                             End If
                                         Catch ex As Exception
                                             RenraRia.MessageBox.Message.Show(ex.Message, fDialog.FileName, RenraRia.MessageBox.eIcon.Error, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")

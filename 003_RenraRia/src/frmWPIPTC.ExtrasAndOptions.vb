@@ -20,7 +20,7 @@ Partial Public Class frmWPIPTC
                 Using dlg As New dlgPictureSaveFormat(fileName, picture, extension, AppFunctions.ExifWriteSupport = AppFunctions.ExifCharSet.UTF8)
                     Select Case dlg.ShowDialog(Me)
                         Case System.Windows.Forms.DialogResult.None
-                            RenraRia.MessageBox.Message.Show(_Resources(66), "", RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
+                            RenraRia.MessageBox.Message.Show(_Resources(ResourceIndex.SaveFailed), "", RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
                         Case System.Windows.Forms.DialogResult.OK
                             result = True
                     End Select
@@ -94,7 +94,7 @@ Partial Public Class frmWPIPTC
         Try
             subjectINI = New INI.FileBase(dataFile)
         Catch ex As Exception
-            RenraRia.MessageBox.Message.Show(String.Format(_Resources(28), Environment.NewLine), "", RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
+            RenraRia.MessageBox.Message.Show(String.Format(_Resources(ResourceIndex.MessageLoadingDefFileSubjectCodesFailed), Environment.NewLine), "", RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
             subjectINI = Nothing
             Return
         End Try
@@ -119,7 +119,7 @@ Partial Public Class frmWPIPTC
             AppFunctions.PropertyFile().Save(False)
         End If
         mv_Verbinder.Show.ResetINIT()
-        RenraRia.MessageBox.Message.Show(String.Format(_Resources(30), Environment.NewLine, My.Application.Info.AssemblyName), _Resources(29), RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
+        RenraRia.MessageBox.Message.Show(String.Format(_Resources(ResourceIndex.MessageResetDialogSurface), Environment.NewLine, My.Application.Info.AssemblyName), _Resources(ResourceIndex.MessageResetDialogSurfaceTitle), RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
     End Sub
 
     Private Sub RestoreWindows_Click(ByVal sender As Object, ByVal e As EventArgs) Handles DialogdarstellungWiederherstellenToolStripMenuItem.Click
@@ -139,11 +139,11 @@ Partial Public Class frmWPIPTC
             Try
                 AddHandler dlg.HelpRequest, AddressOf OpenFileDialog_HelpRequest
                 With dlg
-                    .Title = _Resources(31)
+                    .Title = _Resources(ResourceIndex.OFDExifDefsTitle)
                     .FileName = ""
                     .InitialDirectory = RenraRia.Path.GetSpecialFolderPath(RenraRia.Path.SpecialFolderNames.Desktop)
                     .DefaultExt = "`Ŧɧ"
-                    .Filter = _Resources(32) & ""
+                    .Filter = _Resources(ResourceIndex.OFDExifDefsFilter) & ""
                     .ShowHelp = True
                     If .ShowDialog() = System.Windows.Forms.DialogResult.OK Then
                         ImportPropertyFile(.FileName, True)
@@ -159,7 +159,7 @@ Partial Public Class frmWPIPTC
         Dim message As String
         Dim propertyPath As String = AppFunctions.PropertyPath()
         If propertyPath.Length = 0 Then
-            RenraRia.MessageBox.Message.Show(_Resources(33), "", RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
+            RenraRia.MessageBox.Message.Show(_Resources(ResourceIndex.OFDExifDefsMsgBoxErrorNoLoad), "", RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
             Return
         End If
         If StrComp(fileName, propertyPath & "", CompareMethod.Text) = 0 Then
@@ -173,7 +173,7 @@ Partial Public Class frmWPIPTC
             Try
                 Dim currentINI As New INI.File(AppFunctions.INIKey) With {.FileName = propertyPath & ""}
                 Dim currentSection As INI.Section = currentINI.Item("", True)
-                currentInfo = String.Format(_Resources(35), Environment.NewLine, ControlChars.Tab, currentSection.KeyExt("", ""), currentSection.KeyExt("", ""), currentSection.KeyExt("", ""))
+                currentInfo = String.Format(_Resources(ResourceIndex.MessageExifDefsQuestionOverrideDetails), Environment.NewLine, ControlChars.Tab, currentSection.KeyExt("", ""), currentSection.KeyExt("", ""), currentSection.KeyExt("", ""))
                 currentSection = Nothing
                 currentINI = Nothing
             Catch ex As Exception
@@ -182,24 +182,24 @@ Partial Public Class frmWPIPTC
                 If System.IO.File.Exists(fileName) Then
                     Dim newINI As New INI.File(AppFunctions.INIKey) With {.FileName = fileName}
                     Dim newSection As INI.Section = newINI.Item("", True)
-                    newInfo = String.Format(_Resources(35), Environment.NewLine, ControlChars.Tab, newSection.KeyExt("", ""), newSection.KeyExt("", ""), newSection.KeyExt("", ""))
+                    newInfo = String.Format(_Resources(ResourceIndex.MessageExifDefsQuestionOverrideDetails), Environment.NewLine, ControlChars.Tab, newSection.KeyExt("", ""), newSection.KeyExt("", ""), newSection.KeyExt("", ""))
                     newSection = Nothing
                     newINI = Nothing
                 End If
             Catch ex As Exception
             End Try
-            message = String.Format(_Resources(34), Environment.NewLine, ControlChars.Tab, currentInfo, CStr(FileIO.FileSystem.GetFileInfo(propertyPath & "").LastWriteTime), fileName, newInfo, CStr(FileIO.FileSystem.GetFileInfo(fileName).LastWriteTime))
-            If RenraRia.MessageBox.Message.Show(message, _Resources(31), RenraRia.MessageBox.eIcon.Question, RenraRia.MessageBox.eButton.YesNo, RenraRia.MessageBox.eButton.None, "") = RenraRia.MessageBox.eButton.No Then
+            message = String.Format(_Resources(ResourceIndex.MessageExifDefsQuestionOverride), Environment.NewLine, ControlChars.Tab, currentInfo, CStr(FileIO.FileSystem.GetFileInfo(propertyPath & "").LastWriteTime), fileName, newInfo, CStr(FileIO.FileSystem.GetFileInfo(fileName).LastWriteTime))
+            If RenraRia.MessageBox.Message.Show(message, _Resources(ResourceIndex.OFDExifDefsTitle), RenraRia.MessageBox.eIcon.Question, RenraRia.MessageBox.eButton.YesNo, RenraRia.MessageBox.eButton.None, "") = RenraRia.MessageBox.eButton.No Then
                 Return
             End If
         End If
 
         My.Computer.FileSystem.CopyFile(fileName, propertyPath & "", True)
-        message = _Resources(36)
+        message = _Resources(ResourceIndex.MessageExifDefsDefinitionCopied)
         If showRestartHint Then
-            message = message & Environment.NewLine & String.Format(_Resources(37), My.Application.Info.AssemblyName)
+            message = message & Environment.NewLine & String.Format(_Resources(ResourceIndex.MessageRestartProgram), My.Application.Info.AssemblyName)
         End If
-        RenraRia.MessageBox.Message.Show(message, _Resources(31), RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
+        RenraRia.MessageBox.Message.Show(message, _Resources(ResourceIndex.OFDExifDefsTitle), RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
     End Sub
 
     Private Sub OpenFileDialog_HelpRequest(ByVal sender As Object, ByVal e As EventArgs)

@@ -198,7 +198,7 @@ Partial Public Class frmWPIPTC
                 Case -1
                     .ToolTipText = TmpTooltip
                 Case Else
-                    .ToolTipText = _Resources(38) & .GetItemText(.SelectedItem) & Environment.NewLine & Environment.NewLine & TmpTooltip
+                    .ToolTipText = _Resources(ResourceIndex.MessageCurrentCharSet) & .GetItemText(.SelectedItem) & Environment.NewLine & Environment.NewLine & TmpTooltip
             End Select
 
         End With
@@ -246,14 +246,14 @@ Partial Public Class frmWPIPTC
 
     Private Sub btnStereoFile_Click(sender As Object, e As EventArgs) Handles tsmPictureRegister.Click
         Dim FilePath As String = AppFunctions.PropertyPath & qi.gdo("")
-        Dim ErrorTitle As String = _Resources(39)
-        Dim ErrorFindingApplication As String = _Resources(40)
+        Dim ErrorTitle As String = _Resources(ResourceIndex.MessageRegisterTitle)
+        Dim ErrorFindingApplication As String = _Resources(ResourceIndex.MessageRegisterErrorMsg)
         'registry file path
         If Directory.Exists(FilePath) = False Then
             Try
                 Directory.CreateDirectory(FilePath)
             Catch
-                RenraRia.MessageBox.Message.Show(_Resources(41) & String.Format(ErrorFindingApplication, Environment.NewLine, FilePath), ErrorTitle, RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, String.Empty)
+                RenraRia.MessageBox.Message.Show(_Resources(ResourceIndex.MessageRegisterPathCouldNotGenerated) & String.Format(ErrorFindingApplication, Environment.NewLine, FilePath), ErrorTitle, RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, String.Empty)
                 Exit Sub
             End Try
         End If
@@ -263,7 +263,7 @@ Partial Public Class frmWPIPTC
             Try
                 File.Delete(FilePath)
             Catch
-                RenraRia.MessageBox.Message.Show(_Resources(42) & String.Format(ErrorFindingApplication, Environment.NewLine, FilePath), ErrorTitle, RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, String.Empty)
+                RenraRia.MessageBox.Message.Show(_Resources(ResourceIndex.MessageRegisterOldRegFileCouldNotRemoved) & String.Format(ErrorFindingApplication, Environment.NewLine, FilePath), ErrorTitle, RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, String.Empty)
                 Exit Sub
             End Try
         End If
@@ -307,7 +307,7 @@ Partial Public Class frmWPIPTC
                 End With
             End Using
         Catch
-            RenraRia.MessageBox.Message.Show(_Resources(43) & String.Format(ErrorFindingApplication, Environment.NewLine, FilePath), ErrorTitle, RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, String.Empty)
+            RenraRia.MessageBox.Message.Show(_Resources(ResourceIndex.MessageRegisterCouldNotCreateRegFile) & String.Format(ErrorFindingApplication, Environment.NewLine, FilePath), ErrorTitle, RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, String.Empty)
             Exit Sub
         End Try
 
@@ -327,14 +327,14 @@ Partial Public Class frmWPIPTC
 
     Private Sub btnDeStereoFile_Click(sender As Object, e As EventArgs) Handles tsmPictureDeRegister.Click
         Dim FilePath As String = AppFunctions.PropertyPath & qi.gdo("")
-        Dim ErrorTitle As String = _Resources(44)
-        Dim ErrorFindingApplication As String = _Resources(45)
+        Dim ErrorTitle As String = _Resources(ResourceIndex.MessageRegisterRemoveTitle)
+        Dim ErrorFindingApplication As String = _Resources(ResourceIndex.MessageRegisterRemoveErrorMsg)
         'registry file path
         If Directory.Exists(FilePath) = False Then
             Try
                 Directory.CreateDirectory(FilePath)
             Catch
-                RenraRia.MessageBox.Message.Show(_Resources(41) & String.Format(ErrorFindingApplication, Environment.NewLine, FilePath), ErrorTitle, RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, String.Empty)
+                RenraRia.MessageBox.Message.Show(_Resources(ResourceIndex.MessageRegisterPathCouldNotGenerated) & String.Format(ErrorFindingApplication, Environment.NewLine, FilePath), ErrorTitle, RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, String.Empty)
                 Exit Sub
             End Try
         End If
@@ -344,7 +344,7 @@ Partial Public Class frmWPIPTC
             Try
                 File.Delete(FilePath)
             Catch
-                RenraRia.MessageBox.Message.Show(_Resources(42) & String.Format(ErrorFindingApplication, Environment.NewLine, FilePath), ErrorTitle, RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, String.Empty)
+                RenraRia.MessageBox.Message.Show(_Resources(ResourceIndex.MessageRegisterOldRegFileCouldNotRemoved) & String.Format(ErrorFindingApplication, Environment.NewLine, FilePath), ErrorTitle, RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, String.Empty)
                 Exit Sub
             End Try
         End If
@@ -365,7 +365,7 @@ Partial Public Class frmWPIPTC
                 End With
             End Using
         Catch
-            RenraRia.MessageBox.Message.Show(_Resources(43) & String.Format(ErrorFindingApplication, Environment.NewLine, FilePath), ErrorTitle, RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, String.Empty)
+            RenraRia.MessageBox.Message.Show(_Resources(ResourceIndex.MessageRegisterCouldNotCreateRegFile) & String.Format(ErrorFindingApplication, Environment.NewLine, FilePath), ErrorTitle, RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, String.Empty)
             Exit Sub
         End Try
 

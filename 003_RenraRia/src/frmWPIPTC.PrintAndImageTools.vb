@@ -129,7 +129,7 @@ Partial Public Class frmWPIPTC
                     Try
                         RunFunction.Invoke()
                     Catch
-                        RenraRia.MessageBox.Message.Show(String.Format(frmWPIPTC._Resources(63), Key.Name), qi.gdo(""), RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, qi.gdo(""))
+                        RenraRia.MessageBox.Message.Show(String.Format(frmWPIPTC._Resources(ResourceIndex.INIStartProcess), Key.Name), qi.gdo(""), RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, qi.gdo(""))
                     End Try
             End Select
         Next
@@ -294,7 +294,7 @@ Partial Public Class frmWPIPTC
         With CType(sender, ToolStripMenuItem)
             If .Checked = False Then
                 .BackColor = Color.Maroon
-                .Text = _Resources(76)
+                .Text = _Resources(ResourceIndex.ExpertModeOff)
 
                 If TabControl.SelectedIndex > 1 Then
                     TabControl.SelectedIndex = 1
@@ -314,7 +314,7 @@ Partial Public Class frmWPIPTC
 
             ElseIf .Checked Then
                 .BackColor = Color.ForestGreen
-                .Text = _Resources(75)
+                .Text = _Resources(ResourceIndex.ExpertModeOn)
 
                 For i As Integer = 2 To (TabControl.TabCount - 1)
                     TabControl.TabPages(i).Enabled = True

@@ -260,7 +260,7 @@ Partial Public Class frmWPIPTC
       New dlgProgress(
         ConvertPicture(New ParameterizedThreadStart(AddressOf ConvertFilesProc), SaveWork, SelectedFiles,
                          SaveDestination, ProgStep, ProgMax),
-        _Resources(67), ProgStep, ProgMax, ToolIPTC.Renderer)
+        _Resources(ResourceIndex.TitleConvertImages), ProgStep, ProgMax, ToolIPTC.Renderer)
     Prog.Show()
   End Sub
 

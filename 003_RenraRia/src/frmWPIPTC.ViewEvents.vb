@@ -193,7 +193,7 @@ Partial Public Class frmWPIPTC
             l_Counter += 1
             Select Case l_Counter
               Case 5
-                Message.Show(String.Format(_Resources(61), "%LB"), "%ST", eIcon.Information, eButton.Ok, eButton.None, "")
+                Message.Show(String.Format(_Resources(ResourceIndex.CopyCardInvokeStartFailed), "%LB"), "%ST", eIcon.Information, eButton.Ok, eButton.None, "")
                 Exit Do
               Case Else
                 System.Threading.Thread.Sleep(500)
