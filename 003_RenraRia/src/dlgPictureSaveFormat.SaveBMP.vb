@@ -24,7 +24,7 @@ Partial Public Class dlgPictureSaveFormat
 
         If _BitmapData IsNot Nothing Then
             If BMP.SupportedPixelFormats().Contains(_BitmapData.BitmapPixelFormat) = False Then
-                RenraRia.MessageBox.Message.Show(String.Format(_Resources(5), ""), "ImageMagick", RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
+                RenraRia.MessageBox.Message.Show(String.Format(_Resources(ResourceIndex.MsgPixelFormatNotSupported), ""), "ImageMagick", RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
                 Return False
             End If
             Dim BitmapSource As BitmapSource
@@ -88,7 +88,7 @@ Partial Public Class dlgPictureSaveFormat
 
                 If BitmapSource Is Nothing Then Return False
                 If BMP.SupportedPixelFormats().Contains(translateMediaPixelFormat(BitmapSource.Format)) = False Then
-                    RenraRia.MessageBox.Message.Show(String.Format(_Resources(5), ""), "ImageMagick", RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
+                    RenraRia.MessageBox.Message.Show(String.Format(_Resources(ResourceIndex.MsgPixelFormatNotSupported), ""), "ImageMagick", RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
                     Return False
                 End If
                 Dim BMPMode As BMP.BitmapCompressionMode = BMP.BitmapCompressionMode.RGB
@@ -128,7 +128,7 @@ Partial Public Class dlgPictureSaveFormat
 SaveBitmap:
                 If Bitmap Is Nothing Then Return False
                 If BMP.SupportedPixelFormats().Contains(Bitmap.PixelFormat) = False Then
-                    RenraRia.MessageBox.Message.Show(String.Format(_Resources(5), ""), "ImageMagick", RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
+                    RenraRia.MessageBox.Message.Show(String.Format(_Resources(ResourceIndex.MsgPixelFormatNotSupported), ""), "ImageMagick", RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
                     Return False
                 End If
                 Dim BMPMode As BMP.BitmapCompressionMode = BMP.BitmapCompressionMode.RGB

@@ -38,7 +38,7 @@ Partial Public Class dlgPictureSaveFormat
         End If
 
         If chkICCCopy.Checked Then
-            Select Case RenraRia.MessageBox.Message.Show(String.Format(_Resources(0), ""), _Resources(1), eIcon.Question, eButton.YesNoCancel, eButton.No, "")
+            Select Case RenraRia.MessageBox.Message.Show(String.Format(_Resources(ResourceIndex.MsgJXRICCWarning), ""), _Resources(ResourceIndex.MsgTitleICCProfile), eIcon.Question, eButton.YesNoCancel, eButton.No, "")
                 Case eButton.Cancel, eButton.No
                     Return False
             End Select
@@ -112,7 +112,7 @@ Partial Public Class dlgPictureSaveFormat
             newHeight = bmp.Height
 
             If Not JPEGXR.SupportedPixelFormats().Contains(bmp.PixelFormat) Then
-                RenraRia.MessageBox.Message.Show(String.Format(_Resources(5), ""), "", eIcon.Information, eButton.Ok, eButton.None, "")
+                RenraRia.MessageBox.Message.Show(String.Format(_Resources(ResourceIndex.MsgPixelFormatNotSupported), ""), "", eIcon.Information, eButton.Ok, eButton.None, "")
                 Return False
             End If
 
@@ -304,7 +304,7 @@ Partial Public Class dlgPictureSaveFormat
             If bmp Is Nothing Then Return False
 
             If Not PPM.SupportedPixelFormats().Contains(bmp.PixelFormat) Then
-                RenraRia.MessageBox.Message.Show(String.Format(_Resources(5), ""), "", eIcon.Information, eButton.Ok, eButton.None, "")
+                RenraRia.MessageBox.Message.Show(String.Format(_Resources(ResourceIndex.MsgPixelFormatNotSupported), ""), "", eIcon.Information, eButton.Ok, eButton.None, "")
                 Return False
             End If
 
@@ -312,7 +312,7 @@ Partial Public Class dlgPictureSaveFormat
         End If
 
         If Not ppmImage.Init() Then
-            RenraRia.MessageBox.Message.Show(String.Format(_Resources(5), ""), "", eIcon.Information, eButton.Ok, eButton.None, "")
+            RenraRia.MessageBox.Message.Show(String.Format(_Resources(ResourceIndex.MsgPixelFormatNotSupported), ""), "", eIcon.Information, eButton.Ok, eButton.None, "")
             Return False
         End If
 

@@ -55,7 +55,7 @@ Partial Public Class dlgPictureSaveFormat
             ' Check for a supported pixel format...
             '--------------------------------------------------------------------------------------------------------------------
             If Not PCX.SupportedPixelFormats().Contains(_BitmapData.BitmapPixelFormat()) Then
-                RenraRia.MessageBox.Message.Show(String.Format(_Resources(5), vbCrLf & vbCrLf), "Save picture failed", RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, vbCrLf)
+                RenraRia.MessageBox.Message.Show(String.Format(_Resources(ResourceIndex.MsgPixelFormatNotSupported), vbCrLf & vbCrLf), "Save picture failed", RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, vbCrLf)
                 Return False
             End If
             If Scale AndAlso _BitmapData.Width <> CInt(numWidth.Value) Then
@@ -83,7 +83,7 @@ Partial Public Class dlgPictureSaveFormat
         ' Check for a supported pixel format...
         '--------------------------------------------------------------------------------------------------------------------
         If Not PCX.SupportedPixelFormats().Contains(bmpTemp.PixelFormat) Then
-            RenraRia.MessageBox.Message.Show(String.Format(_Resources(5), vbCrLf & vbCrLf), "Save picture failed", RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, vbCrLf)
+            RenraRia.MessageBox.Message.Show(String.Format(_Resources(ResourceIndex.MsgPixelFormatNotSupported), vbCrLf & vbCrLf), "Save picture failed", RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, vbCrLf)
             Return False
         End If
         '--------------------------------------------------------------------------------------------------------------------

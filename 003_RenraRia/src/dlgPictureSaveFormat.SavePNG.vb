@@ -87,7 +87,7 @@ Partial Public Class dlgPictureSaveFormat
 
         'Unterstützte Farbtiefe testen
         If Not PNG.SupportedPixelFormats.Contains(mPngPicture.PixelFormat) Then
-            Message.Show(String.Format(_Resources(5), vbNullString), "Error", eIcon.Information, eButton.Ok, eButton.None, "")
+            Message.Show(String.Format(_Resources(ResourceIndex.MsgPixelFormatNotSupported), vbNullString), "Error", eIcon.Information, eButton.Ok, eButton.None, "")
             Return False
         End If
 
@@ -99,7 +99,7 @@ Partial Public Class dlgPictureSaveFormat
             mPng = New PNG
             mPng.Picture = mPngPicture
             If Not mPng.Init() Then
-                Message.Show(String.Format(_Resources(5), vbNullString), "Error", eIcon.Information, eButton.Ok, eButton.None, "")
+                Message.Show(String.Format(_Resources(ResourceIndex.MsgPixelFormatNotSupported), vbNullString), "Error", eIcon.Information, eButton.Ok, eButton.None, "")
                 Return False
             End If
             mPngMeta = New Picture(mPng, RenraRia.Picture.Type.PNG)

@@ -144,7 +144,7 @@ Partial Public Class dlgPictureSaveFormat
         mHeight = mSource.PixelHeight
 
         If Tiff.SupportedPixelFormats.Contains(translateMediaPixelFormat(mSource.Format)) = False Then
-          RenraRia.MessageBox.Message.Show(String.Format(_Resources(5), "TIFF"), "Unsupported Picture", eIcon.Information, eButton.Ok, eButton.None, String.Empty)
+          RenraRia.MessageBox.Message.Show(String.Format(_Resources(ResourceIndex.MsgPixelFormatNotSupported), "TIFF"), "Unsupported Picture", eIcon.Information, eButton.Ok, eButton.None, String.Empty)
           Return False
         End If
 
@@ -213,7 +213,7 @@ Partial Public Class dlgPictureSaveFormat
       mHeight = mBmp.Height
 
       If Tiff.SupportedPixelFormats.Contains(mBmp.PixelFormat) = False Then
-        RenraRia.MessageBox.Message.Show(String.Format(_Resources(5), "TIFF"), "Unsupported Picture", eIcon.Information, eButton.Ok, eButton.None, String.Empty)
+        RenraRia.MessageBox.Message.Show(String.Format(_Resources(ResourceIndex.MsgPixelFormatNotSupported), "TIFF"), "Unsupported Picture", eIcon.Information, eButton.Ok, eButton.None, String.Empty)
         Return False
       End If
 

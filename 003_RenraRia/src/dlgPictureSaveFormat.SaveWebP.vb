@@ -32,7 +32,7 @@ Partial Public Class dlgPictureSaveFormat
 
         If _BitmapData IsNot Nothing Then
             If Not WebP.SupportedPixelFormats().Contains(_BitmapData.BitmapPixelFormat) Then
-                Message.Show(String.Format(_Resources(5), _BitmapData.BitmapPixelFormat), _Resources(ResourceIndex.MsgWebPFormat), eIcon.Information, eButton.Ok, eButton.None, "")
+                Message.Show(String.Format(_Resources(ResourceIndex.MsgPixelFormatNotSupported), _BitmapData.BitmapPixelFormat), _Resources(ResourceIndex.MsgWebPFormat), eIcon.Information, eButton.Ok, eButton.None, "")
                 Return False
             Else
                 myImgSize.Width = _BitmapData.Width
@@ -65,7 +65,7 @@ Partial Public Class dlgPictureSaveFormat
 
         If myImage Is Nothing Then Return False
         If Not WebP.SupportedPixelFormats().Contains(myImage.PixelFormat) Then
-            Message.Show(String.Format(_Resources(5), myImage.PixelFormat), _Resources(ResourceIndex.MsgWebPFormat), eIcon.Information, eButton.Ok, eButton.None, "")
+            Message.Show(String.Format(_Resources(ResourceIndex.MsgPixelFormatNotSupported), myImage.PixelFormat), _Resources(ResourceIndex.MsgWebPFormat), eIcon.Information, eButton.Ok, eButton.None, "")
             Return False
         End If
 
