@@ -17,242 +17,242 @@ Partial Public Class IPTCTag
                 Case IPTCRecord.Envelope
                     Select Case Tag
                         Case 0
-                            Return _Resources(0)
+                            Return _Resources(ResourceIndex.EnvelopeVersion)
                         Case 5
-                            Return _Resources(1)
+                            Return _Resources(ResourceIndex.Destination)
                         Case 20
-                            Return _Resources(2)
+                            Return _Resources(ResourceIndex.FileFormat)
                         Case 22
-                            Return _Resources(3)
+                            Return _Resources(ResourceIndex.FileVersion)
                         Case 30
-                            Return _Resources(4)
+                            Return _Resources(ResourceIndex.ServiceIdentifier)
                         Case 40
-                            Return _Resources(5)
+                            Return _Resources(ResourceIndex.EnvelopeNumber)
                         Case 50
-                            Return _Resources(6)
+                            Return _Resources(ResourceIndex.ProductID)
                         Case 60
-                            Return _Resources(7)
+                            Return _Resources(ResourceIndex.EnvelopePriority)
                         Case 70
-                            Return _Resources(8)
+                            Return _Resources(ResourceIndex.DateSent)
                         Case 80
-                            Return _Resources(9)
+                            Return _Resources(ResourceIndex.TimeSent)
                         Case 90
-                            Return _Resources(10)
+                            Return _Resources(ResourceIndex.CodedCharacterSet)
                         Case 100
-                            Return _Resources(11)
+                            Return _Resources(ResourceIndex.UniqueObjectName)
                         Case 120
-                            Return _Resources(12)
+                            Return _Resources(ResourceIndex.ARMIdentifier)
                         Case 122
-                            Return _Resources(13)
+                            Return _Resources(ResourceIndex.ARMVersion)
                         Case Else
                             Return xHexTag()
                     End Select
                 Case IPTCRecord.Application
                     Select Case Tag
                         Case 0
-                            Return _Resources(14)
+                            Return _Resources(ResourceIndex.ApplicationVersion)
                         Case 3
-                            Return _Resources(15)
+                            Return _Resources(ResourceIndex.ObjectTypeReference)
                         Case 4
-                            Return _Resources(16)
+                            Return _Resources(ResourceIndex.ObjectAttributeReference)
                         Case 5
-                            Return _Resources(17)
+                            Return _Resources(ResourceIndex.ObjectName)
                         Case 7
-                            Return _Resources(18)
+                            Return _Resources(ResourceIndex.EditState)
                         Case 8
-                            Return _Resources(19)
+                            Return _Resources(ResourceIndex.EditorialUpdate)
                         Case 10
-                            Return _Resources(20)
+                            Return _Resources(ResourceIndex.Urgency)
                         Case 12
-                            Return _Resources(21)
+                            Return _Resources(ResourceIndex.SubjectReference)
                         Case 15
-                            Return _Resources(22)
+                            Return _Resources(ResourceIndex.Category)
                         Case 20
-                            Return _Resources(23)
+                            Return _Resources(ResourceIndex.SupplementalCategories)
                         Case 22
-                            Return _Resources(24)
+                            Return _Resources(ResourceIndex.FixtureIdentifier)
                         Case 25
-                            Return _Resources(25)
+                            Return _Resources(ResourceIndex.Keywords)
                         Case 26
-                            Return _Resources(26)
+                            Return _Resources(ResourceIndex.ContentLocationCode)
                         Case 27
-                            Return _Resources(27)
+                            Return _Resources(ResourceIndex.ContentLocationName)
                         Case 30
-                            Return _Resources(28)
+                            Return _Resources(ResourceIndex.ReleaseDate)
                         Case 35
-                            Return _Resources(29)
+                            Return _Resources(ResourceIndex.ReleaseTime)
                         Case 37
-                            Return _Resources(30)
+                            Return _Resources(ResourceIndex.ExpirationDate)
                         Case 38
-                            Return _Resources(31)
+                            Return _Resources(ResourceIndex.ExpirationTime)
                         Case 40
-                            Return _Resources(32)
+                            Return _Resources(ResourceIndex.SpecialInstructions)
                         Case 42
-                            Return _Resources(33)
+                            Return _Resources(ResourceIndex.ActionAdvised)
                         Case 45
-                            Return _Resources(34)
+                            Return _Resources(ResourceIndex.ReferenceService)
                         Case 47
-                            Return _Resources(35)
+                            Return _Resources(ResourceIndex.ReferenceDate)
                         Case 50
-                            Return _Resources(36)
+                            Return _Resources(ResourceIndex.ReferenceNumber)
                         Case 55
-                            Return _Resources(37)
+                            Return _Resources(ResourceIndex.DateCreated)
                         Case 60
-                            Return _Resources(38)
+                            Return _Resources(ResourceIndex.TimeCreated)
                         Case 62
-                            Return _Resources(39)
+                            Return _Resources(ResourceIndex.DigitalCreationDate)
                         Case 63
-                            Return _Resources(40)
+                            Return _Resources(ResourceIndex.DigitalCreationTime)
                         Case 65
-                            Return _Resources(41)
+                            Return _Resources(ResourceIndex.OriginatingProgram)
                         Case 70
-                            Return _Resources(42)
+                            Return _Resources(ResourceIndex.ProgramVersion)
                         Case 75
-                            Return _Resources(43)
+                            Return _Resources(ResourceIndex.ObjectCycle)
                         Case 80
-                            Return _Resources(44)
+                            Return _Resources(ResourceIndex.ByLine)
                         Case 85
-                            Return _Resources(45)
+                            Return _Resources(ResourceIndex.ByLineTitle)
                         Case 90
-                            Return _Resources(46)
+                            Return _Resources(ResourceIndex.City)
                         Case 92
-                            Return _Resources(47)
+                            Return _Resources(ResourceIndex.SubLocation)
                         Case 95
-                            Return _Resources(48)
+                            Return _Resources(ResourceIndex.ProvinceState)
                         Case 100
-                            Return _Resources(49)
+                            Return _Resources(ResourceIndex.CountryPrimaryLocationCode)
                         Case 101
-                            Return _Resources(50)
+                            Return _Resources(ResourceIndex.CountryPrimaryLocationName)
                         Case 103
-                            Return _Resources(51)
+                            Return _Resources(ResourceIndex.OriginalTransmissionReference)
                         Case 105
-                            Return _Resources(52)
+                            Return _Resources(ResourceIndex.Headline)
                         Case 110
-                            Return _Resources(53)
+                            Return _Resources(ResourceIndex.Credit)
                         Case 115
-                            Return _Resources(54)
+                            Return _Resources(ResourceIndex.Source)
                         Case 116
-                            Return _Resources(55)
+                            Return _Resources(ResourceIndex.CopyrightNotice)
                         Case 118
-                            Return _Resources(56)
+                            Return _Resources(ResourceIndex.Contact)
                         Case 120
-                            Return _Resources(57)
+                            Return _Resources(ResourceIndex.CaptionAbstract)
                         Case 122
-                            Return _Resources(58)
+                            Return _Resources(ResourceIndex.WriterEditor)
                         Case 125
-                            Return _Resources(59)
+                            Return _Resources(ResourceIndex.RasterizedCaption)
                         Case 130
-                            Return _Resources(60)
+                            Return _Resources(ResourceIndex.ImageType)
                         Case 131
-                            Return _Resources(61)
+                            Return _Resources(ResourceIndex.ImageOrientation)
                         Case 135
-                            Return _Resources(62)
+                            Return _Resources(ResourceIndex.LanguageIdentifier)
                         Case 150
-                            Return _Resources(63)
+                            Return _Resources(ResourceIndex.AudioType)
                         Case 151
-                            Return _Resources(64)
+                            Return _Resources(ResourceIndex.AudioSamplingRate)
                         Case 152
-                            Return _Resources(65)
+                            Return _Resources(ResourceIndex.AudioSamplingResolution)
                         Case 153
-                            Return _Resources(66)
+                            Return _Resources(ResourceIndex.AudioDuration)
                         Case 154
-                            Return _Resources(67)
+                            Return _Resources(ResourceIndex.AudioOutcue)
                         Case 200
-                            Return _Resources(68)
+                            Return _Resources(ResourceIndex.ObjectPreviewFileFormat)
                         Case 201
-                            Return _Resources(69)
+                            Return _Resources(ResourceIndex.ObjectPreviewFileVersion)
                         Case 202
-                            Return _Resources(70)
+                            Return _Resources(ResourceIndex.ObjectPreviewData)
                         Case Else
                             Return xHexTag()
                     End Select
                 Case IPTCRecord.NewsPhoto
                     Select Case Tag
                         Case 0
-                            Return _Resources(71)
+                            Return _Resources(ResourceIndex.NewsPhotoVersion)
                         Case 10
-                            Return _Resources(72)
+                            Return _Resources(ResourceIndex.PictureNumber)
                         Case 20
-                            Return _Resources(73)
+                            Return _Resources(ResourceIndex.ImageWidth)
                         Case 30
-                            Return _Resources(74)
+                            Return _Resources(ResourceIndex.ImageHeight)
                         Case 40
-                            Return _Resources(75)
+                            Return _Resources(ResourceIndex.PixelWidth)
                         Case 50
-                            Return _Resources(76)
+                            Return _Resources(ResourceIndex.PixelHeight)
                         Case 55
-                            Return _Resources(77)
+                            Return _Resources(ResourceIndex.SupplementalType)
                         Case 60
-                            Return _Resources(78)
+                            Return _Resources(ResourceIndex.ColorRepresentation)
                         Case 64
-                            Return _Resources(79)
+                            Return _Resources(ResourceIndex.InterchangeColorSpace)
                         Case 65
-                            Return _Resources(80)
+                            Return _Resources(ResourceIndex.ColorSequence)
                         Case 66
-                            Return _Resources(81)
+                            Return _Resources(ResourceIndex.ICCProfile)
                         Case 70
-                            Return _Resources(82)
+                            Return _Resources(ResourceIndex.ColorCalibrationMatrix)
                         Case 80
-                            Return _Resources(83)
+                            Return _Resources(ResourceIndex.LookUpTable)
                         Case 84
-                            Return _Resources(84)
+                            Return _Resources(ResourceIndex.NumIndexEntries)
                         Case 85
-                            Return _Resources(85)
+                            Return _Resources(ResourceIndex.ColorPalette)
                         Case 86
-                            Return _Resources(86)
+                            Return _Resources(ResourceIndex.BitsPerSample)
                         Case 90
-                            Return _Resources(87)
+                            Return _Resources(ResourceIndex.SampleStructure)
                         Case 100
-                            Return _Resources(88)
+                            Return _Resources(ResourceIndex.ScanningDirection)
                         Case 102
-                            Return _Resources(89)
+                            Return _Resources(ResourceIndex.ImageRotation)
                         Case 110
-                            Return _Resources(90)
+                            Return _Resources(ResourceIndex.DataCompressionMethod)
                         Case 120
-                            Return _Resources(91)
+                            Return _Resources(ResourceIndex.QuantizationMethod)
                         Case 125
-                            Return _Resources(92)
+                            Return _Resources(ResourceIndex.EndPoints)
                         Case 130
-                            Return _Resources(93)
+                            Return _Resources(ResourceIndex.ExcursionTolerance)
                         Case 135
-                            Return _Resources(94)
+                            Return _Resources(ResourceIndex.BitsPerComponent)
                         Case 140
-                            Return _Resources(95)
+                            Return _Resources(ResourceIndex.MaximumDensityRange)
                         Case 145
-                            Return _Resources(96)
+                            Return _Resources(ResourceIndex.GammaCompensatedValue)
                         Case Else
                             Return xHexTag()
                     End Select
                 Case IPTCRecord.PreObject
                     Select Case Tag
                         Case 0
-                            Return _Resources(97)
+                            Return _Resources(ResourceIndex.PreObjectVersion)
                         Case 10
-                            Return _Resources(98)
+                            Return _Resources(ResourceIndex.SizeMode)
                         Case 20
-                            Return _Resources(99)
+                            Return _Resources(ResourceIndex.MaxSubFileSize)
                         Case 90
-                            Return _Resources(100)
+                            Return _Resources(ResourceIndex.ObjectSizeAnnounced)
                         Case 95
-                            Return _Resources(101)
+                            Return _Resources(ResourceIndex.MaximumObjectSize)
                         Case Else
                             Return xHexTag()
                     End Select
                 Case IPTCRecord.Object
                     Select Case Tag
                         Case 0
-                            Return _Resources(102)
+                            Return _Resources(ResourceIndex.ObjectVersion)
                         Case 10
-                            Return _Resources(103)
+                            Return _Resources(ResourceIndex.SubFile)
                         Case Else
                             Return xHexTag()
                     End Select
                 Case IPTCRecord.PostObject
                     Select Case Tag
                         Case 0
-                            Return _Resources(104)
+                            Return _Resources(ResourceIndex.PostObjectVersion)
                         Case 10
-                            Return _Resources(105)
+                            Return _Resources(ResourceIndex.ConfirmedObjectSize)
                         Case Else
                             Return xHexTag()
                     End Select
