@@ -96,10 +96,10 @@ Namespace Batch
                         With Me.mv_lstBatchXMPActionType
                             Try
                                 .BeginUpdate()
-                                Call .Items.Add(_Resources(0))
-                                Call .Items.Add(_Resources(1))
-                                Call .Items.Add(_Resources(2))
-                                Call .Items.Add(_Resources(3))
+                                Call .Items.Add(_Resources(ResourceIndex.NoAction))
+                                Call .Items.Add(_Resources(ResourceIndex.ExportToXMP))
+                                Call .Items.Add(_Resources(ResourceIndex.ImportFromXMP))
+                                Call .Items.Add(_Resources(ResourceIndex.Delete))
                             Finally
                                 .EndUpdate()
                             End Try

@@ -232,7 +232,7 @@ Partial Public Class View
             Dirty()
             lb = Nothing
         Else
-            RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(220), "",
+            RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(ResourceIndex.ExifAndIPTCOneFieldMustSelected), "",
                                     eIcon.Exclamation, eButton.Ok, eButton.None, "")
         End If
     End Sub
@@ -280,10 +280,10 @@ Partial Public Class View
                 End Try
                 lb = Nothing
             Else
-                RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(233), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
+                RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(ResourceIndex.MetaDataOneFieldMustSelected), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
             End If
         Else
-            RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(233), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
+            RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(ResourceIndex.MetaDataOneFieldMustSelected), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
         End If
     End Sub
 
@@ -353,7 +353,7 @@ Partial Public Class View
                 lbBatchWork = DirectCast(mv_lstBatchWork, VelmeLix)
                 If mv_lstBatchReplaceSearchValue.Items.Count = 0 Then
                     If mv_txtBatchReplaceSearchValue.Text.Length = 0 Then
-                        RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(233), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
+                        RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(ResourceIndex.MetaDataOneFieldMustSelected), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
                         Exit Sub
                     End If
                     ReDim temp(0)
@@ -381,10 +381,10 @@ Partial Public Class View
                 End With
                 lbBatchWork = Nothing
             Else
-                RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(233), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
+                RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(ResourceIndex.MetaDataOneFieldMustSelected), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
             End If
         Else
-            RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(233), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
+            RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(ResourceIndex.MetaDataOneFieldMustSelected), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
         End If
     End Sub
 
@@ -537,7 +537,7 @@ Partial Public Class View
     Private Function ReplaceSelectedWork(ByVal NewItem As BatchListItem) As Boolean
         With mv_lstBatchWork
             If .SelectedIndices.Count <> 1 OrElse .SelectedItem Is Nothing OrElse .SelectedItem.GetType IsNot NewItem.GetType Then
-                RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(233), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
+                RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(ResourceIndex.MetaDataOneFieldMustSelected), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
                 Return False
             End If
             Dim Index As Integer = .SelectedIndex
@@ -551,7 +551,7 @@ Partial Public Class View
 
     Private Sub mv_cmdValueSetBatchEdit_Click(sender As Object, e As EventArgs) Handles mv_cmdValueSetBatchEdit.Click
         If mv_lstValueSetBatchMetaType.SelectedIndex < 0 OrElse mv_lstValueSetBatchVariable.SelectedIndex < 0 Then
-            RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(233), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
+            RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(ResourceIndex.MetaDataOneFieldMustSelected), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
             Exit Sub
         End If
         Dim NewItem As New ValueSet
@@ -563,7 +563,7 @@ Partial Public Class View
 
     Private Sub mv_cmdBatchReplaceEdit_Click(sender As Object, e As EventArgs) Handles mv_cmdBatchReplaceEdit.Click
         If mv_lstBatchReplaceMetaType.SelectedIndex < 0 OrElse mv_lstBatchReplaceVariable.SelectedIndex < 0 Then
-            RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(233), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
+            RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(ResourceIndex.MetaDataOneFieldMustSelected), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
             Exit Sub
         End If
         Dim Search As String()
@@ -589,7 +589,7 @@ Partial Public Class View
 
     Private Sub mv_cmdBatchXMPActionAdd_Click(sender As Object, e As EventArgs) Handles mv_cmdBatchXMPActionAdd.Click
         If mv_lstBatchXMPActionVariable.SelectedIndices.Count = 0 OrElse mv_lstBatchXMPActionType.SelectedIndex < 0 Then
-            RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(233), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
+            RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(ResourceIndex.MetaDataOneFieldMustSelected), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
             Exit Sub
         End If
         With mv_lstBatchWork
@@ -604,7 +604,7 @@ Partial Public Class View
 
     Private Sub mv_cmdBatchXMPActionEdit_Click(sender As Object, e As EventArgs) Handles mv_cmdBatchXMPActionEdit.Click
         If mv_lstBatchXMPActionVariable.SelectedIndex < 0 OrElse mv_lstBatchXMPActionType.SelectedIndex < 0 Then
-            RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(233), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
+            RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(ResourceIndex.MetaDataOneFieldMustSelected), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
             Exit Sub
         End If
         ReplaceSelectedWork(XMPItemFromControls(mv_lstBatchXMPActionVariable.SelectedIndex))
@@ -619,7 +619,7 @@ Partial Public Class View
 
     Private Sub mv_btnBatchMiscAdd_Click(sender As Object, e As EventArgs) Handles mv_btnBatchMiscAdd.Click
         If mv_lstBatchMiscAction.SelectedIndex < 0 Then
-            RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(233), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
+            RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(ResourceIndex.MetaDataOneFieldMustSelected), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
             Exit Sub
         End If
         mv_lstBatchWork.Items.Add(MiscItemFromControls())
@@ -628,7 +628,7 @@ Partial Public Class View
 
     Private Sub mv_btnBatchMiscEdit_Click(sender As Object, e As EventArgs) Handles mv_btnBatchMiscEdit.Click
         If mv_lstBatchMiscAction.SelectedIndex < 0 Then
-            RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(233), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
+            RenraRia.MessageBox.Message.Show(DirectCast(mv_Form, IWin32Window), _Resources(ResourceIndex.MetaDataOneFieldMustSelected), "", eIcon.Exclamation, eButton.Ok, eButton.None, "")
             Exit Sub
         End If
         ReplaceSelectedWork(MiscItemFromControls())

@@ -22,10 +22,10 @@ Namespace Batch
 
         Private Function LoadSectionPool(ByVal Section As String, Optional ByVal AskForSave As Boolean = True) As Boolean
             If _Dirty = True Then
-                Select Case RenraRia.MessageBox.Message.Show(mv_Form, _Resources(196) & Environment.NewLine & _Resources(197), _Resources(198), eIcon.Question, eButton.YesNoCancel, eButton.Yes, "")
+                Select Case RenraRia.MessageBox.Message.Show(mv_Form, _Resources(196) & Environment.NewLine & _Resources(ResourceIndex.SaveBefore), _Resources(ResourceIndex.LoadBatchJobTitle), eIcon.Question, eButton.YesNoCancel, eButton.Yes, "")
                     Case eButton.Yes
                         If String.IsNullOrEmpty(_PoolName) Then
-                            Dim l_SectionNumber As String = _Resources(199)
+                            Dim l_SectionNumber As String = _Resources(ResourceIndex.Unknown)
 
                             If mv_lstBatchSectionList.Items.Contains(l_SectionNumber) Then
                                 Dim l_Number As Integer
@@ -39,7 +39,7 @@ Namespace Batch
                                 l_SectionNumber = l_SectionNumber & ")" & l_Number.ToString & "("
                             End If
 
-                            l_SectionNumber = InputBox(_Resources(200), _Resources(201), l_SectionNumber)
+                            l_SectionNumber = InputBox(_Resources(ResourceIndex.EnterValidPoolName), _Resources(ResourceIndex.SaveJobTitle), l_SectionNumber)
 
                             If String.IsNullOrEmpty(l_SectionNumber) Then
                                 Return False
@@ -47,7 +47,7 @@ Namespace Batch
                             _PoolName = l_SectionNumber
                         End If
                         If Not SavePool(_PoolName, True) Then
-                            RenraRia.MessageBox.Message.Show(mv_Form, _Resources(202), _Resources(198), eIcon.Information, eButton.Ok, eButton.None, "")
+                            RenraRia.MessageBox.Message.Show(mv_Form, _Resources(ResourceIndex.OperationCanceled), _Resources(ResourceIndex.LoadBatchJobTitle), eIcon.Information, eButton.Ok, eButton.None, "")
 
                             Return False
                         End If
@@ -90,7 +90,7 @@ Namespace Batch
 
             ElseIf Not Section = "" Then
 
-                RenraRia.MessageBox.Message.Show(mv_Form, String.Format(_Resources(203), Section), Nothing, eIcon.Exclamation, eButton.Ok, eButton.None, "")
+                RenraRia.MessageBox.Message.Show(mv_Form, String.Format(_Resources(ResourceIndex.SectionNotExists), Section), Nothing, eIcon.Exclamation, eButton.Ok, eButton.None, "")
 
             End If
 
@@ -100,9 +100,9 @@ Namespace Batch
         Private Function SavePool(ByVal Section As String, Optional ByVal AskForOverWrite As Boolean = True) As Boolean
             If Not INI.FileBase.TestSectionName(Section) Then
                 If Section.Length <> 0 Then
-                    RenraRia.MessageBox.Message.Show(mv_Form, _Resources(205) & INI.FileBase.SectionNameInvalidLiterals, Nothing, eIcon.Exclamation, eButton.Ok, eButton.None, "")
+                    RenraRia.MessageBox.Message.Show(mv_Form, _Resources(ResourceIndex.InvalidCharacterInJobName) & INI.FileBase.SectionNameInvalidLiterals, Nothing, eIcon.Exclamation, eButton.Ok, eButton.None, "")
                 Else
-                    RenraRia.MessageBox.Message.Show(mv_Form, _Resources(204), Nothing, eIcon.Exclamation, eButton.Ok, eButton.None, "")
+                    RenraRia.MessageBox.Message.Show(mv_Form, _Resources(ResourceIndex.JobNameMustGiven), Nothing, eIcon.Exclamation, eButton.Ok, eButton.None, "")
                 End If
 
                 Return False
@@ -110,13 +110,13 @@ Namespace Batch
 
             If Not mv_INI.SectionExists(Section) Then
                 If Not mv_INI.SectionAdd(Section, True) Then
-                    RenraRia.MessageBox.Message.Show(mv_Form, String.Format(_Resources(206), Section), Nothing, eIcon.Exclamation, eButton.Ok, eButton.None, "")
+                    RenraRia.MessageBox.Message.Show(mv_Form, String.Format(_Resources(ResourceIndex.JobCannotSave), Section), Nothing, eIcon.Exclamation, eButton.Ok, eButton.None, "")
 
                     Return False
                 End If
             Else
                 If AskForOverWrite Then
-                    If RenraRia.MessageBox.Message.Show(mv_Form, String.Format(_Resources(207), Section) & Environment.NewLine & Environment.NewLine & _Resources(208), Nothing, eIcon.Question, eButton.YesNo, eButton.None, "") = eButton.No Then
+                    If RenraRia.MessageBox.Message.Show(mv_Form, String.Format(_Resources(ResourceIndex.JobExists), Section) & Environment.NewLine & Environment.NewLine & _Resources(ResourceIndex.Overwrite), Nothing, eIcon.Question, eButton.YesNo, eButton.None, "") = eButton.No Then
                         Return False
                     End If
                 End If
@@ -194,7 +194,7 @@ Namespace Batch
                                 _PoolName = Nothing
                             End If
                         Else
-                            RenraRia.MessageBox.Message.Show(mv_Form, String.Format(_Resources(209), .Text), Nothing, eIcon.Exclamation, eButton.Ok, eButton.None, "")
+                            RenraRia.MessageBox.Message.Show(mv_Form, String.Format(_Resources(ResourceIndex.JobCantDelete), .Text), Nothing, eIcon.Exclamation, eButton.Ok, eButton.None, "")
                         End If
                     End With
 
@@ -203,7 +203,7 @@ Namespace Batch
 
                     Using l_DLG As New SaveFileDialog
                         l_DLG.DefaultExt = _Resources(196)
-                        l_DLG.Filter = _Resources(210) & "|*." & _Resources(196)
+                        l_DLG.Filter = _Resources(ResourceIndex.INIFiles) & "|*." & _Resources(196)
                         l_DLG.OverwritePrompt = False
                         l_DLG.FileName = ""
                         l_DLG.InitialDirectory = RenraRia.Path.GetSpecialFolderPath(RenraRia.Path.SpecialFolderNames.Desktop)
@@ -219,17 +219,17 @@ Namespace Batch
                             Dim l_SectionName As String = mv_lstBatchSectionList.Text.ToString
 
                             Do
-                                l_SectionName = InputBox(_Resources(211), _Resources(212), l_SectionName)
-                                If String.IsNullOrEmpty(l_SectionName) Then l_SectionName = _Resources(213)
+                                l_SectionName = InputBox(_Resources(ResourceIndex.EnterUniqueSectionName), _Resources(ResourceIndex.ExportJobs), l_SectionName)
+                                If String.IsNullOrEmpty(l_SectionName) Then l_SectionName = _Resources(ResourceIndex.ExportSection)
 
                                 If l_SectionName.Length = 0 Then
                                     Exit Sub
                                 End If
 
                                 If Not INI.FileBase.TestSectionName(l_SectionName) Then
-                                    RenraRia.MessageBox.Message.Show(mv_Form, _Resources(214) & Environment.NewLine & l_SectionName & _Resources(215) & Environment.NewLine & INI.FileBase.SectionNameInvalidLiterals & Environment.NewLine & _Resources(203), _Resources(218), eIcon.Exclamation, eButton.Ok, eButton.None, "")
+                                    RenraRia.MessageBox.Message.Show(mv_Form, _Resources(ResourceIndex.SectionNameInvalidCharacters) & Environment.NewLine & l_SectionName & _Resources(ResourceIndex.InvalidCharacters) & Environment.NewLine & INI.FileBase.SectionNameInvalidLiterals & Environment.NewLine & _Resources(ResourceIndex.SectionNotExists), _Resources(ResourceIndex.Export), eIcon.Exclamation, eButton.Ok, eButton.None, "")
                                 ElseIf l_File.SectionExists(l_SectionName) Then
-                                    Dim IPTCQuestion As eButton = RenraRia.MessageBox.Message.Show(mv_Form, String.Format(_Resources(216) & Environment.NewLine & _Resources(217), l_SectionName), _Resources(218), eIcon.Exclamation, eButton.AbortRetryIgnore, eButton.None, "")
+                                    Dim IPTCQuestion As eButton = RenraRia.MessageBox.Message.Show(mv_Form, String.Format(_Resources(ResourceIndex.SectionExists) & Environment.NewLine & _Resources(ResourceIndex.EnterDifferentSectionName), l_SectionName), _Resources(ResourceIndex.Export), eIcon.Exclamation, eButton.AbortRetryIgnore, eButton.None, "")
 
                                     Select Case IPTCQuestion
                                         Case eButton.Retry
@@ -267,7 +267,7 @@ Namespace Batch
 
                     Using l_DLG As New OpenFileDialog
                         l_DLG.DefaultExt = _Resources(196)
-                        l_DLG.Filter = _Resources(210) & "|*." & _Resources(196)
+                        l_DLG.Filter = _Resources(ResourceIndex.INIFiles) & "|*." & _Resources(196)
                         l_DLG.CheckFileExists = True
                         l_DLG.FileName = "*." & _Resources(196)
                         l_DLG.InitialDirectory = RenraRia.Path.GetSpecialFolderPath(RenraRia.Path.SpecialFolderNames.Desktop)
@@ -278,7 +278,7 @@ Namespace Batch
                             Select Case l_File.CodeType
                                 Case INI.CodeType.Code1
                                 Case Else
-                                    RenraRia.MessageBox.Message.Show(mv_Form, _Resources(219), Nothing, eIcon.Information, eButton.Ok, eButton.None, "")
+                                    RenraRia.MessageBox.Message.Show(mv_Form, _Resources(ResourceIndex.DontLoadSecureINIs), Nothing, eIcon.Information, eButton.Ok, eButton.None, "")
 
                                     Exit Sub
                             End Select
