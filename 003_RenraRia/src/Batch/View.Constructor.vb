@@ -28,62 +28,62 @@ Namespace Batch
 
             Dim tabview1, tabview2, tabview3 As TableLayoutPanel
             With BatchTabPage
-                With CType(CType(.Controls(cTooltab2), ToolStripContainer).ContentPanel.Controls(cTooltab2), WPSplitContainer)
-                    Me.mv_BatchTabView = CType(.Panel1.Controls(cTooltab3), TabControl)
-                    With CType(.Panel2.Controls(cTooltab4), TableLayoutPanel)
-                        Me._DirtyControl = .Controls(cTooltab5)
-                        Me.mv_lstBatchWork = CType(.Controls(cTooltab6), VelmeLix)
-                        Me.mv_cmdBatchDel = CType(.Controls(cTooltab7), Button)
-                        Me.mv_cmdBatchUp = CType(.Controls(cTooltab8), Button)
-                        Me.mv_cmdBatchDown = CType(.Controls(cTooltab9), Button)
+                With CType(CType(.Controls(cIndexContainer), ToolStripContainer).ContentPanel.Controls(cIndexContainer), WPSplitContainer)
+                    Me.mv_BatchTabView = CType(.Panel1.Controls(cIndexBatchTabView), TabControl)
+                    With CType(.Panel2.Controls(cIndexWorkTable), TableLayoutPanel)
+                        Me._DirtyControl = .Controls(cIndexDirtyControl)
+                        Me.mv_lstBatchWork = CType(.Controls(cIndexLstBatchWork), VelmeLix)
+                        Me.mv_cmdBatchDel = CType(.Controls(cIndexCmdBatchDel), Button)
+                        Me.mv_cmdBatchUp = CType(.Controls(cIndexCmdBatchUp), Button)
+                        Me.mv_cmdBatchDown = CType(.Controls(cIndexCmdBatchDown), Button)
                     End With
                 End With
 
-                With Me.mv_BatchTabView.TabPages(cTooltab10)
-                    tabview1 = CType(.Controls(cTooltab11), TableLayoutPanel)
-                    Me.mv_lstTransferBatchIPTC = CType(tabview1.Controls(cTooltab12), ListBox)
+                With Me.mv_BatchTabView.TabPages(cIndexTransferPage)
+                    tabview1 = CType(.Controls(cIndexTransferTable), TableLayoutPanel)
+                    Me.mv_lstTransferBatchIPTC = CType(tabview1.Controls(cIndexLstTransferBatchIPTC), ListBox)
                     Me.mv_lstTransferBatchIPTC.Items.Clear()
                     Me.mv_lstTransferBatchIPTC.Items.AddRange(_aIPTCVariables)
-                    Me.mv_lstTransferBatchExif = CType(tabview1.Controls(cTooltab13), ListBox)
+                    Me.mv_lstTransferBatchExif = CType(tabview1.Controls(cIndexLstTransferBatchExif), ListBox)
                     Me.mv_lstTransferBatchExif.Items.Clear()
                     Me.mv_lstTransferBatchExif.Items.AddRange(_aExifVariables)
-                    Me.mv_numIPTCArrayPos = CType(tabview1.Controls(cTooltab14), NumericUpDown)
-                    Me.mv_numEXIFArrayPos = CType(tabview1.Controls(cTooltab15), NumericUpDown)
-                    Me.mv_cmbTransferBatchDirection = CType(tabview1.Controls(cTooltab16), ComboBox)
+                    Me.mv_numIPTCArrayPos = CType(tabview1.Controls(cIndexNumIPTCArrayPos), NumericUpDown)
+                    Me.mv_numEXIFArrayPos = CType(tabview1.Controls(cIndexNumEXIFArrayPos), NumericUpDown)
+                    Me.mv_cmbTransferBatchDirection = CType(tabview1.Controls(cIndexCmbTransferBatchDirection), ComboBox)
                     Me.mv_cmbTransferBatchDirection.SelectedIndex = 0
-                    Me.mv_cmdTransferBatchAdd = CType(tabview1.Controls(cTooltab17), Button)
+                    Me.mv_cmdTransferBatchAdd = CType(tabview1.Controls(cIndexCmdTransferBatchAdd), Button)
                 End With
 
-                With Me.mv_BatchTabView.TabPages(cTooltab18)
-                    tabview2 = CType(.Controls(cTooltab19), TableLayoutPanel)
-                    Me.mv_lstValueSetBatchMetaType = CType(tabview2.Controls(cTooltab20), ListBox)
-                    Me.mv_lstValueSetBatchVariable = CType(tabview2.Controls(cTooltab21), ListBox)
-                    Me.mv_txtValueSetBatchValue = CType(tabview2.Controls(cTooltab22), TextBox)
-                    Me.mv_cmdValueSetBatchAdd = CType(tabview2.Controls(cTooltab23), Button)
-                    Me.mv_cmdValueSetBatchEdit = CType(tabview2.Controls(cTooltab24), Button)
-                    Me.mv_cmdValueSetVariable = CType(tabview2.Controls(cTooltab25), Button)
-                    Me.mv_btnBatchValueSetValueCopyright = CType(tabview2.Controls(cTooltab101), Button)
+                With Me.mv_BatchTabView.TabPages(cIndexValueSetPage)
+                    tabview2 = CType(.Controls(cIndexValueSetTable), TableLayoutPanel)
+                    Me.mv_lstValueSetBatchMetaType = CType(tabview2.Controls(cIndexLstValueSetBatchMetaType), ListBox)
+                    Me.mv_lstValueSetBatchVariable = CType(tabview2.Controls(cIndexLstValueSetBatchVariable), ListBox)
+                    Me.mv_txtValueSetBatchValue = CType(tabview2.Controls(cIndexTxtValueSetBatchValue), TextBox)
+                    Me.mv_cmdValueSetBatchAdd = CType(tabview2.Controls(cIndexCmdValueSetBatchAdd), Button)
+                    Me.mv_cmdValueSetBatchEdit = CType(tabview2.Controls(cIndexCmdValueSetBatchEdit), Button)
+                    Me.mv_cmdValueSetVariable = CType(tabview2.Controls(cIndexCmdValueSetVariable), Button)
+                    Me.mv_btnBatchValueSetValueCopyright = CType(tabview2.Controls(cIndexBtnBatchValueSetValueCopyright), Button)
                 End With
 
-                With Me.mv_BatchTabView.TabPages(cTooltab26)
-                    tabview3 = CType(.Controls(cTooltab27), TableLayoutPanel)
-                    Me.mv_lstBatchReplaceMetaType = CType(tabview3.Controls(cTooltab28), ListBox)
-                    Me.mv_lstBatchReplaceVariable = CType(tabview3.Controls(cTooltab29), ListBox)
-                    Me.mv_txtBatchReplaceSearchValue = CType(tabview3.Controls(cTooltab30), TextBox)
-                    Me.mv_lstBatchReplaceSearchValue = CType(tabview3.Controls(cTooltab31), ListBox)
-                    Me.mv_cmdBatchReplaceSearchValueDel = CType(tabview3.Controls(cTooltab32), Button)
-                    Me.mv_cmdBatchReplaceSearchValueAdd = CType(tabview3.Controls(cTooltab33), Button)
-                    Me.mv_txtBatchReplaceNewValue = CType(tabview3.Controls(cTooltab34), TextBox)
-                    Me.mv_cmdBatchReplaceEdit = CType(tabview3.Controls(cTooltab35), Button)
-                    Me.mv_cmdBatchReplaceAdd = CType(tabview3.Controls(cTooltab36), Button)
-                    Me.mv_cmdBatchReplaceVariable = CType(tabview3.Controls(cTooltab37), Button)
-                    Me.mv_btnBatchReplaceValueCopyright = CType(tabview3.Controls(cTooltab81), Button)
-                    Me.mv_btnBatchReplaceSearchCopyright = CType(tabview3.Controls(cTooltab106), Button)
+                With Me.mv_BatchTabView.TabPages(cIndexReplacePage)
+                    tabview3 = CType(.Controls(cIndexReplaceTable), TableLayoutPanel)
+                    Me.mv_lstBatchReplaceMetaType = CType(tabview3.Controls(cIndexLstBatchReplaceMetaType), ListBox)
+                    Me.mv_lstBatchReplaceVariable = CType(tabview3.Controls(cIndexLstBatchReplaceVariable), ListBox)
+                    Me.mv_txtBatchReplaceSearchValue = CType(tabview3.Controls(cIndexTxtBatchReplaceSearchValue), TextBox)
+                    Me.mv_lstBatchReplaceSearchValue = CType(tabview3.Controls(cIndexLstBatchReplaceSearchValue), ListBox)
+                    Me.mv_cmdBatchReplaceSearchValueDel = CType(tabview3.Controls(cIndexCmdBatchReplaceSearchValueDel), Button)
+                    Me.mv_cmdBatchReplaceSearchValueAdd = CType(tabview3.Controls(cIndexCmdBatchReplaceSearchValueAdd), Button)
+                    Me.mv_txtBatchReplaceNewValue = CType(tabview3.Controls(cIndexTxtBatchReplaceNewValue), TextBox)
+                    Me.mv_cmdBatchReplaceEdit = CType(tabview3.Controls(cIndexCmdBatchReplaceEdit), Button)
+                    Me.mv_cmdBatchReplaceAdd = CType(tabview3.Controls(cIndexCmdBatchReplaceAdd), Button)
+                    Me.mv_cmdBatchReplaceVariable = CType(tabview3.Controls(cIndexCmdBatchReplaceVariable), Button)
+                    Me.mv_btnBatchReplaceValueCopyright = CType(tabview3.Controls(cIndexBtnBatchReplaceValueCopyright), Button)
+                    Me.mv_btnBatchReplaceSearchCopyright = CType(tabview3.Controls(cIndexBtnBatchReplaceSearchCopyright), Button)
                 End With
 
-                With Me.mv_BatchTabView.TabPages(cTooltab38)
-                    With CType(.Controls(cTooltab39), TableLayoutPanel)
-                        Me.mv_lstBatchXMPActionVariable = CType(.Controls(cTooltab40), VelmeLix)
+                With Me.mv_BatchTabView.TabPages(cIndexXMPPage)
+                    With CType(.Controls(cIndexXMPTable), TableLayoutPanel)
+                        Me.mv_lstBatchXMPActionVariable = CType(.Controls(cIndexLstBatchXMPActionVariable), VelmeLix)
                         With Me.mv_lstBatchXMPActionVariable
                             Try
                                 .BeginUpdate()
@@ -92,7 +92,7 @@ Namespace Batch
                                 .EndUpdate()
                             End Try
                         End With
-                        Me.mv_lstBatchXMPActionType = CType(.Controls(cTooltab41), VelmeLix)
+                        Me.mv_lstBatchXMPActionType = CType(.Controls(cIndexLstBatchXMPActionType), VelmeLix)
                         With Me.mv_lstBatchXMPActionType
                             Try
                                 .BeginUpdate()
@@ -104,14 +104,14 @@ Namespace Batch
                                 .EndUpdate()
                             End Try
                         End With
-                        Me.mv_cmdBatchXMPActionAdd = CType(.Controls(cTooltab42), Button)
-                        Me.mv_cmdBatchXMPActionEdit = CType(.Controls(cTooltab43), Button)
+                        Me.mv_cmdBatchXMPActionAdd = CType(.Controls(cIndexCmdBatchXMPActionAdd), Button)
+                        Me.mv_cmdBatchXMPActionEdit = CType(.Controls(cIndexCmdBatchXMPActionEdit), Button)
                     End With
                 End With
 
-                With Me.mv_BatchTabView.TabPages(cTooltab82)
-                    With CType(.Controls(cTooltab83), TableLayoutPanel)
-                        Me.mv_lstBatchMiscAction = CType(.Controls(cTooltab84), VelmeLix)
+                With Me.mv_BatchTabView.TabPages(cIndexMiscPage)
+                    With CType(.Controls(cIndexMiscTable), TableLayoutPanel)
+                        Me.mv_lstBatchMiscAction = CType(.Controls(cIndexLstBatchMiscAction), VelmeLix)
                         With Me.mv_lstBatchMiscAction
                             Try
                                 .BeginUpdate()
@@ -120,18 +120,18 @@ Namespace Batch
                                 .EndUpdate()
                             End Try
                         End With
-                        Me.mv_txtBatchMiscValue = CType(.Controls(cTooltab85), TextBox)
-                        Me.mv_btnBatchMiscAdd = CType(.Controls(cTooltab86), Button)
-                        Me.mv_btnBatchMiscEdit = CType(.Controls(cTooltab87), Button)
+                        Me.mv_txtBatchMiscValue = CType(.Controls(cIndexTxtBatchMiscValue), TextBox)
+                        Me.mv_btnBatchMiscAdd = CType(.Controls(cIndexBtnBatchMiscAdd), Button)
+                        Me.mv_btnBatchMiscEdit = CType(.Controls(cIndexBtnBatchMiscEdit), Button)
                     End With
                 End With
             End With
 
             With Me.mv_ToolStrip
-                Me.mv_cmdAction = CType(.Items(cTooltab52), ToolStripButton)
-                Me.mv_cmdBatchSectionAdd = CType(.Items(cTooltab47), ToolStripButton)
-                Me.mv_cmdBatchSectionDel = CType(.Items(cTooltab48), ToolStripButton)
-                Me.mv_lstBatchSectionList = CType(.Items(cTooltab49), ToolStripWPComboBox)
+                Me.mv_cmdAction = CType(.Items(cIndexCmdAction), ToolStripButton)
+                Me.mv_cmdBatchSectionAdd = CType(.Items(cIndexCmdBatchSectionAdd), ToolStripButton)
+                Me.mv_cmdBatchSectionDel = CType(.Items(cIndexCmdBatchSectionDel), ToolStripButton)
+                Me.mv_lstBatchSectionList = CType(.Items(cIndexLstBatchSectionList), ToolStripWPComboBox)
             End With
 
             ' Resolve the INI file, following a shortcut if there is one, and create it if missing.
@@ -139,14 +139,14 @@ Namespace Batch
             Dim sl As ShellLink
 
             strINIPath = AppFunctions.PropertyPath
-            strININame = cTooltab50
-            strLinkName = cTooltab51
+            strININame = cBatchININame
+            strLinkName = cBatchLinkName
 ExistCheck:
             If System.IO.File.Exists(strINIPath & strLinkName) Then
                 sl = New ShellLink(strINIPath & strLinkName)
                 Try
                     If System.IO.Directory.Exists(System.IO.Path.GetDirectoryName(sl.Target)) Then
-                        strININame = cTooltab54 & System.IO.Path.GetFileName(sl.Target)
+                        strININame = cPathSeparator & System.IO.Path.GetFileName(sl.Target)
                         strINIPath = System.IO.Path.GetDirectoryName(sl.Target)
                         GoTo ExistCheck
                     End If
@@ -180,7 +180,7 @@ ExistCheck:
                 .Items.AddRange(CType(Me.mv_INI.Sections(VariantType.Array Or VariantType.String), String()))
                 .Items.RemoveAt(0)
             End With
-            Call Me.LoadSectionPool(cTooltab53, False)
+            Call Me.LoadSectionPool(cStartSection, False)
 
             Me.mv_AutoCompleteExifVars = New AutoComplete
             Call Me.mv_AutoCompleteExifVars.InitExif()

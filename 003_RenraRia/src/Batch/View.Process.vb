@@ -10,7 +10,7 @@ Namespace Batch
         ''' </summary>
         Public Shared Function CreateProcessInstance(ByVal SectionName As String, ByVal Files() As RenraRia.File.FileInfo) As frmProcess
             Dim Work As New List(Of BatchListItem)
-            Dim BatchINI As New INI.FileBase(AppFunctions.PropertyPath & cTooltab50)
+            Dim BatchINI As New INI.FileBase(AppFunctions.PropertyPath & cBatchININame)
             If BatchINI.SectionExists(SectionName) Then
                 Dim Section As INI.Section = BatchINI.Item(SectionName, True)
                 For i As Integer = 0 To Section.Count - 1

@@ -198,7 +198,7 @@ Namespace Batch
                         End If
                     End With
 
-                Case mv_ToolStrip.Items(cTooltabSaveSelection).Name
+                Case mv_ToolStrip.Items(cIndexSaveSelection).Name
                     If mv_lstBatchWork.SelectedItems.Count = 0 Then Exit Sub
 
                     Using l_DLG As New SaveFileDialog
@@ -262,7 +262,7 @@ Namespace Batch
                         End If
                     End Using
 
-                Case mv_ToolStrip.Items(cTooltabLoadList).Name
+                Case mv_ToolStrip.Items(cIndexLoadList).Name
                     Dim l_File As INI.FileBase = Nothing
 
                     Using l_DLG As New OpenFileDialog

@@ -213,76 +213,76 @@ Partial Public Class View
   ' Stellen der Controls in der Registerkarte "tabBatch" des Hauptfensters (Reihenfolge, in der
   ' frmWPIPTC.InitializeComponent sie hinzufügt), der Werkzeugleiste und Namen der Batch-INI-Datei.
   ' Registerkarte: ToolStripContainer, darin der Teiler; links das TabControl, rechts die Tabelle der Arbeitsliste
-  Private Const cTooltab2 As Integer = 0
-  Private Const cTooltab3 As Integer = 0
-  Private Const cTooltab4 As Integer = 0
+  Private Const cIndexContainer As Integer = 0
+  Private Const cIndexBatchTabView As Integer = 0
+  Private Const cIndexWorkTable As Integer = 0
   ' Arbeitsliste (ihre Schrift zeigt ungespeicherte Änderungen), Löschen, Auf, Ab
-  Private Const cTooltab5 As Integer = 0
-  Private Const cTooltab6 As Integer = 0
-  Private Const cTooltab7 As Integer = 1
-  Private Const cTooltab8 As Integer = 2
-  Private Const cTooltab9 As Integer = 3
+  Private Const cIndexDirtyControl As Integer = 0
+  Private Const cIndexLstBatchWork As Integer = 0
+  Private Const cIndexCmdBatchDel As Integer = 1
+  Private Const cIndexCmdBatchUp As Integer = 2
+  Private Const cIndexCmdBatchDown As Integer = 3
   ' Übertragen: Seite, Tabelle, IPTC, Exif, IPTC-Stelle, Exif-Stelle, Richtung, Hinzufügen
-  Private Const cTooltab10 As Integer = 0
-  Private Const cTooltab11 As Integer = 0
-  Private Const cTooltab12 As Integer = 0
-  Private Const cTooltab13 As Integer = 1
-  Private Const cTooltab14 As Integer = 2
-  Private Const cTooltab15 As Integer = 3
-  Private Const cTooltab16 As Integer = 4
-  Private Const cTooltab17 As Integer = 5
+  Private Const cIndexTransferPage As Integer = 0
+  Private Const cIndexTransferTable As Integer = 0
+  Private Const cIndexLstTransferBatchIPTC As Integer = 0
+  Private Const cIndexLstTransferBatchExif As Integer = 1
+  Private Const cIndexNumIPTCArrayPos As Integer = 2
+  Private Const cIndexNumEXIFArrayPos As Integer = 3
+  Private Const cIndexCmbTransferBatchDirection As Integer = 4
+  Private Const cIndexCmdTransferBatchAdd As Integer = 5
   ' Werte setzen: Seite, Tabelle, Metadatenart, Variable, Wert, Hinzufügen, Ändern, Variablen, Copyright
-  Private Const cTooltab18 As Integer = 1
-  Private Const cTooltab19 As Integer = 0
-  Private Const cTooltab20 As Integer = 1
-  Private Const cTooltab21 As Integer = 3
-  Private Const cTooltab22 As Integer = 5
-  Private Const cTooltab23 As Integer = 8
-  Private Const cTooltab24 As Integer = 9
-  Private Const cTooltab25 As Integer = 6
-  Private Const cTooltab101 As Integer = 7
+  Private Const cIndexValueSetPage As Integer = 1
+  Private Const cIndexValueSetTable As Integer = 0
+  Private Const cIndexLstValueSetBatchMetaType As Integer = 1
+  Private Const cIndexLstValueSetBatchVariable As Integer = 3
+  Private Const cIndexTxtValueSetBatchValue As Integer = 5
+  Private Const cIndexCmdValueSetBatchAdd As Integer = 8
+  Private Const cIndexCmdValueSetBatchEdit As Integer = 9
+  Private Const cIndexCmdValueSetVariable As Integer = 6
+  Private Const cIndexBtnBatchValueSetValueCopyright As Integer = 7
   ' Ersetzen: Seite, Tabelle, Metadatenart, Variable, Suchtext, Suchwerte, Suchwert löschen, Suchwert hinzufügen,
   ' neuer Wert, Ändern, Hinzufügen, Variablen, Copyright (neuer Wert), Copyright (Suchtext)
-  Private Const cTooltab26 As Integer = 2
-  Private Const cTooltab27 As Integer = 0
-  Private Const cTooltab28 As Integer = 1
-  Private Const cTooltab29 As Integer = 3
-  Private Const cTooltab30 As Integer = 5
-  Private Const cTooltab31 As Integer = 8
-  Private Const cTooltab32 As Integer = 9
-  Private Const cTooltab33 As Integer = 7
-  Private Const cTooltab34 As Integer = 11
-  Private Const cTooltab35 As Integer = 15
-  Private Const cTooltab36 As Integer = 14
-  Private Const cTooltab37 As Integer = 13
-  Private Const cTooltab81 As Integer = 12
-  Private Const cTooltab106 As Integer = 6
+  Private Const cIndexReplacePage As Integer = 2
+  Private Const cIndexReplaceTable As Integer = 0
+  Private Const cIndexLstBatchReplaceMetaType As Integer = 1
+  Private Const cIndexLstBatchReplaceVariable As Integer = 3
+  Private Const cIndexTxtBatchReplaceSearchValue As Integer = 5
+  Private Const cIndexLstBatchReplaceSearchValue As Integer = 8
+  Private Const cIndexCmdBatchReplaceSearchValueDel As Integer = 9
+  Private Const cIndexCmdBatchReplaceSearchValueAdd As Integer = 7
+  Private Const cIndexTxtBatchReplaceNewValue As Integer = 11
+  Private Const cIndexCmdBatchReplaceEdit As Integer = 15
+  Private Const cIndexCmdBatchReplaceAdd As Integer = 14
+  Private Const cIndexCmdBatchReplaceVariable As Integer = 13
+  Private Const cIndexBtnBatchReplaceValueCopyright As Integer = 12
+  Private Const cIndexBtnBatchReplaceSearchCopyright As Integer = 6
   ' XMP: Seite, Tabelle, Variable, Aktion, Hinzufügen, Ändern
-  Private Const cTooltab38 As Integer = 3
-  Private Const cTooltab39 As Integer = 0
-  Private Const cTooltab40 As Integer = 3
-  Private Const cTooltab41 As Integer = 1
-  Private Const cTooltab42 As Integer = 4
-  Private Const cTooltab43 As Integer = 5
+  Private Const cIndexXMPPage As Integer = 3
+  Private Const cIndexXMPTable As Integer = 0
+  Private Const cIndexLstBatchXMPActionVariable As Integer = 3
+  Private Const cIndexLstBatchXMPActionType As Integer = 1
+  Private Const cIndexCmdBatchXMPActionAdd As Integer = 4
+  Private Const cIndexCmdBatchXMPActionEdit As Integer = 5
   ' Sonstiges: Seite, Tabelle, Aktion, Wert, Hinzufügen, Ändern
-  Private Const cTooltab82 As Integer = 4
-  Private Const cTooltab83 As Integer = 0
-  Private Const cTooltab84 As Integer = 1
-  Private Const cTooltab85 As Integer = 3
-  Private Const cTooltab86 As Integer = 4
-  Private Const cTooltab87 As Integer = 5
+  Private Const cIndexMiscPage As Integer = 4
+  Private Const cIndexMiscTable As Integer = 0
+  Private Const cIndexLstBatchMiscAction As Integer = 1
+  Private Const cIndexTxtBatchMiscValue As Integer = 3
+  Private Const cIndexBtnBatchMiscAdd As Integer = 4
+  Private Const cIndexBtnBatchMiscEdit As Integer = 5
   ' Werkzeugleiste: Start, Liste der gespeicherten Arbeitslisten, Speichern, Löschen, Auswahl speichern, Liste laden
-  Private Const cTooltab52 As Integer = 0
-  Private Const cTooltab49 As Integer = 2
-  Private Const cTooltab47 As Integer = 3
-  Private Const cTooltab48 As Integer = 4
-  Private Const cTooltabSaveSelection As Integer = 6
-  Private Const cTooltabLoadList As Integer = 7
+  Private Const cIndexCmdAction As Integer = 0
+  Private Const cIndexLstBatchSectionList As Integer = 2
+  Private Const cIndexCmdBatchSectionAdd As Integer = 3
+  Private Const cIndexCmdBatchSectionDel As Integer = 4
+  Private Const cIndexSaveSelection As Integer = 6
+  Private Const cIndexLoadList As Integer = 7
   ' Batch-INI-Datei im Eigenschaftenverzeichnis, Verknüpfung auf eine andere Stelle, Trenner, beim Start geladene Liste
-  Private Const cTooltab50 As String = "Batch.ini"
-  Private Const cTooltab51 As String = "Batch.ini.lnk"
-  Private Shared ReadOnly cTooltab54 As String = System.IO.Path.DirectorySeparatorChar
-  Private Const cTooltab53 As String = ""
+  Private Const cBatchININame As String = "Batch.ini"
+  Private Const cBatchLinkName As String = "Batch.ini.lnk"
+  Private Shared ReadOnly cPathSeparator As String = System.IO.Path.DirectorySeparatorChar
+  Private Const cStartSection As String = ""
 #End Region ' Control indexes
 
 
