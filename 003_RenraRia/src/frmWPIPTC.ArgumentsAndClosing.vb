@@ -84,9 +84,9 @@ Partial Public Class frmWPIPTC
             For i As Integer = 0 To InputArguments.Count - 1
                 If InputArguments(i).StartsWith(".") Then
                     Dim Param As String = InputArguments(i)
-                    Dim B As String = Param.ToLower
+                    Dim LowerParam As String = Param.ToLower
 
-                    If B.StartsWith(".poi:") Then
+                    If LowerParam.StartsWith(".poi:") Then
                         Dim HdlParam As String = Param.Substring(11)
                         Dim PopParam As String = ""
 
@@ -159,10 +159,10 @@ Partial Public Class frmWPIPTC
     Private Function FilterPatternArguments(ByVal Files As String(), ByVal Pattern As Thumbnail.View.PatternInfo()) As String()
         Dim i As Integer = -1
         Dim Filter As New List(Of String)
-        Dim C As String = Thumbnail.View.GenerateTestPattern(Pattern)
+        Dim TestPatternText As String = Thumbnail.View.GenerateTestPattern(Pattern)
 
         For i = 0 To Files.GetUpperBound(0)
-            If Thumbnail.View.TestPattern(Files(i), C) Then
+            If Thumbnail.View.TestPattern(Files(i), TestPatternText) Then
                 Filter.Add(Files(i))
             End If
         Next

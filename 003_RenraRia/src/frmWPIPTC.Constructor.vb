@@ -200,12 +200,12 @@ Partial Public Class frmWPIPTC
             With My.CommandLine.AlternativeCommandLine
                 If .Count > 0 Then
                     Dim sPar As String = .Item(0)
-                    Dim i As String = sPar.ToLower
+                    Dim sSwitch As String = sPar.ToLower
                     If sPar.Contains(":") Then
-                        i = i.Substring(0, i.IndexOf(":"c))
+                        sSwitch = sSwitch.Substring(0, sSwitch.IndexOf(":"c))
                     End If
 
-                    Select Case i
+                    Select Case sSwitch
                         ' Protokollaufzeichnung starten
                         Case "-5"
                             AppFunctions.ProtocolSwitch(True)
@@ -241,7 +241,7 @@ Partial Public Class frmWPIPTC
                             ' Automatische IPTC-Daten Abarbeitung
                         Case "-6"
                             Dim sSection As String
-                            If sPar.Length = i.Length Then
+                            If sPar.Length = sSwitch.Length Then
                                 sSection = ""
                             Else
                                 sSection = sPar.Substring(sPar.IndexOf(":"c) + 1)
