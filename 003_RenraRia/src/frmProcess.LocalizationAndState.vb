@@ -221,14 +221,14 @@ Partial Public Class frmProcess
                             TranslateString2Exif(tagTIFF, .EXIF, String.Join(vbLf, newValues))
                         End If
                     Case Batch.Direction.ToIPTC
-                        Dim t As String = TranslateExif2String(tagTIFF, .EXIF, -1)
-                        If t Is Nothing Then Exit Sub
-                        If t.Contains(";") Then
-                            Me.AddToStringArray(newValues, t.Split(";"c))
-                        ElseIf t.Contains(",") Then
-                            Me.AddToStringArray(newValues, t.Split(","c))
+                        Dim ExifText As String = TranslateExif2String(tagTIFF, .EXIF, -1)
+                        If ExifText Is Nothing Then Exit Sub
+                        If ExifText.Contains(";") Then
+                            Me.AddToStringArray(newValues, ExifText.Split(";"c))
+                        ElseIf ExifText.Contains(",") Then
+                            Me.AddToStringArray(newValues, ExifText.Split(","c))
                         Else
-                            Me.AddToStringArray(newValues, {t})
+                            Me.AddToStringArray(newValues, {ExifText})
                         End If
                 End Select
             End With

@@ -12,8 +12,8 @@ Partial Public Class frmProcess
         Select Case Compare
             Case CompareMethod.Binary
                 For i As Integer = 0 To value.Length - 1
-                    Dim t As String = value.Substring(i, 1)
-                    If allowedChars.Contains(t) Then sb.Append(t)
+                    Dim character As String = value.Substring(i, 1)
+                    If allowedChars.Contains(character) Then sb.Append(character)
                 Next
             Case CompareMethod.Text
                 Dim act As String = allowedChars.ToLower
