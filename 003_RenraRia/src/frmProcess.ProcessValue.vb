@@ -13,9 +13,9 @@ Partial Public Class frmProcess
     ''' Expands the template for one batch value set and writes the result to the EXIF or IPTC field
     ''' it names, replacing the placeholder with that field's current value.
     ''' </summary>
-    Private Overloads Sub ProcessValue(ByVal IPTCObj As IPTC, ByVal Tiff As Tiff, ByVal vs As Batch.ValueSet, ByVal pi As String)
+    Private Overloads Sub ProcessValue(ByVal IPTCObj As IPTC, ByVal Tiff As Tiff, ByVal vs As Batch.ValueSet, ByVal FilePath As String)
 
-        Dim Value As String = ReplaceTagVars(vs.Value, Tiff, Nothing, pi)
+        Dim Value As String = ReplaceTagVars(vs.Value, Tiff, Nothing, FilePath)
 
         ' Only a template that contains the placeholder reads the current value; any other result
         ' is written as it stands.
@@ -86,9 +86,9 @@ Partial Public Class frmProcess
     ''' <summary>
     ''' EXIF-only form, where Bits names the tag.
     ''' </summary>
-    Private Overloads Sub ProcessValue(ByVal Tiff As Tiff, ByVal Bits As String, ByVal Value As String, ByVal pi As String)
+    Private Overloads Sub ProcessValue(ByVal Tiff As Tiff, ByVal Bits As String, ByVal Value As String, ByVal FilePath As String)
 
-        Dim vName As String = ReplaceTagVars(Value, Tiff, Nothing, pi)
+        Dim vName As String = ReplaceTagVars(Value, Tiff, Nothing, FilePath)
 
         If vName.Contains(UnknownValue) Then
             Select Case vName
@@ -120,9 +120,9 @@ Partial Public Class frmProcess
     ''' <summary>
     ''' IPTC form, where Bits names the field and list values are extended.
     ''' </summary>
-    Private Overloads Sub ProcessIPTCValue(ByVal IPTCObj As IPTC, ByVal Tiff As Tiff, ByVal Bits As String, ByVal Value As String, ByVal pi As String)
+    Private Overloads Sub ProcessIPTCValue(ByVal IPTCObj As IPTC, ByVal Tiff As Tiff, ByVal Bits As String, ByVal Value As String, ByVal FilePath As String)
 
-        Dim vName As String = ReplaceTagVars(Value, Tiff, Nothing, pi)
+        Dim vName As String = ReplaceTagVars(Value, Tiff, Nothing, FilePath)
 
         If vName.Contains(UnknownValue) Then
             Select Case vName
