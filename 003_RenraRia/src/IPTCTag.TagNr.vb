@@ -1,10 +1,10 @@
 Partial Public Class IPTCTag
     Implements RenraRia.Localization.ILocalizationResource
 
-    Public Shared Function TagNr(h As String) As Byte()
+    Public Shared Function TagNr(Name As String) As Byte()
         Dim result() As Byte = {}
-        If String.IsNullOrEmpty(h) Then Return result
-        Select Case h.ToLower
+        If String.IsNullOrEmpty(Name) Then Return result
+        Select Case Name.ToLower
             Case "ariffversion"
                 Return {1, 0}
             Case "rectype"
