@@ -171,8 +171,8 @@ Public MustInherit Class Bruch
 
 #Region "Operators"
 #Region "Class"
-    Public Shared Function TryParse(ByVal Value As String, ByRef h As Bruch, Optional ByVal Type As FractionType = FractionType.Empty) As Boolean
-        h = Nothing
+    Public Shared Function TryParse(ByVal Value As String, ByRef Result As Bruch, Optional ByVal Type As FractionType = FractionType.Empty) As Boolean
+        Result = Nothing
         If String.IsNullOrEmpty(Value) Then Return False
         Dim a As Double
         If Value.Contains(Delimiter) = True Then
@@ -184,10 +184,10 @@ Public MustInherit Class Bruch
                     Dim bType As Integer = Math.Sign(v(0)) * Math.Sign(v(1))
 
                     If Type = FractionType.SRATIONAL OrElse (Type = FractionType.Empty AndAlso bType < 0) Then
-                        h = New Bruch_INT(v(0), v(1))
+                        Result = New Bruch_INT(v(0), v(1))
                         Return True
                     ElseIf bType >= 0 Then
-                        h = New Bruch_UINT(Math.Abs(v(0)), Math.Abs(v(1)))
+                        Result = New Bruch_UINT(Math.Abs(v(0)), Math.Abs(v(1)))
                         Return True
                     End If
                     Return False
@@ -203,10 +203,10 @@ Public MustInherit Class Bruch
                 a = Val(Value.Replace(",", "."))
 
                 If Type = FractionType.SRATIONAL OrElse (Type = FractionType.Empty AndAlso a < 0) Then
-                    h = New Bruch_INT(a)
+                    Result = New Bruch_INT(a)
                     Return True
                 Else
-                    h = New Bruch_UINT(Math.Abs(a))
+                    Result = New Bruch_UINT(Math.Abs(a))
                     Return True
                 End If
             Catch
@@ -216,8 +216,8 @@ Public MustInherit Class Bruch
             Return False
         End If
     End Function
-    Public Shared Function TryParse(ByVal Value As String, ByRef h As Bruch_UINT) As Boolean
-        h = Nothing
+    Public Shared Function TryParse(ByVal Value As String, ByRef Result As Bruch_UINT) As Boolean
+        Result = Nothing
         If String.IsNullOrEmpty(Value) Then Return False
         Dim a As Double
         If Value.Contains(Delimiter) = True Then
@@ -229,7 +229,7 @@ Public MustInherit Class Bruch
                     Dim bType As Integer = Math.Sign(v(0)) * Math.Sign(v(1))
 
                     If bType >= 0 Then
-                        h = New Bruch_UINT(Math.Abs(v(0)), Math.Abs(v(1)))
+                        Result = New Bruch_UINT(Math.Abs(v(0)), Math.Abs(v(1)))
                         Return True
                     Else
                         Return False
@@ -245,7 +245,7 @@ Public MustInherit Class Bruch
             Try
                 a = Val(Value.Replace(",", "."))
 
-                If a >= 0 Then h = New Bruch_UINT(a) : Return True
+                If a >= 0 Then Result = New Bruch_UINT(a) : Return True
                 Return False
             Catch
                 Return False
@@ -254,8 +254,8 @@ Public MustInherit Class Bruch
             Return False
         End If
     End Function
-    Public Shared Function TryParse(ByVal Value As String, ByRef h As Bruch_INT) As Boolean
-        h = Nothing
+    Public Shared Function TryParse(ByVal Value As String, ByRef Result As Bruch_INT) As Boolean
+        Result = Nothing
         If String.IsNullOrEmpty(Value) Then Return False
         Dim a As Double
         If Value.Contains(Delimiter) = True Then
@@ -266,7 +266,7 @@ Public MustInherit Class Bruch
                     Dim v(1) As Long : v(0) = CLng(splittbl(0)) : v(1) = CLng(splittbl(1))
                     Dim bType As Integer = Math.Sign(v(0)) * Math.Sign(v(1))
 
-                    h = New Bruch_INT(v(0), v(1))
+                    Result = New Bruch_INT(v(0), v(1))
                     Return True
                 Else
                     Return False
@@ -279,7 +279,7 @@ Public MustInherit Class Bruch
             Try
                 a = Val(Value.Replace(",", "."))
 
-                h = New Bruch_INT(a)
+                Result = New Bruch_INT(a)
                 Return True
             Catch
                 Return False
@@ -291,84 +291,84 @@ Public MustInherit Class Bruch
 #End Region
 
 #Region "Object"
-    Public Shared Function TryParse(ByVal Value As Object, ByRef h As Bruch_UINT) As Boolean
+    Public Shared Function TryParse(ByVal Value As Object, ByRef Result As Bruch_UINT) As Boolean
         Try
             If Value Is Nothing Then Return False
-            If TypeOf Value Is Bruch_UINT Then h = Value : Return True
+            If TypeOf Value Is Bruch_UINT Then Result = Value : Return True
             If TypeOf Value Is Bruch_INT Then
                 Try
-                    h = CType(Value, Bruch_INT) : Return True
+                    Result = CType(Value, Bruch_INT) : Return True
                 Catch ex As Exception
                     Return False
                 End Try
             End If
-            If TypeOf Value Is String Then Return TryParse(CStr(Value), h)
+            If TypeOf Value Is String Then Return TryParse(CStr(Value), Result)
             If TypeOf Value Is Double Then
                 If DirectCast(Value, Double) < 0 Then Throw New InvalidCastException("Value is signed")
-                h = FromDouble(DirectCast(Value, Double), FractionType.RATIONAL) : Return True
+                Result = FromDouble(DirectCast(Value, Double), FractionType.RATIONAL) : Return True
             End If
-            If TypeOf Value Is UInteger Then h = New Bruch_UINT(DirectCast(Value, UInteger), 1UI) : Return True
+            If TypeOf Value Is UInteger Then Result = New Bruch_UINT(DirectCast(Value, UInteger), 1UI) : Return True
             If TypeOf Value Is Integer Then
                 If DirectCast(Value, Integer) < 0 Then Throw New InvalidCastException("Value is signe")
-                h = New Bruch_UINT(CUInt(Value), 1UI) : Return True
+                Result = New Bruch_UINT(CUInt(Value), 1UI) : Return True
             End If
             If (TypeOf Value Is Short OrElse TypeOf Value Is UShort OrElse TypeOf Value Is Byte OrElse TypeOf Value Is SByte OrElse TypeOf Value Is Long OrElse TypeOf Value Is ULong) Then
                 If CLng(Value) < 0L Then Throw New InvalidCastException("Value is signed")
-                h = New Bruch_UINT(CUInt(Value), 1UI) : Return True
+                Result = New Bruch_UINT(CUInt(Value), 1UI) : Return True
             End If
             If TypeOf Value Is Decimal Then
                 If CDbl(Value) < 0 Then Throw New InvalidCastException("Value is signed")
-                h = FromDouble(CDbl(Value), FractionType.RATIONAL) : Return True
+                Result = FromDouble(CDbl(Value), FractionType.RATIONAL) : Return True
             End If
             If TypeOf Value Is Latitude Then
                 Dim tmp As Latitude = CType(Value, Latitude)
-                h = FromDouble(Math.Abs(CType(Value, Latitude).toDouble), FractionType.RATIONAL) : Return True
+                Result = FromDouble(Math.Abs(CType(Value, Latitude).toDouble), FractionType.RATIONAL) : Return True
             End If
             If TypeOf Value Is Longitude Then
                 Dim tmp As Longitude = CType(Value, Longitude)
-                h = FromDouble(Math.Abs(CType(Value, Longitude).toDouble), FractionType.RATIONAL) : Return True
+                Result = FromDouble(Math.Abs(CType(Value, Longitude).toDouble), FractionType.RATIONAL) : Return True
             End If
             Return False
         Catch
             Return False
         End Try
     End Function
-    Public Shared Function TryParse(ByVal Value As Object, ByRef h As Bruch_INT) As Boolean
+    Public Shared Function TryParse(ByVal Value As Object, ByRef Result As Bruch_INT) As Boolean
         Try
             If Value Is Nothing Then Return False
-            If TypeOf Value Is Bruch_INT Then h = Value : Return True
+            If TypeOf Value Is Bruch_INT Then Result = Value : Return True
             If TypeOf Value Is Bruch_UINT Then
                 Try
-                    h = CType(Value, Bruch_UINT) : Return True
+                    Result = CType(Value, Bruch_UINT) : Return True
                 Catch ex As Exception
                     Return False
                 End Try
             End If
-            If TypeOf Value Is String Then Return TryParse(CStr(Value), h)
+            If TypeOf Value Is String Then Return TryParse(CStr(Value), Result)
             If TypeOf Value Is Double Then
                 If DirectCast(Value, Double) < 0 Then Throw New InvalidCastException("Value is signed")
-                h = FromDouble(DirectCast(Value, Double), FractionType.SRATIONAL) : Return True
+                Result = FromDouble(DirectCast(Value, Double), FractionType.SRATIONAL) : Return True
             End If
-            If TypeOf Value Is UInteger Then h = New Bruch_INT(CInt(Value), 1) : Return True
+            If TypeOf Value Is UInteger Then Result = New Bruch_INT(CInt(Value), 1) : Return True
             If TypeOf Value Is Integer Then
                 If DirectCast(Value, Integer) < 0 Then Throw New InvalidCastException("Value is signe")
-                h = New Bruch_INT(DirectCast(Value, Integer), 1) : Return True
+                Result = New Bruch_INT(DirectCast(Value, Integer), 1) : Return True
             End If
             If (TypeOf Value Is Short OrElse TypeOf Value Is UShort OrElse TypeOf Value Is Byte OrElse TypeOf Value Is SByte OrElse TypeOf Value Is Long OrElse TypeOf Value Is ULong) Then
                 If CLng(Value) < 0L Then Throw New InvalidCastException("Value is signed")
-                h = New Bruch_INT(CInt(Value), 1) : Return True
+                Result = New Bruch_INT(CInt(Value), 1) : Return True
             End If
             If TypeOf Value Is Decimal Then
                 If CDbl(Value) < 0 Then Throw New InvalidCastException("Value is signed")
-                h = FromDouble(CDbl(Value), FractionType.SRATIONAL) : Return True
+                Result = FromDouble(CDbl(Value), FractionType.SRATIONAL) : Return True
             End If
             If TypeOf Value Is Latitude Then
                 Dim Buffer As Latitude = CType(Value, Latitude)
-                h = FromDouble(CType(Buffer, Latitude).toDouble, FractionType.SRATIONAL) : Return True
+                Result = FromDouble(CType(Buffer, Latitude).toDouble, FractionType.SRATIONAL) : Return True
             End If
             If TypeOf Value Is Longitude Then
                 Dim Buffer As Longitude = CType(Value, Longitude)
-                h = FromDouble(CType(Buffer, Longitude).toDouble, FractionType.SRATIONAL) : Return True
+                Result = FromDouble(CType(Buffer, Longitude).toDouble, FractionType.SRATIONAL) : Return True
             End If
             Return False
         Catch
@@ -391,7 +391,7 @@ Public MustInherit Class Bruch
     ''' <exception cref="ArgumentException"><paramref name="Value"/> ist leer oder nicht gültig für die Konvertierung in einen Bruch.</exception>
     Public Shared Function Parse(ByVal Value As String, Optional ByVal Type As FractionType = FractionType.Empty) As Bruch
         If String.IsNullOrEmpty(Value) Then Throw New ArgumentException("Value cannot be Nothing or empty", NameOf(Value))
-        Dim h As Bruch
+        Dim Result As Bruch
         If Value.Contains(Delimiter) = True Then
             Dim splittbl() As String = Value.Split(Delimiter, 2)
 
@@ -401,9 +401,9 @@ Public MustInherit Class Bruch
                     Dim bType As Integer = Math.Sign(v(0)) * Math.Sign(v(1))
 
                     If Type = FractionType.SRATIONAL OrElse (Type = FractionType.Empty AndAlso bType < 0) Then
-                        h = New Bruch_INT(v(0), v(1))
+                        Result = New Bruch_INT(v(0), v(1))
                     ElseIf bType >= 0 Then
-                        h = New Bruch_UINT(Math.Abs(v(0)), Math.Abs(v(1)))
+                        Result = New Bruch_UINT(Math.Abs(v(0)), Math.Abs(v(1)))
                     Else
                         Throw New ArgumentException("Value ist not parseable: " & Value, NameOf(Value))
                     End If
@@ -419,9 +419,9 @@ Public MustInherit Class Bruch
                 a = Val(Value.Replace(",", "."))
 
                 If Type = FractionType.SRATIONAL OrElse (Type = FractionType.Empty AndAlso a < 0) Then
-                    h = New Bruch_INT(a)
+                    Result = New Bruch_INT(a)
                 Else
-                    h = New Bruch_UINT(Math.Abs(a))
+                    Result = New Bruch_UINT(Math.Abs(a))
                 End If
             Catch ex As Exception
                 Throw New ArgumentException("Value ist not parseable: " & Value, NameOf(Value), ex)
@@ -430,7 +430,7 @@ Public MustInherit Class Bruch
             Throw New ArgumentException("Value ist not parseable: " & Value, NameOf(Value))
         End If
 
-        Return h
+        Return Result
     End Function
 
     ''' <summary>

@@ -19,19 +19,19 @@ Namespace RenraRia.Types
         ''' <summary>
         ''' Преобразует числа в градусы, минуты и, необязательно, секунды
         ''' </summary>
-        ''' <param name="h">Градусы</param>
-        ''' <param name="m">Минуты</param>
-        ''' <param name="q">Секунды</param>
-        ''' <param name="t">Символ сферы: С (север) или Ю (юг)</param>
-        Public Sub New(h As Integer, m As Integer, Optional q As Integer = 0, Optional t As String = "")
-            Dim s As Integer = Math.Sign(h)
-            _Degrees = Math.Abs(h Mod 90) + Math.Abs(m) / 60 + Math.Abs(q) / 3600
+        ''' <param name="Degrees">Градусы</param>
+        ''' <param name="Minutes">Минуты</param>
+        ''' <param name="Seconds">Секунды</param>
+        ''' <param name="Sphere">Символ сферы: С (север) или Ю (юг)</param>
+        Public Sub New(Degrees As Integer, Minutes As Integer, Optional Seconds As Integer = 0, Optional Sphere As String = "")
+            Dim s As Integer = Math.Sign(Degrees)
+            _Degrees = Math.Abs(Degrees Mod 90) + Math.Abs(Minutes) / 60 + Math.Abs(Seconds) / 3600
 
             If s < 0 Then
                 _Degrees = -_Degrees
             End If
 
-            Dim c As String = Left(Trim(t), 1)
+            Dim c As String = Left(Trim(Sphere), 1)
             Select Case c
                 Case ChrW(1070) ' Юг ("Ю")
                     With Me
@@ -48,19 +48,19 @@ Namespace RenraRia.Types
         ''' <summary>
         ''' Добавляет параметр как десятичную долю секунды
         ''' </summary>
-        ''' <param name="h">Градусы</param>
-        ''' <param name="m">Минуты</param>
-        ''' <param name="q">Секунды</param>
-        ''' <param name="t">Символ сферы: С (север) или Ю (юг)</param>
-        Public Sub New(h As Integer, m As Integer, q As Double, Optional t As String = "")
-            Dim s As Integer = Math.Sign(h)
-            _Degrees = Math.Abs(h Mod 90) + Math.Abs(m) / 60 + Math.Abs(q) / 3600
+        ''' <param name="Degrees">Градусы</param>
+        ''' <param name="Minutes">Минуты</param>
+        ''' <param name="Seconds">Секунды</param>
+        ''' <param name="Sphere">Символ сферы: С (север) или Ю (юг)</param>
+        Public Sub New(Degrees As Integer, Minutes As Integer, Seconds As Double, Optional Sphere As String = "")
+            Dim s As Integer = Math.Sign(Degrees)
+            _Degrees = Math.Abs(Degrees Mod 90) + Math.Abs(Minutes) / 60 + Math.Abs(Seconds) / 3600
 
             If s < 0 Then
                 _Degrees = -_Degrees
             End If
 
-            Dim c As String = Left(Trim(t), 1)
+            Dim c As String = Left(Trim(Sphere), 1)
             Select Case c
                 Case ChrW(1070) ' Юг ("Ю")
                     With Me
@@ -77,18 +77,18 @@ Namespace RenraRia.Types
         ''' <summary>
         ''' Преобразует числа в градусы и минуты
         ''' </summary>
-        ''' <param name="h">Градусы</param>
-        ''' <param name="m">Минуты</param>
-        ''' <param name="q">Символ сферы: С (север) или Ю (юг)</param>
-        Public Sub New(h As Integer, m As Double, Optional q As String = "")
-            Dim s As Integer = Math.Sign(h)
-            _Degrees = Math.Abs(h Mod 90) + Math.Abs(m) / 60
+        ''' <param name="Degrees">Градусы</param>
+        ''' <param name="Minutes">Минуты</param>
+        ''' <param name="Sphere">Символ сферы: С (север) или Ю (юг)</param>
+        Public Sub New(Degrees As Integer, Minutes As Double, Optional Sphere As String = "")
+            Dim s As Integer = Math.Sign(Degrees)
+            _Degrees = Math.Abs(Degrees Mod 90) + Math.Abs(Minutes) / 60
 
             If s < 0 Then
                 _Degrees = -_Degrees
             End If
 
-            Dim c As String = Left(Trim(q), 1)
+            Dim c As String = Left(Trim(Sphere), 1)
             Select Case c
                 Case ChrW(1070) ' Юг ("Ю")
                     With Me
@@ -105,25 +105,25 @@ Namespace RenraRia.Types
         ''' <summary>
         ''' Добавляет дробный параметр (десятичный градус)
         ''' </summary>
-        ''' <param name="h">Градусы</param>
-        Public Sub New(h As Double)
-            _Degrees = h Mod 90
+        ''' <param name="Degrees">Градусы</param>
+        Public Sub New(Degrees As Double)
+            _Degrees = Degrees Mod 90
         End Sub
 
         ''' <summary>
         ''' Добавляет дробный параметр (десятичный градус) и символ сферы
         ''' </summary>
-        ''' <param name="h">Градусы</param>
-        ''' <param name="m">Sphere</param>
+        ''' <param name="Degrees">Градусы</param>
+        ''' <param name="Sphere">Sphere</param>
         ''' <remarks>
         ''' Символ сферы может быть окружён пробелами, табуляциями, запятыми и точками с запятой.
         ''' </remarks>
-        Public Sub New(h As Double, m As String)
-            _Degrees = h Mod 90
-            If Not String.IsNullOrEmpty(m) Then
-                m = m.Trim(Chr(32), Chr(9), Chr(44), Chr(59))
-                If Not String.IsNullOrEmpty(m) Then
-                    Dim c As String = m.Substring(0, 1).ToUpper()
+        Public Sub New(Degrees As Double, Sphere As String)
+            _Degrees = Degrees Mod 90
+            If Not String.IsNullOrEmpty(Sphere) Then
+                Sphere = Sphere.Trim(Chr(32), Chr(9), Chr(44), Chr(59))
+                If Not String.IsNullOrEmpty(Sphere) Then
+                    Dim c As String = Sphere.Substring(0, 1).ToUpper()
                     Select Case c
                         Case ChrW(1070) ' Юг ("Ю")
                             _Degrees = -Math.Abs(_Degrees)
@@ -143,16 +143,16 @@ Namespace RenraRia.Types
             End Get
             Set
                 Dim s As Integer
-                Dim h As Integer
+                Dim d As Integer
                 Dim m As Integer
-                Dim q As Double
-                Call Split(value, h, m, q, s)
+                Dim sec As Double
+                Call Split(value, d, m, sec, s)
 
                 If value <> 0 Then
                     s = Math.Sign(value)
                 End If
                 With Me
-                    ._Degrees = Join(value Mod 90, m, q, s)
+                    ._Degrees = Join(value Mod 90, m, sec, s)
                 End With
             End Set
         End Property
@@ -204,24 +204,24 @@ Namespace RenraRia.Types
             End Get
         End Property
 
-        Public Shared Widening Operator CType(h As Double) As Latitude
-            Return New Latitude(h)
+        Public Shared Widening Operator CType(Value As Double) As Latitude
+            Return New Latitude(Value)
         End Operator
 
-        Public Shared Operator =(h As Latitude, m As Latitude) As Boolean
-            Return (h.toDouble = m.toDouble)
+        Public Shared Operator =(value1 As Latitude, value2 As Latitude) As Boolean
+            Return (value1.toDouble = value2.toDouble)
         End Operator
 
-        Public Shared Operator <>(h As Latitude, m As Latitude) As Boolean
-            Return (h.toDouble <> m.toDouble)
+        Public Shared Operator <>(value1 As Latitude, value2 As Latitude) As Boolean
+            Return (value1.toDouble <> value2.toDouble)
         End Operator
 
-        Public Shared Operator <(h As Latitude, m As Latitude) As Boolean
-            Return (h.toDouble < m.toDouble)
+        Public Shared Operator <(value1 As Latitude, value2 As Latitude) As Boolean
+            Return (value1.toDouble < value2.toDouble)
         End Operator
 
-        Public Shared Operator >(h As Latitude, m As Latitude) As Boolean
-            Return (h.toDouble > m.toDouble)
+        Public Shared Operator >(value1 As Latitude, value2 As Latitude) As Boolean
+            Return (value1.toDouble > value2.toDouble)
         End Operator
     End Class
     ''' <summary>
@@ -241,19 +241,19 @@ Namespace RenraRia.Types
         ''' <summary>
         ''' Преобразует числа в градусы, минуты и, необязательно, секунды
         ''' </summary>
-        ''' <param name="h">Градусы</param>
-        ''' <param name="m">Минуты</param>
-        ''' <param name="q">Секунды</param>
-        ''' <param name="t">Символ сферы: З (запад) или В (восток)</param>
-        Public Sub New(h As Integer, m As Integer, Optional q As Integer = 0, Optional t As String = "")
-            Dim s As Integer = Math.Sign(h)
-            _Degrees = Math.Abs(h Mod 180) + Math.Abs(m) / 60 + Math.Abs(q) / 3600
+        ''' <param name="Degrees">Градусы</param>
+        ''' <param name="Minutes">Минуты</param>
+        ''' <param name="Seconds">Секунды</param>
+        ''' <param name="Sphere">Символ сферы: З (запад) или В (восток)</param>
+        Public Sub New(Degrees As Integer, Minutes As Integer, Optional Seconds As Integer = 0, Optional Sphere As String = "")
+            Dim s As Integer = Math.Sign(Degrees)
+            _Degrees = Math.Abs(Degrees Mod 180) + Math.Abs(Minutes) / 60 + Math.Abs(Seconds) / 3600
 
             If s < 0 Then
                 _Degrees = -_Degrees
             End If
 
-            Dim c As String = Left(Trim(t), 1)
+            Dim c As String = Left(Trim(Sphere), 1)
             Select Case c
                 Case ChrW(1047) ' Запад ("З")
                     With Me
@@ -268,19 +268,19 @@ Namespace RenraRia.Types
         ''' <summary>
         ''' Добавляет параметр как десятичную долю секунды
         ''' </summary>
-        ''' <param name="h">Градусы</param>
-        ''' <param name="m">Минуты</param>
-        ''' <param name="q">Секунды</param>
-        ''' <param name="t">Символ сферы: З (запад) или В (восток)</param>
-        Public Sub New(h As Integer, m As Integer, q As Double, Optional t As String = "")
-            Dim s As Integer = Math.Sign(h)
-            _Degrees = Math.Abs(h Mod 180) + Math.Abs(m) / 60 + Math.Abs(q) / 3600
+        ''' <param name="Degrees">Градусы</param>
+        ''' <param name="Minutes">Минуты</param>
+        ''' <param name="Seconds">Секунды</param>
+        ''' <param name="Sphere">Символ сферы: З (запад) или В (восток)</param>
+        Public Sub New(Degrees As Integer, Minutes As Integer, Seconds As Double, Optional Sphere As String = "")
+            Dim s As Integer = Math.Sign(Degrees)
+            _Degrees = Math.Abs(Degrees Mod 180) + Math.Abs(Minutes) / 60 + Math.Abs(Seconds) / 3600
 
             If s < 0 Then
                 _Degrees = -_Degrees
             End If
 
-            Dim c As String = Left(Trim(t), 1)
+            Dim c As String = Left(Trim(Sphere), 1)
             Select Case c
                 Case ChrW(1047) ' Запад ("З")
                     With Me
@@ -295,18 +295,18 @@ Namespace RenraRia.Types
         ''' <summary>
         ''' Преобразует числа в градусы и минуты
         ''' </summary>
-        ''' <param name="h">Градусы</param>
-        ''' <param name="m">Минуты</param>
-        ''' <param name="q">Символ сферы: З (запад) или В (восток)</param>
-        Public Sub New(h As Integer, m As Double, Optional q As String = "")
-            Dim s As Integer = Math.Sign(h)
-            _Degrees = Math.Abs(h Mod 180) + Math.Abs(m) / 60
+        ''' <param name="Degrees">Градусы</param>
+        ''' <param name="Minutes">Минуты</param>
+        ''' <param name="Sphere">Символ сферы: З (запад) или В (восток)</param>
+        Public Sub New(Degrees As Integer, Minutes As Double, Optional Sphere As String = "")
+            Dim s As Integer = Math.Sign(Degrees)
+            _Degrees = Math.Abs(Degrees Mod 180) + Math.Abs(Minutes) / 60
 
             If s < 0 Then
                 _Degrees = -_Degrees
             End If
 
-            Dim c As String = Left(Trim(q), 1)
+            Dim c As String = Left(Trim(Sphere), 1)
             Select Case c
                 Case ChrW(1047) ' Запад ("З")
                     With Me
@@ -321,25 +321,25 @@ Namespace RenraRia.Types
         ''' <summary>
         ''' Добавляет дробный параметр (десятичный градус)
         ''' </summary>
-        ''' <param name="h">Градусы</param>
-        Public Sub New(h As Double)
-            _Degrees = h Mod 180
+        ''' <param name="Degrees">Градусы</param>
+        Public Sub New(Degrees As Double)
+            _Degrees = Degrees Mod 180
         End Sub
 
         ''' <summary>
         ''' Добавляет дробный параметр (десятичный градус) и символ сферы
         ''' </summary>
-        ''' <param name="h">Градусы</param>
-        ''' <param name="m">Sphere</param>
+        ''' <param name="Degrees">Градусы</param>
+        ''' <param name="Sphere">Sphere</param>
         ''' <remarks>
         ''' Символ сферы может быть окружён пробелами, табуляциями, запятыми и точками с запятой.
         ''' </remarks>
-        Public Sub New(h As Double, m As String)
-            _Degrees = h Mod 180
-            If Not String.IsNullOrEmpty(m) Then
-                m = m.Trim(Chr(32), Chr(9), Chr(44), Chr(59))
-                If Not String.IsNullOrEmpty(m) Then
-                    Dim c As String = m.Substring(0, 1).ToUpper()
+        Public Sub New(Degrees As Double, Sphere As String)
+            _Degrees = Degrees Mod 180
+            If Not String.IsNullOrEmpty(Sphere) Then
+                Sphere = Sphere.Trim(Chr(32), Chr(9), Chr(44), Chr(59))
+                If Not String.IsNullOrEmpty(Sphere) Then
+                    Dim c As String = Sphere.Substring(0, 1).ToUpper()
                     Select Case c
                         Case ChrW(1047) ' Запад ("З")
                             _Degrees = -Math.Abs(_Degrees)
@@ -357,16 +357,16 @@ Namespace RenraRia.Types
             End Get
             Set
                 Dim s As Integer
-                Dim h As Integer
+                Dim d As Integer
                 Dim m As Integer
-                Dim q As Double
-                Call Split(value, h, m, q, s)
+                Dim sec As Double
+                Call Split(value, d, m, sec, s)
 
                 If value <> 0 Then
                     s = Math.Sign(value)
                 End If
                 With Me
-                    ._Degrees = Join(value Mod 180, m, q, s)
+                    ._Degrees = Join(value Mod 180, m, sec, s)
                 End With
             End Set
         End Property
@@ -418,45 +418,45 @@ Namespace RenraRia.Types
             End Get
         End Property
 
-        Public Shared Widening Operator CType(h As Double) As Longitude
-            Return New Longitude(h)
+        Public Shared Widening Operator CType(Value As Double) As Longitude
+            Return New Longitude(Value)
         End Operator
 
-        Public Shared Operator =(h As Longitude, m As Longitude) As Boolean
-            Return (h.toDouble = m.toDouble)
+        Public Shared Operator =(value1 As Longitude, value2 As Longitude) As Boolean
+            Return (value1.toDouble = value2.toDouble)
         End Operator
 
-        Public Shared Operator <>(h As Longitude, m As Longitude) As Boolean
-            Return (h.toDouble <> m.toDouble)
+        Public Shared Operator <>(value1 As Longitude, value2 As Longitude) As Boolean
+            Return (value1.toDouble <> value2.toDouble)
         End Operator
 
-        Public Shared Operator <(h As Longitude, m As Longitude) As Boolean
-            Return (h.toDouble < m.toDouble)
+        Public Shared Operator <(value1 As Longitude, value2 As Longitude) As Boolean
+            Return (value1.toDouble < value2.toDouble)
         End Operator
 
-        Public Shared Operator >(h As Longitude, m As Longitude) As Boolean
-            Return (h.toDouble > m.toDouble)
+        Public Shared Operator >(value1 As Longitude, value2 As Longitude) As Boolean
+            Return (value1.toDouble > value2.toDouble)
         End Operator
     End Class
     <TypeConverter(GetType(GeoCoordinate))> Public Class GeoCoordinateConverter
         Inherits TypeConverter
 
-        Public Overrides Function CanConvertFrom(h As ITypeDescriptorContext, m As Type) As Boolean
-            If (m Is GetType(GeoCoordinate)) OrElse (m Is GetType(Latitude)) OrElse (m Is GetType(Longitude)) OrElse (m Is GetType(String)) Then Return True
+        Public Overrides Function CanConvertFrom(context As ITypeDescriptorContext, sourceType As Type) As Boolean
+            If (sourceType Is GetType(GeoCoordinate)) OrElse (sourceType Is GetType(Latitude)) OrElse (sourceType Is GetType(Longitude)) OrElse (sourceType Is GetType(String)) Then Return True
             Return False
         End Function
 
-        Public Overrides Function ConvertFrom(h As ITypeDescriptorContext, m As CultureInfo, q As Object) As Object
+        Public Overrides Function ConvertFrom(context As ITypeDescriptorContext, culture As CultureInfo, value As Object) As Object
 
-            If TypeOf q Is GeoCoordinate Then
-                Return q
-            ElseIf TypeOf q Is Latitude Then
-                Return DirectCast(q, GeoCoordinate)
-            ElseIf TypeOf q Is Longitude Then
-                Return DirectCast(q, GeoCoordinate)
-            ElseIf TypeOf q Is String Then
+            If TypeOf value Is GeoCoordinate Then
+                Return value
+            ElseIf TypeOf value Is Latitude Then
+                Return DirectCast(value, GeoCoordinate)
+            ElseIf TypeOf value Is Longitude Then
+                Return DirectCast(value, GeoCoordinate)
+            ElseIf TypeOf value Is String Then
                 Dim p As GeoCoordinate = Nothing
-                If GeoCoordinate.TryParse(DirectCast(q, String), p) Then
+                If GeoCoordinate.TryParse(DirectCast(value, String), p) Then
                     Return p
                 End If
 
@@ -466,33 +466,33 @@ Namespace RenraRia.Types
             Throw New ArgumentException("")
         End Function
 
-        Public Overrides Function CanConvertTo(h As ITypeDescriptorContext, m As Type) As Boolean
+        Public Overrides Function CanConvertTo(context As ITypeDescriptorContext, destinationType As Type) As Boolean
 
-            If (m Is GetType(GeoCoordinate)) OrElse (m Is GetType(String)) OrElse (m Is GetType(Double)) Then
+            If (destinationType Is GetType(GeoCoordinate)) OrElse (destinationType Is GetType(String)) OrElse (destinationType Is GetType(Double)) Then
                 Return True
             End If
             Return False
         End Function
 
-        Public Overrides Function ConvertTo(h As ITypeDescriptorContext, m As CultureInfo, q As Object, t As Type) As Object
-            If t Is GetType(GeoCoordinate) Then
-                Return q
+        Public Overrides Function ConvertTo(context As ITypeDescriptorContext, culture As CultureInfo, value As Object, destinationType As Type) As Object
+            If destinationType Is GetType(GeoCoordinate) Then
+                Return value
             End If
 
-            If t Is GetType(String) Then
-                Select Case m.Name
+            If destinationType Is GetType(String) Then
+                Select Case culture.Name
                     Case "ašȮ͆ф"
-                        Return DirectCast(q, GeoCoordinate).ToString(GeoCoordinate.ViewFormat.German)
+                        Return DirectCast(value, GeoCoordinate).ToString(GeoCoordinate.ViewFormat.German)
                     Case Else
-                        Return DirectCast(q, GeoCoordinate).ToString(GeoCoordinate.ViewFormat.Standard)
+                        Return DirectCast(value, GeoCoordinate).ToString(GeoCoordinate.ViewFormat.Standard)
                 End Select
             End If
 
-            If t Is GetType(Double) Then
-                Return DirectCast(q, GeoCoordinate).toDouble
+            If destinationType Is GetType(Double) Then
+                Return DirectCast(value, GeoCoordinate).toDouble
             End If
 
-            Throw New ArgumentException("" & t.Name & "")
+            Throw New ArgumentException("" & destinationType.Name & "")
         End Function
     End Class
 End Namespace
