@@ -10,11 +10,11 @@ Partial Public Class Manager
 
 #Region "Class Events"
 
-	Public Event PictureInfoReady(p0 As PictureInfo, p1 As Integer, p2 As DateTime)
-	Public Event PictureInfoTemporaryReady(p0 As PictureInfo, p1 As Integer, p2 As DateTime)
-	Public Event PictureInfoError(p0 As PictureInfo, p1 As Integer, p2 As DateTime)
-	Public Event PictureInfoNotReady(p0 As PictureInfo, p1 As Integer, p2 As DateTime)
-	Public Event PictureBasicReady(p0 As DateTime)
+	Public Event PictureInfoReady(PictureInfo As PictureInfo, Index As Integer, GUID As DateTime)
+	Public Event PictureInfoTemporaryReady(PictureInfo As PictureInfo, Index As Integer, GUID As DateTime)
+	Public Event PictureInfoError(PictureInfo As PictureInfo, Index As Integer, GUID As DateTime)
+	Public Event PictureInfoNotReady(PictureInfo As PictureInfo, Index As Integer, GUID As DateTime)
+	Public Event PictureBasicReady(GUID As DateTime)
 	Public Event CacheEmpty()
 	Public Event CacheInUse()
 
@@ -340,16 +340,16 @@ Partial Public Class Manager
 
 #Region "Private Functions"
 
-	Private Function PictureInfoGet(p0 As String) As PictureInfo
-		Return TryCast(_PictureInfo.Item(p0), PictureInfo)
+	Private Function PictureInfoGet(FileName As String) As PictureInfo
+		Return TryCast(_PictureInfo.Item(FileName), PictureInfo)
 	End Function
 
-	Private Sub PictureInfoAdded(p0 As String, p1 As PictureInfo)
-		If String.IsNullOrEmpty(p0) Then Exit Sub
+	Private Sub PictureInfoAdded(FileName As String, Info As PictureInfo)
+		If String.IsNullOrEmpty(FileName) Then Exit Sub
 		SyncLock mv_PictureInfoSyncLoc
 			Try
-				If _PictureInfo.ContainsKey(p0) = False Then
-					_PictureInfo.Add(p0, p1)
+				If _PictureInfo.ContainsKey(FileName) = False Then
+					_PictureInfo.Add(FileName, Info)
 				End If
 			Catch ex As ArgumentException
 
@@ -360,9 +360,9 @@ Partial Public Class Manager
 
 #Region "Private Functions"
 
-	Private Function CacheGetFile(ByRef p0 As Integer, ByRef p1 As DateTime) As FileInfo
+	Private Function CacheGetFile(ByRef Index As Integer, ByRef GUID As DateTime) As FileInfo
 		If _CacheFileNames.Count = 0 Then
-			p0 = -1
+			Index = -1
 			Return Nothing
 		End If
 		Dim l As FileInfoIndex
@@ -387,12 +387,12 @@ Partial Public Class Manager
 
 				l.InUse = True
 
-				p0 = l.Index
-				p1 = l.GUID
+				Index = l.Index
+				GUID = l.GUID
 				Return l.FileInfo
 			Loop
 		End SyncLock
-		p0 = -1
+		Index = -1
 		Return Nothing
 	End Function
 
@@ -732,16 +732,16 @@ Partial Public Class Manager
 #Region "Public Functions"
 
 	Private Sub _Cycle(sender As Object, e As Timers.ElapsedEventArgs) Handles _Timer.Elapsed
-		Dim s As Boolean = True
+		Dim allStopped As Boolean = True
 		For loop1 As Integer = 0 To _Pipes.GetUpperBound(0)
-			s = s And (_Pipes(loop1) Is Nothing OrElse _Pipes(loop1).IsStopped)
+			allStopped = allStopped And (_Pipes(loop1) Is Nothing OrElse _Pipes(loop1).IsStopped)
 		Next
 
 		Try
-			If s Then
+			If allStopped Then
 				If _CacheFileNames.Count > 0 Then
-					Dim q As FileInfoIndex = _CacheFileNames(0)
-					ApplyPictureInfo(q.FileInfo, q.Index, q.GUID)
+					Dim first As FileInfoIndex = _CacheFileNames(0)
+					ApplyPictureInfo(first.FileInfo, first.Index, first.GUID)
 				End If
 			End If
 		Catch ex As Exception
@@ -920,12 +920,12 @@ Partial Public Class Manager
 
 #Region "PictureInfo Creation"
 
-	Public Sub BasicPictureInfo(ByVal p0 As Object)
+	Public Sub BasicPictureInfo(ByVal State As Object)
 		mv_AcceptStopAction = True
 		mv_StopAction = False
 		Dim lGUID As DateTime
 		Try
-			Dim Bpi As BasicInfoThreadingStructure = TryCast(p0, BasicInfoThreadingStructure)
+			Dim Bpi As BasicInfoThreadingStructure = TryCast(State, BasicInfoThreadingStructure)
 			If Bpi Is Nothing Then Exit Sub
 			lGUID = Bpi.GUID
 			Dim Path() As FileInfo = Bpi.Files
@@ -945,23 +945,23 @@ Partial Public Class Manager
 		RaiseEvent PictureBasicReady(lGUID)
 	End Sub
 
-	Public Function BasicPictureInfo(ByVal p0 As String, p1 As Integer, p2 As DateTime) As ApplyInfo
+	Public Function BasicPictureInfo(ByVal FileName As String, Index As Integer, GUID As DateTime) As ApplyInfo
 
-		If String.IsNullOrEmpty(p0) Then Return ApplyInfo.NotExist
+		If String.IsNullOrEmpty(FileName) Then Return ApplyInfo.NotExist
 
-		Dim p_Loop As PictureInfo = TryCast(_PictureInfo(p0), PictureInfo)
+		Dim p_Loop As PictureInfo = TryCast(_PictureInfo(FileName), PictureInfo)
 
-		p_Loop = ValidatePicInfo(p0, p_Loop)
+		p_Loop = ValidatePicInfo(FileName, p_Loop)
 
 		If p_Loop IsNot Nothing Then
-			If p_Loop.DBInfo.LastWriteTime = New IO.FileInfo(p0).LastWriteTime Then
+			If p_Loop.DBInfo.LastWriteTime = New IO.FileInfo(FileName).LastWriteTime Then
 				SortValue(p_Loop)
 				Select Case p_Loop.DrawInfo
 					Case Redraw.ToDraw
-						RaiseEvent PictureInfoTemporaryReady(p_Loop, p1, p2)
+						RaiseEvent PictureInfoTemporaryReady(p_Loop, Index, GUID)
 						Return ApplyInfo.Basic
 					Case Redraw.NoDraw, Redraw.IsDrawed, Redraw.Stored
-						RaiseEvent PictureInfoTemporaryReady(p_Loop, p1, p2)
+						RaiseEvent PictureInfoTemporaryReady(p_Loop, Index, GUID)
 						Return ApplyInfo.Ready
 				End Select
 				Return ApplyInfo.Basic
@@ -969,10 +969,10 @@ Partial Public Class Manager
 		End If
 
 		If p_Loop Is Nothing Then
-			p_Loop = New PictureInfo(p0)
+			p_Loop = New PictureInfo(FileName)
 			SyncLock mv_PictureInfoSyncLoc
 				Try
-					If _PictureInfo.ContainsKey(p0) = False Then _PictureInfo.Add(p0, p_Loop)
+					If _PictureInfo.ContainsKey(FileName) = False Then _PictureInfo.Add(FileName, p_Loop)
 				Catch ex As ArgumentException
 					Return ApplyInfo.InProgress
 				End Try
@@ -985,7 +985,7 @@ Partial Public Class Manager
 		Try
 			p_Loop.DrawInfo = Redraw.ToDraw
 
-			RaiseEvent PictureInfoTemporaryReady(p_Loop, p1, p2)
+			RaiseEvent PictureInfoTemporaryReady(p_Loop, Index, GUID)
 		Catch ex As Exception
 			Return ApplyInfo.Error
 		End Try
@@ -994,23 +994,23 @@ Partial Public Class Manager
 
 	End Function
 
-	Public Function BasicPictureInfo(ByVal p0 As FileInfo, p1 As Integer, p2 As DateTime) As ApplyInfo
+	Public Function BasicPictureInfo(ByVal FileInfo As FileInfo, Index As Integer, GUID As DateTime) As ApplyInfo
 
-		If p0 Is Nothing Then Return ApplyInfo.NotExist
+		If FileInfo Is Nothing Then Return ApplyInfo.NotExist
 
-		Dim p_Loop As PictureInfo = TryCast(_PictureInfo(p0.FullName), PictureInfo)
+		Dim p_Loop As PictureInfo = TryCast(_PictureInfo(FileInfo.FullName), PictureInfo)
 
-		p_Loop = ValidatePicInfo(p0.FullName, p_Loop)
+		p_Loop = ValidatePicInfo(FileInfo.FullName, p_Loop)
 
 		If p_Loop IsNot Nothing Then
-			If p_Loop.DBInfo.LastWriteTime = p0.LastWriteTime Then
+			If p_Loop.DBInfo.LastWriteTime = FileInfo.LastWriteTime Then
 				SortValue(p_Loop)
 				Select Case p_Loop.DrawInfo
 					Case Redraw.ToDraw
-						RaiseEvent PictureInfoTemporaryReady(p_Loop, p1, p2)
+						RaiseEvent PictureInfoTemporaryReady(p_Loop, Index, GUID)
 						Return ApplyInfo.Basic
 					Case Redraw.NoDraw, Redraw.IsDrawed, Redraw.Stored
-						RaiseEvent PictureInfoTemporaryReady(p_Loop, p1, p2)
+						RaiseEvent PictureInfoTemporaryReady(p_Loop, Index, GUID)
 						Return ApplyInfo.Ready
 				End Select
 				Return ApplyInfo.Basic
@@ -1018,10 +1018,10 @@ Partial Public Class Manager
 		End If
 
 		If p_Loop Is Nothing Then
-			p_Loop = New PictureInfo(p0)
+			p_Loop = New PictureInfo(FileInfo)
 			SyncLock mv_PictureInfoSyncLoc
 				Try
-					If _PictureInfo.ContainsKey(p0.FullName) = False Then _PictureInfo.Add(p0.FullName, p_Loop)
+					If _PictureInfo.ContainsKey(FileInfo.FullName) = False Then _PictureInfo.Add(FileInfo.FullName, p_Loop)
 				Catch ex As ArgumentException
 					Return ApplyInfo.InProgress
 				End Try
@@ -1038,7 +1038,7 @@ Partial Public Class Manager
 			If l1 IsNot Nothing Then
 				l1.Dispose()
 			End If
-			RaiseEvent PictureInfoTemporaryReady(p_Loop, p1, p2)
+			RaiseEvent PictureInfoTemporaryReady(p_Loop, Index, GUID)
 		Catch ex As Exception
 			Return ApplyInfo.Error
 		End Try
@@ -1066,25 +1066,25 @@ Partial Public Class Manager
 		End SyncLock
 	End Sub
 
-	Public Function Rename(ByVal p0 As PictureInfo, ByVal p1 As String, p2 As DateTime, Optional ByVal p3 As Integer = -1) As Boolean
+	Public Function Rename(ByVal PictureInfo As PictureInfo, ByVal NewName As String, GUID As DateTime, Optional ByVal Index As Integer = -1) As Boolean
 
-		If p0 Is Nothing Then Return False
-		If p0.FileInfo Is Nothing Then Return False
-		Dim OldPath As String = p0.FileInfo.FullName
+		If PictureInfo Is Nothing Then Return False
+		If PictureInfo.FileInfo Is Nothing Then Return False
+		Dim OldPath As String = PictureInfo.FileInfo.FullName
 
 		Try
-			With p0
-				If .FileInfo.FullName <> p1 Then
-					.FileInfo.UpdateFileName(p1)
+			With PictureInfo
+				If .FileInfo.FullName <> NewName Then
+					.FileInfo.UpdateFileName(NewName)
 				End If
 				.DBInfo.FileName = .FileInfo.Name
 				.DBInfo.Folder = .FileInfo.DirectoryName
 				.DBInfo.LastWriteTime = .FileInfo.LastWriteTime
 				If .FileInfo.AccessType = AccessType.Local Then
 					If .FileInfo.FullName.Substring(1, 1) = "\" Then
-						Dim d As New IO.DriveInfo(p1)
+						Dim d As New IO.DriveInfo(NewName)
 						If d.IsReady Then
-							p0.DBInfo.VolumeName = d.VolumeLabel
+							PictureInfo.DBInfo.VolumeName = d.VolumeLabel
 						End If
 						d = Nothing
 					End If
@@ -1096,26 +1096,26 @@ Partial Public Class Manager
 
 		SyncLock mv_PictureInfoSyncLoc
 			_PictureInfo.Remove(OldPath)
-			p0.GenerateHashCode()
-			If _PictureInfo.Contains(p1) = False Then _PictureInfo.Add(p1, p0)
+			PictureInfo.GenerateHashCode()
+			If _PictureInfo.Contains(NewName) = False Then _PictureInfo.Add(NewName, PictureInfo)
 		End SyncLock
 
-		ApplyPictureInfo(p0.FileInfo, p3, p2, True)
+		ApplyPictureInfo(PictureInfo.FileInfo, Index, GUID, True)
 
 		Return True
 	End Function
 
-	Public Function Rename(ByVal p0 As String, ByVal p1 As String, p2 As DateTime) As Boolean
-		StartPictureInfoFromVolume(p0)
-		Dim p_Loop As PictureInfo = TryCast(_PictureInfo(p0), PictureInfo)
+	Public Function Rename(ByVal OldName As String, ByVal NewName As String, GUID As DateTime) As Boolean
+		StartPictureInfoFromVolume(OldName)
+		Dim p_Loop As PictureInfo = TryCast(_PictureInfo(OldName), PictureInfo)
 		Dim l As FileInfo = Nothing
 		If p_Loop Is Nothing Then
 			p_Loop = New PictureInfo()
-			Select Case FileSystemInfo.PathType(p0)
+			Select Case FileSystemInfo.PathType(OldName)
 				Case AccessType.Local
-					l = New IOFileInfo(p0)
+					l = New IOFileInfo(OldName)
 				Case AccessType.WebDAVCollection
-					l = WebDAV.FileInfoFromUri(p0)
+					l = WebDAV.FileInfoFromUri(OldName)
 				Case AccessType.FTP
 					Return False
 				Case AccessType.SFTP, AccessType.FTPS
@@ -1131,11 +1131,11 @@ Partial Public Class Manager
 				.DBInfo.LastWriteTime = l.LastWriteTime
 				.DBInfo.VolumeName = mv_TestDriveVolume
 				SyncLock mv_PictureInfoSyncLoc
-					_PictureInfo.Remove(p0)
+					_PictureInfo.Remove(OldName)
 					p_Loop.GenerateHashCode()
-					_PictureInfo.Add(p1, p_Loop)
+					_PictureInfo.Add(NewName, p_Loop)
 				End SyncLock
-				ApplyPictureInfo(l, -1, p2, True)
+				ApplyPictureInfo(l, -1, GUID, True)
 				Return True
 			Catch
 				Return False
@@ -1143,26 +1143,26 @@ Partial Public Class Manager
 		End With
 	End Function
 
-	Public Function ValidatePicInfo(p0 As String, p1 As PictureInfo) As PictureInfo
-		If p1 Is Nothing Then Return Nothing
-		If p1.FileInfo.FullName.Equals(p0) Then Return p1
+	Public Function ValidatePicInfo(FileName As String, PictureInfo As PictureInfo) As PictureInfo
+		If PictureInfo Is Nothing Then Return Nothing
+		If PictureInfo.FileInfo.FullName.Equals(FileName) Then Return PictureInfo
 
-		With p1
+		With PictureInfo
 			Try
-				If p0.Contains("\\") Then
-					If p1.FileInfo IsNot Nothing Then
+				If FileName.Contains("\\") Then
+					If PictureInfo.FileInfo IsNot Nothing Then
 						.DBInfo.FileName = .FileInfo.DisplayName
 						.DBInfo.Folder = .FileInfo.DirectoryName
 						.DBInfo.LastWriteTime = .FileInfo.LastWriteTime
 						.DBInfo.VolumeName = ""
 					Else
-						.FileInfo = WebDAV.FileInfoFromUri(p0)
-						.DBInfo.FileName = WebDAV.FileNameFromUri(p0)
-						.DBInfo.Folder = WebDAV.DirectoryPathFromUri(p0)
+						.FileInfo = WebDAV.FileInfoFromUri(FileName)
+						.DBInfo.FileName = WebDAV.FileNameFromUri(FileName)
+						.DBInfo.Folder = WebDAV.DirectoryPathFromUri(FileName)
 						.DBInfo.LastWriteTime = .FileInfo.LastWriteTime
 					End If
 				Else
-					.FileInfo = New IOFileInfo(p0)
+					.FileInfo = New IOFileInfo(FileName)
 					.DBInfo.FileName = .FileInfo.Name
 					.DBInfo.Folder = .FileInfo.DirectoryName
 					.DBInfo.LastWriteTime = .FileInfo.LastWriteTime
@@ -1171,27 +1171,27 @@ Partial Public Class Manager
 
 				SyncLock mv_PictureInfoSyncLoc
 					Try
-						_PictureInfo.Remove(p0)
+						_PictureInfo.Remove(FileName)
 					Catch
 					End Try
-					p1.GenerateHashCode()
-					_PictureInfo.Add(p0, p1)
+					PictureInfo.GenerateHashCode()
+					_PictureInfo.Add(FileName, PictureInfo)
 				End SyncLock
-				Return p1
+				Return PictureInfo
 			Catch
-				Return p1
+				Return PictureInfo
 			End Try
 		End With
 
 	End Function
 
-	Public Function Update(p0 As String, p1 As DateTime) As Boolean
-		StartPictureInfoFromVolume(p0)
-		Dim p_Loop As PictureInfo = TryCast(_PictureInfo(p0), PictureInfo)
+	Public Function Update(FileName As String, GUID As DateTime) As Boolean
+		StartPictureInfoFromVolume(FileName)
+		Dim p_Loop As PictureInfo = TryCast(_PictureInfo(FileName), PictureInfo)
 		Dim l As FileInfo = Nothing
 		If p_Loop Is Nothing Then
 			p_Loop = New PictureInfo
-			l = FileInfo.Create(p0)
+			l = FileInfo.Create(FileName)
 		Else
 			l = p_Loop.FileInfo
 		End If
@@ -1201,9 +1201,9 @@ Partial Public Class Manager
 				.DBInfo.LastWriteTime = l.LastWriteTime
 				.DBInfo.VolumeName = mv_TestDriveVolume
 				SyncLock mv_PictureInfoSyncLoc
-					_PictureInfo.Remove(p0)
+					_PictureInfo.Remove(FileName)
 					p_Loop.GenerateHashCode()
-					_PictureInfo.Add(p0, p_Loop)
+					_PictureInfo.Add(FileName, p_Loop)
 				End SyncLock
 				p_Loop.DBThumb.PixelCount = 0UL
 				p_Loop.DrawInfo = Redraw.ToDraw
@@ -1216,7 +1216,7 @@ Partial Public Class Manager
 		End With
 	End Function
 
-	Public Function Update(FileInfo As FileInfo, p1 As DateTime) As Boolean
+	Public Function Update(FileInfo As FileInfo, GUID As DateTime) As Boolean
 		StartPictureInfoFromVolume(FileInfo.FullName)
 		Dim p_Loop As PictureInfo = TryCast(_PictureInfo(FileInfo.FullName), PictureInfo)
 		Dim l As FileInfo = Nothing
@@ -1247,7 +1247,7 @@ Partial Public Class Manager
 		End With
 	End Function
 
-	Public Function Update(PictureInfo As PictureInfo, p1 As DateTime) As Boolean
+	Public Function Update(PictureInfo As PictureInfo, GUID As DateTime) As Boolean
 		If PictureInfo Is Nothing Then Return False
 		StartPictureInfoFromVolume(PictureInfo.FileInfo.FullName)
 		If _PictureInfo.ContainsKey(PictureInfo.FileInfo.FullName) = False Then Return False

@@ -3,10 +3,10 @@ Public Class ThreadPipe_PictureInfo
     Inherits RenraRia.Threading.ThreadWrapperBase
     Implements IDisposable
 
-    Public Delegate Sub AbortEventHandler(FileInfo As RenraRia.File.FileInfo, p1 As Date)
-    Public Event InfoReady(FileInfo As RenraRia.File.FileInfo, p1 As Integer, p2 As Date, p3 As PictureInfo)
+    Public Delegate Sub AbortEventHandler(FileInfo As RenraRia.File.FileInfo, GUID As Date)
+    Public Event InfoReady(FileInfo As RenraRia.File.FileInfo, Index As Integer, GUID As Date, Info As PictureInfo)
     Public Event Abort As AbortEventHandler
-    Public Delegate Sub ErrorEventHandler(p0 As String, p1 As Integer, p2 As Date, p3 As ErrCode, p4 As PictureInfo)
+    Public Delegate Sub ErrorEventHandler(FileName As String, Index As Integer, GUID As Date, ErrorCode As ErrCode, Info As PictureInfo)
     Public Event [Error] As ErrorEventHandler
     Public Delegate Sub IsReadyEventHandler()
     Public Event IsReady As IsReadyEventHandler
@@ -18,8 +18,8 @@ Public Class ThreadPipe_PictureInfo
     Public Property oGUID As Date
 
 #Disable Warning BC42105 ' Funktion leitet nicht alle Codepfade ab
-    Public Delegate Function CacheGetFile(ByRef p0 As Integer, ByRef p1 As Date) As RenraRia.File.FileInfo
-    Public Delegate Sub CacheRemove(p0 As String, p1 As Date)
+    Public Delegate Function CacheGetFile(ByRef Index As Integer, ByRef GUID As Date) As RenraRia.File.FileInfo
+    Public Delegate Sub CacheRemove(FileName As String, GUID As Date)
 #Enable Warning BC42105 ' Funktion leitet nicht alle Codepfade ab
 
     Public Enum ErrCode As Integer
@@ -29,8 +29,8 @@ Public Class ThreadPipe_PictureInfo
         FileInUse = 3
         FileNotSupported = 4
     End Enum
-    Public Delegate Function GetPictureInfo(p0 As String) As PictureInfo
-    Public Delegate Sub PictureInfoAdd(p0 As String, p1 As PictureInfo)
+    Public Delegate Function GetPictureInfo(FileName As String) As PictureInfo
+    Public Delegate Sub PictureInfoAdd(FileName As String, Info As PictureInfo)
 
     Public Property IsStopped As Boolean = True
 
@@ -61,11 +61,11 @@ Public Class ThreadPipe_PictureInfo
         End Set
     End Property
 
-    Public Sub New(ByVal p0 As PictureInfoAdd, ByVal p1 As GetPictureInfo, ByVal p2 As CacheGetFile, ByVal p3 As CacheRemove)
-        _PictureInfoAdd = p0
-        _GetPictureInfo = p1
-        _CacheGetFile = p2
-        _CacheRemove = p3
+    Public Sub New(ByVal PictureInfoAdd As PictureInfoAdd, ByVal GetPictureInfo As GetPictureInfo, ByVal CacheGetFile As CacheGetFile, ByVal CacheRemove As CacheRemove)
+        _PictureInfoAdd = PictureInfoAdd
+        _GetPictureInfo = GetPictureInfo
+        _CacheGetFile = CacheGetFile
+        _CacheRemove = CacheRemove
         ' Kill does nothing until the first StartTask has run.
         _IsCompleted = True
 
@@ -84,8 +84,8 @@ Public Class ThreadPipe_PictureInfo
 
     End Sub
 
-    Public Overloads Sub Start(ByVal p1 As Threading.ThreadPriority)
-        _Priority = p1
+    Public Overloads Sub Start(ByVal Priority As Threading.ThreadPriority)
+        _Priority = Priority
         If Thread Is Nothing OrElse Not (Thread.IsAlive) OrElse IsStopped Then
             Thread = New Threading.Thread(AddressOf StartTask)
             Thread.CurrentCulture = My.Application.Culture
@@ -96,7 +96,7 @@ Public Class ThreadPipe_PictureInfo
             ' The thread may end between the check and this call, so a failure to set the priority
             ' is ignored.
             Try
-                Thread.Priority = p1
+                Thread.Priority = Priority
             Catch ex As Exception
             End Try
         End If
