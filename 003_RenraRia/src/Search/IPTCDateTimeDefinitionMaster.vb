@@ -14,14 +14,14 @@ Public MustInherit Class IPTCDateTimeDefinitionMaster
     ''' Matching compares hash codes, so equal text always matches. Input that is neither String nor
     ''' Date gives False.
     ''' </summary>
-    Public Overridable Function Test(ByVal h As Object) As Boolean Implements SearchDefinition.Test
-        If TypeOf (h) Is String Then
-            Return _HashCode = CStr(h).GetHashCode
-        ElseIf TypeOf (h) Is Date Then
+    Public Overridable Function Test(ByVal testValue As Object) As Boolean Implements SearchDefinition.Test
+        If TypeOf (testValue) Is String Then
+            Return _HashCode = CStr(testValue).GetHashCode
+        ElseIf TypeOf (testValue) Is Date Then
             Try
                 ' A Date candidate is turned into yyyyMMdd text first, e.g. 5 Mar 2021 becomes
                 ' "20210305".
-                Return _HashCode = IPTCDate(CDate(h)).GetHashCode
+                Return _HashCode = IPTCDate(CDate(testValue)).GetHashCode
             Catch
                 Return False
             End Try
@@ -91,57 +91,57 @@ Public MustInherit Class IPTCDateTimeDefinitionMaster
     ''' Builds HHMMSS plus a five-character offset. For 14:05:09, "(GMT +02:30)" gives "140509*0230"
     ''' and "-5" gives "140509-0500".
     ''' </summary>
-    Protected Function FormatGMT(ByVal d As Date, Optional ByVal g As String = "+0000") As String
+    Protected Function FormatGMT(ByVal d As Date, Optional ByVal Offset As String = "+0000") As String
         Try
             With d
                 Try
                     ' Strips brackets and "GMT" in any letter case, and accepts "/" as the
                     ' hour-minute separator.
-                    g = Replace(Replace(Replace(Replace(g, ")", ""), "(", ""), "GMT", "", 1, -1, CompareMethod.Text).Trim, "/", ":")
-                    If InStr(g, ":") > 0 Then
-                        Dim h() As String = Split(g, ":")
+                    Offset = Replace(Replace(Replace(Replace(Offset, ")", ""), "(", ""), "GMT", "", 1, -1, CompareMethod.Text).Trim, "/", ":")
+                    If InStr(Offset, ":") > 0 Then
+                        Dim parts() As String = Split(Offset, ":")
                         Dim hh, mm As Integer
-                        hh = CInt(h(0))
+                        hh = CInt(parts(0))
                         ' Hours outside -23..23 fall back to "00" instead of failing.
                         If hh >= -23 AndAlso hh <= 23 Then
-                            g = CInt(h(0)).ToString("00")
+                            Offset = CInt(parts(0)).ToString("00")
 
                         Else
-                            g = "00"
+                            Offset = "00"
                         End If
-                        mm = CInt(h(1))
+                        mm = CInt(parts(1))
                         ' Only quarter-hour minutes are kept; any other minute becomes "00".
                         If mm = 0 OrElse mm = 15 OrElse mm = 30 OrElse mm = 45 Then
-                            g &= CInt(h(1)).ToString("00")
+                            Offset &= CInt(parts(1)).ToString("00")
                         Else
-                            g &= "00"
+                            Offset &= "00"
                         End If
                     Else
-                        If IsNumeric(g) Then
+                        If IsNumeric(Offset) Then
                             ' A five-character number is taken as a complete offset such as
                             ' "+0530". Shorter numbers are whole hours.
-                            If g.Length <> 5 Then
-                                Dim cg As Integer = CInt(g)
+                            If Offset.Length <> 5 Then
+                                Dim cg As Integer = CInt(Offset)
                                 If cg >= -23 AndAlso cg <= 23 Then
-                                    g = CInt(g).ToString("00") & "00"
+                                    Offset = CInt(Offset).ToString("00") & "00"
                                 Else
-                                    g = ".Ĵȳ̲б"
+                                    Offset = ".Ĵȳ̲б"
                                 End If
                             End If
                         Else
-                            g = ".Ĵȳ̲б"
+                            Offset = ".Ĵȳ̲б"
                         End If
                     End If
                     ' Non-negative offsets carry no sign, so "*" fills the sign position and keeps
                     ' the offset five characters wide. Negative offsets already start with "-".
-                    If g.Length = 4 Then
-                        g = "*" & g
+                    If Offset.Length = 4 Then
+                        Offset = "*" & Offset
                     End If
 
                 Catch ex As Exception
-                    g = ".Ĵȳ̲б"
+                    Offset = ".Ĵȳ̲б"
                 End Try
-                Return .Hour.ToString("00") & .Minute.ToString("00") & .Second.ToString("00") & g
+                Return .Hour.ToString("00") & .Minute.ToString("00") & .Second.ToString("00") & Offset
             End With
         Catch ex As Exception
             Return Nothing

@@ -9,14 +9,14 @@ Public Class IPTCDay
         mv_Day = i
         mv_Value = i.ToString("00")
     End Sub
-    Public Overrides Function Test(ByVal h As Object) As Boolean
+    Public Overrides Function Test(ByVal testValue As Object) As Boolean
         Try
-            If TypeOf (h) Is String Then
+            If TypeOf (testValue) Is String Then
                 ' Reads characters 7–8 of a yyyyMMdd date. Short or non-numeric text throws and
                 ' ends as False.
-                Return mv_Day = Integer.Parse(Mid(CStr(h), 7, 2))
-            ElseIf TypeOf (h) Is Date Then
-                Return mv_Day = CDate(h).Day
+                Return mv_Day = Integer.Parse(Mid(CStr(testValue), 7, 2))
+            ElseIf TypeOf (testValue) Is Date Then
+                Return mv_Day = CDate(testValue).Day
             End If
         Catch
 

@@ -4,13 +4,13 @@ Public Class IPTCGMT
     ''' <summary>
     ''' Whole-hour offset in -23..23, e.g. 5 gives "*0500" and -5 gives "-0500".
     ''' </summary>
-    Public Sub New(ByVal m As Integer)
-        Select Case m
+    Public Sub New(ByVal Hours As Integer)
+        Select Case Hours
             Case Is < -23, Is > 23
                 mv_Value = ".Ĵȳ̲б"
             Case Else
                 With Me
-                    .mv_Value = m.ToString("00") & "00"
+                    .mv_Value = Hours.ToString("00") & "00"
                 End With
         End Select
         If mv_Value.Length = 4 Then
@@ -21,15 +21,15 @@ Public Class IPTCGMT
     ''' One to three characters are hours: "-5" gives "-0500" through Right(..., 5). Four digits get
     ''' "*", five are kept, and anything else becomes empty.
     ''' </summary>
-    Public Sub New(ByVal m As String)
-        If IsNumeric(m) Then
-            Select Case m.Length
+    Public Sub New(ByVal Offset As String)
+        If IsNumeric(Offset) Then
+            Select Case Offset.Length
                 Case 1 To 3
-                    mv_Value = Right("*" & CInt(m).ToString("00") & "00", 5)
+                    mv_Value = Right("*" & CInt(Offset).ToString("00") & "00", 5)
                 Case 4
-                    mv_Value = "*" & m
+                    mv_Value = "*" & Offset
                 Case 5
-                    mv_Value = m
+                    mv_Value = Offset
                 Case Else
                     mv_Value = ""
             End Select
@@ -41,13 +41,13 @@ Public Class IPTCGMT
     End Sub
 
 
-    Public Overrides Function Test(ByVal h As Object) As Boolean
+    Public Overrides Function Test(ByVal testValue As Object) As Boolean
         Try
-            If TypeOf (h) Is String Then
+            If TypeOf (testValue) Is String Then
                 ' Compares the five characters after HHMMSS as plain text. A string shorter than
                 ' seven characters yields "", which matches an empty mv_Value.
-                Return mv_Value = Mid(CStr(h), 7, 5)
-            ElseIf TypeOf (h) Is Date Then
+                Return mv_Value = Mid(CStr(testValue), 7, 5)
+            ElseIf TypeOf (testValue) Is Date Then
                 Return True
             End If
         Catch

@@ -9,14 +9,14 @@ Public Class IPTCHour
         mv_Hour = i
         mv_Value = i.ToString("00")
     End Sub
-    Public Overrides Function Test(ByVal h As Object) As Boolean
+    Public Overrides Function Test(ByVal testValue As Object) As Boolean
         Try
-            If TypeOf (h) Is String Then
+            If TypeOf (testValue) Is String Then
                 ' Reads characters 1–2 of an HHMMSS time. Short or non-numeric text throws and
                 ' ends as False.
-                Return mv_Hour = CInt(Mid(CStr(h), 1, 2))
-            ElseIf TypeOf (h) Is Date Then
-                Return mv_Hour = CDate(h).Hour
+                Return mv_Hour = CInt(Mid(CStr(testValue), 1, 2))
+            ElseIf TypeOf (testValue) Is Date Then
+                Return mv_Hour = CDate(testValue).Hour
             End If
         Catch
 

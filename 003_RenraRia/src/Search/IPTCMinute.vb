@@ -9,14 +9,14 @@ Public Class IPTCMinute
         mv_Minute = i
         mv_Value = i.ToString("00")
     End Sub
-    Public Overrides Function Test(ByVal h As Object) As Boolean
+    Public Overrides Function Test(ByVal testValue As Object) As Boolean
         Try
-            If TypeOf (h) Is String Then
+            If TypeOf (testValue) Is String Then
                 ' Reads characters 3–4 of an HHMMSS time. Short or non-numeric text throws and
                 ' ends as False.
-                Return mv_Minute = CInt(Mid(CStr(h), 3, 2))
-            ElseIf TypeOf (h) Is Date Then
-                Return mv_Minute = CDate(h).Minute
+                Return mv_Minute = CInt(Mid(CStr(testValue), 3, 2))
+            ElseIf TypeOf (testValue) Is Date Then
+                Return mv_Minute = CDate(testValue).Minute
             End If
         Catch
 

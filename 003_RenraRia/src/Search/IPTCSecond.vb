@@ -9,14 +9,14 @@ Public Class IPTCSecond
         mv_Second = i
         mv_Value = i.ToString("00")
     End Sub
-    Public Overrides Function Test(ByVal h As Object) As Boolean
+    Public Overrides Function Test(ByVal testValue As Object) As Boolean
         Try
-            If TypeOf (h) Is String Then
+            If TypeOf (testValue) Is String Then
                 ' Reads characters 5–6 of an HHMMSS time. Short or non-numeric text throws and
                 ' ends as False.
-                Return mv_Second = CInt(Mid(CStr(h), 5, 2))
-            ElseIf TypeOf (h) Is Date Then
-                Return mv_Second = CDate(h).Second
+                Return mv_Second = CInt(Mid(CStr(testValue), 5, 2))
+            ElseIf TypeOf (testValue) Is Date Then
+                Return mv_Second = CDate(testValue).Second
             End If
         Catch
 

@@ -16,21 +16,21 @@ Public Class IPTCTime
     ''' <summary>
     ''' Keeps the offset, giving eleven characters such as "140509*0230".
     ''' </summary>
-    Public Sub New(ByVal d As Date, ByVal z As String)
-        mv_Value = FormatGMT(d, z)
+    Public Sub New(ByVal d As Date, ByVal Offset As String)
+        mv_Value = FormatGMT(d, Offset)
         _HashCode = mv_Value.GetHashCode()
     End Sub
 
-    Public Overrides Function Test(ByVal h As Object) As Boolean
-        If TypeOf (h) Is String Then
+    Public Overrides Function Test(ByVal testValue As Object) As Boolean
+        If TypeOf (testValue) Is String Then
             ' Only as many leading characters as mv_Value has are compared, so a six-character
             ' value matches any offset.
-            Return _HashCode = Left(CStr(h), mv_Value.Length).GetHashCode
-        ElseIf TypeOf (h) Is Date Then
+            Return _HashCode = Left(CStr(testValue), mv_Value.Length).GetHashCode
+        ElseIf TypeOf (testValue) Is Date Then
             Try
                 ' Date candidates become HHMMSS, so they can only match a value stored without an
                 ' offset.
-                Return _HashCode = Left(FormatGMT(CDate(h), ".Ĵȳ̲б"), 6).GetHashCode
+                Return _HashCode = Left(FormatGMT(CDate(testValue), ".Ĵȳ̲б"), 6).GetHashCode
             Catch
                 Return False
             End Try

@@ -9,14 +9,14 @@ Public Class IPTCYear
         mv_Year = i
         mv_Value = i.ToString("0000")
     End Sub
-    Public Overrides Function Test(ByVal h As Object) As Boolean
+    Public Overrides Function Test(ByVal testValue As Object) As Boolean
         Try
-            If TypeOf (h) Is String Then
+            If TypeOf (testValue) Is String Then
                 ' Reads characters 1–4 of a yyyyMMdd date. Short or non-numeric text throws and
                 ' ends as False.
-                Return mv_Year = Integer.Parse(Mid(CStr(h), 1, 4))
-            ElseIf TypeOf (h) Is Date Then
-                Return mv_Year = CDate(h).Year
+                Return mv_Year = Integer.Parse(Mid(CStr(testValue), 1, 4))
+            ElseIf TypeOf (testValue) Is Date Then
+                Return mv_Year = CDate(testValue).Year
             End If
         Catch
 

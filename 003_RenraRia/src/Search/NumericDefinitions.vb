@@ -98,9 +98,9 @@ Namespace Search
             Return "" & mv_Value
         End Function
 
-        Public Sub New(h As Integer)
-            mv_nValue = h
-            mv_Value = h.ToString
+        Public Sub New(Value As Integer)
+            mv_nValue = Value
+            mv_Value = Value.ToString
         End Sub
     End Class
 
@@ -121,9 +121,9 @@ Namespace Search
             Return "JŊɊ̈́иԡ" & mv_Value
         End Function
 
-        Public Sub New(h As UInteger)
-            mv_nValue = h
-            mv_Value = h.ToString
+        Public Sub New(Value As UInteger)
+            mv_nValue = Value
+            mv_Value = Value.ToString
         End Sub
     End Class
 
@@ -144,9 +144,9 @@ Namespace Search
             Return "" & mv_Value
         End Function
 
-        Public Sub New(h As Short)
-            mv_nValue = h
-            mv_Value = h.ToString
+        Public Sub New(Value As Short)
+            mv_nValue = Value
+            mv_Value = Value.ToString
         End Sub
     End Class
 
@@ -167,9 +167,9 @@ Namespace Search
             Return "" & mv_Value
         End Function
 
-        Public Sub New(h As UShort)
-            mv_nValue = h
-            mv_Value = h.ToString
+        Public Sub New(Value As UShort)
+            mv_nValue = Value
+            mv_Value = Value.ToString
         End Sub
     End Class
 
@@ -190,9 +190,9 @@ Namespace Search
             Return "" & mv_Value
         End Function
 
-        Public Sub New(h As Integer)
-            mv_ISO = h
-            mv_Value = h.ToString
+        Public Sub New(Value As Integer)
+            mv_ISO = Value
+            mv_Value = Value.ToString
         End Sub
     End Class
 End Namespace

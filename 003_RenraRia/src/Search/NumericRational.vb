@@ -13,24 +13,24 @@ Namespace Search
         ''' <summary>
         ''' Erzeugt eine einfache Zahl.
         ''' </summary>
-        ''' <param name="h">Die Zahl als Bruch Klasse.</param>
-        Sub New(ByVal h As Types.Bruch)
+        ''' <param name="Value">Die Zahl als Bruch Klasse.</param>
+        Sub New(ByVal Value As Types.Bruch)
             Try
-                mv_Value = h.ToString
+                mv_Value = Value.ToString
                 ReDim mv_dValue(0)
-                mv_dValue(0) = Math.Round(h.ToDouble, ROUND)
+                mv_dValue(0) = Math.Round(Value.ToDouble, ROUND)
             Catch
             End Try
         End Sub
         ''' <summary>
         ''' Erzeugt eine einfache Zahl.
         ''' </summary>
-        ''' <param name="h">Die Zahl. Mögliche Schreibweisen 1, 1.25, 1!4,...</param>
-        Sub New(ByVal h As String)
+        ''' <param name="Value">Die Zahl. Mögliche Schreibweisen 1, 1.25, 1!4,...</param>
+        Sub New(ByVal Value As String)
             Try
-                If h.Contains(".") OrElse h.Trim.Contains("!") Then
+                If Value.Contains(".") OrElse Value.Trim.Contains("!") Then
                     'Bruch
-                    Dim v As String() = h.Trim.Split({"!"}, StringSplitOptions.RemoveEmptyEntries)
+                    Dim v As String() = Value.Trim.Split({"!"}, StringSplitOptions.RemoveEmptyEntries)
                     ReDim mv_dValue(v.GetUpperBound(0))
                     For I As Integer = 0 To v.GetUpperBound(0)
                         Dim teile = v(I).Split("/"c)
@@ -43,12 +43,12 @@ Namespace Search
                                 mv_dValue(I) = Math.Round(CDbl(teile(0)) / CDbl(teile(1)), ROUND)
                         End Select
                     Next
-                    mv_Value = h
+                    mv_Value = Value
                 Else
                     'Zahl
-                    If IsNumeric(h) Then
+                    If IsNumeric(Value) Then
                         ReDim mv_dValue(0)
-                        mv_dValue(0) = Math.Round(CDbl(h), ROUND)
+                        mv_dValue(0) = Math.Round(CDbl(Value), ROUND)
                         mv_Value = mv_dValue(0).ToString
                     Else
                         ReDim mv_dValue(0)
@@ -65,12 +65,12 @@ Namespace Search
         ''' <summary>
         ''' Erzeugt eine einfache Zahl.
         ''' </summary>
-        ''' <param name="h">Die Zahl.</param>
-        Sub New(ByVal h As Integer)
+        ''' <param name="Value">Die Zahl.</param>
+        Sub New(ByVal Value As Integer)
             Try
                 ReDim mv_dValue(0)
-                mv_Value = h.ToString
-                mv_dValue(0) = h
+                mv_Value = Value.ToString
+                mv_dValue(0) = Value
             Catch ex As Exception
 
             End Try
@@ -78,12 +78,12 @@ Namespace Search
         ''' <summary>
         ''' Erzeugt eine einfache Zahl.
         ''' </summary>
-        ''' <param name="h">Die Zahl.</param>
-        Sub New(ByVal h As UInt32)
+        ''' <param name="Value">Die Zahl.</param>
+        Sub New(ByVal Value As UInt32)
             Try
                 ReDim mv_dValue(0)
-                mv_Value = h.ToString
-                mv_dValue(0) = h
+                mv_Value = Value.ToString
+                mv_dValue(0) = Value
             Catch ex As Exception
 
             End Try
@@ -91,12 +91,12 @@ Namespace Search
         ''' <summary>
         ''' Erzeugt eine einfache Zahl.
         ''' </summary>
-        ''' <param name="h">Die Zahl.</param>
-        Sub New(ByVal h As Double)
+        ''' <param name="Value">Die Zahl.</param>
+        Sub New(ByVal Value As Double)
             Try
                 ReDim mv_dValue(0)
-                mv_Value = h.ToString
-                mv_dValue(0) = h
+                mv_Value = Value.ToString
+                mv_dValue(0) = Value
             Catch ex As Exception
 
             End Try
@@ -104,21 +104,21 @@ Namespace Search
         ''' <summary>
         ''' Überprüft ob der übergebene Wert mit dem definierten Wert übereinstimmt.
         ''' </summary>
-        ''' <param name="h"></param>
+        ''' <param name="testValue"></param>
         ''' <returns></returns>
-        Public Overrides Function Test(ByVal h As Object) As Boolean
+        Public Overrides Function Test(ByVal testValue As Object) As Boolean
             Try
-                If TypeOf h Is Bruch Then
-                    Return mv_dValue(0) = Math.Round(CType(h, Bruch).ToDouble, ROUND)
-                ElseIf TypeOf h Is Bruch() Then
-                    Dim b = CType(h, Bruch())
+                If TypeOf testValue Is Bruch Then
+                    Return mv_dValue(0) = Math.Round(CType(testValue, Bruch).ToDouble, ROUND)
+                ElseIf TypeOf testValue Is Bruch() Then
+                    Dim b = CType(testValue, Bruch())
                     If b.Length <> Me.mv_dValue.Length Then Exit Function
                     For I = 0 To b.GetUpperBound(0)
                         If Me.mv_dValue(I) <> Math.Round(b(I).ToDouble, ROUND) Then Exit Function
                     Next
                     Return True
-                ElseIf TypeOf h Is String Then
-                    Dim x = (CStr(h).Trim)
+                ElseIf TypeOf testValue Is String Then
+                    Dim x = (CStr(testValue).Trim)
                     If x.Contains(".") OrElse x.Contains("!") Then
                         'Bruch
                         Dim v As String() = x.Trim.Split({"!"}, StringSplitOptions.RemoveEmptyEntries)
@@ -137,11 +137,11 @@ Namespace Search
                         Return True
                     Else
                         If IsNumeric(x) Then
-                            Return Me.mv_dValue(0) = Math.Round(CDbl(CStr(h)), ROUND)
+                            Return Me.mv_dValue(0) = Math.Round(CDbl(CStr(testValue)), ROUND)
                         End If
                     End If
-                ElseIf IsNumeric(h) Then
-                    Return Me.mv_dValue(0) = Math.Round(CDbl(h), ROUND)
+                ElseIf IsNumeric(testValue) Then
+                    Return Me.mv_dValue(0) = Math.Round(CDbl(testValue), ROUND)
                 End If
             Catch ex As Exception
                 Return False

@@ -10,12 +10,12 @@ Namespace Search
         ''' <summary>
         ''' Erzeugt einen Bereich.
         ''' </summary>
-        ''' <param name="h">Minimaler Wert als Bruchklasse.</param>
-        ''' <param name="m">Maximaler Wert als Bruchklasse.</param>
-        Sub New(ByVal h As Bruch, ByVal m As Bruch)
+        ''' <param name="MinValue">Minimaler Wert als Bruchklasse.</param>
+        ''' <param name="MaxValue">Maximaler Wert als Bruchklasse.</param>
+        Sub New(ByVal MinValue As Bruch, ByVal MaxValue As Bruch)
             Try
-                _MinValue = Math.Round(h.ToDouble, ROUND)
-                _MaxValue = Math.Round(m.ToDouble, ROUND)
+                _MinValue = Math.Round(MinValue.ToDouble, ROUND)
+                _MaxValue = Math.Round(MaxValue.ToDouble, ROUND)
                 If _MinValue > _MaxValue Then
                     Dim hr = _MinValue
                     _MinValue = _MaxValue
@@ -29,12 +29,12 @@ Namespace Search
         ''' <summary>
         ''' Erzeugt einen Bereich
         ''' </summary>
-        ''' <param name="h">Mögliche Schreibweizen: 1:2; 1-5; -122,54#įȡ12; 1/1!4-234/235</param>
-        Sub New(ByVal h As String)
+        ''' <param name="Value">Mögliche Schreibweizen: 1:2; 1-5; -122,54#įȡ12; 1/1!4-234/235</param>
+        Sub New(ByVal Value As String)
             Try
-                If h.Contains(".") Then
+                If Value.Contains(".") Then
                     'Bruch
-                    Dim v As String() = h.Trim.Split({"!", ",", ":"}, StringSplitOptions.RemoveEmptyEntries)
+                    Dim v As String() = Value.Trim.Split({"!", ",", ":"}, StringSplitOptions.RemoveEmptyEntries)
                     Dim x As Bruch = Nothing
                     If v.Length <> 0 Then
                         If Bruch.TryParse(v(0), x, Bruch.FractionType.Empty) = True Then _MinValue = Math.Round(x.ToDouble, ROUND)
@@ -42,9 +42,9 @@ Namespace Search
                     If v.Length > 1 Then
                         If Bruch.TryParse(v(1), x, Bruch.FractionType.Empty) = True Then _MaxValue = Math.Round(x.ToDouble, ROUND)
                     End If
-                ElseIf IsNumeric(h.Replace("!", "").Replace("/", "").Replace(",", "").Replace("-", "").Replace(":", "")) Then
+                ElseIf IsNumeric(Value.Replace("!", "").Replace("/", "").Replace(",", "").Replace("-", "").Replace(":", "")) Then
                     'Ganzzahl
-                    Dim v As String() = h.Trim.Split({"!", ",", ":"}, StringSplitOptions.RemoveEmptyEntries)
+                    Dim v As String() = Value.Trim.Split({"!", ",", ":"}, StringSplitOptions.RemoveEmptyEntries)
                     If v.Length <> 0 Then
                         If Double.TryParse(v(0), _MinValue) = True Then _MinValue = Math.Round(_MinValue, ROUND)
                     End If
@@ -66,12 +66,12 @@ Namespace Search
         ''' <summary>
         ''' Erzeugt einen Bereich
         ''' </summary>
-        ''' <param name="h">Minimaler Beriech.</param>
-        ''' <param name="m">Maxmimaler Beriech.</param>
-        Sub New(ByVal h As Integer, ByVal m As Integer)
+        ''' <param name="MinValue">Minimaler Beriech.</param>
+        ''' <param name="MaxValue">Maxmimaler Beriech.</param>
+        Sub New(ByVal MinValue As Integer, ByVal MaxValue As Integer)
             Try
-                _MinValue = h
-                _MaxValue = m
+                _MinValue = MinValue
+                _MaxValue = MaxValue
                 If _MinValue > _MaxValue Then
                     Dim hr = _MinValue
                     _MinValue = _MaxValue
@@ -85,12 +85,12 @@ Namespace Search
         ''' <summary>
         ''' Erzeugt einen Bereich
         ''' </summary>
-        ''' <param name="h">Minimaler Beriech.</param>
-        ''' <param name="m">Maxmimaler Beriech.</param>
-        Sub New(ByVal h As UInt32, ByVal m As UInt32)
+        ''' <param name="MinValue">Minimaler Beriech.</param>
+        ''' <param name="MaxValue">Maxmimaler Beriech.</param>
+        Sub New(ByVal MinValue As UInt32, ByVal MaxValue As UInt32)
             Try
-                _MinValue = h
-                _MaxValue = m
+                _MinValue = MinValue
+                _MaxValue = MaxValue
                 If _MinValue > _MaxValue Then
                     Dim hr = _MinValue
                     _MinValue = _MaxValue
@@ -104,12 +104,12 @@ Namespace Search
         ''' <summary>
         ''' Erzeugt einen Bereich
         ''' </summary>
-        ''' <param name="h">Minimaler Beriech.</param>
-        ''' <param name="m">Maxmimaler Beriech.</param>
-        Sub New(ByVal h As Double, ByVal m As Double)
+        ''' <param name="MinValue">Minimaler Beriech.</param>
+        ''' <param name="MaxValue">Maxmimaler Beriech.</param>
+        Sub New(ByVal MinValue As Double, ByVal MaxValue As Double)
             Try
-                _MinValue = h
-                _MaxValue = m
+                _MinValue = MinValue
+                _MaxValue = MaxValue
                 If _MinValue > _MaxValue Then
                     Dim hr = _MinValue
                     _MinValue = _MaxValue
@@ -124,22 +124,22 @@ Namespace Search
         ''' <summary>
         ''' Überprüft ob der übergebene Wert in definierten Wertebereich liegt.
         ''' </summary>
-        ''' <param name="h"></param>
+        ''' <param name="testValue"></param>
         ''' <returns></returns>
-        Public Overrides Function Test(ByVal h As Object) As Boolean
+        Public Overrides Function Test(ByVal testValue As Object) As Boolean
             Try
-                If TypeOf h Is Bruch Then
-                    eqt = Math.Round(CType(h, Bruch).ToDouble, ROUND)
+                If TypeOf testValue Is Bruch Then
+                    eqt = Math.Round(CType(testValue, Bruch).ToDouble, ROUND)
                     Return If(Me._MinValue <= eqt AndAlso eqt <= Me._MaxValue, True, False)
-                ElseIf TypeOf h Is Bruch() Then
-                    Dim b = CType(h, Bruch())
+                ElseIf TypeOf testValue Is Bruch() Then
+                    Dim b = CType(testValue, Bruch())
                     For i = 0 To b.GetUpperBound(0)
                         eqt = Math.Round(b(i).ToDouble, ROUND)
                         If Not (Me._MinValue <= eqt AndAlso eqt <= Me._MaxValue) Then Return False
                     Next
                     Return True
-                ElseIf TypeOf h Is String Then
-                    Dim x = CStr(h).Trim
+                ElseIf TypeOf testValue Is String Then
+                    Dim x = CStr(testValue).Trim
                     If x.Contains(".") OrElse x.Contains("!") Then
                         'Bruch
                         Dim v As String() = x.Trim.Split({"!"}, StringSplitOptions.RemoveEmptyEntries)
@@ -158,12 +158,12 @@ Namespace Search
                         Return True
                     Else
                         If IsNumeric(x) Then
-                            eqt = Math.Round(CDbl(CStr(h)), ROUND)
+                            eqt = Math.Round(CDbl(CStr(testValue)), ROUND)
                             Return If(Me._MinValue <= eqt AndAlso eqt <= Me._MaxValue, True, False)
                         End If
                     End If
-                ElseIf IsNumeric(h) Then
-                    eqt = Math.Round(CDbl(CStr(h)), ROUND)
+                ElseIf IsNumeric(testValue) Then
+                    eqt = Math.Round(CDbl(CStr(testValue)), ROUND)
                     Return If(Me._MinValue <= eqt AndAlso eqt <= Me._MaxValue, True, False)
                 End If
             Catch ex As Exception

@@ -9,13 +9,13 @@ Public MustInherit Class StringDefinitionMaster
     Protected mv_Value As String = ""
     Protected _HashCode As Integer
     Protected mv_Compare As CompareMethod = CompareMethod.Text
-    Public Overridable Function Test(ByVal h As Object) As Boolean Implements SearchDefinition.Test
+    Public Overridable Function Test(ByVal testValue As Object) As Boolean Implements SearchDefinition.Test
         Select Case mv_Compare
             Case CompareMethod.Binary
-                If TypeOf (h) Is String Then
-                    Return _HashCode = CStr(h).GetHashCode
-                ElseIf TypeOf (h) Is String() Then
-                    Dim hh() As String = h
+                If TypeOf (testValue) Is String Then
+                    Return _HashCode = CStr(testValue).GetHashCode
+                ElseIf TypeOf (testValue) Is String() Then
+                    Dim hh() As String = testValue
                     For i = 0 To hh.Length - 1
                         Dim hhh = hh(i)
                         If _HashCode = hhh.GetHashCode Then
@@ -29,10 +29,10 @@ Public MustInherit Class StringDefinitionMaster
             ' The candidate is lower-cased before hashing, so a case-insensitive match needs
             ' _HashCode taken from lower-cased text.
             Case CompareMethod.Text
-                If TypeOf (h) Is String Then
-                    Return _HashCode = CStr(h).ToLower.GetHashCode
-                ElseIf TypeOf (h) Is String() Then
-                    Dim hh() As String = h
+                If TypeOf (testValue) Is String Then
+                    Return _HashCode = CStr(testValue).ToLower.GetHashCode
+                ElseIf TypeOf (testValue) Is String() Then
+                    Dim hh() As String = testValue
                     For i = 0 To hh.Length - 1
                         Dim hhh = hh(i).ToLower
                         If _HashCode = hhh.GetHashCode Then
