@@ -5,9 +5,9 @@ Imports System.Text
 <System.Diagnostics.DebuggerDisplay("ErrorContainer({mv_Name}): Count={mv_lError}, Handler={mv_HandlerStack.Length}")>
 Public Class ErrorContainer
     ' ### Handler, the function delegation for a self managed error handler.
-    Public Delegate Function ErrHandler(p0 As ErrorSingle) As Boolean
+    Public Delegate Function ErrHandler(ErrorItem As ErrorSingle) As Boolean
 
-    Public Event OnError(p0 As ErrorSingle)
+    Public Event OnError(ErrorItem As ErrorSingle)
     Public Event OnResize()
     Public Event OnClear()
 
@@ -35,8 +35,8 @@ Public Class ErrorContainer
     Sub New()
     End Sub
 
-    Sub New(ByVal h As String)
-        mv_Name = CStr(h)
+    Sub New(ByVal Name As String)
+        mv_Name = Name
     End Sub
 
     '############################################################################
@@ -51,10 +51,10 @@ Public Class ErrorContainer
         End If
     End Sub
 
-    Public Sub InstallErrhandler(ByVal h As ErrHandler)
-        ReDim Preserve mv_HandlerStack(CInt(mv_ErrExtern))
-        mv_HandlerStack(mv_ErrExtern) = CType(RunErrHandler, ErrHandler)
-        RunErrHandler = h
+    Public Sub InstallErrhandler(ByVal Handler As ErrHandler)
+        ReDim Preserve mv_HandlerStack(mv_ErrExtern)
+        mv_HandlerStack(mv_ErrExtern) = RunErrHandler
+        RunErrHandler = Handler
         mv_ErrExtern += 1
     End Sub
 
@@ -76,65 +76,65 @@ Public Class ErrorContainer
     '############################################################################
 
     'To eleveate and re-raise an error
-    Public Sub Raise(ByVal h As Integer, Optional ByVal m As String = "", Optional ByVal q As String = "", Optional ByVal t As Object = "")
-        Dim w As New ErrorSingle(h, m, q, t)
-        RaiseEvent OnError(w) 'Raise and OnError in RaiseEvent tells some other process has catched the error.
+    Public Sub Raise(ByVal Number As Integer, Optional ByVal Description As String = "", Optional ByVal Creator As String = "", Optional ByVal Cause As Object = "")
+        Dim ErrorItem As New ErrorSingle(Number, Description, Creator, Cause)
+        RaiseEvent OnError(ErrorItem) 'Raise and OnError in RaiseEvent tells some other process has catched the error.
 
         RaiseEvent OnResize() 'Raise and OnResize in RaiseEvent will eventually grow a window in the ErrorBox.
 
         'If there is no other Errorhandler micro, we will raise the Virtual Error Panel.
-        If RunErrHandler(w) Then
-            w.Raise()
+        If RunErrHandler(ErrorItem) Then
+            ErrorItem.Raise()
             SyncLock mv_ThreadSync
-                ReDim Preserve mv_aError(CInt(mv_lError))
-                mv_aError(mv_lError) = w
+                ReDim Preserve mv_aError(mv_lError)
+                mv_aError(mv_lError) = ErrorItem
                 mv_lError += 1
             End SyncLock
         End If
     End Sub
 
     'The shared function will also be called from the error Instance if Structure / ErrorSingle..
-    Public Sub Raise(ByVal h As ErrorSingle)
-        h.Raise(h)          'Shared function expects anointent to be raised.
+    Public Sub Raise(ByVal ErrorItem As ErrorSingle)
+        ErrorItem.Raise(ErrorItem)          'Shared function expects anointent to be raised.
         SyncLock mv_ThreadSync
-            ReDim Preserve mv_aError(CInt(mv_lError))
-            mv_aError(mv_lError) = h    'add it to the virtual error panel
+            ReDim Preserve mv_aError(mv_lError)
+            mv_aError(mv_lError) = ErrorItem    'add it to the virtual error panel
             mv_lError += 1
         End SyncLock
 
         RaiseEvent OnResize() 'Raise an resize event to grow the datagrid..
-        RaiseEvent OnError(h)       'and finally, click?
+        RaiseEvent OnError(ErrorItem)       'and finally, click?
     End Sub
 
     'AddError - Add an error to the error content.
-    Public Sub Add(ByVal h As Integer, ByVal m As String, ByVal q As String, ByVal t As Object)
+    Public Sub Add(ByVal Number As Integer, ByVal Description As String, ByVal Creator As String, ByVal Cause As Object)
         SyncLock mv_ThreadSync
-            ReDim Preserve mv_aError(CInt(mv_lError))
-            mv_aError(mv_lError) = New ErrorSingle(h, m, q, t)
+            ReDim Preserve mv_aError(mv_lError)
+            mv_aError(mv_lError) = New ErrorSingle(Number, Description, Creator, Cause)
             mv_lError += 1
         End SyncLock
         RaiseEvent OnResize()
     End Sub
 
     'AddError - Add an error to the error content.
-    Public Sub Add(ByVal h As ErrorSingle)
+    Public Sub Add(ByVal ErrorItem As ErrorSingle)
         SyncLock mv_ThreadSync
-            ReDim Preserve mv_aError(CInt(mv_lError))
-            mv_aError(mv_lError) = h
+            ReDim Preserve mv_aError(mv_lError)
+            mv_aError(mv_lError) = ErrorItem
             mv_lError += 1
         End SyncLock
         RaiseEvent OnResize()
     End Sub
 
     'AddError - Add an error to the error content.
-    Public Sub Add(ByVal h As ErrorContainer)
+    Public Sub Add(ByVal Container As ErrorContainer)
         Dim a As Integer
 
-        If h.Count() > 0 Then
+        If Container.Count() > 0 Then
             SyncLock mv_ThreadSync
-                ReDim Preserve mv_aError(mv_lError + h.Count() - 1)
-                For a = 0 To h.Count() - 1
-                    mv_aError(mv_lError) = h(a)
+                ReDim Preserve mv_aError(mv_lError + Container.Count() - 1)
+                For a = 0 To Container.Count() - 1
+                    mv_aError(mv_lError) = Container(a)
                     mv_lError += 1
                     RaiseEvent OnResize()
                 Next
@@ -150,8 +150,8 @@ Public Class ErrorContainer
     'Clear - Delete the Virtual Error panel element.
     Public Sub Clear()
         If mv_lError > 0 Then
-            For Each h In mv_aError
-                h = Nothing
+            For Each entry In mv_aError
+                entry = Nothing
             Next
             SyncLock mv_ThreadSync
                 mv_lError = 0
@@ -161,10 +161,10 @@ Public Class ErrorContainer
         End If
     End Sub
 
-    Public Sub Resize(ByVal h As Integer)
-        If h > -1 And h < mv_lError Then
+    Public Sub Resize(ByVal Size As Integer)
+        If Size > -1 And Size < mv_lError Then
             SyncLock mv_ThreadSync
-                mv_lError = h
+                mv_lError = Size
                 ReDim Preserve mv_aError(mv_lError - 1)
             End SyncLock
             RaiseEvent OnResize()
@@ -177,52 +177,50 @@ Public Class ErrorContainer
     End Function
 
     'Return a single error
-    Default Public ReadOnly Property Item(ByVal h As Integer) As ErrorSingle
+    Default Public ReadOnly Property Item(ByVal Index As Integer) As ErrorSingle
         Get
-            Dim m As ErrorSingle = Nothing
-
-            If h >= 0 AndAlso h < mv_lError Then
-                Return mv_aError(h)
+            If Index >= 0 AndAlso Index < mv_lError Then
+                Return mv_aError(Index)
             End If
-            Return m
+            Return Nothing
         End Get
     End Property
 
     'ToString(False) returns a compact error string, means messages and far end errdescription, without creator and cause.
-    Public Overloads Function ToString(Optional ByVal h As Boolean = False) As String
-        Dim m As New StringBuilder
+    Public Overloads Function ToString(Optional ByVal Detailed As Boolean = False) As String
+        Dim sb As New StringBuilder
 
-        For Each q In mv_aError
-            m.AppendLine(q.ToString(h))
+        For Each entry In mv_aError
+            sb.AppendLine(entry.ToString(Detailed))
         Next
-        Return m.ToString()
+        Return sb.ToString()
     End Function
 
-    'Indent fills with the indent char the level of the parameter h (int)
-    Public Shared Function Indent(ByVal h As Integer, ByVal m As String) As String
-        If (h > 0) AndAlso (Not String.IsNullOrEmpty(m)) Then
-            Dim q As New StringBuilder(h * m.Length) 'Apriori known length
-            For a As Integer = 0 To h - 1
-                q.Append(m)
+    'Indent fills with the indent char the level of the parameter Level (int)
+    Public Shared Function Indent(ByVal Level As Integer, ByVal IndentChars As String) As String
+        If (Level > 0) AndAlso (Not String.IsNullOrEmpty(IndentChars)) Then
+            Dim sb As New StringBuilder(Level * IndentChars.Length) 'Apriori known length
+            For a As Integer = 0 To Level - 1
+                sb.Append(IndentChars)
             Next
-            Return q.ToString()
+            Return sb.ToString()
         End If
         Return ""
     End Function
 
-    Public Function [Structure](Optional ByVal h As Integer = 0,
-                                Optional ByVal m As String = vbTab,
-                                Optional ByVal q As Char = " "c) As String
+    Public Function [Structure](Optional ByVal Level As Integer = 0,
+                                Optional ByVal IndentChars As String = vbTab,
+                                Optional ByVal Separator As Char = " "c) As String
 
         If mv_aError.Length = 0 Then Return ""
-        Dim t As New StringBuilder
-        t.AppendLine(Indent(h, m) & "ErrorContainer[" & q & mv_aError.Length)
-        h += 1
+        Dim sb As New StringBuilder
+        sb.AppendLine(Indent(Level, IndentChars) & "ErrorContainer[" & Separator & mv_aError.Length)
+        Level += 1
         For Each a As ErrorSingle In mv_aError
-            t.AppendLine(a.Structure(h, m, q))
+            sb.AppendLine(a.Structure(Level, IndentChars, Separator))
         Next
-        h -= 1
-        Return t.ToString
+        Level -= 1
+        Return sb.ToString
     End Function
 
 End Class

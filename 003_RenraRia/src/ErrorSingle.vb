@@ -15,40 +15,39 @@ Public Class ErrorSingle
     Sub New()
     End Sub
 
-    Sub New(ByVal h As Integer,
-             Optional ByVal m As String = "",
-             Optional ByVal q As String = "",
-             Optional ByVal t As Object = Nothing)
-        mv_lError = h
-        mv_sDescription = m
-        mv_sCreator = q
-        mv_vCause = t
+    Sub New(ByVal Number As Integer,
+             Optional ByVal Description As String = "",
+             Optional ByVal Creator As String = "",
+             Optional ByVal Cause As Object = Nothing)
+        mv_lError = Number
+        mv_sDescription = Description
+        mv_sCreator = Creator
+        mv_vCause = Cause
     End Sub
 
     'RaiseErr - Add an error to the Virtual Error Panel.
-    Public Sub Raise(ByVal h As Integer,
-                     Optional ByVal m As String = "",
-                     Optional ByVal q As String = "",
-                     Optional ByVal t As Object = Nothing)
+    Public Sub Raise(ByVal Number As Integer,
+                     Optional ByVal Description As String = "",
+                     Optional ByVal Creator As String = "",
+                     Optional ByVal Cause As Object = Nothing)
         'Download Information from passed argument, fill given signature in the virtual error panel...
-        mv_lError = h
-        mv_sDescription = m
-        mv_sCreator = q
-        mv_vCause = t
+        mv_lError = Number
+        mv_sDescription = Description
+        mv_sCreator = Creator
+        mv_vCause = Cause
         'AddError into system object..
         If (TypeOf RenraRia.Debug.Root Is ErrorContainer) Then
             Dim r As ErrorContainer = RenraRia.Debug.Root 'Root must be an ErrorContainer...
-            Dim a As Integer = h
-            r.Add(a, m, q, t)
+            r.Add(Number, Description, Creator, Cause)
         End If
     End Sub
 
     'Raise - add an error to the Virtual Error Panel.
-    Public Sub Raise(ByRef h As ErrorSingle)
+    Public Sub Raise(ByRef ErrorItem As ErrorSingle)
         'Raise definitively add the given signature in the virtual error panel...
         If (TypeOf RenraRia.Debug.Root Is ErrorContainer) Then
             Dim r As ErrorContainer = RenraRia.Debug.Root 'Root must be an ErrorContainer...
-            r.Add(h)
+            r.Add(ErrorItem)
         End If
     End Sub
 
@@ -57,8 +56,7 @@ Public Class ErrorSingle
         'Raise definitively add the given signature in the virtual error panel...
         If (TypeOf RenraRia.Debug.Root Is ErrorContainer) Then
             Dim r As ErrorContainer = RenraRia.Debug.Root 'Root must be an ErrorContainer...
-            Dim a As ErrorSingle = Me
-            r.Add(a.mv_lError, mv_sDescription, mv_sCreator, mv_vCause)
+            r.Add(mv_lError, mv_sDescription, mv_sCreator, mv_vCause)
         End If
     End Sub
 
@@ -100,24 +98,24 @@ Public Class ErrorSingle
     End Property
 
     'ToString(False) returns a compact error string, means messages and far end errdescription, without creator and cause.
-    Public Function ToString(Optional ByVal h As Boolean = False) As String
-        Select Case CBool(h)
+    Public Function ToString(Optional ByVal Detailed As Boolean = False) As String
+        Select Case Detailed
             Case False
                 Return Number.ToString + "|" + Description.ToString()
             Case True
-                Return Number.ToString + "|" + Description.ToString() + "|" + Creator.ToString() + CStr(")") + If(Cause Is Nothing, "", Cause.ToString()) + CStr("(")
+                Return Number.ToString + "|" + Description.ToString() + "|" + Creator.ToString() + ")" + If(Cause Is Nothing, "", Cause.ToString()) + "("
             Case Else
                 Return Nothing
         End Select
     End Function
 
     'Structure - returns a detailed error stack.
-    Public Function [Structure](Optional ByVal h As Integer = 0,
-                                Optional ByVal m As String = vbTab,
-                                Optional ByVal q As Char = " "c) As String
+    Public Function [Structure](Optional ByVal Level As Integer = 0,
+                                Optional ByVal IndentChars As String = vbTab,
+                                Optional ByVal Separator As Char = " "c) As String
         'Return details of one entry in a errorcontainer
         If Cause IsNot Nothing Then
-            Return Number.ToString + "|" + Description.ToString() + "|" + Creator.ToString() + CStr(")") + Cause.ToString() + CStr("(")
+            Return Number.ToString + "|" + Description.ToString() + "|" + Creator.ToString() + ")" + Cause.ToString() + "("
         Else
             Return Number.ToString + "|" + Description.ToString() + "|" + Creator.ToString()
         End If
@@ -125,6 +123,6 @@ Public Class ErrorSingle
 
     'ToStringHex - returns a detailed error stack.
     Public Function ToStringHex() As String
-        Return Number.ToString("X") + "|" + Description.ToString() + "|" + Creator.ToString() + CStr(")") + If(Cause Is Nothing, "", Cause.ToString()) + CStr("|")
+        Return Number.ToString("X") + "|" + Description.ToString() + "|" + Creator.ToString() + ")" + If(Cause Is Nothing, "", Cause.ToString()) + "|"
     End Function
 End Class
