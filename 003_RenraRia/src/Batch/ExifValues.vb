@@ -11,12 +11,12 @@ Public Module ExifValues
     ''' <summary>
     ''' Wert eines Exif-Tags
     ''' </summary>
-    ''' <param name="h">Exif-Daten des Bildes</param>
+    ''' <param name="Exif">Exif-Daten des Bildes</param>
     ''' <param name="Tag">Name des Tags (ExifTag oder GPSTag) oder <see cref="Batch.ExifTagInfo"/></param>
     ''' <param name="Index">Stelle in einem Tag mit mehreren Werten; -1: alle Werte, durch ; getrennt</param>
     ''' <returns>Text des Wertes, bei Datumsangaben ein Datum; Nothing, wenn das Bild den Tag nicht hat.</returns>
-    Public Function TranslateExif2String(ByVal h As RenraRia.Picture.Tiff, ByVal Tag As Object, Optional ByVal Index As Integer = -1) As Object
-        If h Is Nothing OrElse Tag Is Nothing Then Return Nothing
+    Public Function TranslateExif2String(ByVal Exif As RenraRia.Picture.Tiff, ByVal Tag As Object, Optional ByVal Index As Integer = -1) As Object
+        If Exif Is Nothing OrElse Tag Is Nothing Then Return Nothing
         Dim TagID As Integer
         Dim GPS As Boolean = False
         If TypeOf Tag Is Batch.ExifTagInfo Then
@@ -39,7 +39,7 @@ Public Module ExifValues
             End If
         End If
 
-        Dim Page As RenraRia.Picture.IFD = h.Page(0)
+        Dim Page As RenraRia.Picture.IFD = Exif.Page(0)
         If Page Is Nothing Then Return Nothing
         Dim Dir As RenraRia.Picture.IFD = Nothing
         If GPS Then

@@ -14,9 +14,9 @@ Public Class ListTranslateItem
         Name = qi.gdo("")
         _Display = qi.gdo("")
     End Sub
-    Sub New(h As String, m As String)
-        Name = h
-        _Display = m
+    Sub New(ItemName As String, DisplayText As String)
+        Name = ItemName
+        _Display = DisplayText
     End Sub
     ''' <summary>
     ''' List controls show ToString output, so this entry appears by Name, not Display, unless
