@@ -7,23 +7,23 @@ Public Class INISecurityException
         MyBase.New(FileBase.ResourceString(FileBase.ResourceIndex.ErrorSecurityBreakAccess))
     End Sub
 
-    Sub New(h As String)
-        MyBase.New(h)
+    Sub New(Message As String)
+        MyBase.New(Message)
     End Sub
 
-    Sub New(h As ErrObject)
+    Sub New(ErrObject As ErrObject)
         ' Passing Nothing throws NullReferenceException here, before the base constructor runs.
-        MyBase.New(h.Description)
-        _ErrObject = h
+        MyBase.New(ErrObject.Description)
+        _ErrObject = ErrObject
     End Sub
 
-    Sub New(h As String, m As ErrObject)
-        MyBase.New(h)
-        _ErrObject = m
+    Sub New(Message As String, ErrObject As ErrObject)
+        MyBase.New(Message)
+        _ErrObject = ErrObject
     End Sub
 
-    Sub New(h As String, m As Exception)
-        MyBase.New(h, m)
+    Sub New(Message As String, InnerException As Exception)
+        MyBase.New(Message, InnerException)
     End Sub
 
     Private _ErrObject As ErrObject
