@@ -121,9 +121,9 @@ Namespace RenraRia.Network
                 End Get
             End Property
         End Class
-        Private Delegate Sub DelegateFoundEvent(ByVal p0 As NetWorkResource.NetItem)
+        Private Delegate Sub DelegateFoundEvent(ByVal Item As NetWorkResource.NetItem)
         Public Event NetworkError(ByVal sender As Object, ByVal e As NetworkErrorEvent)
-        Public Event ResourceFound(ByVal sender As Object, ByVal p1 As NetWorkResource.NetItem)
+        Public Event ResourceFound(ByVal sender As Object, ByVal Item As NetWorkResource.NetItem)
         Public Event ReadReady As EventHandler '( Sender as object , E As EventArgs )
         Private _Thread As Thread = Nothing
         Private _Ready As Boolean = False
@@ -260,14 +260,14 @@ Namespace RenraRia.Network
             End Try
         End Function
 
-        Private Sub ResourceError(sender As Object, p1 As NetWorkResource.NetItem, ErrorCode As NetWorkResource.ErrorCodes)
+        Private Sub ResourceError(sender As Object, Item As NetWorkResource.NetItem, ErrorCode As NetWorkResource.ErrorCodes)
             AppFunctions.ProtokollAppendText("ErrorCode:" & ErrorCode.ToString & ";")
-            AppFunctions.ProtokollAppendText("Provider:" & ChechString(p1.Provider))
-            AppFunctions.ProtokollAppendText("Type:" & ChechString(p1.Type.ToString))
-            AppFunctions.ProtokollAppendText("Domain:" & ChechString(p1.Domain))
-            AppFunctions.ProtokollAppendText("Server:" & ChechString(p1.Server))
-            AppFunctions.ProtokollAppendText("Share:" & ChechString(p1.Share))
-            RaiseEvent NetworkError(Me, New NetworkErrorEvent(p1.Domain, p1.Server, New NetWorkResourceException(p1.Provider, p1.Domain, p1.Server, p1.Share, p1.Type, ErrorCode)))
+            AppFunctions.ProtokollAppendText("Provider:" & ChechString(Item.Provider))
+            AppFunctions.ProtokollAppendText("Type:" & ChechString(Item.Type.ToString))
+            AppFunctions.ProtokollAppendText("Domain:" & ChechString(Item.Domain))
+            AppFunctions.ProtokollAppendText("Server:" & ChechString(Item.Server))
+            AppFunctions.ProtokollAppendText("Share:" & ChechString(Item.Share))
+            RaiseEvent NetworkError(Me, New NetworkErrorEvent(Item.Domain, Item.Server, New NetWorkResourceException(Item.Provider, Item.Domain, Item.Server, Item.Share, Item.Type, ErrorCode)))
         End Sub
 
         Private Function ChechString(sChecked As String) As String
@@ -275,20 +275,20 @@ Namespace RenraRia.Network
             Return sChecked
         End Function
 
-        Private Sub ResourceFoundThreadSave(ByVal sender As Object, ByVal p1 As NetWorkResource.NetItem)
+        Private Sub ResourceFoundThreadSave(ByVal sender As Object, ByVal Item As NetWorkResource.NetItem)
             If _Stop Then Exit Sub
             Dim aParameters() As Object
             If _SyncControl IsNot Nothing Then
                 If Not _SyncControl.IsHandleCreated Then Exit Sub
-                aParameters = New Object() {p1}
+                aParameters = New Object() {Item}
                 _SyncControl.Invoke(_DelegateFoundEvent, aParameters)
             Else
-                RaiseEvent ResourceFound(Me, p1)
+                RaiseEvent ResourceFound(Me, Item)
             End If
         End Sub
-        Private Sub ResourceFoundNothreadsave(p1 As NetWorkResource.NetItem)
+        Private Sub ResourceFoundNothreadsave(Item As NetWorkResource.NetItem)
             If _Stop Then Exit Sub
-            RaiseEvent ResourceFound(Me, p1)
+            RaiseEvent ResourceFound(Me, Item)
         End Sub
         Public ReadOnly Property Ready As Boolean
             Get

@@ -7,37 +7,37 @@ Public Module ShareModule
 
 	Declare Unicode Function NetServerEnum Lib "netapi32.dll" Alias "NetServerEnum" _
 			(
-			ByVal p0 As Text.StringBuilder,
-			ByVal p1 As Integer,
-			ByRef p2 As IntPtr,
-			ByVal p3 As Integer,
-			ByRef p4 As Integer,
-			ByRef p5 As Integer,
-			ByVal p6 As Types,
-			ByVal p7 As Text.StringBuilder,
-			ByVal p8 As IntPtr) As ErrorCodes
+			ByVal ServerName As Text.StringBuilder,
+			ByVal Level As Integer,
+			ByRef Buffer As IntPtr,
+			ByVal PrefMaxLen As Integer,
+			ByRef EntriesRead As Integer,
+			ByRef TotalEntries As Integer,
+			ByVal ServerType As Types,
+			ByVal Domain As Text.StringBuilder,
+			ByVal ResumeHandle As IntPtr) As ErrorCodes
 
 
 	Declare Unicode Function NetShareEnum Lib "netapi32.dll" Alias "NetShareEnum" _
 			(
-			ByVal p0 As Text.StringBuilder,
-			ByVal p1 As Integer,
-			ByRef p2 As IntPtr,
-			ByVal p3 As Integer,
-			ByRef p4 As Integer,
-			ByRef p5 As Integer,
-			ByRef p6 As Integer) As ErrorCodes
+			ByVal ServerName As Text.StringBuilder,
+			ByVal Level As Integer,
+			ByRef Buffer As IntPtr,
+			ByVal PrefMaxLen As Integer,
+			ByRef EntriesRead As Integer,
+			ByRef TotalEntries As Integer,
+			ByRef ResumeHandle As Integer) As ErrorCodes
 
 
-	Declare Unicode Function NetShareGetInfo Lib "netapi32.dll" Alias "NetShareGetInfo" (ByVal p0 As String,
-																					ByVal p1 As String,
-																					ByVal p2 As Integer,
-																					ByRef p3 As IntPtr) _
+	Declare Unicode Function NetShareGetInfo Lib "netapi32.dll" Alias "NetShareGetInfo" (ByVal ServerName As String,
+																					ByVal NetName As String,
+																					ByVal Level As Integer,
+																					ByRef Buffer As IntPtr) _
 			As Integer
 
 
 	<DllImport("netapi32.dll", CharSet:=CharSet.Unicode)>
-	Private Function NetApiBufferFree(ByVal p0 As IntPtr) _
+	Private Function NetApiBufferFree(ByVal Buffer As IntPtr) _
 			As <MarshalAs(UnmanagedType.I4)> ErrorCodes
 	End Function
 
