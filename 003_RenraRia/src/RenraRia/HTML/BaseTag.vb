@@ -21,15 +21,15 @@ Namespace RenraRia.HTML
             End Set
         End Property
 
-        Public MustOverride Function GetTagsByName(ByVal Name As String, Optional p1 As Boolean = False) As List(Of BaseTag)
+        Public MustOverride Function GetTagsByName(ByVal Name As String, Optional SearchInChildren As Boolean = False) As List(Of BaseTag)
 
-        Public MustOverride Function GetTagsByID(ByVal ID As String, Optional p1 As Boolean = False) As List(Of BaseTag)
+        Public MustOverride Function GetTagsByID(ByVal ID As String, Optional SearchInChildren As Boolean = False) As List(Of BaseTag)
 
-        Public MustOverride Function GetTagsByPropertyName(ByVal p0 As String, Optional p1 As Boolean = False) As List(Of BaseTag)
+        Public MustOverride Function GetTagsByPropertyName(ByVal PropertyName As String, Optional SearchInChildren As Boolean = False) As List(Of BaseTag)
 
         Public MustOverride Property Content As String
 
-        Public MustOverride Function FormatContent(ByVal p0 As Int32, ByVal p1 As String) As String
+        Public MustOverride Function FormatContent(ByVal CharInLine As Int32, ByVal Tab As String) As String
 
         Public Overridable Function HasProperties() As Boolean
             Return False

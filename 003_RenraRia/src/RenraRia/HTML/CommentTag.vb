@@ -7,8 +7,8 @@ Namespace RenraRia.HTML
 
 		Private _Content As String
 
-		Public Sub New(ByVal h As String)
-			_Content = h
+		Public Sub New(ByVal Content As String)
+			_Content = Content
 		End Sub
 
 		Public Overrides Property Content As String

@@ -28,8 +28,8 @@ Namespace RenraRia.HTML
         ''' <summary>
         ''' Neue Liste von Childtags aus dem übergebenen Inhalt
         ''' </summary>
-        Public Sub New(ByVal h As String)
-            Me.Content = h
+        Public Sub New(ByVal Source As String)
+            Me.Content = Source
         End Sub
 
         Public Overrides Property Content As String
@@ -52,7 +52,7 @@ Namespace RenraRia.HTML
                     Return Value.ToString()
                 End If
             End Get
-            Set(ByVal h As String)
+            Set(ByVal value As String)
                 Dim i As Integer = 0
 
                 _Childs.Clear()
@@ -64,7 +64,7 @@ Namespace RenraRia.HTML
                     Dim HasEndTag As Boolean = False
                     Dim IsXmlLikeSingleTag As Boolean = False
 
-                    BaseTag.ParseHtml(h, i, MyName, MyProperties, MyChilds, HasEndTag, IsXmlLikeSingleTag)
+                    BaseTag.ParseHtml(value, i, MyName, MyProperties, MyChilds, HasEndTag, IsXmlLikeSingleTag)
 
                     If String.IsNullOrEmpty(MyName) = True Then
                         If MyChilds.Count > 0 Then _Childs.AddRange(MyChilds)
@@ -78,7 +78,7 @@ Namespace RenraRia.HTML
                     Else
                         _Childs.Add(New Tag() With {.Name = MyName, .Properties = MyProperties.ToArray(), .IsSingleXMLLikeTag = IsXmlLikeSingleTag, .Childs = MyChilds.ToArray(), .HasEndTag = HasEndTag})
                     End If
-                Loop While i < h.Length
+                Loop While i < value.Length
 
                 _Childs.TrimExcess()
             End Set
@@ -91,7 +91,7 @@ Namespace RenraRia.HTML
             Return False
         End Function
 
-        Default Public Overrides Property [Property](ByVal h As String) As TagProperty
+        Default Public Overrides Property [Property](ByVal Name As String) As TagProperty
             Get
                 Return Nothing
             End Get
@@ -100,11 +100,11 @@ Namespace RenraRia.HTML
             End Set
         End Property
 
-        Public Overrides Property PropertyValue(ByVal h As String) As String
+        Public Overrides Property PropertyValue(ByVal Name As String) As String
             Get
                 Return Nothing
             End Get
-            Set(ByVal m As String)
+            Set(ByVal value As String)
                 Throw New NotSupportedException(Me.GetType().Name)
             End Set
         End Property

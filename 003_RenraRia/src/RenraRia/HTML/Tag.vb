@@ -13,40 +13,39 @@ Namespace RenraRia.HTML
         Public Sub New()
         End Sub
 
-        Public Sub New(ByVal h As String)
-            Dim m As String = h
+        Public Sub New(ByVal Source As String)
             Dim i As Integer = 0
-            ParseHtml(m, i, _Name, _Properties, _Childs, _HasEndTag, _IsSingleXMLLikeTag)
+            ParseHtml(Source, i, _Name, _Properties, _Childs, _HasEndTag, _IsSingleXMLLikeTag)
         End Sub
 
-        Public Sub New(ByVal h As String, ByRef m As Integer)
-            HTML.BaseTag.ParseHtml(h, m, _Name, _Properties, _Childs, _HasEndTag, _IsSingleXMLLikeTag)
+        Public Sub New(ByVal Source As String, ByRef StartIndex As Integer)
+            HTML.BaseTag.ParseHtml(Source, StartIndex, _Name, _Properties, _Childs, _HasEndTag, _IsSingleXMLLikeTag)
         End Sub
 
         Public Overrides Property Content() As String
             Get
-                Dim m As New StringBuilder
-                m.Append("="c & _Name)
+                Dim sb As New StringBuilder
+                sb.Append("="c & _Name)
                 If _Properties.Count > 0 Then
                     For i As Integer = 0 To _Properties.Count - 1
-                        m.Append("!"c & _Properties(i).Content)
+                        sb.Append("!"c & _Properties(i).Content)
                     Next
                 End If
                 If _IsSingleXMLLikeTag Then
-                    m.Append("."c)
+                    sb.Append("."c)
                 Else
-                    m.Append("?")
+                    sb.Append("?")
                     For i As Integer = 0 To _Childs.Count - 1
-                        m.Append(_Childs(i).Content)
+                        sb.Append(_Childs(i).Content)
                     Next
                     If _HasEndTag Then
-                        m.Append(">Į" & _Name & "?")
+                        sb.Append(">Į" & _Name & "?")
                     End If
                 End If
-                Return m.ToString
+                Return sb.ToString
             End Get
-            Set(ByVal v As String)
-                ParseHtml(v, 0, _Name, _Properties, _Childs, _HasEndTag, _IsSingleXMLLikeTag)
+            Set(ByVal value As String)
+                ParseHtml(value, 0, _Name, _Properties, _Childs, _HasEndTag, _IsSingleXMLLikeTag)
             End Set
         End Property
 
@@ -181,8 +180,8 @@ Namespace RenraRia.HTML
             Get
                 Return _HasEndTag
             End Get
-            Set(ByVal v As Boolean)
-                _HasEndTag = v
+            Set(ByVal value As Boolean)
+                _HasEndTag = value
             End Set
         End Property
 
