@@ -695,7 +695,7 @@ Partial Public Class DirView
         Public MustOverride Sub DoFinalize()
         Public MustOverride Function FindNode(ByVal Path As String) As TreeNode
         Public MustOverride Overloads Function CopyTo(ByVal Files() As String) As Boolean
-        Public MustOverride Overloads Function CopyTo(ByVal p0 As String) As Boolean
+        Public MustOverride Overloads Function CopyTo(ByVal FileName As String) As Boolean
         Public MustOverride Function PropertyDlg() As Boolean
 
     End Class

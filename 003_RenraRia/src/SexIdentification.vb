@@ -5,7 +5,7 @@ Public Class SexIdentification
         Female = 2
     End Enum
 
-    Public Shared Function SexByFirstName(h As String) As Identifer
+    Public Shared Function SexByFirstName(FirstName As String) As Identifer
         Dim scoreF As Integer, scoreM As Integer, scoreK As Integer
         Dim index As Integer
         Dim k As String
@@ -30,11 +30,11 @@ Public Class SexIdentification
         Static firstNameEndWithComparision As String() = New String() {StringCodec.Decode(""), StringCodec.Decode(""), StringCodec.Decode(""), StringCodec.Decode(""), StringCodec.Decode("fťɱͭѭ"), StringCodec.Decode("fŬɱͫѲ"), StringCodec.Decode("fūɭͬѸ"), StringCodec.Decode(""), StringCodec.Decode("aŪɩͤ"), StringCodec.Decode("cūɯͩѤ"), StringCodec.Decode(""), StringCodec.Decode(""), StringCodec.Decode(""), StringCodec.Decode(""), StringCodec.Decode("nŦɣͯ"), StringCodec.Decode("hţɸ"), StringCodec.Decode(""), StringCodec.Decode("hūɬ"), StringCodec.Decode(""), StringCodec.Decode("hťɱͫѲ"), StringCodec.Decode(""), StringCodec.Decode(""), StringCodec.Decode(""), StringCodec.Decode(""), StringCodec.Decode("pŬɬͨ"), StringCodec.Decode("")}
 
         k = StringCodec.Decode("")
-        h = h.ToLower()
+        FirstName = FirstName.ToLower()
 
         'Check end for male
-        For i As Integer = h.Length To 1 Step -1
-            k = h.Substring(h.Length - i, i)
+        For i As Integer = FirstName.Length To 1 Step -1
+            k = FirstName.Substring(FirstName.Length - i, i)
             Select Case i
                 Case 4
                     index = Array.IndexOf(endK4, k)
@@ -48,8 +48,8 @@ Public Class SexIdentification
             End Select
         Next
 
-        For j As Integer = h.Length To 1 Step -1
-            k = h.Substring(h.Length - j, j)
+        For j As Integer = FirstName.Length To 1 Step -1
+            k = FirstName.Substring(FirstName.Length - j, j)
             Select Case j
                 Case 2
                     index = Array.IndexOf(endM2, k)
@@ -61,8 +61,8 @@ Public Class SexIdentification
         Next
 
         'Check end for female
-        For n As Integer = h.Length To 1 Step -1
-            k = h.Substring(h.Length - n, n)
+        For n As Integer = FirstName.Length To 1 Step -1
+            k = FirstName.Substring(FirstName.Length - n, n)
             Select Case n
                 Case 1
                     index = Array.IndexOf(endF1, k)
@@ -87,7 +87,7 @@ Public Class SexIdentification
 
         scoreF = scoreF - scoreM - scoreK
 
-        index = Array.IndexOf(firstNameEndWithComparision, h)
+        index = Array.IndexOf(firstNameEndWithComparision, FirstName)
         unknown = CInt(index > 0) And 1
 
         Return CType(IIf(unknown = 1, Identifer.Unknown, IIf(scoreF > 0, Identifer.Female, Identifer.Male)), Identifer)

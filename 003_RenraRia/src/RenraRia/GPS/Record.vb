@@ -46,30 +46,30 @@ Namespace RenraRia.GPS
         ''' <summary>
         ''' Reads this record.
         ''' </summary>
-        Public Sub Read(h As BinaryReader)
-            CameraGroups = h.ReadUInt32()
-            Time = DateTime.FromBinary(h.ReadInt64())
-            Latitude = h.ReadDouble()
-            Longitude = h.ReadDouble()
-            Altitude = h.ReadSingle()
+        Public Sub Read(Reader As BinaryReader)
+            CameraGroups = Reader.ReadUInt32()
+            Time = DateTime.FromBinary(Reader.ReadInt64())
+            Latitude = Reader.ReadDouble()
+            Longitude = Reader.ReadDouble()
+            Altitude = Reader.ReadSingle()
         End Sub
 
         ''' <summary>
         ''' Creates and reads a record.
         ''' </summary>
-        Public Shared Function Create(h As BinaryReader) As Record
-            Create.Read(h)
+        Public Shared Function Create(Reader As BinaryReader) As Record
+            Create.Read(Reader)
         End Function
 
         ''' <summary>
         ''' Write this record.
         ''' </summary>
-        Public Sub Write(h As BinaryWriter)
-            h.Write(CameraGroups)
-            h.Write(Time.ToBinary())
-            h.Write(Latitude)
-            h.Write(Longitude)
-            h.Write(Altitude)
+        Public Sub Write(Writer As BinaryWriter)
+            Writer.Write(CameraGroups)
+            Writer.Write(Time.ToBinary())
+            Writer.Write(Latitude)
+            Writer.Write(Longitude)
+            Writer.Write(Altitude)
         End Sub
 
     End Structure
