@@ -146,8 +146,8 @@ Namespace RenraRia.DataBase
       ' ReSharper disable once TooWideVisibility
     End Sub
     
-    Public Sub New(ByVal h As Table)
-      _Table = h
+    Public Sub New(ByVal Table As Table)
+      _Table = Table
     End Sub
   #End Region
 

@@ -11,11 +11,11 @@ Namespace RenraRia.DataBase.CSV
 #Enable Warning IDE1006 ' Naming Styles
 
         End Sub
-        Public Sub New(ByVal h As FieldSet, ByVal m As Object(), ByVal q As Long)
+        Public Sub New(ByVal FieldSet As FieldSet, ByVal Values As Object(), ByVal Position As Long)
 
-            _FieldSet = h
-            _Values = m
-            _Position = q
+            _FieldSet = FieldSet
+            _Values = Values
+            _Position = Position
 
         End Sub
 

@@ -39,22 +39,22 @@ Namespace RenraRia.DataBase.dBASE
 
         Default Public Overrides Property Value(ByVal FieldName As String) As Object
             Get
-                Dim h As Field = _FieldSet(FieldName)
-                If h Is Nothing Then
+                Dim fld As Field = _FieldSet(FieldName)
+                If fld Is Nothing Then
                     ' An unknown field name yields Nothing rather than an exception.
                     Return Nothing
                 Else
-                    Return h.Read(_RAW)
+                    Return fld.Read(_RAW)
                 End If
             End Get
             Set(value As Object)
-                Dim h As Field = _FieldSet(FieldName)
-                If h Is Nothing Then
+                Dim fld As Field = _FieldSet(FieldName)
+                If fld Is Nothing Then
                     ' An unknown field name is ignored: nothing is written and the record is not
                     ' marked dirty.
                     Exit Property
                 Else
-                    h.Write(_RAW, value)
+                    fld.Write(_RAW, value)
                     _Dirty = True
                     If _FieldSet.FlushImmediatly Then Flush()
                 End If
