@@ -72,9 +72,9 @@ Namespace Search
             _nValueMin = nValueMin
             _nValueMax = nValueMax
             If _nValueMin > _nValueMax Then
-                Dim h As Integer = _nValueMin
+                Dim tmp As Integer = _nValueMin
                 _nValueMin = _nValueMax
-                _nValueMax = h
+                _nValueMax = tmp
             End If
 
             mv_Value = _nValueMin.ToString & "#įȡ" & _nValueMax.ToString

@@ -15,10 +15,10 @@ Public MustInherit Class StringDefinitionMaster
                 If TypeOf (testValue) Is String Then
                     Return _HashCode = CStr(testValue).GetHashCode
                 ElseIf TypeOf (testValue) Is String() Then
-                    Dim hh() As String = testValue
-                    For i = 0 To hh.Length - 1
-                        Dim hhh = hh(i)
-                        If _HashCode = hhh.GetHashCode Then
+                    Dim candidates() As String = testValue
+                    For i = 0 To candidates.Length - 1
+                        Dim candidate = candidates(i)
+                        If _HashCode = candidate.GetHashCode Then
                             Return True
                         End If
                     Next
@@ -32,10 +32,10 @@ Public MustInherit Class StringDefinitionMaster
                 If TypeOf (testValue) Is String Then
                     Return _HashCode = CStr(testValue).ToLower.GetHashCode
                 ElseIf TypeOf (testValue) Is String() Then
-                    Dim hh() As String = testValue
-                    For i = 0 To hh.Length - 1
-                        Dim hhh = hh(i).ToLower
-                        If _HashCode = hhh.GetHashCode Then
+                    Dim candidates() As String = testValue
+                    For i = 0 To candidates.Length - 1
+                        Dim candidate = candidates(i).ToLower
+                        If _HashCode = candidate.GetHashCode Then
                             Return True
                         End If
                     Next
