@@ -1,5 +1,3 @@
-Imports RenraRia.Grid
-
 Namespace RenraRia.Grid
 
 ''' <summary>
