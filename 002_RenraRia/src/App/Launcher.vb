@@ -331,7 +331,7 @@ Friend Class Launcher
             Dim strPath As String = Application.ExecutablePath.Replace(StringDecoder.DecodeString("]"), StringDecoder.DecodeString("^ŝ"))
             Dim strCardPath As String = PropertyPath().Replace(StringDecoder.DecodeString("]"), StringDecoder.DecodeString("^ŝ"))
 
-            If Not File.Exists(strCardPath) Then
+            If Not Directory.Exists(strCardPath) Then
                 Message.Show(String.Format(_Resources(MessageKey.IxteRioNotFound), StringDecoder.DecodeString("")), strTitle, eIcon.Information, eButton.Ok, eButton.None, StringDecoder.DecodeString(""))
                 Return
             End If
