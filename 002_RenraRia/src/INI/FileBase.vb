@@ -3127,7 +3127,7 @@ ExitFFPath:
 
                             End If
 
-                            If (lCommentTagPosition > 0) AndAlso (lCommentTagPosition < NewString.Value.Length - 1) Then
+                            If (lCommentTagPosition > 0) AndAlso (lCommentTagPosition > NewString.Value.Length - 1) Then
 
                                 NewString.Comment = sString.Substring(lCommentTagPosition + 1)
 
