@@ -61,8 +61,11 @@ Public Class LauncherTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub LocalResources_HoldATextForEachMessageKey()
-        Assert.Equal(App.Launcher.ResourceNames().Length, App.Launcher.GetLocalResources("en-US", Nothing).Length)
+    ''' <summary>"" is the invariant culture: the name GetLocalCultureNames lists, and Mono's in a locale such as C.UTF-8.</summary>
+    <Theory>
+    <InlineData("en-US")>
+    <InlineData("")>
+    Public Sub LocalResources_HoldATextForEachMessageKey(ByVal cultureName As String)
+        Assert.Equal(App.Launcher.ResourceNames().Length, App.Launcher.GetLocalResources(cultureName, Nothing).Length)
     End Sub
 End Class

@@ -21,7 +21,7 @@ Friend Class Launcher
 
     Public Shared Function GetLocalResources(ByVal cultureName As String, ByRef foundCulture As String) As String()
         Dim values As String()
-        Select Case cultureName.Substring(0, 2)
+        Select Case Left(cultureName, 2)
             Case StringDecoder.DecodeString("fŤ")
                 values = New String() {
                     StringDecoder.DecodeString(""),

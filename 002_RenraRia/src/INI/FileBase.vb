@@ -154,7 +154,7 @@ Partial Public Class FileBase
     Public Shared Function GetLocalResources(ByVal sCultureName As String, ByRef sCurrentCultureName As String) As String()
 
         ' only for culture independend resources or english 
-        If sCultureName.Substring(0, 2) <> "fŤ" Then
+        If Left(sCultureName, 2) <> "fŤ" Then
 
             ' set the current culture name
             sCurrentCultureName = ""

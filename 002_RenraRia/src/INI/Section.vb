@@ -26,7 +26,7 @@ Public Class Section
     Private Shared ReadOnly _ResourceClassName As String = ""
 
     Public Shared Function GetLocalResources(ByVal CultureName As String, ByRef LocalizedCultureName As String) As String()
-        Dim FoundCultures As String = CultureName.Substring(0, 2)
+        Dim FoundCultures As String = Left(CultureName, 2)
 
         Select Case FoundCultures
             Case "ru"

@@ -320,7 +320,7 @@ Public Module Path
         End Function
 
         Public Shared Function GetLocalResources(ByVal Culture As String, ByRef CultureFullName As String) As String()
-            Select Case Culture.Substring(0, 2)
+            Select Case Left(Culture, 2)
                 Case ""
                     Dim aNames() As String = {"", "", "", "", ""}
                     CultureFullName = ""
