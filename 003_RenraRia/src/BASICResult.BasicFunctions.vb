@@ -176,7 +176,7 @@ Partial Public Class BASICResult
             Next
             If Offset <= -1 Then Return Nothing
             Try
-                Thumb = previewdata(Offset + Cmp)
+                Thumb = Text.Encoding.Default.GetString(previewdata, Offset, Cmp)
             Catch
                 Return Nothing
             End Try : Return Thumb

@@ -120,4 +120,26 @@ Public Class MetaTests
         End Using
     End Sub
 
+    ' A private function of the BASIC evaluator (BASICResult's Token) on a picture whose maker notes hold the one tag given.
+    Private Shared Function CallBasic(Func As String, Tag As Integer, Value As Object, Type As RenraRia.Picture.TIFF_IFDType, ParamArray Args As Object()) As Object
+        Dim tiff As New RenraRia.Picture.Tiff("II"), exif As New RenraRia.Picture.IFD(tiff, tiff), maker As New RenraRia.Picture.IFD(tiff, tiff)
+        tiff.Page(0).TagAdd(RenraRia.Picture.ExifTag.ExifIFDPointer, exif)
+        exif.TagAdd(RenraRia.Picture.ExifTag.MakerNote, New RenraRia.Picture.MakerNotes(tiff, exif, Nothing, Nothing, maker, "", RenraRia.Picture.MakerNoteManufaktor.None))
+        maker.TagAdd(CType(Tag, RenraRia.Picture.ExifTag), Value, Type)
+        Dim tags As New ExifTranslateTags(Nothing), flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        GetType(ExifTranslateTags).GetField("mv_oExif", flags).SetValue(tags, tiff)
+        Dim token As Type = GetType(BASICResult).GetNestedType("Token", Reflection.BindingFlags.NonPublic)
+        Try
+            Return token.GetMethod(Func, flags).Invoke(Activator.CreateInstance(token, New BASICResult("", tags, Nothing, Nothing)), Args)
+        Catch ex As Reflection.TargetInvocationException
+            Return ex.InnerException.Message
+        End Try
+    End Function
+
+    <Fact>
+    Public Sub BasicMakerNoteFunctionsReadTheirTags()
+        ' preview: 2 entries (id 7 -> offset 8), its 4 bytes at offset 8
+        Assert.Equal("JPEG", CallBasic("MakerNotePreview", 1, New Byte() {2, 0, 0, 0, 7, 0, 8, 0, 74, 80, 69, 71}, RenraRia.Picture.TIFF_IFDType.UNDEFINED, CUShort(1), 7, 4))
+    End Sub
+
 End Class
