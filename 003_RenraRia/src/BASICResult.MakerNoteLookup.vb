@@ -30,6 +30,7 @@ Partial Public Class BASICResult
             Dim type As TIFF_IFDType
             If CType(TypeSpec, String).Length = 0 Then
                 oneIsSign = True
+                type = MakerNoteTag.ValueType
             Else
                 If Not IsNumeric(TypeSpec) Then
                     If CType(TypeSpec, String).Length > 1 Then

@@ -140,6 +140,9 @@ Public Class MetaTests
     Public Sub BasicMakerNoteFunctionsReadTheirTags()
         ' preview: 2 entries (id 7 -> offset 8), its 4 bytes at offset 8
         Assert.Equal("JPEG", CallBasic("MakerNotePreview", 1, New Byte() {2, 0, 0, 0, 7, 0, 8, 0, 74, 80, 69, 71}, RenraRia.Picture.TIFF_IFDType.UNDEFINED, CUShort(1), 7, 4))
+        ' pairs of a tag taken as it stands (empty type): values 0-1 with 2-3
+        Assert.Equal("1/3,2/4", CallBasic("JoinMakerNotePairs", 1, New UShort() {1, 2, 3, 4}, RenraRia.Picture.TIFF_IFDType.SHORT, 1, "", 0, 2, 2, "/", ","))
+        Assert.Equal("a/c,b/d", CallBasic("JoinMakerNotePairs", 1, "abcd", RenraRia.Picture.TIFF_IFDType.ASCIIZ, 1, "", 0, 2, 2, "/", ","))
     End Sub
 
 End Class
