@@ -143,7 +143,7 @@ Partial Public Class BASICResult
 			scaleX = values(4) / values(6)
 			scaleY = values(5) / values(7)
 			widthOffset = 8
-			heightOffset = 8
+			heightOffset = 8 + count
 			xOffset = 8 + (count << 1)
 			yOffset = xOffset + count
 			halfWidth = values(4) >> 1

@@ -143,6 +143,8 @@ Public Class MetaTests
         ' pairs of a tag taken as it stands (empty type): values 0-1 with 2-3
         Assert.Equal("1/3,2/4", CallBasic("JoinMakerNotePairs", 1, New UShort() {1, 2, 3, 4}, RenraRia.Picture.TIFF_IFDType.SHORT, 1, "", 0, 2, 2, "/", ","))
         Assert.Equal("a/c,b/d", CallBasic("JoinMakerNotePairs", 1, "abcd", RenraRia.Picture.TIFF_IFDType.ASCIIZ, 1, "", 0, 2, 2, "/", ","))
+        ' one AF area 30x20 (widths, then heights, x, y; then the selected area), picture and AF frame 100x80
+        Assert.EndsWith("_(3020)", CStr(CallBasic("GetAFAreas", 1, New Short() {0, 0, 1, 1, 100, 80, 100, 80, 30, 20, 10, 5, 1}, RenraRia.Picture.TIFF_IFDType.SSHORT, 1, "")))
     End Sub
 
 End Class
