@@ -94,4 +94,17 @@ Public Class RoutinenTests
         End Using
     End Sub
 
+    ' Style helper (Hack.Style): the instance's GetStyle tells whether the control has the style, before and after SetStyle.
+    <Fact>
+    Public Sub StyleHelperReadsTheStyleOfItsControl()
+        Using button As New Button
+            Dim style As New Hack.Style(button)
+            Dim before As Boolean = style.GetStyle(ControlStyles.Selectable, False)
+            style.SetStyle(ControlStyles.Selectable, False)
+            Dim after As Boolean = style.GetStyle(ControlStyles.Selectable, False)
+            Assert.True(before)
+            Assert.False(after)
+        End Using
+    End Sub
+
 End Class

@@ -24,8 +24,8 @@ Public Class Style
 	Public Sub SetStyle(ByVal flag As ControlStyles, ByVal value As Boolean)
 		_MethodInfoSet.Invoke(_Control, New Object() {flag, value})
 	End Sub
-	Public Function GetStyle(ByVal flag As ControlStyles, ByVal value As Boolean) As ControlStyles
-		Return DirectCast(_MethodInfoGet.Invoke(_Control, New Object() {flag}), ControlStyles)
+	Public Function GetStyle(ByVal flag As ControlStyles, ByVal value As Boolean) As Boolean
+		Return DirectCast(_MethodInfoGet.Invoke(_Control, New Object() {flag}), Boolean)
 	End Function
 
 	Public Shared Sub SetStyle(ByVal Control As Control, ByVal flag As ControlStyles, ByVal value As Boolean)

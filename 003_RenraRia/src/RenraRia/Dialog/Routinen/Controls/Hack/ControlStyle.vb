@@ -24,8 +24,8 @@ Namespace RenraRia.Dialog.Routinen.Controls.Hack
         Public Sub SetStyle(flag As ControlStyles, SetFlag As Boolean)
             _MethodInfoSet.Invoke(_Control, New Object() {flag, SetFlag})
         End Sub
-        Public Function GetStyle(flag As ControlStyles, SetFlag As Boolean) As ControlStyles
-            Return DirectCast(_MethodInfoGet.Invoke(_Control, New Object() {flag}), ControlStyles)
+        Public Function GetStyle(flag As ControlStyles, SetFlag As Boolean) As Boolean
+            Return DirectCast(_MethodInfoGet.Invoke(_Control, New Object() {flag}), Boolean)
         End Function
         Public Sub OnPaintBackground(e As PaintEventArgs)
             _MethodOnPaintBackground.Invoke(_Control, New Object() {e})
