@@ -88,7 +88,7 @@ Public Class FullObjectWork
                                 _ar(i) &= _p.ParameterType.FullName
 
                                 If (_p.Attributes And ParameterAttributes.HasDefault) Then
-                                    _ar(i) &= "#Ŀȡ" & _p.DefaultValue.ToString
+                                    _ar(i) &= "#Ŀȡ" & System.Convert.ToString(_p.DefaultValue)
                                 End If
 
                             End If
