@@ -52,7 +52,7 @@ Namespace RenraRia.Dialog.Routinen
         XP
         Server2003
         Vista 'Win Vista
-        Server2008 'Win Vista SP1
+        Server2008 'Win Server 2008
         Windows7 'Win 6.1
         Server2008R2 'R2
         Server2011

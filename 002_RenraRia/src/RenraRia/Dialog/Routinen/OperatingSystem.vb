@@ -26,7 +26,11 @@ Public Class OperatingSystem
                     Case 0
                         Select Case CInt(ver(2))
                             Case 6001
-                                _OS = OS.Server2008
+                                If My.Computer.Info.OSFullName.Contains("Server") Then
+                                    _OS = OS.Server2008
+                                Else
+                                    _OS = OS.Vista
+                                End If
                             Case Else
                                 _OS = OS.Vista
                         End Select

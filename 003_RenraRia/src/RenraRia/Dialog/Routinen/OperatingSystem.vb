@@ -24,7 +24,16 @@ Namespace RenraRia.Dialog.Routinen
 					Select Case CInt(parts(1))
 						Case 0
 							Select Case CInt(parts(2))
-								Case 6001 : cached = OS.Server2008
+								Case 6001
+									Try
+										If My.Computer.Info.OSFullName.Contains("Server 2008") Then
+											cached = OS.Server2008
+										Else
+											cached = OS.Vista
+										End If
+									Catch
+										cached = OS.Vista
+									End Try
 								Case Else : cached = OS.Vista
 							End Select
 						Case 1
