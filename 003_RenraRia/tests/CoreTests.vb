@@ -279,4 +279,23 @@ Public Class CoreTests
         cfg.AutoLoad = False
         Assert.Equal("changed", cfg.Item("S").KeyExt("a", ""))
     End Sub
+
+    ' Shortcuts (LinkMove.FindRealFile): links that lead round in a cycle, or a link that its target's folder leads back to,
+    ' end the search at the target that came round again instead of following it for ever.
+    <Fact>
+    Public Sub ShortcutsInACycleEndTheSearch()
+        Dim start As String = TempFile("a.cfg", Nothing)
+        Dim dir As String = Path.GetDirectoryName(start)
+        For Each link As String() In {({"a*ůɬͪ", "b.x"}), ({"b.*ůɬͪ", "c.x"}), ({"c.*ůɬͪ", "b.x"}), ({"r*ůɬͪ", "d.x"})}
+            Using shortcut As New ShellLink With {.Target = Path.Combine(dir, link(1))}
+                shortcut.Save(Path.Combine(dir, link(0)))
+            End Using
+        Next
+        Dim search As Task(Of String) = Task.Run(Function() RenraRia.Link.LinkMove.FindRealFile(start))
+        Assert.True(search.Wait(10000))
+        Assert.Equal(Path.Combine(dir, "b.x"), search.Result)
+        search = Task.Run(Function() RenraRia.Link.LinkMove.FindRealFile(start, "r.cfg"))
+        Assert.True(search.Wait(10000))
+        Assert.Equal(Path.Combine(dir, "d.x"), search.Result)
+    End Sub
 End Class

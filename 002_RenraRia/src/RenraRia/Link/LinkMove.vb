@@ -23,13 +23,14 @@ Namespace RenraRia.Link
             Dim FName$ = System.IO.Path.GetDirectoryName([as])
             Dim FileR$ = System.IO.Path.Combine(FName, System.IO.Path.GetFileNameWithoutExtension([as]))
             Dim fDepp$ = [as]
+            Dim Gesehen As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {fDepp}
             Dim Lnk$ = FileR & StringDecoder.DecodeString("*ůɬͪ")
             Do
                 While (File.Exists(Lnk))
                     Using shortcut As New ShellLink(Lnk)
                         [as] = shortcut.Target
                         Lnk = System.IO.Path.ChangeExtension([as], StringDecoder.DecodeString("*ůɬͪ"))
-                        If (([as].Equals(fDepp))) Then
+                        If (Not Gesehen.Add([as])) Then
                             ExitSearch = False
                             Exit While
                         End If
@@ -70,13 +71,14 @@ Namespace RenraRia.Link
             Dim FName$ = System.IO.Path.GetDirectoryName([as])
             Dim FileR$ = System.IO.Path.Combine(FName, System.IO.Path.GetFileNameWithoutExtension([as]))
             Dim fDepp$ = [as]
+            Dim Gesehen As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {fDepp}
             Dim Lnk$ = System.IO.Path.Combine(FName, System.IO.Path.GetFileNameWithoutExtension(by)) & StringDecoder.DecodeString("*ůɬͪ")
             Do
                 While (File.Exists(Lnk))
                     Using shortcut As New ShellLink(Lnk)
                         [as] = shortcut.Target
                         Lnk = System.IO.Path.Combine(System.IO.Path.GetDirectoryName([as]), System.IO.Path.GetFileNameWithoutExtension(by)) & StringDecoder.DecodeString("*ůɬͪ")
-                        If (([as].Equals(fDepp))) Then
+                        If (Not Gesehen.Add([as])) Then
                             ExitSearch = False
                             Exit While
                         End If

@@ -10,6 +10,7 @@ Namespace RenraRia.Link
             Dim iniPfad As String = System.IO.Path.GetDirectoryName(realfile),
                 iniFile As String = System.IO.Path.Combine(iniPfad, System.IO.Path.GetFileNameWithoutExtension(realfile)),
                 primFile As String = realfile,
+                seenFiles As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {primFile},
                 shlFile As String = iniFile & "*ůɬͪ",
                 shlLoop As Boolean = True
             Do '...solange
@@ -17,7 +18,7 @@ Namespace RenraRia.Link
                     Using sLink As New ShellLink(shlFile)
                         realfile = sLink.Target 'Ausgabe des Symbolziels
                         shlFile = System.IO.Path.ChangeExtension(realfile, "*ůɬͪ") 'Verknüpft zum nächsten
-                        If realfile.Equals(primFile) Then shlLoop = False Else Continue Do
+                        If Not seenFiles.Add(realfile) Then shlLoop = False Else Continue Do
                     End Using
                 End If
                 If System.IO.File.Exists(realfile) Then
@@ -47,6 +48,7 @@ Namespace RenraRia.Link
             Dim iniPfad As String = System.IO.Path.GetDirectoryName(realfile),
                 iniFile As String = System.IO.Path.Combine(iniPfad, System.IO.Path.GetFileNameWithoutExtension(realfile)),
                 primFile As String = realfile,
+                seenFiles As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {primFile},
                 shlFile As String = System.IO.Path.Combine(iniPfad, System.IO.Path.GetFileNameWithoutExtension(reffile)) & "*ůɬͪ",
                 shlLoop As Boolean = True
             Do '...solange
@@ -54,7 +56,7 @@ Namespace RenraRia.Link
                     Using sLink As New ShellLink(shlFile)
                         realfile = sLink.Target 'Ausgabe des Symbolziels
                         shlFile = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(realfile), System.IO.Path.GetFileNameWithoutExtension(reffile)) & "*ůɬͪ"
-                        If realfile.Equals(primFile) Then shlLoop = False Else Continue Do
+                        If Not seenFiles.Add(realfile) Then shlLoop = False Else Continue Do
                     End Using
                 End If
                 If System.IO.File.Exists(realfile) Then
