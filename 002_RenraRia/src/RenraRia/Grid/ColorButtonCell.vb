@@ -291,7 +291,7 @@ Namespace RenraRia.Grid
 
                 Using _
                 cb As New ButtonProperties( _
-                    _Format, (_State And PushButtonState.Pressed) <> 0, False)
+                    _Format, _State = PushButtonState.Pressed, False)
 
                     With cb
                         .ForeColor = cellStyle.ForeColor

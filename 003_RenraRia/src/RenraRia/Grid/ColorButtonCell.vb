@@ -210,7 +210,7 @@ Namespace RenraRia.Grid
           End If
         End If
 
-        Using BP As New Button.ButtonProperties(_Format, (_State And PushButtonState.Pressed) <> 0, False)
+        Using BP As New Button.ButtonProperties(_Format, _State = PushButtonState.Pressed, False)
 
           With BP
             ' Markierung IN/DESMARKIERT
