@@ -136,9 +136,8 @@ Partial Public Class dlgMessage
             ' Make Cancel the default cancel button unless No is shown
             If visible_buttons.Contains(cmdNo) = False Then
                 Me.CancelButton = cmdCancel
-            Else
-                visible_buttons.Add(cmdCancel)
             End If
+            visible_buttons.Add(cmdCancel)
         End If
 
         If (Buttons And CInt(cmdAbort.Tag)) = 0 Then
