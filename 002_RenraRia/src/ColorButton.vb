@@ -130,7 +130,7 @@ Public Class ColorButton
             Catch
             End Try
             Select Case Skin.SkinStyle
-                Case Skin.SkinStyleMember.Vista
+                Case Is <> Skin.SkinStyleMember.Windows8
                     Select Case Value
                         ' Color equality also compares the known-colour identity, so only
                         ' SystemColors.Control itself picks the skin's standard gradient, not an
@@ -418,7 +418,7 @@ Public Class ColorButton
         'Neue, passende Brushes
         'Color.Empty = Auto-Color
         Select Case Skin.SkinStyle
-            Case Skin.SkinStyleMember.Vista
+            Case Is <> Skin.SkinStyleMember.Windows8
                 Select Case BackColor
                     Case SystemColors.Control
                         ' Nothing here is Color's default, the same Color.Empty that the BackColor
@@ -572,7 +572,7 @@ Public Class ColorButton
         Dim r As Rectangle = ClientRectangle
 
         Select Case Skin.SkinStyle
-            Case Skin.SkinStyleMember.Vista
+            Case Is <> Skin.SkinStyleMember.Windows8
                 ' The region outline is built on a rectangle one pixel larger so it covers the
                 ' right and bottom pixels of the border drawn on ClientRectangle.
                 r.Width += 1

@@ -172,8 +172,10 @@ Partial Public Class ColorButton
         Dim pn As Pen = Nothing
         Dim FocusRect As Rectangle
 
-        ' This covers a paint that arrives before any resize has built the styles.
+        ' This covers a paint that arrives before any resize has built the styles. Below 4 by 4
+        ' pixels none are built, and a button never larger than that has nothing to paint with.
         If _ClientRectangle.IsEmpty Then InitStyle()
+        If _DrawPathArea Is Nothing Then Exit Sub
 
         Select Case _ButtonStyle
             Case ColorButtonStyle.Standard

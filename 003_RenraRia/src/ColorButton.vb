@@ -542,9 +542,9 @@ Public Class ColorButton
 
     Private Sub CreateStandardPaths()
         Dim rc As Rectangle = ClientRectangle
-        ' Skin styles other than Vista and Windows8 leave the Region and paths as they were.
+        ' Every skin style but Windows8 gets the Vista outline, as it gets the Vista brushes.
         Select Case Skin.SkinStyle
-            Case Skin.SkinStyleMember.Vista
+            Case Is <> Skin.SkinStyleMember.Windows8
                 DisposeDrawPaths()
                 rc.Width += 1
                 rc.Height += 1
@@ -696,10 +696,12 @@ Public Class ColorButton
         Dim upperLeftColor As Color
 
         ' An empty rectangle means paths and brushes have not been built yet, so they are created
-        ' on first paint.
+        ' on first paint. Below 4 by 4 pixels none are built, and a button never larger than that
+        ' has nothing to paint with.
         If _ClientRectangle.IsEmpty Then
             CreatePathsAndBrushes()
         End If
+        If _DrawPathArea Is Nothing Then Exit Sub
 
         Select Case _ButtonStyle
             Case ColorButtonStyle.Standard

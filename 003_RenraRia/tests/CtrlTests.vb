@@ -206,6 +206,28 @@ Public Class CtrlTests
         End Using
     End Sub
 
+    ' A standard colour button paints its face under an Office skin style; a 3x3 one paints too (nothing to see, no exception).
+    <Fact>
+    Public Sub ColorButtonPaintsUnderAnOfficeSkinAndWhenTiny()
+        Dim paint As Func(Of Size, Color) =
+            Function(size)
+                Using button As New ColorButton With {.BackColor = SystemColors.Control, .Size = size}, bmp As New Bitmap(80, 24), g As Graphics = Graphics.FromImage(bmp)
+                    g.Clear(Color.Magenta)
+                    GetType(ColorButton).GetMethod("OnPaint", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(button, {New PaintEventArgs(g, button.ClientRectangle)})
+                    Return bmp.GetPixel(40, 12)
+                End Using
+            End Function
+        Dim before As RenraRia.Skin.Skin.SkinStyleMember = RenraRia.Skin.Skin.SkinStyle
+        Try
+            RenraRia.Skin.Skin.SkinStyle = RenraRia.Skin.Skin.SkinStyleMember.Office2007
+            Assert.NotEqual(Color.Magenta.ToArgb(), paint(New Size(80, 24)).ToArgb())
+            RenraRia.Skin.Skin.SkinStyle = RenraRia.Skin.Skin.SkinStyleMember.Vista
+            paint(New Size(3, 3))
+        Finally
+            RenraRia.Skin.Skin.SkinStyle = before
+        End Try
+    End Sub
+
     ' Compare and edit an INI key: old and new value stand side by side; on apply the target key takes the edited value.
     <Fact>
     Public Sub IniKeyCompareAppliesTheEditedValue()
