@@ -428,7 +428,7 @@ Optional ByVal p_DelButton As Button = Nothing)
                         End If
 
                         If mv_AutoCompleteExif.UserActive Then
-                            mv_AutoComplete.UserActive = False
+                            mv_AutoCompleteExif.UserActive = False
                             Exit Sub
                         End If
                     End If

@@ -243,4 +243,21 @@ Public Class MetaScreenTests
         End Using
     End Sub
 
+    ' IPTC combo field (ComboWorks): Enter while the Exif-variable autocompletion is user-active ends that, so the next
+    ' Enter moves on.
+    <Fact>
+    Public Sub ComboEnterEndsTheUserActiveExifAutocompletion()
+        Using form As New Form, combo As New ComboBox, autotext As New AutoComplete, exifVars As New AutoComplete
+            form.Controls.Add(combo)
+            Dim works As New ComboWorks(combo, New CheckBox)
+            Dim replaceFile As String = Path.Combine(TempDir(), "replace.ini")
+            File.WriteAllText(replaceFile, "[Orte]" & vbCrLf & "HH=Hamburg")
+            works.SetReplaceReferenz(autotext, New INI.FileBase(replaceFile).Item("Orte", True), "#")
+            works.SetExifVarReferenz(exifVars)
+            exifVars.UserActive = True
+            GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(combo, {New KeyEventArgs(Keys.Enter)})
+            Assert.False(exifVars.UserActive)
+        End Using
+    End Sub
+
 End Class
