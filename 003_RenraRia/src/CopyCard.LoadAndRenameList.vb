@@ -358,6 +358,7 @@ Partial Public Class CopyCard
     Private Sub cmbRenameList_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) _
         Handles cmbRenameList.SelectedIndexChanged
         Dim KeyCard As INI.Key = DirectCast(cmbRenameList.SelectedItem, INI.Key)
+        If KeyCard Is Nothing Then Exit Sub
         Dim Pathvalue As String = KeyCard.Value
 
         Me.txtDestPath.Text = Pathvalue

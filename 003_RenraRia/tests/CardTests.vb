@@ -109,6 +109,29 @@ Public Class CardTests
         Assert.Equal(3, Directory.GetFiles(Path.Combine(card, "DCIM", "100TEST")).Length)
     End Sub
 
+    ' Favourite target paths: added while another is chosen, the list is filled anew; chosen, a favourite gives its
+    ' path to the target box; deleted while chosen, it leaves the list.
+    <Fact>
+    Public Sub FavouritePathsAreAddedChosenAndDeleted()
+        Dim names As String() = {"A" & Guid.NewGuid().ToString("N"), "B" & Guid.NewGuid().ToString("N")}
+        Using dlg As New CopyCard()
+            dlg.Show()
+            Dim list As ComboBox = AppTests.Find(Of ComboBox)(dlg, "cmbRenameList")
+            Dim target As TextBox = AppTests.Find(Of TextBox)(dlg, "txtDestPath")
+            For Each name As String In names
+                target.Text = Path.Combine(Path.GetTempPath(), name)
+                list.Text = name
+                AppTests.Find(Of Button)(dlg, "btnFavoriteAdd").PerformClick()
+                list.SelectedItem = list.Items.Cast(Of INI.Key)().Single(Function(k) k.Name = name)
+            Next
+            target.Text = ""
+            list.SelectedItem = list.Items.Cast(Of INI.Key)().Single(Function(k) k.Name = names(0))
+            Assert.Equal(Path.Combine(Path.GetTempPath(), names(0)), target.Text)
+            AppTests.Find(Of Button)(dlg, "btnFavoritesDel").PerformClick()
+            Assert.Equal({names(1)}, list.Items.Cast(Of INI.Key)().Select(Function(k) k.Name).Where(Function(n) names.Contains(n)))
+        End Using
+    End Sub
+
     ' Lets the forms work (invokes of the worker threads) until the condition holds or the time is up.
     Friend Shared Function WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal ms As Integer = 20000) As Boolean
         Dim sw As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
