@@ -54,13 +54,13 @@ Partial Public Class CopyCard
                             Dim newSortName As String = Strings.Right(Path.GetFileNameWithoutExtension(f.DisplayName), 4)
                             Dim imgCard As FileInfoCard
                             If _FilesIndex.ContainsKey(newSortName) Then
-                                imgCard = _Files(_FilesIndex(newSortName))
+                                imgCard = _FilesIndex(newSortName)
                                 imgCard.FileNames.Add(New FilePositions With {.Source = f})
                             Else
                                 imgCard = New FileInfoCard With {.PathHashCode = pathHash, .SortName = newSortName}
                                 imgCard.FileNames.Add(New FilePositions With {.Source = f})
                                 _Files.Add(imgCard)
-                                _FilesIndex.Add(newSortName, _Files.Count - 1)
+                                _FilesIndex.Add(newSortName, imgCard)
                             End If
                         Next
                     ElseIf _SortType = LinkSortingInfo.FileName Then
@@ -69,13 +69,13 @@ Partial Public Class CopyCard
                             Dim newSortName As String = Strings.Right(Path.GetFileNameWithoutExtension(f.DisplayName), 4)
                             Dim imgCard As FileInfoCard
                             If _FilesIndex.ContainsKey(newSortName) Then
-                                imgCard = _Files(_FilesIndex(newSortName))
+                                imgCard = _FilesIndex(newSortName)
                                 imgCard.FileNames.Add(New FilePositions With {.Source = f})
                             Else
                                 imgCard = New FileInfoCard With {.PathHashCode = pathHash, .SortName = newSortName}
                                 imgCard.FileNames.Add(New FilePositions With {.Source = f})
                                 _Files.Add(imgCard)
-                                _FilesIndex.Add(newSortName, _Files.Count - 1)
+                                _FilesIndex.Add(newSortName, imgCard)
                             End If
                         Next
                         RaiseEvent Action(String.Format(_Resources(55), Dir))
@@ -87,7 +87,7 @@ Partial Public Class CopyCard
                             Dim newSortName As String = Strings.Right(Path.GetFileNameWithoutExtension(f.DisplayName), 4)
                             Dim imgCard As FileInfoCard
                             If _FilesIndex.ContainsKey(newSortName) Then
-                                imgCard = _Files(_FilesIndex(newSortName))
+                                imgCard = _FilesIndex(newSortName)
                                 imgCard.FileNames.Add(New FilePositions With {.Source = f})
                                 If Picture.TestFileType(f.DisplayName) Then
                                     Select Case f.Extension.ToLower
@@ -112,7 +112,7 @@ Partial Public Class CopyCard
                                 imgCard = New FileInfoCard With {.PathHashCode = pathHash, .SortName = newSortName, .SortDate = f.LastWriteTime}
                                 imgCard.FileNames.Add(New FilePositions With {.Source = f})
                                 _Files.Add(imgCard)
-                                _FilesIndex.Add(newSortName, _Files.Count - 1)
+                                _FilesIndex.Add(newSortName, imgCard)
                             End If
                         Next
                         RaiseEvent Action(String.Format(_Resources(56), _Drive.Substring(0, 2)))
@@ -124,7 +124,7 @@ Partial Public Class CopyCard
                             Dim newSortName As String = Strings.Right(Path.GetFileNameWithoutExtension(f.DisplayName), 4)
                             Dim imgCard As FileInfoCard
                             If _FilesIndex.ContainsKey(newSortName) Then
-                                imgCard = _Files(_FilesIndex(newSortName))
+                                imgCard = _FilesIndex(newSortName)
                                 imgCard.FileNames.Add(New FilePositions With {.Source = f})
                                 If Picture.TestFileType(f.DisplayName) Then
                                     Select Case f.Extension.ToLower
@@ -151,7 +151,7 @@ Partial Public Class CopyCard
                                 imgCard = New FileInfoCard With {.PathHashCode = pathHash, .SortName = newSortName, .SortDate = _GetExifDateTime(f)}
                                 imgCard.FileNames.Add(New FilePositions With {.Source = f})
                                 _Files.Add(imgCard)
-                                _FilesIndex.Add(newSortName, _Files.Count - 1)
+                                _FilesIndex.Add(newSortName, imgCard)
                             End If
                         Next
                         RaiseEvent Action(String.Format(_Resources(56), _Drive.Substring(0, 2)))

@@ -132,6 +132,28 @@ Public Class CardTests
         End Using
     End Sub
 
+    ' Card scan sorted by file date over two numbered folders: a file of the second folder joins the card of the
+    ' picture of the same number in the first, also when the sort after the first folder has moved that card.
+    <Fact>
+    Public Sub CardScanByFileDateJoinsTheFilesOfBothFoldersByNumber()
+        Dim dcim As String = Path.Combine(TempDir(), "DCIM")
+        Directory.CreateDirectory(Path.Combine(dcim, "100TEST"))
+        Directory.CreateDirectory(Path.Combine(dcim, "101TEST"))
+        Dim folders As String() = Directory.GetDirectories(dcim)          ' in the order the scan reads them
+        File.WriteAllText(Path.Combine(folders(0), "IMG_0001.JPG"), "")
+        File.WriteAllText(Path.Combine(folders(0), "IMG_0002.JPG"), "")
+        Dim pictures As String() = Directory.GetFiles(folders(0)).Select(Function(f) Path.GetFileName(f)).ToArray()
+        File.SetLastWriteTime(Path.Combine(folders(0), pictures(0)), New Date(2020, 1, 2)) ' the sort turns them round
+        File.SetLastWriteTime(Path.Combine(folders(0), pictures(1)), New Date(2020, 1, 1))
+        File.WriteAllText(Path.Combine(folders(1), Path.ChangeExtension(pictures(0), "WAV")), "voice memo")
+        Using form As New Form, scan As New CopyCard.ScanDrive(form, Path.GetDirectoryName(dcim), "DCIM", CopyCard.LinkSortingInfo.FileDateTime, False)
+            scan.Start()
+            Assert.True(WaitFor(Function() scan.IsCompleted), "the scan does not end")
+            Assert.Equal({pictures(1), pictures(0)}, scan.Files.Select(Function(c) c.FileNames(0).Source.DisplayName))
+            Assert.Equal({pictures(0), Path.ChangeExtension(pictures(0), "WAV")}, scan.Files(1).FileNames.Select(Function(f) f.Source.DisplayName))
+        End Using
+    End Sub
+
     ' Lets the forms work (invokes of the worker threads) until the condition holds or the time is up.
     Friend Shared Function WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal ms As Integer = 20000) As Boolean
         Dim sw As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
