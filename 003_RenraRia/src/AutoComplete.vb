@@ -16,6 +16,7 @@ Public Class AutoComplete
     Private mv_List As List(Of INIListItem)
     Private WithEvents mv_SourceForm As Form
     Private WithEvents mv_SourceControl As EditControl
+    Private mv_SourceCtrl As Control
     Private mv_CursorPos As Integer
     Private mv_SelLength As Integer
     Private mv_sSearch As String
@@ -297,6 +298,7 @@ Public Class AutoComplete
             If cb Is Nothing = False Then mv_SourceControl = New ComboControl(cb) _
                 Else If tbw Is Nothing = False Then mv_SourceControl = New WPTextControl(tbw) _
                 Else If txt Is Nothing = False Then mv_SourceControl = New TextControl(txt)
+            mv_SourceCtrl = sourceCtrl
             ' Mausrad auf die ListAutoComplete übertragen
             MouseWheelRedirector.Attach(ListAutoComplete)
             Dim _SourceControl As EditControl = mv_SourceControl
@@ -350,6 +352,7 @@ Public Class AutoComplete
 
         mv_SourceControl.MouseWheelRedirectorAttach = False
         mv_SourceControl = Nothing
+        mv_SourceCtrl = Nothing
         mv_SourceForm = Nothing
 
         ' Reset temp. selection
@@ -375,6 +378,7 @@ Public Class AutoComplete
         ElseIf SourceControl Is Nothing Then
             SourceEdit = mv_SourceControl
             If SourceEdit Is Nothing Then Exit Sub
+            SourceControl = mv_SourceCtrl
         Else
             Exit Sub
         End If

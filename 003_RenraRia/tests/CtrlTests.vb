@@ -338,6 +338,23 @@ Public Class CtrlTests
         Assert.Equal(3, steps)
     End Sub
 
+    ' Autotext called again without a control while its list is open (taken from the box it was opened for) works on that box.
+    <Fact>
+    Public Sub AutoTextWithoutAControlWorksOnTheBoxOfTheOpenList()
+        Dim file As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".ini")
+        IO.File.WriteAllText(file, "[AutoComplete]" & vbCrLf & "ort=Berlin")
+        Dim cfg As New INI.FileBase(file)
+        Using form As New Form, box As New TextBox With {.Name = "box"}, auto As New AutoComplete(cfg.Item("AutoComplete", True), "#")
+            form.Controls.Add(box)
+            form.Show()
+            auto.AutoText(box)
+            Assert.True(auto.Active)
+            auto.AutoText()
+            Assert.True(auto.Active)
+            Assert.Equal("box", auto.ControlName)
+        End Using
+    End Sub
+
     ' Info form: lines appended from another thread end up in its text box, in order.
     <Fact>
     Public Sub InfoFormCollectsTheLinesOfAWorkThread()
