@@ -16,7 +16,7 @@ Partial Public Class ExifView
                                              ByRef rVersion As String) As String()
 
         Dim rResStrings() As String
-        Dim strCult As String = pCodeID.Substring(0, 2)
+        Dim strCult As String = Strings.Left(pCodeID, 2)
 
         Select Case strCult
 

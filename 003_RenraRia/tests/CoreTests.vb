@@ -133,6 +133,14 @@ Public Class CoreTests
         Assert.Equal("Viewer", locale.LoadResourceDataSection("fr-FR", "Viewer").Name)
     End Sub
 
+    ' Built-in texts asked for with an empty culture name, as a culture switch asks for the defaults under the culture's
+    ' section of the locale file: each class gives its texts.
+    <Fact>
+    Public Sub BuiltInTextsAreGivenForAnEmptyCultureName()
+        Assert.NotEmpty(RenraRia.Picture.PCD.GetLocalResources("", Nothing))
+        Assert.NotEmpty(ExifView.GetLocalResources("", Nothing))
+    End Sub
+
     <Fact>
     Public Sub ErrorContainerCollectsAndRaisesErrors()
         Dim errors As New ErrorContainer("test")

@@ -27,7 +27,7 @@ Public Class PCD : Implements IDisposable, ILocalizationResource, MetaPicture
 
 	Public Shared Function GetLocalResources(CultureName As String, ByRef ResultCultureName As String) As String()
 
-		If CultureName.Substring(0, 2) = "e" Then
+		If Strings.Left(CultureName, 2) = "e" Then
 			ResultCultureName = "e"
 			Return New String(19) {
 				"Bild Identifikation (IID)", 'ResourceIndex.SpecificationVersion
