@@ -1262,7 +1262,7 @@ CreateInstance_Default_Case:
 
     Public Overridable Function setUShortArray(ByVal StartAt As Integer, ByVal NewArray() As UShort, Optional ByVal Length As Integer = -1) As Boolean
         If StartAt < 0 Then StartAt = 0
-        If Length < 0 Then Length = (mv_Array.Length - StartAt) >> 1
+        If Length < 0 Then Length = NewArray.Length
 
         If mv_Array.Length > 0 Then
             'Daten kopieren
@@ -1279,7 +1279,7 @@ CreateInstance_Default_Case:
 
     Public Overridable Function setShortArray(ByVal StartAt As Integer, ByVal NewArray() As Short, Optional ByVal Length As Integer = -1) As Boolean
         If StartAt < 0 Then StartAt = 0
-        If Length < 0 Then Length = (mv_Array.Length - StartAt) >> 1
+        If Length < 0 Then Length = NewArray.Length
 
         If mv_Array.Length > 0 Then
             'Daten kopieren

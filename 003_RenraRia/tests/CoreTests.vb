@@ -306,4 +306,19 @@ Public Class CoreTests
         Assert.True(search.Wait(10000))
         Assert.Equal(Path.Combine(dir, "d.x"), search.Result)
     End Sub
+
+    ''' <summary>
+    ''' Binary: a short array written with the default length into a larger binary takes as many elements as it holds.
+    ''' </summary>
+    <Fact>
+    Public Sub ShortArrayWrittenIntoALargerBinaryTakesItsOwnLength()
+        Dim data As New Binary(New Byte(9) {}, Nothing, "", BinaryCharSet.Default, -1)
+        Assert.True(data.setShortArray(2, New Short() {1, -2}))
+        Assert.True(data.setUShortArray(6, New UShort() {3}))
+        Assert.Equal(New Short() {0, 1, -2, 3, 0}, data.getShortArray(0, 5))
+        Dim big As New RenraRia.BigBinary(New Byte(9) {})
+        Assert.True(big.setShortArray(2, New Short() {1, -2}))
+        Assert.True(big.setUShortArray(6, New UShort() {3}))
+        Assert.Equal(New Short() {0, 1, -2, 3, 0}, big.getShortArray(0, 5))
+    End Sub
 End Class

@@ -1235,7 +1235,7 @@ Public Class BigBinary
                                              ByVal bufferUShortArray() As UShort, _
                                              Optional ByVal Length As Integer = -1) As Boolean
         If Cursor < 0 Then Cursor = 0
-        If Length < 0 Then Length = (Me._Array.Length - Cursor) >> 1
+        If Length < 0 Then Length = bufferUShortArray.Length
 
         If Me._Array.Length > 0 Then
             If (Cursor + (Length << 1)) <= Me._Array.Length Then
@@ -1251,7 +1251,7 @@ Public Class BigBinary
                                             ByVal bufferShortArray() As Short, _
                                             Optional ByVal Length As Integer = -1) As Boolean
         If Cursor < 0 Then Cursor = 0
-        If Length < 0 Then Length = (Me._Array.Length - Cursor) >> 1
+        If Length < 0 Then Length = bufferShortArray.Length
 
         If Me._Array.Length > 0 Then
             If (Cursor + (Length << 1)) <= Me._Array.Length Then
