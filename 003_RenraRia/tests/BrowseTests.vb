@@ -69,6 +69,15 @@ Public Class BrowseTests
     End Sub
 
     ''' <summary>
+    ''' Batch work: an XMP transfer item of the metering mode, read from a work list, goes to the Exif metering-mode tag.
+    ''' </summary>
+    <Fact>
+    Public Sub BatchXmpTransferOfTheMeteringModeTakesItsExifTag()
+        Dim loaded = DirectCast(New Batch.TransferXMP().Load("Y|" & CInt(Batch.XMPAction.FromXMP) & "|exif:MeteringMode"), Batch.TransferXMP)
+        Assert.Equal(RenraRia.Picture.ExifTag.MeteringMode, Assert.Single(loaded.Parameter.ExifTags).Tag)
+    End Sub
+
+    ''' <summary>
     ''' Starts a vsftpd on 127.0.0.1 (on a free port, given back) for anonymous upload into /upload of a new folder
     ''' (root/upload); the caller kills it.
     ''' </summary>

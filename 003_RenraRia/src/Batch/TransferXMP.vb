@@ -167,7 +167,7 @@ Public Class TransferXMP : Implements BatchListItem, ColorListItem
                     _Param.ExifTags.Add(New ExifTagInfo With {.Tag = ExifTag.DateTimeDigitized})
                 Case "exif:MeteringMode".ToLower
                     _Param.Types.Add(MetaType.EXIF)
-                    _Param.ExifTags.Add(New ExifTagInfo With {.Tag = ExifTag.Flash})
+                    _Param.ExifTags.Add(New ExifTagInfo With {.Tag = ExifTag.MeteringMode})
                     _Param.MultiXMP = True
                     _Param.XMPList = New String() {"", "", "", "", ""}
                 Case "exif:ISOSpeedRatings".ToLower
