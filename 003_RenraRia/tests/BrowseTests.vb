@@ -78,6 +78,19 @@ Public Class BrowseTests
     End Sub
 
     ''' <summary>
+    ''' Batch work: a picture list stored as a text file over a longer list of an earlier run holds only the new lines.
+    ''' </summary>
+    <Fact>
+    Public Sub BatchTextListStoredOverALongerOneHoldsOnlyTheNewLines()
+        Dim list As New Batch.Misc.ImageList With {.StorePath = Path.Combine(TempDir(), "list.txt"), .Type = Batch.Misc.ImageList.ListType.TextFile}
+        list.Files.AddRange({"/pictures/first-long-name.jpg", "/pictures/second-long-name.jpg"})
+        list.Store()
+        list.Append("/p/a.jpg")
+        list.Store()
+        Assert.Equal(New String() {"/p/a.jpg"}, System.IO.File.ReadAllLines(list.StorePath))
+    End Sub
+
+    ''' <summary>
     ''' Starts a vsftpd on 127.0.0.1 (on a free port, given back) for anonymous upload into /upload of a new folder
     ''' (root/upload); the caller kills it.
     ''' </summary>

@@ -56,7 +56,7 @@ Namespace Batch
       Public Sub Store()
         Select Case Me.Type
           Case ListType.TextFile
-            Using outfile As IO.FileStream = System.IO.File.Open(StorePath, IO.FileMode.OpenOrCreate, IO.FileAccess.ReadWrite, IO.FileShare.ReadWrite)
+            Using outfile As IO.FileStream = System.IO.File.Open(StorePath, IO.FileMode.Create, IO.FileAccess.ReadWrite, IO.FileShare.ReadWrite)
               Using outstream As New IO.StreamWriter(outfile, New Text.UTF8Encoding(False), 1024, True)
                 For i As Integer = 0 To Files.Count - 1
                   outstream.WriteLine(Files(i))
