@@ -79,7 +79,7 @@ Partial Public Class BMP
         Dim iOffset As Integer
         Dim pos As Integer
 
-        ImageSize = Marshal.SizeOf(iFileHeader) + CInt(ImageInfoHeader.DefaultSize) + bmPalette.Length
+        ImageSize = Marshal.SizeOf(iFileHeader) + CInt(ImageInfoHeader.DefaultSize) + bmPalette.Length * 4
 
         iFileHeader.Offset = ImageSize
 

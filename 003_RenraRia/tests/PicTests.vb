@@ -251,4 +251,20 @@ Public Class PicTests
         Assert.Equal(New Byte() {0, 0, 0, 255}, {c, m, y, k})
     End Sub
 
+    ' BMP with run-length coding (the save dialog's compressed BMP of a 4 or 8-bit picture): the header the picture is
+    ' built with counts the palette in bytes, 4 a colour, as the header of the file written from it.
+    <Theory>
+    <InlineData(PixelFormat.Format8bppIndexed, BMP.BitmapCompressionMode.RLE8, 1078)>
+    <InlineData(PixelFormat.Format4bppIndexed, BMP.BitmapCompressionMode.RLE4, 118)>
+    Public Sub IndexedBmpHeaderCountsThePaletteInBytes(ByVal format As PixelFormat, ByVal mode As BMP.BitmapCompressionMode, ByVal offset As Integer)
+        Dim x As New BMP()
+        Using b As Bitmap = BitmapConverterAccord.ConvertBitmapToSpecified(MakeBitmap(16, 8), format, BitmapConverterAccord.Dithering.Stucki)
+            x.Picture(mode) = b
+        End Using
+        Dim built As String = x.Structure()
+        Assert.Contains("Offset: " & offset, built)
+        x.Data()
+        Assert.Equal(x.Structure(), built)
+    End Sub
+
 End Class

@@ -82,7 +82,7 @@ Partial Public Class BMP
             End With
         End If
 
-        CursorPos = System.Runtime.InteropServices.Marshal.SizeOf(FileHeader) + CInt(InfoHeader.DefaultSize) + Palette.Length
+        CursorPos = System.Runtime.InteropServices.Marshal.SizeOf(FileHeader) + CInt(InfoHeader.DefaultSize) + Palette.Length * 4
 
         FileHeader.Offset = CursorPos
 

@@ -338,7 +338,7 @@ Partial Public Class BMP
                 Next index
             End With
         End If
-        Dim Offset As Integer = Marshal.SizeOf(FH) + CInt(IH.DefaultSize) + Palet.Length
+        Dim Offset As Integer = Marshal.SizeOf(FH) + CInt(IH.DefaultSize) + Palet.Length * 4
         FH.Offset = Offset
         Dim bmData As BitmapData = Nothing
         Dim data() As Byte
