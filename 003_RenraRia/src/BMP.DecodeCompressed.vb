@@ -347,7 +347,11 @@ RLE8_Repeat:
                 data_stream.Position = 0
 
                 Try
-                    bmp_out = New Bitmap(data_stream, UseICCProfile)
+                    ' The bitmap reads from its stream as long as it lives: it gets a copy that stays open.
+                    Dim copy As New MemoryStream()
+                    data_stream.CopyTo(copy)
+                    copy.Position = 0
+                    bmp_out = New Bitmap(copy, UseICCProfile)
                 Finally
                     data_stream.Close()
                 End Try

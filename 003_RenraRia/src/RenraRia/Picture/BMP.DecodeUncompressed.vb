@@ -183,7 +183,11 @@ Namespace RenraRia.Picture
                     Using _Stream As Stream = Data.Stream
                         _Stream.Position = 0
                         Try
-                            _Bitmap = New Bitmap(_Stream, False)
+                            ' The bitmap reads from its stream as long as it lives: it gets a copy that stays open.
+                            Dim copy As New MemoryStream()
+                            _Stream.CopyTo(copy)
+                            copy.Position = 0
+                            _Bitmap = New Bitmap(copy, False)
                         Finally
                             _Stream.Close()
                         End Try

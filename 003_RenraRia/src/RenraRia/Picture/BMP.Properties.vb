@@ -49,7 +49,11 @@ Namespace RenraRia.Picture
                     Case BMP.BitmapCompressionMode.JPEG, BMP.BitmapCompressionMode.PNG
                         Using s As Stream = _ImageData.Stream
                             s.Position = 0
-                            gdi = CType(Bitmap.FromStream(s), Bitmap)
+                            ' The bitmap reads from its stream as long as it lives: it gets a copy that stays open.
+                            Dim copy As New MemoryStream()
+                            s.CopyTo(copy)
+                            copy.Position = 0
+                            gdi = CType(Bitmap.FromStream(copy), Bitmap)
                             s.Close()
                         End Using
                         If _ICCData IsNot Nothing AndAlso _UseICCProfile Then CMS.ApplyICCProfile(gdi, _ICCData, CMS.CMSEnum.LCMSdwFlags.SOFTPROOFING Or CMS.CMSEnum.LCMSdwFlags.HIGHRESPRECALC)
@@ -62,7 +66,10 @@ Namespace RenraRia.Picture
                         Try
                             Using s As Stream = Data().Stream
                                 s.Position = 0
-                                bp = New Bitmap(s, True)
+                                Dim copy As New MemoryStream() ' a copy that stays open, as for JPEG and PNG above
+                                s.CopyTo(copy)
+                                copy.Position = 0
+                                bp = New Bitmap(copy, True)
                                 s.Close()
                             End Using
                         Catch e As Exception
@@ -86,7 +93,10 @@ Namespace RenraRia.Picture
 
                 Using s As Stream = Data.Stream
                     s.Position = 0
-                    gdi = New Bitmap(s, False)
+                    Dim copy As New MemoryStream() ' a copy that stays open, as for JPEG and PNG above
+                    s.CopyTo(copy)
+                    copy.Position = 0
+                    gdi = New Bitmap(copy, False)
                     s.Close()
                 End Using
                 If gdi.PixelFormat = Imaging.PixelFormat.Format32bppRgb Then
