@@ -3314,7 +3314,7 @@ ExitFFPath:
                 ' if the string starts with a comment sign
                 Return (BasicStr(sValue))
 
-            Case sValue.Contains(":")
+            Case sValue.Contains(";")
 
                 ' value with a comment
                 Return (sValue.Substring(0, sValue.IndexOf(";"c)).TrimEnd(New Char() {" "c, ControlChars.Tab}))
