@@ -58,7 +58,7 @@ Partial Public Class IPTCByLineGrid
     ' Lokalisierungsroutine, um Sprachressourcen aus der ini-Datei und/oder der Programm-Assembly zu laden.
     Public Shared Function GetLocalResources(ByVal lang As String, ByRef actCultureName As String) As String()
         Dim ret As String()
-        If lang.Substring(0, 2) = "de" Then
+        If Strings.Left(lang, 2) = "de" Then
             ret = { _
                  "Bildinhalt",
                  "Bildinhalt,Bildrechte", ' Favoriten BildRechte

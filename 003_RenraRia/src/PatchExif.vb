@@ -26,7 +26,7 @@ Partial Public Class PatchExif
     End Function
 
     Public Shared Function GetLocalResources(id As String, ByRef CultureName As String) As String()
-        Select Case id.Substring(0, 2)
+        Select Case Strings.Left(id, 2)
             Case "de"
                 GetLocalResources = New String(5) {"Metadaten Bilder Patchen", _
                                                    "{0} von {1} Bildern wurden gepatcht", _

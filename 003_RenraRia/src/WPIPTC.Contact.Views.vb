@@ -118,7 +118,7 @@ Public Class ContactView
 
     Public Shared Function GetLocalResources(Language As String, ByRef CultureName As String) As String()
 
-        Dim Language2 As String = Language.Substring(0, 2)
+        Dim Language2 As String = Strings.Left(Language, 2)
 
         Select Case Language2
             Case "de"

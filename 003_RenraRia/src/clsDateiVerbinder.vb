@@ -89,7 +89,7 @@ Public Class clsDateiVerbinder
     End Sub
 
     Shared Function GetLocalResources(ByVal cultureName As String, ByRef localName As String) As String()
-        Select Case cultureName.Substring(0, 2)
+        Select Case Strings.Left(cultureName, 2)
             Case Encoding.UTF8.GetString(New Byte() {&H64, &H65})
                 Dim LocResource(8) As String
                 LocResource(0) = Encoding.UTF8.GetString(New Byte() {&HC3, &H9C, &H62, &H65, &H72, &H70, &H72, &HC3, &HBC, &H66, &H74, &H20, &H64, &H69, &H65, &H20, &H64, &H61, &H74, &H65, &H69, &H2D, &H53, &H74, &H72, &HC3, &HBC, &H63, &H6B, &H65, &H20, &H61, &H75, &H66, &H20, &H47, &HC3, &HBC, &H6C, &H74, &H69, &H67, &H6B, &H65, &H69, &H74, &H3A, &H0D, &H0A})

@@ -586,7 +586,7 @@ Partial Public Class clsProgramStart
     Private Shared ReadOnly _ResourceClassName As String = "clsProgramStart"
 
     Public Shared Function GetLocalResources(Culture As String, ByRef LoadedCulture As String) As String()
-        Select Case Culture.Substring(0, 2)
+        Select Case Strings.Left(Culture, 2)
             Case "en"
                 LoadedCulture = "en"
                 Return New String() {

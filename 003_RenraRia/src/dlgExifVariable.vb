@@ -127,7 +127,7 @@ Public Class dlgExifVariable
 
 
     Public Shared Function GetLocalResources(lang As String, ByRef CultureName As String) As String()
-        Select Case lang.Substring(0, 2)
+        Select Case Strings.Left(lang, 2)
             Case "de"
                 Dim LocalResources As String() = New String(103) {}
 

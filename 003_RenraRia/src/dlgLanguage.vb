@@ -207,7 +207,7 @@ Partial Public Class dlgLanguage
 
     Public Shared Function GetLocalResources(ByVal cultureName As String, ByRef ChangeName As String) As String()
 
-        Select Case cultureName.Substring(0, 2)
+        Select Case Strings.Left(cultureName, 2)
             Case "de"
                 Dim localResources(0 To ResourceIndex.Entries) As String
 

@@ -9,7 +9,7 @@ Partial Public Class dlgOptions
 
     Public Shared Function GetLocalResources(localpath As String, Optional ByRef sResourceSet As String = Nothing) As String()
         Dim sResources() As String
-        Select Case localpath.Substring(0, 2) ' Get the language code from the file name
+        Select Case Strings.Left(localpath, 2) ' Get the language code from the file name
             Case ""
 
                 ReDim sResources(93)

@@ -16,7 +16,7 @@ Partial Public Class frmTimeSerialEdit
 
     ''' <summary>Functions to load default local resource-strings</summary>
     Public Shared Function GetLocalResources(ByVal cultureName As String, ByRef newCultureName As String) As String()
-        Select Case cultureName.Substring(0, 2)
+        Select Case Strings.Left(cultureName, 2)
             Case "ru"
                 newCultureName = "ru"
                 Return New String() {

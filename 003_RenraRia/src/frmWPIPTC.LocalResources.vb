@@ -10,7 +10,7 @@ Partial Public Class frmWPIPTC
     ''' <param name="sError">String that holds error message in case the language is not found.</param>
     Public Overloads Shared Function GetLocalResources(ByVal sLang As String, ByRef sError As String) As String()
         Dim sRes() As String
-        Select Case sLang.Substring(0, 2)
+        Select Case Strings.Left(sLang, 2)
             Case qi.gdo("ar")
                 sRes = New String(81) {}
                 sRes(0) = qi.gdo("تعذَّر العثور على المجلد المحدد: ")

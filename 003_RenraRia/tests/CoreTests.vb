@@ -134,9 +134,11 @@ Public Class CoreTests
     End Sub
 
     ' Built-in texts asked for with an empty culture name, as a culture switch asks for the defaults under the culture's
-    ' section of the locale file: each class gives its texts.
+    ' section of the locale file, and as the start asks under the invariant culture (LANG=C): each class gives its texts.
     <Fact>
     Public Sub BuiltInTextsAreGivenForAnEmptyCultureName()
+        Assert.NotEmpty(frmWPIPTC.GetLocalResources("", Nothing))
+        Assert.NotEmpty(clsProgramStart.GetLocalResources("", Nothing))
         Assert.NotEmpty(RenraRia.Picture.PCD.GetLocalResources("", Nothing))
         Assert.NotEmpty(ExifView.GetLocalResources("", Nothing))
     End Sub

@@ -54,7 +54,7 @@ Imports WPLanguageID = RenraRia.Localization.LanguageID
         Public Shared Function GetLocalResources(ByVal Culture As String, ByRef _CurrentCultureName As String) As String()
 
             '*** Kultur-Namen vereinheitlichen
-            Select Case Culture.Substring(0, 2)
+            Select Case Strings.Left(Culture, 2)
                 '*** Englische Sprachen
                 Case LanguageID.Englisch
                     _CurrentCultureName = WPCultureInfo.English

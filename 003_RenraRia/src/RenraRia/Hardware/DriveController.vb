@@ -101,7 +101,7 @@ Public Class DriveController
     ''' <param name="CurrentCultureName">Culture name of returned strings.</param>
     ''' <returns>Array of resource strings.</returns>
     Public Shared Function GetLocalResources(ByVal CultureName As String, ByRef CurrentCultureName As String) As String()
-        If CultureName.Substring(0, 2) = "" Then
+        If Strings.Left(CultureName, 2) = "" Then
             CurrentCultureName = ""
             Return New String(9) {"",
                                   "",

@@ -256,7 +256,7 @@ Namespace RenraRia.Network
 
     Public Shared Function GetLocalResources(culture As String, ByRef CultureName As String) As String()
 
-      Dim temp As String = culture.Substring(0, 2)
+      Dim temp As String = Strings.Left(culture, 2)
 
       Select Case temp
         Case "en" 'English

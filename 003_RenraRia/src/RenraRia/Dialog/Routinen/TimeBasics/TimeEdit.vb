@@ -568,7 +568,7 @@ Partial Friend Module TimeEdit
         End Enum
 
         Public Shared Function GetLocalResources(Language As String, ByRef CultureName As String) As String()
-            Select Case Language.Substring(0, 2)
+            Select Case Strings.Left(Language, 2)
                 Case "de"
                     ' German
                     CultureName = "de"
