@@ -1296,7 +1296,7 @@ CreateInstance_Default_Case:
 
     Public Overridable Function setUIntegerArray(ByVal StartAt As Integer, ByVal NewArray() As UInteger, Optional ByVal Length As Integer = -1) As Boolean
         If StartAt < 0 Then StartAt = 0
-        If Length < 0 Then Length = (mv_Array.Length - StartAt) >> 2
+        If Length < 0 Then Length = NewArray.Length
 
         If mv_Array.Length > 0 Then
             'Daten kopieren
@@ -1313,7 +1313,7 @@ CreateInstance_Default_Case:
 
     Public Overridable Function setIntegerArray(ByVal StartAt As Integer, ByVal NewArray() As Integer, Optional ByVal Length As Integer = -1) As Boolean
         If StartAt < 0 Then StartAt = 0
-        If Length < 0 Then Length = (mv_Array.Length - StartAt) >> 2
+        If Length < 0 Then Length = NewArray.Length
 
         If mv_Array.Length > 0 Then
             'Daten kopieren
@@ -1330,7 +1330,7 @@ CreateInstance_Default_Case:
 
     Public Overridable Function setSingleArray(ByVal StartAt As Integer, ByVal NewArray() As Single, Optional ByVal Length As Integer = -1) As Boolean
         If StartAt < 0 Then StartAt = 0
-        If Length < 0 Then Length = (mv_Array.Length - StartAt) >> 2
+        If Length < 0 Then Length = NewArray.Length
 
         If mv_Array.Length > 0 Then
             'Daten kopieren
@@ -1347,7 +1347,7 @@ CreateInstance_Default_Case:
 
     Public Overridable Function setDoubleArray(ByVal StartAt As Integer, ByVal NewArray() As Double, Optional ByVal Length As Integer = -1) As Boolean
         If StartAt < 0 Then StartAt = 0
-        If Length < 0 Then Length = (mv_Array.Length - StartAt) >> 3
+        If Length < 0 Then Length = NewArray.Length
 
         If mv_Array.Length > 0 Then
             'Daten kopieren

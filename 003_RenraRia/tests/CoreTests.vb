@@ -310,7 +310,7 @@ Public Class CoreTests
     End Sub
 
     ''' <summary>
-    ''' Binary: a short array written with the default length into a larger binary takes as many elements as it holds.
+    ''' Binary: a short (or integer) array written with the default length into a larger binary takes as many elements as it holds.
     ''' </summary>
     <Fact>
     Public Sub ShortArrayWrittenIntoALargerBinaryTakesItsOwnLength()
@@ -318,9 +318,13 @@ Public Class CoreTests
         Assert.True(data.setShortArray(2, New Short() {1, -2}))
         Assert.True(data.setUShortArray(6, New UShort() {3}))
         Assert.Equal(New Short() {0, 1, -2, 3, 0}, data.getShortArray(0, 5))
+        Assert.True(data.setIntegerArray(0, New Integer() {7}))
+        Assert.Equal(New Short() {7, 0, -2, 3, 0}, data.getShortArray(0, 5))
         Dim big As New RenraRia.BigBinary(New Byte(9) {})
         Assert.True(big.setShortArray(2, New Short() {1, -2}))
         Assert.True(big.setUShortArray(6, New UShort() {3}))
         Assert.Equal(New Short() {0, 1, -2, 3, 0}, big.getShortArray(0, 5))
+        Assert.True(big.setIntegerArray(0, New Integer() {7}))
+        Assert.Equal(New Short() {7, 0, -2, 3, 0}, big.getShortArray(0, 5))
     End Sub
 End Class

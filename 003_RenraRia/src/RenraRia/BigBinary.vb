@@ -1267,7 +1267,7 @@ Public Class BigBinary
                                                ByVal bufferUIntegerArray() As UInteger, _
                                                Optional ByVal Length As Integer = -1) As Boolean
         If Cursor < 0 Then Cursor = 0
-        If Length < 0 Then Length = (Me._Array.Length - Cursor) >> 2
+        If Length < 0 Then Length = bufferUIntegerArray.Length
 
         If Me._Array.Length > 0 Then
             If (Cursor + (Length << 2)) <= Me._Array.Length Then
@@ -1283,7 +1283,7 @@ Public Class BigBinary
                                               ByVal bufferIntegerArray() As Integer, _
                                               Optional ByVal Length As Integer = -1) As Boolean
         If Cursor < 0 Then Cursor = 0
-        If Length < 0 Then Length = (Me._Array.Length - Cursor) >> 2
+        If Length < 0 Then Length = bufferIntegerArray.Length
 
         If Me._Array.Length > 0 Then
             If (Cursor + (Length << 2)) <= Me._Array.Length Then
@@ -1299,7 +1299,7 @@ Public Class BigBinary
                                              ByVal bufferSingleArray() As Single, _
                                              Optional ByVal Length As Integer = -1) As Boolean
         If Cursor < 0 Then Cursor = 0
-        If Length < 0 Then Length = (Me._Array.Length - Cursor) >> 2
+        If Length < 0 Then Length = bufferSingleArray.Length
 
         If Me._Array.Length > 0 Then
             If (Cursor + (Length << 2)) <= Me._Array.Length Then
@@ -1315,7 +1315,7 @@ Public Class BigBinary
                                              ByVal bufferDoubleArray() As Double, _
                                              Optional ByVal Length As Integer = -1) As Boolean
         If Cursor < 0 Then Cursor = 0
-        If Length < 0 Then Length = (Me._Array.Length - Cursor) >> 3
+        If Length < 0 Then Length = bufferDoubleArray.Length
 
         If Me._Array.Length > 0 Then
             If (Cursor + (Length << 3)) <= Me._Array.Length Then
