@@ -69,12 +69,14 @@ Public Class BrowseTests
     End Sub
 
     ''' <summary>
-    ''' Batch work: an XMP transfer item of the metering mode, read from a work list, goes to the Exif metering-mode tag.
+    ''' Batch work: an XMP transfer item of the metering mode (or the ISO speed), read from a work list, goes to the Exif metering-mode (ISO speed) tag.
     ''' </summary>
     <Fact>
     Public Sub BatchXmpTransferOfTheMeteringModeTakesItsExifTag()
         Dim loaded = DirectCast(New Batch.TransferXMP().Load("Y|" & CInt(Batch.XMPAction.FromXMP) & "|exif:MeteringMode"), Batch.TransferXMP)
         Assert.Equal(RenraRia.Picture.ExifTag.MeteringMode, Assert.Single(loaded.Parameter.ExifTags).Tag)
+        Dim iso = DirectCast(New Batch.TransferXMP().Load("Y|" & CInt(Batch.XMPAction.FromXMP) & "|exif:ISOSpeed"), Batch.TransferXMP)
+        Assert.Equal(RenraRia.Picture.ExifTag.ISOSpeed, Assert.Single(iso.Parameter.ExifTags).Tag)
     End Sub
 
     ''' <summary>

@@ -176,13 +176,13 @@ Public Class TransferXMP : Implements BatchListItem, ColorListItem
                 Case "exif:PhotographicSensitivity".ToLower
                     _Param.Types.Add(MetaType.EXIF)
                     _Param.ExifTags.Add(New ExifTagInfo With {.Tag = ExifTag.ISOSpeedRatings})
-                Case "exif:ISOSpeed".ToLower, "exifEX:ISOSpeedLatitudeyyy".ToLower
+                Case "exif:ISOSpeedLatitudeyyy".ToLower, "exifEX:ISOSpeedLatitudeyyy".ToLower
                     _Param.Types.Add(MetaType.EXIF)
                     _Param.ExifTags.Add(New ExifTagInfo With {.Tag = ExifTag.ISOSpeedLatitudeyyy})
-                Case "exif:ISOSpeedLatitudeyyy".ToLower, "exifEX:ISOSpeedLatitudezzz".ToLower
+                Case "exif:ISOSpeedLatitudezzz".ToLower, "exifEX:ISOSpeedLatitudezzz".ToLower
                     _Param.Types.Add(MetaType.EXIF)
                     _Param.ExifTags.Add(New ExifTagInfo With {.Tag = ExifTag.ISOSpeedLatitudezzz})
-                Case "exif:ISOSpeedLatitudezzz".ToLower, "exifEX:ISOSpeed".ToLower
+                Case "exif:ISOSpeed".ToLower, "exifEX:ISOSpeed".ToLower
                     _Param.Types.Add(MetaType.EXIF)
                     _Param.ExifTags.Add(New ExifTagInfo With {.Tag = ExifTag.ISOSpeed})
                 Case "exif:StandardOutputSensitivity".ToLower, "msprop:StandardOutputSensitivity".ToLower
