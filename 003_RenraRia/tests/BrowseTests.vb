@@ -75,6 +75,7 @@ Public Class BrowseTests
     Public Sub BatchXmpTransferOfTheMeteringModeTakesItsExifTag()
         Dim loaded = DirectCast(New Batch.TransferXMP().Load("Y|" & CInt(Batch.XMPAction.FromXMP) & "|exif:MeteringMode"), Batch.TransferXMP)
         Assert.Equal(RenraRia.Picture.ExifTag.MeteringMode, Assert.Single(loaded.Parameter.ExifTags).Tag)
+        Assert.False(loaded.Parameter.MultiXMP) ' a single value, read under its own name, not the five fields of the flash
         Dim iso = DirectCast(New Batch.TransferXMP().Load("Y|" & CInt(Batch.XMPAction.FromXMP) & "|exif:ISOSpeed"), Batch.TransferXMP)
         Assert.Equal(RenraRia.Picture.ExifTag.ISOSpeed, Assert.Single(iso.Parameter.ExifTags).Tag)
     End Sub

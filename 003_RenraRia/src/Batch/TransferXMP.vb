@@ -159,6 +159,8 @@ Public Class TransferXMP : Implements BatchListItem, ColorListItem
                 Case "exif:Flash".ToLower
                     _Param.Types.Add(MetaType.EXIF)
                     _Param.ExifTags.Add(New ExifTagInfo With {.Tag = ExifTag.Flash})
+                    _Param.MultiXMP = True
+                    _Param.XMPList = New String() {"", "", "", "", ""}
                 Case "exif:DateTimeOriginal".ToLower
                     _Param.Types.Add(MetaType.EXIF)
                     _Param.ExifTags.Add(New ExifTagInfo With {.Tag = ExifTag.DateTimeOriginal})
@@ -168,8 +170,6 @@ Public Class TransferXMP : Implements BatchListItem, ColorListItem
                 Case "exif:MeteringMode".ToLower
                     _Param.Types.Add(MetaType.EXIF)
                     _Param.ExifTags.Add(New ExifTagInfo With {.Tag = ExifTag.MeteringMode})
-                    _Param.MultiXMP = True
-                    _Param.XMPList = New String() {"", "", "", "", ""}
                 Case "exif:ISOSpeedRatings".ToLower
                     _Param.Types.Add(MetaType.EXIF)
                     _Param.ExifTags.Add(New ExifTagInfo With {.Tag = ExifTag.ISOSpeedRatings})
