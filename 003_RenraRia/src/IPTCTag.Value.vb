@@ -286,7 +286,7 @@ Partial Public Class IPTCTag
                         Case IPTCNewsPhotoTag.PixelHeight
                             SetShortValue(value, 0)
                         Case IPTCNewsPhotoTag.SupplementalType
-                            SetShortValue(value, 0)
+                            SetByteValue(value, 0)
                         Case IPTCNewsPhotoTag.ColorRepresentation
                             SetShortValue(value, 0)
                         Case IPTCNewsPhotoTag.InterchangeColorSpace

@@ -47,6 +47,23 @@ Public Class MetaTests
     End Sub
 
     <Fact>
+    Public Sub IptcSupplementalTypeIsWrittenAsOneOctetAndReadBack()
+        ' 3:55 Supplemental Type of the NewsPhoto record: one octet, a binary number (IIM)
+        Dim src As String = NewPicture(System.Drawing.Imaging.ImageFormat.Jpeg, ".jpg"), dst As String = src & ".iptc.jpg"
+        Using p As New RenraRia.Picture.Picture(src)
+            Dim iptc As New RenraRia.Metadata.IPTC(p.IPTCObject)
+            iptc.TagAdd(IPTCRecord.NewsPhoto, IPTCNewsPhotoTag.SupplementalType, 2)
+            p.IPTCObject = iptc.Data
+            Assert.True(p.Save(dst))
+        End Using
+        Using p As New RenraRia.Picture.Picture(dst)
+            Dim tag As IPTCTag = New RenraRia.Metadata.IPTC(p.IPTCObject).Tag(IPTCRecord.NewsPhoto, IPTCNewsPhotoTag.SupplementalType)(0)
+            Assert.Equal(1, tag.BinaryValue.Count)
+            Assert.Equal(2, CInt(tag.Value))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub XmpPacketOfAJpegIsWrittenAndReadBack()
         Dim src As String = NewPicture(System.Drawing.Imaging.ImageFormat.Jpeg, ".jpg"), dst As String = src & ".xmp.jpg"
         Dim doc As New RenraRia.Picture.XMP.Document("<x:xmpmeta xmlns:x=""adobe:ns:meta/""><rdf:RDF xmlns:rdf=""http://www.w3.org/1999/02/22-rdf-syntax-ns#"">" &
