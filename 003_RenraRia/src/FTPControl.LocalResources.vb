@@ -103,10 +103,10 @@ Partial Public Class FTPControl
 
         Names = [Enum].GetNames(GetType(ResourceIndex))
 
-        If _Resources IsNot Nothing Then
+        If _Resources IsNot Nothing AndAlso Culture = GetCurrentCultureName() Then
             Values = CType(_Resources.Clone(), String())
         Else
-            Values = GetLocalResources(GetCurrentCultureName(), Nothing)
+            Values = GetLocalResources(Culture, Nothing)
         End If
 
         Return True

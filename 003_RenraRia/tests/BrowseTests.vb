@@ -151,4 +151,25 @@ Public Class BrowseTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' FTP tab's texts: the data asked for a culture other than the loaded one are that culture's texts, not the
+    ''' loaded ones; the loaded culture's data are the texts set for it.
+    ''' </summary>
+    <Fact>
+    Public Sub FtpTabCultureDataAreThoseOfTheCultureAskedFor()
+        Dim tab As RenraRia.Localization.ILocalizationResource = DirectCast(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(FTPControl)), FTPControl)
+        Dim names As String() = Nothing, before As String() = Nothing, values As String() = Nothing
+        Dim culture As String = tab.GetCurrentCultureName()
+        tab.GetCultureData(culture, names, before)
+        Try
+            tab.SetCultureData("de-DE", {names(0)}, {"Nicht verbunden"})
+            Assert.True(tab.GetCultureData("de-DE", names, values))
+            Assert.Equal("Nicht verbunden", values(0))
+            Assert.True(tab.GetCultureData("en-US", names, values))
+            Assert.Equal(FTPControl.GetLocalResources("en-US", Nothing), values)
+        Finally
+            tab.SetCultureData(culture, names, before)
+        End Try
+    End Sub
+
 End Class
