@@ -463,10 +463,11 @@ Partial Public Class FTPControl
         Dim DownLoads As Boolean = False
         Dim UpLoads As Boolean = False
 
-        For Each Item As ListViewItem In lvTransAction.Items
+        For Each Item As ListViewItem In lvTransAction.Items.Cast(Of ListViewItem)().ToArray()
             If TypeOf Item.Tag Is RenraRia.FTP.FtpState Then
             Else
                 Item.Remove()
+                Continue For
             End If
 
             With DirectCast(Item.Tag, RenraRia.FTP.FtpState)
