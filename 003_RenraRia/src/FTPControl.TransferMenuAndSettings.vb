@@ -24,10 +24,6 @@ Partial Public Class FTPControl
                 For Each item As ListViewItem In .Items
                     Dim fs As FtpState = TryCast(item.Tag, FtpState)
                     If fs Is Nothing Then Continue For
-                    If Not fs.DeleteFileByFailure Then
-                        _FTP.AllActionsContinue()
-                        Return
-                    End If
                     With fs
                         Dim pb As ProgressBar = .ProgressBar
                         Dim sl As Label = .SpeedLabel

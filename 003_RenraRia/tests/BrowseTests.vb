@@ -1,3 +1,5 @@
+Imports System.Windows.Forms
+
 ' Tests of area 6-BRW: folders and thumbnails, picture lists, batch work, search, FTP, memory cards and mail.
 Public Class BrowseTests
 
@@ -149,6 +151,50 @@ Public Class BrowseTests
         Finally
             If Not server.HasExited Then server.Kill()
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' FTP tab without its constructor (its work list stops at INI.File's licence check): the control is built by
+    ''' UserControl's constructor and its InitializeComponent, with an FTP client that connects to nothing.
+    ''' </summary>
+    Private Shared Function FtpTab() As FTPControl
+        Const flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance
+        Dim tab As FTPControl = DirectCast(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(FTPControl)), FTPControl)
+        GetType(UserControl).GetConstructor(Type.EmptyTypes).Invoke(tab, Nothing)
+        GetType(FTPControl).GetMethod("InitializeComponent", flags).Invoke(tab, Nothing)
+        GetType(FTPControl).GetProperty("_FTP", flags).SetValue(tab, New RenraRia.FTP("ftp://127.0.0.1:1", "anonymous", "guest", False))
+        Return tab
+    End Function
+
+    ''' <summary>
+    ''' FTP transfer list: Continue drops an item that holds no transfer state and goes on with the others;
+    ''' Stop clears the list and its progress controls also for a download, whose file is kept on failure.
+    ''' </summary>
+    <Fact>
+    Public Sub FtpTransferListContinueAndStop()
+        Const flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim tab As FTPControl = FtpTab()
+        Dim list As ListView = DirectCast(GetType(FTPControl).GetProperty("lvTransAction", flags).GetValue(tab), ListView)
+        Dim state As New RenraRia.FTP.FtpState With {.DeleteFileByFailure = False, .OperationException = New Exception()}
+        Dim done As New ListViewItem({"a.jpg", "x", "", "", "", ""})
+        Dim kept As New ListViewItem({"b.jpg", "x", "", "", "", ""}) With {.Tag = state}
+        list.Items.AddRange({done, kept})
+        GetType(FTPControl).GetMethod("TransferContinueStart", flags).Invoke(tab, {Nothing, EventArgs.Empty})
+        Assert.Equal(1, list.Items.Count)
+        Assert.Same(kept, list.Items(0))
+        Assert.Null(state.OperationException)
+
+        Dim bar As New ProgressBar, speed As New Label With {.Text = "1 KB/s"}
+        state.ProgressBar = bar
+        state.SpeedLabel = speed
+        state.ListItem = kept
+        list.Controls.Add(bar)
+        list.Controls.Add(speed)
+        GetType(FTPControl).GetMethod("_tsmTransferStop_Click", flags).Invoke(tab, {Nothing, EventArgs.Empty})
+        Assert.Equal(0, list.Items.Count)
+        Assert.DoesNotContain(bar, list.Controls.Cast(Of Control)())
+        Assert.DoesNotContain(speed, list.Controls.Cast(Of Control)())
+        Assert.True(bar.IsDisposed)
     End Sub
 
     ''' <summary>
