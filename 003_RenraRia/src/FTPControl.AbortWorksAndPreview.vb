@@ -119,7 +119,7 @@ Partial Public Class FTPControl
                     ftpState.Request.KeepAlive = True
                     ftpState.Request.EnableSsl = idxSection.KeyExt(_Resources(27), False)
 
-                    ftpState.Password = Hex2String(idxSection.KeyExt(_Resources(9), _Resources(0)))
+                    ftpState.Password = Hex2String(idxSection.KeyExt(_Resources(8), _Resources(0)))
                     ftpState.WasInterrupted = True
 
                     ftpState.User = Hex2String(idxSection.KeyExt(_Resources(10), _Resources(0)))
@@ -215,7 +215,7 @@ Partial Public Class FTPControl
         sec.Key(_Resources(11)) = ftpState.Request.Method
 
         sec.Key(_Resources(10)) = String2Hex(ftpState.User)
-        sec.Key(_Resources(9)) = String2Hex(ftpState.Password)
+        sec.Key(_Resources(8)) = String2Hex(ftpState.Password)
         sec.Key(_Resources(27)) = tsbSSL.Checked
 
         sec.Key(_Resources(6)) = ftpState.TemporaryFile
