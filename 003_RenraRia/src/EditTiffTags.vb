@@ -1682,7 +1682,7 @@ Partial Public Class EditTiffTags
             End Select
           End If
           If (cmbValueType.SelectedIndex > -1) Then
-            If (CStr(Me.cmbValueType.SelectedItem) = "") Then
+            If (CStr(Me.cmbValueType.SelectedItem) = TIFF_IFDType.UNDEFINED.ToString()) Then
               Select Case CType(System.Convert.ToUInt16(txtExifTag.Value), ExifTag)
                 Case ExifTag.UserComment
                   Me.cmbUndefValueType.Enabled = True

@@ -196,6 +196,29 @@ Public Class MetaScreenTests
         Assert.Equal("neu", CStr(ifd0.Tag(RenraRia.Picture.ExifTag.ImageDescription).Value).TrimEnd(ChrW(0)))
     End Sub
 
+    ' Exif tab, tag editor (EditTiffTags): a tag name of type UNDEFINED picked in the name list (the user comment) takes
+    ' that type and enables the kinds of an undefined value, set to ASCII.
+    <Fact>
+    Public Sub TagEditorSetsUpAnUndefinedTagPickedByName()
+        Dim tiff As New RenraRia.Picture.Tiff()
+        tiff.ExifCreate()
+        Dim ifd0 As RenraRia.Picture.IFD = tiff.Page(0)
+        ifd0.Name = "IFD0"
+        Dim tag As RenraRia.Picture.IFDTag = ifd0.TagAdd(RenraRia.Picture.ExifTag.ImageDescription, "alt", RenraRia.Picture.TIFF_IFDType.ASCIIZ)
+        Using form As New Form
+            Dim editor As New EditTiffTags With {.Dock = DockStyle.Fill}
+            form.Controls.Add(editor)
+            form.Show()
+            editor.SetTiffTag(tag)
+            Dim kinds As ComboBox = Named(Of ComboBox)(editor, "cmbUndefValueType")
+            Assert.False(kinds.Enabled)
+            Named(Of ComboBox)(editor, "cmbExifTagNames").SelectedItem = RenraRia.Picture.ExifTag.UserComment.ToString()
+            Assert.Equal(RenraRia.Picture.TIFF_IFDType.UNDEFINED.ToString(), CStr(Named(Of ComboBox)(editor, "cmbValueType").SelectedItem))
+            Assert.True(kinds.Enabled)
+            Assert.Equal(0, kinds.SelectedIndex)
+        End Using
+    End Sub
+
     ' Contact tab (VCardControl): the name of a vCard is shown in the person page; the last name edited there is in
     ' the summary page the user turns to next and in the vCard the control gives back and in the text written from it.
     <Fact>
