@@ -76,6 +76,7 @@ Public Class EditWorks
         Case IPTCValueType.UTCDateTime
           multiValues(i) = (DirectCast(tag.Value, RenraRia.Types.UTCDateTime)).ToString
         Case IPTCValueType.Integer
+          multiValues(i) = CStr(tag.Value)
       End Select
 
       tag = Nothing

@@ -283,4 +283,19 @@ Public Class MetaScreenTests
         End Using
     End Sub
 
+    ' IPTC field with a favourites list (EditWorks): a tag whose value is a number (Urgency) is shown in the field.
+    <Fact>
+    Public Sub FavouritesFieldShowsANumberTag()
+        Using form As New Form, text As New TextBox With {.Name = "txtUrgency"}, combo As New ComboBox With {.Name = "cmbUrgency"}
+            form.Controls.Add(text)
+            Dim works As New EditWorks(text, New CheckBox, New Button, combo, New Button, New Button, New INI.FileBase(Path.Combine(TempDir(), "favorites.ini")))
+            works.SetIPTCTagNr(IPTCRecord.Application, CByte(IPTCApplicationTag.Urgency))
+            ' 2:10 Urgency "5" as read from a picture
+            Dim raw As Byte() = {&H1C, 2, 10, 0, 1, AscW("5"c)}
+            works.AddIPTCTag(New RenraRia.Metadata.IPTC(New Binary(raw, Nothing, "", BinaryCharSet.Default, -1)).Tag(IPTCApplicationTag.Urgency)(0))
+            works.LoadFromIPTC(True)
+            Assert.Equal("5", text.Text)
+        End Using
+    End Sub
+
 End Class
