@@ -23,6 +23,11 @@ Partial Public Class ExifDetailGrid
     Private Const ListFirstDisplayed As String = ".FirstDisplayed"
     Private Const ListFullRowClick As String = ".FullRowClick"
     Private Const ListHotTracking As String = ".HotTracking"
+    ' Gruppe der Abschnitte, deren Darstellung unter den Schlüsseln steht (zwischen Name und Endung)
+    Private Const ListPages As String = ".Pages"
+    Private Const ListExif As String = ".Exif"
+    Private Const ListGPS As String = ".GPS"
+    Private Const ListMakerNotes As String = ".MakerNotes"
     Private _IPTC As IPTC
     Private _Pages As New List(Of GridSection)
     Private _Exif As New List(Of GridSection)
@@ -1375,9 +1380,9 @@ Partial Public Class ExifDetailGrid
 
         Exifliste = _Pages
 
-        VisibleValue = Properties.KeyExt(_Name & ListVisible, "")
-        FilterActiveValue = Properties.KeyExt(_Name & ListFilterActive, "")
-        FilterValue = Properties.KeyExt(_Name & ListFilter, "")
+        VisibleValue = Properties.KeyExt(_Name & ListPages & ListVisible, "")
+        FilterActiveValue = Properties.KeyExt(_Name & ListPages & ListFilterActive, "")
+        FilterValue = Properties.KeyExt(_Name & ListPages & ListFilter, "")
 
         If Exifliste.Count = 0 AndAlso String.IsNullOrEmpty(VisibleValue) = False Then
             Invis = VisibleValue.Split(","c)
@@ -1420,9 +1425,9 @@ Partial Public Class ExifDetailGrid
 
         Exifliste = _Exif
 
-        VisibleValue = Properties.KeyExt(_Name & ListVisible, "")
-        FilterActiveValue = Properties.KeyExt(_Name & ListFilterActive, "")
-        FilterValue = Properties.KeyExt(_Name & ListFilter, "")
+        VisibleValue = Properties.KeyExt(_Name & ListExif & ListVisible, "")
+        FilterActiveValue = Properties.KeyExt(_Name & ListExif & ListFilterActive, "")
+        FilterValue = Properties.KeyExt(_Name & ListExif & ListFilter, "")
 
         If Exifliste.Count = 2 AndAlso String.IsNullOrEmpty(VisibleValue) = False Then
             Invis = VisibleValue.Split(","c)
@@ -1466,19 +1471,19 @@ Partial Public Class ExifDetailGrid
         Exifliste = Nothing
 
         'GPS
-        Dim Val As String = Properties.KeyExt(_Name & ListVisible, "")
+        Dim Val As String = Properties.KeyExt(_Name & ListGPS & ListVisible, "")
         If String.IsNullOrEmpty(Val) = False Then
             If IsNumeric(Val) Then _GPS.IsVisible = CInt(Val)
-            _GPS.IsFiltered = Properties.KeyExt(_Name & ListFilterActive, False)
-            _GPS.Filter = Properties.KeyExt(_Name & ListFilter, "").Split("|"c)
+            _GPS.IsFiltered = Properties.KeyExt(_Name & ListGPS & ListFilterActive, False)
+            _GPS.Filter = Properties.KeyExt(_Name & ListGPS & ListFilter, "").Split("|"c)
         End If
 
         'Makernotes
         Exifliste = _MakerNotes
 
-        VisibleValue = Properties.KeyExt(_Name & ListVisible, "")
-        FilterActiveValue = Properties.KeyExt(_Name & ListFilterActive, "")
-        FilterValue = Properties.KeyExt(_Name & ListFilter, "")
+        VisibleValue = Properties.KeyExt(_Name & ListMakerNotes & ListVisible, "")
+        FilterActiveValue = Properties.KeyExt(_Name & ListMakerNotes & ListFilterActive, "")
+        FilterValue = Properties.KeyExt(_Name & ListMakerNotes & ListFilter, "")
 
         If Exifliste.Count = 0 AndAlso String.IsNullOrEmpty(VisibleValue) = False Then
             Invis = VisibleValue.Split(","c)
@@ -1574,9 +1579,9 @@ Partial Public Class ExifDetailGrid
             ResultFilter.Add(String.Join("}", ex.Filter))
         Next
         If Result.Count > 0 Then
-            Prop.Key(_Name & ListVisible) = String.Join("-", Result.ToArray)
-            Prop.Key(_Name & ListFilterActive) = String.Join("-", ResultFilterActive.ToArray)
-            Prop.Key(_Name & ListFilter) = String.Join(ChrW(31), ResultFilter.ToArray)
+            Prop.Key(_Name & ListPages & ListVisible) = String.Join("-", Result.ToArray)
+            Prop.Key(_Name & ListPages & ListFilterActive) = String.Join("-", ResultFilterActive.ToArray)
+            Prop.Key(_Name & ListPages & ListFilter) = String.Join(ChrW(31), ResultFilter.ToArray)
             Result.Clear()
             ResultFilter.Clear()
             ResultFilterActive.Clear()
@@ -1588,18 +1593,18 @@ Partial Public Class ExifDetailGrid
             ResultFilter.Add(String.Join("}", ex.Filter))
         Next
         If Result.Count > 0 Then
-            Prop.Key(_Name & ListVisible) = String.Join("-", Result.ToArray)
-            Prop.Key(_Name & ListFilterActive) = String.Join("-", ResultFilterActive.ToArray)
-            Prop.Key(_Name & ListFilter) = String.Join(ChrW(31), ResultFilter.ToArray)
+            Prop.Key(_Name & ListExif & ListVisible) = String.Join("-", Result.ToArray)
+            Prop.Key(_Name & ListExif & ListFilterActive) = String.Join("-", ResultFilterActive.ToArray)
+            Prop.Key(_Name & ListExif & ListFilter) = String.Join(ChrW(31), ResultFilter.ToArray)
             Result.Clear()
             ResultFilter.Clear()
             ResultFilterActive.Clear()
         End If
 
         'GPS
-        Prop.Key(_Name & ListVisible) = _GPS.IsVisible
-        Prop.Key(_Name & ListFilterActive) = _GPS.IsFiltered
-        Prop.Key(_Name & ListFilter) = String.Join("}", _GPS.Filter)
+        Prop.Key(_Name & ListGPS & ListVisible) = _GPS.IsVisible
+        Prop.Key(_Name & ListGPS & ListFilterActive) = _GPS.IsFiltered
+        Prop.Key(_Name & ListGPS & ListFilter) = String.Join("}", _GPS.Filter)
 
         'Makernotes
         For Each ex As GridSection In _MakerNotes
@@ -1608,9 +1613,9 @@ Partial Public Class ExifDetailGrid
             ResultFilter.Add(String.Join("}", ex.Filter))
         Next
         If Result.Count > 0 Then
-            Prop.Key(_Name & ListVisible) = String.Join("-", Result.ToArray)
-            Prop.Key(_Name & ListFilterActive) = String.Join("-", ResultFilterActive.ToArray)
-            Prop.Key(_Name & ListFilter) = String.Join(ChrW(31), ResultFilter.ToArray)
+            Prop.Key(_Name & ListMakerNotes & ListVisible) = String.Join("-", Result.ToArray)
+            Prop.Key(_Name & ListMakerNotes & ListFilterActive) = String.Join("-", ResultFilterActive.ToArray)
+            Prop.Key(_Name & ListMakerNotes & ListFilter) = String.Join(ChrW(31), ResultFilter.ToArray)
             Result.Clear()
             ResultFilter.Clear()
             ResultFilterActive.Clear()
