@@ -1576,12 +1576,12 @@ Partial Public Class ExifDetailGrid
         For Each ex As GridSection In _Pages
             Result.Add(CInt(ex.IsVisible).ToString)
             ResultFilterActive.Add(CInt(ex.IsFiltered).ToString)
-            ResultFilter.Add(String.Join("}", ex.Filter))
+            ResultFilter.Add(String.Join("|", ex.Filter))
         Next
         If Result.Count > 0 Then
-            Prop.Key(_Name & ListPages & ListVisible) = String.Join("-", Result.ToArray)
-            Prop.Key(_Name & ListPages & ListFilterActive) = String.Join("-", ResultFilterActive.ToArray)
-            Prop.Key(_Name & ListPages & ListFilter) = String.Join(ChrW(31), ResultFilter.ToArray)
+            Prop.Key(_Name & ListPages & ListVisible) = String.Join(",", Result.ToArray)
+            Prop.Key(_Name & ListPages & ListFilterActive) = String.Join(",", ResultFilterActive.ToArray)
+            Prop.Key(_Name & ListPages & ListFilter) = String.Join(ChrW(30), ResultFilter.ToArray)
             Result.Clear()
             ResultFilter.Clear()
             ResultFilterActive.Clear()
@@ -1590,32 +1590,32 @@ Partial Public Class ExifDetailGrid
         For Each ex As GridSection In _Exif
             Result.Add(CInt(ex.IsVisible).ToString)
             ResultFilterActive.Add(CInt(ex.IsFiltered).ToString)
-            ResultFilter.Add(String.Join("}", ex.Filter))
+            ResultFilter.Add(String.Join("|", ex.Filter))
         Next
         If Result.Count > 0 Then
-            Prop.Key(_Name & ListExif & ListVisible) = String.Join("-", Result.ToArray)
-            Prop.Key(_Name & ListExif & ListFilterActive) = String.Join("-", ResultFilterActive.ToArray)
-            Prop.Key(_Name & ListExif & ListFilter) = String.Join(ChrW(31), ResultFilter.ToArray)
+            Prop.Key(_Name & ListExif & ListVisible) = String.Join(",", Result.ToArray)
+            Prop.Key(_Name & ListExif & ListFilterActive) = String.Join(",", ResultFilterActive.ToArray)
+            Prop.Key(_Name & ListExif & ListFilter) = String.Join(ChrW(30), ResultFilter.ToArray)
             Result.Clear()
             ResultFilter.Clear()
             ResultFilterActive.Clear()
         End If
 
         'GPS
-        Prop.Key(_Name & ListGPS & ListVisible) = _GPS.IsVisible
+        Prop.Key(_Name & ListGPS & ListVisible) = CInt(_GPS.IsVisible).ToString
         Prop.Key(_Name & ListGPS & ListFilterActive) = _GPS.IsFiltered
-        Prop.Key(_Name & ListGPS & ListFilter) = String.Join("}", _GPS.Filter)
+        Prop.Key(_Name & ListGPS & ListFilter) = String.Join("|", _GPS.Filter)
 
         'Makernotes
         For Each ex As GridSection In _MakerNotes
             Result.Add(CInt(ex.IsVisible).ToString)
             ResultFilterActive.Add(CInt(ex.IsFiltered).ToString)
-            ResultFilter.Add(String.Join("}", ex.Filter))
+            ResultFilter.Add(String.Join("|", ex.Filter))
         Next
         If Result.Count > 0 Then
-            Prop.Key(_Name & ListMakerNotes & ListVisible) = String.Join("-", Result.ToArray)
-            Prop.Key(_Name & ListMakerNotes & ListFilterActive) = String.Join("-", ResultFilterActive.ToArray)
-            Prop.Key(_Name & ListMakerNotes & ListFilter) = String.Join(ChrW(31), ResultFilter.ToArray)
+            Prop.Key(_Name & ListMakerNotes & ListVisible) = String.Join(",", Result.ToArray)
+            Prop.Key(_Name & ListMakerNotes & ListFilterActive) = String.Join(",", ResultFilterActive.ToArray)
+            Prop.Key(_Name & ListMakerNotes & ListFilter) = String.Join(ChrW(30), ResultFilter.ToArray)
             Result.Clear()
             ResultFilter.Clear()
             ResultFilterActive.Clear()

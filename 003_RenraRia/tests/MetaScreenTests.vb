@@ -219,6 +219,31 @@ Public Class MetaScreenTests
         End Using
     End Sub
 
+    ' Exif tab, detail view (ExifDetailGrid): the display of the sections kept in the settings is given back at the next
+    ' start: the Exif sections and GPS shown stay shown, and the keys of no other group make a page of their own.
+    <Fact>
+    Public Sub DetailGridGetsItsSectionsDisplayBackFromTheSettings()
+        Dim settings As New INI.FileBase(Path.Combine(TempDir(), "view.ini"))
+        settings.SectionAdd("View", True)
+        Dim section As INI.Section = settings.Item("View", True)
+        Using grid As New DataGridView
+            Dim saved As New ExifDetailGrid("Detail", grid, CType(Nothing, INI.File))
+            saved.ExpandAll()
+            saved.SaveProperties(section)
+        End Using
+        Using grid As New DataGridView
+            Dim loaded As New ExifDetailGrid("Detail", grid, CType(Nothing, INI.File))
+            loaded.LoadProperties(section)
+            ' the sections' lists are the grid's own (private) fields
+            Dim Field = Function(owner As Object, name As String) owner.GetType().GetField(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public).GetValue(owner)
+            Assert.Empty(DirectCast(Field(loaded, "_Pages"), IEnumerable).Cast(Of Object)())
+            For Each exif As Object In DirectCast(Field(loaded, "_Exif"), IEnumerable)
+                Assert.True(CBool(Field(exif, "IsVisible")))
+            Next
+            Assert.True(CBool(Field(Field(loaded, "_GPS"), "IsVisible")))
+        End Using
+    End Sub
+
     ' Contact tab (VCardControl): the name of a vCard is shown in the person page; the last name edited there is in
     ' the summary page the user turns to next and in the vCard the control gives back and in the text written from it.
     <Fact>
