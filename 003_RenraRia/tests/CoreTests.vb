@@ -85,6 +85,14 @@ Public Class CoreTests
     End Sub
 
     <Fact>
+    Public Sub StructuredDataPutsSubKeysOfAnotherPrefixUnderTheGivenKey()
+        Dim s As INI.Section = INI.FileBase.FromString("[S]").Item("S")
+        s.KeyObjectStructuredData("Pos") = {New INI.Key("Other/X", "1"), New INI.Key("Other/Y", "2")}
+        Assert.Equal(New String() {"Pos/X", "Pos/Y"}, s.KeyNames())
+        Assert.Equal("2", s.KeyExt("Pos/Y", ""))
+    End Sub
+
+    <Fact>
     Public Sub KeyFindTakesWildcardsOrRegularExpressions()
         Dim cfg As INI.FileBase = INI.FileBase.FromString("[S]" & vbCrLf & "EscSeq.A=1" & vbCrLf & "EscSeq.B=2" & vbCrLf & "Other=3")
         Dim s As INI.Section = cfg.Item("S")

@@ -514,7 +514,7 @@ Partial Public Class Section
 					ElseIf Not kv.Name.Contains("/") Then
 						kv.Name = sKey
 					ElseIf Not kv.Name.StartsWith(sKey & "/") Then
-						aParts = kv.Name.Split("."c)
+						aParts = kv.Name.Split("/"c)
 						If Not aParts(0).Equals(sKey) Then
 							aParts(0) = sKey
 						End If
