@@ -85,6 +85,18 @@ Public Class CoreTests
     End Sub
 
     <Fact>
+    Public Sub DataPathPlaceholderIsReplacedByTheDataFolder()
+        Const regKey As String = "HKEY_CURRENT_USER\Software\ALRITRA Software\Free Fillet"
+        Microsoft.Win32.Registry.SetValue(regKey, "FilePath", "C:\Data\Ini\FreeFile")
+        Try
+            Dim cfg As INI.FileBase = INI.FileBase.FromString("[S]")
+            Assert.Equal("C:\Data\Ini\FreeFile\x.ini", cfg.Normalize("{FFData}\x.ini"))
+        Finally
+            Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\ALRITRA Software", False)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub StructuredDataPutsSubKeysOfAnotherPrefixUnderTheGivenKey()
         Dim s As INI.Section = INI.FileBase.FromString("[S]").Item("S")
         s.KeyObjectStructuredData("Pos") = {New INI.Key("Other/X", "1"), New INI.Key("Other/Y", "2")}

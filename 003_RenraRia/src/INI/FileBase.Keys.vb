@@ -438,7 +438,7 @@ Namespace INI
 					sSpecFolder = FFDataPath()
 
 					If Not String.IsNullOrEmpty(sSpecFolder) Then
-						sPath = Replace(sPath, mv_aPlaceHolder(stack) & "FF" & mv_aPlaceHolder(stack + 1), sSpecFolder, 1, -1, CompareMethod.Text)
+						sPath = Replace(sPath, mv_aPlaceHolder(stack) & "FFData" & mv_aPlaceHolder(stack + 1), sSpecFolder, 1, -1, CompareMethod.Text)
 					End If
 
 				Catch
