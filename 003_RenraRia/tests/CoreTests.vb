@@ -105,6 +105,16 @@ Public Class CoreTests
     End Sub
 
     <Fact>
+    Public Sub IniReadFromAStreamReportsAMissingSection()
+        Dim data As Byte() = Latin1.GetBytes("[S]" & vbCrLf & "a=1")
+        For Each cfg As INI.FileBase In {New INI.FileBase(New MemoryStream(data), Nothing), New INI.FileBase(New MemoryStream(data), data.Length, Nothing)}
+            Assert.Equal("1", cfg.Item("S").KeyExt("a", ""))
+            Assert.Null(cfg.Item("Missing"))
+            Assert.Equal(1, cfg.Error.Count())
+        Next
+    End Sub
+
+    <Fact>
     Public Sub KeyFindTakesWildcardsOrRegularExpressions()
         Dim cfg As INI.FileBase = INI.FileBase.FromString("[S]" & vbCrLf & "EscSeq.A=1" & vbCrLf & "EscSeq.B=2" & vbCrLf & "Other=3")
         Dim s As INI.Section = cfg.Item("S")
