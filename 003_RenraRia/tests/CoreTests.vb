@@ -85,12 +85,13 @@ Public Class CoreTests
     End Sub
 
     <Fact>
-    Public Sub DataPathPlaceholderIsReplacedByTheDataFolder()
+    Public Sub FolderPlaceholdersAreReplacedByTheDataAndTheProgramFolder()
         Const regKey As String = "HKEY_CURRENT_USER\Software\ALRITRA Software\Free Fillet"
         Microsoft.Win32.Registry.SetValue(regKey, "FilePath", "C:\Data\Ini\FreeFile")
         Try
             Dim cfg As INI.FileBase = INI.FileBase.FromString("[S]")
             Assert.Equal("C:\Data\Ini\FreeFile\x.ini", cfg.Normalize("{FFData}\x.ini"))
+            Assert.Equal("C:\Data\x.ini", cfg.Normalize("{FF}\x.ini"))
         Finally
             Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\ALRITRA Software", False)
         End Try

@@ -298,7 +298,7 @@ Partial Public Class FileBase
 		CachedPath = RegFF("HKEY_CURRENT_USER\Software\ALRITRA Software\Free Fillet", "FilePath", vbNullString)
 		If String.IsNullOrEmpty(CachedPath) Then Return CachedPath
 		Try
-			CachedPath = CachedPath.Substring(0, CachedPath.IndexOf("\Ini\FreeFile", StringComparison.OrdinalIgnoreCase) - 1)
+			CachedPath = CachedPath.Substring(0, CachedPath.IndexOf("\Ini\FreeFile", StringComparison.OrdinalIgnoreCase))
 		Catch
 			CachedPath = Nothing
 		End Try
