@@ -64,7 +64,7 @@ Partial Public Class CopyCard
 
     For Each oScanner As ScanDrive In lstScanner
       If Not CheckContinue() Then Return False
-      If oScanner.Files.Count = 0 Then Return True
+      If oScanner.Files.Count = 0 Then Continue For
 
       lstFiles = oScanner.Files
       sFolders = oScanner.Folders

@@ -154,6 +154,32 @@ Public Class CardTests
         End Using
     End Sub
 
+    ' Copy of the scanned cards (as Cache And Wait copies them): a card whose scan found no files is passed over, and
+    ' the files of the cards scanned after it are copied too (each copy then stands in for its file on the card).
+    <Fact>
+    Public Sub CardCopyGoesOnPastACardWithoutFiles()
+        Dim empty As String = MakeCard(Nothing)
+        Dim card As String = MakeCard(Nothing, "IMG_0001.JPG")
+        Dim original As String = Path.Combine(card, "DCIM", "100TEST", "IMG_0001.JPG")
+        Using dlg As New CopyCard(), first As New CopyCard.ScanDrive(dlg, empty, "DCIM", CopyCard.LinkSortingInfo.UnSorted, False),
+              last As New CopyCard.ScanDrive(dlg, card, "DCIM", CopyCard.LinkSortingInfo.UnSorted, False)
+            dlg.Show()
+            first.Start()
+            last.Start()
+            Assert.True(WaitFor(Function() first.IsCompleted AndAlso last.IsCompleted), "the scans do not end")
+            Assert.Empty(first.Files)
+            Dim copy As Reflection.MethodInfo = GetType(CopyCard).GetMethod("CopyScannedFiles", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            Assert.True(CBool(copy.Invoke(dlg, {New List(Of CopyCard.ScanDrive) From {first, last}, TempDir(), False, New List(Of String)})))
+            Dim copied As String = last.Files(0).FileNames(0).Source.FullName
+            Try
+                Assert.NotEqual(original, copied)
+                Assert.True(File.Exists(copied), copied)
+            Finally
+                If copied <> original Then Directory.Delete(Path.GetDirectoryName(copied), True)
+            End Try
+        End Using
+    End Sub
+
     ' Lets the forms work (invokes of the worker threads) until the condition holds or the time is up.
     Friend Shared Function WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal ms As Integer = 20000) As Boolean
         Dim sw As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
