@@ -409,7 +409,7 @@ Partial Public Class DirView
                     End If
                 Finally
                     If iText Is Nothing Then iText = ""
-                    If iText.Contains("}") Then
+                    If iText.Contains("}") AndAlso iText.Contains("|") Then
                         iText = iText.Split("|"c)(1)
                     End If
                     If isTextChanged Then

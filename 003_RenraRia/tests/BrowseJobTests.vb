@@ -284,6 +284,30 @@ Public Class BrowseJobTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Folder tree, path box: a path typed with Enter whose folder name holds a closing brace (a GUID) but no pipe: an
+    ''' existing folder is chosen in the tree, a missing one is told in the message popup.
+    ''' </summary>
+    <Fact>
+    Public Sub FolderTreePathBoxTakesAFolderNamedWithAGuid()
+        Dim folder As String = Path.Combine(TempDir(), "{" & Guid.NewGuid().ToString() & "}")
+        Directory.CreateDirectory(folder)
+        Dim shown As New List(Of String)
+        Using answer As Timer = AnswerMessages(shown), frm As New Form, list As New ListView With {.VirtualMode = True}, tree As New DirView
+            NewView(frm, list, tree)
+            Dim box As Control = Field(Of Control)(tree, "Favorites")
+            Dim keyDown As Reflection.MethodInfo = GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            box.Text = folder                                                   ' typed, Enter
+            keyDown.Invoke(box, {New KeyEventArgs(Keys.Enter)})
+            Dim nodes As TreeView = Field(Of TreeView)(tree, "TreeView")
+            Assert.True(WaitFor(Function() nodes.SelectedNode IsNot Nothing AndAlso nodes.SelectedNode.Name = folder))
+            Assert.Empty(shown)
+            box.Text = folder & "x"                                             ' a folder that is not there
+            keyDown.Invoke(box, {New KeyEventArgs(Keys.Enter)})
+            Assert.Equal(1, shown.Count)
+        End Using
+    End Sub
+
     ' A mouse click as the window system hands it to a control: the pointer moves to the middle of the bounds, then the
     ' button's down message and its up message (the next number).
     Private Shared Sub MouseClick(ByVal c As Control, ByVal down As Integer, ByVal bounds As Rectangle)
