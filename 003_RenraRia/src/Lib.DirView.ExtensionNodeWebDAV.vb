@@ -29,7 +29,7 @@ Public Class DirView_ExtensionNodeWebDAV
 
 		Me.WorkFlags = DirView.DirFlags.AllowDrop
 
-		Me._DirInfo = New Directoryinfo (DirView_ExtensionNodeWebDAV.ClearFullPath (dav.Name), dav.DisplayName, AccessType.WebDAVCollection)
+		Me._DirInfo = If (dav Is Nothing, New Directoryinfo (".", "", AccessType.WebDAVCollection), New Directoryinfo (DirView_ExtensionNodeWebDAV.ClearFullPath (dav.Name), dav.DisplayName, AccessType.WebDAVCollection))
 		Me._DirInfo.ItemContainer = dav
 
 	End Sub
