@@ -364,31 +364,31 @@ Public Class FastDialog
 	End Sub
 
 	Private Sub btnFastLeft_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnFastLeft.Click
-		_CurrentIndex -= 10
-		If _CurrentIndex < 0 Then _CurrentIndex = 0
+		Dim iIndex As Integer = _CurrentIndex - 10
+		If iIndex < 0 Then iIndex = 0
 
-		ShowFile(_CurrentIndex)
+		ShowFile(iIndex)
 	End Sub
 
 	Private Sub btnFastRight_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnFastRight.Click
-		_CurrentIndex += 10
-		If _CurrentIndex >= _aFiles.Count Then _CurrentIndex = _aFiles.Count - 1
+		Dim iIndex As Integer = _CurrentIndex + 10
+		If iIndex >= _aFiles.Count Then iIndex = _aFiles.Count - 1
 
-		ShowFile(_CurrentIndex)
+		ShowFile(iIndex)
 	End Sub
 
 	Private Sub btnLeft_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnLeft.Click
-		_CurrentIndex -= 1
-		If _CurrentIndex < 0 Then _CurrentIndex = 0
+		Dim iIndex As Integer = _CurrentIndex - 1
+		If iIndex < 0 Then iIndex = 0
 
-		ShowFile(_CurrentIndex)
+		ShowFile(iIndex)
 	End Sub
 
 	Private Sub btnRight_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnRight.Click
-		_CurrentIndex += 1
-		If _CurrentIndex >= _aFiles.Count Then _CurrentIndex = _aFiles.Count - 1
+		Dim iIndex As Integer = _CurrentIndex + 1
+		If iIndex >= _aFiles.Count Then iIndex = _aFiles.Count - 1
 
-		ShowFile(_CurrentIndex)
+		ShowFile(iIndex)
 	End Sub
 
 	Private Sub btnGoTo_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnGoTo.Click

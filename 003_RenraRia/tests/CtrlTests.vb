@@ -268,6 +268,31 @@ Public Class CtrlTests
         End Using
     End Sub
 
+    ' Fast dialog with unsaved changes: Cancel in the save question keeps the picture shown and its place; the next
+    ' step (changes not saved) goes on from that picture.
+    <Fact>
+    Public Sub FastDialogCancelledStepKeepsThePicture()
+        Dim dir As String = TempDir()
+        For Each name As String In {"a.jpg", "b.jpg", "c.jpg"}
+            Using bmp As New Bitmap(16, 16)
+                bmp.Save(Path.Combine(dir, name), Imaging.ImageFormat.Jpeg)
+            End Using
+        Next
+        Dim format As String = FastDialog.GetLocalResources(Globalization.CultureInfo.CurrentCulture.Name, Nothing)(5)
+        Using dialog As New FastDialog({New RenraRia.File.DirectoryInfo(dir)})
+            dialog.Show()
+            Dim status As TextBox = Member(Of TextBox)(dialog, "Status")
+            dialog.Dirty = True
+            WhenShown(Of dlgMessage)(Sub(message) Find(Of Button)(message, "cmdCancel").PerformClick(), False)
+            Member(Of Button)(dialog, "btnRight").PerformClick()
+            Assert.Equal(String.Format(format, 1, 3), status.Text)
+            Assert.True(dialog.Dirty)
+            WhenShown(Of dlgMessage)(Sub(message) Find(Of Button)(message, "cmdNo").PerformClick(), False)
+            Member(Of Button)(dialog, "btnRight").PerformClick()
+            Assert.Equal(String.Format(format, 2, 3), status.Text)
+        End Using
+    End Sub
+
     ' HTML show: a document is shown in the viewer window under its title; disposing the document closes the window.
     <Fact>
     Public Sub HtmlDocumentIsShownUnderItsTitleAndClosedWithIt()
