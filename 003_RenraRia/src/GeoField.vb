@@ -85,12 +85,12 @@ Partial Public Class GeoField
             If value = _ReadOnly Then Return
             _ReadOnly = value
             Select Case _ReadOnly
-                Case False
+                Case True
                     numDegrees.Enabled = False
                     numMinutes.Enabled = False
                     numSeconds.Enabled = False
                     btnSphere.Enabled = False
-                Case True
+                Case False
                     If _InitValue IsNot Nothing OrElse (_GPSTag > GPSTag.VersionID AndAlso _Tiff IsNot Nothing) Then
                         numDegrees.Enabled = True
                         numMinutes.Enabled = True

@@ -293,6 +293,21 @@ Public Class CtrlTests
         End Using
     End Sub
 
+    ' Coordinate field (GeoField, as POI and the GPS reading use it): read-only locks the fields of a coordinate shown,
+    ' read-only switched off unlocks them again.
+    <Fact>
+    Public Sub GeoFieldReadOnlyLocksTheFields()
+        Using field As New GeoField()
+            field.Value = New RenraRia.Types.Latitude(-33.5)
+            field.ReadOnly = True
+            Assert.False(Member(Of NumericUpDown)(field, "numDegrees").Enabled)
+            Assert.False(Member(Of ColorButton)(field, "btnSphere").Enabled)
+            field.ReadOnly = False
+            Assert.True(Member(Of NumericUpDown)(field, "numDegrees").Enabled)
+            Assert.True(Member(Of ColorButton)(field, "btnSphere").Enabled)
+        End Using
+    End Sub
+
     ' HTML show: a document is shown in the viewer window under its title; disposing the document closes the window.
     <Fact>
     Public Sub HtmlDocumentIsShownUnderItsTitleAndClosedWithIt()
