@@ -275,7 +275,7 @@ Partial Public Class POI
 
     End Sub
 
-    Protected Overrides Sub OnFormClosing(e As FormClosingEventArgs)
+    Protected Overrides Sub OnFormClosed(e As FormClosedEventArgs)
         ' Without this, there will be a memory leak... really!!!
         _txtRadius = Nothing
         _txtHeight = Nothing
@@ -295,7 +295,7 @@ Partial Public Class POI
             MenuItem.DropDownItems.RemoveAt(i)
         Next
         ' Don't miss!
-        MyBase.OnFormClosing(e)
+        MyBase.OnFormClosed(e)
 
     End Sub
 

@@ -311,6 +311,33 @@ Public Class MetaJobTests
         End Using
     End Sub
 
+    ' Places: a closing that is cancelled (as by the main window, which refuses to quit while Places is open, after its
+    ' owned Places heard of the closing) leaves Places as it was: the priority entries of the list's context menu and
+    ' the text boxes of its number fields stay.
+    <Fact>
+    Public Sub PlacesStayUsableWhenTheirClosingIsCancelled()
+        Using form As New Form With {.Name = "frmWPIPTC"}
+            form.Show()
+            Using first As New POI(FileView(form)) ' a first start writes the icon list (poi.ini) that the next one reads
+                first.Show(form)
+                WaitFor(Function() False, 1000) ' lets its delayed load (and the wait cursor's thread) invoke into it
+            End Using
+            Using poi As New POI(FileView(form))
+                poi.Show(form)
+                WaitFor(Function() False, 1000)
+                Dim member As Func(Of String, Object) = Function(name) GetType(POI).GetProperty(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic).GetValue(poi)
+                Dim priority As ToolStripMenuItem = DirectCast(DirectCast(member("grdContextMenu"), ContextMenuStrip).Items("FileIDNum"), ToolStripMenuItem)
+                Dim count As Integer = priority.DropDownItems.Count
+                Assert.True(count > 2)
+                AddHandler poi.FormClosing, Sub(sender As Object, e As FormClosingEventArgs) e.Cancel = True
+                poi.Close()
+                Assert.True(poi.Visible)
+                Assert.Equal(count, priority.DropDownItems.Count)
+                Assert.NotNull(member("_txtRadius"))
+            End Using
+        End Using
+    End Sub
+
     ' Camera profiles (dlgCameraProfiles, from the main window's menu): a profile added for a maker is written into the
     ' camera index file by OK and listed again when the dialog opens next.
     <Fact>
