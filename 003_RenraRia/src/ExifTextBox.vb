@@ -637,8 +637,8 @@ Partial Public Class ExifTextBox
 
                          Else
 
-                              If _PreFix.Length > 0 Then Text = Replace(Text, _PreFix, "", 1, 1, CompareMethod.Text).Trim
-                              If _PostFix.Length > 0 Then Text = Replace(Text, _PostFix, "", 1, 1, CompareMethod.Text).Trim
+                              If String.IsNullOrEmpty(_PreFix) = False Then Text = Replace(Text, _PreFix, "", 1, 1, CompareMethod.Text).Trim
+                              If String.IsNullOrEmpty(_PostFix) = False Then Text = Replace(Text, _PostFix, "", 1, 1, CompareMethod.Text).Trim
 
                          End If
                     End If

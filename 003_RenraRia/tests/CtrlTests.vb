@@ -293,6 +293,39 @@ Public Class CtrlTests
         End Using
     End Sub
 
+    ' Fast dialog, the Model field of a picture with Make and Model edited as the user does (focus, type, leave): the
+    ' picture is marked changed; Cancel in the save question of the next step keeps that picture and the edit.
+    <Fact>
+    Public Sub FastDialogEditedModelFieldIsKeptOnCancelledStep()
+        Dim dir As String = TempDir()
+        For Each name As String In {"a.jpg", "b.jpg", "c.jpg"}
+            Using bmp As New Bitmap(16, 16)
+                bmp.Save(Path.Combine(dir, name), Imaging.ImageFormat.Jpeg)
+            End Using
+            Dim pic As New RenraRia.Picture.Picture(Path.Combine(dir, name), False, True)
+            Dim jpg As RenraRia.Picture.JPEG = CType(pic.SourceClass, RenraRia.Picture.JPEG)
+            jpg.ExifCreate()
+            jpg.ExifObject().Page(0).TagAdd(RenraRia.Picture.ExifTag.Make, "M")
+            jpg.ExifObject().Page(0).TagAdd(RenraRia.Picture.ExifTag.Model, "X")
+            pic.Save(Path.Combine(dir, name))
+            pic.Dispose()
+        Next
+        Dim format As String = FastDialog.GetLocalResources(Globalization.CultureInfo.CurrentCulture.Name, Nothing)(5)
+        Using dialog As New FastDialog({New RenraRia.File.DirectoryInfo(dir)})
+            dialog.Show()
+            Dim model As ExifTextBox = Find(Of ExifTextBox)(dialog, "staModel")
+            Assert.Equal("X", model.Text)
+            model.Select()
+            model.Text = "XY"
+            Find(Of ExifTextBox)(dialog, "staMake").Select()
+            Assert.True(dialog.Dirty)
+            WhenShown(Of dlgMessage)(Sub(message) Find(Of Button)(message, "cmdCancel").PerformClick(), False)
+            Member(Of Button)(dialog, "btnRight").PerformClick()
+            Assert.Equal(String.Format(format, 1, 3), Member(Of TextBox)(dialog, "Status").Text)
+            Assert.Equal("XY", model.Text)
+        End Using
+    End Sub
+
     ' Coordinate field (GeoField, as POI and the GPS reading use it): read-only locks the fields of a coordinate shown,
     ' read-only switched off unlocks them again.
     <Fact>
