@@ -227,7 +227,7 @@ Public Class FastDialog
 		Try
 			MyClass.TopMost = False
 			Dim s As String = String.Format(_Resources(1), _aFiles(_CurrentIndex))
-			Select Case RenraRia.MessageBox.Message.Show(Me, String.Format(_Resources(1), _aFiles(_CurrentIndex)) & " " & _Resources(2), "", RenraRia.MessageBox.eIcon.Question, RenraRia.MessageBox.eButton.YesNoCancel, RenraRia.MessageBox.eButton.None, "")
+			Select Case RenraRia.MessageBox.Message.Show(Me, String.Format(_Resources(1), _aFiles(_CurrentIndex).FullName) & " " & _Resources(2), "", RenraRia.MessageBox.eIcon.Question, RenraRia.MessageBox.eButton.YesNoCancel, RenraRia.MessageBox.eButton.None, "")
 				Case RenraRia.MessageBox.eButton.Yes
 					If _Picture IsNot Nothing AndAlso Not _Picture.Save("") Then
 						RenraRia.MessageBox.Message.Show(Me, _Resources(3), "", RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
@@ -308,7 +308,7 @@ Public Class FastDialog
 			Try
 				_Picture = New RenraRia.Picture.Picture(_aFiles(iIndex), False, False)
 			Catch ex As Exception
-				RenraRia.MessageBox.Message.Show(Me, String.Format(_Resources(4), _aFiles(iIndex)) & " " & ex.Message, "", RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
+				RenraRia.MessageBox.Message.Show(Me, String.Format(_Resources(4), _aFiles(iIndex).FullName) & " " & ex.Message, "", RenraRia.MessageBox.eIcon.Exclamation, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
 			End Try
 			PictureInfo.Picture = _Picture
 

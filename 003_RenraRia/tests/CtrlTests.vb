@@ -294,7 +294,7 @@ Public Class CtrlTests
     End Sub
 
     ' Fast dialog, the Model field of a picture with Make and Model edited as the user does (focus, type, leave): the
-    ' picture is marked changed; Cancel in the save question of the next step keeps that picture and the edit.
+    ' picture is marked changed; the save question of the next step names the picture, and Cancel keeps it and the edit.
     <Fact>
     Public Sub FastDialogEditedModelFieldIsKeptOnCancelledStep()
         Dim dir As String = TempDir()
@@ -319,8 +319,13 @@ Public Class CtrlTests
             model.Text = "XY"
             Find(Of ExifTextBox)(dialog, "staMake").Select()
             Assert.True(dialog.Dirty)
-            WhenShown(Of dlgMessage)(Sub(message) Find(Of Button)(message, "cmdCancel").PerformClick(), False)
+            Dim question As String = Nothing
+            WhenShown(Of dlgMessage)(Sub(message)
+                                         question = CStr(GetType(dlgMessage).GetField("_Message", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(message)) ' the text it paints
+                                         Find(Of Button)(message, "cmdCancel").PerformClick()
+                                     End Sub, False)
             Member(Of Button)(dialog, "btnRight").PerformClick()
+            Assert.Contains(Path.Combine(dir, Find(Of Control)(dialog, "staFileName").Text), question)
             Assert.Equal(String.Format(format, 1, 3), Member(Of TextBox)(dialog, "Status").Text)
             Assert.Equal("XY", model.Text)
         End Using
