@@ -83,6 +83,22 @@ Public Class MetaTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub XmpConverterFindsThePacketsRdfRootAndItsDefinition()
+        ' XMP tab, Import Exif, then save (XMPView.Save): the converter's CreateDefinition looks for the packet's rdf:RDF
+        ' (the root that CreateRoot finds or makes) before it looks for the definition
+        Dim doc As New RenraRia.Picture.XMP.Document("<x:xmpmeta xmlns:x=""adobe:ns:meta/""><rdf:RDF xmlns:rdf=""http://www.w3.org/1999/02/22-rdf-syntax-ns#"">" &
+            "<rdf:Description rdf:about="""" xmlns:dc=""http://purl.org/dc/elements/1.1/""><dc:title><rdf:Alt><rdf:li xml:lang=""x-default"">t</rdf:li></rdf:Alt></dc:title></rdf:Description></rdf:RDF></x:xmpmeta>")
+        Dim import As New RenraRia.Picture.XMP.ConvertFromTiff(Nothing, doc.DataBase), found As System.Xml.XmlElement = Nothing
+        Dim t As Threading.Tasks.Task = Threading.Tasks.Task.Run(Sub()
+                                                                     import.CreateDefinition("xmlns:dc", "http://purl.org/dc/elements/1.1/")
+                                                                     found = import.CreateDefinition(New RenraRia.Picture.XMP.ConvertFrom.DefinitionPair("xmlns:dc", "http://purl.org/dc/elements/1.1/"))
+                                                                 End Sub)
+        Assert.True(t.Wait(20000), "CreateDefinition did not end")
+        Assert.Same(doc.DataBase.GetElementsByTagName("rdf:Description")(0), found)
+        Assert.Equal(1, doc.DataBase.GetElementsByTagName("rdf:Description").Count)
+    End Sub
+
     ''' <summary> A version 2 monitor profile with a white point ('wtpt', XYZ) and a copyright ('cprt', text) tag. </summary>
     Private Shared Function SmallProfile() As Byte()
         Dim b As New List(Of Byte)

@@ -147,18 +147,18 @@ End Sub
 
     Public Overridable Sub CreateDefinition(ByVal Definition As String, ByVal URI As String)
         'Ensures that the specified Definition exists...
-Reacquire: If FindNode(nls("Rdf:RDF")) Is Nothing Then Me.CreateRoot() : GoTo Reacquire
+Reacquire: If FindNode(nls("rdf:RDF")) Is Nothing Then Me.CreateRoot() : GoTo Reacquire
         If Me.HasDefinition(Definition) Then Exit Sub
         Dim DfnNode As Xml.XmlElement = _XML.CreateElement(nls("qŦɧ"), nls(""), _URI_Rdf)
         Me.WriteAttribute(DfnNode, nls("qŦɧ"), nls(""), _URI_Rdf, nls(""))
         DfnNode.SetAttribute(Definition, URI)
         'Append the namespace Definition to the Rdf node...
-        FindNode(nls("Rdf:RDF")).AppendChild(DfnNode)
+        FindNode(nls("rdf:RDF")).AppendChild(DfnNode)
     End Sub
 
     Public Overridable Function CreateDefinition(ByVal ParamArray args() As DefinitionPair) As Xml.XmlElement
         'Ensures that the specified Definition exists...
-Reacquire: If FindNode(nls("Rdf:RDF")) Is Nothing Then Me.CreateRoot() : GoTo Reacquire
+Reacquire: If FindNode(nls("rdf:RDF")) Is Nothing Then Me.CreateRoot() : GoTo Reacquire
         If args Is Nothing Then Return Nothing
         If args.Length = 0 Then Return Nothing
         If Me.HasDefinition(args(0).Definition) Then Return DirectCast(FindNode(nls("rdf:Description"), args(0).Definition), Xml.XmlElement)
@@ -170,7 +170,7 @@ Reacquire: If FindNode(nls("Rdf:RDF")) Is Nothing Then Me.CreateRoot() : GoTo Re
             End With
         Next
         'Append the namespace Definition to the Rdf node...
-        FindNode(nls("Rdf:RDF")).AppendChild(DfnNode)
+        FindNode(nls("rdf:RDF")).AppendChild(DfnNode)
         Return DfnNode
     End Function
 
