@@ -268,33 +268,9 @@ Public Class CtrlTests
         End Using
     End Sub
 
-    ' Fast dialog with unsaved changes: Cancel in the save question keeps the picture shown and its place; the next
-    ' step (changes not saved) goes on from that picture.
-    <Fact>
-    Public Sub FastDialogCancelledStepKeepsThePicture()
-        Dim dir As String = TempDir()
-        For Each name As String In {"a.jpg", "b.jpg", "c.jpg"}
-            Using bmp As New Bitmap(16, 16)
-                bmp.Save(Path.Combine(dir, name), Imaging.ImageFormat.Jpeg)
-            End Using
-        Next
-        Dim format As String = FastDialog.GetLocalResources(Globalization.CultureInfo.CurrentCulture.Name, Nothing)(5)
-        Using dialog As New FastDialog({New RenraRia.File.DirectoryInfo(dir)})
-            dialog.Show()
-            Dim status As TextBox = Member(Of TextBox)(dialog, "Status")
-            dialog.Dirty = True
-            WhenShown(Of dlgMessage)(Sub(message) Find(Of Button)(message, "cmdCancel").PerformClick(), False)
-            Member(Of Button)(dialog, "btnRight").PerformClick()
-            Assert.Equal(String.Format(format, 1, 3), status.Text)
-            Assert.True(dialog.Dirty)
-            WhenShown(Of dlgMessage)(Sub(message) Find(Of Button)(message, "cmdNo").PerformClick(), False)
-            Member(Of Button)(dialog, "btnRight").PerformClick()
-            Assert.Equal(String.Format(format, 2, 3), status.Text)
-        End Using
-    End Sub
-
     ' Fast dialog, the Model field of a picture with Make and Model edited as the user does (focus, type, leave): the
-    ' picture is marked changed; the save question of the next step names the picture, and Cancel keeps it and the edit.
+    ' picture is marked changed; the save question of the next step names the picture, Cancel keeps it and the edit,
+    ' and the next step (changes not saved) goes on from that picture.
     <Fact>
     Public Sub FastDialogEditedModelFieldIsKeptOnCancelledStep()
         Dim dir As String = TempDir()
@@ -328,6 +304,9 @@ Public Class CtrlTests
             Assert.Contains(Path.Combine(dir, Find(Of Control)(dialog, "staFileName").Text), question)
             Assert.Equal(String.Format(format, 1, 3), Member(Of TextBox)(dialog, "Status").Text)
             Assert.Equal("XY", model.Text)
+            WhenShown(Of dlgMessage)(Sub(message) Find(Of Button)(message, "cmdNo").PerformClick(), False)
+            Member(Of Button)(dialog, "btnRight").PerformClick()
+            Assert.Equal(String.Format(format, 2, 3), Member(Of TextBox)(dialog, "Status").Text)
         End Using
     End Sub
 
