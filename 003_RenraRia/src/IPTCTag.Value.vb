@@ -120,7 +120,7 @@ Partial Public Class IPTCTag
             Return Nothing
         End Get
         Set(value As Object)
-            Static LockVal As String = ChrW(0)
+            Static LockVal As String = "0123456789"
             Static LockVal2 As String = LockVal & ChrW(44) & ChrW(255)
 
             Select Case Section

@@ -54,6 +54,32 @@ Public Class MetaJobTests
         End Using
     End Sub
 
+    ' IPTC tab, Urgency: the urgency picked in its list (entries 0 to 8, added with Ctrl+Enter) is saved into the
+    ' picture as the IIM's numeric character (2:10, one octet).
+    <Fact>
+    Public Sub IptcTabSavesThePickedUrgency()
+        Dim file As String = MakeJpeg(), saved As String = file & ".iptc.jpg"
+        Using pic As New RenraRia.Picture.Picture(file)
+            Using form As New Form, page As New TabPage With {.Name = "Suchen"}
+                page.Controls.Add(New CheckBox With {.Name = "chkUrgency", .Checked = True})
+                Dim combo As New ComboBox With {.Name = "cmbUrgency"}
+                page.Controls.Add(combo)
+                form.Controls.Add(page)
+                form.Show()
+                Dim view As New IPTCView(page, Nothing, Nothing)
+                view.View(pic)
+                combo.Items.AddRange(New Object() {"0", "1", "2", "3", "4", "5", "6", "7", "8"})
+                combo.SelectedIndex = 5
+                pic.IPTCObject = view.IPTCObject()
+            End Using
+            Assert.True(pic.Save(saved))
+        End Using
+        Using pic As New RenraRia.Picture.Picture(saved)
+            Dim tag As IPTCTag = New RenraRia.Metadata.IPTC(pic.IPTCObject).Tag(IPTCApplicationTag.Urgency)(0)
+            Assert.Equal(New Byte() {AscW("5"c)}, tag.BinaryValue.getByteArray(0, tag.BinaryValue.Count))
+        End Using
+    End Sub
+
     ' The Exif tab as the main window's designer lays it out: tool strip container, main split (detail split with the
     ' main and detail grid; tree split with the tree and its context menu), and the tab's tool strip.
     Private Shared Function ExifTab(ByVal form As Form) As TabPage
