@@ -270,6 +270,16 @@ Public Class CoreTests
     End Sub
 
     <Fact>
+    Public Sub CsvDecimalWithANumberFormatTakesANegativeValueAndRefusesText()
+        Dim fs As New RenraRia.DataBase.FieldSet(Nothing)
+        fs.AddRAW(New RenraRia.DataBase.CSV.CSVTable.CSVField("Amount", GetType(Decimal), fs) With {.FormatProvider = Globalization.CultureInfo.InvariantCulture})
+        Dim negative As New RenraRia.DataBase.CSV.CSVRecord(fs, New Object() {"-1,234.5"}, 0)
+        Assert.True(negative.ValidateValues())
+        Assert.Equal(-1234.5D, negative(0))
+        Assert.False(New RenraRia.DataBase.CSV.CSVRecord(fs, New Object() {"n/a"}, 1).ValidateValues())
+    End Sub
+
+    <Fact>
     Public Sub GpxTrackFileIsRead()
         Dim file As String = TempFile("track.gpx", String.Join(vbCrLf, {
             "<?xml version=""1.0"" encoding=""UTF-8""?><gpx version=""1.1"" creator=""test"">",

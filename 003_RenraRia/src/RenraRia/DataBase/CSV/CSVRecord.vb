@@ -94,10 +94,11 @@ Namespace RenraRia.DataBase.CSV
                                 End If
                                 Return False
                             Else
-                                If Decimal.TryParse(fldval.ToString(), NumberStyles.AllowDecimalPoint Or NumberStyles.AllowThousands, fld.FormatProvider, dv) Then
+                                If Decimal.TryParse(fldval.ToString(), NumberStyles.AllowLeadingSign Or NumberStyles.AllowDecimalPoint Or NumberStyles.AllowThousands, fld.FormatProvider, dv) Then
                                     _Values(i) = dv
+                                    Continue For
                                 End If
-                                Continue For
+                                Return False
                             End If
                         Case GetType(DateTime)
                             Try
