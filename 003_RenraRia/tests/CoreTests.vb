@@ -280,6 +280,23 @@ Public Class CoreTests
     End Sub
 
     <Fact>
+    Public Sub CsvTableWithASemicolonIsCreatedSavedAndLoadedAgain()
+        Dim file As String = TempFile("people.csv", Nothing), saved As String = Path.ChangeExtension(file, ".2.csv")
+        RenraRia.DataBase.CSV.CSVTable.Create(file, {New RenraRia.DataBase.CSV.CSVTable.CSVField("Name", GetType(String)),
+                                                     New RenraRia.DataBase.CSV.CSVTable.CSVField("Age", GetType(Integer))}, ";"c, 1252)
+        Using t As New RenraRia.DataBase.CSV.CSVTable(file, 1252)
+            Assert.Equal(New String() {"Name", "Age"}, t.FieldSet.FieldNames())
+            t.RecordAdd("Anna", 42)
+            Assert.True(t.Save(saved))
+        End Using
+        Using t As New RenraRia.DataBase.CSV.CSVTable(saved, 1252)
+            Assert.Equal(";"c, t.Separator)
+            Assert.Equal("Anna", t(0).ValueExt("Name", ""))
+            Assert.Equal(42, t(0).ValueExt("Age", 0))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub GpxTrackFileIsRead()
         Dim file As String = TempFile("track.gpx", String.Join(vbCrLf, {
             "<?xml version=""1.0"" encoding=""UTF-8""?><gpx version=""1.1"" creator=""test"">",

@@ -418,7 +418,7 @@ Namespace RenraRia.DataBase.CSV
 
 				HeadText = Line(0)
 
-				If (HeadText.StartsWith("Version=", StringComparison.OrdinalIgnoreCase) = True) Then
+				If (HeadText.StartsWith("Version=", StringComparison.OrdinalIgnoreCase) = True OrElse HeadText.StartsWith("Separator=", StringComparison.OrdinalIgnoreCase) = True) Then
 
 					If (ParseHeader(HeadText) = True AndAlso Line.Length > 1) Then
 
@@ -676,7 +676,7 @@ Namespace RenraRia.DataBase.CSV
 
 			HeadText = Line(0)
 
-			If (HeadText.StartsWith("Version=", StringComparison.OrdinalIgnoreCase) = True) Then
+			If (HeadText.StartsWith("Version=", StringComparison.OrdinalIgnoreCase) = True OrElse HeadText.StartsWith("Separator=", StringComparison.OrdinalIgnoreCase) = True) Then
 
 				If (ParseHeader(HeadText) = True AndAlso Line.Length > 1) Then
 
@@ -733,7 +733,7 @@ Namespace RenraRia.DataBase.CSV
 			Dim InText As Boolean
 			Dim Field As CSVField
 
-			If (Text.StartsWith("Version=", StringComparison.OrdinalIgnoreCase) = True AndAlso Text.Contains("<") = True) Then
+			If ((Text.StartsWith("Version=", StringComparison.OrdinalIgnoreCase) = True AndAlso Text.Contains("<") = True) OrElse Text.StartsWith("Separator=", StringComparison.OrdinalIgnoreCase) = True) Then
 
 				Text = Text.Split("="c)(1).Trim(" "c, ControlChars.Tab, """"c)
 
