@@ -297,6 +297,20 @@ Public Class CoreTests
     End Sub
 
     <Fact>
+    Public Sub CompareGreaterSelectsNumbersAndDatesAboveTheConstant()
+        Dim fs As New RenraRia.DataBase.FieldSet(Nothing)
+        For Each f In {"N", "D", "T"}
+            fs.AddRAW(New RenraRia.DataBase.CSV.CSVTable.CSVField(f, Nothing, fs))
+        Next
+        Dim rec As New RenraRia.DataBase.CSV.CSVRecord(fs, New Object() {5, 2.5, #5/1/2020#}, 0)
+        Dim greater = RenraRia.DataBase.CompareRecord.eOperator.Greater
+        Assert.True(New RenraRia.DataBase.CompareRecord.CompareInteger(0, 3, greater).Test(rec))
+        Assert.True(New RenraRia.DataBase.CompareRecord.CompareDouble(1, 1.5, greater).Test(rec))
+        Assert.True(New RenraRia.DataBase.CompareRecord.CompareDateTime(2, #1/1/2020#, greater).Test(rec))
+        Assert.False(New RenraRia.DataBase.CompareRecord.CompareInteger(0, 7, greater).Test(rec))
+    End Sub
+
+    <Fact>
     Public Sub GpxTrackFileIsRead()
         Dim file As String = TempFile("track.gpx", String.Join(vbCrLf, {
             "<?xml version=""1.0"" encoding=""UTF-8""?><gpx version=""1.1"" creator=""test"">",

@@ -71,15 +71,15 @@ Namespace RenraRia.DataBase.CompareRecord
                     Case eOperator.Equal
                         Return Me._Compare = CInt(Rec.Value(Me.FieldIndex))
                     Case eOperator.Greater
-                        Return Me._Compare > CInt(Rec.Value(Me.FieldIndex))
+                        Return CInt(Rec.Value(Me.FieldIndex)) > Me._Compare
                     Case eOperator.GreaterEqual
-                        Return Me._Compare >= CInt(Rec.Value(Me.FieldIndex))
+                        Return CInt(Rec.Value(Me.FieldIndex)) >= Me._Compare
                     Case eOperator.NotEqual
                         Return Me._Compare <> CInt(Rec.Value(Me.FieldIndex))
                     Case eOperator.Smaller
-                        Return Me._Compare < CInt(Rec.Value(Me.FieldIndex))
+                        Return CInt(Rec.Value(Me.FieldIndex)) < Me._Compare
                     Case eOperator.SmallerEqual
-                        Return Me._Compare <= CInt(Rec.Value(Me.FieldIndex))
+                        Return CInt(Rec.Value(Me.FieldIndex)) <= Me._Compare
                     Case Else
                         Return Me._Compare = CInt(Rec.Value(Me.FieldIndex))
                 End Select
@@ -109,15 +109,15 @@ Namespace RenraRia.DataBase.CompareRecord
                     Case eOperator.Equal
                         Return Me._Compare = CDbl(Rec.Value(Me.FieldIndex))
                     Case eOperator.Greater
-                        Return Me._Compare > CDbl(Rec.Value(Me.FieldIndex))
+                        Return CDbl(Rec.Value(Me.FieldIndex)) > Me._Compare
                     Case eOperator.GreaterEqual
-                        Return Me._Compare >= CDbl(Rec.Value(Me.FieldIndex))
+                        Return CDbl(Rec.Value(Me.FieldIndex)) >= Me._Compare
                     Case eOperator.NotEqual
                         Return Me._Compare <> CDbl(Rec.Value(Me.FieldIndex))
                     Case eOperator.Smaller
-                        Return Me._Compare < CDbl(Rec.Value(Me.FieldIndex))
+                        Return CDbl(Rec.Value(Me.FieldIndex)) < Me._Compare
                     Case eOperator.SmallerEqual
-                        Return Me._Compare <= CDbl(Rec.Value(Me.FieldIndex))
+                        Return CDbl(Rec.Value(Me.FieldIndex)) <= Me._Compare
                     Case Else
                         Return Me._Compare = CDbl(Rec.Value(Me.FieldIndex))
                 End Select

@@ -57,15 +57,15 @@ Namespace RenraRia.DataBase.CompareRecord
                     Case eOperator.Equal
                         Return Date.Compare(_Compare, CDate(Value(Me.FieldIndex))) = 0
                     Case eOperator.Greater
-                        Return Date.Compare(_Compare, CDate(Value(Me.FieldIndex))) > 0
+                        Return Date.Compare(CDate(Value(Me.FieldIndex)), _Compare) > 0
                     Case eOperator.GreaterEqual
-                        Return Date.Compare(_Compare, CDate(Value(Me.FieldIndex))) >= 0
+                        Return Date.Compare(CDate(Value(Me.FieldIndex)), _Compare) >= 0
                     Case eOperator.NotEqual
                         Return Date.Compare(_Compare, CDate(Value(Me.FieldIndex))) <> 0
                     Case eOperator.Smaller
-                        Return Date.Compare(_Compare, CDate(Value(Me.FieldIndex))) < 0
+                        Return Date.Compare(CDate(Value(Me.FieldIndex)), _Compare) < 0
                     Case eOperator.SmallerEqual
-                        Return Date.Compare(_Compare, CDate(Value(Me.FieldIndex))) <= 0
+                        Return Date.Compare(CDate(Value(Me.FieldIndex)), _Compare) <= 0
                     Case Else
                         Return Date.Compare(_Compare, CDate(Value(Me.FieldIndex))) = 0
                 End Select
