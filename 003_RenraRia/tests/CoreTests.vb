@@ -297,6 +297,16 @@ Public Class CoreTests
     End Sub
 
     <Fact>
+    Public Sub CsvFieldsStayWhenTheBeforeChangeEventRefusesTheirClear()
+        Dim file As String = TempFile("people.csv", "Name;Age" & vbCrLf & "Anna;42" & vbCrLf)
+        Using t As New RenraRia.DataBase.CSV.CSVTable(file, 1252)
+            AddHandler t.FieldSet.BeforeChangeStructure, Sub(e) e.Handled = True
+            t.FieldSet.Clear()
+            Assert.Equal(New String() {"Name", "Age"}, t.FieldSet.FieldNames())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CompareGreaterSelectsNumbersAndDatesAboveTheConstant()
         Dim fs As New RenraRia.DataBase.FieldSet(Nothing)
         For Each f In {"N", "D", "T"}

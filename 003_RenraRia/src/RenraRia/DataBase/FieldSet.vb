@@ -325,7 +325,8 @@ Namespace RenraRia.DataBase
     End Sub
     Public Sub Clear() Implements ICollection(Of Field).Clear
       If _Table.CanChangeStructure Then
-        Dim e As New FieldSetEventArgs(Me)
+        Dim e As New FieldSetEventArgsClear(Me)
+        RaiseEvent BeforeChangeStructure(e)
         If Not e.Handled Then
           _Fields.Clear()
           RaiseEvent AfterChangedStructure(e)
