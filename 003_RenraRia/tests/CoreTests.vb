@@ -258,6 +258,18 @@ Public Class CoreTests
     End Sub
 
     <Fact>
+    Public Sub DBaseObjectKeySearchKeepsItsFieldWhenAStringKeySearchIsSetUp()
+        Dim file As String = TempFile("people.dbf", Nothing)
+        IO.File.WriteAllBytes(file, DbfBytes())
+        Using t As New RenraRia.DataBase.dBASE.dBASETable(file, True, True, False)
+            t.InitiateKeyAccess(t.FieldSet("AGE").Index)
+            t.InitiateKeyAccess4String(t.FieldSet("NAME").Index, True, True)
+            Assert.Equal(0L, t.FindByKey(CObj(42L)).Position)
+            Assert.Equal(0L, t.FindByKey("anna").Position)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CsvTableIsRead()
         Dim file As String = TempFile("people.csv", "Name;Age" & vbCrLf & "Anna;42" & vbCrLf & """Bert; jr."";7" & vbCrLf)
         Using t As New RenraRia.DataBase.CSV.CSVTable(file, 1252)

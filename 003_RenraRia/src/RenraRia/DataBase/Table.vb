@@ -659,7 +659,7 @@ Namespace RenraRia.DataBase
                 _SearchLastIndexString = -1
             End If
 
-            _FieldPos = iIndexField
+            _FieldPosString = iIndexField
             _KeyPosString = New Dictionary(Of String, Long)
             _IgnoreCase = ignoreCase
             _IgnoreWhiteSpace = ignoreWhiteSpace
@@ -746,7 +746,7 @@ Namespace RenraRia.DataBase
                     Continue For
                 End If
 
-                Dim TempVal As String = TryCast(ds(_FieldPos), String)
+                Dim TempVal As String = TryCast(ds(_FieldPosString), String)
 
                 '   Пропускаем запись где не заполнен ключ
                 If TempVal Is Nothing Then Continue For
