@@ -269,6 +269,20 @@ Public Class CoreTests
         End Using
     End Sub
 
+    Private Class DBaseFolderWithATable : Inherits RenraRia.DataBase.dBASE.dBASENative
+        Public Sub New(folder As String) ' the names as its folder search left them (the pattern is hidden here)
+            MyBase.New(folder)
+            _Tables = {"sales.2020"}
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub DBaseFolderKeepsTableNamesWithADotOnTheSecondAsk()
+        Dim db As New DBaseFolderWithATable(Path.GetTempPath())
+        Assert.Equal({"sales.2020"}, db.Tables())
+        Assert.True(db.TableExists("sales.2020"))
+    End Sub
+
     <Fact>
     Public Sub CsvTableIsRead()
         Dim file As String = TempFile("people.csv", "Name;Age" & vbCrLf & "Anna;42" & vbCrLf & """Bert; jr."";7" & vbCrLf)

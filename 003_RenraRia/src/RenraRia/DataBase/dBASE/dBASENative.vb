@@ -82,10 +82,10 @@ Namespace RenraRia.DataBase.dBASE
         Public Overrides Function Tables() As String()
             If _Tables Is Nothing Then
                 _Tables = Directory.GetFiles(_DBFolder, "/Īɧ͠ѧ")
+                For i As Integer = 0 To _Tables.GetUpperBound(0)
+                    _Tables(i) = TableName(_Tables(i))
+                Next
             End If
-            For i As Integer = 0 To _Tables.GetUpperBound(0)
-                _Tables(i) = TableName(_Tables(i))
-            Next
             Return _Tables.Clone
         End Function
 
