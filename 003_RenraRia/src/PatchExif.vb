@@ -475,8 +475,8 @@ Partial Public Class PatchExif
                         Case TIFF_IFDType.RATIONAL
                             If String.IsNullOrEmpty(valueText) Then
                                 Return New RenraRia.Types.Bruch_UINT(0UI)
-                            ElseIf valueText.Contains("/") OrElse valueText.Contains(",") Then
-                                Return New RenraRia.Types.Bruch_UINT(Val(valueText.Replace(".", ",")))
+                            ElseIf valueText.Contains(".") OrElse valueText.Contains(",") Then
+                                Return New RenraRia.Types.Bruch_UINT(Val(valueText.Replace(",", ".")))
                             Else
                                 Dim parts As String() = valueText.Split(New Char() {"/"c})
                                 If parts.Length = 1 Then
@@ -488,8 +488,8 @@ Partial Public Class PatchExif
                         Case TIFF_IFDType.SRATIONAL
                             If String.IsNullOrEmpty(valueText) Then
                                 Return New RenraRia.Types.Bruch_INT(0)
-                            ElseIf valueText.Contains("/") OrElse valueText.Contains(",") Then
-                                Return New RenraRia.Types.Bruch_INT(Val(valueText.Replace(".", ",")))
+                            ElseIf valueText.Contains(".") OrElse valueText.Contains(",") Then
+                                Return New RenraRia.Types.Bruch_INT(Val(valueText.Replace(",", ".")))
                             Else
                                 Dim parts As String() = valueText.Split(New Char() {"/"c})
                                 If parts.Length = 1 Then
@@ -595,8 +595,8 @@ Partial Public Class PatchExif
                             Dim Res(lst.GetUpperBound(0)) As RenraRia.Types.Bruch_UINT
                             For i As Integer = 0 To lst.GetUpperBound(0)
                                 With lst(i)
-                                    If .Contains("/") OrElse .Contains(",") Then
-                                        Res(i) = New RenraRia.Types.Bruch_UINT(Val(.Replace(".", ",")))
+                                    If .Contains(".") OrElse .Contains(",") Then
+                                        Res(i) = New RenraRia.Types.Bruch_UINT(Val(.Replace(",", ".")))
                                     Else
                                         Dim parts As String() = .Split(New Char() {"/"c})
                                         If parts.Length = 1 Then
@@ -612,8 +612,8 @@ Partial Public Class PatchExif
                             Dim Res(lst.GetUpperBound(0)) As RenraRia.Types.Bruch_INT
                             For i As Integer = 0 To lst.GetUpperBound(0)
                                 With lst(i)
-                                    If .Contains("/") OrElse .Contains(",") Then
-                                        Res(i) = New RenraRia.Types.Bruch_INT(Val(.Replace(".", ",")))
+                                    If .Contains(".") OrElse .Contains(",") Then
+                                        Res(i) = New RenraRia.Types.Bruch_INT(Val(.Replace(",", ".")))
                                     Else
                                         Dim parts As String() = .Split(New Char() {"/"c})
                                         If parts.Length = 1 Then

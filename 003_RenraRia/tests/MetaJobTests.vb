@@ -518,7 +518,7 @@ Public Class MetaJobTests
             Dim exif As New RenraRia.Picture.Tiff()
             exif.ExifCreate()
             For i As Integer = 0 To tags.Length - 1 Step 2
-                exif.Page(0).TagAdd(CType(tags(i), RenraRia.Picture.ExifTag), tags(i + 1), RenraRia.Picture.TIFF_IFDType.ASCIIZ)
+                exif.Page(0).TagAdd(CType(tags(i), RenraRia.Picture.ExifTag), tags(i + 1), If(TypeOf tags(i + 1) Is String, RenraRia.Picture.TIFF_IFDType.ASCIIZ, RenraRia.Picture.TIFF_IFDType.Auto))
             Next
             Assert.True(pic.ExifImport(exif))
             Assert.True(pic.Save(file & ".exif.jpg"))
@@ -532,10 +532,10 @@ Public Class MetaJobTests
     End Function
 
     ' Exif patch (PatchExif, from the Exif tab's tool strip): a search-and-replace entry for a tag, run on the picture
-    ' chosen in the file view, rewrites that tag in the file.
+    ' chosen in the file view, rewrites that tag in the file; a fraction typed for a rational tag is written whole.
     <Fact>
     Public Sub ExifPatchRewritesATagOfTheChosenPicture()
-        Dim file As String = CameraJpeg(RenraRia.Picture.ExifTag.Artist, "Meier")
+        Dim file As String = CameraJpeg(RenraRia.Picture.ExifTag.Artist, "Meier", RenraRia.Picture.ExifTag.XResolution, New RenraRia.Types.Bruch_UINT(72UI, 1UI))
         Using form As New Form With {.Name = "frmWPIPTC"}
             form.Show()
             Dim view As Thumbnail.View = FileView(form)
@@ -548,6 +548,10 @@ Public Class MetaJobTests
                 Named(Of ComboBox)(patch, "cmbTag").SelectedItem = "Artist"
                 Named(Of TextBox)(patch, "txtSearch").Text = "Meier"
                 Named(Of TextBox)(patch, "txtReplace").Text = "Bauer"
+                Named(Of Button)(patch, "btnAdd").PerformClick()
+                Named(Of ComboBox)(patch, "cmbTag").SelectedItem = "XResolution"
+                Named(Of TextBox)(patch, "txtSearch").Text = ""
+                Named(Of TextBox)(patch, "txtReplace").Text = "300/4"
                 Named(Of Button)(patch, "btnAdd").PerformClick()
                 Named(Of Button)(patch, "btnOK").PerformClick()
             End Using
@@ -562,6 +566,8 @@ Public Class MetaJobTests
         End Using
         Using pic As New RenraRia.Picture.Picture(file)
             Assert.Equal("Bauer", CStr(pic.ExifObject.Page(0).Tag(RenraRia.Picture.ExifTag.Artist).Value).TrimEnd(ChrW(0)))
+            Dim res As RenraRia.Types.Bruch_UINT = pic.ExifObject.Page(0).Tag(RenraRia.Picture.ExifTag.XResolution).Value
+            Assert.Equal({300UI, 4UI}, {res.Numerator, res.Denominator})
         End Using
     End Sub
 
