@@ -393,8 +393,8 @@ Partial Public Class PictureInfo
       fract(0) = fract(0).Trim.Replace("-", "/")
       fract(1) = fract(0)
     End If
-    If Not IsNumeric(fract(0).Replace(".", "").Replace("!", "")) OrElse _
-          Not IsNumeric(fract(1).Replace(".", "").Replace("!", "")) Then
+    If Not IsNumeric(fract(0).Replace(".", "").Replace("/", "")) OrElse _
+          Not IsNumeric(fract(1).Replace(".", "").Replace("/", "")) Then
       RenraRia.MessageBox.Message.Show(Me, _Resources(2), "", RenraRia.MessageBox.eIcon.Information, RenraRia.MessageBox.eButton.Ok, RenraRia.MessageBox.eButton.None, "")
       showDPI()
       Exit Sub
@@ -411,19 +411,19 @@ Partial Public Class PictureInfo
         newDPI.Unit = DPIUnit.DPI
     End Select
 
-    If fract(0).Contains(".") Then
+    If fract(0).Contains("/") Then
       xys = fract(0).Split(New Char() {"/"c})
       newDPI.XResolution = New Bruch_UINT(CUInt(xys(0)), CUInt(xys(1)))
-    ElseIf fract(0).Contains("/") Then
+    ElseIf fract(0).Contains(".") Then
       newDPI.XResolution = New Bruch_UINT(Val(fract(0)))
     Else
       newDPI.XResolution = New Bruch_UINT(CUInt(fract(0)))
     End If
 
-    If fract(1).Contains(".") Then
+    If fract(1).Contains("/") Then
       xys = fract(1).Split(New Char() {"/"c})
       newDPI.YResolution = New Bruch_UINT(CUInt(xys(0)), CUInt(xys(1)))
-    ElseIf fract(1).Contains("/") Then
+    ElseIf fract(1).Contains(".") Then
       newDPI.YResolution = New Bruch_UINT(Val(fract(1)))
     Else
       newDPI.YResolution = New Bruch_UINT(CUInt(fract(1)))

@@ -291,6 +291,27 @@ Public Class MetaScreenTests
         End Using
     End Sub
 
+    ' Info tab, resolution field: a resolution typed with a decimal point or as a fraction is taken when the field is left.
+    <Fact>
+    Public Sub InfoTabTakesATypedResolution()
+        Dim file As String = Path.Combine(TempDir(), "bild.tif") ' a TIFF keeps its resolution as fractions
+        Using b As New Bitmap(16, 12, PixelFormat.Format24bppRgb)
+            b.Save(file, ImageFormat.Tiff)
+        End Using
+        Using pic As New RenraRia.Picture.Picture(file), form As New Form
+            Dim info As New PictureInfo With {.Dock = DockStyle.Fill}
+            form.Controls.Add(info)
+            form.Show()
+            info.Picture = pic
+            Dim box As TextBox = Named(Of TextBox)(info, "staDPI")
+            For Each typed As String In {"72.5", "300/4"}
+                box.Text = typed
+                GetType(Control).GetMethod("OnLeave", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(box, {EventArgs.Empty})
+                Assert.Equal(If(typed = "72.5", 72.5, 75.0), pic.DPI.XResolution.ToDouble())
+            Next
+        End Using
+    End Sub
+
     ' IPTC combo field (ComboWorks): Enter while the Exif-variable autocompletion is user-active ends that, so the next
     ' Enter moves on.
     <Fact>
