@@ -707,7 +707,7 @@ Public Class RationalField
 
                             End Select
 
-                            Tag.Value = t
+                            If ArrayIndex >= 0 Then Tag.Value = t
 
                         Case Picture.TIFF_IFDType.SRATIONAL
                             Dim t As Types.Bruch_INT()
@@ -747,7 +747,7 @@ Public Class RationalField
 
                             End Select
 
-                            Tag.Value = t
+                            If ArrayIndex >= 0 Then Tag.Value = t
 
                     End Select
                 End If

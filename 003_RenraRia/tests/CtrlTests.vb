@@ -310,6 +310,25 @@ Public Class CtrlTests
         End Using
     End Sub
 
+    ' Rational field on an Exif tag in its scalar mode (ArrayIndex -1): the value edited is kept in the tag when the
+    ' field is left.
+    <Fact>
+    Public Sub RationalFieldKeepsTheEditOfASingleValueTag()
+        Dim tiff As New RenraRia.Picture.Tiff()
+        tiff.ExifCreate()
+        tiff.GetIFDByDef(RenraRia.Picture.IFDPos.ExifIFD).TagAdd(RenraRia.Picture.ExifTag.ExposureTime, New RenraRia.Types.Bruch_UINT(1UI, 60UI), RenraRia.Picture.TIFF_IFDType.Auto)
+        Using form As New Form, field As New RationalField With {.ArrayIndex = -1}
+            form.Controls.Add(field)
+            form.Show()
+            field.ExifInfo = tiff
+            field.ExifTag = RenraRia.Picture.ExifTag.ExposureTime
+            field.Numerator.Value = 2
+            GetType(Control).GetMethod("OnLeave", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(field, {EventArgs.Empty})
+            Dim kept As RenraRia.Types.Bruch_UINT = tiff.GetIFDByDef(RenraRia.Picture.IFDPos.ExifIFD).Tag(RenraRia.Picture.ExifTag.ExposureTime).Value
+            Assert.Equal({2UI, 60UI}, {kept.Numerator, kept.Denominator})
+        End Using
+    End Sub
+
     ' Coordinate field (GeoField, as POI and the GPS reading use it): read-only locks the fields of a coordinate shown,
     ' read-only switched off unlocks them again.
     <Fact>
