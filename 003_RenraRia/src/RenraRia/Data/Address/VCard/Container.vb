@@ -362,7 +362,7 @@ Public Class Container
             r.Add(doc.Raw)
         Next
         Try
-            System.IO.File.WriteAllText(File, String.Join(Definition.sCRLFchar, r.ToArray))
+            System.IO.File.WriteAllText(File, String.Join(Definition.sCRLFchar, r.ToArray), Encoding.Default)
             _FileName = File
             Return True
         Catch ex As Exception
