@@ -267,6 +267,14 @@ Public Class MetaScreenTests
         End Using
     End Sub
 
+    ' Contact tab, the vCard behind it: name parts join in the display format's order.
+    <Fact>
+    Public Sub VCardDataOfTheContactTab()
+        Dim order As RenraRia.Data.Address.VCard.Definition.eDisplayFormat = RenraRia.Data.Address.VCard.Definition.eDisplayFormat.LastNameFirstName
+        Assert.Equal("Muster Max", RenraRia.Data.Address.VCard.Definition.NameConvention.NamePart.Join(" ", New RenraRia.Data.Address.VCard.Definition.NameConvention.NamePart() {
+            New RenraRia.Data.Address.VCard.Definition.NameConvention.FirstName("Max", order), New RenraRia.Data.Address.VCard.Definition.NameConvention.LastName("Muster", order)}))
+    End Sub
+
     ' Info tab (PictureInfo): the picture's file name and the rating kept in its Exif data are shown; the next picture,
     ' one without Exif, shows no camera of the one before.
     <Fact>

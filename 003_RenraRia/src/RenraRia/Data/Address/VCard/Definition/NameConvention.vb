@@ -267,7 +267,7 @@ Namespace RenraRia.Data.Address.VCard.Definition
 
                 ' Concatenate non-empty array elements.
                 For Each value In Values
-                    Select Case value
+                    Select Case value?.ToString
                         Case Nothing
                         Case Else
                             sb.Append(value.ToString)
