@@ -267,12 +267,17 @@ Public Class MetaScreenTests
         End Using
     End Sub
 
-    ' Contact tab, the vCard behind it: name parts join in the display format's order.
+    ' Contact tab, the vCard behind it: name parts join in the display format's order; a
+    ' photo read from a vCard line keeps its data in the text written (also one the picture library can't open).
     <Fact>
     Public Sub VCardDataOfTheContactTab()
         Dim order As RenraRia.Data.Address.VCard.Definition.eDisplayFormat = RenraRia.Data.Address.VCard.Definition.eDisplayFormat.LastNameFirstName
         Assert.Equal("Muster Max", RenraRia.Data.Address.VCard.Definition.NameConvention.NamePart.Join(" ", New RenraRia.Data.Address.VCard.Definition.NameConvention.NamePart() {
             New RenraRia.Data.Address.VCard.Definition.NameConvention.FirstName("Max", order), New RenraRia.Data.Address.VCard.Definition.NameConvention.LastName("Muster", order)}))
+        Dim card As New RenraRia.Data.Address.VCard.Document
+        Dim data As String = "UklGRjwAAABXRUJQVlA4IDAAAADQAQCdASoBAAEAAgA0JaACdLoB+AADsAD+8MQL/yC5YXXI1/8gP+QH/ID/+PIAAAA=" ' a 1x1 WebP
+        card.Add(New RenraRia.Data.Address.VCard.VCardLineType.Photo With {.Line = "photo;TYPE=WEBP:" & data})
+        Assert.Contains(data, card.Raw())
     End Sub
 
     ' Info tab (PictureInfo): the picture's file name and the rating kept in its Exif data are shown; the next picture,

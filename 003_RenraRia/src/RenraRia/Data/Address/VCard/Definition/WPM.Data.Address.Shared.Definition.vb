@@ -119,7 +119,7 @@ Namespace RenraRia.Data.Address.VCard.Definition
         Public Overrides Property Line As String
             Get
                 If String.IsNullOrEmpty(_Uri) = True Then
-                    If _Image Is Nothing Then Return Nothing
+                    If _Image Is Nothing AndAlso String.IsNullOrEmpty(_ImageTextContent) Then Return Nothing
                     If String.IsNullOrEmpty(_ImageTextContent) Then SetTextualContentFromImage()
                     Return ExportWithoutNewLines(ID() & ";" & _Type & ";" & _ImageTextContent, 75)
                 Else
@@ -150,7 +150,7 @@ Namespace RenraRia.Data.Address.VCard.Definition
         End Property
         Public Overrides Function ExportLineV2() As String
             If String.IsNullOrEmpty(_Uri) Then
-                If _Image Is Nothing Then Return Nothing
+                If _Image Is Nothing AndAlso String.IsNullOrEmpty(_ImageTextContent) Then Return Nothing
                 If String.IsNullOrEmpty(_ImageTextContent) Then SetTextualContentFromImage()
                 Return FoldLine(ID() & CStr(IIf(String.IsNullOrEmpty(_Type), "", ":" & _Type.ToUpper())) & "" & _ImageTextContent, 75)
             End If
