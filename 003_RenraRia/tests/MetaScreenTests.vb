@@ -269,6 +269,7 @@ Public Class MetaScreenTests
 
     ' Contact tab, the vCard behind it: name parts join in the display format's order; a
     ' photo read from a vCard line keeps its data in the text written (also one the picture library can't open).
+    ' A contact without photo and logo becomes a vCard (as the control's Contact does).
     <Fact>
     Public Sub VCardDataOfTheContactTab()
         Dim order As RenraRia.Data.Address.VCard.Definition.eDisplayFormat = RenraRia.Data.Address.VCard.Definition.eDisplayFormat.LastNameFirstName
@@ -278,6 +279,8 @@ Public Class MetaScreenTests
         Dim data As String = "UklGRjwAAABXRUJQVlA4IDAAAADQAQCdASoBAAEAAgA0JaACdLoB+AADsAD+8MQL/yC5YXXI1/8gP+QH/ID/+PIAAAA=" ' a 1x1 WebP
         card.Add(New RenraRia.Data.Address.VCard.VCardLineType.Photo With {.Line = "photo;TYPE=WEBP:" & data})
         Assert.Contains(data, card.Raw())
+        card = RenraRia.Data.Address.VCard.Document.FromContact(New RenraRia.Data.Address.Contact With {.LastName = "Muster", .FirstName = "Max"})
+        Assert.Contains("Muster;Max", card.Raw())
     End Sub
 
     ' Info tab (PictureInfo): the picture's file name and the rating kept in its Exif data are shown; the next picture,

@@ -1303,8 +1303,8 @@ Redo:
             .FirstName = Contact.FirstName
             .AdditionalName = Contact.AdditionalName
             .Note = Contact.Note
-            .Photo = CType(Contact.Photo.Clone(), Drawing.Image)
-            .Logo = CType(Contact.Logo.Clone(), Drawing.Image)
+            .Photo = If(Contact.Photo Is Nothing, Nothing, CType(Contact.Photo.Clone(), Drawing.Image))
+            .Logo = If(Contact.Logo Is Nothing, Nothing, CType(Contact.Logo.Clone(), Drawing.Image))
             .Organization = Contact.Organization
             .Office = Contact.Office
             .Section = Contact.Section
