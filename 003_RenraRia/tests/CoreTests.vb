@@ -435,4 +435,17 @@ Public Class CoreTests
         Assert.True(big.setIntegerArray(0, New Integer() {7}))
         Assert.Equal(New Short() {7, 0, -2, 3, 0}, big.getShortArray(0, 5))
     End Sub
+
+    ''' <summary>
+    ''' BigBinary: a text inserted at a position or at the cursor stands there, the bytes that stood there follow it.
+    ''' </summary>
+    <Fact>
+    Public Sub TextInsertedIntoABigBinaryIsFollowedByTheBytesThatStoodThere()
+        Dim big As New RenraRia.BigBinary(New Byte() {1, 2, 3, 4})
+        Assert.True(big.insString("AB", 2))
+        Assert.Equal(New Byte() {1, 2, 65, 66, 3, 4}, big.getByteArray(0))
+        big.getByteArrayByCursor(5)
+        Assert.True(big.insStringByCursor("C"))
+        Assert.Equal(New Byte() {1, 2, 65, 66, 3, 67, 4}, big.getByteArray(0))
+    End Sub
 End Class

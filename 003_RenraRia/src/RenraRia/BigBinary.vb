@@ -800,23 +800,23 @@ Public Class BigBinary
         Dim newArray As New ByteArray(ObjectOldLength + Length, ByteArray.eByteOrder.II, ByteArray.SourceType.Automatic)
 
         'Daten vor dem Cursor kopieren
-        Amplitude = System.Math.Min(Cursor - 1, (256 * 1024))
-        buf = New Byte(Amplitude - 1) {}
+        buf = New Byte(System.Math.Min(ObjectOldLength, (256 * 1024)) - 1) {}
+        Amplitude = buf.Length
         For goCursor As Integer = 0 To Cursor - 1 Step Amplitude
+            If goCursor + Amplitude > Cursor Then Amplitude = Cursor - goCursor
             Me._Array.CopyTo(goCursor, buf, 0, Amplitude)
             newArray.CopyFrom(goCursor, buf, 0, Amplitude)
-            If goCursor + Amplitude > Cursor - 1 Then Amplitude = Cursor - goCursor
         Next goCursor
 
         'Einfügen String
-        Me._Array.CopyFrom(Cursor, Me._TextConvert.GetBytes(strValue))
+        newArray.CopyFrom(Cursor, Me._TextConvert.GetBytes(strValue))
 
         'Daten verschieben
-        Amplitude = System.Math.Min(Me._Array.Length - Cursor - 1, Amplitude)
-        For copyCursor As Integer = Cursor To Me._Array.Length - 1 Step Amplitude
+        Amplitude = buf.Length
+        For copyCursor As Integer = Cursor To ObjectOldLength - 1 Step Amplitude
+            If copyCursor + Amplitude > ObjectOldLength Then Amplitude = ObjectOldLength - copyCursor
             Me._Array.CopyTo(copyCursor, buf, 0, Amplitude)
             newArray.CopyFrom(copyCursor + Length, buf, 0, Amplitude)
-            If copyCursor + Amplitude > Cursor - 1 Then Amplitude = Cursor - copyCursor
         Next copyCursor
 
         'Puffer freigeben
@@ -852,23 +852,23 @@ Public Class BigBinary
         Dim newArray As New ByteArray(ObjectOldLength + strLength, ByteArray.eByteOrder.II, ByteArray.SourceType.Automatic)
 
         'Daten vor dem Cursor kopieren
-        Amplitude = System.Math.Min(Cursor - 1, (256 * 1024))
-        buf = New Byte(Amplitude - 1) {}
+        buf = New Byte(System.Math.Min(ObjectOldLength, (256 * 1024)) - 1) {}
+        Amplitude = buf.Length
         For goCursor As Integer = 0 To Cursor - 1 Step Amplitude
+            If goCursor + Amplitude > Cursor Then Amplitude = Cursor - goCursor
             Me._Array.CopyTo(goCursor, buf, 0, Amplitude)
             newArray.CopyFrom(goCursor, buf, 0, Amplitude)
-            If goCursor + Amplitude > Cursor - 1 Then Amplitude = Cursor - goCursor
         Next goCursor
 
         'Einfügen String
-        Me._Array.CopyFrom(Cursor, Me._TextConvert.GetBytes(strValue))
+        newArray.CopyFrom(Cursor, Me._TextConvert.GetBytes(strValue))
 
         'Daten verschieben
-        Amplitude = System.Math.Min(Me._Array.Length - Cursor - 1, Amplitude)
-        For copyCursor As Integer = Cursor To Me._Array.Length - 1 Step Amplitude
+        Amplitude = buf.Length
+        For copyCursor As Integer = Cursor To ObjectOldLength - 1 Step Amplitude
+            If copyCursor + Amplitude > ObjectOldLength Then Amplitude = ObjectOldLength - copyCursor
             Me._Array.CopyTo(copyCursor, buf, 0, Amplitude)
             newArray.CopyFrom(copyCursor + strLength, buf, 0, Amplitude)
-            If copyCursor + Amplitude > Cursor - 1 Then Amplitude = Cursor - copyCursor
         Next copyCursor
 
         'Puffer freigeben
