@@ -448,4 +448,12 @@ Public Class CoreTests
         Assert.True(big.insStringByCursor("C"))
         Assert.Equal(New Byte() {1, 2, 65, 66, 3, 67, 4}, big.getByteArray(0))
     End Sub
+
+    ' BigBinary in Motorola byte order: numbers are read in that order after a text was inserted too.
+    <Fact>
+    Public Sub BigBinaryKeepsItsByteOrderOverAnInsert()
+        Dim big As New RenraRia.BigBinary(New Byte() {1, 2}, "MM")
+        Assert.True(big.insString("A", 0))
+        Assert.Equal(CUShort(&H102), big.getUShort(1))
+    End Sub
 End Class

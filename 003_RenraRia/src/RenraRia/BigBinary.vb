@@ -797,7 +797,7 @@ Public Class BigBinary
 
         'Länge anpassen und erweitern
         Me._Array.Resize(ObjectOldLength + Length, False, True)
-        Dim newArray As New ByteArray(ObjectOldLength + Length, ByteArray.eByteOrder.II, ByteArray.SourceType.Automatic)
+        Dim newArray As New ByteArray(ObjectOldLength + Length, Me._Convert.ByteOrder, ByteArray.SourceType.Automatic)
 
         'Daten vor dem Cursor kopieren
         buf = New Byte(System.Math.Min(ObjectOldLength, (256 * 1024)) - 1) {}
@@ -849,7 +849,7 @@ Public Class BigBinary
 
         'Länge anpassen und erweitern
         Me._Array.Resize(ObjectOldLength + strLength, False, True)
-        Dim newArray As New ByteArray(ObjectOldLength + strLength, ByteArray.eByteOrder.II, ByteArray.SourceType.Automatic)
+        Dim newArray As New ByteArray(ObjectOldLength + strLength, Me._Convert.ByteOrder, ByteArray.SourceType.Automatic)
 
         'Daten vor dem Cursor kopieren
         buf = New Byte(System.Math.Min(ObjectOldLength, (256 * 1024)) - 1) {}
