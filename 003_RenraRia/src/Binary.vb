@@ -365,7 +365,7 @@ CreateInstance_Default_Case:
             If Value < 0 Then Value = 0
             mv_PositionCursor = Value
             'Set cursor to end of binary, if trying to go beyond end
-            If mv_PositionCursor > mv_Array.Length Then mv_PositionCursor = mv_Array.Length
+            If mv_PositionCursor > Me.Count Then mv_PositionCursor = Me.Count
         End Set
     End Property
 

@@ -456,4 +456,14 @@ Public Class CoreTests
         Assert.True(big.insString("A", 0))
         Assert.Equal(CUShort(&H102), big.getUShort(1))
     End Sub
+
+    ' BigBinary: the cursor set inside the bytes stays there; set past their end it goes to the end.
+    <Fact>
+    Public Sub CursorOfABigBinaryIsSetWithinItsBytes()
+        Dim big As New RenraRia.BigBinary(New Byte() {1, 2, 3})
+        big.Cursor = 2
+        Assert.Equal(3, CInt(big.getByteArrayByCursor(1)(0)))
+        big.Cursor = 9
+        Assert.Equal(3, big.Cursor)
+    End Sub
 End Class
