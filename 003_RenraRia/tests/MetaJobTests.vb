@@ -386,6 +386,16 @@ Public Class MetaJobTests
         End Using
     End Sub
 
+    ' Camera profiles as the dialog writes them: each profile's two specific properties and their values are loaded.
+    <Fact>
+    Public Sub CameraProfileLoadsBothSpecificPropertiesOfAProfile()
+        Dim file As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".ini")
+        IO.File.WriteAllText(file, "[Kamera]" & vbCrLf & "Specific1=%a%" & vbCrLf & "Specific-Value1=x" & vbCrLf & "Specific2=%b%" & vbCrLf & "Specific-Value2=y")
+        Dim profile As New RenraRia.Camera.CameraProfile(file)
+        Dim defs = CType(GetType(RenraRia.Camera.CameraProfile).GetField("_CameraDefs", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(profile), List(Of RenraRia.Camera.CameraDefinition))
+        Assert.Equal({"%a%=x", "%b%=y"}, defs.Single().Keys.Select(Function(k) k.Name & "=" & k.Value))
+    End Sub
+
     ' Exif tab in the main window: a new tag asked for on an IFD of the picture's tag tree opens the tag editor
     ' (EditTiffTags, which takes its tool tip and help from the main window) beside the tree; the tag filled in there
     ' and taken with OK stands in the tree.

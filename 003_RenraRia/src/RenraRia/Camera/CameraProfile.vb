@@ -24,15 +24,15 @@ Namespace RenraRia.Camera
 
                 Keys = New List(Of CameraDefinition.Key)
 
-                StrKeyName = Section.KeyExt("Property", MaskLite.Decrypt(""))
-                StrKeyValue = Section.KeyExt("Value", MaskLite.Decrypt(""))
+                StrKeyName = Section.KeyExt("Specific1", MaskLite.Decrypt(""))
+                StrKeyValue = Section.KeyExt("Specific-Value1", MaskLite.Decrypt(""))
 
                 If Not String.IsNullOrEmpty(StrKeyValue) Then
                     Keys.Add(New CameraDefinition.Key With {.Name = StrKeyName, .Value = StrKeyValue})
                 End If
 
-                StrKeyName = Section.KeyExt("Property", MaskLite.Decrypt(""))
-                StrKeyValue = Section.KeyExt("Value", MaskLite.Decrypt(""))
+                StrKeyName = Section.KeyExt("Specific2", MaskLite.Decrypt(""))
+                StrKeyValue = Section.KeyExt("Specific-Value2", MaskLite.Decrypt(""))
 
                 If Not String.IsNullOrEmpty(StrKeyValue) Then
                     Keys.Add(New CameraDefinition.Key With {.Name = StrKeyName, .Value = StrKeyValue})
