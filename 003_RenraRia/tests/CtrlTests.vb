@@ -387,6 +387,12 @@ Public Class CtrlTests
         Assert.Equal(Tuple.Create("Stadt", "City"), result(1))
     End Sub
 
+    ' Combined values as text: pairs joined by an item separator of two characters end with the last pair.
+    <Fact>
+    Public Sub CombinedValuesJoinedByALongerSeparatorEndWithTheLastPair()
+        Assert.Equal("a=b, c=d", RenraRia.Dialog.CombineValues.MakeTupleArray2String({Tuple.Create("a", "b"), Tuple.Create("c", "d")}, ", ", "="))
+    End Sub
+
     ' Progress dialog: it starts the work thread with its parameters once shown, counts the steps the work reports
     ' and is closed by the work when it is done.
     <Fact>

@@ -67,7 +67,7 @@ Public Module CombineValues
             If builder.Length = 0 Then
                 text = ""
             Else
-                text = builder.ToString(0, builder.Length - 1)
+                text = builder.ToString(0, builder.Length - Len(itemSeparator))
             End If
         Finally
             builder = Nothing
