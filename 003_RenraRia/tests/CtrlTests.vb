@@ -370,6 +370,12 @@ Public Class CtrlTests
         Assert.Equal("Blau", result)
     End Sub
 
+    ' List choice by index: an empty list gives no entry (-1), not the first.
+    <Fact>
+    Public Sub ListChoiceByIndexOfAnEmptyListGivesNoEntry()
+        Assert.Equal(-1, RenraRia.Dialog.Listen.ListenAuswahlToIndex(Nothing, {}, "Format"))
+    End Sub
+
     ' Combined values: pairs are shown in the grid, a value missing from its list is marked, the edited pairs come back.
     <Fact>
     Public Sub CombinedValuesGiveBackTheEditedPairs()

@@ -50,11 +50,11 @@ Public Module Listen
   ''' <param name="Parent">Das Eltern-Formular des Dialogs.</param>
   ''' <param name="Liste">Das vorzugebende Array.</param>
   ''' <param name="Caption">Der anzuzeigende Titel des Dialogs.</param>
-  ''' <returns>Einen Integer. Ist <c>-1</c> zurückgegeben worden, so wurde <c>Abbruch</c> geklickt.</returns>
+  ''' <returns>Einen Integer. Ist <c>-1</c> zurückgegeben worden, so wurde <c>Abbruch</c> geklickt oder die Liste war leer.</returns>
   Public Function ListenAuswahlToIndex(ByVal Parent As Form,
                                               ByVal Liste() As String,
                                               ByVal Caption As String) As Integer
-    If Liste Is Nothing OrElse Liste.Length = 0 Then Return 0
+    If Liste Is Nothing OrElse Liste.Length = 0 Then Return -1
     Using Dlg As New dlgListAuswahl
       With Dlg
         .Text = Caption
