@@ -466,4 +466,13 @@ Public Class CoreTests
         big.Cursor = 9
         Assert.Equal(3, big.Cursor)
     End Sub
+
+    ' BigBinary made from a Binary longer than its 64 KB copy buffer: it holds all the bytes.
+    <Fact>
+    Public Sub BigBinaryMadeFromALongBinaryHoldsAllItsBytes()
+        Dim bytes(99999) As Byte
+        bytes(99999) = 7
+        Dim big As New RenraRia.BigBinary(New Binary(bytes, Nothing, "", BinaryCharSet.Default, -1))
+        Assert.Equal(bytes, big.getByteArray(0))
+    End Sub
 End Class

@@ -70,7 +70,7 @@ Public Class BigBinary
         Dim toCursor As Integer = Count
         While goCursor < Count OrElse toCursor > 0
             Buffer.WriteToByteArray(WriteBuffer, 0, goCursor, Length)
-            Me._Array.CopyFrom(goCursor, WriteBuffer)
+            Me._Array.CopyFrom(goCursor, WriteBuffer, 0, Length)
             goCursor += Length
             toCursor -= Length
             If toCursor < 0 Then toCursor = 0
