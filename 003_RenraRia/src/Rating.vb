@@ -217,7 +217,7 @@ Partial Public Class Rating
             If value > 100 Then Return
             _Dirty = False
             Dim ToAdd As Integer = 0
-            For i As Integer = 0 To _Percents.GetUpperBound(0)
+            For i As Integer = _Percents.GetUpperBound(0) To 0 Step -1
                 If value = _Percents(i) Then
                     _Stars = i
                     Exit For
@@ -225,10 +225,10 @@ Partial Public Class Rating
                     ToAdd = _Percents(i) - CInt(value)
                 ElseIf value > _Percents(i) Then
                     Dim Rest As Integer = CInt(value) - _Percents(i)
-                    If Rest < ToAdd Then
-                        _Stars = i - 1
-                        If _Stars < 0 Then
-                            _Stars = 0
+                    If Rest > ToAdd Then
+                        _Stars = i + 1
+                        If _Stars > _StarsCount Then
+                            _Stars = _StarsCount
                         End If
                     Else
                         _Stars = i

@@ -162,6 +162,8 @@ Public Class CtrlTests
             editor.Dirty = True
             Assert.True(grid.EndEdit())
             Assert.Equal(5, CInt(grid(0, 0).Value))
+            editor.RatingPercent = 50 ' a percent rating (Exif RatingPercent) shows the nearest stars
+            Assert.Equal(3, editor.Rating)
         End Using
     End Sub
 
