@@ -64,6 +64,9 @@ Public Class BrowseJobTests
             Dim names As String() = view.Files().Select(Function(f) f.Name).OrderBy(Function(n) n).ToArray()
             Assert.Equal({"a.jpg", "b.jpg"}, names)
         End Using
+        Using unshown As New DirView ' a tree whose window is not made yet takes the folder (its refresh waits for Shown)
+            unshown.SelectPath(dir, True)
+        End Using
     End Sub
 
     ''' <summary>

@@ -233,7 +233,7 @@ Partial Public Class DirView
                 Return SelectPathInternal(Path, False)
             End If
         Finally
-            If Refresh Then
+            If Refresh AndAlso Me.IsHandleCreated Then
                 ThreadRaiseChangeFolder()
             End If
         End Try
