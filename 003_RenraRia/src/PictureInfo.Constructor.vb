@@ -114,6 +114,7 @@ Partial Public Class PictureInfo
         loader.CurrentCulture = My.Application.Culture
         loader.Priority = ThreadPriority.Highest
         loader.Start(viewFile)
+        loader.Join() ' the grids, filters and sequences are there before the caller sets a property or a picture
     End Sub
 
     Private Sub LoadViewFile(ByVal state As Object)

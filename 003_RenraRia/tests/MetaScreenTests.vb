@@ -294,7 +294,7 @@ Public Class MetaScreenTests
             exif.Page(0).TagAdd(RenraRia.Picture.ExifTag.Make, "Canon", RenraRia.Picture.TIFF_IFDType.ASCIIZ)
             Assert.True(pic.ExifImport(exif))
             Using form As New Form
-                Dim info As New PictureInfo With {.Dock = DockStyle.Fill}
+                Dim info As New PictureInfo With {.Dock = DockStyle.Fill, .ToggleFullRowClick = True} ' set at once, as FastDialog's designer does
                 form.Controls.Add(info)
                 form.Show()
                 info.Picture = pic
