@@ -377,6 +377,8 @@ case_No:
 
         If SavePOIToFile(FileName) = True Then
             Dirty = False
+        Else
+            Exit Sub
         End If
 
 L_OK:

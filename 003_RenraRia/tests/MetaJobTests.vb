@@ -364,6 +364,41 @@ Public Class MetaJobTests
         End Using
     End Sub
 
+    ' Places, OK: a list that can't be saved (the disk is full) stays open and unsaved after the error message.
+    <Fact>
+    Public Sub PlacesStayOpenWhenTheirSavingFails()
+        Dim prop As INI.FileBase = AppFunctions.PropertyFile()
+        prop.SectionAddIfNotExist("MyPOI", True)
+        prop.Item("MyPOI", True).Key("FileName") = "/dev/full"
+        Dim answer As New Timer With {.Interval = 50} ' OK to the error, No to a question whether to save
+        AddHandler answer.Tick, Sub()
+                                    For Each f As dlgMessage In Application.OpenForms.OfType(Of dlgMessage)().Where(Function(m) m.Visible).ToArray()
+                                        Named(Of Button)(f, If(Named(Of Button)(f, "cmdOk").Visible, "cmdOk", "cmdNo")).PerformClick()
+                                    Next
+                                End Sub
+        answer.Start()
+        Using form As New Form With {.Name = "frmWPIPTC"}
+            form.Show()
+            Using poi As New POI(FileView(form))
+                poi.Show(form)
+                poi.LoadPOIFromFile(PlaceList())
+                poi.Dirty = True
+                Named(Of Button)(poi, "btnOK").PerformClick()
+                Assert.True(poi.Visible)
+                Assert.True(poi.Dirty)
+            End Using
+        End Using
+        answer.Dispose()
+        prop.Item("MyPOI", True).Key("FileName") = ""
+    End Sub
+
+    ' A place list in Places' own format: the section Orte with the place Oper.
+    Private Shared Function PlaceList() As String
+        Dim list As String = Path.Combine(Path.GetDirectoryName(MakeJpeg()), "orte.txt")
+        IO.File.WriteAllText(list, "[Orte]" & vbCrLf & String.Join(vbTab, "Oper", "48.2", "16.37", "0", "0.1", "0"))
+        Return list
+    End Function
+
     ' Camera profiles (dlgCameraProfiles, from the main window's menu): a profile added for a maker is written into the
     ' camera index file by OK and listed again when the dialog opens next.
     <Fact>
