@@ -160,7 +160,7 @@ case_No:
                     SW.Close()
                 End Try
             End Using
-        Catch ex As IO.IOException
+        Catch ex As Exception
             MessageBox.Message.Show(String.Concat(_Resources(50), Environment.NewLine, ex.Message), String.Empty, MessageBox.eIcon.Exclamation, MessageBox.eButton.Ok, MessageBox.eButton.None, String.Empty)
 
             Return False

@@ -364,12 +364,12 @@ Public Class MetaJobTests
         End Using
     End Sub
 
-    ' Places, OK: a list that can't be saved (the disk is full) stays open and unsaved after the error message.
+    ' Places, OK: a list that can't be saved (the disk is full; its name is taken by a folder, as by a file that may not
+    ' be written) stays open and unsaved after the error message.
     <Fact>
     Public Sub PlacesStayOpenWhenTheirSavingFails()
         Dim prop As INI.FileBase = AppFunctions.PropertyFile()
         prop.SectionAddIfNotExist("MyPOI", True)
-        prop.Item("MyPOI", True).Key("FileName") = "/dev/full"
         Dim answer As New Timer With {.Interval = 50} ' OK to the error, No to a question whether to save
         AddHandler answer.Tick, Sub()
                                     For Each f As dlgMessage In Application.OpenForms.OfType(Of dlgMessage)().Where(Function(m) m.Visible).ToArray()
@@ -382,10 +382,13 @@ Public Class MetaJobTests
             Using poi As New POI(FileView(form))
                 poi.Show(form)
                 poi.LoadPOIFromFile(PlaceList())
-                poi.Dirty = True
-                Named(Of Button)(poi, "btnOK").PerformClick()
-                Assert.True(poi.Visible)
-                Assert.True(poi.Dirty)
+                For Each target As String In {"/dev/full", Path.GetTempPath()}
+                    prop.Item("MyPOI", True).Key("FileName") = target
+                    poi.Dirty = True
+                    Named(Of Button)(poi, "btnOK").PerformClick()
+                    Assert.True(poi.Visible)
+                    Assert.True(poi.Dirty)
+                Next
             End Using
         End Using
         answer.Dispose()
