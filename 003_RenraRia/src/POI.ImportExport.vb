@@ -122,7 +122,7 @@ Partial Public Class POI
                                     Dim sFields() As String = sLine.Split(ControlChars.Tab)
                                     If nProgressIndex = nProgressStep Then
                                         nProgressIndex = 0
-                                        Status.Text = (nLine + 1).ToString() & sProgressTextDelimiter & sFields(2)
+                                        Status.Text = (nLine + 1).ToString() & sProgressTextDelimiter & If(sFields.Length > 2, sFields(2), String.Empty)
                                         staProgress.PerformStep()
                                         Application.DoEvents()
                                     End If

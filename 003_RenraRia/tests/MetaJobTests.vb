@@ -395,6 +395,39 @@ Public Class MetaJobTests
         prop.Item("MyPOI", True).Key("FileName") = ""
     End Sub
 
+    ' Places, Import of a text list (the import dialog's third file type; the filter texts are hidden here, so the test
+    ' fills the dialog's type list): a blank line of a CRLF file at a progress step is passed over, and the places after it
+    ' are imported into the section chosen.
+    <Fact>
+    Public Sub PlacesImportATextListPastABlankLine()
+        Dim list As String = Path.Combine(Path.GetDirectoryName(MakeJpeg()), "liste.txt")
+        Dim place As Func(Of String, String) = Function(name) String.Join(vbTab, "x", "y", name, "a", "b", "c", "d", "e", "f", "48.1", "16.3", "g")
+        IO.File.WriteAllText(list, String.Join(vbCrLf, place("Erste"), "", place("Zweite"), ""))
+        Using form As New Form With {.Name = "frmWPIPTC"}
+            form.Show()
+            Using poi As New POI(FileView(form))
+                poi.Show(form)
+                poi.LoadPOIFromFile(PlaceList())
+                Dim grid As RenraRia.Dialog.Routinen.Controls.WPSectionGrid = Named(Of RenraRia.Dialog.Routinen.Controls.WPSectionGrid)(poi, "grdPOIList")
+                grid.CurrentCell = grid.Rows(0).Cells(1)
+                Dim pick As New Timer With {.Interval = 50}
+                AddHandler pick.Tick, Sub()
+                                          Dim dlg As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "DialogForm" AndAlso f.Visible)
+                                          If dlg Is Nothing Then Return
+                                          pick.Stop()
+                                          Dim types As ComboBox = dlg.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDownList)
+                                          types.Items.AddRange({"*", "GPX", "Text", "POI"})
+                                          types.SelectedIndex = 2
+                                          AnswerFileDialog(list)
+                                      End Sub
+                pick.Start()
+                AnswerMessages("cmdYes") ' into the section Orte
+                Named(Of Button)(poi, "btnImport").PerformClick()
+                Assert.Equal({"Oper", "Erste", "Zweite"}, grid.Sections("Orte").Rows.List.Select(Function(r) CStr(r.Cells(0).Value)))
+            End Using
+        End Using
+    End Sub
+
     ' A place list in Places' own format: the section Orte with the place Oper.
     Private Shared Function PlaceList() As String
         Dim list As String = Path.Combine(Path.GetDirectoryName(MakeJpeg()), "orte.txt")
