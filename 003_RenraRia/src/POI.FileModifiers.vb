@@ -247,7 +247,7 @@ Partial Public Class POI
 
                                 If PoisFound.Count = 0 AndAlso
                                     PoisFound2.Count = 0 AndAlso
-                                    PoisFound.Count = 0 Then Continue For
+                                    PoisFound3.Count = 0 Then Continue For
 
                                 Dim FoundPoi As WayPointEx = Nothing
                                 Dim NearestPoi As WayPointEx = Nothing

@@ -428,10 +428,59 @@ Public Class MetaJobTests
         End Using
     End Sub
 
-    ' A place list in Places' own format: the section Orte with the place Oper.
-    Private Shared Function PlaceList() As String
+    ' Places, coordinates from the IPTC location fields (POI._RoutineLocation, the job that Find GPS names; no handler in
+    ' these files joins it, so it is called as its handler): a picture whose keywords name neighbouring places of the
+    ' keyword list chosen, with no location list chosen, gets their coordinates written into a new Exif.
+    <Fact>
+    Public Sub PlacesWriteTheCoordinatesOfKeywordPlaces()
+        Dim file As String = MakeJpeg(), saved As String = file & ".k.jpg"
+        Using pic As New RenraRia.Picture.Picture(file)
+            Dim iptc As New RenraRia.Metadata.IPTC()
+            iptc.TagAdd(IPTCApplicationTag.Keywords, "Oper")
+            iptc.TagAdd(IPTCApplicationTag.Keywords, "Dom")
+            pic.IPTCObject = iptc.Data
+            Assert.True(pic.Save(saved))
+        End Using
+        IO.File.Delete(file)
+        Dim lists As Integer = 0 ' the location list is cancelled, the keyword list takes the section Orte
+        Dim answer As New Timer With {.Interval = 50}
+        AddHandler answer.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Visible AndAlso x.Tag IsNot "answered").ToArray()
+                                        If TypeOf f Is dlgListAuswahl Then
+                                            f.Tag = "answered"
+                                            lists += 1
+                                            If lists = 2 Then Named(Of ListBox)(f, "lstListe").SelectedIndex = 0
+                                            Named(Of Button)(f, If(lists = 1, "Cancel_Button", "OK_Button")).PerformClick()
+                                        ElseIf TypeOf f Is dlgMessage Then
+                                            f.Tag = "answered"
+                                            Named(Of Button)(f, "cmdOk").PerformClick()
+                                        End If
+                                    Next
+                                End Sub
+        answer.Start()
+        Using form As New Form With {.Name = "frmWPIPTC"}
+            form.Show()
+            Dim view As Thumbnail.View = FileView(form)
+            view.DirView.SelectPath(Path.GetDirectoryName(saved), True)
+            Assert.True(WaitFor(Function() view.Files().Length = 1))
+            view.SetFileFocus(saved, True, True)
+            Assert.True(WaitFor(Function() view.SelectedFiles().Length = 1))
+            Using poi As New POI(view)
+                poi.Show(form)
+                poi.LoadPOIFromFile(PlaceList(String.Join(vbTab, "Dom", "48.205", "16.372", "0", "1", "0")))
+                GetType(POI).GetMethod("_RoutineLocation", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(poi, {Nothing, EventArgs.Empty})
+            End Using
+        End Using
+        answer.Dispose()
+        Using pic As New RenraRia.Picture.Picture(saved)
+            Assert.True(pic.HasExif(False))
+        End Using
+    End Sub
+
+    ' A place list in Places' own format: the section Orte with the place Oper (radius 1 km) and the lines given.
+    Private Shared Function PlaceList(ParamArray lines As String()) As String
         Dim list As String = Path.Combine(Path.GetDirectoryName(MakeJpeg()), "orte.txt")
-        IO.File.WriteAllText(list, "[Orte]" & vbCrLf & String.Join(vbTab, "Oper", "48.2", "16.37", "0", "0.1", "0"))
+        IO.File.WriteAllLines(list, {"[Orte]", String.Join(vbTab, "Oper", "48.2", "16.37", "0", "1", "0")}.Concat(lines))
         Return list
     End Function
 
