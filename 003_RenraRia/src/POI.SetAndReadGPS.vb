@@ -306,7 +306,7 @@ Partial Public Class POI
 
             If TypeOf Row Is RenraRia.Dialog.Routinen.Controls.Grid.SectionRow Then Exit Sub
 
-            _BatchView.AddValueSet(Batch.MetaType.IPTC, "", DirectCast(Row.Cells(1).Value, Types.Latitude).ToString(Types.GeoCoordinate.ViewFormat.Double))
+            _BatchView.AddValueSet(Batch.MetaType.EXIF, "", DirectCast(Row.Cells(1).Value, Types.Latitude).ToString(Types.GeoCoordinate.ViewFormat.Double))
             _BatchView.AddValueSet(Batch.MetaType.EXIF, "", DirectCast(Row.Cells(2).Value, Types.Longitude).ToString(Types.GeoCoordinate.ViewFormat.Double))
             _BatchView.AddValueSet(Batch.MetaType.EXIF, "", DirectCast(Row.Cells(3).Value, Double).ToString(CultureInfo.CreateSpecificCulture("`ŪȮ͗ђ")))
         End With

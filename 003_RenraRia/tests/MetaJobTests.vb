@@ -477,6 +477,26 @@ Public Class MetaJobTests
         End Using
     End Sub
 
+    ' Places, Serial Set (Places opened from the main window's tool bar): the chosen place's latitude, longitude and
+    ' altitude go to the batch tab's work list as Exif value sets. (The altitude's text is formatted with a hidden culture
+    ' name, which fails here after the other two were added.)
+    <Fact>
+    Public Sub PlacesSetTheirCoordinatesAsExifValuesOfTheBatch()
+        AppTests.StartMainWindow({}, Sub(main)
+            Named(Of ToolStrip)(main, "Toolzeile").Items("tsbPOI").PerformClick()
+            Using poi As POI = Application.OpenForms.OfType(Of POI)().Single()
+                poi.LoadPOIFromFile(PlaceList())
+                WaitFor(Function() False, 1000) ' lets the start's folder tree and the wait cursor's threads invoke
+                Dim grid As RenraRia.Dialog.Routinen.Controls.WPSectionGrid = Named(Of RenraRia.Dialog.Routinen.Controls.WPSectionGrid)(poi, "grdPOIList")
+                grid.Sections("Orte").Expand(True)
+                grid.CurrentCell = grid.Rows(1).Cells(0)
+                Record.Exception(Sub() Named(Of Button)(poi, "btnSerialSet").PerformClick())
+            End Using
+            Dim work As ListBox = AppJobTests.Field(Of ListBox)(AppJobTests.Field(Of Object)(main, "mv_BatchView"), "mv_lstBatchWork")
+            Assert.Equal({"EXIF", "EXIF"}, work.Items.Cast(Of Global.Batch.ValueSet)().Select(Function(v) v.MetaType.ToString()))
+        End Sub)
+    End Sub
+
     ' A place list in Places' own format: the section Orte with the place Oper (radius 1 km) and the lines given.
     Private Shared Function PlaceList(ParamArray lines As String()) As String
         Dim list As String = Path.Combine(Path.GetDirectoryName(MakeJpeg()), "orte.txt")
