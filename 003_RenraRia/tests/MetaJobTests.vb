@@ -460,11 +460,7 @@ Public Class MetaJobTests
         answer.Start()
         Using form As New Form With {.Name = "frmWPIPTC"}
             form.Show()
-            Dim view As Thumbnail.View = FileView(form)
-            view.DirView.SelectPath(Path.GetDirectoryName(saved), True)
-            Assert.True(WaitFor(Function() view.Files().Length = 1))
-            view.SetFileFocus(saved, True, True)
-            Assert.True(WaitFor(Function() view.SelectedFiles().Length = 1))
+            Dim view As Thumbnail.View = ViewWithChosenPicture(form, saved)
             Using poi As New POI(view)
                 poi.Show(form)
                 poi.LoadPOIFromFile(PlaceList(String.Join(vbTab, "Dom", "48.205", "16.372", "0", "1", "0")))
@@ -496,6 +492,16 @@ Public Class MetaJobTests
             Assert.Equal({"EXIF", "EXIF"}, work.Items.Cast(Of Global.Batch.ValueSet)().Select(Function(v) v.MetaType.ToString()))
         End Sub)
     End Sub
+
+    ' The file view of the form, on the folder of the picture given, with that picture chosen.
+    Private Shared Function ViewWithChosenPicture(form As Form, file As String) As Thumbnail.View
+        Dim view As Thumbnail.View = FileView(form)
+        view.DirView.SelectPath(Path.GetDirectoryName(file), True)
+        Assert.True(WaitFor(Function() view.Files().Length = 1))
+        view.SetFileFocus(file, True, True)
+        Assert.True(WaitFor(Function() view.SelectedFiles().Length = 1))
+        Return view
+    End Function
 
     ' A place list in Places' own format: the section Orte with the place Oper (radius 1 km) and the lines given.
     Private Shared Function PlaceList(ParamArray lines As String()) As String
@@ -688,11 +694,7 @@ Public Class MetaJobTests
         Dim file As String = CameraJpeg(RenraRia.Picture.ExifTag.Artist, "Meier", RenraRia.Picture.ExifTag.XResolution, New RenraRia.Types.Bruch_UINT(72UI, 1UI))
         Using form As New Form With {.Name = "frmWPIPTC"}
             form.Show()
-            Dim view As Thumbnail.View = FileView(form)
-            view.DirView.SelectPath(Path.GetDirectoryName(file), True)
-            Assert.True(WaitFor(Function() view.Files().Length = 1))
-            view.SetFileFocus(file, True, True)
-            Assert.True(WaitFor(Function() view.SelectedFiles().Length = 1))
+            Dim view As Thumbnail.View = ViewWithChosenPicture(form, file)
             Using patch As New PatchExif(view)
                 patch.Show(form)
                 Named(Of ComboBox)(patch, "cmbTag").SelectedItem = "Artist"
