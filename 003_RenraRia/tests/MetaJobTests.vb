@@ -479,6 +479,7 @@ Public Class MetaJobTests
     <Fact>
     Public Sub PlacesSetTheirCoordinatesAsExifValuesOfTheBatch()
         AppTests.StartMainWindow({}, Sub(main)
+            AppTests.LetTheWelcomeScreenClose() ' as a user opens Places after it (its form name is hidden: Places can't read its settings while it is open)
             Named(Of ToolStrip)(main, "Toolzeile").Items("tsbPOI").PerformClick()
             Using poi As POI = Application.OpenForms.OfType(Of POI)().Single()
                 poi.LoadPOIFromFile(PlaceList())
