@@ -796,7 +796,6 @@ Public Class BigBinary
         End If
 
         'Länge anpassen und erweitern
-        Me._Array.Resize(ObjectOldLength + Length, False, True)
         Dim newArray As New ByteArray(ObjectOldLength + Length, Me._Convert.ByteOrder, ByteArray.SourceType.Automatic)
 
         'Daten vor dem Cursor kopieren
@@ -848,7 +847,6 @@ Public Class BigBinary
         End If
 
         'Länge anpassen und erweitern
-        Me._Array.Resize(ObjectOldLength + strLength, False, True)
         Dim newArray As New ByteArray(ObjectOldLength + strLength, Me._Convert.ByteOrder, ByteArray.SourceType.Automatic)
 
         'Daten vor dem Cursor kopieren
