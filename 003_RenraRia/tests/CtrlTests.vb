@@ -146,11 +146,12 @@ Public Class CtrlTests
         Assert.Equal("neu", IO.File.ReadAllText(Path.Combine(target, "a.txt")))
     End Sub
 
-    ' A rating column of a grid: the cell hands its stars to the rating editor and takes the edited stars back.
+    ' A rating column of a grid: the cell hands its stars (in the column's star colour) to the rating editor and takes
+    ' the edited stars back.
     <Fact>
     Public Sub RatingCellEditsTheStarsAndGivesThemBack()
         Using form As New Form, grid As New DataGridView With {.Dock = DockStyle.Fill, .AllowUserToAddRows = False}
-            grid.Columns.Add(New RenraRia.Grid.RatingColumn(5, False, Color.Gold))
+            grid.Columns.Add(New RenraRia.Grid.RatingColumn(5, False, Color.Red))
             grid.Rows.Add(New Object() {3})
             form.Controls.Add(grid)
             form.Show()
@@ -158,6 +159,7 @@ Public Class CtrlTests
             Assert.True(grid.BeginEdit(False))
             Dim editor As Rating = DirectCast(grid.EditingControl, Rating)
             Assert.Equal(3, editor.Rating)
+            Assert.Equal(Color.Red, editor.StarColor)
             editor.Rating = 5
             editor.Dirty = True
             Assert.True(grid.EndEdit())

@@ -17,6 +17,15 @@ Namespace RenraRia.Grid
             _StarColor = BColor
         End Sub
 
+        Public Overrides Function Clone() As Object
+            Dim c As RatingCell = DirectCast(MyBase.Clone(), RatingCell)
+            c._Stars = _Stars
+            c._ButtonFace = _ButtonFace
+            c._StarColor = _StarColor
+            c._ValueType = _ValueType
+            Return c
+        End Function
+
         Private WithEvents _Rating As RatingEditingColumn
 
 
