@@ -348,6 +348,18 @@ Public Class CtrlTests
         End Using
     End Sub
 
+    ' A date column of an Exif date: the cells of its rows show their dates as read in the column's format.
+    <Fact>
+    Public Sub DateTimePickerColumnShowsItsRowsInItsFormat()
+        Using form As New Form, grid As New DataGridView With {.Dock = DockStyle.Fill, .AllowUserToAddRows = False}
+            grid.Columns.Add(New RenraRia.Grid.WPDateTimePickerColumn(RenraRia.Dialog.Routinen.TimeBasics.DateTimeType.ExifDateTime))
+            grid.Rows.Add(New Object() {"2020:01:02 03:04:05"})
+            form.Controls.Add(grid)
+            form.Show()
+            Assert.Equal(RenraRia.WPDateTimePicker.DisplayFormattedValue("2020:01:02 03:04:05", RenraRia.Dialog.Routinen.TimeBasics.DateTimeType.ExifDateTime), grid(0, 0).FormattedValue)
+        End Using
+    End Sub
+
     ' HTML show: a document is shown in the viewer window under its title; disposing the document closes the window.
     <Fact>
     Public Sub HtmlDocumentIsShownUnderItsTitleAndClosedWithIt()

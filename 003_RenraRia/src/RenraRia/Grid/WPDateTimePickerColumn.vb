@@ -54,6 +54,12 @@ Namespace RenraRia.Grid
 			_Format = Format
 		End Sub
 
+		Public Overrides Function Clone() As Object
+			Dim c As WPDateTimePickerCell = DirectCast(MyBase.Clone(), WPDateTimePickerCell)
+			c._Format = _Format
+			Return c
+		End Function
+
 		Public Overrides Sub InitializeEditingControl(
 				ByVal rowIndex As Integer, ByVal initialFormattedValue As Object,
 				ByVal dataGridViewCellStyle As System.Windows.Forms.DataGridViewCellStyle)
