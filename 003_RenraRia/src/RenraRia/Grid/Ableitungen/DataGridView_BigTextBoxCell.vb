@@ -77,7 +77,7 @@ Namespace RenraRia.Grid.Ableitungen
                 End With
             End If
             ctrl.Multiline = _MultiLine
-            ctrl.Text = DirectCast(Value, String)
+            ctrl.Text = TryCast(Value, String)
         End Sub
 
 
