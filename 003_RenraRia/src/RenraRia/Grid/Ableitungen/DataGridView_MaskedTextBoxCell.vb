@@ -62,7 +62,7 @@ Namespace RenraRia.Grid.Ableitungen
             MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
             Dim ctrl = DirectCast(DataGridView.EditingControl, DataGridView_MaskedTextBoxEditingControl)
             ctrl.Mask = Me.Style.Format
-            ctrl.Text = DirectCast(Value, String)
+            ctrl.Text = TryCast(Value, String)
         End Sub
 
 
