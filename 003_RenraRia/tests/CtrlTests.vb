@@ -188,16 +188,19 @@ Public Class CtrlTests
         End Using
     End Sub
 
-    ' The editor of a masked text column: typing marks its value changed, so the grid commits it when the cell is left.
+    ' The editors of a masked and a big text column: typing marks their value changed, so the grid commits it when the
+    ' cell is left.
     <Fact>
     Public Sub MaskedTextEditorMarksTypingAsChanged()
-        Using grid As New DataGridView
-            Dim editor = DirectCast(Activator.CreateInstance(New RenraRia.Grid.Ableitungen.DataGridView_MaskedTextBoxCell().EditType), IDataGridViewEditingControl)
-            editor.EditingControlDataGridView = grid
-            DirectCast(editor, MaskedTextBox).Text = "12"
-            Assert.True(editor.EditingControlValueChanged)
-            DirectCast(editor, Control).Dispose()
-        End Using
+        For Each cell As DataGridViewCell In {New RenraRia.Grid.Ableitungen.DataGridView_MaskedTextBoxCell(), New RenraRia.Grid.Ableitungen.DataGridView_BigTextBoxCell()}
+            Using grid As New DataGridView
+                Dim editor = DirectCast(Activator.CreateInstance(cell.EditType), IDataGridViewEditingControl)
+                editor.EditingControlDataGridView = grid
+                DirectCast(editor, Control).Text = "12"
+                Assert.True(editor.EditingControlValueChanged)
+                DirectCast(editor, Control).Dispose()
+            End Using
+        Next
     End Sub
 
     ' A colour button put on a form with a red fore colour, without one of its own, paints its text in red.

@@ -164,6 +164,15 @@ Namespace RenraRia.Grid.Ableitungen
 
 
         ''' <summary>
+        ''' Meldet dem <see cref="System.Windows.Forms.DataGridView"/> jede Änderung des Textes, damit die Zelle geändert gilt.
+        ''' </summary>
+        Private Sub DataGridView_BigTextBoxEditingControl_TextChanged(sender As Object, e As EventArgs) Handles Me.TextChanged
+            If _dataGridViewControl Is Nothing Then Exit Sub
+            _valueIsChanged = True
+            _dataGridViewControl.NotifyCurrentCellDirty(True)
+        End Sub
+
+        ''' <summary>
         ''' Wird aufgerufen, wenn der Benutzer eine Taste drückt, die einen Wert in der Vorschau
         ''' anzeigen kann.
         ''' </summary>
