@@ -107,4 +107,13 @@ Public Class RoutinenTests
         End Using
     End Sub
 
+    ' Reflection helper (Hack.FullObjectWork): a value set through the indexed Property overload reaches the item.
+    <Fact>
+    Public Sub ObjectWorkSetsAnIndexedProperty()
+        Dim list As New List(Of String) From {"a", "b"}
+        Dim worker As New Hack.FullObjectWork(list)
+        worker.Property("Item", Nothing, 1) = "c"
+        Assert.Equal("c", list(1))
+    End Sub
+
 End Class

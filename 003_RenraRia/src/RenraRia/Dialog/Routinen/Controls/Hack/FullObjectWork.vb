@@ -171,7 +171,7 @@ Namespace RenraRia.Dialog.Routinen.Controls.Hack
             Set(value As Object)
                 Dim t As Type
                 If Type Is Nothing Then t = Me._Class.GetType Else t = Type
-                t.GetProperty(Name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.SetProperty).GetSetMethod(True).Invoke(Me._Class, Arguments)
+                t.GetProperty(Name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.SetProperty).GetSetMethod(True).Invoke(Me._Class, Arguments.Concat({value}).ToArray)
             End Set
         End Property
 
