@@ -337,10 +337,10 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
             Return SignedLOWORD(CInt(CLng(x)))
         End Function
         Public Shared Function SignedHIWORD(x As Integer) As Integer
-            Return CType(CShort((x >> 16) And &HFFFF), Integer)
+            Return x >> 16
         End Function
         Public Shared Function SignedLOWORD(x As Integer) As Integer
-            Return CType(CShort(x And &HFFFF), Integer)
+            Return (x << 16) >> 16
         End Function
 #End Region
 
