@@ -161,7 +161,7 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
         Public Shared Function GetMousePos(pos As Integer) As Point
             Dim res As Point = Nothing
             res.X = pos And (65535 >> 1)
-            If pos And &H8000 Then res.X = -res.X
+            If pos And &H8000 Then res.X -= &H8000
             res.Y = pos >> 16
             Return res
         End Function
