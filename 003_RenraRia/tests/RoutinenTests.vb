@@ -116,12 +116,13 @@ Public Class RoutinenTests
         Assert.Equal("c", list(1))
     End Sub
 
-    ' Message words (WPDragDropBasics): a negative mouse coordinate packed into a message parameter comes back negative (also as GetMousePos's X).
+    ' Message words (WPDragDropBasics): a negative mouse coordinate packed into a message parameter comes back negative (also as GetMousePos's X, and from a 64-bit parameter that holds it zero-extended).
     <Fact>
     Public Sub SignedWordsOfAMessageParameterKeepTheirSign()
         Dim lParam As Integer = RenraRia.Dialog.Routinen.DragDropBasics.WPDragDropBasics.MAKELONG(-3, -2)
         Assert.Equal(-3, RenraRia.Dialog.Routinen.DragDropBasics.WPDragDropBasics.SignedLOWORD(lParam))
         Assert.Equal(-2, RenraRia.Dialog.Routinen.DragDropBasics.WPDragDropBasics.SignedHIWORD(lParam))
+        Assert.Equal(-2, RenraRia.Dialog.Routinen.DragDropBasics.WPDragDropBasics.SignedHIWORD(New IntPtr(&HFFFEFFFDL)))
         Assert.Equal(New System.Drawing.Point(-3, -2), RenraRia.Dialog.Routinen.DragDropBasics.WPDragDropBasics.GetMousePos(lParam))
     End Sub
 

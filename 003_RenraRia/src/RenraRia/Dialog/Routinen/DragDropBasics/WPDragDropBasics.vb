@@ -319,22 +319,22 @@ Namespace RenraRia.Dialog.Routinen.DragDropBasics
             Return ((x >> 16) And &HFFFF)
         End Function
         Public Shared Function HIWORD(x As IntPtr) As Integer
-            Return ((CInt(CLng(x)) >> 16) And &HFFFF)
+            Return ((CInt(CLng(x) << 32 >> 32) >> 16) And &HFFFF)
         End Function
         Public Shared Function LOWORD(x As Integer) As Integer
             Return (x And &HFFFF)
         End Function
         Public Shared Function LOWORD(x As IntPtr) As Integer
-            Return (CInt(CLng(x)) And &HFFFF)
+            Return (CInt(CLng(x) << 32 >> 32) And &HFFFF)
         End Function
         Public Shared Function MAKELONG(a As Integer, b As Integer) As Integer
             Return (b << 16) Or (a And &HFFFF)
         End Function
         Public Shared Function SignedHIWORD(x As IntPtr) As Integer
-            Return SignedHIWORD(CInt(CLng(x)))
+            Return SignedHIWORD(CInt(CLng(x) << 32 >> 32))
         End Function
         Public Shared Function SignedLOWORD(x As IntPtr) As Integer
-            Return SignedLOWORD(CInt(CLng(x)))
+            Return SignedLOWORD(CInt(CLng(x) << 32 >> 32))
         End Function
         Public Shared Function SignedHIWORD(x As Integer) As Integer
             Return x >> 16
