@@ -1,5 +1,6 @@
 Imports System.Drawing
 Imports System.Windows.Forms
+Imports RF = RenraRia.File
 
 ' Tests of the shared controls and dialogs of the main program (area 2-CTRL).
 Public Class CtrlTests
@@ -145,6 +146,26 @@ Public Class CtrlTests
         Assert.Equal(1, listed)
         Assert.Equal("neu", IO.File.ReadAllText(Path.Combine(target, "a.txt")))
     End Sub
+
+    ' Moving a file to a place of another kind (written through that place's own stream, as FTP): the data lands at the
+    ' target and the source goes.
+    <Fact>
+    Public Sub MoveToAnotherKindOfPlaceKeepsTheDataAtTheTarget()
+        Dim dir As String = TempDir()
+        IO.File.WriteAllText(Path.Combine(dir, "a.txt"), "daten")
+        Assert.True(New RF.IOFileInfo(Path.Combine(dir, "a.txt")).MoveTo(New OtherPlaceFile(Path.Combine(dir, "b.txt"))))
+        Assert.False(IO.File.Exists(Path.Combine(dir, "a.txt")))
+        Assert.Equal("daten", IO.File.ReadAllText(Path.Combine(dir, "b.txt")))
+    End Sub
+
+    Private Class OtherPlaceFile : Inherits RF.FileInfo
+        Public Sub New(file As String)
+            MyBase.New(file, Nothing, RF.AccessType.FTP)
+        End Sub
+        Public Overrides Function OpenWrite() As Stream
+            Return IO.File.Create(FullName)
+        End Function
+    End Class
 
     ' A rating column of a grid: the cell hands its stars (in the column's star colour) to the rating editor and takes
     ' the edited stars back.

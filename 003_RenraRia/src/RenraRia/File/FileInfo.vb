@@ -277,6 +277,7 @@ Namespace RenraRia.File
                 Loop
             End If
             If CopyStream(OpenRead(), Length, [to].OpenWrite(), -1) Then
+                result = Delete()
                 _FullName = [to].FullName
                 If _FullName IsNot Nothing Then
                     _HashCode = _FullName.GetHashCode
@@ -285,7 +286,7 @@ Namespace RenraRia.File
                 End If
                 _DisplayName = [to].Name
                 [to].Refresh()
-                Return Delete()
+                Return result
             End If
             Return False
         End Function
