@@ -167,6 +167,15 @@ Public Class CtrlTests
         End Function
     End Class
 
+    ' A folder copied into another folder: its files keep their names there.
+    <Fact>
+    Public Sub CopyOfAFolderKeepsTheNamesOfItsFiles()
+        Dim source As String = TempDir(), target As String = TempDir()
+        IO.File.WriteAllText(Path.Combine(source, "a.txt"), "a")
+        Assert.True(RF.FileSystemInfo.Copy({New RF.DirectoryInfo(source)}, {New RF.DirectoryInfo(target)}, Nothing))
+        Assert.Equal("a", IO.File.ReadAllText(Path.Combine(target, "a.txt")))
+    End Sub
+
     ' A rating column of a grid: the cell hands its stars (in the column's star colour) to the rating editor and takes
     ' the edited stars back.
     <Fact>

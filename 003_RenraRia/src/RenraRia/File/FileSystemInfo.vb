@@ -629,7 +629,7 @@ Namespace RenraRia.File
                             With DirectCast(Destinations(x), DirectoryInfo)
                                 For y As Integer = 0 To fis.GetUpperBound(0)
                                     FI_Src.Add(fis(y))
-                                    Dim ni As FileInfo = .GenerateFileInfoForThisDirectory(Files(x).DisplayName)
+                                    Dim ni As FileInfo = .GenerateFileInfoForThisDirectory(fis(y).DisplayName)
                                     If ni Is Nothing Then Throw New ArgumentException("" & .DisplayName)
                                     FI_Dest.Add(ni)
                                 Next
