@@ -176,6 +176,88 @@ Public Class CtrlTests
         Assert.Equal("a", IO.File.ReadAllText(Path.Combine(target, "a.txt")))
     End Sub
 
+    ' A file copied to another folder of its container: the container copies it to that folder under its name.
+    <Fact>
+    Public Sub CopyWithinAContainerGoesToTheTargetFolder()
+        Dim box As New ItemBox
+        Dim source As New RF.DirectoryInfo("box:/a", Nothing, RF.AccessType.ZIPCollection) With {.ItemContainer = box}
+        Dim target As New RF.DirectoryInfo("box:/b", Nothing, RF.AccessType.ZIPCollection) With {.ItemContainer = box}
+        Assert.True(RF.FileSystemInfo.Copy({New RF.FileInfo("box:/a/x.jpg", Nothing, RF.AccessType.ZIPCollection, source, box)}, {target}, Nothing))
+        Assert.Equal("box:/a/x.jpg > box:/b/x.jpg", box.Copied)
+    End Sub
+
+    ' A container that holds nothing, gives an item's properties by its name and notes the copy it is asked for.
+    Private Class ItemBox : Implements RF.ItemContainer, RF.StreamHelper
+        Public Copied As String
+        Public Function ItemProperties(name As String) As RF.FileInfo Implements RF.ItemContainer.ItemProperties
+            Return New RF.FileInfo(name, Nothing, RF.AccessType.ZIPCollection)
+        End Function
+        Public Function CopyItem(name As String, newName As String) As Boolean Implements RF.ItemContainer.CopyItem
+            Copied = name & " > " & newName
+            Return True
+        End Function
+        Public Function PathSeparator() As Char Implements RF.ItemContainer.PathSeparator
+            Return "/"c
+        End Function
+        Public Function StreamHelper() As RF.StreamHelper Implements RF.ItemContainer.StreamHelper
+            Return Me
+        End Function
+        Public Function Items(name As String) As RF.FileInfo() Implements RF.ItemContainer.Items
+            Return {}
+        End Function
+        Public Function Items(name As String, ext As String) As RF.FileInfo() Implements RF.ItemContainer.Items
+            Return {}
+        End Function
+        Public Function Items(name As String, ParamArray exts() As String) As RF.FileInfo() Implements RF.ItemContainer.Items
+            Return {}
+        End Function
+        Public Function Container(name As String) As RF.DirectoryInfo() Implements RF.ItemContainer.Container
+            Return {}
+        End Function
+        Public Function RenameItem(name As String, newName As String) As Boolean Implements RF.ItemContainer.RenameItem
+            Return False
+        End Function
+        Public Function MoveItem(name As String, newName As String) As Boolean Implements RF.ItemContainer.MoveItem
+            Return False
+        End Function
+        Public Function DeleteItem(name As String) As Boolean Implements RF.ItemContainer.DeleteItem
+            Return False
+        End Function
+        Public Function CreateContainer(name As String) As Boolean Implements RF.ItemContainer.CreateContainer
+            Return False
+        End Function
+        Public Function Exists(name As String) As Boolean Implements RF.ItemContainer.Exists
+            Return False
+        End Function
+        Public Function ReadStream(name As String, ByRef length As Long) As Stream Implements RF.StreamHelper.ReadStream
+            Return Nothing
+        End Function
+        Public Function WriteStream(name As String) As Stream Implements RF.StreamHelper.WriteStream
+            Return Nothing
+        End Function
+        Public Function Open(name As String, mode As FileMode, ByRef length As Long) As Stream Implements RF.StreamHelper.Open
+            Return Nothing
+        End Function
+        Public Function Open(name As String, mode As FileMode, access As FileAccess, ByRef length As Long) As Stream Implements RF.StreamHelper.Open
+            Return Nothing
+        End Function
+        Public Function Open(name As String, mode As FileMode, access As FileAccess, share As FileShare, ByRef length As Long) As Stream Implements RF.StreamHelper.Open
+            Return Nothing
+        End Function
+        Public Function SupportsOpen() As Boolean Implements RF.StreamHelper.SupportsOpen
+            Return False
+        End Function
+        Public Function SupportsFileMode(mode As FileMode) As Boolean Implements RF.StreamHelper.SupportsFileMode
+            Return False
+        End Function
+        Public Function SupportsFileAccess(access As FileAccess) As Boolean Implements RF.StreamHelper.SupportsFileAccess
+            Return False
+        End Function
+        Public Function SupportsFileShare(share As FileShare) As Boolean Implements RF.StreamHelper.SupportsFileShare
+            Return False
+        End Function
+    End Class
+
     ' A rating column of a grid: the cell hands its stars (in the column's star colour) to the rating editor and takes
     ' the edited stars back.
     <Fact>

@@ -351,7 +351,7 @@ Namespace RenraRia.File
                     Else
                         Do
                             Try
-                                If dir.MoveFile(src.FullName, dir.FullName) Then
+                                If dir.MoveFile(src.FullName, dest.FullName) Then
                                     src.UpdateFileName(dest.FullName) : src.DisplayName = dest.DisplayName : dest.Refresh()
                                 End If
                             Catch ex As Exception
@@ -502,7 +502,7 @@ Namespace RenraRia.File
                     Else
                         Do
                             Try
-                                If dir.CopyFile(src.FullName, dir.FullName) Then
+                                If dir.CopyFile(src.FullName, dest.FullName) Then
                                     src.UpdateFileName(dest.FullName) : src.DisplayName = dest.DisplayName : dest.Refresh()
                                 End If
                             Catch ex As Exception
