@@ -176,6 +176,13 @@ Public Class CtrlTests
         Assert.Equal("a", IO.File.ReadAllText(Path.Combine(target, "a.txt")))
     End Sub
 
+    ' A folder in a container (as a ZIP file or a device): the properties asked for are those of the file named.
+    <Fact>
+    Public Sub ContainerFolderGivesThePropertiesOfTheFileNamed()
+        Dim folder As New RF.DirectoryInfo("box:/a", Nothing, RF.AccessType.ZIPCollection) With {.ItemContainer = New ItemBox}
+        Assert.Equal("box:/a/x.jpg", folder.GetFileProperties("box:/a/x.jpg").FullName)
+    End Sub
+
     ' A file copied to another folder of its container: the container copies it to that folder under its name.
     <Fact>
     Public Sub CopyWithinAContainerGoesToTheTargetFolder()

@@ -225,7 +225,7 @@ Namespace RenraRia.File
                     Case Else : Return Nothing
                 End Select
 
-            Else : Return Me.ItemContainer.ItemProperties(Me.FullName)
+            Else : Return Me.ItemContainer.ItemProperties(fileToGet)
 
             End If
 
