@@ -182,7 +182,7 @@ Namespace RenraRia.File
                 Dim _IsResourceLocation As Boolean = True
                 Select Case _IsResourceLocation
                     Case Source.StartsWith("::")
-                        Dim _Guid As New Guid(Source.Substring(12))
+                        Dim _Guid As New Guid(Source.Substring(2))
                         Return GetKnownFolderPath(_Guid)
                     Case Source.StartsWith(_MachineName)
                         Dim Parsererino() As String = Source.Split(New [String]() {"]"}, StringSplitOptions.RemoveEmptyEntries)
