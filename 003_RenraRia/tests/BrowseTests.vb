@@ -148,6 +148,17 @@ Public Class BrowseTests
             Dim uploaded As String = Path.Combine(dir, "root", "upload", "a.jpg")
             Assert.True(System.IO.File.Exists(uploaded), "not uploaded: " & states(0).OperationException?.ToString())
             Assert.Equal(System.IO.File.ReadAllBytes(picture), System.IO.File.ReadAllBytes(uploaded))
+
+            ' download queue: a file missing on the server fails, the queue goes on with the next and ends
+            Dim finished As New Threading.ManualResetEvent(False)
+            AddHandler client.DownLoadFinished, Sub() finished.Set()
+            Dim local As String = Path.Combine(dir, "down")
+            Directory.CreateDirectory(local)
+            client.FilesDownLoadInit(local, {New RenraRia.FTP.FTPItem("/upload/missing.jpg", RenraRia.FTP.FTPFileSystemType.File),
+                                             New RenraRia.FTP.FTPItem("/upload/a.jpg", RenraRia.FTP.FTPFileSystemType.File)})
+            client.StartDownload()
+            Assert.True(finished.WaitOne(20000), "the download queue stalled")
+            Assert.Equal(System.IO.File.ReadAllBytes(picture), System.IO.File.ReadAllBytes(Path.Combine(local, "a.jpg")))
         Finally
             If Not server.HasExited Then server.Kill()
         End Try

@@ -172,6 +172,7 @@ Namespace RenraRia
         Private WithEvents _DownloadThread As New System.ComponentModel.BackgroundWorker
         Private _DownloadList As New List(Of FtpState)
         Private _DownloadCounter As Integer = -1
+        Private _DownloadState As FtpState
 
         Private _StopAllAction As Boolean = False
         Private _WaitAllAction As Boolean = False
@@ -798,7 +799,8 @@ Namespace RenraRia
         Private Sub DownLoadWorker(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles _DownloadThread.RunWorkerCompleted
             Try
 
-                RaiseEvent DownLoadFileFinished(CType(e.Result, FtpState))
+                If e.Error IsNot Nothing Then _DownloadState.OperationException = e.Error
+                RaiseEvent DownLoadFileFinished(If(e.Cancelled OrElse e.Error IsNot Nothing, _DownloadState, CType(e.Result, FtpState)))
 
             Catch ex As Reflection.TargetInvocationException
 
@@ -809,6 +811,7 @@ Namespace RenraRia
 
         Private Sub DownLoadWorkerDo(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles _DownloadThread.DoWork
             Dim State As FtpState = CType(e.Argument, FtpState)
+            _DownloadState = State
 
             Dim tmpFileName As String
             If String.IsNullOrEmpty(State.TemporaryFile) Then
