@@ -165,6 +165,25 @@ Public Class BrowseTests
     End Sub
 
     ''' <summary>
+    ''' FTP read stream: a server file of 100 bytes whose data stream ends after 40 (the connection dropped): Read ends
+    ''' with 0 bytes. (The stream's own RETR has a hidden method name, so its data stream is set here.)
+    ''' </summary>
+    <Fact>
+    Public Sub FtpReadStreamEndsWhenTheDataStreamEndsEarly()
+        Const flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim t As Type = GetType(RenraRia.FTPRoutinen.FTPReadFileStream)
+        Dim s As Stream = DirectCast(Runtime.Serialization.FormatterServices.GetUninitializedObject(t), Stream)
+        t.GetField("_ContentLength", flags).SetValue(s, 100L)
+        t.GetField("_CacheSize", flags).SetValue(s, 8192)
+        t.GetField("_CacheShift", flags).SetValue(s, 13)
+        t.GetField("_Cache", flags).SetValue(s, New Array(0) {})
+        t.GetField("_Stream", flags).SetValue(s, New MemoryStream(New Byte(39) {}))
+        Dim read As Threading.Tasks.Task(Of Integer) = Threading.Tasks.Task.Run(Function() s.Read(New Byte(99) {}, 0, 100))
+        Assert.True(read.Wait(5000), "Read did not end")
+        Assert.Equal(0, read.Result)
+    End Sub
+
+    ''' <summary>
     ''' FTP tab without its constructor (its work list stops at INI.File's licence check): the control is built by
     ''' UserControl's constructor and its InitializeComponent, with an FTP client that connects to nothing.
     ''' </summary>

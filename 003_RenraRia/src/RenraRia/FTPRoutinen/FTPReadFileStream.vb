@@ -406,8 +406,9 @@ Partial Public Class FTPReadFileStream
                             _PerRead += _Read
                             _ByteCount -= _Read
 
-                        Loop While _ByteCount <> 0
+                        Loop While _ByteCount <> 0 AndAlso _Read <> 0
 
+                        If _Read = 0 Then Return 0
                         _Cache(_StartCacheIndex) = _Buffer
                         _FTPStreamPosition += _Buffer.Length
 
@@ -427,8 +428,9 @@ Partial Public Class FTPReadFileStream
                                 _PerRead += _Read
                                 _ByteCount -= _Read
 
-                            Loop While _ByteCount <> 0
+                            Loop While _ByteCount <> 0 AndAlso _Read <> 0
 
+                            If _Read = 0 Then Return 0
                             _Cache(_StartCacheIndex - 1) = _Buffer
                             _FTPStreamPosition += _CacheSize
 
@@ -449,12 +451,11 @@ Partial Public Class FTPReadFileStream
                             _Read2 = _Stream.Read(_Buffer2, _PerRead2, _ByteCount2)
                             _PerRead2 += _Read2
                             _ByteCount2 -= _Read2
-                        Loop While _ByteCount2 <> 0
-
-                        _Cache(_StartCacheIndex) = _Buffer2
-                        _FTPStreamPosition += _Buffer2.Length
+                        Loop While _ByteCount2 <> 0 AndAlso _Read2 <> 0
 
                         If _Read2 = 0 Then Return 0
+                        _Cache(_StartCacheIndex) = _Buffer2
+                        _FTPStreamPosition += _Buffer2.Length
 
                     End If
 
