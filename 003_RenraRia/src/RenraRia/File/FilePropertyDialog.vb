@@ -64,7 +64,7 @@ Public Class FilePropertyDialog
               Marshal.SizeOf(info),
             Int32)
 
-    info.lpVerb = ""
+    info.lpVerb = "properties"
     info.lpFile = FilePath
     info.nShow = SW_SHOW
     info.fMask = SEE_MASK_INVOKEIDLIST
