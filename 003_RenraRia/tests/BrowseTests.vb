@@ -159,6 +159,18 @@ Public Class BrowseTests
             client.StartDownload()
             Assert.True(finished.WaitOne(20000), "the download queue stalled")
             Assert.Equal(System.IO.File.ReadAllBytes(picture), System.IO.File.ReadAllBytes(Path.Combine(local, "a.jpg")))
+
+            ' a further start while a download runs (as the FTP tab starts each new download) skips no file of the queue
+            System.IO.File.Copy(picture, Path.Combine(dir, "root", "upload", "b.jpg"))
+            finished.Reset()
+            local = Path.Combine(dir, "down2")
+            Directory.CreateDirectory(local)
+            client.FilesDownLoadInit(local, {New RenraRia.FTP.FTPItem("/upload/a.jpg", RenraRia.FTP.FTPFileSystemType.File),
+                                             New RenraRia.FTP.FTPItem("/upload/b.jpg", RenraRia.FTP.FTPFileSystemType.File)})
+            client.StartDownload()
+            client.StartDownload()
+            Assert.True(finished.WaitOne(20000), "the download queue stalled")
+            Assert.True(System.IO.File.Exists(Path.Combine(local, "b.jpg")), "b.jpg skipped")
         Finally
             If Not server.HasExited Then server.Kill()
         End Try

@@ -777,11 +777,11 @@ Namespace RenraRia
 
             If _StopAllAction Then Exit Sub
             Try
+                If _DownloadThread.IsBusy Then Exit Sub
                 If _DownloadCounter < _DownloadList.Count - 1 Then
                     SyncLock _StartDownloadSync
                         _DownloadCounter += 1
                     End SyncLock
-                    If _DownloadThread.IsBusy Then Exit Sub
                     If _DownloadCounter <= -1 Then Exit Sub
                     _DownloadThread.RunWorkerAsync(_DownloadList.Item(_DownloadCounter))
                 Else
