@@ -177,20 +177,28 @@ Public Class BrowseTests
     End Sub
 
     ''' <summary>
-    ''' FTP read stream: a server file of 100 bytes whose data stream ends after 40 (the connection dropped): Read ends
-    ''' with 0 bytes. (The stream's own RETR has a hidden method name, so its data stream is set here.)
+    ''' FTP read stream: 24000 bytes from the start of a file of 300 MB are the file's bytes also past the end of the
+    ''' first cache block; a file of 100 bytes whose data stream ends after 40 (the connection dropped): Read ends with
+    ''' 0 bytes. (The stream's own RETR has a hidden method name, so its data stream is set here.)
     ''' </summary>
     <Fact>
-    Public Sub FtpReadStreamEndsWhenTheDataStreamEndsEarly()
+    Public Sub FtpReadStreamReadsBlocksAndEndsWithTheDataStream()
         Const flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         Dim t As Type = GetType(RenraRia.FTPRoutinen.FTPReadFileStream)
-        Dim s As Stream = DirectCast(Runtime.Serialization.FormatterServices.GetUninitializedObject(t), Stream)
-        t.GetField("_ContentLength", flags).SetValue(s, 100L)
-        t.GetField("_CacheSize", flags).SetValue(s, 8192)
-        t.GetField("_CacheShift", flags).SetValue(s, 13)
-        t.GetField("_Cache", flags).SetValue(s, New Array(0) {})
-        t.GetField("_Stream", flags).SetValue(s, New MemoryStream(New Byte(39) {}))
-        Dim read As Threading.Tasks.Task(Of Integer) = Threading.Tasks.Task.Run(Function() s.Read(New Byte(99) {}, 0, 100))
+        Dim data As Byte() = Enumerable.Range(0, 32768).Select(Function(i) CByte(i Mod 251)).ToArray()
+        Dim open As Func(Of Long, Integer, Stream) =
+            Function(length, streamed)
+                Dim st As Stream = DirectCast(Runtime.Serialization.FormatterServices.GetUninitializedObject(t), Stream)
+                t.GetField("_ContentLength", flags).SetValue(st, length)
+                t.GetMethod("Init", flags).Invoke(st, Nothing)
+                t.GetField("_Stream", flags).SetValue(st, New MemoryStream(data, 0, streamed))
+                Return st
+            End Function
+        Dim buffer(23999) As Byte
+        Assert.Equal(24000, open(300000000L, data.Length).Read(buffer, 0, 24000))
+        Assert.Equal(data.Take(24000), buffer)
+        Dim s As Stream = open(100L, 40)
+        Dim read As Threading.Tasks.Task(Of Integer) = Threading.Tasks.Task.Run(Function() s.Read(buffer, 0, 100))
         Assert.True(read.Wait(5000), "Read did not end")
         Assert.Equal(0, read.Result)
     End Sub

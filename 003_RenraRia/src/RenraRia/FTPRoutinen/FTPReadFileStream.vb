@@ -80,6 +80,7 @@ Partial Public Class FTPReadFileStream
         End If
 
         _CacheShift = CInt(Math.Log10(_CacheSize) / Math.Log10(2))
+        _CacheSize = 1 << _CacheShift
 
         _Cache = New Array(CInt((_ContentLength + _CacheSize - 1) >> _CacheShift) - 1) {}
 
