@@ -36,6 +36,29 @@ Public Class RoutinenTests
         End Using
     End Sub
 
+    ' Section grid: the expansion state it gives out, set again after the sections changed, restores each section's state.
+    <Fact>
+    Public Sub SectionGridRestoresTheExpansionStateItGaveOut()
+        Using form As New Form
+            Dim grid As New WPSectionGrid With {.Dock = DockStyle.Fill}
+            grid.Columns.Add("Name", "Name")
+            form.Controls.Add(grid)
+            form.Show()
+            Dim a As Grid.Section = grid.Sections.Add("A", "A")
+            a.Rows.Add("a1")
+            Dim b As Grid.Section = grid.Sections.Add("B", "B")
+            b.Rows.Add("b1")
+            a.Collapse(True)
+            b.Expand(True)
+            Dim state As String = grid.GetExpansionState()
+            a.Expand(True)
+            b.Collapse(True)
+            grid.SetExpansionState(state)
+            Assert.False(a.IsExpanded)
+            Assert.True(b.IsExpanded)
+        End Using
+    End Sub
+
     ' A Vista bar drawn from a round path (a Modern button's area) stays inside the path: the corner of its bounds
     ' keeps the background, the middle takes the bar.
     <Fact>

@@ -2509,9 +2509,9 @@ Restart:
 
     'First, add the first visible row index, the column and row index of the current cell.
     sb.Append(Me.FirstDisplayedScrollingRowIndex.ToString() & _
-                ";" & _
+                ":" & _
                 Me.CurrentCellAddress.X & _
-                "-" & _
+                "," & _
                 Me.CurrentCellAddress.Y)
 
     'then walk through all the sections,
@@ -2519,7 +2519,7 @@ Restart:
     'of the expansion status, plus expansion status for all of its subsections.
     For i As Integer = 0 To _Sections.Count - 1
 
-      sb.Append(":" & ExpansionStateForSection(i.ToString(), _Sections(i)))
+      sb.Append(";" & ExpansionStateForSection(i.ToString(), _Sections(i)))
 
     Next
 
@@ -2533,13 +2533,13 @@ Restart:
 
     Dim sb As New System.Text.StringBuilder()
 
-    sb.Append(":" & offset & ";" & CInt(section.IsExpanded))
+    sb.Append(";" & offset & ":" & CInt(section.IsExpanded))
 
     Dim col As SectionCollection = section.Sections
 
     For i As Integer = 0 To col.Count - 1
 
-      sb.Append(":" & ExpansionStateForSection(offset & "/" & i.ToString(), col(i)))
+      sb.Append(";" & ExpansionStateForSection(offset & "." & i.ToString(), col(i)))
 
     Next
 
