@@ -59,6 +59,22 @@ Public Class RoutinenTests
         End Using
     End Sub
 
+    ' List box helper (as the options dialog's lists use it): moving up a selection whose first item is already at the
+    ' top keeps that item and the next selected one in their order.
+    <Fact>
+    Public Sub ListMoveUpKeepsASelectionAtTheTopInOrder()
+        Using form As New Form, list As New System.Windows.Forms.ListBox With {.SelectionMode = SelectionMode.MultiExtended}
+            form.Controls.Add(list)
+            form.Show()
+            list.Items.AddRange({"a", "b", "c", "d"})
+            list.SetSelected(0, True)
+            list.SetSelected(1, True)
+            list.SetSelected(3, True)
+            RenraRia.Dialog.Routinen.ListBox.MoveUp(list)
+            Assert.Equal({"a", "b", "d", "c"}, list.Items.Cast(Of String).ToArray())
+        End Using
+    End Sub
+
     ' A Vista bar drawn from a round path (a Modern button's area) stays inside the path: the corner of its bounds
     ' keeps the background, the middle takes the bar.
     <Fact>

@@ -93,7 +93,7 @@ Namespace RenraRia.Dialog.Routinen
             With listBox '
                 For i As Integer = 0 To .SelectedIndices.Count - 1
                     Dim index As Integer = .SelectedIndices(i)
-                    If index > 0 Then
+                    If index > i Then
                         .Items.Insert(index - 1, .Items.Item(index))
                         .SetSelected(index - 1, True)
                         .Items.RemoveAt(index + 1)
