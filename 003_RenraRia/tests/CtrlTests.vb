@@ -593,6 +593,17 @@ Public Class CtrlTests
         End Using
     End Sub
 
+    ' Categorized favourites: an entry whose key gives level 0 after a deeper entry stands under its category.
+    <Fact>
+    Public Sub FavoritesPutAnEntryOfLevelZeroUnderItsCategory()
+        Dim file As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".ini")
+        IO.File.WriteAllText(file, "[Orte]" & vbCrLf & "1=Berlin" & vbCrLf & "2=Mitte" & vbCrLf & "0=Hamburg")
+        Using box As New VelmeLixWithCategorizedFavorites
+            box.FavoriteINI = New INI.FileBase(file)
+            Assert.Equal("Hamburg", box.Favorites.Nodes(1).LastNode.Text)
+        End Using
+    End Sub
+
     ' Info form: lines appended from another thread end up in its text box, in order.
     <Fact>
     Public Sub InfoFormCollectsTheLinesOfAWorkThread()

@@ -350,7 +350,7 @@ Imports WPLanguageID = RenraRia.Localization.LanguageID
                                     If ParentNode Is Nothing Then ParentNode = Category
                                 Else
                                     Do While ParentNode.Level + 1 <> Level
-                                        If TypeOf ParentNode Is TreeNode Then
+                                        If TypeOf ParentNode.Parent Is TreeNode Then
                                             ParentNode = ParentNode.Parent
                                         Else
                                             ParentNode = Category
