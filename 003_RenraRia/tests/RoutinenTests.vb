@@ -75,6 +75,22 @@ Public Class RoutinenTests
         End Using
     End Sub
 
+    ' List box helper: moving down a selection whose last item is already at the bottom keeps that item and the one
+    ' selected above it in their order.
+    <Fact>
+    Public Sub ListMoveDownKeepsASelectionAtTheBottomInOrder()
+        Using form As New Form, list As New System.Windows.Forms.ListBox With {.SelectionMode = SelectionMode.MultiExtended}
+            form.Controls.Add(list)
+            form.Show()
+            list.Items.AddRange({"a", "b", "c", "d"})
+            list.SetSelected(0, True)
+            list.SetSelected(2, True)
+            list.SetSelected(3, True)
+            RenraRia.Dialog.Routinen.ListBox.MoveDn(list)
+            Assert.Equal({"b", "a", "c", "d"}, list.Items.Cast(Of String).ToArray())
+        End Using
+    End Sub
+
     ' A Vista bar drawn from a round path (a Modern button's area) stays inside the path: the corner of its bounds
     ' keeps the background, the middle takes the bar.
     <Fact>

@@ -107,7 +107,7 @@ Namespace RenraRia.Dialog.Routinen
             With listBox '
                 For i As Integer = .SelectedIndices.Count - 1 To 0 Step -1
                     Dim index As Integer = .SelectedIndices(i)
-                    If index < .Items.Count - 1 Then
+                    If index < .Items.Count - .SelectedIndices.Count + i Then
                         .Items.Insert(index + 2, .Items.Item(index))
                         .SetSelected(index + 2, True)
                         .Items.RemoveAt(index)
