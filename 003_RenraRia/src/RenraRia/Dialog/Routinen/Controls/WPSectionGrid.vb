@@ -2928,7 +2928,7 @@ Restart:
 
         Next
 
-        .Key(Me.Name & "") = String.Join("-", sta)
+        .Key(Me.Name & "") = String.Join(",", sta)
 
       End If
 
@@ -2939,7 +2939,7 @@ Restart:
 
         Next
 
-        .Key(Me.Name & "" & "") = String.Join("-", sta)
+        .Key(Me.Name & "" & "") = String.Join(",", sta)
 
       End If
 
