@@ -306,6 +306,24 @@ Public Class MetaJobTests
         End Using
     End Sub
 
+    ' GPS tracks, Add: the points of the opened track are written into the GPS database, a data file and an index a year.
+    <Fact>
+    Public Sub GpxTrackIsAddedToTheGpsDatabase()
+        Dim db As String = Path.Combine(AppFunctions.DataPath(), "gpsdb")
+        If Directory.Exists(db) Then Directory.Delete(db, True)
+        Dim gpx As String = Path.Combine(Path.GetDirectoryName(MakeJpeg()), "track.gpx")
+        IO.File.WriteAllText(gpx, "<?xml version=""1.0""?><gpx version=""1.1"" creator=""test""><trk><trkseg>" &
+            "<trkpt lat=""50.7374"" lon=""7.0982""><time>2003-05-06T10:00:00Z</time></trkpt>" &
+            "<trkpt lat=""50.738"" lon=""7.099""><time>2003-05-06T10:01:00Z</time></trkpt></trkseg></trk></gpx>")
+        Using dlg As New dlgGPSTracksImport
+            dlg.Show()
+            dlg.Import(gpx)
+            AnswerMessages("cmdOk") ' the number of points added
+            Named(Of Button)(dlg, "btnAddImport").PerformClick()
+            Assert.Equal(2 * 32, New FileInfo(Path.Combine(db, "2003.tmp")).Length)
+        End Using
+    End Sub
+
     ' Places (POI, from the main window's tool bar): a place with its coordinates (as the GPS reading sets them) and a
     ' name is added; the first place asks for the name of its section.
     <Fact>

@@ -328,7 +328,7 @@ Namespace RenraRia.GPS
           ErrorIdx = 1
           DeleteFile(IO.Path.ChangeExtension(DestinationFN, "old"))
           ErrorIdx = 2
-          DeleteFile(IO.Path.ChangeExtension(DestinationFN, ""))
+          DeleteFile(DestinationFN)
           Thread.Sleep(500)
           ErrorIdx = 3
           RenameFile(DestinationFN, IO.Path.ChangeExtension(DestinationFN, ""))
