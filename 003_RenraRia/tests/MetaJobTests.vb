@@ -306,7 +306,8 @@ Public Class MetaJobTests
         End Using
     End Sub
 
-    ' GPS tracks, Add: the points of the opened track are written into the GPS database, a data file and an index a year.
+    ' GPS tracks, Add: the points of the opened track are written into the GPS database, a data file and an index a year,
+    ' and the dialog's database list shows their year.
     <Fact>
     Public Sub GpxTrackIsAddedToTheGpsDatabase()
         Dim db As String = Path.Combine(AppFunctions.DataPath(), "gpsdb")
@@ -321,6 +322,7 @@ Public Class MetaJobTests
             AnswerMessages("cmdOk") ' the number of points added
             Named(Of Button)(dlg, "btnAddImport").PerformClick()
             Assert.Equal(2 * 32, New FileInfo(Path.Combine(db, "2003.tmp")).Length)
+            Assert.Equal("2003", Named(Of RenraRia.Dialog.Routinen.Controls.WPSectionGrid)(dlg, "grdData").Sections(0).Name) ' the year is listed
         End Using
     End Sub
 

@@ -45,7 +45,7 @@ Namespace RenraRia.GPS
       Dim dd() As String = Directory.GetFiles(_BaseDir, "*.dat")
       Dim Y, Base As Integer
       For Base = 0 To dd.GetUpperBound(0)
-        If Integer.TryParse(IO.Path.GetFileNameWithoutExtension(dd(Base)), Y) AndAlso System.IO.File.Exists(IO.Path.ChangeExtension(dd(Base), "")) Then
+        If Integer.TryParse(IO.Path.GetFileNameWithoutExtension(dd(Base)), Y) AndAlso System.IO.File.Exists(IO.Path.ChangeExtension(dd(Base), "tmp")) Then
           _Years.Add(Y)
         End If
       Next
