@@ -383,6 +383,24 @@ Public Class CoreTests
         End Using
     End Sub
 
+    ' GPS database (the import dialog's delete of a day): the day that stays keeps its own points.
+    <Fact>
+    Public Sub GpsDatabaseKeepsTheOtherDayWhenADayIsRemoved()
+        Dim db As String = Path.GetDirectoryName(TempFile("x", Nothing))
+        Dim point As Func(Of Integer, Double, RenraRia.GPS.Record) = Function(day, lat) New RenraRia.GPS.Record With {.Time = New Date(2003, 5, day, 10, 0, 0), .Latitude = lat}
+        Using base As New RenraRia.GPS.GPSBase(db)
+            Assert.True(base.AddTable({point(6, 50.5), point(7, 51.5)}, 0))
+        End Using
+        Using base As New RenraRia.GPS.GPSBase(db)
+            Assert.True(base.LoadTable(2003))
+            Assert.Equal(1, base.RemoveBaseIndex(2003, base(0))) ' 7 May, the first day in the data file
+        End Using
+        Using base As New RenraRia.GPS.GPSBase(db)
+            Assert.True(base.LoadTable(2003) AndAlso base.LoadDay(0, 126))
+            Assert.Equal(50.5, base.DayRecords(0).Latitude)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub AutoLoadReloadsAFileChangedOutside()
         Dim file As String = TempFile("watch.cfg", "[S]" & vbCrLf & "a=1")

@@ -443,7 +443,7 @@ Namespace RenraRia.GPS
             ErrorIdx = 1
             DeleteFile(IO.Path.ChangeExtension(YearFN, "old"))
             ErrorIdx = 2
-            DeleteFile(IO.Path.ChangeExtension(YearFN, ""))
+            DeleteFile(YearFN)
             Thread.Sleep(500)
             ErrorIdx = 3
             RenameFile(YearFN, IO.Path.ChangeExtension(YearFN, ""))
@@ -590,7 +590,7 @@ Namespace RenraRia.GPS
             ErrorIdx = 1
             DeleteFile(IO.Path.ChangeExtension(YearFN, "old"))
             ErrorIdx = 2
-            DeleteFile(IO.Path.ChangeExtension(YearFN, ""))
+            DeleteFile(YearFN)
             Thread.Sleep(500)
             ErrorIdx = 3
             RenameFile(YearFN, IO.Path.ChangeExtension(YearFN, ""))
