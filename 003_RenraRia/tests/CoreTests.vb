@@ -366,6 +366,25 @@ Public Class CoreTests
         End Using
     End Sub
 
+    ' KML gives longitude first ("lon,lat,alt"); the placemark's time is read from its name here.
+    <Fact>
+    Public Sub KmlPlacemarkIsRead()
+        Dim file As String = TempFile("track.kml", String.Join(vbCrLf, {
+            "<?xml version=""1.0"" encoding=""UTF-8""?>",
+            "<kml xmlns=""http://www.opengis.net/kml/2.2""><Document>",
+            "<Placemark><name>Pos -05-01T10:00:00 2020</name><coordinates><coordinates>11.25,48.5,520</coordinates></coordinates></Placemark>",
+            "</Document></kml>"}))
+
+        Using track As RenraRia.GPS.Import.Import = RenraRia.GPS.Import.Import.CreateImport(file)
+            Assert.IsType(Of RenraRia.GPS.Import.KMLImport)(track)
+            Dim point As RenraRia.GPS.Record = track.Tracks()(0)
+            Assert.Equal(#5/1/2020 10:00:00 AM#, point.Time)
+            Assert.Equal(48.5, point.Latitude)
+            Assert.Equal(11.25, point.Longitude)
+            Assert.Equal(520.0F, point.Altitude)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub NmeaTrackFileIsRead()
         Dim file As String = TempFile("track.nmea", String.Join(vbCrLf, {

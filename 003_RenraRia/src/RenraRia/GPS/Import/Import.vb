@@ -455,8 +455,8 @@ Namespace RenraRia.GPS.Import
 
                                         Case "coordinates"
                                             Dim tmpValues() As String = kordin.InnerText.Split(","c)
-                                            Record.Latitude = Val(tmpValues.GetValue(0))
-                                            Record.Longitude = Val(tmpValues.GetValue(1))
+                                            Record.Longitude = Val(tmpValues.GetValue(0))
+                                            Record.Latitude = Val(tmpValues.GetValue(1))
 
                                             If tmpValues.Length > 2 Then Record.Altitude = Val(tmpValues.GetValue(2))
 
