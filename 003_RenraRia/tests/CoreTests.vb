@@ -372,7 +372,7 @@ Public Class CoreTests
         Dim file As String = TempFile("track.kml", String.Join(vbCrLf, {
             "<?xml version=""1.0"" encoding=""UTF-8""?>",
             "<kml xmlns=""http://www.opengis.net/kml/2.2""><Document>",
-            "<Placemark><name>Pos -05-01T10:00:00 2020</name><coordinates><coordinates>11.25,48.5,520</coordinates></coordinates></Placemark>",
+            "<Placemark><name>Pos -05-01T10:00:00 2020</name><Point><coordinates>11.25,48.5,520</coordinates></Point></Placemark>",
             "</Document></kml>"}))
 
         Using track As RenraRia.GPS.Import.Import = RenraRia.GPS.Import.Import.CreateImport(file)

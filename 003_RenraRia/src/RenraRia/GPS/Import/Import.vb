@@ -449,7 +449,7 @@ Namespace RenraRia.GPS.Import
                                 Record.Time = String.Join("", tmpValueList)
                                 IsValid = True
 
-                            Case NodeName = "coordinates"
+                            Case NodeName = "point"
                                 For Each kordin As Xml.XmlElement In tmpTime.ChildNodes
                                     Select Case kordin.Name.ToLower()
 
