@@ -219,6 +219,21 @@ Public Class MetaScreenTests
         End Using
     End Sub
 
+    ' Exif tab, date cell (IFDTreeNodeEXIF): a date shown with its time offset and written back unchanged keeps date and offset.
+    <Fact>
+    Public Sub ExifDateWithOffsetIsWrittenBackAsShown()
+        Dim tiff As New RenraRia.Picture.Tiff()
+        tiff.ExifCreate()
+        Dim exif As RenraRia.Picture.IFD = tiff.GetIFDByDef(RenraRia.Picture.IFDPos.ExifIFD)
+        Dim tag As RenraRia.Picture.IFDTag = exif.TagAdd(RenraRia.Picture.ExifTag.DateTimeOriginal, "2020:01:02 03:04:05", RenraRia.Picture.TIFF_IFDType.ASCIIZ)
+        exif.TagAdd(RenraRia.Picture.ExifTag.OffsetTimeOriginal, "+02:00", RenraRia.Picture.TIFF_IFDType.ASCIIZ)
+        Dim kind As Type = GetType(ExifView).GetNestedType("IFDTreeNodeEXIF", Reflection.BindingFlags.NonPublic)
+        Dim cell As Object = Activator.CreateInstance(kind, tag, exif, RenraRia.Picture.ExifTag.DateTimeOriginal, [Enum].ToObject(kind.GetNestedType("UserCommentType"), 0), 0)
+        kind.GetMethod("WriteInfo").Invoke(cell, {kind.GetMethod("ReadInfo").Invoke(cell, Nothing)})
+        Assert.Equal("2020:01:02 03:04:05", CStr(exif.Tag(RenraRia.Picture.ExifTag.DateTimeOriginal).Value).TrimEnd(ChrW(0)))
+        Assert.Equal("+02:00", CStr(exif.Tag(RenraRia.Picture.ExifTag.OffsetTimeOriginal).Value).TrimEnd(ChrW(0)))
+    End Sub
+
     ' Exif tab, detail view (ExifDetailGrid): the display of the sections kept in the settings is given back at the next
     ' start: the Exif sections and GPS shown stay shown, and the keys of no other group make a page of their own.
     <Fact>

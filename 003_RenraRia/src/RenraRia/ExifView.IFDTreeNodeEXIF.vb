@@ -101,7 +101,7 @@ Partial Public Class ExifView
                                 If i.TagExists(ExifTag.OffsetTime) Then
                                     Dim x As String = i.Tag(ExifTag.OffsetTime).Value.ToString
                                     If Not x.Contains("!") Then
-                                        s &= ChrW(&H7D) & x
+                                        s &= ChrW(&H7C) & x
                                     End If
                                 End If
                             Catch
@@ -111,7 +111,7 @@ Partial Public Class ExifView
                                 Try
                                     Dim x As String = _oIFD.Tag(ExifTag.OffsetTimeOriginal).Value.ToString
                                     If Not x.Contains("!") Then
-                                        s &= ChrW(&H7D) & x
+                                        s &= ChrW(&H7C) & x
                                     End If
                                 Catch
                                 End Try
@@ -121,7 +121,7 @@ Partial Public Class ExifView
                                 Try
                                     Dim x As String = _oIFD.Tag(ExifTag.OffsetTimeDigitized).Value.ToString
                                     If Not x.Contains("!") Then
-                                        s &= ChrW(&H7D) & x
+                                        s &= ChrW(&H7C) & x
                                     End If
                                 Catch
                                 End Try
