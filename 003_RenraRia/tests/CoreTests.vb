@@ -174,6 +174,12 @@ Public Class CoreTests
         Assert.NotEmpty(ExifView.GetLocalResources("", Nothing))
     End Sub
 
+    ' HTML text: ampersands in prose before a later semicolon are decoded without losing the rest of the text.
+    <Fact>
+    Public Sub HtmlTextWithTwoAmpersandsBeforeASemicolonIsDecoded()
+        Assert.EndsWith(" more", RenraRia.HTML.BaseTag.DecodeHTMLText("Tom & Jerry & friends; more"))
+    End Sub
+
     <Fact>
     Public Sub ErrorContainerCollectsAndRaisesErrors()
         Dim errors As New ErrorContainer("test")

@@ -362,7 +362,7 @@ Namespace RenraRia.HTML
                         End If
                 End Select
 
-                cIndex = Value.IndexOfAny(New Char() {"%"c, "&"c}, cIndex + 1)
+                cIndex = Value.IndexOfAny(New Char() {"%"c, "&"c}, Math.Max(cIndex + 1, JustAfterLastIndex))
             Loop
 
             Res.Append(Value.Substring(JustAfterLastIndex, len - JustAfterLastIndex))
