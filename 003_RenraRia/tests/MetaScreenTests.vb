@@ -234,6 +234,17 @@ Public Class MetaScreenTests
         Assert.Equal("+02:00", CStr(exif.Tag(RenraRia.Picture.ExifTag.OffsetTimeOriginal).Value).TrimEnd(ChrW(0)))
     End Sub
 
+    ' Exif tab, title cell (IFDTreeNodeEXIF): a Windows title is written as UCS-2 ending in a null and read back as typed.
+    <Fact>
+    Public Sub ExifWindowsTitleIsWrittenAndReadBack()
+        Dim tiff As New RenraRia.Picture.Tiff()
+        tiff.ExifCreate()
+        Dim kind As Type = GetType(ExifView).GetNestedType("IFDTreeNodeEXIF", Reflection.BindingFlags.NonPublic)
+        Dim cell As Object = Activator.CreateInstance(kind, Nothing, tiff.Page(0), RenraRia.Picture.ExifTag.XPTitle, [Enum].ToObject(kind.GetNestedType("UserCommentType"), 0), 0)
+        kind.GetMethod("WriteInfo").Invoke(cell, {"Hallo"})
+        Assert.Equal("Hallo", kind.GetMethod("ReadInfo").Invoke(cell, Nothing))
+    End Sub
+
     ' Exif tab, detail view (ExifDetailGrid): the display of the sections kept in the settings is given back at the next
     ' start: the Exif sections and GPS shown stay shown, and the keys of no other group make a page of their own.
     <Fact>

@@ -177,14 +177,14 @@ Partial Public Class ExifView
                     End Select
                 Case ExifTag.XPAuthor, ExifTag.XPComment, ExifTag.XPSubject, ExifTag.XPTitle
                     If _oTag.ValueType <> TIFF_IFDType.UNDEFINED Then _oTag.ValueType = TIFF_IFDType.UNDEFINED
-                    _oTag.Value = System.Text.Encoding.Unicode.GetBytes(sInfo & ChrW(1))
+                    _oTag.Value = System.Text.Encoding.Unicode.GetBytes(sInfo & ChrW(0))
                     RaiseEvent Dirty()
                     Return True
                 Case ExifTag.XPKeywords
                     If _oTag.ValueType <> TIFF_IFDType.UNDEFINED Then _oTag.ValueType = TIFF_IFDType.UNDEFINED
                     Dim i() As String = Split(sInfo, ";") '' Put in sorted order
                     Array.Sort(i, AddressOf Compare)
-                    _oTag.Value = System.Text.Encoding.Unicode.GetBytes(String.Join(ChrW(&H3A), i) & ChrW(1))
+                    _oTag.Value = System.Text.Encoding.Unicode.GetBytes(String.Join(ChrW(&H3A), i) & ChrW(0))
                     RaiseEvent Dirty()
                     Return True
                 Case ExifTag.Copyright
