@@ -234,7 +234,8 @@ Public Class MetaScreenTests
         Assert.Equal("+02:00", CStr(exif.Tag(RenraRia.Picture.ExifTag.OffsetTimeOriginal).Value).TrimEnd(ChrW(0)))
     End Sub
 
-    ' Exif tab, title cell (IFDTreeNodeEXIF): a Windows title is written as UCS-2 ending in a null and read back as typed.
+    ' Exif tab, Windows tags (IFDTreeNodeEXIF): a title is written as UCS-2 ending in a null and read back as typed; keywords
+    ' are written as Windows reads them.
     <Fact>
     Public Sub ExifWindowsTitleIsWrittenAndReadBack()
         Dim tiff As New RenraRia.Picture.Tiff()
@@ -243,6 +244,9 @@ Public Class MetaScreenTests
         Dim cell As Object = Activator.CreateInstance(kind, Nothing, tiff.Page(0), RenraRia.Picture.ExifTag.XPTitle, [Enum].ToObject(kind.GetNestedType("UserCommentType"), 0), 0)
         kind.GetMethod("WriteInfo").Invoke(cell, {"Hallo"})
         Assert.Equal("Hallo", kind.GetMethod("ReadInfo").Invoke(cell, Nothing))
+        cell = Activator.CreateInstance(kind, Nothing, tiff.Page(0), RenraRia.Picture.ExifTag.XPKeywords, [Enum].ToObject(kind.GetNestedType("UserCommentType"), 0), 0)
+        kind.GetMethod("WriteInfo").Invoke(cell, {"Rom;Oper"}) ' keywords are kept sorted, parted by semicolons
+        Assert.Equal("Oper;Rom" & ChrW(0), System.Text.Encoding.Unicode.GetString(CType(tiff.Page(0).Tag(RenraRia.Picture.ExifTag.XPKeywords).Value, Byte())))
     End Sub
 
     ' Exif tab, detail view (ExifDetailGrid): the display of the sections kept in the settings is given back at the next

@@ -184,7 +184,7 @@ Partial Public Class ExifView
                     If _oTag.ValueType <> TIFF_IFDType.UNDEFINED Then _oTag.ValueType = TIFF_IFDType.UNDEFINED
                     Dim i() As String = Split(sInfo, ";") '' Put in sorted order
                     Array.Sort(i, AddressOf Compare)
-                    _oTag.Value = System.Text.Encoding.Unicode.GetBytes(String.Join(ChrW(&H3A), i) & ChrW(0))
+                    _oTag.Value = System.Text.Encoding.Unicode.GetBytes(String.Join(ChrW(&H3B), i) & ChrW(0))
                     RaiseEvent Dirty()
                     Return True
                 Case ExifTag.Copyright
