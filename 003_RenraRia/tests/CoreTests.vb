@@ -174,10 +174,10 @@ Public Class CoreTests
         Assert.NotEmpty(ExifView.GetLocalResources("", Nothing))
     End Sub
 
-    ' HTML text: ampersands in prose before a later semicolon are decoded without losing the rest of the text.
+    ' HTML text: ampersands in prose before a later semicolon, which name no character, are kept as they stand.
     <Fact>
     Public Sub HtmlTextWithTwoAmpersandsBeforeASemicolonIsDecoded()
-        Assert.EndsWith(" more", RenraRia.HTML.BaseTag.DecodeHTMLText("Tom & Jerry & friends; more"))
+        Assert.Equal("Tom & Jerry & friends; more", RenraRia.HTML.BaseTag.DecodeHTMLText("Tom & Jerry & friends; more"))
     End Sub
 
     <Fact>

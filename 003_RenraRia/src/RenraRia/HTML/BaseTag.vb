@@ -354,7 +354,7 @@ Namespace RenraRia.HTML
                                     Case "" : Res.Append("⇔"c)
 
                                     Case Else ' unknown reference
-                                        Res.Append("'" & Value.Substring(cIndex, eIndex - cIndex) & ":")
+                                        Res.Append("&" & Value.Substring(cIndex, eIndex - cIndex) & ";")
                                 End Select
 
                                 JustAfterLastIndex = eIndex + 1
