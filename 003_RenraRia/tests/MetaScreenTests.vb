@@ -234,6 +234,17 @@ Public Class MetaScreenTests
         Assert.Equal("+02:00", CStr(exif.Tag(RenraRia.Picture.ExifTag.OffsetTimeOriginal).Value).TrimEnd(ChrW(0)))
     End Sub
 
+    ' Exif tab, user comment cell (IFDTreeNodeEXIF): a comment typed in as Unicode is read back as typed.
+    <Fact>
+    Public Sub ExifUnicodeUserCommentIsReadBackAsTyped()
+        Dim tiff As New RenraRia.Picture.Tiff()
+        tiff.ExifCreate()
+        Dim kind As Type = GetType(ExifView).GetNestedType("IFDTreeNodeEXIF", Reflection.BindingFlags.NonPublic)
+        Dim cell As Object = Activator.CreateInstance(kind, Nothing, tiff.GetIFDByDef(RenraRia.Picture.IFDPos.ExifIFD), RenraRia.Picture.ExifTag.UserComment, [Enum].ToObject(kind.GetNestedType("UserCommentType"), 2), 0)
+        kind.GetMethod("WriteInfo").Invoke(cell, {"Grüße"})
+        Assert.Equal("Grüße", kind.GetMethod("ReadInfo").Invoke(cell, Nothing))
+    End Sub
+
     ' Exif tab, Windows tags (IFDTreeNodeEXIF): a title is written as UCS-2 ending in a null and read back as typed; keywords
     ' are written as Windows reads them.
     <Fact>

@@ -158,11 +158,12 @@ Partial Public Class ExifView
                             _oTag.Value = b
                             RaiseEvent Dirty()
                             Return True
-                        Case UserCommentType.UNICODE
-                            Dim i As Integer = System.Text.Encoding.UTF8.GetByteCount(sInfo) + 9
+                        Case UserCommentType.UNICODE '' UCS-2 in the byte order of the Exif data, as ReadInfo reads it
+                            Dim e As System.Text.Encoding = If(_oTag.Root.ByteOrder = "MM", System.Text.Encoding.BigEndianUnicode, System.Text.Encoding.Unicode)
+                            Dim i As Integer = e.GetByteCount(sInfo) + 8
                             Dim b(i - 1) As Byte
                             System.Text.Encoding.ASCII.GetBytes("UNICODE", 0, 7, b, 0)
-                            System.Text.Encoding.UTF8.GetBytes(sInfo, 0, sInfo.Length, b, 8)
+                            e.GetBytes(sInfo, 0, sInfo.Length, b, 8)
                             _oTag.Value = b
                             RaiseEvent Dirty()
                             Return True
