@@ -296,7 +296,7 @@ Namespace RenraRia.File
                 If Not fadf.IsHandleCreated Then Return
             Loop
             For x As Integer = 0 To fal.Source.GetUpperBound(0) : TotalSize += fal.Source(x).Length : Next
-            While Not fadf.Visible : System.Threading.Thread.Sleep(50) : End While
+            While Not fadf.Visible OrElse Not fadf.IsHandleCreated : System.Threading.Thread.Sleep(50) : End While
             fadf.ThreadSaveRefresh() : fadf.StartAction(fal.Source.Length, TotalSize)
             For x As Integer = 0 To fal_.Source.GetUpperBound(0)
                 Do Until Not fadf.CurrentAction = WPProgress.ProgressAction.Wait : System.Threading.Thread.Sleep(50) : Loop
@@ -447,7 +447,7 @@ Namespace RenraRia.File
                 If Not fadf.IsHandleCreated Then Return
             Loop
             For x As Integer = 0 To fal.Source.GetUpperBound(0) : TotalSize += fal.Source(x).Length : Next
-            While Not fadf.Visible : System.Threading.Thread.Sleep(50) : End While
+            While Not fadf.Visible OrElse Not fadf.IsHandleCreated : System.Threading.Thread.Sleep(50) : End While
             fadf.ThreadSaveRefresh() : fadf.StartAction(fal.Source.Length, TotalSize)
             For x As Integer = 0 To fal_.Source.GetUpperBound(0)
                 Do Until Not fadf.CurrentAction = WPProgress.ProgressAction.Wait : System.Threading.Thread.Sleep(50) : Loop
