@@ -60,34 +60,20 @@ Public Class RoutinenTests
     End Sub
 
     ' List box helper (as the options dialog's lists use it): moving up a selection whose first item is already at the
-    ' top keeps that item and the next selected one in their order.
+    ' top, or down one whose last item is already at the bottom, keeps those items in their order.
     <Fact>
-    Public Sub ListMoveUpKeepsASelectionAtTheTopInOrder()
+    Public Sub ListMoveKeepsASelectionAtTheEndInOrder()
         Using form As New Form, list As New System.Windows.Forms.ListBox With {.SelectionMode = SelectionMode.MultiExtended}
             form.Controls.Add(list)
             form.Show()
             list.Items.AddRange({"a", "b", "c", "d"})
-            list.SetSelected(0, True)
-            list.SetSelected(1, True)
-            list.SetSelected(3, True)
+            For Each i As Integer In {0, 1, 3} : list.SetSelected(i, True) : Next
             RenraRia.Dialog.Routinen.ListBox.MoveUp(list)
             Assert.Equal({"a", "b", "d", "c"}, list.Items.Cast(Of String).ToArray())
-        End Using
-    End Sub
-
-    ' List box helper: moving down a selection whose last item is already at the bottom keeps that item and the one
-    ' selected above it in their order.
-    <Fact>
-    Public Sub ListMoveDownKeepsASelectionAtTheBottomInOrder()
-        Using form As New Form, list As New System.Windows.Forms.ListBox With {.SelectionMode = SelectionMode.MultiExtended}
-            form.Controls.Add(list)
-            form.Show()
-            list.Items.AddRange({"a", "b", "c", "d"})
-            list.SetSelected(0, True)
-            list.SetSelected(2, True)
-            list.SetSelected(3, True)
+            list.ClearSelected()
+            For Each i As Integer In {0, 2, 3} : list.SetSelected(i, True) : Next
             RenraRia.Dialog.Routinen.ListBox.MoveDn(list)
-            Assert.Equal({"b", "a", "c", "d"}, list.Items.Cast(Of String).ToArray())
+            Assert.Equal({"b", "a", "d", "c"}, list.Items.Cast(Of String).ToArray())
         End Using
     End Sub
 
