@@ -159,12 +159,7 @@ Partial Public Class ExifView
                             RaiseEvent Dirty()
                             Return True
                         Case UserCommentType.UNICODE '' UCS-2 in the byte order of the Exif data, as ReadInfo reads it
-                            Dim e As System.Text.Encoding = If(_oTag.Root.ByteOrder = "MM", System.Text.Encoding.BigEndianUnicode, System.Text.Encoding.Unicode)
-                            Dim i As Integer = e.GetByteCount(sInfo) + 8
-                            Dim b(i - 1) As Byte
-                            System.Text.Encoding.ASCII.GetBytes("UNICODE", 0, 7, b, 0)
-                            e.GetBytes(sInfo, 0, sInfo.Length, b, 8)
-                            _oTag.Value = b
+                            _oTag.Value = Global.RenraRia.Picture.Picture.ConvertStringToUserCommentTag(sInfo, Global.RenraRia.Picture.Picture.UserCommentType.Unicode, _oTag.Root.ByteOrder).Value
                             RaiseEvent Dirty()
                             Return True
                         Case UserCommentType.JIS
