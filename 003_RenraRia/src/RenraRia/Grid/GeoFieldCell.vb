@@ -75,7 +75,7 @@ Namespace RenraRia.Grid
                 Case TypeOf Value Is GeoCoordinate
                     gi.Value = CType(Value, GeoCoordinate)
                 Case Value Is Nothing
-                    gi.Value = If(_DefaultValue Is Nothing, Nothing, TryCast(_DefaultValue.Clone(), GeoCoordinate))
+                    gi.Value = TryCast(_DefaultValue?.Clone(), GeoCoordinate)
             End Select
         End Sub
         '''<summary>
